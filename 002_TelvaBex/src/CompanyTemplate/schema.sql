@@ -40,8 +40,8 @@ CREATE TABLE [dbo].[TblAccountTxnCategory] (
 GO
 
 CREATE TABLE [dbo].[TblAlamalyat] (
-    [Almadfo] nvarchar(250) NULL,
-    [Alqema] nvarchar(250) NULL,
+    [Almadfo] decimal(18,3) NULL DEFAULT 0,
+    [Alqema] decimal(18,3) NULL DEFAULT 0,
     [AmalyaNo] bigint NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
@@ -108,7 +108,7 @@ CREATE TABLE [dbo].[TblArchiveIndexJob] (
     [Error] nvarchar(250) NULL,
     [FileID] bigint NULL DEFAULT 0,
     [JobID] bigint NULL DEFAULT 0,
-    [LeaseUntil] nvarchar(250) NULL,
+    [LeaseUntil] datetime NULL,
     [NextPart] nvarchar(250) NULL,
     [OwnerToken] nvarchar(250) NULL,
     [Priority] bigint NULL DEFAULT 0,
@@ -135,10 +135,10 @@ GO
 
 CREATE TABLE [dbo].[TblBarcode] (
     [BarcodeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Alard] nvarchar(250) NULL,
-    [Alertefa] nvarchar(250) NULL,
+    [Alard] decimal(18,3) NULL DEFAULT 0,
+    [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
-    [Altol] nvarchar(250) NULL,
+    [Altol] decimal(18,3) NULL DEFAULT 0,
     [BarcodeSale] bit NULL DEFAULT 0,
     [BarcodeUnitID] bit NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
@@ -149,7 +149,11 @@ GO
 
 CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0
+    [Barcode] bit NULL DEFAULT 0,
+    [ChHideSar] bit NULL DEFAULT 0,
+    [Text1] nvarchar(max) NULL,
+    [Text2] nvarchar(max) NULL,
+    [Titel] nvarchar(250) NULL
 )
 GO
 
@@ -159,7 +163,7 @@ CREATE TABLE [dbo].[TblBranch] (
     [BranchDetails] nvarchar(max) NULL,
     [BranchLogoPath] nvarchar(250) NULL,
     [BranchName] nvarchar(250) NULL,
-    [BranchNo] bigint NULL DEFAULT 0,
+    [BranchNo] nvarchar(250) NULL,
     [BranchPhone] nvarchar(250) NULL,
     [DefaultKhazenaTreeID] bigint NULL DEFAULT 0,
     [DefaultStoreID] bigint NULL DEFAULT 0,
@@ -174,6 +178,7 @@ CREATE TABLE [dbo].[TblBranch] (
     [HideBranch] bit NULL DEFAULT 0,
     [InterBranchTreeID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0
@@ -332,7 +337,7 @@ CREATE TABLE [dbo].[TblCrmDocument] (
     [DocumentId] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [PeriodLabel] nvarchar(250) NULL
 )
@@ -342,7 +347,7 @@ CREATE TABLE [dbo].[TblCrmEvent] (
     [Action] char(1) NULL,
     [Details] nvarchar(max) NULL,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [OccurredUtc] datetime NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0
@@ -352,7 +357,7 @@ GO
 CREATE TABLE [dbo].[TblCrmField] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
-    [EntityKind] bigint NULL DEFAULT 0
+    [EntityKind] nvarchar(250) NULL
 )
 GO
 
@@ -367,7 +372,7 @@ CREATE TABLE [dbo].[TblCrmLookup] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Archived] nvarchar(250) NULL,
     [ColorKey] nvarchar(250) NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0
@@ -378,7 +383,7 @@ CREATE TABLE [dbo].[TblCrmMessage] (
     [ContactId] bigint NULL DEFAULT 0,
     [CreatedUtc] datetime2 NULL,
     [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] bigint NULL DEFAULT 0,
+    [EntityKind] nvarchar(250) NULL,
     [PartyId] bigint NULL DEFAULT 0,
     [Recipient] nvarchar(40) NULL,
     [RequestId] uniqueidentifier NULL,
@@ -407,7 +412,7 @@ CREATE TABLE [dbo].[TblCrmParty] (
 GO
 
 CREATE TABLE [dbo].[TblCrmPreference] (
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RowVersion] rowversion NOT NULL,
     [UserNo] bigint NULL DEFAULT 0,
@@ -450,12 +455,15 @@ GO
 CREATE TABLE [dbo].[TblCurrency] (
     [CurrID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
+    [Currda] decimal(18,3) NULL DEFAULT 0,
     [Currency] nvarchar(250) NULL,
+    [Currma] decimal(18,3) NULL DEFAULT 0,
     [CurrMelsavel] nvarchar(250) NULL,
     [CurrName] nvarchar(250) NULL,
     [CurrNo] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [Sheet_EsalCurrID] bigint NULL DEFAULT 0
 )
 GO
@@ -482,7 +490,7 @@ CREATE TABLE [dbo].[TblCustomerGroup] (
     [CustomerGroupID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CustomerEstehqaqDay] bigint NULL DEFAULT 0,
     [CustomerGroupName] nvarchar(250) NULL,
-    [CustomerMaxMelsavel] nvarchar(250) NULL,
+    [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
@@ -535,6 +543,7 @@ GO
 
 CREATE TABLE [dbo].[TblDoctorEncounter] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AmendmentReason] nvarchar(max) NULL,
     [AssessmentSummary] nvarchar(250) NULL,
     [ChiefComplaint] nvarchar(250) NULL,
     [CompletedDate] date NULL,
@@ -552,8 +561,9 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EncounterDate] datetime NULL,
     [EncounterTime] datetime NULL,
-    [EncounterType] bigint NULL DEFAULT 0,
+    [EncounterType] nvarchar(250) NULL,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EpisodeID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FollowUpDate] datetime NULL,
     [IsCompleted] bit NULL DEFAULT 0,
@@ -568,20 +578,56 @@ CREATE TABLE [dbo].[TblDoctorEncounter] (
     [SickNo] bigint NULL DEFAULT 0,
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
-    [SignedUser] nvarchar(250) NULL,
+    [SignedUser] decimal(18,3) NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
     [SubjectiveSummary] nvarchar(250) NULL,
     [VersionNo] nvarchar(250) NULL
 )
 GO
 
+CREATE TABLE [dbo].[TblDoctorEncounterAudit] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActingDocNo] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
+    [ComputerName] nvarchar(250) NULL,
+    [Del] int NULL DEFAULT 0,
+    [DetailText] nvarchar(max) NULL,
+    [EncounterID] bigint NULL DEFAULT 0,
+    [EventDate] date NULL,
+    [EventText] nvarchar(max) NULL,
+    [EventTime] time(7) NULL,
+    [EventType] nvarchar(100) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [Section] nvarchar(200) NULL,
+    [SickNo] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [dbo].[TblDoctorEncounterDiagnosis] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddToProblemList] nvarchar(250) NULL,
+    [BodySite] nvarchar(250) NULL,
+    [ClinicalStatus] nvarchar(250) NULL,
+    [CodeDisplay] nvarchar(250) NULL,
+    [CodeSystem] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DiagnosisCode] nvarchar(250) NULL,
     [DiagnosisText] nvarchar(max) NULL,
+    [DiagnosisType] bigint NULL DEFAULT 0,
     [EncounterID] bigint NULL DEFAULT 0,
     [IsPrimary] bit NULL DEFAULT 0,
-    [SequenceNo] bigint NULL DEFAULT 0
+    [Laterality] nvarchar(250) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SequenceNo] bigint NULL DEFAULT 0,
+    [Severity] varchar(20) NULL,
+    [VerificationStatus] nvarchar(250) NULL
 )
 GO
 
@@ -611,6 +657,7 @@ GO
 
 CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
     [DocType] bigint NULL DEFAULT 0
 )
 GO
@@ -638,7 +685,7 @@ GO
 
 CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
     [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Generation] nvarchar(250) NULL
+    [Generation] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -712,8 +759,8 @@ CREATE TABLE [dbo].[TblEsal] (
     [BranchID] bigint NULL DEFAULT 0,
     [CurrCost_da] decimal(18,3) NULL DEFAULT 0,
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlkhasm] nvarchar(250) NULL,
-    [CurrEsalAlQema] nvarchar(250) NULL,
+    [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlQema_da] nvarchar(250) NULL,
     [CurrEsalAlQema_ma] nvarchar(250) NULL,
     [CurrID] bigint NULL DEFAULT 0,
@@ -734,15 +781,16 @@ CREATE TABLE [dbo].[TblEsal] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [EsalAlkhasm] nvarchar(250) NULL,
-    [EsalAlQema] nvarchar(250) NULL,
+    [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema_da] nvarchar(250) NULL,
-    [EsalAlQema_ma] nvarchar(250) NULL,
+    [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
     [EsalPrinted] nvarchar(250) NULL,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraMasrofID] bigint NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
@@ -788,7 +836,7 @@ GO
 
 CREATE TABLE [dbo].[TblEwa] (
     [AlqesmName] nvarchar(250) NULL,
-    [BedNo] bigint NULL DEFAULT 0,
+    [BedNo] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
@@ -803,14 +851,14 @@ CREATE TABLE [dbo].[TblEwa] (
     [EnterTime] datetime NULL,
     [ExitDate] datetime NULL,
     [ExitTime] datetime NULL,
-    [FileExit] nvarchar(250) NULL,
+    [FileExit] decimal(18,3) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
     [RoomInvoiceDays] bigint NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
-    [RoomNo] bigint NULL DEFAULT 0,
+    [RoomNo] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -825,11 +873,11 @@ CREATE TABLE [dbo].[TblFatora] (
     [CheckInDate] bit NULL DEFAULT 0,
     [CheckOutDate] bit NULL DEFAULT 0,
     [CompanyID] bigint NULL DEFAULT 0,
-    [CurrFatoraAlbaqy] nvarchar(250) NULL,
-    [CurrFatoraAlkhasm] nvarchar(250) NULL,
-    [CurrFatoraAlmadfo] nvarchar(250) NULL,
-    [CurrFatoraAlmadfoCard] nvarchar(250) NULL,
-    [CurrFatoraAlsafy] nvarchar(250) NULL,
+    [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0,
+    [CurrFatoraAlsafy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
@@ -839,8 +887,8 @@ CREATE TABLE [dbo].[TblFatora] (
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
-    [DocumentDateSadad] nvarchar(250) NULL,
-    [DocumentDateTaslem] nvarchar(250) NULL,
+    [DocumentDateSadad] datetime NULL,
+    [DocumentDateTaslem] datetime NULL,
     [DocumentID] bigint NULL DEFAULT 0,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -853,14 +901,15 @@ CREATE TABLE [dbo].[TblFatora] (
     [EstelamType] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
     [ExpenseAllocationMode] bigint NULL DEFAULT 0,
-    [FatoraAlbaqy] nvarchar(250) NULL,
-    [FatoraAlkhasm] nvarchar(250) NULL,
-    [FatoraAlmadfo] nvarchar(250) NULL,
-    [FatoraAlmadfoCard] nvarchar(250) NULL,
-    [FatoraAlsafy] nvarchar(250) NULL,
-    [FatoraBusy] nvarchar(250) NULL,
+    [Family] nvarchar(250) NULL,
+    [FatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlmadfo] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlmadfoCard] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAlsafy] decimal(18,3) NULL DEFAULT 0,
+    [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
-    [FatoraBusyUntil] nvarchar(250) NULL,
+    [FatoraBusyUntil] datetime NULL,
     [FatoraBusyUser] nvarchar(250) NULL,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
@@ -870,7 +919,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] nvarchar(250) NULL,
+    [FatoraPrinted] decimal(18,3) NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -883,7 +932,8 @@ CREATE TABLE [dbo].[TblFatora] (
     [HajezID] bigint NULL DEFAULT 0,
     [HasMarbleDetails] bit NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
-    [ManufacturingBatchVersion] nvarchar(250) NULL,
+    [ManufacturingBatchVersion] decimal(18,3) NULL DEFAULT 0,
+    [Net] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [OfflineRef] nvarchar(250) NULL,
     [OrderClosedBy] nvarchar(250) NULL,
@@ -895,16 +945,18 @@ CREATE TABLE [dbo].[TblFatora] (
     [RealCheckOutDate] datetime NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [RoomID] bigint NULL DEFAULT 0,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sheet] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [SourcePrescriptionID] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [ToStoreID] bigint NULL DEFAULT 0,
+    [Total] decimal(18,3) NULL DEFAULT 0,
     [ToTreeCostID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0,
@@ -912,6 +964,7 @@ CREATE TABLE [dbo].[TblFatora] (
     [TreeID_Card] bigint NULL DEFAULT 0,
     [TreeID_Khazena] bigint NULL DEFAULT 0,
     [TreeID_Mandob] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0,
     [VarianceAwaiting] nvarchar(250) NULL
 )
 GO
@@ -950,13 +1003,14 @@ GO
 
 CREATE TABLE [dbo].[TblFatoraHaraka] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Aladad] nvarchar(250) NULL,
-    [Alard] nvarchar(250) NULL,
-    [Alertefa] nvarchar(250) NULL,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
+    [Alard] decimal(18,3) NULL DEFAULT 0,
+    [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
-    [Almadfo] nvarchar(250) NULL,
-    [AltahmelQema] nvarchar(250) NULL,
-    [Altol] nvarchar(250) NULL,
+    [Almadfo] decimal(18,3) NULL DEFAULT 0,
+    [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
+    [Altol] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeID] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -965,13 +1019,16 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] nvarchar(250) NULL,
+    [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [DocumentWait] int NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExpectedDate] datetime NULL,
-    [ExpenseAllocated] nvarchar(250) NULL,
+    [ExpenseAllocated] decimal(18,3) NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraKmia] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
@@ -988,31 +1045,33 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [ItemName] nvarchar(max) NULL,
     [JardCalcVersion] bigint NULL DEFAULT 0,
     [KhedmaDate] datetime NULL,
-    [Kmia] nvarchar(250) NULL,
+    [Kmia] decimal(18,3) NULL DEFAULT 0,
     [KmiaJard] decimal(18,3) NULL DEFAULT 0,
-    [KmiaPay] bigint NULL DEFAULT 0,
-    [KmiaShra] nvarchar(250) NULL,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LabMahlolNo] bigint NULL DEFAULT 0,
     [LabResult] nvarchar(250) NULL,
     [LineIndex] bigint NULL DEFAULT 0,
     [ManualExpenseAllocation] nvarchar(250) NULL,
     [MarbleGroupID] bigint NULL DEFAULT 0,
     [MarbleUnitName] nvarchar(250) NULL,
-    [MaxUnitKmia] nvarchar(250) NULL,
+    [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0,
     [MedicalServiceID] uniqueidentifier NULL,
-    [MontajItemNisba] decimal(18,3) NULL DEFAULT 0,
+    [MontajItemNisba] nvarchar(250) NULL,
     [Note] nvarchar(max) NULL,
-    [Printed] nvarchar(250) NULL,
+    [Printed] int NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
     [RecNote] nvarchar(max) NULL,
     [Sar] decimal(18,3) NULL DEFAULT 0,
+    [SaveUser] bigint NULL DEFAULT 0,
     [SilaLineOrder] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreName] nvarchar(max) NULL,
     [Sum] decimal(18,3) NULL DEFAULT 0,
-    [SumAlmadfo] nvarchar(250) NULL,
+    [SumAlmadfo] decimal(18,3) NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
@@ -1054,6 +1113,7 @@ CREATE TABLE [dbo].[TblFinancialTxn] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [FinancialTxnID] bigint NULL DEFAULT 0,
     [HeaderTreeCostID] bigint NULL DEFAULT 0,
     [HeaderTreeID] bigint NULL DEFAULT 0,
@@ -1101,7 +1161,7 @@ CREATE TABLE [dbo].[TblGarmetraAmal] (
     [FatoraType] bigint NULL DEFAULT 0,
     [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalDateClose] nvarchar(250) NULL,
-    [GarmetraAmalDateFinish] nvarchar(250) NULL,
+    [GarmetraAmalDateFinish] datetime NULL,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
     [GarmetraAmalName] nvarchar(250) NULL,
     [GarmetraAmalState] bigint NULL DEFAULT 0,
@@ -1111,6 +1171,7 @@ CREATE TABLE [dbo].[TblGarmetraAmal] (
     [OrderFatoraID] bigint NULL DEFAULT 0,
     [OrderSheetID] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
+    [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -1124,7 +1185,7 @@ GO
 CREATE TABLE [dbo].[TblGarmetraAmalAndTree] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AmalNote] nvarchar(max) NULL,
-    [AmalQema] nvarchar(250) NULL,
+    [AmalQema] decimal(18,3) NULL DEFAULT 0,
     [AmalTreeID] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0
 )
@@ -1133,7 +1194,7 @@ GO
 CREATE TABLE [dbo].[TblGeneralArchiveAcl] (
     [FolderID] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [Rights] bigint NULL DEFAULT 0
+    [Rights] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -1159,6 +1220,7 @@ CREATE TABLE [dbo].[TblGeneralArchiveFolder] (
 GO
 
 CREATE TABLE [dbo].[TblGroupAndSheet] (
+    [DocumentType] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
     [SheetID] bigint NULL DEFAULT 0
 )
@@ -1198,10 +1260,14 @@ GO
 CREATE TABLE [dbo].[TblInfo] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Adress] nvarchar(max) NULL,
+    [Adress_2] nvarchar(max) NULL,
     [ClientName] nvarchar(250) NULL,
     [ImagePath] nvarchar(250) NULL,
+    [Note] nvarchar(max) NULL,
     [SubTitel] nvarchar(250) NULL,
-    [Titel] nvarchar(250) NULL
+    [SubTitel_2] nvarchar(250) NULL,
+    [Titel] nvarchar(250) NULL,
+    [Titel_2] nvarchar(250) NULL
 )
 GO
 
@@ -1218,6 +1284,7 @@ CREATE TABLE [dbo].[TblInventoryEffectiveMovementLink] (
     [OriginDocumentType] bigint NULL DEFAULT 0,
     [OriginFatoraID] bigint NULL DEFAULT 0,
     [RecordedBy] nvarchar(250) NULL,
+    [SheetID] bigint NULL DEFAULT 0,
     [SourceDocumentType] bigint NULL DEFAULT 0,
     [SourceFatoraID] bigint NULL DEFAULT 0,
     [SourceJardSessionLineID] bigint NULL DEFAULT 0,
@@ -1293,17 +1360,19 @@ GO
 CREATE TABLE [dbo].[TblItem] (
     [ItemID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Attribute] nvarchar(250) NULL,
-    [CarHajez] nvarchar(250) NULL,
+    [Balance] decimal(18,3) NULL DEFAULT 0,
+    [CarHajez] decimal(18,3) NULL DEFAULT 0,
     [CarHajezDate] datetime NULL,
     [CarHajezName] nvarchar(250) NULL,
     [CarIDNo] nvarchar(250) NULL,
-    [CarSale] nvarchar(250) NULL,
+    [CarSale] decimal(18,3) NULL DEFAULT 0,
     [CarSaleDate] datetime NULL,
     [CarSaleName] nvarchar(250) NULL,
     [CarStore] nvarchar(250) NULL,
     [CarStoreDate] datetime NULL,
     [CarStoreName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
+    [CategoryID] bigint NULL DEFAULT 0,
     [CollapsedName] nvarchar(250) NULL,
     [DefultItemBarcode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -1320,13 +1389,14 @@ CREATE TABLE [dbo].[TblItem] (
     [IsMorajaa] bit NULL DEFAULT 0,
     [IsRoom] bit NULL DEFAULT 0,
     [ItemAlwasf] nvarchar(max) NULL,
+    [ItemBarcode] nvarchar(250) NULL,
     [ItemBarPrinter] nvarchar(250) NULL,
     [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemCurrID] bigint NULL DEFAULT 0,
     [ItemForma] nvarchar(250) NULL,
     [ItemFullName] nvarchar(250) NULL,
-    [ItemHasSerialNumber] nvarchar(250) NULL,
-    [ItemHasSlahia] nvarchar(250) NULL,
+    [ItemHasSerialNumber] decimal(18,3) NULL DEFAULT 0,
+    [ItemHasSlahia] decimal(18,3) NULL DEFAULT 0,
     [ItemImage] varbinary(max) NULL,
     [ItemKham1] nvarchar(250) NULL,
     [ItemKham1Wazn] decimal(18,3) NULL DEFAULT 0,
@@ -1335,18 +1405,18 @@ CREATE TABLE [dbo].[TblItem] (
     [ItemKham3] nvarchar(250) NULL,
     [ItemKham3Wazn] decimal(18,3) NULL DEFAULT 0,
     [ItemKlasheh] nvarchar(250) NULL,
-    [ItemMelsavel] nvarchar(250) NULL,
-    [ItemMelsavelLow] nvarchar(250) NULL,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [ItemMelsavelLow] decimal(18,3) NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
-    [ItemNo] bigint NULL DEFAULT 0,
+    [ItemNo] nvarchar(250) NULL,
     [ItemNote] nvarchar(max) NULL,
-    [ItemOnPay] nvarchar(250) NULL,
+    [ItemOnPay] decimal(18,3) NULL DEFAULT 0,
     [ItemSar] decimal(18,3) NULL DEFAULT 0,
     [ItemSarJ] decimal(18,3) NULL DEFAULT 0,
     [ItemSarJJ] decimal(18,3) NULL DEFAULT 0,
     [ItemSecondName] nvarchar(250) NULL,
-    [ItemStopHaraka] nvarchar(250) NULL,
-    [ItemStopPay] nvarchar(250) NULL,
+    [ItemStopHaraka] decimal(18,3) NULL DEFAULT 0,
+    [ItemStopPay] decimal(18,3) NULL DEFAULT 0,
     [ItemTalabyaPrinter] nvarchar(250) NULL,
     [ItemType] bigint NULL DEFAULT 0,
     [ItemWarning] nvarchar(250) NULL,
@@ -1358,14 +1428,19 @@ CREATE TABLE [dbo].[TblItem] (
     [MontajColor3] nvarchar(250) NULL,
     [MontajColor4] nvarchar(250) NULL,
     [MontajColor5] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
     [RoomCount] bigint NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
-    [RoomNo] bigint NULL DEFAULT 0,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomNo] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [RoomType] bigint NULL DEFAULT 0,
     [SmartDeviceID] bigint NULL DEFAULT 0,
-    [Stock] nvarchar(250) NULL
+    [SortOrder] int NULL DEFAULT 0,
+    [Stock] nvarchar(250) NULL,
+    [TreeID] bigint NULL DEFAULT 0,
+    [UnitID] bigint NULL DEFAULT 0,
+    [Value] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -1373,13 +1448,13 @@ CREATE TABLE [dbo].[TblItemGift] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ItemID] bigint NULL DEFAULT 0,
     [ItemIDGift] nvarchar(250) NULL,
-    [ItemKmiaGift] nvarchar(250) NULL,
-    [ItemKmiaToGift] nvarchar(250) NULL
+    [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0,
+    [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
 CREATE TABLE [dbo].[TblItemImportLedger] (
-    [EntityType] bigint NULL DEFAULT 0,
+    [EntityType] nvarchar(250) NULL,
     [ImportBatchKey] nvarchar(250) NULL
 )
 GO
@@ -1427,8 +1502,8 @@ GO
 CREATE TABLE [dbo].[TblKhedma] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Advice] nvarchar(250) NULL,
-    [Alkhasm] nvarchar(250) NULL,
-    [Alsafy] nvarchar(250) NULL,
+    [Alkhasm] decimal(18,3) NULL DEFAULT 0,
+    [Alsafy] decimal(18,3) NULL DEFAULT 0,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -1441,6 +1516,7 @@ CREATE TABLE [dbo].[TblKhedma] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
+    [EsalDon] nvarchar(250) NULL,
     [EsalNo] bigint NULL DEFAULT 0,
     [Examination] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -1455,6 +1531,7 @@ CREATE TABLE [dbo].[TblKhedma] (
     [PayMethod] nvarchar(250) NULL,
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [RoomChargeEnterNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -1466,10 +1543,10 @@ CREATE TABLE [dbo].[TblKhedma] (
     [TotalAlmadfo] decimal(18,3) NULL DEFAULT 0,
     [UltraSound] nvarchar(250) NULL,
     [UserName] nvarchar(250) NULL,
-    [VisitDon] nvarchar(250) NULL,
+    [VisitDon] decimal(18,3) NULL DEFAULT 0,
     [VisitFatra] nvarchar(250) NULL,
     [VisitNo] bigint NULL DEFAULT 0,
-    [VisitType] bigint NULL DEFAULT 0
+    [VisitType] nvarchar(250) NULL
 )
 GO
 
@@ -1569,11 +1646,13 @@ CREATE TABLE [dbo].[TblLabExternalRequest] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PostedQaidID] bigint NULL DEFAULT 0,
+    [RequestedDate] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SickNo] bigint NULL DEFAULT 0,
+    [SourceEncounterID] bigint NULL DEFAULT 0,
     [SupplierTreeID] bigint NULL DEFAULT 0
 )
 GO
@@ -1593,7 +1672,7 @@ CREATE TABLE [dbo].[TblLabInstrument] (
     [IsActive] bit NULL DEFAULT 0,
     [IsListening] bit NULL DEFAULT 0,
     [LastMessageAt] datetime NULL,
-    [ListenPort] nvarchar(250) NULL,
+    [ListenPort] decimal(18,3) NULL DEFAULT 0,
     [ModelName] nvarchar(250) NULL,
     [Protocol] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -1623,7 +1702,8 @@ CREATE TABLE [dbo].[TblLabNormalValue] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [LabMahlolNo] bigint NULL DEFAULT 0
+    [LabMahlolNo] bigint NULL DEFAULT 0,
+    [LabNormalValue] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -1669,7 +1749,7 @@ CREATE TABLE [dbo].[TblLabReagentLot] (
     [Del] int NULL DEFAULT 0,
     [ExpiryDate] datetime NULL,
     [IsActive] bit NULL DEFAULT 0,
-    [LotNumber] bigint NULL DEFAULT 0,
+    [LotNumber] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentName] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -1809,15 +1889,19 @@ CREATE TABLE [dbo].[TblLabResultTemplateField] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaName] nvarchar(250) NULL,
+    [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
     [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
     [IsRequired] bit NULL DEFAULT 0,
+    [ItemCode] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TemplateID] bigint NULL DEFAULT 0,
+    [TemplateTitle] nvarchar(250) NULL,
     [UnitLabel] nvarchar(250) NULL
 )
 GO
@@ -1829,7 +1913,7 @@ CREATE TABLE [dbo].[TblLabResultValue] (
     [DisplayOrder] int NULL DEFAULT 0,
     [ExpectedText] nvarchar(max) NULL,
     [FieldKey] nvarchar(250) NULL,
-    [FieldKind] bigint NULL DEFAULT 0,
+    [FieldKind] nvarchar(250) NULL,
     [FieldLabel] nvarchar(250) NULL,
     [Filled] nvarchar(250) NULL,
     [GroupName] nvarchar(250) NULL,
@@ -1987,7 +2071,7 @@ CREATE TABLE [dbo].[TblMainDeviceClaim] (
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
-    [Generation] nvarchar(250) NULL,
+    [Generation] decimal(18,3) NULL DEFAULT 0,
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
@@ -2023,6 +2107,7 @@ CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,3) NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
     [RecipeLineID] bigint NULL DEFAULT 0
 )
@@ -2144,16 +2229,20 @@ CREATE TABLE [dbo].[TblMarbleCutWage] (
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
-    [NetMaterialCurrency] nvarchar(250) NULL,
+    [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
-    [WageBase] nvarchar(250) NULL,
+    [WageBase] decimal(18,3) NULL DEFAULT 0,
     [WageCurrency] nvarchar(250) NULL,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -2203,7 +2292,7 @@ CREATE TABLE [dbo].[TblMarbleGroup] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] nvarchar(250) NULL,
+    [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0
@@ -2211,6 +2300,7 @@ CREATE TABLE [dbo].[TblMarbleGroup] (
 GO
 
 CREATE TABLE [dbo].[TblMarbleOperation] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Category] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -2221,12 +2311,14 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [GroupID] bigint NULL DEFAULT 0,
     [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [ManualWageQuantity] decimal(18,3) NULL DEFAULT 0,
-    [NetServiceCurrency] nvarchar(250) NULL,
+    [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
     [NewOperation] nvarchar(250) NULL,
     [OldOperation] nvarchar(250) NULL,
     [OperationID] bigint NULL DEFAULT 0,
@@ -2241,7 +2333,7 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [SketchMarkup] nvarchar(250) NULL,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
-    [WageBase] nvarchar(250) NULL,
+    [WageBase] decimal(18,3) NULL DEFAULT 0,
     [WageCurrency] nvarchar(250) NULL,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -2383,7 +2475,7 @@ GO
 CREATE TABLE [dbo].[TblMedicalPrescription] (
     [PrescriptionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChartGeneratedAt] datetime NULL,
-    [ChartVersion] nvarchar(250) NULL,
+    [ChartVersion] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -2490,6 +2582,7 @@ CREATE TABLE [dbo].[TblMedicalSpecialtyModule] (
 GO
 
 CREATE TABLE [dbo].[TblMedicalTextTemplate] (
+    [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -2510,6 +2603,7 @@ CREATE TABLE [dbo].[TblNisba] (
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExamNo] bigint NULL DEFAULT 0,
     [PriceNo] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
@@ -2580,7 +2674,7 @@ CREATE TABLE [dbo].[TblPartyContact] (
     [Note] nvarchar(max) NULL,
     [PartyID] bigint NULL DEFAULT 0,
     [Phone] nvarchar(250) NULL,
-    [Preferred] nvarchar(250) NULL,
+    [Preferred] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2600,7 +2694,7 @@ CREATE TABLE [dbo].[TblPartyLink] (
     [EditUser] bigint NULL DEFAULT 0,
     [IsCurrent] bit NULL DEFAULT 0,
     [PartyID] bigint NULL DEFAULT 0,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2625,7 +2719,7 @@ CREATE TABLE [dbo].[TblPatientClinicalForm] (
     [SickNo] bigint NULL DEFAULT 0,
     [SignedDate] datetime NULL,
     [SignedTime] datetime NULL,
-    [SignedUser] nvarchar(250) NULL,
+    [SignedUser] decimal(18,3) NULL DEFAULT 0,
     [VersionNo] nvarchar(250) NULL
 )
 GO
@@ -2673,7 +2767,11 @@ CREATE TABLE [dbo].[TblPatientProblemList] (
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [Notes] nvarchar(max) NULL,
+    [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [Severity] varchar(20) NULL,
     [SickNo] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL
@@ -2708,6 +2806,7 @@ CREATE TABLE [dbo].[TblPresFrquency] (
 GO
 
 CREATE TABLE [dbo].[TblPresName] (
+    [Del] int NULL DEFAULT 0,
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL
 )
@@ -2761,11 +2860,13 @@ GO
 CREATE TABLE [dbo].[TblPriceExam] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ComNisba] nvarchar(250) NULL,
+    [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
     [ExamCount] bigint NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
@@ -2843,10 +2944,10 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [ElkhsmMenHesabarhanBahz] bit NULL DEFAULT 0,
-    [EndSession] bigint NULL DEFAULT 0,
+    [EndSession] decimal(18,3) NULL DEFAULT 0,
     [EntajCostQema] decimal(18,3) NULL DEFAULT 0,
     [EnterFatoraGarmetra] int NULL DEFAULT 0,
-    [EnterProject] nvarchar(250) NULL,
+    [EnterProject] decimal(18,3) NULL DEFAULT 0,
     [EnterTreeCost] int NULL DEFAULT 0,
     [EventTime] decimal(18,3) NULL DEFAULT 0,
     [GroupTalabyaPrinter] bit NULL,
@@ -2860,14 +2961,14 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
     [HospitalStructuredPrescription] bit NULL DEFAULT 0,
     [KeyDr] nvarchar(250) NULL,
-    [LabExternalBilling] nvarchar(250) NULL,
-    [LabExternalPostJournal] nvarchar(250) NULL,
-    [LabExternalPriceSource] decimal(18,3) NULL DEFAULT 0,
+    [LabExternalBilling] int NULL DEFAULT 0,
+    [LabExternalPostJournal] int NULL DEFAULT 0,
+    [LabExternalPriceSource] int NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
-    [LabLabelsAtReception] nvarchar(250) NULL,
-    [LegacyOrderLinkUi] nvarchar(250) NULL,
+    [LabLabelsAtReception] int NULL DEFAULT 0,
+    [LegacyOrderLinkUi] int NULL DEFAULT 0,
     [ManufacturingEffectiveCorrection] bit NULL,
-    [MarbleCatalogVersion] nvarchar(250) NULL,
+    [MarbleCatalogVersion] decimal(18,3) NULL DEFAULT 0,
     [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
     [MarbleJournalSheetID] bigint NULL DEFAULT 0,
     [MarbleSchemaReady] bit NULL DEFAULT 0,
@@ -2875,11 +2976,11 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [NewAfterSave] bit NULL DEFAULT 0,
     [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
     [OrderAutoPermit] bit NULL,
-    [OrderIssueInvoiceSheet] nvarchar(250) NULL,
+    [OrderIssueInvoiceSheet] int NULL DEFAULT 0,
     [OrderProductionCreditTree] decimal(18,3) NULL DEFAULT 0,
-    [OrderProductionSheet] nvarchar(250) NULL,
-    [OrderProductionValuation] nvarchar(250) NULL,
-    [OrderReceiptInvoiceSheet] nvarchar(250) NULL,
+    [OrderProductionSheet] int NULL DEFAULT 0,
+    [OrderProductionValuation] int NULL DEFAULT 0,
+    [OrderReceiptInvoiceSheet] int NULL DEFAULT 0,
     [PaperType] int NULL DEFAULT 0,
     [PrintAfterSave] int NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
@@ -2906,7 +3007,7 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [ShowSadadForm] bit NULL DEFAULT 0,
     [ShowTreeAsTreeCost] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
-    [SilaClassicShell] nvarchar(250) NULL,
+    [SilaClassicShell] int NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
     [SMSApiKey] nvarchar(250) NULL,
@@ -2968,6 +3069,7 @@ CREATE TABLE [dbo].[TblProject] (
     [EditUser] bigint NULL DEFAULT 0,
     [EstimatedCost] decimal(18,3) NULL DEFAULT 0,
     [HideProject] bit NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [ProjectDetails] nvarchar(max) NULL,
     [ProjectName] nvarchar(250) NULL,
     [ProjectNo] bigint NULL DEFAULT 0,
@@ -2989,9 +3091,10 @@ CREATE TABLE [dbo].[TblProjectItem] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [HideItem] bit NULL DEFAULT 0,
+    [ItemCount] int NULL DEFAULT 0,
     [ItemName] nvarchar(max) NULL,
-    [ItemNo] bigint NULL DEFAULT 0,
-    [LastAlertThreshold] nvarchar(250) NULL,
+    [ItemNo] nvarchar(250) NULL,
+    [LastAlertThreshold] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PlannedCost] decimal(18,3) NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
@@ -3010,7 +3113,7 @@ CREATE TABLE [dbo].[TblPurchaseVariance] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [Difference] nvarchar(250) NULL,
+    [Difference] decimal(18,3) NULL DEFAULT 0,
     [DifferencePercent] decimal(18,3) NULL DEFAULT 0,
     [InvoiceDocType] bigint NULL DEFAULT 0,
     [InvoicedPrice] decimal(18,3) NULL DEFAULT 0,
@@ -3036,6 +3139,7 @@ GO
 
 CREATE TABLE [dbo].[TblQaid] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [Curr] nvarchar(250) NULL,
     [CurrCost] decimal(18,3) NULL DEFAULT 0,
@@ -3053,6 +3157,7 @@ CREATE TABLE [dbo].[TblQaid] (
     [EnterNo] bigint NULL DEFAULT 0,
     [GarmetraAmalHarakaType] bigint NULL DEFAULT 0,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
+    [LineCount] bigint NULL DEFAULT 0,
     [LineDate] datetime NULL,
     [ma] decimal(18,3) NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
@@ -3085,13 +3190,14 @@ CREATE TABLE [dbo].[TblQaidNo] (
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [Family] nvarchar(250) NULL,
     [IsQaidFirst] bit NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidDate] datetime NULL,
-    [QaidDon] bigint NULL DEFAULT 0,
+    [QaidDon] decimal(18,3) NULL DEFAULT 0,
     [QaidNote] nvarchar(max) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
@@ -3121,7 +3227,7 @@ CREATE TABLE [dbo].[TblReminder] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SnoozeUntil] nvarchar(250) NULL,
+    [SnoozeUntil] datetime NULL,
     [SourceID] bigint NULL DEFAULT 0,
     [SourceKind] nvarchar(50) NULL,
     [SourceSheetID] bigint NULL DEFAULT 0,
@@ -3238,7 +3344,8 @@ CREATE TABLE [dbo].[TblScanner] (
     [MedicalServiceID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0
+    [SaveUser] bigint NULL DEFAULT 0,
+    [ScanType] bigint NULL DEFAULT 0
 )
 GO
 
@@ -3526,8 +3633,8 @@ CREATE TABLE [dbo].[TblSerialNumber] (
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
     [SerialItemID] nvarchar(250) NULL,
-    [SerialKmiaPay] nvarchar(250) NULL,
-    [SerialKmiaShra] nvarchar(250) NULL,
+    [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL
 )
 GO
@@ -3535,44 +3642,76 @@ GO
 CREATE TABLE [dbo].[TblSheet] (
     [SheetID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0,
-    [BillingPolicy] nvarchar(250) NULL,
+    [BillingPolicy] decimal(18,3) NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
+    [ChEsalSarfDriver] bit NULL DEFAULT 0,
+    [ChFatoraBarcode] bit NULL DEFAULT 0,
+    [ChFatoraLiveEnter] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DocumentSing] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EsalCurrID] bigint NULL DEFAULT 0,
+    [EsalHajezCurrID] bigint NULL DEFAULT 0,
+    [EsalHajezPrintCopy] decimal(18,3) NULL DEFAULT 0,
+    [EsalHajezTreeCostID] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_da] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_da2] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_ma] bigint NULL DEFAULT 0,
+    [EsalHajezTreeID_ma2] bigint NULL DEFAULT 0,
+    [EsalTreeCostID_da] bigint NULL DEFAULT 0,
+    [EsalTreeCostID_ma] bigint NULL DEFAULT 0,
     [EsalTreeID_da] bigint NULL DEFAULT 0,
     [EsalTreeID_da2] bigint NULL DEFAULT 0,
     [EsalTreeID_ma] bigint NULL DEFAULT 0,
     [EsalTreeID_ma2] bigint NULL DEFAULT 0,
-    [Fatora_Hajez] nvarchar(250) NULL,
-    [Fatora_Hotel] nvarchar(250) NULL,
-    [Fatora_Masrof] nvarchar(250) NULL,
-    [Fatora_Resturant] nvarchar(250) NULL,
+    [Fatora_DeviceFix] bit NULL DEFAULT 0,
+    [Fatora_Hajez] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_Hotel] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_Masrof] decimal(18,3) NULL DEFAULT 0,
+    [Fatora_POS] bit NULL DEFAULT 0,
+    [Fatora_Resturant] decimal(18,3) NULL DEFAULT 0,
+    [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraBottomNote] nvarchar(max) NULL,
     [FatoraCurrID] bigint NULL DEFAULT 0,
     [FatoraEntajStoreID] bigint NULL DEFAULT 0,
+    [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0,
+    [FatoraNaqdyAjel] nvarchar(250) NULL,
     [FatoraSarType] bigint NULL DEFAULT 0,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
+    [FatoraTreeID_Mandob] bigint NULL DEFAULT 0,
+    [HideFatoraDetails] bit NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
     [IsMainBranch] bit NULL DEFAULT 0,
+    [IsQaidFirst] bit NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
+    [KmiaPay] decimal(18,3) NULL DEFAULT 0,
+    [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
     [LoanUtc] datetime NULL,
+    [Name] nvarchar(250) NULL,
+    [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
     [NumberPadding] nvarchar(250) NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
-    [NumberYearly] nvarchar(250) NULL,
+    [NumberYearly] decimal(18,3) NULL DEFAULT 0,
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
-    [OrderWorkflow] nvarchar(250) NULL,
+    [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
+    [PaperType] bigint NULL DEFAULT 0,
+    [Prefix] nvarchar(250) NULL,
+    [PrintAfterSave] bit NULL DEFAULT 0,
+    [PrintFatoraDirect] bit NULL DEFAULT 0,
+    [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
+    [QaidBottomNote] nvarchar(max) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
     [QaidDocumentSing] nvarchar(250) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
@@ -3581,34 +3720,49 @@ CREATE TABLE [dbo].[TblSheet] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SheetName] nvarchar(max) NULL,
+    [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShowAlbaad] bit NULL DEFAULT 0,
+    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowSadadForm] bit NULL DEFAULT 0,
+    [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
+    [StopAutoSelectUnity] bit NULL DEFAULT 0,
     [StopFatoraCostSale] bit NULL DEFAULT 0,
     [StopFatoraHaraka] bit NULL DEFAULT 0,
     [StopFatoraQaid] bigint NULL DEFAULT 0,
+    [StopUserHistory] bit NULL DEFAULT 0,
     [TblNoName] nvarchar(250) NULL,
     [TreeID_AjezFaiedStore] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMasmoh] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab] bigint NULL DEFAULT 0,
     [TreeID_AlKhasmAlMoktasab1] bigint NULL DEFAULT 0,
+    [TreeID_BaladyNisba] bigint NULL DEFAULT 0,
     [TreeID_CostSale] bigint NULL DEFAULT 0,
+    [TreeID_Customer] bigint NULL DEFAULT 0,
+    [TreeID_Customer2] bigint NULL DEFAULT 0,
+    [TreeID_DriverNisba] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree] bigint NULL DEFAULT 0,
     [TreeID_FatoraTree2] bigint NULL DEFAULT 0,
+    [TreeID_FatoraTreeMasrof] bigint NULL DEFAULT 0,
     [TreeID_MandobMasrof] bigint NULL DEFAULT 0,
     [TreeID_MardodPay] bigint NULL DEFAULT 0,
     [TreeID_MardodShra] bigint NULL DEFAULT 0,
+    [TreeID_NaqabaNisba] bigint NULL DEFAULT 0,
     [TreeID_Supplier] bigint NULL DEFAULT 0,
+    [TreeID_Supplier2] bigint NULL DEFAULT 0,
     [TreeID_TotalPay] bigint NULL DEFAULT 0,
     [TreeID_TotalShra] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] bigint NULL DEFAULT 0,
     [Yearly] nvarchar(250) NULL,
     [YearNo] bigint NULL DEFAULT 0
 )
 GO
 
 CREATE TABLE [dbo].[TblShippingCompany] (
+    [Del] int NULL DEFAULT 0,
     [ShippingComID] bigint NULL DEFAULT 0,
     [ShippingComName] nvarchar(250) NULL
 )
@@ -3624,7 +3778,7 @@ CREATE TABLE [dbo].[TblSick] (
     [AgeMonths] nvarchar(250) NULL,
     [BirthDate] datetime NULL,
     [BloodGroup] nvarchar(250) NULL,
-    [CardType] bigint NULL DEFAULT 0,
+    [CardType] nvarchar(250) NULL,
     [ChCompany] bit NULL DEFAULT 0,
     [ChPrivate] bit NULL DEFAULT 0,
     [ComNo] bigint NULL DEFAULT 0,
@@ -3674,6 +3828,7 @@ CREATE TABLE [dbo].[TblSilaBranchLocalCopy] (
     [MachineName] nvarchar(250) NULL,
     [ProgramVersion] nvarchar(250) NULL,
     [ReconcileDiff] int NULL DEFAULT 0,
+    [ReconcileText] nvarchar(max) NULL,
     [ReconcileUtc] datetime2(0) NULL,
     [RegisteredUtc] datetime2(0) NULL,
     [ServerName] nvarchar(250) NULL
@@ -3692,7 +3847,7 @@ GO
 CREATE TABLE [dbo].[TblSlahiaDate] (
     [ItemID] bigint NULL DEFAULT 0,
     [SlahiaDate] date NULL,
-    [SlahiaMelsavel] nvarchar(250) NULL,
+    [SlahiaMelsavel] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0
 )
 GO
@@ -3701,6 +3856,8 @@ CREATE TABLE [dbo].[TblStore] (
     [StoreID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BranchID] bigint NULL DEFAULT 0,
     [FixedAssetID] bigint NULL DEFAULT 0,
+    [ItemID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(250) NULL,
     [NetPeriodBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [StoreName] nvarchar(250) NULL,
     [StoreTreeID] bigint NULL DEFAULT 0
@@ -3709,9 +3866,11 @@ GO
 
 CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
-    [StoreMelsavel] nvarchar(250) NULL
+    [StoreMelsavel] decimal(18,3) NULL DEFAULT 0
 )
 GO
 
@@ -3744,7 +3903,7 @@ CREATE TABLE [dbo].[TblSubLedgerControl] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
-    [PartyType] bigint NULL DEFAULT 0,
+    [PartyType] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -3806,11 +3965,11 @@ CREATE TABLE [dbo].[TblTarkeba] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EnterKmia] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
-    [ItemKmia] nvarchar(250) NULL,
+    [ItemKmia] decimal(18,3) NULL DEFAULT 0,
     [ItemType] bigint NULL DEFAULT 0,
-    [Kmia] nvarchar(250) NULL,
+    [Kmia] decimal(18,3) NULL DEFAULT 0,
     [MontajID] bigint NULL DEFAULT 0,
-    [MontajKmia] nvarchar(250) NULL,
+    [MontajKmia] decimal(18,3) NULL DEFAULT 0,
     [MontajUnitID] bigint NULL DEFAULT 0,
     [UnitID] bigint NULL DEFAULT 0
 )
@@ -3849,6 +4008,9 @@ CREATE TABLE [dbo].[TblTelegramBotUser] (
     [ChatId] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
+    [EditDate] date NULL,
+    [EditTime] time(7) NULL,
+    [EditUser] bigint NULL DEFAULT 0,
     [FirstSeenAt] datetime NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
@@ -3928,6 +4090,7 @@ CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
     [AccountClassManual] nvarchar(250) NULL,
+    [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
     [CardParentOverrideID] bigint NULL DEFAULT 0,
@@ -3942,6 +4105,7 @@ CREATE TABLE [dbo].[TblTree] (
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DisplayName] nvarchar(250) NULL,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
@@ -3970,12 +4134,15 @@ CREATE TABLE [dbo].[TblTree] (
     [MelsavelFirstDa] decimal(18,3) NULL DEFAULT 0,
     [MelsavelFirstMa] decimal(18,3) NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
+    [PayrollGroup] nvarchar(100) NULL,
     [RealCheckOutDate] datetime NULL,
-    [RoomStatus] nvarchar(250) NULL,
+    [RoomStatus] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
     [SaveUser] bigint NULL DEFAULT 0,
+    [ShiftSettlementTreeID] bigint NULL DEFAULT 0,
     [TreeAddress] nvarchar(max) NULL,
     [TreeCity] nvarchar(250) NULL,
     [TreeCostID] bigint NULL DEFAULT 0,
@@ -3987,7 +4154,7 @@ CREATE TABLE [dbo].[TblTree] (
     [TreeIdType] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeLocation] nvarchar(250) NULL,
-    [TreeMelsavel] nvarchar(250) NULL,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNat] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
@@ -4004,20 +4171,22 @@ CREATE TABLE [dbo].[TblTreeCost] (
     [Del] int NULL DEFAULT 0,
     [HideTreeCost] bit NULL DEFAULT 0,
     [MobileNo] nvarchar(250) NULL,
+    [Name] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [TreeCostName] nvarchar(max) NULL,
-    [TreeCostNo] decimal(18,3) NULL DEFAULT 0,
+    [TreeCostNo] nvarchar(250) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0,
     [TreeLevel] bigint NULL DEFAULT 0,
+    [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeName] nvarchar(250) NULL,
     [TreeNote] nvarchar(max) NULL,
-    [TreeNum] bigint NULL DEFAULT 0,
+    [TreeNum] nvarchar(250) NULL,
     [TreeNumDoted] nvarchar(250) NULL,
     [TreeParentID] bigint NULL DEFAULT 0,
-    [TreeType] bigint NULL DEFAULT 0
+    [TreeType] nvarchar(250) NULL
 )
 GO
 
@@ -4025,7 +4194,7 @@ CREATE TABLE [dbo].[TblTreeMelsavel] (
     [AvgCurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
-    [TreeCurrMelsavel] nvarchar(250) NULL,
+    [TreeCurrMelsavel] decimal(18,3) NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
 )
 GO
@@ -4081,10 +4250,17 @@ GO
 
 CREATE TABLE [dbo].[TblUnity] (
     [UnitID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DocumentDateTaslem] nvarchar(250) NULL,
+    [Aladad] decimal(18,3) NULL DEFAULT 0,
+    [DocumentDateTaslem] datetime NULL,
+    [DocumentNo] nvarchar(200) NULL,
     [EstehqaqDate] datetime NULL,
+    [IsDefault] bit NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
-    [UnitDefult] bigint NULL DEFAULT 0,
+    [ItemMelsavel] decimal(18,3) NULL DEFAULT 0,
+    [Position] nvarchar(250) NULL,
+    [Price] decimal(18,3) NULL DEFAULT 0,
+    [QaidID] bigint NULL DEFAULT 0,
+    [UnitDefult] decimal(18,3) NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [UnitName] nvarchar(max) NULL,
     [UnitSar] decimal(18,3) NULL DEFAULT 0
@@ -4095,6 +4271,7 @@ CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
+    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
@@ -4112,6 +4289,7 @@ CREATE TABLE [dbo].[TblUser] (
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
+    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL
 )
 GO
@@ -4198,6 +4376,7 @@ CREATE TABLE [dbo].[TblVelratoBranchOutbox] (
     [Reason] varchar(40) NULL,
     [Ref] varchar(24) NULL,
     [SendState] nvarchar(250) NULL,
+    [Seq] bigint NULL DEFAULT 0,
     [State] nvarchar(250) NULL
 )
 GO
@@ -4219,7 +4398,8 @@ CREATE TABLE [dbo].[TblVelratoBranchSeedTouch] (
     [Action] char(1) NULL,
     [BeforePrint] char(64) NULL,
     [Family] nvarchar(250) NULL,
-    [HeaderKey] bigint NULL DEFAULT 0
+    [HeaderKey] bigint NULL DEFAULT 0,
+    [UserNo] bigint NULL DEFAULT 0
 )
 GO
 
@@ -4253,14 +4433,14 @@ GO
 
 CREATE TABLE [dbo].[TblVelratoServiceJob] (
     [JobID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Attempts] nvarchar(250) NULL,
+    [Attempts] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DurationMs] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FinishedUtc] datetime NULL,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LeaseOwner] nvarchar(250) NULL,
     [LeaseToken] nvarchar(250) NULL,
     [LeaseUntilUtc] datetime NULL,
@@ -4293,7 +4473,7 @@ CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
     [IntervalMinutes] bigint NULL DEFAULT 0,
-    [Kind] bigint NULL DEFAULT 0,
+    [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
     [NextRunUtc] datetime NULL
@@ -4320,10 +4500,15 @@ CREATE TABLE [dbo].[TblWelvezoDriver] (
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
+    [DriverCar2No] bigint NULL DEFAULT 0,
+    [DriverCarNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [HideWelvezoDriver] bit NULL DEFAULT 0,
+    [WelvezoDriverAlwasf] nvarchar(max) NULL,
     [WelvezoDriverName] nvarchar(250) NULL,
-    [WelvezoDriverNo] bigint NULL DEFAULT 0
+    [WelvezoDriverNo] bigint NULL DEFAULT 0,
+    [WelvezoDriverTreeID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -4340,8 +4525,13 @@ CREATE TABLE [dbo].[TblWelvezoNaqlList] (
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoHajezType] bigint NULL DEFAULT 0,
-    [WelvezoNaqlListName] nvarchar(250) NULL
+    [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
+    [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
+    [WelvezoNaqlListName] nvarchar(250) NULL,
+    [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
+    [WelvezoNaqlQema] nvarchar(250) NULL
 )
 GO
 
@@ -4359,6 +4549,7 @@ CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
     [IsEnabled] bit NULL DEFAULT 0,
     [RuleCode] nvarchar(250) NULL,
     [TemplateCode] nvarchar(250) NULL,
+    [TemplateId] bigint NULL DEFAULT 0,
     [TriggerCode] nvarchar(250) NULL,
     [UpdatedAtUtc] datetime NULL,
     [UpdatedByUser] nvarchar(250) NULL
@@ -4458,7 +4649,7 @@ CREATE TABLE [dbo].[TblWhatsAppOutbox] (
     [JobLeaseExpiresAtUtc] datetime NULL,
     [JobLeaseOwner] nvarchar(250) NULL,
     [JobLeaseToken] nvarchar(250) NULL,
-    [JobStatus] nvarchar(250) NULL,
+    [JobStatus] decimal(18,3) NULL DEFAULT 0,
     [MessageKind] bigint NULL DEFAULT 0,
     [MessageText] nvarchar(max) NULL,
     [NextAttemptAtUtc] datetime NULL,
@@ -4731,7 +4922,7 @@ GO
 
 -- ViewFatora: one row per invoice line with its invoice, item and account.
 CREATE VIEW [dbo].[ViewFatora] AS
-SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.SheetID, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
+SELECT f.FatoraID, f.DocumentType, f.DocumentNo, f.DocumentDate, f.TreeID, t.TreeName, f.StoreID, f.CurrID, f.BranchID,
     f.TreeCostID, f.FatoraTotal, f.FatoraAlkhasm, f.FatoraAlsafy, f.FatoraAlmadfo, f.FatoraAlbaqy, f.Del, f.DocumentWait, f.SaveUser,
     h.IDNumber AS LineID, h.ItemID, ISNULL(h.ItemName, i.ItemName) AS ItemName, h.UnitID, h.Kmia AS Quantity, h.Sar AS Price,
     ISNULL(h.Kmia, 0) * ISNULL(h.Sar, 0) AS Total
@@ -4761,10 +4952,11 @@ GO
 -- vw_AdmissionNo: each admission with its patient's account; TreeNameText is "TreeNum-TreeName".
 CREATE VIEW [dbo].[vw_AdmissionNo] AS
 SELECT e.EnterNo, e.SickNo, s.SickName, s.TreeID,
-    ISNULL((SELECT CONVERT(nvarchar(20), t.TreeNum) + N'-' + t.TreeName FROM dbo.TblTree t WHERE t.TreeID = s.TreeID), N'') AS TreeNameText,
+    ISNULL(CONVERT(nvarchar(20), t.TreeNum) + N'-' + t.TreeName, N'') AS TreeNameText,
     e.EnterDate, e.EiadaNo, e.DocNo
 FROM dbo.TblEwa e
 JOIN dbo.TblSick s ON s.SickNo = e.SickNo
+LEFT JOIN dbo.TblTree t ON t.TreeID = s.TreeID
 WHERE ISNULL(e.Del, 0) <> 1
 GO
 
