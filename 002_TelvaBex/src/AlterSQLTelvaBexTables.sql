@@ -223,8 +223,8 @@ IF OBJECT_ID(N'dbo.TblBarcode', N'U') IS NULL CREATE TABLE [dbo].[TblBarcode] (
     [Alertefa] decimal(18,3) NULL DEFAULT 0,
     [Alhozma] nvarchar(250) NULL,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeSale] bit NULL DEFAULT 0,
-    [BarcodeUnitID] bit NULL DEFAULT 0,
+    [BarcodeSale] decimal(18,3) NULL DEFAULT 0,
+    [BarcodeUnitID] bigint NULL DEFAULT 0,
     [ItemBarcode] nvarchar(250) NULL,
     [ItemID] bigint NULL DEFAULT 0,
     [SubPackCode] nvarchar(250) NULL)
@@ -232,8 +232,8 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'Alard') IS NULL ALTER TABLE [dbo].[TblBarcode
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alertefa') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alertefa] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'Alhozma') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Alhozma] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'Altol') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [Altol] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeSale') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeSale] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcode', N'BarcodeUnitID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [BarcodeUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemBarcode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcode', N'ItemID') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblBarcode] ADD [SubPackCode] nvarchar(250) NULL
@@ -241,12 +241,12 @@ IF COL_LENGTH(N'dbo.TblBarcode', N'SubPackCode') IS NULL ALTER TABLE [dbo].[TblB
 --[TblBarcodeCreator]
 IF OBJECT_ID(N'dbo.TblBarcodeCreator', N'U') IS NULL CREATE TABLE [dbo].[TblBarcodeCreator] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Barcode] bit NULL DEFAULT 0,
+    [Barcode] nvarchar(250) NULL,
     [ChHideSar] bit NULL DEFAULT 0,
     [Text1] nvarchar(max) NULL,
     [Text2] nvarchar(max) NULL,
     [Titel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Barcode') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Barcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'ChHideSar') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [ChHideSar] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text1') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text1] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblBarcodeCreator', N'Text2') IS NULL ALTER TABLE [dbo].[TblBarcodeCreator] ADD [Text2] nvarchar(max) NULL
@@ -409,326 +409,6 @@ IF COL_LENGTH(N'dbo.TblCompany', N'EditUser') IS NULL ALTER TABLE [dbo].[TblComp
 IF COL_LENGTH(N'dbo.TblCompany', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblCompany', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCompany', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [TreeID] bigint NULL DEFAULT 0
-
---[TblCrmAccess]
-IF OBJECT_ID(N'dbo.TblCrmAccess', N'U') IS NULL CREATE TABLE [dbo].[TblCrmAccess] (
-    [CanAmounts] bit NULL DEFAULT 0,
-    [CanArchive] bit NULL DEFAULT 0,
-    [CanAssign] bit NULL DEFAULT 0,
-    [CanExport] bit NULL DEFAULT 0,
-    [CanSend] bit NULL DEFAULT 0,
-    [Enabled] bigint NULL DEFAULT 0,
-    [RoleCode] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [TeamId] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAmounts') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAmounts] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanArchive') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanArchive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanAssign') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanAssign] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanExport') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanExport] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'CanSend') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [CanSend] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [Enabled] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RoleCode') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RoleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'TeamId') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [TeamId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmAccess', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmAccess] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmActivity]
-IF OBJECT_ID(N'dbo.TblCrmActivity', N'U') IS NULL CREATE TABLE [dbo].[TblCrmActivity] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcknowledgedUtc] datetime NULL,
-    [ActivityTypeId] bigint NULL DEFAULT 0,
-    [Archived] nvarchar(250) NULL,
-    [AssignedBy] bigint NULL DEFAULT 0,
-    [AssignedUtc] datetime NULL,
-    [CompletedUtc] datetime NULL,
-    [DealId] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Priority] bigint NULL DEFAULT 0,
-    [RowVersion] rowversion NOT NULL,
-    [Status] nvarchar(250) NULL,
-    [UpdatedUtc] datetime2 NULL)
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AcknowledgedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AcknowledgedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'ActivityTypeId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [ActivityTypeId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedBy') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedBy] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'AssignedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [AssignedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'DealId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DealId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmActivity', N'UpdatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmActivity] ADD [UpdatedUtc] datetime2 NULL
-
---[TblCrmCase]
-IF OBJECT_ID(N'dbo.TblCrmCase', N'U') IS NULL CREATE TABLE [dbo].[TblCrmCase] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [CategoryId] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [DueDate] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Priority] bigint NULL DEFAULT 0,
-    [ReopenCount] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'CategoryId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CategoryId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmCase', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Priority') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Priority] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'ReopenCount') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [ReopenCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmCase', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmCase] ADD [Status] nvarchar(250) NULL
-
---[TblCrmContact]
-IF OBJECT_ID(N'dbo.TblCrmContact', N'U') IS NULL CREATE TABLE [dbo].[TblCrmContact] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [Consent] nvarchar(250) NULL,
-    [PartyContactID] bigint NULL DEFAULT 0,
-    [PartyId] bigint NULL DEFAULT 0,
-    [WhatsApp] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmContact', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmContact', N'Consent') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [Consent] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmContact', N'PartyContactID') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [PartyContactID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmContact', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmContact', N'WhatsApp') IS NULL ALTER TABLE [dbo].[TblCrmContact] ADD [WhatsApp] nvarchar(250) NULL
-
---[TblCrmDeal]
-IF OBJECT_ID(N'dbo.TblCrmDeal', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDeal] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [ClosedUtc] datetime NULL,
-    [CreatedUtc] datetime2 NULL,
-    [CurrencyId] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [ExpectedDate] datetime NULL,
-    [ExpectedValue] decimal(18,3) NULL DEFAULT 0,
-    [IsQualified] bit NULL DEFAULT 0,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [QualifiedUtc] datetime NULL,
-    [ResumeDate] datetime NULL,
-    [SourceId] bigint NULL DEFAULT 0,
-    [StageId] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ClosedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ClosedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'CurrencyId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [CurrencyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ExpectedDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ExpectedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ExpectedValue') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ExpectedValue] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'IsQualified') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [IsQualified] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'QualifiedUtc') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [QualifiedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'ResumeDate') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [ResumeDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'StageId') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [StageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDeal', N'Status') IS NULL ALTER TABLE [dbo].[TblCrmDeal] ADD [Status] nvarchar(250) NULL
-
---[TblCrmDocument]
-IF OBJECT_ID(N'dbo.TblCrmDocument', N'U') IS NULL CREATE TABLE [dbo].[TblCrmDocument] (
-    [Available] nvarchar(250) NULL,
-    [Caption] nvarchar(250) NULL,
-    [DatabaseName] nvarchar(250) NULL,
-    [DocumentId] bigint NULL DEFAULT 0,
-    [DocumentType] bigint NULL DEFAULT 0,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [PeriodLabel] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'Available') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Available] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'Caption') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [Caption] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DatabaseName') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DatabaseName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [EntityKind] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmDocument', N'PeriodLabel') IS NULL ALTER TABLE [dbo].[TblCrmDocument] ADD [PeriodLabel] nvarchar(250) NULL
-
---[TblCrmEvent]
-IF OBJECT_ID(N'dbo.TblCrmEvent', N'U') IS NULL CREATE TABLE [dbo].[TblCrmEvent] (
-    [Action] char(1) NULL,
-    [Details] nvarchar(max) NULL,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] nvarchar(250) NULL,
-    [OccurredUtc] datetime NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'Action') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Action] char(1) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'Details') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [Details] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [EntityKind] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'OccurredUtc') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [OccurredUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmEvent', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmEvent] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmField]
-IF OBJECT_ID(N'dbo.TblCrmField', N'U') IS NULL CREATE TABLE [dbo].[TblCrmField] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [EntityKind] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblCrmField', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmField', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmField] ADD [EntityKind] nvarchar(250) NULL
-
---[TblCrmFieldValue]
-IF OBJECT_ID(N'dbo.TblCrmFieldValue', N'U') IS NULL CREATE TABLE [dbo].[TblCrmFieldValue] (
-    [EntityId] bigint NULL DEFAULT 0,
-    [FieldId] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'FieldId') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [FieldId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmFieldValue', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmFieldValue] ADD [Value] decimal(18,3) NULL DEFAULT 0
-
---[TblCrmLookup]
-IF OBJECT_ID(N'dbo.TblCrmLookup', N'U') IS NULL CREATE TABLE [dbo].[TblCrmLookup] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [ColorKey] nvarchar(250) NULL,
-    [Kind] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [SortOrder] int NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'ColorKey') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [ColorKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Kind] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmLookup', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblCrmLookup] ADD [SortOrder] int NULL DEFAULT 0
-
---[TblCrmMessage]
-IF OBJECT_ID(N'dbo.TblCrmMessage', N'U') IS NULL CREATE TABLE [dbo].[TblCrmMessage] (
-    [ContactId] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [EntityId] bigint NULL DEFAULT 0,
-    [EntityKind] nvarchar(250) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [Recipient] nvarchar(40) NULL,
-    [RequestId] uniqueidentifier NULL,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'ContactId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [ContactId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'EntityKind') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [EntityKind] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'Recipient') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [Recipient] nvarchar(40) NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'RequestId') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [RequestId] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblCrmMessage', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmMessage] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblCrmParty]
-IF OBJECT_ID(N'dbo.TblCrmParty', N'U') IS NULL CREATE TABLE [dbo].[TblCrmParty] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Archived] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [CreditDays] bigint NULL DEFAULT 0,
-    [DueDate] datetime NULL,
-    [Lat] nvarchar(250) NULL,
-    [Lng] nvarchar(250) NULL,
-    [LocationSource] nvarchar(250) NULL,
-    [LocationUtc] datetime NULL,
-    [Name] nvarchar(250) NULL,
-    [OwnerUser] nvarchar(250) NULL,
-    [PartyID] bigint NULL DEFAULT 0,
-    [Phone] nvarchar(250) NULL,
-    [PromisedPayDate] datetime NULL,
-    [SourceId] bigint NULL DEFAULT 0,
-    [TreeID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Archived') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Archived] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'CreditDays') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [CreditDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'DueDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [DueDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lat') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lat] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Lng') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Lng] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationSource') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationSource] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'LocationUtc') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [LocationUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'OwnerUser') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [OwnerUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'PartyID') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [PartyID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'Phone') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [Phone] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'PromisedPayDate') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [PromisedPayDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblCrmParty', N'SourceId') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmParty', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCrmParty] ADD [TreeID] bigint NULL DEFAULT 0
-
---[TblCrmPreference]
-IF OBJECT_ID(N'dbo.TblCrmPreference', N'U') IS NULL CREATE TABLE [dbo].[TblCrmPreference] (
-    [Kind] nvarchar(250) NULL,
-    [Name] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [UserNo] bigint NULL DEFAULT 0,
-    [Value] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Kind') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Kind] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Name') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Name] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [UserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmPreference', N'Value') IS NULL ALTER TABLE [dbo].[TblCrmPreference] ADD [Value] decimal(18,3) NULL DEFAULT 0
-
---[TblCrmSettings]
-IF OBJECT_ID(N'dbo.TblCrmSettings', N'U') IS NULL CREATE TABLE [dbo].[TblCrmSettings] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [DefaultCreditDays] bigint NULL DEFAULT 0,
-    [Enabled] nvarchar(250) NULL,
-    [StaleDealDays] bigint NULL DEFAULT 0,
-    [Version] nvarchar(250) NULL,
-    [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0,
-    [VisitProofEnabled] bit NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'DefaultCreditDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [DefaultCreditDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'Enabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'StaleDealDays') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [StaleDealDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'Version') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [Version] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitMatchMeters') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitMatchMeters] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmSettings', N'VisitProofEnabled') IS NULL ALTER TABLE [dbo].[TblCrmSettings] ADD [VisitProofEnabled] bit NULL DEFAULT 0
-
---[TblCrmVisit]
-IF OBJECT_ID(N'dbo.TblCrmVisit', N'U') IS NULL CREATE TABLE [dbo].[TblCrmVisit] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ActivityId] bigint NULL DEFAULT 0,
-    [CheckInAccuracy] bit NULL DEFAULT 0,
-    [CheckInDenied] bit NULL DEFAULT 0,
-    [CheckInLat] bit NULL DEFAULT 0,
-    [CheckInLng] bit NULL DEFAULT 0,
-    [CheckInUtc] bit NULL DEFAULT 0,
-    [CheckOutAccuracy] bit NULL DEFAULT 0,
-    [CheckOutLat] bit NULL DEFAULT 0,
-    [CheckOutLng] bit NULL DEFAULT 0,
-    [CheckOutUtc] bit NULL DEFAULT 0,
-    [DistanceMeters] decimal(18,3) NULL DEFAULT 0,
-    [Notes] nvarchar(max) NULL,
-    [PartyId] bigint NULL DEFAULT 0,
-    [PhotoFileID] bigint NULL DEFAULT 0,
-    [Source] nvarchar(250) NULL,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'ActivityId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [ActivityId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInDenied') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInDenied] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckInUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckInUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutAccuracy') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutAccuracy] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLat') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLat] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutLng') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutLng] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'CheckOutUtc') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [CheckOutUtc] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'DistanceMeters') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [DistanceMeters] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'Notes') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Notes] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'PartyId') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PartyId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'PhotoFileID') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [PhotoFileID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'Source') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [Source] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblCrmVisit', N'UserNo') IS NULL ALTER TABLE [dbo].[TblCrmVisit] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblCurrency]
 IF OBJECT_ID(N'dbo.TblCurrency', N'U') IS NULL CREATE TABLE [dbo].[TblCurrency] (
@@ -1087,43 +767,6 @@ IF OBJECT_ID(N'dbo.TblDocType', N'U') IS NULL CREATE TABLE [dbo].[TblDocType] (
 IF COL_LENGTH(N'dbo.TblDocType', N'Del') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
 
---[TblDocumentClassificationSession]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationSession', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSession] (
-    [Del] int NULL DEFAULT 0,
-    [ExpiresUtc] datetime2 NULL,
-    [MaxLevel] bigint NULL DEFAULT 0,
-    [PermissionGeneration] nvarchar(250) NULL,
-    [SaveDate] date NULL,
-    [SaveTime] time(7) NULL,
-    [SaveUser] bigint NULL DEFAULT 0,
-    [SessionID] bigint NULL DEFAULT 0,
-    [UserNo] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'Del') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'ExpiresUtc') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [ExpiresUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'MaxLevel') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [MaxLevel] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'PermissionGeneration') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [PermissionGeneration] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveDate] date NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'SessionID') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [SessionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSession', N'UserNo') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSession] ADD [UserNo] bigint NULL DEFAULT 0
-
---[TblDocumentClassificationShareOrigin]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationShareOrigin', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationShareOrigin] (
-    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [CloudArmedUtc] datetime NULL,
-    [OriginID] bigint NULL DEFAULT 0,
-    [Secret] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'CloudArmedUtc') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [CloudArmedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'OriginID') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [OriginID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocumentClassificationShareOrigin', N'Secret') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationShareOrigin] ADD [Secret] nvarchar(250) NULL
-
---[TblDocumentClassificationSnapshotState]
-IF OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentClassificationSnapshotState] (
-    [Id] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [Generation] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDocumentClassificationSnapshotState', N'Generation') IS NULL ALTER TABLE [dbo].[TblDocumentClassificationSnapshotState] ADD [Generation] decimal(18,3) NULL DEFAULT 0
-
 --[TblDocumentLink]
 IF OBJECT_ID(N'dbo.TblDocumentLink', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentLink] (
     [LinkID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1239,8 +882,8 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [CurrCost_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [CurrEsalAlQema_da] nvarchar(250) NULL,
-    [CurrEsalAlQema_ma] nvarchar(250) NULL,
+    [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
+    [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrID_da] bigint NULL DEFAULT 0,
     [CurrID_ma] bigint NULL DEFAULT 0,
@@ -1261,11 +904,11 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [EditUser] bigint NULL DEFAULT 0,
     [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema] decimal(18,3) NULL DEFAULT 0,
-    [EsalAlQema_da] nvarchar(250) NULL,
+    [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0,
     [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0,
     [EsalID] bigint NULL DEFAULT 0,
     [EsalNote] nvarchar(max) NULL,
-    [EsalPrinted] nvarchar(250) NULL,
+    [EsalPrinted] int NULL DEFAULT 0,
     [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0,
     [Family] nvarchar(250) NULL,
@@ -1305,8 +948,8 @@ IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_da') IS NULL ALTER TABLE [dbo].[TblEsal
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrCost_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrCost_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_da] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'CurrEsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrEsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_da] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'CurrID_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [CurrID_ma] bigint NULL DEFAULT 0
@@ -1327,11 +970,11 @@ IF COL_LENGTH(N'dbo.TblEsal', N'EditTime') IS NULL ALTER TABLE [dbo].[TblEsal] A
 IF COL_LENGTH(N'dbo.TblEsal', N'EditUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlkhasm') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlkhasm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_da') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_da] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalAlQema_ma') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalAlQema_ma] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalID') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalNote') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblEsal', N'EsalPrinted') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfTypeWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfTypeWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'EsalSarfWelvezoDriver') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [EsalSarfWelvezoDriver] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'Family') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [Family] nvarchar(250) NULL
@@ -1401,7 +1044,7 @@ IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [ItemID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [RoomChargeUnit] nvarchar(250) NULL,
-    [RoomInvoiceDays] bigint NULL DEFAULT 0,
+    [RoomInvoiceDays] int NULL DEFAULT 0,
     [RoomInvoiceDocumentType] bigint NULL DEFAULT 0,
     [RoomInvoiceID] bigint NULL DEFAULT 0,
     [RoomNo] nvarchar(250) NULL,
@@ -1429,7 +1072,7 @@ IF COL_LENGTH(N'dbo.TblEwa', N'FileExit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD
 IF COL_LENGTH(N'dbo.TblEwa', N'ItemID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'Note') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomChargeUnit') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomChargeUnit] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDays') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceDocumentType') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomInvoiceID') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomInvoiceID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEwa', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblEwa] ADD [RoomNo] nvarchar(250) NULL
@@ -1443,8 +1086,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [BillState] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [CompanyID] bigint NULL DEFAULT 0,
     [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0,
     [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0,
@@ -1483,7 +1126,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraBusy] decimal(18,3) NULL DEFAULT 0,
     [FatoraBusyHost] nvarchar(250) NULL,
     [FatoraBusyUntil] datetime NULL,
-    [FatoraBusyUser] nvarchar(250) NULL,
+    [FatoraBusyUser] bigint NULL DEFAULT 0,
     [FatoraDetailsNote] nvarchar(max) NULL,
     [FatoraDocumentType] bigint NULL DEFAULT 0,
     [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0,
@@ -1492,7 +1135,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [FatoraID] bigint NULL DEFAULT 0,
     [FatoraNote] nvarchar(max) NULL,
     [FatoraPayShraID] bigint NULL DEFAULT 0,
-    [FatoraPrinted] decimal(18,3) NULL DEFAULT 0,
+    [FatoraPrinted] int NULL DEFAULT 0,
     [FatoraTotal] decimal(18,3) NULL DEFAULT 0,
     [FatoraType] bigint NULL DEFAULT 0,
     [FinancialTxnID] bigint NULL DEFAULT 0,
@@ -1541,8 +1184,8 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [VarianceAwaiting] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatora', N'BillState') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BillState] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [BranchID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'CompanyID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CompanyID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlbaqy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlbaqy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'CurrFatoraAlkhasm') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [CurrFatoraAlkhasm] decimal(18,3) NULL DEFAULT 0
@@ -1581,7 +1224,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraAlsafy') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusy') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusy] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyHost') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyHost] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUntil] datetime NULL
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraBusyUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDetailsNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDetailsNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGarmetraDocumentType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraGarmetraDocumentType] bigint NULL DEFAULT 0
@@ -1590,7 +1233,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'FatoraGridNote') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraNote') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPayShraID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPayShraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'FatoraPrinted') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraPrinted] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraTotal') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FatoraType') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FatoraType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'FinancialTxnID') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [FinancialTxnID] bigint NULL DEFAULT 0
@@ -1701,7 +1344,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
     [Altol] decimal(18,3) NULL DEFAULT 0,
-    [BarcodeID] bit NULL DEFAULT 0,
+    [BarcodeID] bigint NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CarIDNo] nvarchar(250) NULL,
     [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0,
@@ -1710,7 +1353,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [CurrSar] decimal(18,3) NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
     [CysarexBarcode] nvarchar(250) NULL,
-    [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [CysarexBarcodeID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [DocumentWait] int NULL DEFAULT 0,
@@ -1777,7 +1420,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Alhozma') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Almadfo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Almadfo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Altol') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Altol] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'BranchID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CostAllocationPercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CostAllocationPercent] decimal(18,3) NULL DEFAULT 0
@@ -1786,7 +1429,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrID') IS NULL ALTER TABLE [dbo].[TblF
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSar') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSar] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcode') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'CysarexBarcodeID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [CysarexBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'DocumentWait') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [DocumentWait] int NULL DEFAULT 0
@@ -1897,7 +1540,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
-    [ReminderLeadMinutes] bigint NULL DEFAULT 0,
+    [ReminderLeadMinutes] int NULL DEFAULT 0,
     [ReminderNote] nvarchar(max) NULL,
     [ReminderOpenedDate] datetime NULL,
     [ReminderTime] datetime NULL,
@@ -1931,7 +1574,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'QaidID') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderLeadMinutes') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderLeadMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderNote') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderOpenedDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderOpenedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [ReminderTime] datetime NULL
@@ -2203,7 +1846,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
     [MovementID] bigint NULL DEFAULT 0,
     [NewCostTotal] decimal(18,3) NULL DEFAULT 0,
     [NewUnitCost] decimal(18,3) NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [OldCostTotal] decimal(18,3) NULL DEFAULT 0,
     [OldUnitCost] decimal(18,3) NULL DEFAULT 0,
     [TriggerDocumentType] bigint NULL DEFAULT 0,
@@ -2212,7 +1855,7 @@ IF OBJECT_ID(N'dbo.TblInventoryRevaluationAudit', N'U') IS NULL CREATE TABLE [db
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'MovementID') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [MovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'NewUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [NewUnitCost] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldCostTotal') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldCostTotal] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'OldUnitCost') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [OldUnitCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblInventoryRevaluationAudit', N'TriggerDocumentType') IS NULL ALTER TABLE [dbo].[TblInventoryRevaluationAudit] ADD [TriggerDocumentType] bigint NULL DEFAULT 0
@@ -2378,7 +2021,7 @@ IF OBJECT_ID(N'dbo.TblItem', N'U') IS NULL CREATE TABLE [dbo].[TblItem] (
     [MontajColor5] nvarchar(250) NULL,
     [Name] nvarchar(250) NULL,
     [RoomCareType] bigint NULL DEFAULT 0,
-    [RoomCount] bigint NULL DEFAULT 0,
+    [RoomCount] int NULL DEFAULT 0,
     [RoomFloor] nvarchar(250) NULL,
     [RoomNo] nvarchar(250) NULL,
     [RoomStatus] decimal(18,3) NULL DEFAULT 0,
@@ -2460,7 +2103,7 @@ IF COL_LENGTH(N'dbo.TblItem', N'MontajColor4') IS NULL ALTER TABLE [dbo].[TblIte
 IF COL_LENGTH(N'dbo.TblItem', N'MontajColor5') IS NULL ALTER TABLE [dbo].[TblItem] ADD [MontajColor5] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'Name') IS NULL ALTER TABLE [dbo].[TblItem] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomCareType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCareType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'RoomCount') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'RoomFloor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomFloor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'RoomStatus') IS NULL ALTER TABLE [dbo].[TblItem] ADD [RoomStatus] decimal(18,3) NULL DEFAULT 0
@@ -2483,13 +2126,6 @@ IF COL_LENGTH(N'dbo.TblItemGift', N'ItemID') IS NULL ALTER TABLE [dbo].[TblItemG
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemIDGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemIDGift] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaGift] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItemGift', N'ItemKmiaToGift') IS NULL ALTER TABLE [dbo].[TblItemGift] ADD [ItemKmiaToGift] decimal(18,3) NULL DEFAULT 0
-
---[TblItemImportLedger]
-IF OBJECT_ID(N'dbo.TblItemImportLedger', N'U') IS NULL CREATE TABLE [dbo].[TblItemImportLedger] (
-    [EntityType] nvarchar(250) NULL,
-    [ImportBatchKey] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'EntityType') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [EntityType] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblItemImportLedger', N'ImportBatchKey') IS NULL ALTER TABLE [dbo].[TblItemImportLedger] ADD [ImportBatchKey] nvarchar(250) NULL
 
 --[TblItemShortcutButton]
 IF OBJECT_ID(N'dbo.TblItemShortcutButton', N'U') IS NULL CREATE TABLE [dbo].[TblItemShortcutButton] (
@@ -2593,7 +2229,7 @@ IF OBJECT_ID(N'dbo.TblKhedma', N'U') IS NULL CREATE TABLE [dbo].[TblKhedma] (
     [Prescription] nvarchar(250) NULL,
     [QaidID] bigint NULL DEFAULT 0,
     [RequestedDate] datetime NULL,
-    [RoomChargeEnterNo] bigint NULL DEFAULT 0,
+    [RoomChargeEnterNo] bigint NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2639,7 +2275,7 @@ IF COL_LENGTH(N'dbo.TblKhedma', N'PayMethod') IS NULL ALTER TABLE [dbo].[TblKhed
 IF COL_LENGTH(N'dbo.TblKhedma', N'Prescription') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [Prescription] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'QaidID') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblKhedma', N'RequestedDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RequestedDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblKhedma', N'RoomChargeEnterNo') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [RoomChargeEnterNo] bigint NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblKhedma', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblKhedma] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -2735,7 +2371,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [ProcessingID] bigint NULL DEFAULT 0,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
-    [ReceivedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
     [SampleID] bigint NULL DEFAULT 0,
     [Status] nvarchar(250) NULL,
@@ -2749,7 +2385,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ParsedAt') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawHash') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawHash] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RemoteIp') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RemoteIp] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Status] nvarchar(250) NULL
@@ -2758,7 +2394,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'TotalLength') IS NULL ALTER TABLE [d
 --[TblLabDeviceResult]
 IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLabDeviceResult] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AnalyzedAt] datetime NULL,
+    [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
     [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
     [DeviceCode] nvarchar(250) NULL,
@@ -2778,7 +2414,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [StatusReason] nvarchar(max) NULL,
     [TargetUnit] nvarchar(250) NULL,
     [TemplateFieldID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AppliedReportID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AppliedReportID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ConvertedValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ConvertedValue] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'DeviceCode') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [DeviceCode] nvarchar(250) NULL
@@ -2925,8 +2561,8 @@ IF COL_LENGTH(N'dbo.TblLabNormalValue', N'LabNormalValue') IS NULL ALTER TABLE [
 --[TblLabProfileReference]
 IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[TblLabProfileReference] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AgeFromDays] bigint NULL DEFAULT 0,
-    [AgeToDays] bigint NULL DEFAULT 0,
+    [AgeFromDays] int NULL DEFAULT 0,
+    [AgeToDays] int NULL DEFAULT 0,
     [CriticalHigh] nvarchar(250) NULL,
     [CriticalLow] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -2941,8 +2577,8 @@ IF OBJECT_ID(N'dbo.TblLabProfileReference', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [SaveUser] bigint NULL DEFAULT 0,
     [Sex] nvarchar(250) NULL,
     [SourceNote] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeFromDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeFromDays] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabProfileReference', N'AgeToDays') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [AgeToDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalHigh') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalHigh] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'CriticalLow') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [CriticalLow] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabProfileReference', N'Del') IS NULL ALTER TABLE [dbo].[TblLabProfileReference] ADD [Del] int NULL DEFAULT 0
@@ -2967,7 +2603,7 @@ IF OBJECT_ID(N'dbo.TblLabQcRecord', N'U') IS NULL CREATE TABLE [dbo].[TblLabQcRe
     [Passed] nvarchar(250) NULL,
     [ProfileID] bigint NULL DEFAULT 0,
     [ReagentLotID] bigint NULL DEFAULT 0,
-    [RunAt] datetime NULL,
+    [RunAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -2978,7 +2614,7 @@ IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ObservedText') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'Passed') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [Passed] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ProfileID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ProfileID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'ReagentLotID') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [ReagentLotID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabQcRecord', N'RunAt') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [RunAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabQcRecord', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabQcRecord] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -3063,7 +2699,7 @@ IF COL_LENGTH(N'dbo.TblLabReportGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[
 --[TblLabResultApproval]
 IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -3079,7 +2715,7 @@ IF OBJECT_ID(N'dbo.TblLabResultApproval', N'U') IS NULL CREATE TABLE [dbo].[TblL
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultApproval] ADD [EditDate] date NULL
@@ -3099,7 +2735,7 @@ IF COL_LENGTH(N'dbo.TblLabResultApproval', N'SaveUser') IS NULL ALTER TABLE [dbo
 --[TblLabResultLineApproval]
 IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[TblLabResultLineApproval] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ApprovedAt] datetime NULL,
+    [ApprovedAt] datetime2(7) NULL,
     [ApprovedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
@@ -3115,7 +2751,7 @@ IF OBJECT_ID(N'dbo.TblLabResultLineApproval', N'U') IS NULL CREATE TABLE [dbo].[
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ValueID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedAt') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'ApprovedBy') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [ApprovedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultLineApproval', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultLineApproval] ADD [EditDate] date NULL
@@ -3146,7 +2782,7 @@ IF OBJECT_ID(N'dbo.TblLabResultReport', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [MedicalServiceID] uniqueidentifier NULL,
     [Method] nvarchar(250) NULL,
     [NarrativeResult] nvarchar(250) NULL,
-    [PublishedAt] datetime NULL,
+    [PublishedAt] datetime2(7) NULL,
     [ReportGroupName] nvarchar(250) NULL,
     [ReportGroupNote] nvarchar(max) NULL,
     [ReportGroupOrder] bigint NULL DEFAULT 0,
@@ -3171,7 +2807,7 @@ IF COL_LENGTH(N'dbo.TblLabResultReport', N'EnteredBy') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [MedicalServiceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'Method') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [Method] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'NarrativeResult') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [NarrativeResult] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabResultReport', N'PublishedAt') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [PublishedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupName') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupNote') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultReport', N'ReportGroupOrder') IS NULL ALTER TABLE [dbo].[TblLabResultReport] ADD [ReportGroupOrder] bigint NULL DEFAULT 0
@@ -3403,8 +3039,8 @@ IF OBJECT_ID(N'dbo.TblLabSpecimen', N'U') IS NULL CREATE TABLE [dbo].[TblLabSpec
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReceivedAt] datetime NULL,
-    [RejectedAt] datetime NULL,
+    [ReceivedAt] datetime2(7) NULL,
+    [RejectedAt] datetime2(7) NULL,
     [RejectionReason] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3426,8 +3062,8 @@ IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditTime') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [ReceivedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectedAt') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'RejectionReason') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [RejectionReason] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabSpecimen', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabSpecimen] ADD [SaveTime] time(7) NULL
@@ -3531,7 +3167,7 @@ IF COL_LENGTH(N'dbo.TblLabTubeType', N'TubeName') IS NULL ALTER TABLE [dbo].[Tbl
 
 --[TblMainDeviceClaim]
 IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMainDeviceClaim] (
-    [ClaimedUtc] datetime NULL,
+    [ClaimedUtc] datetime2(7) NULL,
     [DeviceFingerprint] nvarchar(250) NULL,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
@@ -3539,8 +3175,8 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [HostMode] nvarchar(250) NULL,
     [Id] tinyint NULL DEFAULT 0,
     [LastBackupState] bigint NULL DEFAULT 0,
-    [LastBackupUtc] datetime NULL,
-    [LastHeartbeatUtc] datetime NULL,
+    [LastBackupUtc] datetime2(7) NULL,
+    [LastHeartbeatUtc] datetime2(7) NULL,
     [LeaseUntilUtc] datetime NULL,
     [LicenseKind] bigint NULL DEFAULT 0,
     [MachineName] nvarchar(250) NULL,
@@ -3550,7 +3186,7 @@ IF OBJECT_ID(N'dbo.TblMainDeviceClaim', N'U') IS NULL CREATE TABLE [dbo].[TblMai
     [TakeoverRequestedBy] nvarchar(250) NULL,
     [TakeoverRequestedUtc] datetime NULL,
     [WorkersJson] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'ClaimedUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [ClaimedUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [DeviceFingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [EditTime] time(7) NULL
@@ -3558,8 +3194,8 @@ IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Generation') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'HostMode') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [HostMode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'Id') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [Id] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupState') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupState] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastBackupUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastBackupUtc] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LastHeartbeatUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LastHeartbeatUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LeaseUntilUtc') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LeaseUntilUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'LicenseKind') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [LicenseKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMainDeviceClaim', N'MachineName') IS NULL ALTER TABLE [dbo].[TblMainDeviceClaim] ADD [MachineName] nvarchar(250) NULL
@@ -3693,14 +3329,14 @@ IF OBJECT_ID(N'dbo.TblManufacturingOperationAudit', N'U') IS NULL CREATE TABLE [
     [BeforeSnapshot] nvarchar(250) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [OccurredAt] datetime NULL,
+    [OccurredAt] datetime2(7) NULL,
     [Operation] nvarchar(16) NULL,
     [UserID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'AfterSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [AfterSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'BeforeSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [BeforeSnapshot] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'OccurredAt') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [OccurredAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'Operation') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [Operation] nvarchar(16) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingOperationAudit', N'UserID') IS NULL ALTER TABLE [dbo].[TblManufacturingOperationAudit] ADD [UserID] bigint NULL DEFAULT 0
 
@@ -3710,9 +3346,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
     [CreatedAt] datetime2 NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [ReadAt] datetime NULL,
+    [ReadAt] datetime2(7) NULL,
     [ReasonCodes] nvarchar(250) NULL,
-    [RecipientDoneAt] datetime NULL,
+    [RecipientDoneAt] datetime2(7) NULL,
     [ReminderID] bigint NULL DEFAULT 0,
     [RequestedBy] nvarchar(250) NULL,
     [SourceRevision] nvarchar(250) NULL,
@@ -3720,9 +3356,9 @@ IF OBJECT_ID(N'dbo.TblManufacturingReviewOccurrence', N'U') IS NULL CREATE TABLE
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [CreatedAt] datetime2 NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReadAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReasonCodes') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReasonCodes] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RecipientDoneAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'ReminderID') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [ReminderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'RequestedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [RequestedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingReviewOccurrence', N'SourceRevision') IS NULL ALTER TABLE [dbo].[TblManufacturingReviewOccurrence] ADD [SourceRevision] nvarchar(250) NULL
@@ -3733,18 +3369,38 @@ IF OBJECT_ID(N'dbo.TblManufacturingSourceRevision', N'U') IS NULL CREATE TABLE [
     [RevisionID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ChildDocumentType] bigint NULL DEFAULT 0,
     [ChildFatoraID] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2(7) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateKey] nvarchar(64) NULL,
     [LogicalOrderMovementID] bigint NULL DEFAULT 0,
     [ParentDocumentType] bigint NULL DEFAULT 0,
     [ParentFatoraID] bigint NULL DEFAULT 0,
+    [ParentSnapshot] nvarchar(max) NULL,
     [RootDocumentType] bigint NULL DEFAULT 0,
     [RootFatoraID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ChildFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ChildFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreatedBy] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'CreateKey') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [CreateKey] nvarchar(64) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentFatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'ParentSnapshot') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [ParentSnapshot] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootDocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootDocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingSourceRevision', N'RootFatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevision] ADD [RootFatoraID] bigint NULL DEFAULT 0
+
+--[TblManufacturingSourceRevisionRow]
+IF OBJECT_ID(N'dbo.TblManufacturingSourceRevisionRow', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingSourceRevisionRow] (
+    [RevisionRowID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChildMovementID] bigint NULL DEFAULT 0,
+    [LogicalOrderMovementID] bigint NULL DEFAULT 0,
+    [ParentMovementID] bigint NULL DEFAULT 0,
+    [RevisionID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ChildMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ChildMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'LogicalOrderMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [LogicalOrderMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'ParentMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [ParentMovementID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingSourceRevisionRow', N'RevisionID') IS NULL ALTER TABLE [dbo].[TblManufacturingSourceRevisionRow] ADD [RevisionID] bigint NULL DEFAULT 0
 
 --[TblMarbleAccrual]
 IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleAccrual] (
@@ -3837,7 +3493,7 @@ IF OBJECT_ID(N'dbo.TblMarbleDailyWage', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [AmountCurrency] decimal(18,3) NULL DEFAULT 0,
     [CurrID] bigint NULL DEFAULT 0,
     [CurrSarf] decimal(18,3) NULL DEFAULT 0,
-    [DayCount] bigint NULL DEFAULT 0,
+    [DayCount] int NULL DEFAULT 0,
     [DayRate] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [ExpenseTreeID] bigint NULL DEFAULT 0,
@@ -3856,7 +3512,7 @@ IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountBase') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'AmountCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [AmountCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'CurrSarf') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [CurrSarf] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayCount') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'DayRate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [DayRate] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'Del') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'ExpenseTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [ExpenseTreeID] bigint NULL DEFAULT 0
@@ -3887,12 +3543,12 @@ IF OBJECT_ID(N'dbo.TblMarbleGroup', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleG
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
-    [PieceCount] bigint NULL DEFAULT 0,
+    [PieceCount] int NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [SketchMarkup] nvarchar(250) NULL,
-    [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0,
+    [SourceBarcodeID] bigint NULL DEFAULT 0,
     [ThicknessCm] nvarchar(250) NULL,
     [Version] nvarchar(250) NULL,
     [WidthCm] decimal(18,3) NULL DEFAULT 0)
@@ -3909,12 +3565,12 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'GroupID') IS NULL ALTER TABLE [dbo].[TblM
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'LengthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [LengthCm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [MaterialLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ParcelReference') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ParcelReference] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'PieceCount') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [PieceCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SketchMarkup') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SketchMarkup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'SourceBarcodeID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [SourceBarcodeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ThicknessCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ThicknessCm] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'Version') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [Version] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'WidthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [WidthCm] decimal(18,3) NULL DEFAULT 0
@@ -4195,7 +3851,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [BloodPressure] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EnterNo] bigint NULL DEFAULT 0,
-    [NoteAt] datetime NULL,
+    [NoteAt] datetime2(7) NULL,
     [NoteText] nvarchar(max) NULL,
     [NurseUser] nvarchar(250) NULL,
     [Oxygen] nvarchar(250) NULL,
@@ -4209,7 +3865,7 @@ IF OBJECT_ID(N'dbo.TblMedicalNursingNote', N'U') IS NULL CREATE TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'BloodPressure') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [BloodPressure] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'EnterNo') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [EnterNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteAt') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NoteText') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NoteText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'NurseUser') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [NurseUser] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalNursingNote', N'Oxygen') IS NULL ALTER TABLE [dbo].[TblMedicalNursingNote] ADD [Oxygen] nvarchar(250) NULL
@@ -4413,14 +4069,14 @@ IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[Tb
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
-    [UseCount] bit NULL DEFAULT 0)
+    [UseCount] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsDoctorTemplate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsDoctorTemplate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsFavorite') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsFavorite] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'LastUseDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [LastUseDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] int NULL DEFAULT 0
 
 --[TblNisba]
 IF OBJECT_ID(N'dbo.TblNisba', N'U') IS NULL CREATE TABLE [dbo].[TblNisba] (
@@ -4749,11 +4405,11 @@ IF OBJECT_ID(N'dbo.TblPresDuration', N'U') IS NULL CREATE TABLE [dbo].[TblPresDu
     [Del] int NULL DEFAULT 0,
     [Duration] nvarchar(250) NULL,
     [DurationCode] nvarchar(250) NULL,
-    [DurationDays] bigint NULL DEFAULT 0)
+    [DurationDays] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Del') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresDuration', N'Duration') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [Duration] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationCode') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresDuration', N'DurationDays') IS NULL ALTER TABLE [dbo].[TblPresDuration] ADD [DurationDays] int NULL DEFAULT 0
 
 --[TblPresFrquency]
 IF OBJECT_ID(N'dbo.TblPresFrquency', N'U') IS NULL CREATE TABLE [dbo].[TblPresFrquency] (
@@ -4804,7 +4460,7 @@ IF OBJECT_ID(N'dbo.TblPresVisit', N'U') IS NULL CREATE TABLE [dbo].[TblPresVisit
     [MedicationId] bigint NULL DEFAULT 0,
     [MedicationName] nvarchar(250) NULL,
     [PrescriptionID] bigint NULL DEFAULT 0,
-    [PresDurationDays] bigint NULL DEFAULT 0,
+    [PresDurationDays] int NULL DEFAULT 0,
     [PresFrequencyCode] nvarchar(250) NULL,
     [PresItemID] bigint NULL DEFAULT 0,
     [PresLineKey] uniqueidentifier NULL,
@@ -4825,7 +4481,7 @@ IF COL_LENGTH(N'dbo.TblPresVisit', N'Frquency') IS NULL ALTER TABLE [dbo].[TblPr
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationId') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'MedicationName') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [MedicationName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PrescriptionID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PrescriptionID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPresVisit', N'PresDurationDays') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresDurationDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresFrequencyCode') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresFrequencyCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresItemID') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPresVisit', N'PresLineKey') IS NULL ALTER TABLE [dbo].[TblPresVisit] ADD [PresLineKey] uniqueidentifier NULL
@@ -4868,7 +4524,7 @@ IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam
     [DocNisba] nvarchar(250) NULL,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
-    [ExamCount] bigint NULL DEFAULT 0,
+    [ExamCount] int NULL DEFAULT 0,
     [ExamMelsavel] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
@@ -4883,7 +4539,7 @@ IF COL_LENGTH(N'dbo.TblPriceExam', N'DeleteUser') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblPriceExam', N'DocNisba') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [DocNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamCount') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamMelsavel') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamMelsavel] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExam', N'ItemID') IS NULL ALTER TABLE [dbo].[TblPriceExam] ADD [ItemID] bigint NULL DEFAULT 0
@@ -4960,7 +4616,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [defult_curr] nvarchar(250) NULL,
     [DefultUnity] int NULL DEFAULT 0,
     [DeskSlimmingEnabled] bit NULL DEFAULT 0,
-    [DesktopOfflineMaxDays] bigint NULL DEFAULT 0,
+    [DesktopOfflineMaxDays] int NULL DEFAULT 0,
     [DesktopOfflineMirrorPath] nvarchar(250) NULL,
     [DesktopOfflineOnLoss] nvarchar(250) NULL,
     [DocumentClassificationEnabled] bit NULL,
@@ -5023,7 +4679,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [SendDiagnosticsToSila] bit NULL DEFAULT 0,
     [SendDiagnosticsToVelrato] bit NULL,
     [ServiceJobsEnabled] bit NULL DEFAULT 0,
-    [ServiceJobWaitSeconds] bigint NULL DEFAULT 0,
+    [ServiceJobWaitSeconds] int NULL DEFAULT 0,
     [SetMandobSarNisbaPay] bit NULL DEFAULT 0,
     [SetNisbaTreeByFatora] bit NULL DEFAULT 0,
     [ShowAlbaad] int NULL DEFAULT 0,
@@ -5115,7 +4771,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'DecimalsRate') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblProgSetting', N'defult_curr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [defult_curr] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DefultUnity') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DefultUnity] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DeskSlimmingEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DeskSlimmingEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMaxDays') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMaxDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineMirrorPath') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineMirrorPath] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DesktopOfflineOnLoss') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DesktopOfflineOnLoss] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'DocumentClassificationEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [DocumentClassificationEnabled] bit NULL
@@ -5178,7 +4834,7 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'SearchWithOutEnter') IS NULL ALTER TABLE 
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToSila') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToSila] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SendDiagnosticsToVelrato') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SendDiagnosticsToVelrato] bit NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobsEnabled') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'ServiceJobWaitSeconds') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ServiceJobWaitSeconds] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetMandobSarNisbaPay') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetMandobSarNisbaPay] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'SetNisbaTreeByFatora') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [SetNisbaTreeByFatora] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ShowAlbaad] int NULL DEFAULT 0
@@ -5327,7 +4983,7 @@ IF COL_LENGTH(N'dbo.TblProjectItem', N'SortOrder') IS NULL ALTER TABLE [dbo].[Tb
 --[TblPurchaseVariance]
 IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPurchaseVariance] (
     [VarianceID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AcceptedAt] datetime NULL,
+    [AcceptedAt] datetime2(7) NULL,
     [AcceptedBy] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -5354,7 +5010,7 @@ IF OBJECT_ID(N'dbo.TblPurchaseVariance', N'U') IS NULL CREATE TABLE [dbo].[TblPu
     [TolerancePercent] decimal(18,3) NULL DEFAULT 0,
     [VarianceKind] bigint NULL DEFAULT 0,
     [WithinTolerance] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedAt') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'AcceptedBy') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [AcceptedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'Del') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPurchaseVariance', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPurchaseVariance] ADD [DeleteDate] date NULL
@@ -5528,11 +5184,11 @@ IF OBJECT_ID(N'dbo.TblReminder', N'U') IS NULL CREATE TABLE [dbo].[TblReminder] 
     [ChStoreOrders] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [EventAt] datetime NULL,
-    [FireAt] datetime NULL,
+    [FireAt] datetime2(7) NULL,
     [GroupNo] bigint NULL DEFAULT 0,
-    [LeadMinutes] bigint NULL DEFAULT 0,
-    [RecipientDoneAt] datetime NULL,
-    [RecipientReadAt] datetime NULL,
+    [LeadMinutes] int NULL DEFAULT 0,
+    [RecipientDoneAt] datetime2(7) NULL,
+    [RecipientReadAt] datetime2(7) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -5549,11 +5205,11 @@ IF COL_LENGTH(N'dbo.TblReminder', N'AlertText') IS NULL ALTER TABLE [dbo].[TblRe
 IF COL_LENGTH(N'dbo.TblReminder', N'ChStoreOrders') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [ChStoreOrders] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'Del') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReminder', N'EventAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [EventAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'FireAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [FireAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'LeadMinutes') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [LeadMinutes] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientDoneAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientDoneAt] datetime2(7) NULL
+IF COL_LENGTH(N'dbo.TblReminder', N'RecipientReadAt') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [RecipientReadAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblReminder', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblReminder] ADD [SaveUser] bigint NULL DEFAULT 0
@@ -5595,7 +5251,7 @@ IF OBJECT_ID(N'dbo.TblRfqQuote', N'U') IS NULL CREATE TABLE [dbo].[TblRfqQuote] 
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [ID] bigint NULL DEFAULT 0,
-    [LeadDays] bigint NULL DEFAULT 0,
+    [LeadDays] int NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
     [PaymentTerms] nvarchar(250) NULL,
     [RfqDocType] bigint NULL DEFAULT 0,
@@ -5612,7 +5268,7 @@ IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblR
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'ID') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [ID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblRfqQuote', N'LeadDays') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [LeadDays] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'Note') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'PaymentTerms') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [PaymentTerms] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblRfqQuote', N'RfqDocType') IS NULL ALTER TABLE [dbo].[TblRfqQuote] ADD [RfqDocType] bigint NULL DEFAULT 0
@@ -5754,14 +5410,14 @@ IF OBJECT_ID(N'dbo.TblSerialNumber', N'U') IS NULL CREATE TABLE [dbo].[TblSerial
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
     [ItemIDNumber] bigint NULL DEFAULT 0,
-    [SerialItemID] nvarchar(250) NULL,
+    [SerialItemID] bigint NULL DEFAULT 0,
     [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0,
     [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0,
     [SerialNumber] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [FatoraID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'ItemIDNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [ItemIDNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialItemID') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaPay') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialKmiaShra') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialKmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSerialNumber', N'SerialNumber') IS NULL ALTER TABLE [dbo].[TblSerialNumber] ADD [SerialNumber] nvarchar(250) NULL
@@ -5810,7 +5466,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [FatoraEntajStoreID] bigint NULL DEFAULT 0,
     [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0,
     [FatoraNaqdyAjel] nvarchar(250) NULL,
-    [FatoraSarType] bigint NULL DEFAULT 0,
+    [FatoraSarType] nvarchar(250) NULL,
     [FatoraStoreID] bigint NULL DEFAULT 0,
     [FatoraTreeCostID] bigint NULL DEFAULT 0,
     [FatoraTreeID_Mandob] bigint NULL DEFAULT 0,
@@ -5822,7 +5478,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [KmiaPay] decimal(18,3) NULL DEFAULT 0,
     [KmiaShra] decimal(18,3) NULL DEFAULT 0,
     [LoanTo] nvarchar(250) NULL,
-    [LoanUtc] datetime NULL,
+    [LoanUtc] datetime2(7) NULL,
     [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
@@ -5834,7 +5490,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
     [Padding] nvarchar(250) NULL,
-    [PaperType] bigint NULL DEFAULT 0,
+    [PaperType] nvarchar(250) NULL,
     [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
     [PrintFatoraDirect] bit NULL DEFAULT 0,
@@ -5883,7 +5539,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [TreeID_TotalShra] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserNo] bigint NULL DEFAULT 0,
-    [WelvezoHajezType] bigint NULL DEFAULT 0,
+    [WelvezoHajezType] nvarchar(250) NULL,
     [Yearly] nvarchar(250) NULL,
     [YearNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblSheet', N'AllowFatoraItemGroupSheet') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [AllowFatoraItemGroupSheet] bit NULL DEFAULT 0
@@ -5927,7 +5583,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'FatoraCurrID') IS NULL ALTER TABLE [dbo].[TblSh
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraEntajStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraEntajStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraMandobSarNisba') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraMandobSarNisba] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraNaqdyAjel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraNaqdyAjel] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraSarType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraStoreID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraStoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeCostID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'FatoraTreeID_Mandob') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [FatoraTreeID_Mandob] bigint NULL DEFAULT 0
@@ -5939,7 +5595,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet
 IF COL_LENGTH(N'dbo.TblSheet', N'KmiaPay') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaPay] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'KmiaShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [KmiaShra] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'LoanTo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanTo] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [LoanUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
@@ -5951,7 +5607,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblShe
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Padding] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
@@ -6000,7 +5656,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalPay') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblSheet', N'TreeID_TotalShra') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [TreeID_TotalShra] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'UserName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'UserNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [UserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [WelvezoHajezType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Yearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Yearly] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'YearNo') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [YearNo] bigint NULL DEFAULT 0
 
@@ -6188,7 +5844,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
     [ConnectorID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [OrderID] bigint NULL DEFAULT 0,
-    [ReceivedAtUtc] datetime NULL,
+    [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -6196,7 +5852,7 @@ IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblSt
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'RequestID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [RequestID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveTime] time(7) NULL
@@ -6206,9 +5862,9 @@ IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveUser') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblStoreOrderNoticeEpoch', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNoticeEpoch] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [StartedAtUtc] datetime NULL)
+    [StartedAtUtc] datetime2(7) NULL)
 IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblStoreOrderNoticeEpoch', N'StartedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNoticeEpoch] ADD [StartedAtUtc] datetime2(7) NULL
 
 --[TblSubLedgerControl]
 IF OBJECT_ID(N'dbo.TblSubLedgerControl', N'U') IS NULL CREATE TABLE [dbo].[TblSubLedgerControl] (
@@ -6362,7 +6018,7 @@ IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[Tb
 --[TblTelegramBotUsageLimit]
 IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[TblTelegramBotUsageLimit] (
     [ActualCostUsd] decimal(18,3) NULL DEFAULT 0,
-    [AiRequestCount] bigint NULL DEFAULT 0,
+    [AiRequestCount] int NULL DEFAULT 0,
     [CachedTokens] nvarchar(250) NULL,
     [ChatID] bigint NULL DEFAULT 0,
     [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0,
@@ -6376,7 +6032,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUsageLimit', N'U') IS NULL CREATE TABLE [dbo].[
     [UsageDate] date NULL,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ActualCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ActualCostUsd] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'AiRequestCount') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [AiRequestCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'CachedTokens') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [CachedTokens] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'ChatID') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [ChatID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramBotUsageLimit', N'EstimatedCostUsd') IS NULL ALTER TABLE [dbo].[TblTelegramBotUsageLimit] ADD [EstimatedCostUsd] decimal(18,3) NULL DEFAULT 0
@@ -6399,7 +6055,7 @@ IF OBJECT_ID(N'dbo.TblTelegramBotUser', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FirstSeenAt] datetime NULL,
+    [FirstSeenAt] datetime2(7) NULL,
     [LastLoginAt] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -6414,7 +6070,7 @@ IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'DisplayName') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'FirstSeenAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [FirstSeenAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'LastLoginAt') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [LastLoginAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramBotUser', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramBotUser] ADD [SaveTime] time(7) NULL
@@ -6439,11 +6095,11 @@ IF OBJECT_ID(N'dbo.TblTelegramConversation', N'U') IS NULL CREATE TABLE [dbo].[T
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [StartedAt] datetime NULL,
+    [StartedAt] datetime2(7) NULL,
     [Status] nvarchar(250) NULL,
     [SummaryUpToMessageID] bigint NULL DEFAULT 0,
     [TelegramUserId] bigint NULL DEFAULT 0,
-    [TurnCount] bigint NULL DEFAULT 0,
+    [TurnCount] int NULL DEFAULT 0,
     [UserNo] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'ChatId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [ChatId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Del') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Del] int NULL DEFAULT 0
@@ -6458,11 +6114,11 @@ IF COL_LENGTH(N'dbo.TblTelegramConversation', N'RollingSummary') IS NULL ALTER T
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime NULL
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'StartedAt') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [StartedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'Status') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'SummaryUpToMessageID') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [SummaryUpToMessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TelegramUserId') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TelegramUserId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTelegramConversation', N'TurnCount') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [TurnCount] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramConversation', N'UserNo') IS NULL ALTER TABLE [dbo].[TblTelegramConversation] ADD [UserNo] bigint NULL DEFAULT 0
 
 --[TblTelegramMessage]
@@ -6538,7 +6194,7 @@ IF COL_LENGTH(N'dbo.TblTelegramUserPreference', N'UserNo') IS NULL ALTER TABLE [
 IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountClass] nvarchar(250) NULL,
-    [AccountClassManual] nvarchar(250) NULL,
+    [AccountClassManual] bit NULL DEFAULT 0,
     [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
@@ -6549,8 +6205,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [CarMoreInfo] nvarchar(250) NULL,
     [CarName] nvarchar(250) NULL,
     [CarYearMade] nvarchar(250) NULL,
-    [CheckInDate] bit NULL DEFAULT 0,
-    [CheckOutDate] bit NULL DEFAULT 0,
+    [CheckInDate] datetime NULL,
+    [CheckOutDate] datetime NULL,
     [ChShowInAllTreeCost] bit NULL DEFAULT 0,
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
@@ -6599,8 +6255,8 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeDetails] nvarchar(max) NULL,
     [TreeGroup] nvarchar(250) NULL,
     [TreeID_1] bigint NULL DEFAULT 0,
-    [TreeIdNumber] bigint NULL DEFAULT 0,
-    [TreeIdType] bigint NULL DEFAULT 0,
+    [TreeIdNumber] nvarchar(250) NULL,
+    [TreeIdType] nvarchar(250) NULL,
     [TreeLevel] bigint NULL DEFAULT 0,
     [TreeLocation] nvarchar(250) NULL,
     [TreeMelsavel] decimal(18,3) NULL DEFAULT 0,
@@ -6613,7 +6269,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeType] nvarchar(250) NULL,
     [WelvezoDriverTreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTree', N'AccountClass') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClass] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[TblTree] ADD [AccountClassManual] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
@@ -6624,8 +6280,8 @@ IF COL_LENGTH(N'dbo.TblTree', N'CarMeter') IS NULL ALTER TABLE [dbo].[TblTree] A
 IF COL_LENGTH(N'dbo.TblTree', N'CarMoreInfo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarMoreInfo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarYearMade') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarYearMade] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'CheckInDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckInDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblTree', N'CheckOutDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CheckOutDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ChShowInAllTreeCost] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
@@ -6674,8 +6330,8 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeCurrID') IS NULL ALTER TABLE [dbo].[TblTree]
 IF COL_LENGTH(N'dbo.TblTree', N'TreeDetails') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeID_1') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeID_1] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLocation') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLocation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeMelsavel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeMelsavel] decimal(18,3) NULL DEFAULT 0
@@ -6872,7 +6528,6 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [UserNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AlkhasmNisba] nvarchar(250) NULL,
     [AlkhasmType] int NULL DEFAULT 0,
-    [Allowed] bit NULL DEFAULT 0,
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
@@ -6882,19 +6537,14 @@ IF OBJECT_ID(N'dbo.TblUser', N'U') IS NULL CREATE TABLE [dbo].[TblUser] (
     [IsShiftEmployee] int NULL DEFAULT 0,
     [KhazenaID] bigint NULL DEFAULT 0,
     [PaletteName] nvarchar(250) NULL,
-    [PrincipalID] bigint NULL DEFAULT 0,
-    [PrincipalType] bigint NULL DEFAULT 0,
-    [ResourceKey] nvarchar(250) NULL,
     [SkinName] nvarchar(250) NULL,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
     [UserName] nvarchar(250) NULL,
     [UserPassword] nvarchar(250) NULL,
-    [UserSarType] bigint NULL DEFAULT 0,
     [UserSingPath] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmNisba') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'AlkhasmType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [AlkhasmType] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'Allowed') IS NULL ALTER TABLE [dbo].[TblUser] ADD [Allowed] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'BranchID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [CardKhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'DocNo') IS NULL ALTER TABLE [dbo].[TblUser] ADD [DocNo] bigint NULL DEFAULT 0
@@ -6904,15 +6554,11 @@ IF COL_LENGTH(N'dbo.TblUser', N'IsDoctor') IS NULL ALTER TABLE [dbo].[TblUser] A
 IF COL_LENGTH(N'dbo.TblUser', N'IsShiftEmployee') IS NULL ALTER TABLE [dbo].[TblUser] ADD [IsShiftEmployee] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'KhazenaID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [KhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'PaletteName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PaletteName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'PrincipalType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [PrincipalType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblUser', N'ResourceKey') IS NULL ALTER TABLE [dbo].[TblUser] ADD [ResourceKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'SkinName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [SkinName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'StoreID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblUser] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserName') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblUser', N'UserPassword') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserPassword] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUser', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSarType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUser', N'UserSingPath') IS NULL ALTER TABLE [dbo].[TblUser] ADD [UserSingPath] nvarchar(250) NULL
 
 --[TblUserActiveSession]
@@ -7197,32 +6843,32 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJob', N'State') IS NULL ALTER TABLE [dbo].[
 
 --[TblVelratoServiceJobKind]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobKind', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobKind] (
-    [AllowedHourFrom] bit NULL DEFAULT 0,
-    [AllowedHourTo] bit NULL DEFAULT 0,
+    [AllowedHourFrom] int NULL DEFAULT 0,
+    [AllowedHourTo] int NULL DEFAULT 0,
     [Caption] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Enabled] nvarchar(250) NULL,
-    [IntervalMinutes] bigint NULL DEFAULT 0,
+    [IntervalMinutes] int NULL DEFAULT 0,
     [Kind] nvarchar(250) NULL,
     [LastResult] nvarchar(250) NULL,
     [LastRunUtc] datetime NULL,
-    [NextRunUtc] datetime NULL)
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] bit NULL DEFAULT 0
+    [NextRunUtc] datetime2(7) NULL)
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourFrom') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourFrom] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'AllowedHourTo') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [AllowedHourTo] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Caption') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Caption] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Del') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditDate') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditTime') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'EditUser') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Enabled') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Enabled] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'IntervalMinutes') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [IntervalMinutes] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [Kind] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime NULL
+IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime2(7) NULL
 
 --[TblVelratoServiceJobWorker]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobWorker', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (
@@ -7296,7 +6942,7 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlList', N'U') IS NULL CREATE TABLE [dbo].[TblWel
     [WelvezoNaqlListAlwasf] nvarchar(max) NULL,
     [WelvezoNaqlListName] nvarchar(250) NULL,
     [WelvezoNaqlListNo] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteUser] bigint NULL DEFAULT 0
@@ -7308,7 +6954,7 @@ IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlCityID') IS NULL ALTER TAB
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListAlwasf') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListAlwasf] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListName') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlListNo') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlListNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWelvezoNaqlListPrice]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlListPrice] (
@@ -7316,285 +6962,11 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlListPrice', N'U') IS NULL CREATE TABLE [dbo].[T
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
     [WelvezoNaqlListID] bigint NULL DEFAULT 0,
-    [WelvezoNaqlQema] nvarchar(250) NULL)
+    [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlListID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlListID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] nvarchar(250) NULL
-
---[TblWhatsAppAutomationRule]
-IF OBJECT_ID(N'dbo.TblWhatsAppAutomationRule', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppAutomationRule] (
-    [CreatedByUser] nvarchar(250) NULL,
-    [IsEnabled] bit NULL DEFAULT 0,
-    [RuleCode] nvarchar(250) NULL,
-    [TemplateCode] nvarchar(250) NULL,
-    [TemplateId] bigint NULL DEFAULT 0,
-    [TriggerCode] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [IsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'RuleCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [RuleCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TemplateId') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TemplateId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'TriggerCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [TriggerCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppAutomationRule', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppAutomationRule] ADD [UpdatedByUser] nvarchar(250) NULL
-
---[TblWhatsAppBatch]
-IF OBJECT_ID(N'dbo.TblWhatsAppBatch', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppBatch] (
-    [BatchId] bigint NULL DEFAULT 0,
-    [CancellationRequested] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
-    [CreatedBy] nvarchar(100) NULL,
-    [CreatedDeviceFingerprint] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [DelayMaxSeconds] bigint NULL DEFAULT 0,
-    [DelayMinSeconds] bigint NULL DEFAULT 0,
-    [PauseEveryCount] bigint NULL DEFAULT 0,
-    [PauseMaxSeconds] bigint NULL DEFAULT 0,
-    [PauseMinSeconds] bigint NULL DEFAULT 0,
-    [PauseRequested] bigint NULL DEFAULT 0,
-    [RetryDefiniteFailures] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [StartedUtc] datetime NULL,
-    [Status] nvarchar(250) NULL,
-    [ValidateNumbers] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CancellationRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedBy] nvarchar(100) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'DelayMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [DelayMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseEveryCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseEveryCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMaxSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMaxSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseMinSeconds') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseMinSeconds] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'PauseRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [PauseRequested] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RetryDefiniteFailures') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RetryDefiniteFailures] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'StartedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [StartedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppBatch', N'ValidateNumbers') IS NULL ALTER TABLE [dbo].[TblWhatsAppBatch] ADD [ValidateNumbers] nvarchar(250) NULL
-
---[TblWhatsAppConsent]
-IF OBJECT_ID(N'dbo.TblWhatsAppConsent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppConsent] (
-    [ConsentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AccountId] bigint NULL DEFAULT 0,
-    [ConsentStatus] nvarchar(250) NULL,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [Evidence] nvarchar(250) NULL,
-    [EvidenceAtUtc] datetime NULL,
-    [RecipientE164] nvarchar(250) NULL,
-    [RowVersion] rowversion NOT NULL,
-    [Source] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'AccountId') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [AccountId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'ConsentStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [ConsentStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Evidence') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Evidence] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'EvidenceAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [EvidenceAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'Source') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [Source] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppConsent', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppConsent] ADD [UpdatedByUser] nvarchar(250) NULL
-
---[TblWhatsAppDeviceConfig]
-IF OBJECT_ID(N'dbo.TblWhatsAppDeviceConfig', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppDeviceConfig] (
-    [DeviceConfigId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ConnectedNumber] bigint NULL DEFAULT 0,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [DeviceFingerprint] nvarchar(250) NULL,
-    [DeviceMode] bigint NULL DEFAULT 0,
-    [DispatcherFingerprint] nvarchar(250) NULL,
-    [IsEnabled] bit NULL DEFAULT 0,
-    [OriginalFingerprint] nvarchar(250) NULL,
-    [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0,
-    [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0,
-    [RowVersion] rowversion NOT NULL,
-    [SessionId] bigint NULL DEFAULT 0,
-    [SessionStatus] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL,
-    [WorkerLeaseActive] nvarchar(250) NULL,
-    [WorkerLeaseExpiresAtUtc] datetime NULL,
-    [WorkerLeaseOwner] nvarchar(250) NULL,
-    [WorkerLeaseToken] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'ConnectedNumber') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [ConnectedNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DeviceMode') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DeviceMode] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'DispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [DispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'IsEnabled') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [IsEnabled] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'OriginalFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [OriginalFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingLocalCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingLocalCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'PendingRemoteCleanupSessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [PendingRemoteCleanupSessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [RowVersion] rowversion NOT NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'SessionStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [SessionStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [UpdatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseActive') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseActive] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseExpiresAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseOwner] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppDeviceConfig', N'WorkerLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppDeviceConfig] ADD [WorkerLeaseToken] nvarchar(250) NULL
-
---[TblWhatsAppMediaBlob]
-IF OBJECT_ID(N'dbo.TblWhatsAppMediaBlob', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppMediaBlob] (
-    [MediaBlobId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [BatchId] bigint NULL DEFAULT 0,
-    [CompletedUtc] datetime NULL,
-    [MimeType] bigint NULL DEFAULT 0,
-    [RetainUntilUtc] datetime NULL,
-    [SafeFileName] nvarchar(250) NULL,
-    [Sha256] nvarchar(250) NULL,
-    [SizeBytes] bigint NULL DEFAULT 0,
-    [Status] nvarchar(250) NULL,
-    [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'CompletedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [CompletedUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [MimeType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [RetainUntilUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SafeFileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Sha256] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [SizeBytes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'Status') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [Status] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppMediaBlob', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppMediaBlob] ADD [TemporaryBytes] varbinary(max) NULL
-
---[TblWhatsAppOutbox]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutbox', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutbox] (
-    [OutboxId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AssignedDispatcherFingerprint] nvarchar(250) NULL,
-    [AttemptCount] bigint NULL DEFAULT 0,
-    [BatchId] bigint NULL DEFAULT 0,
-    [CancellationRequested] nvarchar(250) NULL,
-    [CancellationRequestedAtUtc] datetime NULL,
-    [CancellationRequestedByUser] nvarchar(250) NULL,
-    [CompletedAtUtc] datetime NULL,
-    [CreatedAtUtc] datetime NULL,
-    [CreatedByUser] nvarchar(250) NULL,
-    [CreatedDeviceFingerprint] nvarchar(250) NULL,
-    [CreatedUtc] datetime2 NULL,
-    [DiagnosticCode] nvarchar(250) NULL,
-    [IsPaused] bit NULL DEFAULT 0,
-    [JobLeaseExpiresAtUtc] datetime NULL,
-    [JobLeaseOwner] nvarchar(250) NULL,
-    [JobLeaseToken] nvarchar(250) NULL,
-    [JobStatus] decimal(18,3) NULL DEFAULT 0,
-    [MessageKind] bigint NULL DEFAULT 0,
-    [MessageText] nvarchar(max) NULL,
-    [NextAttemptAtUtc] datetime NULL,
-    [ProviderMessageId] bigint NULL DEFAULT 0,
-    [ProviderStatus] nvarchar(250) NULL,
-    [RecipientE164] nvarchar(250) NULL,
-    [RequestId] uniqueidentifier NULL,
-    [SessionId] bigint NULL DEFAULT 0,
-    [SourceId] bigint NULL DEFAULT 0,
-    [SourceKind] nvarchar(50) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL,
-    [UserMessage] nvarchar(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AssignedDispatcherFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AssignedDispatcherFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'AttemptCount') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [AttemptCount] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'BatchId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [BatchId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequested') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequested] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CancellationRequestedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CancellationRequestedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CompletedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CompletedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedDeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedDeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'IsPaused') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [IsPaused] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseExpiresAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseExpiresAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseOwner') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseOwner] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobLeaseToken') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobLeaseToken] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'JobStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [JobStatus] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'MessageText') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [MessageText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'NextAttemptAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [NextAttemptAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderMessageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'ProviderStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [ProviderStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RecipientE164') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RecipientE164] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'RequestId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [RequestId] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SessionId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SessionId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SourceId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SourceId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'SourceKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [SourceKind] nvarchar(50) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UpdatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutbox', N'UserMessage') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutbox] ADD [UserMessage] nvarchar(max) NULL
-
---[TblWhatsAppOutboxAttachment]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutboxAttachment', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxAttachment] (
-    [AttachmentId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AttachmentKind] bigint NULL DEFAULT 0,
-    [MediaBlobId] bigint NULL DEFAULT 0,
-    [MimeType] bigint NULL DEFAULT 0,
-    [OutboxId] bigint NULL DEFAULT 0,
-    [PurgedAtUtc] datetime NULL,
-    [RetainUntilUtc] datetime NULL,
-    [SafeFileName] nvarchar(250) NULL,
-    [Sha256] nvarchar(250) NULL,
-    [SizeBytes] bigint NULL DEFAULT 0,
-    [TemporaryBytes] varbinary(max) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'AttachmentKind') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [AttachmentKind] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MediaBlobId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MediaBlobId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'MimeType') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [MimeType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'PurgedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [PurgedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'RetainUntilUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [RetainUntilUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SafeFileName') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SafeFileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'Sha256') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [Sha256] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'SizeBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [SizeBytes] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxAttachment', N'TemporaryBytes') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxAttachment] ADD [TemporaryBytes] varbinary(max) NULL
-
---[TblWhatsAppOutboxEvent]
-IF OBJECT_ID(N'dbo.TblWhatsAppOutboxEvent', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppOutboxEvent] (
-    [EventId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [AttemptNo] bigint NULL DEFAULT 0,
-    [CreatedUtc] datetime2 NULL,
-    [DeviceFingerprint] nvarchar(250) NULL,
-    [DiagnosticCode] nvarchar(250) NULL,
-    [NextStatus] nvarchar(250) NULL,
-    [OutboxId] bigint NULL DEFAULT 0,
-    [PreviousStatus] nvarchar(250) NULL,
-    [ProviderMessageId] bigint NULL DEFAULT 0,
-    [UserId] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'AttemptNo') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [AttemptNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'CreatedUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [CreatedUtc] datetime2 NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DeviceFingerprint') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DeviceFingerprint] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'DiagnosticCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [DiagnosticCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'NextStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [NextStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'OutboxId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [OutboxId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'PreviousStatus') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [PreviousStatus] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'ProviderMessageId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [ProviderMessageId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppOutboxEvent', N'UserId') IS NULL ALTER TABLE [dbo].[TblWhatsAppOutboxEvent] ADD [UserId] bigint NULL DEFAULT 0
-
---[TblWhatsAppTemplate]
-IF OBJECT_ID(N'dbo.TblWhatsAppTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblWhatsAppTemplate] (
-    [TemplateId] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [CreatedByUser] nvarchar(250) NULL,
-    [IsActive] bit NULL DEFAULT 0,
-    [TemplateBody] nvarchar(max) NULL,
-    [TemplateCode] nvarchar(250) NULL,
-    [TemplateName] nvarchar(250) NULL,
-    [UpdatedAtUtc] datetime NULL,
-    [UpdatedByUser] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'CreatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [CreatedByUser] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'IsActive') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [IsActive] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateBody') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateBody] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateCode') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateCode] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'TemplateName') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [TemplateName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'UpdatedAtUtc') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [UpdatedAtUtc] datetime NULL
-IF COL_LENGTH(N'dbo.TblWhatsAppTemplate', N'UpdatedByUser') IS NULL ALTER TABLE [dbo].[TblWhatsAppTemplate] ADD [UpdatedByUser] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlListPrice', N'WelvezoNaqlQema') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlListPrice] ADD [WelvezoNaqlQema] decimal(18,3) NULL DEFAULT 0
 
 --[TblWorkspaceGroupHomeSection]
 IF OBJECT_ID(N'dbo.TblWorkspaceGroupHomeSection', N'U') IS NULL CREATE TABLE [dbo].[TblWorkspaceGroupHomeSection] (
@@ -8433,3 +7805,11 @@ BEGIN
                             AND ISNULL(d.Del, 0) <> 1 AND ISNULL(f.Del, 0) <> 1)
     ORDER BY p.PrescriptionID DESC, v.IDNumber;
 END')
+
+--[UX_TblVelratoServiceJob_Active]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblVelratoServiceJob_Active' AND object_id = OBJECT_ID(N'dbo.TblVelratoServiceJob'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblVelratoServiceJob WHERE State IN (''pending'', ''running'') AND Del = 0 GROUP BY Kind, ScopeKey HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblVelratoServiceJob_Active ON dbo.TblVelratoServiceJob (Kind, ScopeKey) WHERE State IN (''pending'', ''running'') AND Del = 0')
+
+--[UX_TblKhedma_RoomChargeEnterNo]
+IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'UX_TblKhedma_RoomChargeEnterNo' AND object_id = OBJECT_ID(N'dbo.TblKhedma'))
+EXEC(N'IF NOT EXISTS (SELECT 1 FROM dbo.TblKhedma WHERE RoomChargeEnterNo IS NOT NULL GROUP BY RoomChargeEnterNo HAVING COUNT(*) > 1) CREATE UNIQUE INDEX UX_TblKhedma_RoomChargeEnterNo ON dbo.TblKhedma (RoomChargeEnterNo) WHERE RoomChargeEnterNo IS NOT NULL')

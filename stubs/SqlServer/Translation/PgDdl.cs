@@ -21,8 +21,15 @@ namespace SqlServerStandIn.Translation
         {
             if (c.DataType == null)
             {
-                if (c.ComputedColumnExpression != null) throw Unsupported(c, "computed column");
-                throw Unsupported(c, "column without type");
+                // A computed column: a stored generated column of the type its CONVERT/CAST gives; its T-SQL text stays in the comment for sys.computed_columns.
+                var e = c.ComputedColumnExpression;
+                var typed = new FirstConversion();
+                e?.Accept(typed);
+                if (typed.Type == null) throw Unsupported(c, e != null ? "computed column" : "column without type");
+                var ct = TypeMap.From(typed.Type);
+                var text = string.Concat(Enumerable.Range(e.FirstTokenIndex, e.LastTokenIndex - e.FirstTokenIndex + 1).Select(i => e.ScriptTokenStream[i].Text));
+                after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + ct.Declared + "\t(" + text + ")"));
+                return (forAdd ? "ADD COLUMN " : "") + Q(c.ColumnIdentifier.Value) + " " + ct.Pg + " GENERATED ALWAYS AS (" + Expr(e) + ") STORED";
             }
             var t = TypeMap.From(c.DataType);
             var sb = Q(c.ColumnIdentifier.Value) + " " + t.Pg;
@@ -59,6 +66,13 @@ namespace SqlServerStandIn.Translation
             if (c.Index != null) after.Add(IndexSql(c.Index.Name, table, c.Index.Unique, new[] { Q(c.ColumnIdentifier.Value) }, null));
             after.Add(ColumnComment(table, c, t));
             return (forAdd ? "ADD COLUMN " : "") + sb;
+        }
+
+        sealed class FirstConversion : TSqlFragmentVisitor
+        {
+            public DataTypeReference Type;
+            public override void Visit(CastCall node) => Type ??= node.DataType;
+            public override void Visit(ConvertCall node) => Type ??= node.DataType;
         }
 
         static string Actions(ForeignKeyConstraintDefinition fk)
@@ -179,12 +193,28 @@ namespace SqlServerStandIn.Translation
             return "ALTER TABLE " + table + " " + string.Join(", ", items);
         }
 
-        /// <summary>Index names are per table in SQL Server and per schema in PostgreSQL: the index is called table$index.</summary>
+        /// <summary>Index names are per table in SQL Server and per schema in PostgreSQL: the index is called table$index
+        /// (shortened with a hash where that passes PostgreSQL's 63 bytes); its comment keeps the name as written.</summary>
+        static string PgIndexName(string table, string index)
+        {
+            var full = (table + "$" + index).ToLowerInvariant();
+            if (System.Text.Encoding.UTF8.GetByteCount(full) <= 63) return full;
+            var hash = Convert.ToHexString(System.Security.Cryptography.MD5.HashData(System.Text.Encoding.UTF8.GetBytes(full))).Substring(0, 8).ToLowerInvariant();
+            string Cut(string x, int bytes) { while (System.Text.Encoding.UTF8.GetByteCount(x) > bytes) x = x.Substring(0, x.Length - 1); return x; }
+            return Cut(table.ToLowerInvariant(), 20) + "$" + Cut(index.ToLowerInvariant(), 32) + "~" + hash;
+        }
+
         string IndexSql(Identifier name, string table, bool unique, IEnumerable<string> cols, string tail)
         {
             var bare = table.Substring(table.LastIndexOf('.') + 1).Trim('"');
-            var ix = name != null ? Q(IndexKey(bare, name.Value)) : "";
-            return "CREATE " + (unique ? "UNIQUE " : "") + "INDEX " + ix + " ON " + table + " (" + string.Join(", ", cols) + ")" + (tail ?? "");
+            var ix = name != null ? Q(PgIndexName(bare, name.Value)) : "";
+            var sql = "CREATE " + (unique ? "UNIQUE " : "") + "INDEX " + ix + " ON " + table + " (" + string.Join(", ", cols) + ")" + (tail ?? "");
+            if (name != null)
+            {
+                var dot = table.LastIndexOf("\".\"", StringComparison.Ordinal);
+                sql += "; COMMENT ON INDEX " + (dot >= 0 ? table.Substring(0, dot + 1) + "." : "") + ix + " IS " + Lit(name.Value);
+            }
+            return sql;
         }
 
         string IndexName(SchemaObjectName table, string index)
@@ -192,16 +222,7 @@ namespace SqlServerStandIn.Translation
             var t = Obj(table);
             var dot = t.LastIndexOf("\".\"", StringComparison.Ordinal);
             var schema = dot >= 0 ? t.Substring(0, dot + 1) + "." : "";
-            return schema + Q(IndexKey(table.BaseIdentifier.Value, index));
-        }
-
-        /// <summary>table$index; where that passes PostgreSQL's 63 bytes, a hash of the table stands for it, so that the index's own name (what sys.indexes reads after the $) stays whole.</summary>
-        static string IndexKey(string table, string index)
-        {
-            var key = table + "$" + index;
-            if (System.Text.Encoding.UTF8.GetByteCount(key) <= 63) return key;
-            var hash = System.Security.Cryptography.MD5.HashData(System.Text.Encoding.UTF8.GetBytes(table.ToLowerInvariant()));
-            return Convert.ToHexString(hash, 0, 4).ToLowerInvariant() + "$" + index;
+            return schema + Q(PgIndexName(table.BaseIdentifier.Value, index));
         }
 
         string CreateIndex(CreateIndexStatement ci)
@@ -238,7 +259,9 @@ namespace SqlServerStandIn.Translation
             var name = Obj(v.SchemaObjectName);
             var cols = v.Columns.Count > 0 ? " (" + string.Join(", ", v.Columns.Select(i => Q(i.Value))) + ")" : "";
             var body = Ctes(v.SelectStatement.WithCtesAndXmlNamespaces) + Query(v.SelectStatement.QueryExpression);
-            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body;
+            var text = string.Concat(Enumerable.Range(v.FirstTokenIndex, v.LastTokenIndex - v.FirstTokenIndex + 1).Select(i => v.ScriptTokenStream[i].Text));
+            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body
+                + "; INSERT INTO tsql.view_text VALUES (to_regclass(" + Lit(name) + ")::oid, " + Lit(text) + ") ON CONFLICT (oid) DO UPDATE SET definition = EXCLUDED.definition";
         }
     }
 }
