@@ -209,7 +209,7 @@ Partial Public Class FrmQaidMaly
     Private _qaidOpeningDefaultCost As Long
     Private _qaidCashSettlement As SilaCashSettlementProposal
     Private _qaidCashSettlementSource As String
-    Private _qaidHeaderIdentity As QaidHeaderIdentity
+    Private _qaidHeaderIdentity As New QaidHeaderIdentity
     Private _qaidStoredHeader As DataTable
     Private _qaidOpeningControls As DataTable
     Private _qaidHeaderSource As String
