@@ -174,7 +174,7 @@ Public Partial Class SilaSaveStatusBar
 
     ''' <summary>Identifies the parent form's loaded record. Blank and zero identities both mean a new record.</summary>
     Private Function RecordKey() As String
-        Dim id = (If(RecordIdentity Is Nothing, ReadText(RecordIdControlName), RecordIdentity())).Trim()
+        Dim id = (If(RecordIdentity Is Nothing, ReadText(RecordIdControlName), RecordIdentity.Invoke())).Trim()
         Dim parsed As Decimal
         ' "0", "0.00" or blank (under the current culture) all give the key "", so every unsaved
         ' new record shares the same key. "12" stays "12".
