@@ -402,7 +402,12 @@ Partial Public Class FrmFatora
         ' nothing painted to suppress yet.
         If control.IsHandleCreated Then
             ' WM_SETREDRAW takes 1 to turn painting on and 0 to turn it off.
-            SendMessage(control.Handle, WM_SETREDRAW, If(enabled, New IntPtr(1), IntPtr.Zero), IntPtr.Zero)
+            ' Where user32 is not there (Mono) painting is simply not suppressed.
+            Try
+                SendMessage(control.Handle, WM_SETREDRAW, If(enabled, New IntPtr(1), IntPtr.Zero), IntPtr.Zero)
+            Catch ex As EntryPointNotFoundException
+            Catch ex As DllNotFoundException
+            End Try
         End If
     End Sub
 

@@ -607,7 +607,8 @@ Partial Public Class FrmFatora
     Private _invoiceItemImageAdjustQueued As Boolean
     Private Const InvoiceMinimumRowHeight As Integer = 30
     Private _manufacturingCostPreviewQueued As Boolean
-    Friend _gridPresentationTask As Task(Of Boolean)
+    ' Until the first grid fill there is nothing whose presentation could have failed.
+    Friend _gridPresentationTask As Task(Of Boolean) = Task.FromResult(True)
     Private FillFatoraListGridVersion As Integer
     Private JournalSaveTail As Task
     ''' <summary>
