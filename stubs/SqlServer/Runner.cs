@@ -49,7 +49,8 @@ namespace SqlServerStandIn
             if (errors.Count > 0)
             {
                 var e = errors[0];
-                Program.Log($"syntax: line {e.Line}: {e.Message}");
+                string batch = Regex.Replace(text, @"\s+", " ");
+                Program.Log($"syntax: line {e.Line}: {e.Message}: {(batch.Length > 300 ? batch[..300] + " …" : batch)}");
                 throw new SqlError(102, e.Message, 15) { Line = e.Line };
             }
             foreach (var batch in ((TSqlScript)fragment).Batches)
@@ -188,8 +189,11 @@ namespace SqlServerStandIn
                     break;
                 case SetStatisticsStatement or SetRowCountStatement: break;
                 case SetCommandStatement sc:
-                    foreach (var lt in sc.Commands.OfType<GeneralSetCommand>().Where(g => g.CommandType == GeneralSetCommandType.LockTimeout))
-                        _s.LockTimeout = Convert.ToInt32(Eval(lt.Parameter));
+                    foreach (var g in sc.Commands.OfType<GeneralSetCommand>())
+                    {
+                        if (g.CommandType == GeneralSetCommandType.LockTimeout) _s.LockTimeout = Convert.ToInt32(Eval(g.Parameter));
+                        if (g.CommandType == GeneralSetCommandType.ContextInfo) _s.ContextInfo = Eval(g.Parameter) as byte[] ?? Array.Empty<byte>();
+                    }
                     break; // DATEFORMAT, DEADLOCK_PRIORITY … as PostgreSQL has them
                 case SetErrorLevelStatement or SetTextSizeStatement: break;
                 case ProcedureStatementBody pb when st is CreateProcedureStatement or AlterProcedureStatement or CreateOrAlterProcedureStatement: SaveProcedure(pb); break;
@@ -410,6 +414,11 @@ namespace SqlServerStandIn
             _ => v.ToString()
         };
 
+        /// <summary>Text as SQL Server reads it as a date: '20240131', '20240131 13:45', ISO and the invariant forms.</summary>
+        static DateTime Date(object v) =>
+            v is string s && DateTime.TryParseExact(s.Trim(), new[] { "yyyyMMdd", "yyyyMMdd HH:mm", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm:ss.fff" },
+                CultureInfo.InvariantCulture, DateTimeStyles.None, out var d) ? d : Convert.ToDateTime(v, CultureInfo.InvariantCulture);
+
         /// <summary>A value converted to a variable's declared type, as SQL Server converts on assignment.</summary>
         internal static object Coerce(string type, object v)
         {
@@ -434,8 +443,8 @@ namespace SqlServerStandIn
                         }
                     case "float": return Convert.ToDouble(v, inv);
                     case "real": return Convert.ToSingle(v, inv);
-                    case "date": return (v is DateTime dd ? dd : Convert.ToDateTime(v, inv)).Date;
-                    case "datetime": case "datetime2": case "smalldatetime": return v is DateTimeOffset o ? o.DateTime : v is DateTime d2 ? d2 : Convert.ToDateTime(v, inv);
+                    case "date": return (v is DateTime dd ? dd : Date(v)).Date;
+                    case "datetime": case "datetime2": case "smalldatetime": return v is DateTimeOffset o ? o.DateTime : v is DateTime d2 ? d2 : Date(v);
                     case "datetimeoffset": return v is DateTimeOffset ? v : new DateTimeOffset(Convert.ToDateTime(v, inv));
                     case "time": return v is TimeSpan ? v : v is DateTime t ? t.TimeOfDay : TimeSpan.Parse(Text(v), inv);
                     case "uniqueidentifier": return v is Guid ? v : Guid.Parse(Text(v));

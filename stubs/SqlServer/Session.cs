@@ -38,12 +38,24 @@ namespace SqlServerStandIn
         readonly Dictionary<string, NpgsqlConnection> _pg = new(StringComparer.OrdinalIgnoreCase);
         readonly HashSet<NpgsqlConnection> _inTran = new();
         public readonly int Spid = Interlocked.Increment(ref _lastSpid);
-        string _login, _password, _loginDatabase;
+        string _login, _password, _loginDatabase, _host, _application;
         /// <summary>The current database as SQL Server names it (PostgreSQL's datname).</summary>
         public string Database { get; private set; }
         public int TranCount { get; private set; }
         public string Isolation = "READ COMMITTED";
         int _lockTimeout = -1;
+        string _contextInfo;
+
+        /// <summary>SET CONTEXT_INFO: 128 bytes (zero-padded, as SQL Server keeps them), kept in PostgreSQL as the setting
+        /// tsql.context_info (hex) of each connection, for CONTEXT_INFO() in statements and triggers.</summary>
+        public byte[] ContextInfo
+        {
+            set
+            {
+                _contextInfo = Convert.ToHexString(value.Concat(new byte[Math.Max(0, 128 - value.Length)]).Take(128).ToArray()).ToLowerInvariant();
+                foreach (var c in _pg.Values) Execute(c, "SELECT set_config('tsql.context_info', $1, false)", new object[] { _contextInfo });
+            }
+        }
 
         /// <summary>SET LOCK_TIMEOUT (ms, -1 waits for ever) as PostgreSQL's lock_timeout on each connection.</summary>
         public int LockTimeout
@@ -118,9 +130,9 @@ namespace SqlServerStandIn
 
         bool Login()
         {
-            if (_tds.Read() is not var (t, _, pre) || t != Tds.PreLogin) return false;
-            // VERSION 15.0.2000, ENCRYPTION not supported, INSTOPT, THREADID, MARS off.
-            byte[] body = { 0x0F, 0x00, 0x07, 0xD0, 0x00, 0x00, 0x02, 0x00, 0x00 };
+            if (_tds.Read() is not var (t, _, _) || t != Tds.PreLogin) return false;
+            // VERSION 16.0.1000 (as SERVERPROPERTY answers), ENCRYPTION not supported, INSTOPT, THREADID, MARS off.
+            byte[] body = { 16, 0, 0x03, 0xE8, 0x00, 0x00, 0x02, 0x00, 0x00 };
             var p = new MemoryStream();
             byte[][] opts = { new byte[] { 0, 0, 26, 0, 6 }, new byte[] { 1, 0, 32, 0, 1 }, new byte[] { 2, 0, 33, 0, 1 }, new byte[] { 3, 0, 34, 0, 0 }, new byte[] { 4, 0, 34, 0, 1 } };
             foreach (var o in opts) p.Write(o);
@@ -144,6 +156,8 @@ namespace SqlServerStandIn
                 if (password) for (int i = 0; i < b.Length; i++) { int x = b[i] ^ 0xA5; b[i] = (byte)((x << 4 | x >> 4) & 0xFF); }
                 return Encoding.Unicode.GetString(b);
             }
+            _host = Field(36);
+            _application = Field(48);
             _login = Field(40);
             _password = Field(44, true);
             string database = Field(68);
@@ -172,12 +186,11 @@ namespace SqlServerStandIn
             w.Message(false, 5703, 1, 0, "Changed language setting to us_english.", _cfg.ServerName, "", 1);
             w.Token(0xAD, a =>
             {
-                a.Write((byte)1); a.Write(new byte[] { 0x74, 0, 0, 4 }); a.BVarChar("Microsoft SQL Server"); a.Write(new byte[] { 15, 0, 0x07, 0xD0 });
+                a.Write((byte)1); a.Write(new byte[] { 0x74, 0, 0, 4 }); a.BVarChar("Microsoft SQL Server"); a.Write(new byte[] { 16, 0, 0x03, 0xE8 });
             });
             packetSize = Math.Clamp(packetSize, 512, 32767);
             w.EnvChange(4, packetSize.ToString(), "4096");
-            if (extension) w.Write((byte)0xAE); // FEATUREEXTACK: no feature acknowledged
-            if (extension) w.Write((byte)0xFF);
+            if (extension) w.Write(new byte[] { 0xAE, 0xFF }); // FEATUREEXTACK: no feature acknowledged
             w.Done(0xFD, Tds.DoneFinal, 0, 0);
             _tds.Write(Tds.Reply, w.ToArray());
             _tds.PacketSize = packetSize;
@@ -195,7 +208,8 @@ namespace SqlServerStandIn
                 Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null);
             }
             XactAbort = NoCount = FmtOnly = BrowseInfo = false;
-            _lockTimeout = -1; // DISCARD ALL reset lock_timeout
+            _lockTimeout = -1; // DISCARD ALL reset lock_timeout and tsql.context_info
+            _contextInfo = null;
             Isolation = "READ COMMITTED";
             Database = _loginDatabase;
         }
@@ -220,7 +234,10 @@ namespace SqlServerStandIn
             var cs = new NpgsqlConnectionStringBuilder
             {
                 Host = _cfg.PgHost, Port = _cfg.PgPort, Database = datname, Username = _login, Password = _password,
-                Pooling = false, Timeout = 15, CommandTimeout = 0, Enlist = false, ApplicationName = "sqlserver-standin " + Spid
+                Pooling = false, Timeout = 15, CommandTimeout = 0, Enlist = false,
+                // APP_NAME() and HOST_NAME() answer what the client said at login (the program marks its connections so).
+                ApplicationName = string.IsNullOrEmpty(_application) ? "sqlserver-standin " + Spid : _application,
+                Options = "-c tsql.host_name=" + System.Text.RegularExpressions.Regex.Replace(_host ?? "", @"[\s\\]", m => "\\" + m.Value)
             };
             var c = new NpgsqlConnection(cs.ConnectionString);
             try { c.Open(); }
@@ -248,6 +265,7 @@ namespace SqlServerStandIn
             Setup(c);
             Execute(c, "DELETE FROM tsql.session_context WHERE pid = pg_backend_pid()", null); // left by an earlier backend of this pid
             if (_lockTimeout >= 0) Execute(c, $"SET lock_timeout = {_lockTimeout}", null);
+            if (_contextInfo != null) Execute(c, "SELECT set_config('tsql.context_info', $1, false)", new object[] { _contextInfo });
             _pg[datname] = c;
             return c;
         }
@@ -315,6 +333,13 @@ namespace SqlServerStandIn
                 if (guard) Execute(c, "RELEASE SAVEPOINT standin_statement", null);
                 return r;
             }
+            catch (SqlError e) when (e.Number == 596)
+            {
+                _pg.Remove(c.Database);
+                _inTran.Remove(c);
+                c.Dispose();
+                throw;
+            }
             catch (SqlError)
             {
                 if (guard) Execute(c, "ROLLBACK TO SAVEPOINT standin_statement", null);
@@ -359,8 +384,13 @@ namespace SqlServerStandIn
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
                 return result;
             }
-            catch (PostgresException e) { throw Errors.From(e, sql); }
-            catch (InvalidOperationException e) when (c.State != System.Data.ConnectionState.Open) { throw new SqlError(10054, "A transport-level error has occurred: " + e.Message, 20); }
+            catch (PostgresException e) when (!e.SqlState.StartsWith("57P")) { throw Errors.From(e, sql); }
+            catch (Exception e) when (e is NpgsqlException || c.State != System.Data.ConnectionState.Open)
+            {
+                // The backend went away (its database dropped WITH FORCE, the server stopped): severity 21 ends the client's connection too.
+                Program.Log($"PostgreSQL connection to {c.Database} lost: {e.Message}");
+                throw new SqlError(596, "Cannot continue the execution because the session is in the kill state.", 21);
+            }
         }
 
         static object ReadValue(NpgsqlDataReader rd, int i)
