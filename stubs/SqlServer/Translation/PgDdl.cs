@@ -21,8 +21,15 @@ namespace SqlServerStandIn.Translation
         {
             if (c.DataType == null)
             {
-                if (c.ComputedColumnExpression != null) throw Unsupported(c, "computed column");
-                throw Unsupported(c, "column without type");
+                // A computed column: a stored generated column of the type its CONVERT/CAST gives; its T-SQL text stays in the comment for sys.computed_columns.
+                var e = c.ComputedColumnExpression;
+                var typed = new FirstConversion();
+                e?.Accept(typed);
+                if (typed.Type == null) throw Unsupported(c, e != null ? "computed column" : "column without type");
+                var ct = TypeMap.From(typed.Type);
+                var text = string.Concat(Enumerable.Range(e.FirstTokenIndex, e.LastTokenIndex - e.FirstTokenIndex + 1).Select(i => e.ScriptTokenStream[i].Text));
+                after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + ct.Declared + "\t(" + text + ")"));
+                return (forAdd ? "ADD COLUMN " : "") + Q(c.ColumnIdentifier.Value) + " " + ct.Pg + " GENERATED ALWAYS AS (" + Expr(e) + ") STORED";
             }
             var t = TypeMap.From(c.DataType);
             var sb = Q(c.ColumnIdentifier.Value) + " " + t.Pg;
@@ -59,6 +66,13 @@ namespace SqlServerStandIn.Translation
             if (c.Index != null) after.Add(IndexSql(c.Index.Name, table, c.Index.Unique, new[] { Q(c.ColumnIdentifier.Value) }, null));
             after.Add(ColumnComment(table, c, t));
             return (forAdd ? "ADD COLUMN " : "") + sb;
+        }
+
+        sealed class FirstConversion : TSqlFragmentVisitor
+        {
+            public DataTypeReference Type;
+            public override void Visit(CastCall node) => Type ??= node.DataType;
+            public override void Visit(ConvertCall node) => Type ??= node.DataType;
         }
 
         static string Actions(ForeignKeyConstraintDefinition fk)
@@ -245,7 +259,9 @@ namespace SqlServerStandIn.Translation
             var name = Obj(v.SchemaObjectName);
             var cols = v.Columns.Count > 0 ? " (" + string.Join(", ", v.Columns.Select(i => Q(i.Value))) + ")" : "";
             var body = Ctes(v.SelectStatement.WithCtesAndXmlNamespaces) + Query(v.SelectStatement.QueryExpression);
-            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body;
+            var text = string.Concat(Enumerable.Range(v.FirstTokenIndex, v.LastTokenIndex - v.FirstTokenIndex + 1).Select(i => v.ScriptTokenStream[i].Text));
+            return (replace ? "DROP VIEW IF EXISTS " + name + "; " : "") + "CREATE VIEW " + name + cols + " AS " + body
+                + "; INSERT INTO tsql.view_text VALUES (to_regclass(" + Lit(name) + ")::oid, " + Lit(text) + ") ON CONFLICT (oid) DO UPDATE SET definition = EXCLUDED.definition";
         }
     }
 }
