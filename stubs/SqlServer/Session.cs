@@ -220,10 +220,10 @@ namespace SqlServerStandIn
         public string Resolve(string name)
         {
             if (_resolved.TryGetValue(name, out var known)) return known;
-            const string sql = "SELECT datname FROM pg_database WHERE lower(datname) = lower($1) AND NOT datistemplate ORDER BY datname = $1 DESC";
+            const string sql = "SELECT datname FROM pg_database WHERE lower(datname) = lower($1::text) AND NOT datistemplate ORDER BY datname = $1::text DESC";
             PgResult rows;
             if (_pg.TryGetValue("master", out var master)) rows = Execute(master, sql, new object[] { name });
-            else using (var c = Open("master")) rows = Execute(c, sql, new object[] { name });
+            else using (var c = Open("master")) { Setup(c); rows = Execute(c, sql, new object[] { name }); } // a new cluster's master gets citext here
             return rows.Rows.Count > 0 ? _resolved[name] = (string)rows.Rows[0][0] : null;
         }
         /// <summary>Names found before (three-part names look them up often); CREATE, DROP and USE look again.</summary>
