@@ -2813,6 +2813,7 @@ Partial Class FrmItem
         Me.Name = "FrmItem"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.RightToLeftLayout = True
+        Me.Tag = "المخزون"
         Me.Text = "بطاقة الصنف"
         Me.ResumeLayout(False)
     End Sub

@@ -1449,6 +1449,7 @@ Partial Class FrmMakhzonMelsavel
         Me.Name = "FrmMakhzonMelsavel"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.RightToLeftLayout = True
+        Me.Tag = "المخزون"
         Me.Text = "أرصدة المخزون"
         CType(Me.ReportCommandsMenu, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PopupMenu1, System.ComponentModel.ISupportInitialize).EndInit()
