@@ -421,6 +421,7 @@ namespace SqlServerStandIn
             (c.Type, c.Size) = clr switch
             {
                 _ when clr == typeof(int) => ((byte)0x26, 4),
+                _ when clr == typeof(char) => ((byte)0x26, 1), // "char": a tinyint of the catalog
                 _ when clr == typeof(short) => ((byte)0x26, 2),
                 _ when clr == typeof(long) => ((byte)0x26, 8),
                 _ when clr == typeof(byte) => ((byte)0x26, 1),

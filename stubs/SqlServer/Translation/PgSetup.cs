@@ -721,6 +721,7 @@ CREATE OR REPLACE VIEW sys.syscolumns AS
 CREATE OR REPLACE VIEW sys.sysdatabases AS SELECT d.name, d.database_id::smallint AS dbid, NULL::citext AS filename, d.create_date AS crdate FROM sys.databases d;
 
 -- INFORMATION_SCHEMA
+-- NUMERIC_PRECISION is tinyint, as SQL Server answers it (a reader's GetByte takes it): PostgreSQL's one-byte ""char"", answered as tinyint.
 CREATE OR REPLACE VIEW tsql_information_schema.tables AS
   SELECT current_database()::citext AS table_catalog, tsql.schema_name(o.schema_id) AS table_schema, o.name AS table_name,
          (CASE WHEN o.type = 'U' THEN 'BASE TABLE' ELSE 'VIEW' END)::citext AS table_type
@@ -732,7 +733,7 @@ CREATE OR REPLACE VIEW tsql_information_schema.columns AS
          CASE WHEN tsql.type_base(ct.ty) IN ('nvarchar', 'nchar') THEN CASE WHEN c.max_length = -1 THEN -1 ELSE c.max_length / 2 END
               WHEN tsql.type_base(ct.ty) IN ('varchar', 'char', 'varbinary', 'binary') THEN c.max_length::int END AS character_maximum_length,
          CASE WHEN tsql.type_base(ct.ty) IN ('nvarchar', 'nchar', 'varchar', 'char', 'varbinary', 'binary') THEN c.max_length::int END AS character_octet_length,
-         CASE WHEN tsql.type_base(ct.ty) IN ('decimal', 'numeric', 'int', 'bigint', 'smallint', 'tinyint', 'money', 'smallmoney', 'float', 'real') THEN c.precision::smallint END AS numeric_precision,
+         CASE WHEN tsql.type_base(ct.ty) IN ('decimal', 'numeric', 'int', 'bigint', 'smallint', 'tinyint', 'money', 'smallmoney', 'float', 'real') THEN c.precision::int::""char"" END AS numeric_precision,
          CASE WHEN tsql.type_base(ct.ty) IN ('decimal', 'numeric', 'int', 'bigint', 'smallint', 'tinyint', 'money', 'smallmoney') THEN c.scale::int END AS numeric_scale,
          CASE WHEN tsql.type_base(ct.ty) IN ('datetime', 'datetime2', 'smalldatetime', 'date', 'time', 'datetimeoffset') THEN c.scale::smallint END AS datetime_precision,
          c.collation_name
