@@ -81,8 +81,9 @@ Partial Public Class FrmItem
         End If
 
         Dim permission As Decimal
-        ' Any non-zero value that parses grants the right, negative values included; text that
-        ' does not parse denies it.
+        ' A bit column reads as a Boolean. Any other non-zero value that parses grants the right,
+        ' negative values included; text that does not parse denies it.
+        If TypeOf security(permissionColumn) Is Boolean Then Return CBool(security(permissionColumn))
         Return Decimal.TryParse(
             Convert.ToString(security(permissionColumn)),
             permission) AndAlso permission <> 0D
