@@ -220,10 +220,10 @@ namespace SqlServerStandIn
         public string Resolve(string name)
         {
             if (_resolved.TryGetValue(name, out var known)) return known;
-            const string sql = "SELECT datname FROM pg_database WHERE lower(datname) = lower($1) AND NOT datistemplate ORDER BY datname = $1 DESC";
+            const string sql = "SELECT datname FROM pg_database WHERE lower(datname) = lower($1::text) AND NOT datistemplate ORDER BY datname = $1::text DESC";
             PgResult rows;
             if (_pg.TryGetValue("master", out var master)) rows = Execute(master, sql, new object[] { name });
-            else using (var c = Open("master")) rows = Execute(c, sql, new object[] { name });
+            else using (var c = Open("master")) { Setup(c); rows = Execute(c, sql, new object[] { name }); } // a new cluster's master gets citext here
             return rows.Rows.Count > 0 ? _resolved[name] = (string)rows.Rows[0][0] : null;
         }
         /// <summary>Names found before (three-part names look them up often); CREATE, DROP and USE look again.</summary>
@@ -421,6 +421,7 @@ namespace SqlServerStandIn
             (c.Type, c.Size) = clr switch
             {
                 _ when clr == typeof(int) => ((byte)0x26, 4),
+                _ when clr == typeof(char) => ((byte)0x26, 1), // "char": a tinyint of the catalog
                 _ when clr == typeof(short) => ((byte)0x26, 2),
                 _ when clr == typeof(long) => ((byte)0x26, 8),
                 _ when clr == typeof(byte) => ((byte)0x26, 1),
