@@ -29,9 +29,10 @@ Friend Module SignedInCompany
         Dim server = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
         settings("server_name") = server : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
         settings("serverCn") = "Data Source=" & server & ";User ID=sa;Password=Telva.Local1"
-        ' The program reads its update script beside its executable; under the test host that is the host's folder.
-        Dim script = IO.Path.Combine(Application.StartupPath, "AlterSQLTelvaBexTables.sql")
-        If Not IO.File.Exists(script) Then IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlterSQLTelvaBexTables.sql"), script)
+        ' The program reads its update script beside its executable; under the test host that is the host's folder, shared by
+        ' every checkout: this build's script replaces one another build left there.
+        Dim script = IO.Path.Combine(Application.StartupPath, "AlterSQLTelvaBexTables.sql"), built = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlterSQLTelvaBexTables.sql")
+        If Not IO.File.Exists(script) OrElse IO.File.ReadAllText(script) <> IO.File.ReadAllText(built) Then IO.File.Copy(built, script, True)
         Dim database = "JobTest" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Using wizard As New FrmNewCompany()
             Noting(wizard, AddressOf wizard.Show)
