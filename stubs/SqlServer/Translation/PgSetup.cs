@@ -94,6 +94,13 @@ BEGIN
       EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = text, RIGHTARG = citext, FUNCTION = tsql.%s_text_citext)', o.op, o.n);
     END IF;
   END LOOP;
+  -- bit converts to every number type as SQL Server converts it (PostgreSQL has boolean -> integer only)
+  FOREACH t IN ARRAY ARRAY['bigint', 'smallint', 'numeric', 'double precision', 'real'] LOOP
+    EXECUTE format('CREATE OR REPLACE FUNCTION tsql.bit_to_%s(boolean) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', replace(t, ' ', '_'), t, format('SELECT $1::integer::%s', t));
+    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'boolean'::regtype AND casttarget = t::regtype) THEN
+      EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean)', t, replace(t, ' ', '_'));
+    END IF;
+  END LOOP;
 END $$;
 
 -- built-in functions
@@ -343,6 +350,8 @@ CREATE TABLE IF NOT EXISTS tsql.modules (
 CREATE TABLE IF NOT EXISTS tsql.extended_properties (
   class integer NOT NULL DEFAULT 1, major_id integer NOT NULL, minor_id integer NOT NULL DEFAULT 0, name citext NOT NULL, value text,
   PRIMARY KEY (class, major_id, minor_id, name));
+-- a view's T-SQL text as written (sys.sql_modules)
+CREATE TABLE IF NOT EXISTS tsql.view_text (oid oid PRIMARY KEY, definition text);
 CREATE TABLE IF NOT EXISTS tsql.session_context (pid integer NOT NULL, key citext NOT NULL, value text, PRIMARY KEY (pid, key));
 
 CREATE OR REPLACE FUNCTION tsql.object_id(text, text DEFAULT NULL) RETURNS integer LANGUAGE plpgsql STABLE AS $f$
@@ -497,14 +506,21 @@ BEGIN
     EXECUTE format('DROP VIEW IF EXISTS %I.%I CASCADE', v.schemaname, v.viewname);
   END LOOP;
 END $$;
+-- a database's creation time (its first file's); the same on every read, as the program hashes it with database_guid
+CREATE OR REPLACE FUNCTION tsql.db_create_date(oid) RETURNS timestamp(3) LANGUAGE plpgsql STABLE AS $f$
+BEGIN RETURN (pg_stat_file('base/' || $1 || '/PG_VERSION')).modification::timestamp(3);
+EXCEPTION WHEN OTHERS THEN RETURN timestamp '2000-01-01'; END $f$;
 CREATE OR REPLACE VIEW sys.databases AS
   SELECT d.datname::citext AS name,
          CASE lower(d.datname) WHEN 'master' THEN 1 WHEN 'tempdb' THEN 2 WHEN 'model' THEN 3 WHEN 'msdb' THEN 4 ELSE d.oid::int END AS database_id,
-         NULL::bytea AS owner_sid, statement_timestamp()::timestamp(3) AS create_date, 160::smallint AS compatibility_level,
+         NULL::bytea AS owner_sid, tsql.db_create_date(d.oid)::timestamp(3) AS create_date, 160::smallint AS compatibility_level,
          'Arabic_CI_AS'::citext AS collation_name, 0::smallint AS user_access, 'MULTI_USER'::citext AS user_access_desc,
          false AS is_read_only, 0::smallint AS state, 'ONLINE'::citext AS state_desc, 3::smallint AS recovery_model,
          'SIMPLE'::citext AS recovery_model_desc, false AS is_in_standby, NULL::integer AS source_database_id
     FROM pg_database d WHERE NOT d.datistemplate AND d.datname <> 'postgres';
+CREATE OR REPLACE VIEW sys.database_recovery_status AS
+  SELECT d.database_id, md5(d.name || (SELECT oid FROM pg_database WHERE datname = d.name::text))::uuid AS database_guid, NULL::uuid AS family_guid
+    FROM sys.databases d;
 CREATE OR REPLACE VIEW sys.schemas AS
   SELECT CASE n.nspname WHEN 'tsql_information_schema' THEN 'INFORMATION_SCHEMA' ELSE n.nspname END::citext AS name,
          tsql.sid(n.oid) AS schema_id, 1 AS principal_id
@@ -543,7 +559,7 @@ CREATE OR REPLACE VIEW sys.procedures AS
 CREATE OR REPLACE VIEW sys.sql_modules AS
   SELECT m.object_id, m.definition::citext AS definition, true AS uses_ansi_nulls, true AS uses_quoted_identifier FROM tsql.modules m
   UNION ALL
-  SELECT c.oid::int, ('CREATE VIEW ' || c.relname || ' AS ' || pg_get_viewdef(c.oid))::citext, true, true FROM pg_class c WHERE c.relkind = 'v'
+  SELECT c.oid::int, coalesce((SELECT t.definition FROM tsql.view_text t WHERE t.oid = c.oid), 'CREATE VIEW ' || c.relname || ' AS ' || pg_get_viewdef(c.oid))::citext, true, true FROM pg_class c WHERE c.relkind = 'v'
      AND c.relnamespace NOT IN (SELECT oid FROM pg_namespace WHERE nspname IN ('pg_catalog', 'information_schema', 'sys', 'tsql', 'tsql_information_schema'));
 CREATE OR REPLACE VIEW sys.types AS
   SELECT v.name::citext AS name, v.id::smallint AS system_type_id, v.id AS user_type_id, 4 AS schema_id, NULL::integer AS principal_id,
@@ -580,7 +596,7 @@ CREATE OR REPLACE VIEW sys.identity_columns AS
          (SELECT s.last_value FROM pg_sequences s WHERE format('%I.%I', s.schemaname, s.sequencename) = pg_get_serial_sequence(c.object_id::oid::regclass::text, a.attname)
              OR s.sequencename = pg_get_serial_sequence(c.object_id::oid::regclass::text, a.attname))::numeric AS last_value
     FROM sys.columns c JOIN pg_attribute a ON a.attrelid = c.object_id::oid AND a.attnum = c.column_id WHERE c.is_identity;
-CREATE OR REPLACE VIEW sys.computed_columns AS SELECT c.*, NULL::citext AS definition, false AS is_persisted FROM sys.columns c WHERE c.is_computed;
+CREATE OR REPLACE VIEW sys.computed_columns AS SELECT c.*, nullif(split_part(col_description(c.object_id::oid, c.column_id), E'\t', 3), '')::citext AS definition, true AS is_persisted FROM sys.columns c WHERE c.is_computed;
 CREATE OR REPLACE VIEW sys.indexes AS
   SELECT i.indrelid::int AS object_id,
          coalesce(obj_description(x.oid, 'pg_class'), CASE WHEN strpos(x.relname, '$') > 0 THEN substr(x.relname, strpos(x.relname, '$') + 1) ELSE x.relname END)::citext AS name,
@@ -620,7 +636,7 @@ CREATE OR REPLACE VIEW sys.check_constraints AS
 CREATE OR REPLACE VIEW sys.default_constraints AS
   SELECT ('DF_' || c.relname || '_' || a.attname)::citext AS name, d.oid::int AS object_id, tsql.sid(c.relnamespace) AS schema_id,
          c.oid::int AS parent_object_id, 'D'::citext AS type, 'DEFAULT_CONSTRAINT'::citext AS type_desc, a.attnum::int AS parent_column_id,
-         ('(' || pg_get_expr(d.adbin, d.adrelid) || ')')::citext AS definition, false AS is_system_named
+         ('(' || replace(pg_get_expr(d.adbin, d.adrelid), 'gen_random_uuid()', 'newid()') || ')')::citext AS definition, false AS is_system_named
     FROM pg_attrdef d JOIN pg_class c ON c.oid = d.adrelid JOIN pg_attribute a ON a.attrelid = d.adrelid AND a.attnum = d.adnum;
 CREATE OR REPLACE VIEW sys.triggers AS
   SELECT t.tgname::citext AS name, t.oid::int AS object_id, 1::smallint AS parent_class, t.tgrelid::int AS parent_id, 'TR'::citext AS type,
