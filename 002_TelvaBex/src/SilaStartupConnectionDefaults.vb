@@ -52,7 +52,8 @@ Friend Module SilaStartupConnectionDefaults
             End If
             builder.DataSource &= "," & port.ToString(CultureInfo.InvariantCulture)
             ' A literal TCP port forces TCP instead of an inherited Named Pipes alias.
-            builder.NetworkLibrary = "DBMSSOCN"
+            ' Mono's SqlClient speaks TCP only and has no NetworkLibrary (it throws NotImplementedException).
+            Try : builder.NetworkLibrary = "DBMSSOCN" : Catch ex As NotImplementedException : End Try
         End If
 
         Return builder.ConnectionString

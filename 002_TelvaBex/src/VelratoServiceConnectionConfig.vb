@@ -98,7 +98,8 @@ Public NotInheritable Class VelratoServiceConnectionConfig
         If Not String.IsNullOrWhiteSpace(AccessPort) AndAlso Integer.TryParse(AccessPort, port) AndAlso
            port > 0 AndAlso port < 65536 Then
             builder.DataSource = ServerName & "," & port.ToString(Globalization.CultureInfo.InvariantCulture)
-            builder.NetworkLibrary = "DBMSSOCN"
+            ' Mono's SqlClient speaks TCP only and has no NetworkLibrary (it throws NotImplementedException).
+            Try : builder.NetworkLibrary = "DBMSSOCN" : Catch ex As NotImplementedException : End Try
         End If
         ' A blank user name switches to Windows authentication and ignores Password.
         If String.IsNullOrWhiteSpace(UserName) Then
