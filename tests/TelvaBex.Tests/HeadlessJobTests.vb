@@ -6,7 +6,7 @@ Imports Xunit
 ' connection file written as the program writes it.
 Public Class HeadlessJobTests
     <Fact>
-    Public Sub ServiceCompany_EndsAtTheLicenceCheck()
+    Public Sub ServiceCompany_EndsAtTheLicenceCheck_WorkersRunBehindIt()
         Dim database = SignedInCompany.Ensure()
         Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "headless-" & Guid.NewGuid().ToString("N"))
         Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", root)
@@ -17,5 +17,15 @@ Public Class HeadlessJobTests
         Assert.True(CBool(host.GetMethod("TryHandle").Invoke(Nothing, args)))
         Dim log = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single())
         Assert.True(3 = CInt(args(1)), log)
+        ' Behind the licence check: the company's workers start as the host starts them, and stop.
+        Dim status As String
+        Using SilaExecutionUserContext.BeginCompanyServiceScope()
+            SilaRuntimeServiceCoordinator.StartCompanyScope()
+            Threading.Thread.Sleep(15000)
+            status = SilaResidentServiceHost.StatusText()
+            host.GetMethod("StopCompany", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        End Using
+        Assert.Contains("خدمات الجهاز الرئيسي تعمل لهذه الشركة", status)
+        Assert.EndsWith("STATE متوقفة", IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single()).TrimEnd())
     End Sub
 End Class
