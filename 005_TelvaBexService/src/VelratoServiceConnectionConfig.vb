@@ -107,7 +107,8 @@ Public NotInheritable Class VelratoServiceConnectionConfig
            Integer.TryParse(AccessPort, Port) AndAlso Port > 0 AndAlso Port < 65536 Then
             Builder.DataSource = ServerName & "," & Port.ToString(Globalization.CultureInfo.InvariantCulture)
             ' DBMSSOCN is the TCP/IP network library.
-            Builder.NetworkLibrary = "DBMSSOCN"
+            ' Mono's SqlClient speaks TCP only and has no NetworkLibrary (it throws NotImplementedException).
+            Try : Builder.NetworkLibrary = "DBMSSOCN" : Catch ex As NotImplementedException : End Try
         End If
         ' A blank UserName ignores Password entirely. Otherwise an empty Password is sent as
         ' given.
