@@ -167,6 +167,9 @@ namespace SqlServerStandIn
                         if (!dd.IsIfExists || _s.Resolve(db.Value) != null) _s.DropDatabase(db.Value);
                     break;
                 case AlterDatabaseStatement: break; // recovery, files, options: PostgreSQL keeps its own
+                // The login is a superuser of its own cluster, so EXECUTE AS changes nothing; its cookie is a token for REVERT.
+                case ExecuteAsStatement ea: if (ea.Cookie != null) Assign(ea.Cookie.Name, new byte[] { 1 }); break;
+                case RevertStatement: break;
                 case BeginTransactionStatement: _s.BeginTransaction(_w); break;
                 case CommitTransactionStatement: _s.Commit(_w); break;
                 case RollbackTransactionStatement rb:

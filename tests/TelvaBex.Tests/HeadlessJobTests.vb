@@ -28,4 +28,23 @@ Public Class HeadlessJobTests
         Assert.Contains("خدمات الجهاز الرئيسي تعمل لهذه الشركة", status)
         Assert.EndsWith("STATE متوقفة", IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single()).TrimEnd())
     End Sub
+
+    <Fact>
+    Public Sub ScheduledBackup_RestoresAsAnotherCompany()
+        Dim database = SignedInCompany.Ensure()
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Dim master = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "headless-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        ' Behind the licence (the service backs up only a company whose licence it has seen): the daily copy as due.
+        Dim schedule = Service.VelratoScheduledBackupRunner.ReadSchedule(master)
+        Dim result = Service.VelratoScheduledBackupRunner.Run(master, database, folder, schedule, Service.VelratoBackupKind.Daily, Date.Now)
+        Assert.True(result.Succeeded, result.State)
+        Dim copy = database & "R"
+        VelratoPortableRestoreService.Restore(master, result.FilePath, copy, "Restored", False, "A_TelvaBex")
+        Using connection As New SqlClient.SqlConnection(New SqlClient.SqlConnectionStringBuilder(master) With {.InitialCatalog = copy}.ConnectionString)
+            connection.Open()
+            Assert.Equal(1, CInt(New SqlClient.SqlCommand("SELECT COUNT(*) FROM dbo.TblUser WHERE UserNo=1", connection).ExecuteScalar()))
+        End Using
+    End Sub
 End Class

@@ -489,6 +489,7 @@ CREATE OR REPLACE FUNCTION tsql.has_perms_by_name(text, text, text, text DEFAULT
 CREATE OR REPLACE FUNCTION tsql.user_name(integer DEFAULT NULL) RETURNS citext LANGUAGE sql STABLE AS $f$
   SELECT session_user::citext $f$;
 CREATE OR REPLACE FUNCTION tsql.user_name(text) RETURNS citext LANGUAGE sql STABLE AS 'SELECT session_user::citext';
+CREATE OR REPLACE FUNCTION tsql.user_name(bytea) RETURNS citext LANGUAGE sql STABLE AS 'SELECT session_user::citext';
 CREATE OR REPLACE FUNCTION tsql.database_principal_id(text DEFAULT NULL) RETURNS integer LANGUAGE sql STABLE AS $f$
   SELECT CASE WHEN $1 IS NULL OR lower($1) = 'dbo' THEN 1 WHEN lower($1) = 'public' THEN 0 ELSE (SELECT oid::int FROM pg_roles WHERE rolname = $1) END $f$;
 CREATE OR REPLACE FUNCTION tsql.suser_id() RETURNS integer LANGUAGE sql STABLE AS $f$

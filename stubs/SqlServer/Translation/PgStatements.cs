@@ -38,6 +38,8 @@ namespace SqlServerStandIn.Translation
                 case DbccStatement dbcc when dbcc.Command == DbccCommand.CheckIdent:
                     var lits = dbcc.Literals.Select(l => l.Value switch { Literal lt => lt.Value, ColumnReferenceExpression cr => NameText(cr.MultiPartIdentifier), _ => l.Name }).ToList();
                     return "SELECT tsql.checkident(" + Lit(lits.Count > 0 ? lits[0] : null) + ", " + (lits.Count > 2 && long.TryParse(lits[2], out var seed) ? seed.ToString() : "NULL") + ")";
+                // CHECKDB after a restore: pg_restore has already loaded and checked every row; nothing to report.
+                case DbccStatement dbcc when dbcc.Command == DbccCommand.CheckDB: return "SELECT 1 WHERE false";
                 case CreateFunctionStatement cf: return Function(cf, false);
                 case AlterFunctionStatement af: return Function(af, true);
                 case CreateOrAlterFunctionStatement caf: return Function(caf, true);
