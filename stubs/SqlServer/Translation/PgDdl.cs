@@ -6,8 +6,12 @@ namespace SqlServerStandIn.Translation
     sealed partial class Gen
     {
         /// <summary>The comment that keeps a column's declared name and T-SQL type.</summary>
-        static string ColumnComment(string table, ColumnDefinition c, TypeMap t) =>
-            "COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + t.Declared);
+        static string ColumnComment(string table, ColumnDefinition c, TypeMap t)
+        {
+            // a named default constraint's name goes third ("Name<TAB>type<TAB>DF_name") for sys.default_constraints
+            var df = c.DefaultConstraint?.ConstraintIdentifier?.Value ?? c.Constraints.OfType<DefaultConstraintDefinition>().FirstOrDefault()?.ConstraintIdentifier?.Value;
+            return "COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t" + t.Declared + (df != null ? "\t" + df : ""));
+        }
 
         string Default(ScalarExpression e, TypeMap t)
         {
@@ -103,6 +107,8 @@ namespace SqlServerStandIn.Translation
                         + (fk.ReferencedTableColumns.Count > 0 ? " (" + string.Join(", ", fk.ReferencedTableColumns.Select(i => Q(i.Value))) + ")" : "") + Actions(fk);
                 case DefaultConstraintDefinition d when d.Column != null:
                     after.Add("ALTER TABLE " + table + " ALTER COLUMN " + Q(d.Column.Value) + " SET DEFAULT " + Default(d.Expression, null));
+                    if (d.ConstraintIdentifier != null)
+                        after.Add("SELECT tsql.name_default(" + Lit(table) + ", " + Lit(d.Column.Value) + ", " + Lit(d.ConstraintIdentifier.Value) + ")");
                     return null;
             }
             throw Unsupported(k);
@@ -139,7 +145,20 @@ namespace SqlServerStandIn.Translation
             var table = Obj(at.SchemaObjectName);
             var after = new List<string>();
             var items = new List<string>();
-            foreach (var c in at.Definition.ColumnDefinitions) items.Add(Column(c, table, after, true));
+            foreach (var c in at.Definition.ColumnDefinitions)
+            {
+                if (c.DataType == null && c.ComputedColumnExpression != null)
+                {
+                    // a computed column: its type is read from a probe view of its expression over the table
+                    var expr = Expr(c.ComputedColumnExpression);
+                    after.Add("DO $cc$ DECLARE t text; BEGIN DROP VIEW IF EXISTS pg_temp.\"__cc_probe\"; CREATE TEMP VIEW \"__cc_probe\" AS SELECT " + expr + " AS \"v\" FROM " + table + ";"
+                        + " SELECT format_type(atttypid, atttypmod) INTO t FROM pg_attribute WHERE attrelid = 'pg_temp.__cc_probe'::regclass AND attname = 'v'; DROP VIEW pg_temp.\"__cc_probe\";"
+                        + " EXECUTE format('ALTER TABLE " + table.Replace("'", "''") + " ADD COLUMN " + Q(c.ColumnIdentifier.Value).Replace("'", "''") + " %s GENERATED ALWAYS AS (%s) STORED', t, " + Lit(expr) + "); END $cc$");
+                    after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t"));
+                    continue;
+                }
+                items.Add(Column(c, table, after, true));
+            }
             foreach (var k in at.Definition.TableConstraints)
             {
                 var s = Constraint(k, table, after);
@@ -163,7 +182,7 @@ namespace SqlServerStandIn.Translation
                 case AlterTableAlterColumnOption.Null:
                 case AlterTableAlterColumnOption.NotNull:
                     break;
-                default: return "SELECT 1 WHERE false";
+                default: return "";
             }
             if (ac.DataType == null) throw Unsupported(ac, "ALTER COLUMN");
             var t = TypeMap.From(ac.DataType);
