@@ -1,0 +1,108 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports TelvaBex
+
+' Administration jobs as a signed-in admin runs them, on a company made from the template on the SQL Server stand-in.
+Public Class AdminJobTests
+    ''' <summary>Runs act, closing and noting (caption: text) each window it opens, but the screens of the given types.</summary>
+    Private Shared Function Boxes(act As Action, ParamArray screens As Type()) As List(Of String)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Dim opened As New List(Of String)
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) Not before.Contains(o) AndAlso Not screens.Contains(o.GetType())).ToList()
+                                            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(f)
+                                            opened.Add(f.Text & ": " & CStr(text))
+                                            f.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            act()
+            Application.DoEvents()
+        End Using
+        Return opened
+    End Function
+
+    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    Private Shared Sub Click(form As Form, name As String)
+        Find(Of Button)(form, name).PerformClick()
+    End Sub
+
+    Private Shared Function SignIn(user As String, password As String) As DialogResult
+        Dim login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
+        Boxes(AddressOf login.Show)
+        Find(Of Control)(login, "UserNo").Text = user
+        Find(Of Control)(login, "UserPass").Text = password
+        Boxes(Sub() Click(login, "BtnEnter"))
+        Dim result = login.DialogResult
+        login.Dispose()
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub AGroupWithNoPermissionsSignsInAndIsRefusedTheSettings()
+        SignedInCompany.Ensure()
+        Dim security As New FrmSecurity()
+        Boxes(AddressOf security.Show)
+        Assert.Contains(Boxes(Sub() Click(security, "BtnSave")), Function(b) b.Contains("المجـمـوعة"))
+        Find(Of Control)(security, "GroupName").Text = "Clerks"
+        Dim saved = Boxes(Sub() Click(security, "BtnSave"))
+        Assert.True(CDec(Find(Of Control)(security, "GroupNo").Text) > 0, String.Join(" | ", saved))
+        Boxes(Sub() Click(security, "btn_add_user"), GetType(FrmUser))
+        Dim card = Application.OpenForms.OfType(Of FrmUser)().Single()
+        Assert.Equal("Clerks", Find(Of Control)(card, "GroupName").Text)
+        Find(Of Control)(card, "UserName").Text = "clerk"
+        Find(Of Control)(card, "UserPassword").Text = "c1"
+        saved = Boxes(Sub() Click(card, "BtnSave"))
+        Dim clerk = Find(Of Control)(card, "UserNo").Text
+        Assert.True(CDec(clerk) > 1, String.Join(" | ", saved))
+        card.Close() : security.Close()
+        Try
+            Assert.Equal(DialogResult.OK, SignIn(clerk, "c1"))
+            Dim setting As New FrmSetting()
+            Assert.Contains(Boxes(AddressOf setting.Show), Function(b) b.Contains("الصلاحيـات"))
+        Finally
+            Assert.Equal(DialogResult.OK, SignIn(SignedInCompany.AdminUser, SignedInCompany.AdminPassword))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SettingsSavedInTheSettingsScreenAreReadBack()
+        SignedInCompany.Ensure()
+        Dim setting As New FrmSetting()
+        Boxes(AddressOf setting.Show)
+        Dim year = Find(Of DevExpress.XtraEditors.DateEdit)(setting, "YearStartDate")
+        Dim start = year.EditValue
+        year.EditValue = Nothing
+        Assert.Contains(Boxes(Sub() Click(setting, "btn_save")), Function(b) b.Contains("العام المالي"))
+        year.EditValue = start
+        Dim gift = Find(Of DevExpress.XtraEditors.ToggleSwitch)(setting, "AllowGift")
+        Dim wanted = Not gift.IsOn
+        gift.IsOn = wanted
+        Dim saved = Boxes(Sub() Click(setting, "btn_save"))
+        setting.Close()
+        setting = New FrmSetting()
+        Boxes(AddressOf setting.Show)
+        Assert.True(wanted = Find(Of DevExpress.XtraEditors.ToggleSwitch)(setting, "AllowGift").IsOn, String.Join(" | ", saved))
+        setting.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FreeQueryChangesAndShowsTheCompanysRows()
+        SignedInCompany.Ensure()
+        Dim query As New FrmQuery()
+        Boxes(AddressOf query.Show)
+        Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.StartsWith("Query"))
+        Find(Of Control)(query, "QueryText").Text = "UPDATE TblProgSetting SET AdminNote = N'from the query screen'"
+        Dim ran = Boxes(Sub() Click(query, "btn_ok"))
+        Find(Of Control)(query, "QueryText").Text = "SELECT AdminNote FROM TblProgSetting"
+        ran.AddRange(Boxes(Sub() Click(query, "btn_ok")))
+        Dim view = CType(query.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(query), DevExpress.XtraGrid.Views.Grid.GridView)
+        Assert.True(view.RowCount > 0, String.Join(" | ", ran))
+        Assert.Equal("from the query screen", CStr(view.GetRowCellValue(0, "AdminNote")))
+        query.Close()
+    End Sub
+End Class
