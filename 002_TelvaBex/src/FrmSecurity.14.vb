@@ -46,7 +46,7 @@ Partial Public Class FrmSecurity
                     Else
                         Dim allowedBookTypes As HashSet(Of Integer) = New HashSet(Of Integer)(functionBookTypes)
                         Dim bookRows As List(Of DataRow) = GroupSheetData.Rows.Cast(Of DataRow)().
-                                Where(Function(book) allowedBookTypes.Contains(CInt(book("TypeRow")))).
+                                Where(Function(book) allowedBookTypes.Contains(CInt(book("DocumentType")))).
                                 ToList()
                         ' Counts assigned books among those whose type the function allows. For
                         ' example 3 assigned of 7 matching gives "(3 / 7)".

@@ -106,7 +106,7 @@ Public NotInheritable Class SilaPermissionEvaluator
                 connection.Open()
                 snapshot.SchemaReady = SilaPermissionV2SchemaService.HasRequiredSchema(connection, Nothing)
                 If Not snapshot.SchemaReady OrElse userNo = 0 Then Return snapshot
-                Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
+                Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                     ReadInto(snapshot, connection, transaction)
                     If SilaPermissionPriorPolicyStore.VerifyReadOnly(connection, transaction) = String.Empty Then
                         SilaPermissionPriorPolicyStore.BindRuntimeSnapshot(snapshot, connection, transaction)

@@ -174,7 +174,7 @@ Public Partial Class SilaSaveStatusBar
 
     ''' <summary>Identifies the parent form's loaded record. Blank and zero identities both mean a new record.</summary>
     Private Function RecordKey() As String
-        Dim id = (If(RecordIdentity Is Nothing, ReadText(RecordIdControlName), RecordIdentity())).Trim()
+        Dim id = (If(RecordIdentity Is Nothing, ReadText(RecordIdControlName), RecordIdentity.Invoke())).Trim()
         Dim parsed As Decimal
         ' "0", "0.00" or blank (under the current culture) all give the key "", so every unsaved
         ' new record shares the same key. "12" stays "12".
@@ -303,7 +303,7 @@ Public Partial Class SilaSaveStatusBar
         Dim boundTitle = ReadText(RecordTitleControlName)
         ' Title falls back from the bound control to the form text, then to the owner text.
         Dim title = If(String.IsNullOrWhiteSpace(boundTitle), If(_form Is Nothing, _owner.Text, _form.Text), boundTitle)
-        Dim stateWord = If(RecordState Is Nothing, If(_form Is Nothing, "", VelratoDocumentStateMark.CurrentDocumentWord(_form)), RecordState())
+        Dim stateWord = If(RecordState Is Nothing, If(_form Is Nothing, "", VelratoDocumentStateMark.CurrentDocumentWord(_form)), RecordState.Invoke())
         StatusText.Text = _state.Describe(title, ReadText(RecordNumberControlName), stateWord, IsSettings)
         If _calmNote.Length > 0 AndAlso _calmNoteKey.Length > 0 AndAlso String.Equals(RecordKey(), _calmNoteKey, StringComparison.Ordinal) Then StatusText.Text &= "   |   " & _calmNote
         If Not _state.IsDirty AndAlso ExternalUnsavedChanges IsNot Nothing AndAlso ExternalUnsavedChanges.Invoke() Then StatusText.Text &= "   |   تعديلات غير محفوظة"

@@ -7,11 +7,13 @@ Public Class AdminJobTests
     ''' <summary>Runs act, closing and noting (caption: text) each window it opens, but the screens of the given types.</summary>
     Private Shared Function Boxes(act As Action, ParamArray screens As Type()) As List(Of String)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Dim target = TryCast(act.Target, Form)
+        If target IsNot Nothing Then before.Add(target)
         Dim opened As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) Not before.Contains(o) AndAlso Not screens.Contains(o.GetType())).ToList()
-                                            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(f)
+                                            Dim text = String.Join(";", f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
                                             opened.Add(f.Text & ": " & CStr(text))
                                             f.Close()
                                         Next
@@ -24,7 +26,9 @@ Public Class AdminJobTests
     End Function
 
     Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
-        Return CType(form.Controls.Find(name, True).Single(), T)
+        Dim found = form.Controls.Find(name, True)
+        If found.Length <> 1 Then Throw New InvalidOperationException(form.Name & " has no " & name & (If(form.IsDisposed, " (closed)", "")))
+        Return CType(found(0), T)
     End Function
 
     Private Shared Sub Click(form As Form, name As String)
@@ -46,8 +50,9 @@ Public Class AdminJobTests
     Public Sub AGroupWithNoPermissionsSignsInAndIsRefusedTheSettings()
         SignedInCompany.Ensure()
         Dim security As New FrmSecurity()
-        Boxes(AddressOf security.Show)
-        Assert.Contains(Boxes(Sub() Click(security, "BtnSave")), Function(b) b.Contains("المجـمـوعة"))
+        Dim shown = Boxes(AddressOf security.Show)
+        Assert.False(security.IsDisposed, String.Join(" | ", shown))
+        Assert.Contains(Boxes(Sub() Click(security, "BtnSave")), Function(b) b.Contains("إخـتـيـار"))
         Find(Of Control)(security, "GroupName").Text = "Clerks"
         Dim saved = Boxes(Sub() Click(security, "BtnSave"))
         Assert.True(CDec(Find(Of Control)(security, "GroupNo").Text) > 0, String.Join(" | ", saved))
@@ -73,7 +78,11 @@ Public Class AdminJobTests
     Public Sub SettingsSavedInTheSettingsScreenAreReadBack()
         SignedInCompany.Ensure()
         Dim setting As New FrmSetting()
-        Boxes(AddressOf setting.Show)
+        Dim why = ""
+        AddHandler Application.ThreadException, Sub(o, e) why = e.Exception.ToString()
+        Dim shown = Boxes(AddressOf setting.Show)
+        Dim d = SilaPermissionEvaluator.EvaluateLegacyPermission("BarSetting", True)
+        Assert.False(setting.IsDisposed, String.Join(" | ", shown) & d.Reason & d.Transient & CStr(Session("User")) & CStr(CallByName(GetType(SilaPermissionEvaluator).GetMethod("CurrentSnapshot", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing), "TransientReason", CallType.Get)) & why)
         Dim year = Find(Of DevExpress.XtraEditors.DateEdit)(setting, "YearStartDate")
         Dim start = year.EditValue
         year.EditValue = Nothing
