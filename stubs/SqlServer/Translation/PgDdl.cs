@@ -154,7 +154,9 @@ namespace SqlServerStandIn.Translation
                     after.Add("DO $cc$ DECLARE t text; BEGIN DROP VIEW IF EXISTS pg_temp.\"__cc_probe\"; CREATE TEMP VIEW \"__cc_probe\" AS SELECT " + expr + " AS \"v\" FROM " + table + ";"
                         + " SELECT format_type(atttypid, atttypmod) INTO t FROM pg_attribute WHERE attrelid = 'pg_temp.__cc_probe'::regclass AND attname = 'v'; DROP VIEW pg_temp.\"__cc_probe\";"
                         + " EXECUTE format('ALTER TABLE " + table.Replace("'", "''") + " ADD COLUMN " + Q(c.ColumnIdentifier.Value).Replace("'", "''") + " %s GENERATED ALWAYS AS (%s) STORED', t, " + Lit(expr) + "); END $cc$");
-                    after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t"));
+                    var e = c.ComputedColumnExpression; // its T-SQL text third, for sys.computed_columns
+                    var text = string.Concat(Enumerable.Range(e.FirstTokenIndex, e.LastTokenIndex - e.FirstTokenIndex + 1).Select(i => e.ScriptTokenStream[i].Text));
+                    after.Add("COMMENT ON COLUMN " + table + "." + Q(c.ColumnIdentifier.Value) + " IS " + Lit(c.ColumnIdentifier.Value + "\t\t(" + text + ")"));
                     continue;
                 }
                 items.Add(Column(c, table, after, true));
