@@ -3900,7 +3900,7 @@ CREATE TABLE [dbo].[TblTree] (
     [EmpMoratab] decimal(18,3) NULL DEFAULT 0,
     [EmpNickName] nvarchar(max) NULL,
     [EmpNote] nvarchar(max) NULL,
-    [EmpPayrollActive] int NULL DEFAULT 0,
+    [EmpPayrollActive] int NULL DEFAULT 1,
     [EmpPayrollGroup] nvarchar(100) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
     [HajezDocumentType] bigint NULL DEFAULT 0,
