@@ -65,8 +65,9 @@ namespace SqlServerStandIn.Translation
         /// written as untyped literals so that they take that one's type (0 beside a bit column is false, beside text '0').</summary>
         List<string> Results(IList<ScalarExpression> results)
         {
-            var typed = results.Any(r => r != null && !(r is Literal) && !IsNumberLiteral(r));
-            return results.Select(r => typed && IsNumberLiteral(r) ? Lit(NumberText(r)) : Expr(r)).ToList();
+            var typed = results.Any(r => r != null && !(r is Literal) && !IsNumberLiteral(r) && !IsParam(r));
+            var quote = typed || results.Any(IsParam);
+            return results.Select(r => quote && IsNumberLiteral(r) ? Lit(NumberText(r)) : Expr(r, typed && IsParam(r))).ToList();
         }
 
         static string NumberText(ScalarExpression e) => e switch
@@ -109,8 +110,15 @@ namespace SqlServerStandIn.Translation
         string Column(ColumnReferenceExpression c)
         {
             var ids = c.MultiPartIdentifier?.Identifiers ?? (IList<Identifier>)new List<Identifier>();
-            if (inOutput && ids.Count == 2 && (ids[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || ids[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)))
+            if (inOutput && (ids.Count == 2 || ids.Count == 1 && c.ColumnType == ColumnType.Wildcard)
+                && (ids[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || ids[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)))
+            {
+                // RETURNING sees the target row: named by the target, where FROM tables may have columns of the same name.
+                if (outputQualifier != null)
+                    return c.ColumnType == ColumnType.Wildcard ? outputQualifier + ".*" : outputQualifier + "." + Q(ids[1].Value);
+                if (c.ColumnType == ColumnType.Wildcard) return "*";
                 ids = ids.Skip(1).ToList();
+            }
             switch (c.ColumnType)
             {
                 case ColumnType.Wildcard:
@@ -400,6 +408,10 @@ namespace SqlServerStandIn.Translation
                 case "GREATEST": return "GREATEST(" + All() + ")";
                 case "LEAST": return "LEAST(" + All() + ")";
                 case "COMPRESS": return A(0);
+                case "OBJECT_DEFINITION": return "(SELECT \"definition\" FROM sys.sql_modules WHERE \"object_id\" = " + A(0) + ")";
+                case "SESSIONPROPERTY": return "CASE WHEN upper(CAST(" + A(0) + " AS text)) IN ('ANSI_NULLS', 'ANSI_PADDING', 'ANSI_WARNINGS', 'ARITHABORT', 'CONCAT_NULL_YIELDS_NULL', 'QUOTED_IDENTIFIER') THEN 1 ELSE 0 END";
+                case "FULLTEXTSERVICEPROPERTY": return "0";
+                case "FILEPROPERTY": return "(SELECT \"size\" FROM sys.database_files WHERE \"name\" = " + A(0) + ")";
                 case "CRYPT_GEN_RANDOM": return "tsql.crypt_gen_random(" + A(0) + ")";
                 case "DATABASE_PRINCIPAL_ID": return "tsql.database_principal_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "HASHBYTES": return "tsql.hashbytes(" + A(0) + ", " + A(1) + ")";
