@@ -47,4 +47,22 @@ Public Class HeadlessJobTests
             Assert.Equal(1, CInt(New SqlClient.SqlCommand("SELECT COUNT(*) FROM dbo.TblUser WHERE UserNo=1", connection).ExecuteScalar()))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ServiceJobs_RunOnTheCompany()
+        Dim database = SignedInCompany.Ensure()
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Dim company = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
+        Dim item As Long
+        Using connection As New SqlClient.SqlConnection(company)
+            connection.Open()
+            item = CLng(New SqlClient.SqlCommand("INSERT dbo.TblItem (Del) OUTPUT inserted.ItemID VALUES (0)", connection).ExecuteScalar())
+        End Using
+        ' Each job as the service's job worker hands it on (no AI provider, no update list here: their own paths).
+        For Each line In {"item.cost.refresh|item:" & item & "|True", "stock.cost.backdated|doc:1:1|True", "reminders.sync||True", "ai.daily_briefing||True", "ai.schedules||True", "webserver.update||False"}
+            Dim parts = line.Split("|"c)
+            Dim outcome = SilaServiceJobExecutors.Execute(New VelratoServiceJob With {.Kind = parts(0), .ScopeKey = parts(1)}, company)
+            Assert.True(CBool(parts(2)) = outcome.Success, parts(0) & ": " & outcome.ResultText)
+        Next
+    End Sub
 End Class

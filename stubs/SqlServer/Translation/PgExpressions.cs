@@ -400,6 +400,7 @@ namespace SqlServerStandIn.Translation
                 case "GREATEST": return "GREATEST(" + All() + ")";
                 case "LEAST": return "LEAST(" + All() + ")";
                 case "COMPRESS": return A(0);
+                case "INDEXPROPERTY": return "(SELECT index_id FROM sys.indexes WHERE object_id = " + A(0) + " AND name = " + A(1) + " AND upper(" + A(2) + ") = 'INDEXID')";
                 case "CRYPT_GEN_RANDOM": return "tsql.crypt_gen_random(" + A(0) + ")";
                 case "DATABASE_PRINCIPAL_ID": return "tsql.database_principal_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "HASHBYTES": return "tsql.hashbytes(" + A(0) + ", " + A(1) + ")";

@@ -517,7 +517,8 @@ CREATE OR REPLACE VIEW sys.databases AS
          NULL::bytea AS owner_sid, tsql.db_create_date(d.oid)::timestamp(3) AS create_date, 160::smallint AS compatibility_level,
          'Arabic_CI_AS'::citext AS collation_name, 0::smallint AS user_access, 'MULTI_USER'::citext AS user_access_desc,
          false AS is_read_only, 0::smallint AS state, 'ONLINE'::citext AS state_desc, 3::smallint AS recovery_model,
-         'SIMPLE'::citext AS recovery_model_desc, false AS is_in_standby, NULL::integer AS source_database_id
+         'SIMPLE'::citext AS recovery_model_desc, false AS is_in_standby, NULL::integer AS source_database_id,
+         0::smallint AS snapshot_isolation_state, false AS is_read_committed_snapshot_on -- a new database's defaults
     FROM pg_database d WHERE NOT d.datistemplate AND d.datname <> 'postgres';
 CREATE OR REPLACE VIEW sys.database_recovery_status AS
   SELECT d.database_id, md5(d.name || (SELECT oid FROM pg_database WHERE datname = d.name::text))::uuid AS database_guid, NULL::uuid AS family_guid

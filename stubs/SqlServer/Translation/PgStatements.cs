@@ -99,6 +99,10 @@ namespace SqlServerStandIn.Translation
             return " RETURNING " + list;
         }
 
+        // The statement's own CTEs and the OUTPUT INTO's "__output" make one WITH list.
+        static string WithOutput(string ctes, string intoPrefix) =>
+            ctes != "" && intoPrefix != "" ? ctes.TrimEnd() + ", " + intoPrefix.Substring("WITH ".Length) : ctes + intoPrefix;
+
         string Insert(InsertStatement st)
         {
             var i = st.InsertSpecification;
@@ -118,7 +122,7 @@ namespace SqlServerStandIn.Translation
                 default: throw Unsupported(i.InsertSource, "INSERT … EXEC");
             }
             var ret = Returning(i.OutputClause, i.OutputIntoClause, out var pre, out var post);
-            return Ctes(st.WithCtesAndXmlNamespaces) + pre + sql + ret + post;
+            return WithOutput(Ctes(st.WithCtesAndXmlNamespaces), pre) + sql + ret + post;
         }
 
         /// <summary>When the target names a table of the FROM clause (by alias or name): that reference.</summary>
@@ -315,7 +319,7 @@ namespace SqlServerStandIn.Translation
                 if (ret != "") throw Unsupported(u.OutputClause, "OUTPUT with SET @variable");
                 ret = " RETURNING " + string.Join(", ", varReturns);
             }
-            return ctes + pre + sql + ret + post;
+            return WithOutput(ctes, pre) + sql + ret + post;
         }
 
         string Delete(DeleteStatement st)
@@ -342,7 +346,7 @@ namespace SqlServerStandIn.Translation
                 }
             }
             var ret = Returning(d.OutputClause, d.OutputIntoClause, out var pre, out var post);
-            return ctes + pre + sql + ret + post;
+            return WithOutput(ctes, pre) + sql + ret + post;
         }
 
         string Merge(MergeStatement st)
