@@ -59,7 +59,7 @@ Public Class HeadlessJobTests
             item = CLng(New SqlClient.SqlCommand("INSERT dbo.TblItem (Del) OUTPUT inserted.ItemID VALUES (0)", connection).ExecuteScalar())
         End Using
         ' Each job as the service's job worker hands it on (no AI provider, no update list here: their own paths).
-        For Each line In {"item.cost.refresh|item:" & item & "|True", "stock.cost.backdated|doc:1:1|True", "reminders.sync||True", "ai.daily_briefing||True", "ai.schedules||True", "webserver.update||False"}
+        For Each line In {"stock.rebuild.all||True", "stock.rebuild.item|item:" & item & "|True", "item.cost.refresh|item:" & item & "|True", "stock.cost.backdated|doc:1:1|True", "reminders.sync||True", "ai.daily_briefing||True", "ai.schedules||True", "webserver.update||False"}
             Dim parts = line.Split("|"c)
             Dim outcome = SilaServiceJobExecutors.Execute(New VelratoServiceJob With {.Kind = parts(0), .ScopeKey = parts(1)}, company)
             Assert.True(CBool(parts(2)) = outcome.Success, parts(0) & ": " & outcome.ResultText)

@@ -126,8 +126,12 @@ namespace SqlServerStandIn.Translation
         }
 
         /// <summary>When the target names a table of the FROM clause (by alias or name): that reference.</summary>
-        static NamedTableReference FindTarget(TableReference target, FromClause from)
+        // A table variable named by its alias as the target (UPDATE b … FROM @t b): FindTarget names it, DetachFrom finds it.
+        VariableTableReference varTarget;
+
+        NamedTableReference FindTarget(TableReference target, FromClause from)
         {
+            varTarget = null;
             if (from == null || target is not NamedTableReference nt) return null;
             var name = nt.SchemaObject.BaseIdentifier.Value;
             NamedTableReference found = null;
@@ -139,6 +143,11 @@ namespace SqlServerStandIn.Translation
                         if (found != null) return;
                         if (n.Alias != null ? n.Alias.Value.Equals(name, StringComparison.OrdinalIgnoreCase) && nt.SchemaObject.SchemaIdentifier == null
                                             : n.SchemaObject.BaseIdentifier.Value.Equals(name, StringComparison.OrdinalIgnoreCase)) found = n;
+                        break;
+                    case VariableTableReference v when found == null && v.Alias != null && v.Alias.Value.Equals(name, StringComparison.OrdinalIgnoreCase):
+                        varTarget = v;
+                        found = new NamedTableReference { SchemaObject = new SchemaObjectName(), Alias = v.Alias };
+                        found.SchemaObject.Identifiers.Add(new Identifier { Value = v.Variable.Name });
                         break;
                     case JoinTableReference j: Walk(j.FirstTableReference); Walk(j.SecondTableReference); break;
                     case JoinParenthesisTableReference p: Walk(p.Join); break;
@@ -200,6 +209,7 @@ namespace SqlServerStandIn.Translation
             bool Contains(TableReference t) => t switch
             {
                 NamedTableReference n => ReferenceEquals(n, target),
+                VariableTableReference v => ReferenceEquals(v, varTarget),
                 JoinParenthesisTableReference p => Contains(p.Join),
                 JoinTableReference j => Contains(j.FirstTableReference) || Contains(j.SecondTableReference),
                 _ => false
@@ -210,6 +220,7 @@ namespace SqlServerStandIn.Translation
                 switch (t)
                 {
                     case NamedTableReference n when ReferenceEquals(n, target): return null;
+                    case VariableTableReference v when ReferenceEquals(v, varTarget): return null;
                     case JoinParenthesisTableReference p:
                         var inner = Detach(p.Join);
                         return inner == null ? null : "(" + inner + ")";
