@@ -100,6 +100,10 @@ namespace SqlServerStandIn.Translation
             return " RETURNING " + list;
         }
 
+        // The statement's own CTEs and the OUTPUT INTO's "__output" make one WITH list.
+        static string WithOutput(string ctes, string intoPrefix) =>
+            ctes != "" && intoPrefix != "" ? ctes.TrimEnd() + ", " + intoPrefix.Substring("WITH ".Length) : ctes + intoPrefix;
+
         string Insert(InsertStatement st)
         {
             var i = st.InsertSpecification;
@@ -120,12 +124,16 @@ namespace SqlServerStandIn.Translation
             }
             outputQualifier = TableName(i.Target);
             var ret = Returning(i.OutputClause, i.OutputIntoClause, out var pre, out var post);
-            return Ctes(st.WithCtesAndXmlNamespaces) + pre + sql + ret + post;
+            return WithOutput(Ctes(st.WithCtesAndXmlNamespaces), pre) + sql + ret + post;
         }
 
         /// <summary>When the target names a table of the FROM clause (by alias or name): that reference.</summary>
-        static NamedTableReference FindTarget(TableReference target, FromClause from)
+        // A table variable named by its alias as the target (UPDATE b … FROM @t b): FindTarget names it, DetachFrom finds it.
+        VariableTableReference varTarget;
+
+        NamedTableReference FindTarget(TableReference target, FromClause from)
         {
+            varTarget = null;
             if (from == null || target is not NamedTableReference nt) return null;
             var name = nt.SchemaObject.BaseIdentifier.Value;
             NamedTableReference found = null;
@@ -137,6 +145,11 @@ namespace SqlServerStandIn.Translation
                         if (found != null) return;
                         if (n.Alias != null ? n.Alias.Value.Equals(name, StringComparison.OrdinalIgnoreCase) && nt.SchemaObject.SchemaIdentifier == null
                                             : n.SchemaObject.BaseIdentifier.Value.Equals(name, StringComparison.OrdinalIgnoreCase)) found = n;
+                        break;
+                    case VariableTableReference v when found == null && v.Alias != null && v.Alias.Value.Equals(name, StringComparison.OrdinalIgnoreCase):
+                        varTarget = v;
+                        found = new NamedTableReference { SchemaObject = new SchemaObjectName(), Alias = v.Alias };
+                        found.SchemaObject.Identifiers.Add(new Identifier { Value = v.Variable.Name });
                         break;
                     case JoinTableReference j: Walk(j.FirstTableReference); Walk(j.SecondTableReference); break;
                     case JoinParenthesisTableReference p: Walk(p.Join); break;
@@ -198,6 +211,7 @@ namespace SqlServerStandIn.Translation
             bool Contains(TableReference t) => t switch
             {
                 NamedTableReference n => ReferenceEquals(n, target),
+                VariableTableReference v => ReferenceEquals(v, varTarget),
                 JoinParenthesisTableReference p => Contains(p.Join),
                 JoinTableReference j => Contains(j.FirstTableReference) || Contains(j.SecondTableReference),
                 _ => false
@@ -208,6 +222,7 @@ namespace SqlServerStandIn.Translation
                 switch (t)
                 {
                     case NamedTableReference n when ReferenceEquals(n, target): return null;
+                    case VariableTableReference v when ReferenceEquals(v, varTarget): return null;
                     case JoinParenthesisTableReference p:
                         var inner = Detach(p.Join);
                         return inner == null ? null : "(" + inner + ")";
@@ -327,7 +342,7 @@ namespace SqlServerStandIn.Translation
                 if (ret != "") throw Unsupported(u.OutputClause, "OUTPUT with SET @variable");
                 ret = " RETURNING " + string.Join(", ", varReturns);
             }
-            return ctes + pre + sql + ret + post;
+            return WithOutput(ctes, pre) + sql + ret + post;
         }
 
         string Delete(DeleteStatement st)
@@ -356,7 +371,7 @@ namespace SqlServerStandIn.Translation
                 }
             }
             var ret = Returning(d.OutputClause, d.OutputIntoClause, out var pre, out var post);
-            return ctes + pre + sql + ret + post;
+            return WithOutput(ctes, pre) + sql + ret + post;
         }
 
         string Merge(MergeStatement st)
