@@ -18,7 +18,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
         ' Single throws unless exactly one role row has this GroupNo, which is stored as text.
         Dim row As DataRow = ReadTable(connection, transaction, "TblSecurity").AsEnumerable().Single(
-            Function(item) Long.Parse(item.Field(Of String)("GroupNo")) = groupNo)
+            Function(item) Convert.ToInt64(item("GroupNo"), Globalization.CultureInfo.InvariantCulture) = groupNo)
         ' Ordinal key order gives the writes the same order on every call.
         Dim definitions As List(Of VelratoPermissionDefinition) = SilaPermissionCatalog.All.OrderBy(Function(item) item.PermissionKey, StringComparer.Ordinal).ToList()
         ' Guards the increment below from overflowing. For example, a stamp revision of 5 gives
@@ -123,7 +123,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             deleteCommand.ExecuteNonQuery()
         End Using
         Dim roleRow As DataRow = roleTable.AsEnumerable().Single(
-            Function(item) Long.Parse(item.Field(Of String)("GroupNo")) = groupNo)
+            Function(item) Convert.ToInt64(item("GroupNo"), Globalization.CultureInfo.InvariantCulture) = groupNo)
         Dim definitions As List(Of VelratoPermissionDefinition) = SilaPermissionCatalog.All.ToList()
         Dim metadataTable As DataTable = NewMetadataBuffer()
         Dim capture As New SilaPermissionPriorCapture() With {.MetadataBuffer = metadataTable}
@@ -163,7 +163,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     Friend Shared Function LegacyRoleIntent(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal groupNo As Long) As HashSet(Of String)
         Call RequireTransaction(connection, transaction)
         Dim row As DataRow = ReadTable(connection, transaction, "TblSecurity").AsEnumerable().Single(
-            Function(item) Long.Parse(item.Field(Of String)("GroupNo")) = groupNo)
+            Function(item) Convert.ToInt64(item("GroupNo"), Globalization.CultureInfo.InvariantCulture) = groupNo)
         ' A key counts as intended when either d0 or d1 allows it; lookups ignore case.
         Return New HashSet(Of String)(SilaPermissionCatalog.All.Where(
             Function(definition) SilaPermissionV2SchemaService.LegacyAllowed(

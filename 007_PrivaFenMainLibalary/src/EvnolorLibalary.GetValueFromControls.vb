@@ -2,7 +2,7 @@ Imports DevExpress.XtraEditors
 
 ' The control/field copy helpers that the save, load and clear routines call, written from their callers:
 ' a control whose Name equals a column's name is copied into the current row (Dr) on save and filled from
-' the row on load. Tag "SKIP_Save" keeps a control out of the save, Tag "SKIP" out of the load.
+' the row on load; a combo box tagged "index" keeps its selected index. Tag "SKIP_Save" keeps a control out of the save, Tag "SKIP" out of the load.
 Partial Public Class EvnolorLibalary
 
     ''' <summary>
@@ -16,6 +16,8 @@ Partial Public Class EvnolorLibalary
         Dim Value As Object
         If TypeOf Ctrl Is PictureBox OrElse TypeOf Ctrl Is PictureEdit Then
             Value = EncyrptImge(Ctrl)
+        ElseIf TagText = "index" AndAlso TypeOf Ctrl Is ComboBoxEdit Then
+            Value = CType(Ctrl, ComboBoxEdit).SelectedIndex
         ElseIf TypeOf Ctrl Is BaseEdit Then
             Value = CType(Ctrl, BaseEdit).EditValue
         ElseIf TypeOf Ctrl Is CheckBox Then
@@ -51,6 +53,8 @@ Partial Public Class EvnolorLibalary
                 CType(Ctrl, PictureBox).Image = DecyrptImge(TryCast(FieldValue, Byte()))
             ElseIf TypeOf Ctrl Is PictureEdit Then
                 CType(Ctrl, PictureEdit).Image = DecyrptImge(TryCast(FieldValue, Byte()))
+            ElseIf TagText = "index" AndAlso TypeOf Ctrl Is ComboBoxEdit Then
+                CType(Ctrl, ComboBoxEdit).SelectedIndex = If(FieldValue Is Nothing, -1, CInt(FieldValue))
             ElseIf TypeOf Ctrl Is BaseEdit Then
                 CType(Ctrl, BaseEdit).EditValue = FieldValue
             ElseIf TypeOf Ctrl Is CheckBox Then
