@@ -399,7 +399,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         Dim existingResources =
             New HashSet(Of String)(
                 scopes.AsEnumerable().Where(
-                    Function(row) CLng(row("GroupNo")) = groupNo).
+                    Function(row) CInt(row("PrincipalType")) = 1 AndAlso CLng(row("PrincipalID")) = groupNo).
                     Select(Function(row) Convert.ToString(row("ResourceKey"), CultureInfo.InvariantCulture)),
                 StringComparer.Ordinal)
         Dim allowedScopes As New HashSet(Of String)(StringComparer.Ordinal)

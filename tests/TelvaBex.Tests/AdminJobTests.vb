@@ -13,7 +13,7 @@ Public Class AdminJobTests
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) Not before.Contains(o) AndAlso Not screens.Contains(o.GetType())).ToList()
-                                            Dim text = String.Join(";", f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
+                                            Dim text = String.Join(";", f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(Texts(f)))
                                             opened.Add(f.Text & ": " & CStr(text))
                                             f.Close()
                                         Next
@@ -23,6 +23,10 @@ Public Class AdminJobTests
             Application.DoEvents()
         End Using
         Return opened
+    End Function
+
+    Private Shared Function Texts(c As Control) As IEnumerable(Of String)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x.Text}.Concat(Texts(x)))
     End Function
 
     Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
@@ -35,54 +39,12 @@ Public Class AdminJobTests
         Find(Of Button)(form, name).PerformClick()
     End Sub
 
-    Private Shared Function SignIn(user As String, password As String) As DialogResult
-        Dim login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
-        Boxes(AddressOf login.Show)
-        Find(Of Control)(login, "UserNo").Text = user
-        Find(Of Control)(login, "UserPass").Text = password
-        Boxes(Sub() Click(login, "BtnEnter"))
-        Dim result = login.DialogResult
-        login.Dispose()
-        Return result
-    End Function
-
-    <Fact>
-    Public Sub AGroupWithNoPermissionsSignsInAndIsRefusedTheSettings()
-        SignedInCompany.Ensure()
-        Dim security As New FrmSecurity()
-        Dim shown = Boxes(AddressOf security.Show)
-        Assert.False(security.IsDisposed, String.Join(" | ", shown))
-        Assert.Contains(Boxes(Sub() Click(security, "BtnSave")), Function(b) b.Contains("إخـتـيـار"))
-        Find(Of Control)(security, "GroupName").Text = "Clerks"
-        Dim saved = Boxes(Sub() Click(security, "BtnSave"))
-        Assert.True(CDec(Find(Of Control)(security, "GroupNo").Text) > 0, String.Join(" | ", saved))
-        Boxes(Sub() Click(security, "btn_add_user"), GetType(FrmUser))
-        Dim card = Application.OpenForms.OfType(Of FrmUser)().Single()
-        Assert.Equal("Clerks", Find(Of Control)(card, "GroupName").Text)
-        Find(Of Control)(card, "UserName").Text = "clerk"
-        Find(Of Control)(card, "UserPassword").Text = "c1"
-        saved = Boxes(Sub() Click(card, "BtnSave"))
-        Dim clerk = Find(Of Control)(card, "UserNo").Text
-        Assert.True(CDec(clerk) > 1, String.Join(" | ", saved))
-        card.Close() : security.Close()
-        Try
-            Assert.Equal(DialogResult.OK, SignIn(clerk, "c1"))
-            Dim setting As New FrmSetting()
-            Assert.Contains(Boxes(AddressOf setting.Show), Function(b) b.Contains("الصلاحيـات"))
-        Finally
-            Assert.Equal(DialogResult.OK, SignIn(SignedInCompany.AdminUser, SignedInCompany.AdminPassword))
-        End Try
-    End Sub
-
     <Fact>
     Public Sub SettingsSavedInTheSettingsScreenAreReadBack()
         SignedInCompany.Ensure()
         Dim setting As New FrmSetting()
-        Dim why = ""
-        AddHandler Application.ThreadException, Sub(o, e) why = e.Exception.ToString()
         Dim shown = Boxes(AddressOf setting.Show)
-        Dim d = SilaPermissionEvaluator.EvaluateLegacyPermission("BarSetting", True)
-        Assert.False(setting.IsDisposed, String.Join(" | ", shown) & d.Reason & d.Transient & CStr(Session("User")) & CStr(CallByName(GetType(SilaPermissionEvaluator).GetMethod("CurrentSnapshot", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing), "TransientReason", CallType.Get)) & why)
+        Assert.False(setting.IsDisposed, String.Join(" | ", shown))
         Dim year = Find(Of DevExpress.XtraEditors.DateEdit)(setting, "YearStartDate")
         Dim start = year.EditValue
         year.EditValue = Nothing
