@@ -5626,6 +5626,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblSheet] 
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowAlbaad] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowMaxUnityKmia] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowSadadForm] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SkipSetItemOrHesabMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'StopAutoSelectUnity') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [StopAutoSelectUnity] bit NULL DEFAULT 0

@@ -3503,6 +3503,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [ShowAlbaad] bit NULL DEFAULT 0,
     [ShowMaxUnityKmia] bit NULL DEFAULT 0,
     [ShowSadadForm] bit NULL DEFAULT 0,
+    [ShowUserShortCutButton] bit NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
     [StopAutoSelectUnity] bit NULL DEFAULT 0,
