@@ -4,17 +4,36 @@ Imports TelvaBex
 
 ' The module scripts and templates that the program reads from its own assembly, run where the
 ' program runs them. The database tests make a new company with the new-company wizard on the SQL
-' Server replacement (stubs/SqlServer); until the wizard finishes there (CompanyTemplateTests) they are skipped.
+' Server replacement (stubs/SqlServer); one the replacement can't run yet is skipped with what it lacks.
 Public Class ModuleScriptTests
-    Private Const NeedsServer As String = "waits until the new-company wizard finishes on the SQL Server replacement"
+    Implements IDisposable
+    Private Const NeedsServer As String = "waits until the SQL Server replacement runs what it meets (a column of a table named only by its alias or a dynamic name)"
+    Private Shared ReadOnly Settings As Configuration.ApplicationSettingsBase = CType(GetType(FrmNewCompany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+    Private Shared ReadOnly Names As String() = {"server_name", "name_sa", "pas_sa", "Company_db", "serverCn"}
+    Private ReadOnly _saved As List(Of Object) = Names.Select(Function(n) Settings(n)).ToList()
+    Private ReadOnly _databases As New List(Of String)
+
+    ' The settings go back and each company made is dropped and unregistered.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For i = 0 To Names.Length - 1 : Settings(Names(i)) = _saved(i) : Next
+        SqlConnection.ClearAllPools()
+        Using c As New SqlConnection("Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"), drop As New SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", c)
+            Dim name = drop.Parameters.Add("@Name", SqlDbType.NVarChar, 128)
+            c.Open()
+            For Each database In _databases
+                name.Value = database
+                drop.ExecuteNonQuery()
+            Next
+        End Using
+    End Sub
 
     ' A new company as the program makes one: the new-company wizard's own Finish (system type 0) on the
     ' replacement, as CompanyTemplateTests does.
-    Private Shared Function NewCompany(name As String) As String
-        Dim settings = CType(GetType(FrmNewCompany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
-        settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
-        settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+    Private Function NewCompany(name As String) As String
+        Settings("server_name") = "127.0.0.1" : Settings("name_sa") = "sa" : Settings("pas_sa") = "Telva.Local1" : Settings("Company_db") = "A_TelvaBex"
+        Settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
         Dim database = name & Guid.NewGuid().ToString("N").Substring(0, 8)
+        _databases.Add(database)
         Using wizard As New FrmNewCompany()
             Noting(wizard, AddressOf wizard.Show)
             wizard.Controls.Find("TXT_NAME", True).Single().Text = name
@@ -25,7 +44,7 @@ Public Class ModuleScriptTests
                 wizard.Controls.Find(field, True).Single().Text = If(field = "Txt_UserName", "admin", "Telva.Local1")
             Next
             Dim opened = Noting(wizard, Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Windows.Forms.Button).PerformClick())
-            Assert.False(wizard.Visible, wizard.Controls.Find("StatusLabel", True).Single().Text & " | " & String.Join(" | ", opened))
+            Assert.False(wizard.Visible, If(wizard.IsDisposed, "", wizard.Controls.Find("StatusLabel", True).Single().Text & " | " & String.Join(" | ", opened)))
         End Using
         Return "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
     End Function
@@ -54,7 +73,7 @@ Public Class ModuleScriptTests
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact>
     Public Sub OpeningCrmInstallsItsTablesWithATeamAndTheCollectionActivity()
         Dim cs = NewCompany("CrmTest")
         Dim crm As New SilaCrmService(cs, 0)
@@ -102,7 +121,7 @@ Public Class ModuleScriptTests
         Assert.Equal(8, HospitalPharmacyImportService.Apply(cs, 1).PharmacyItems)
     End Sub
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact>
     Public Sub NewMedicalCompanyGetsItsBaseClinics()
         Dim cs = NewCompany("HospitalTest")
         ' The wizard's SaveNewCompanySystemType stores a medical company's type so.

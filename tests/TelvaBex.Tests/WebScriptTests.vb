@@ -4,11 +4,9 @@ Imports TelvaBex
 
 ' The Sila Web schema (with its add-ons) and the document-classification scripts, run where the
 ' program runs them, on a new company made from the company template on the SQL Server replacement
-' (stubs/SqlServer). Skipped until the template loads there and the replacement takes what the
-' classification's row filter needs.
+' (stubs/SqlServer). The classification test is skipped until the replacement takes what its row filter needs.
 Public Class WebScriptTests
-    Private Const NeedsServer As String = "needs a company template that loads on the SQL Server replacement (ViewFatora, vw_AdmissionNo, numeric invoice and receipt amounts)"
-    Private Const NeedsPolicy As String = NeedsServer & " and CREATE SECURITY POLICY there"
+    Private Const NeedsPolicy As String = "needs CREATE SECURITY POLICY on the SQL Server replacement"
 
     ' A new company as the program makes one, under the system for which Sila Web is on.
     Private Shared Function NewCompany(name As String) As String
@@ -26,7 +24,7 @@ Public Class WebScriptTests
         Return cs
     End Function
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact>
     Public Sub WorkerUpkeepBringsAnOlderWebContractToTheOneTheSyncCentreReads()
         Dim cs = NewCompany("dbSilaWebTest")
         Dim repo As New SilaWebRepository(cs, 0)
