@@ -2055,6 +2055,9 @@ IF COL_LENGTH(N'dbo.TblItem', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblItem]
 IF COL_LENGTH(N'dbo.TblItem', N'EditDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblItem', N'EditTime') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblItem', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EiadaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblItem', N'HideItem') IS NULL ALTER TABLE [dbo].[TblItem] ADD [HideItem] bit NULL DEFAULT 0

@@ -84,10 +84,10 @@ Public Class ModuleScriptTests
         Assert.Contains(lookups, Function(r) CStr(r("Kind")) = "Activity" AndAlso CStr(r("Name")) = "تحصيل")
     End Sub
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact>
     Public Sub JournalNumbersComeFromTheSheetsNumberTable()
         Dim cs = NewCompany("QaidNumberTest")
-        Dim sheet = CLng(Scalar(cs, "SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE ISNULL(Del,0)<>1 AND ISNULL(TblNoName,N'')<>N'' ORDER BY SheetID"))
+        Dim sheet = CLng(Scalar(cs, "SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE ISNULL(Del,0)<>1 AND LTRIM(RTRIM(TblNoName))=N'TblQaidMalyNo' ORDER BY SheetID"))
         Dim table = CStr(Scalar(cs, "SELECT LTRIM(RTRIM(TblNoName)) FROM dbo.TblSheet WHERE SheetID=@sheet", sheet))
         Using c As New SqlConnection(cs)
             c.Open()
@@ -110,7 +110,7 @@ Public Class ModuleScriptTests
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact>
     Public Sub PharmacyImportAddsTheCatalogueOnce()
         Dim cs = NewCompany("PharmacyTest")
         Assert.True(HospitalPharmacyImportService.Preview(cs).Success)
