@@ -184,8 +184,9 @@ CREATE OR REPLACE FUNCTION tsql.hashbytes(text, text) RETURNS bytea LANGUAGE sql
 
 CREATE OR REPLACE FUNCTION tsql.crypt_gen_random(integer) RETURNS bytea LANGUAGE sql VOLATILE AS
   $f$SELECT decode(string_agg(lpad(to_hex(floor(random() * 256)::int), 2, '0'), ''), 'hex') FROM generate_series(1, $1)$f$;
-CREATE SEQUENCE IF NOT EXISTS tsql.rowversion;
-CREATE OR REPLACE FUNCTION tsql.next_rowversion() RETURNS bytea LANGUAGE sql VOLATILE AS $f$SELECT int8send(nextval('tsql.rowversion'))$f$;
+-- (no sequence: SCOPE_IDENTITY() is PostgreSQL's lastval(), which a rowversion default must not move)
+CREATE OR REPLACE FUNCTION tsql.next_rowversion() RETURNS bytea LANGUAGE sql VOLATILE AS
+  $f$SELECT substr(decode(md5(random()::text || clock_timestamp()::text || txid_current()::text), 'hex'), 1, 8)$f$;
 CREATE OR REPLACE FUNCTION tsql.bump_rowversion() RETURNS trigger LANGUAGE plpgsql AS $f$
 BEGIN
   NEW := jsonb_populate_record(NEW, jsonb_build_object(TG_ARGV[0], '\x' || encode(tsql.next_rowversion(), 'hex')));
@@ -456,6 +457,14 @@ BEGIN
   END IF;
 END $f$;
 
+CREATE OR REPLACE FUNCTION tsql.name_default(text, text, text) RETURNS void LANGUAGE plpgsql VOLATILE AS $f$
+DECLARE t regclass := $1::regclass; n smallint; d text;
+BEGIN
+  SELECT attnum INTO n FROM pg_attribute WHERE attrelid = t AND attname = lower($2);
+  d := coalesce(col_description(t, n), $2 || E'\t');
+  EXECUTE format('COMMENT ON COLUMN %s.%I IS %L', t, lower($2), split_part(d, E'\t', 1) || E'\t' || split_part(d, E'\t', 2) || E'\t' || $3);
+END $f$;
+
 -- server, database and session
 CREATE OR REPLACE FUNCTION tsql.db_id(text DEFAULT NULL) RETURNS integer LANGUAGE sql STABLE AS $f$
   SELECT database_id FROM sys.databases WHERE name = coalesce($1, current_database()) $f$;
@@ -489,6 +498,7 @@ CREATE OR REPLACE FUNCTION tsql.has_perms_by_name(text, text, text, text DEFAULT
 CREATE OR REPLACE FUNCTION tsql.user_name(integer DEFAULT NULL) RETURNS citext LANGUAGE sql STABLE AS $f$
   SELECT session_user::citext $f$;
 CREATE OR REPLACE FUNCTION tsql.user_name(text) RETURNS citext LANGUAGE sql STABLE AS 'SELECT session_user::citext';
+CREATE OR REPLACE FUNCTION tsql.user_name(bytea) RETURNS citext LANGUAGE sql STABLE AS 'SELECT session_user::citext';
 CREATE OR REPLACE FUNCTION tsql.database_principal_id(text DEFAULT NULL) RETURNS integer LANGUAGE sql STABLE AS $f$
   SELECT CASE WHEN $1 IS NULL OR lower($1) = 'dbo' THEN 1 WHEN lower($1) = 'public' THEN 0 ELSE (SELECT oid::int FROM pg_roles WHERE rolname = $1) END $f$;
 CREATE OR REPLACE FUNCTION tsql.suser_id() RETURNS integer LANGUAGE sql STABLE AS $f$
@@ -634,7 +644,7 @@ CREATE OR REPLACE VIEW sys.check_constraints AS
   SELECT o.*, false AS is_disabled, false AS is_not_trusted, NULL::integer AS parent_column_id, pg_get_constraintdef(k.oid)::citext AS definition
     FROM sys.objects o JOIN pg_constraint k ON k.oid = o.object_id::oid WHERE o.type = 'C';
 CREATE OR REPLACE VIEW sys.default_constraints AS
-  SELECT ('DF_' || c.relname || '_' || a.attname)::citext AS name, d.oid::int AS object_id, tsql.sid(c.relnamespace) AS schema_id,
+  SELECT coalesce(nullif(split_part(col_description(c.oid, a.attnum), E'\t', 3), ''), 'DF_' || c.relname || '_' || a.attname)::citext AS name, d.oid::int AS object_id, tsql.sid(c.relnamespace) AS schema_id,
          c.oid::int AS parent_object_id, 'D'::citext AS type, 'DEFAULT_CONSTRAINT'::citext AS type_desc, a.attnum::int AS parent_column_id,
          ('(' || replace(pg_get_expr(d.adbin, d.adrelid), 'gen_random_uuid()', 'newid()') || ')')::citext AS definition, false AS is_system_named
     FROM pg_attrdef d JOIN pg_class c ON c.oid = d.adrelid JOIN pg_attribute a ON a.attrelid = d.adrelid AND a.attnum = d.adnum;
@@ -721,6 +731,7 @@ CREATE OR REPLACE VIEW sys.syscolumns AS
 CREATE OR REPLACE VIEW sys.sysdatabases AS SELECT d.name, d.database_id::smallint AS dbid, NULL::citext AS filename, d.create_date AS crdate FROM sys.databases d;
 
 -- INFORMATION_SCHEMA
+-- NUMERIC_PRECISION is tinyint, as SQL Server answers it (a reader's GetByte takes it): PostgreSQL's one-byte ""char"", answered as tinyint.
 CREATE OR REPLACE VIEW tsql_information_schema.tables AS
   SELECT current_database()::citext AS table_catalog, tsql.schema_name(o.schema_id) AS table_schema, o.name AS table_name,
          (CASE WHEN o.type = 'U' THEN 'BASE TABLE' ELSE 'VIEW' END)::citext AS table_type
@@ -732,7 +743,7 @@ CREATE OR REPLACE VIEW tsql_information_schema.columns AS
          CASE WHEN tsql.type_base(ct.ty) IN ('nvarchar', 'nchar') THEN CASE WHEN c.max_length = -1 THEN -1 ELSE c.max_length / 2 END
               WHEN tsql.type_base(ct.ty) IN ('varchar', 'char', 'varbinary', 'binary') THEN c.max_length::int END AS character_maximum_length,
          CASE WHEN tsql.type_base(ct.ty) IN ('nvarchar', 'nchar', 'varchar', 'char', 'varbinary', 'binary') THEN c.max_length::int END AS character_octet_length,
-         CASE WHEN tsql.type_base(ct.ty) IN ('decimal', 'numeric', 'int', 'bigint', 'smallint', 'tinyint', 'money', 'smallmoney', 'float', 'real') THEN c.precision::smallint END AS numeric_precision,
+         CASE WHEN tsql.type_base(ct.ty) IN ('decimal', 'numeric', 'int', 'bigint', 'smallint', 'tinyint', 'money', 'smallmoney', 'float', 'real') THEN c.precision::int::""char"" END AS numeric_precision,
          CASE WHEN tsql.type_base(ct.ty) IN ('decimal', 'numeric', 'int', 'bigint', 'smallint', 'tinyint', 'money', 'smallmoney') THEN c.scale::int END AS numeric_scale,
          CASE WHEN tsql.type_base(ct.ty) IN ('datetime', 'datetime2', 'smalldatetime', 'date', 'time', 'datetimeoffset') THEN c.scale::smallint END AS datetime_precision,
          c.collation_name

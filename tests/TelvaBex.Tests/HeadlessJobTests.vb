@@ -1,0 +1,50 @@
+Imports System.Collections.ObjectModel
+Imports TelvaBex
+Imports Xunit
+
+' The headless company host (--sila-service-company) on a company made from the template, with the service's
+' connection file written as the program writes it.
+Public Class HeadlessJobTests
+    <Fact>
+    Public Sub ServiceCompany_EndsAtTheLicenceCheck_WorkersRunBehindIt()
+        Dim database = SignedInCompany.Ensure()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "headless-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", root)
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Call New VelratoServiceConnectionConfig With {.ServerName = "127.0.0.1", .AccessPort = If(port, ""), .UserName = "sa", .Password = "Telva.Local1", .RegistryDatabase = "A_TelvaBex"}.Save()
+        Dim host = GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True)
+        Dim args As Object() = {New ReadOnlyCollection(Of String)({"--sila-service-company", database}), 0}
+        Assert.True(CBool(host.GetMethod("TryHandle").Invoke(Nothing, args)))
+        Dim log = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single())
+        Assert.True(3 = CInt(args(1)), log)
+        ' Behind the licence check: the company's workers start as the host starts them, and stop.
+        Dim status As String
+        Using SilaExecutionUserContext.BeginCompanyServiceScope()
+            SilaRuntimeServiceCoordinator.StartCompanyScope()
+            Threading.Thread.Sleep(15000)
+            status = SilaResidentServiceHost.StatusText()
+            host.GetMethod("StopCompany", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        End Using
+        Assert.Contains("خدمات الجهاز الرئيسي تعمل لهذه الشركة", status)
+        Assert.EndsWith("STATE متوقفة", IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single()).TrimEnd())
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledBackup_RestoresAsAnotherCompany()
+        Dim database = SignedInCompany.Ensure()
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Dim master = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "headless-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        ' Behind the licence (the service backs up only a company whose licence it has seen): the daily copy as due.
+        Dim schedule = Service.VelratoScheduledBackupRunner.ReadSchedule(master)
+        Dim result = Service.VelratoScheduledBackupRunner.Run(master, database, folder, schedule, Service.VelratoBackupKind.Daily, Date.Now)
+        Assert.True(result.Succeeded, result.State)
+        Dim copy = database & "R"
+        VelratoPortableRestoreService.Restore(master, result.FilePath, copy, "Restored", False, "A_TelvaBex")
+        Using connection As New SqlClient.SqlConnection(New SqlClient.SqlConnectionStringBuilder(master) With {.InitialCatalog = copy}.ConnectionString)
+            connection.Open()
+            Assert.Equal(1, CInt(New SqlClient.SqlCommand("SELECT COUNT(*) FROM dbo.TblUser WHERE UserNo=1", connection).ExecuteScalar()))
+        End Using
+    End Sub
+End Class
