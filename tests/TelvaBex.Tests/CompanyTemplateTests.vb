@@ -23,6 +23,10 @@ Public Class CompanyTemplateTests
         Dim names = {"server_name", "name_sa", "pas_sa", "Company_db", "serverCn"}
         Dim saved = names.Select(Function(n) settings(n)).ToList()
         Dim database = "TplTest" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        ' The session a job test may have signed in (its connection and rows) is put back too.
+        Dim sessionNames = {"ProgDr", "UserDr", "TreeDr", "User"}
+        Dim sessionSaved = sessionNames.Select(Function(n) Member(n)).ToList()
+        Dim signedIn = CType(Member("OBJ"), SilaDataAccess).SQLconn.ConnectionString, wasOpen = CType(Member("OBJ"), SilaDataAccess).SQLconn.State = ConnectionState.Open
         Try
             settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
             settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
@@ -54,8 +58,14 @@ Public Class CompanyTemplateTests
             ' The settings go back and the test's company is dropped and unregistered, so later tests see the machine as before.
             For i = 0 To names.Length - 1 : settings(names(i)) = saved(i) : Next
             Dim data = CType(Member("OBJ"), SilaDataAccess)
-            If data.SQLconn IsNot Nothing AndAlso data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
+            If data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
             SqlClient.SqlConnection.ClearAllPools()
+            data.SQLconn.ConnectionString = signedIn
+            If wasOpen Then data.SQLconn.Open()
+            For i = 0 To sessionNames.Length - 1
+                Dim field = Session.GetField(sessionNames(i))
+                If field IsNot Nothing Then field.SetValue(Nothing, sessionSaved(i)) Else Session.GetProperty(sessionNames(i)).SetValue(Nothing, sessionSaved(i))
+            Next
             Using connection As New SqlClient.SqlConnection("Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"),
                   drop As New SqlClient.SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", connection)
                 drop.Parameters.AddWithValue("@Name", database)
