@@ -34,7 +34,7 @@ Public Class EventJoinFormTests
         End Using
     End Sub
 
-    <Fact(Skip:="After a company is signed in by an earlier test the studio keeps its prompt; open")>
+    <Fact>
     Public Sub StudioNewReportClearsThePrompt()
         Using form As New FrmSilaStudio()
             form.Show()

@@ -51,7 +51,7 @@ Public Class StartJoinTests
         End Using
     End Sub
 
-    <Fact(Skip:="After a company is signed in by an earlier test in the same run the login has an open connection; open")>
+    <Fact>
     Public Sub EnterWithoutAConnectionWarnsAndKeepsTheLoginOpen()
         Using login = ShownLogin()
             Field(login, "UserNo").Text = "1"

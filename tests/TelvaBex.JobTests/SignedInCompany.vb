@@ -11,6 +11,9 @@ Imports TelvaBex
 ' through its Enter button: the version gate, repairs, Tree/User/Prog_Setting, lab catalog and user history run.
 ' It needs the stand-in built from this tree (stubs/SqlServer/start.sh; with SQLSERVER_PORT set, a stand-in of one's
 ' own on that port, which Ensure then uses). It throws with the form's status or the windows shown when a step fails.
+' The job tests share this company and one message loop under Xvfb, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Friend Module SignedInCompany
     Friend Const AdminUser = "1", AdminPassword = "00"
     Private _database As String
