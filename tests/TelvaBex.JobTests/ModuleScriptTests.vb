@@ -7,9 +7,10 @@ Imports TelvaBex
 ' Server replacement (stubs/SqlServer); one the replacement can't run yet is skipped with what it lacks.
 Public Class ModuleScriptTests
     Implements IDisposable
-    Private Const NeedsServer As String = "waits until the SQL Server replacement runs what it meets (a column of a table named only by its alias or a dynamic name)"
     Private Shared ReadOnly Settings As Configuration.ApplicationSettingsBase = CType(GetType(FrmNewCompany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
     Private Shared ReadOnly Names As String() = {"server_name", "name_sa", "pas_sa", "Company_db", "serverCn"}
+    ' The stand-in's port is start.sh's SQLSERVER_PORT where one is set.
+    Private Shared ReadOnly Server As String = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
     Private ReadOnly _saved As List(Of Object) = Names.Select(Function(n) Settings(n)).ToList()
     Private ReadOnly _databases As New List(Of String)
 
@@ -17,7 +18,7 @@ Public Class ModuleScriptTests
     Public Sub Dispose() Implements IDisposable.Dispose
         For i = 0 To Names.Length - 1 : Settings(Names(i)) = _saved(i) : Next
         SqlConnection.ClearAllPools()
-        Using c As New SqlConnection("Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"), drop As New SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", c)
+        Using c As New SqlConnection("Data Source=" & Server & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"), drop As New SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", c)
             Dim name = drop.Parameters.Add("@Name", SqlDbType.NVarChar, 128)
             c.Open()
             For Each database In _databases
@@ -30,8 +31,8 @@ Public Class ModuleScriptTests
     ' A new company as the program makes one: the new-company wizard's own Finish (system type 0) on the
     ' replacement, as CompanyTemplateTests does.
     Private Function NewCompany(name As String) As String
-        Settings("server_name") = "127.0.0.1" : Settings("name_sa") = "sa" : Settings("pas_sa") = "Telva.Local1" : Settings("Company_db") = "A_TelvaBex"
-        Settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+        Settings("server_name") = Server : Settings("name_sa") = "sa" : Settings("pas_sa") = "Telva.Local1" : Settings("Company_db") = "A_TelvaBex"
+        Settings("serverCn") = "Data Source=" & Server & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"
         Dim database = name & Guid.NewGuid().ToString("N").Substring(0, 8)
         _databases.Add(database)
         Using wizard As New FrmNewCompany()
@@ -46,7 +47,7 @@ Public Class ModuleScriptTests
             Dim opened = Noting(wizard, Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Windows.Forms.Button).PerformClick())
             Assert.False(wizard.Visible, If(wizard.IsDisposed, "", wizard.Controls.Find("StatusLabel", True).Single().Text & " | " & String.Join(" | ", opened)))
         End Using
-        Return "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
+        Return "Data Source=" & Server & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
     End Function
 
     Private Shared Function Scalar(cs As String, sql As String, Optional sheet As Long = 0) As Object
@@ -57,7 +58,7 @@ Public Class ModuleScriptTests
         End Using
     End Function
 
-    <Fact(Skip:=NeedsServer)>
+    <Fact>
     Public Sub StoreInstallBuildsTheStoreAndItsConnectorContract()
         Dim cs = NewCompany("VelratoStoreTest")
         ' The store runs under the Velrato product, which the company chooser sets for such a company.

@@ -6,11 +6,10 @@ Imports TelvaBex
 ' program runs them, on a new company made from the company template on the SQL Server replacement
 ' (stubs/SqlServer). The classification test is skipped until the replacement takes what its row filter needs.
 Public Class WebScriptTests
-    Private Const NeedsPolicy As String = "needs CREATE SECURITY POLICY on the SQL Server replacement"
 
     ' A new company as the program makes one, under the system for which Sila Web is on.
     Private Shared Function NewCompany(name As String) As String
-        Dim server = "Data Source=127.0.0.1;User ID=sa;Password=Telva.Local1;Pooling=false;"
+        Dim server = "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";User ID=sa;Password=Telva.Local1;Pooling=false;"
         Using c As New SqlConnection(server & "Initial Catalog=master"), cmd As New SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n),@s nvarchar(max); SET @s=CASE WHEN DB_ID(@n) IS NULL THEN N'' ELSE N'DROP DATABASE '+@q+N'; ' END+N'CREATE DATABASE '+@q; EXEC(@s);", c)
             cmd.Parameters.AddWithValue("@n", name)
             c.Open()
@@ -51,7 +50,7 @@ Public Class WebScriptTests
         Assert.Equal(0, snapshot.Requests.Rows.Count)
     End Sub
 
-    <Fact(Skip:=NeedsPolicy)>
+    <Fact>
     Public Sub SignInWithLabelsInstallsTheClassificationScripts()
         Dim cs = NewCompany("dbClassificationTest")
         Call New SilaWebRepository(cs, 0).Install()

@@ -387,7 +387,8 @@ namespace SqlServerStandIn.Translation
                 case "SERVERPROPERTY": return "tsql.serverproperty(" + A(0) + ")";
                 case "DATABASEPROPERTYEX": return "tsql.databasepropertyex(" + A(0) + ", " + A(1) + ")";
                 case "IS_SRVROLEMEMBER": return "tsql.is_srvrolemember(" + All() + ")";
-                case "IS_MEMBER": case "IS_ROLEMEMBER": return "tsql.is_member(" + A(0) + ")";
+                case "IS_MEMBER": return "tsql.is_member(" + A(0) + ")";
+                case "IS_ROLEMEMBER": return args.Count > 1 ? "tsql.is_rolemember(" + A(0) + ", " + A(1) + ")" : "tsql.is_member(" + A(0) + ")";
                 case "HAS_PERMS_BY_NAME": return "tsql.has_perms_by_name(" + All() + ")";
                 case "HAS_DBACCESS": return "1";
                 case "SUSER_SNAME": case "SUSER_NAME": case "ORIGINAL_LOGIN": case "USER_NAME": case "CURRENT_USER":

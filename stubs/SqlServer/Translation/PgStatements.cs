@@ -44,7 +44,20 @@ namespace SqlServerStandIn.Translation
                 case AlterFunctionStatement af: return Function(af, true);
                 case CreateOrAlterFunctionStatement caf: return Function(caf, true);
                 case DropFunctionStatement df: return "DROP FUNCTION " + (df.IsIfExists ? "IF EXISTS " : "") + string.Join(", ", df.Objects.Select(Obj));
-                // Permissions and principals: the login is a superuser of its own cluster; nothing to do.
+                // Roles, users and grants are recorded for the catalog (sys.database_principals, sys.database_permissions);
+                // the login is a superuser of its own cluster, so none of them limits it.
+                case CreateRoleStatement cr: return Principal(cr.Name.Value, "R");
+                case CreateUserStatement cu: return Principal(cu.Name.Value, "S");
+                case DropRoleStatement dr: return "DELETE FROM tsql.principals WHERE name = " + Lit(dr.Name.Value);
+                case DropUserStatement du: return "DELETE FROM tsql.principals WHERE name = " + Lit(du.Name.Value);
+                case AlterRoleStatement ar when ar.Action is AddMemberAlterRoleAction am:
+                    return "INSERT INTO tsql.role_members (role_name, member_name) VALUES (" + Lit(ar.Name.Value) + ", " + Lit(am.Member.Value) + ") ON CONFLICT DO NOTHING";
+                case GrantStatement g: return Permissions(g, g.WithGrantOption ? "W" : "G");
+                case DenyStatement d: return Permissions(d, "D");
+                case RevokeStatement r: return Permissions(r, null);
+                case CreateSecurityPolicyStatement sp: return SecurityPolicy(sp);
+                case DropSecurityPolicyStatement dsp:
+                    return string.Join("; ", dsp.Objects.Select(o => "SELECT tsql.drop_security_policy(" + Lit(o.BaseIdentifier.Value) + ")"));
                 case SecurityStatement: case RoleStatement: case UserStatement: case AlterAuthorizationStatement:
                 case SetCommandStatement: case CheckpointStatement:
                     return "";
@@ -54,6 +67,50 @@ namespace SqlServerStandIn.Translation
         }
 
         static string NameText(MultiPartIdentifier n) => string.Join(".", n.Identifiers.Select(i => i.Value));
+
+        static string Principal(string name, string type) =>
+            "INSERT INTO tsql.principals (name, type) VALUES (" + Lit(name) + ", " + Lit(type) + ") ON CONFLICT DO NOTHING";
+
+        /// <summary>GRANT/DENY (state G, W or D) or REVOKE (state null) on the database, a schema or an object.</summary>
+        static string Permissions(SecurityStatement s, string state)
+        {
+            var target = s.SecurityTargetObject;
+            string cls = "0", major = "0";
+            if (target?.ObjectName != null)
+            {
+                var name = Lit(NameText(target.ObjectName.MultiPartIdentifier));
+                if (target.ObjectKind == SecurityObjectKind.Schema) { cls = "3"; major = "tsql.schema_id(" + name + ")"; }
+                else { cls = "1"; major = "tsql.object_id(" + name + ")"; }
+            }
+            var names = s.Permissions.Select(p => Lit(string.Join(" ", p.Identifiers.Select(i => i.Value.ToUpperInvariant()))));
+            var grantees = s.Principals.Select(p => Lit(p.Identifier?.Value ?? "public"));
+            var rows = "SELECT " + cls + ", " + major + ", x.g, y.n FROM unnest(ARRAY[" + string.Join(", ", grantees) + "]::citext[]) AS x (g), unnest(ARRAY["
+                + string.Join(", ", names) + "]::citext[]) AS y (n) WHERE " + major + " IS NOT NULL";
+            if (state == null)
+                return "DELETE FROM tsql.permissions t USING (" + rows + ") AS r (c, m, g, n) WHERE t.class = r.c AND t.major_id = r.m AND t.grantee = r.g AND t.permission_name = r.n";
+            return "INSERT INTO tsql.permissions (class, major_id, grantee, permission_name, state) SELECT r.*, " + Lit(state) + " FROM (" + rows
+                + ") AS r ON CONFLICT (class, major_id, grantee, permission_name) DO UPDATE SET state = EXCLUDED.state";
+        }
+
+        /// <summary>A security policy's filter predicates as row-level security policies of the same name: the rows
+        /// for which the predicate function returns no row are filtered out of reads, updates and deletes.</summary>
+        string SecurityPolicy(CreateSecurityPolicyStatement sp)
+        {
+            var name = Q(sp.Name.BaseIdentifier.Value);
+            var on = !sp.SecurityPolicyOptions.Any(o => o.OptionKind == SecurityPolicyOptionKind.State && o.OptionState == OptionState.Off);
+            var sql = new List<string>();
+            foreach (var a in sp.SecurityPredicateActions)
+            {
+                if (a.SecurityPredicateType != SecurityPredicateType.Filter) throw Unsupported(sp, "security policy " + a.SecurityPredicateType + " predicate");
+                var f = a.FunctionCall;
+                var schema = (f.CallTarget as MultiPartIdentifierCallTarget)?.MultiPartIdentifier.Identifiers.Last().Value ?? "dbo";
+                var call = SchemaName(schema) + "." + Q(f.FunctionName.Value) + "(" + string.Join(", ", f.Parameters.Select(x => Expr(x))) + ")";
+                var table = Obj(a.TargetObjectName);
+                sql.Add("CREATE POLICY " + name + " ON " + table + " FOR ALL USING (EXISTS (SELECT 1 FROM " + call + ")) WITH CHECK (true)");
+                sql.Add("ALTER TABLE " + table + (on ? " ENABLE" : " DISABLE") + " ROW LEVEL SECURITY");
+            }
+            return string.Join("; ", sql);
+        }
 
         // ---------------------------------------------------------------- SELECT
 
