@@ -23,7 +23,7 @@ Public Class WebScriptTests
         Return cs
     End Function
 
-    <Fact(Skip:="Did not end within ten minutes in a full run after the other job tests here; open")>
+    <Fact>
     Public Sub WorkerUpkeepBringsAnOlderWebContractToTheOneTheSyncCentreReads()
         Dim cs = NewCompany("dbSilaWebTest")
         Dim repo As New SilaWebRepository(cs, 0)
