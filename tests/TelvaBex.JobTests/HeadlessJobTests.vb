@@ -65,4 +65,22 @@ Public Class HeadlessJobTests
             Assert.True(CBool(parts(2)) = outcome.Success, parts(0) & ": " & outcome.ResultText)
         Next
     End Sub
+
+    <Fact>
+    Public Sub Supervisor_ClaimsTheCompanyAndRunsItsHost()
+        Dim database = SignedInCompany.Ensure()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "supervisor-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", root)
+        Try
+            Call New VelratoServiceConnectionConfig With {.ServerName = "127.0.0.1", .AccessPort = If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), ""), .UserName = "sa", .Password = "Telva.Local1", .RegistryDatabase = "A_TelvaBex", .DefaultCompany = database}.Save()
+            ' As `--console --once` runs it, from the folder that holds TelvaBex.exe: one tick, then stop.
+            Dim supervisor = Activator.CreateInstance(GetType(Service.VelratoScheduledBackupRunner).Assembly.GetType("TelvaBex.Service.VelratoServiceSupervisor", True), IO.Path.GetDirectoryName(GetType(FrmLogin).Assembly.Location))
+            supervisor.GetType().GetMethod("RunOnce").Invoke(supervisor, {True})
+            Dim status = IO.File.ReadAllText(Service.VelratoServicePaths.SupervisorStatusFile)
+            supervisor.GetType().GetMethod("Stop").Invoke(supervisor, Nothing)
+            Assert.Contains(database & " [رئيسي، يعمل]", status)
+        Finally
+            Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
+        End Try
+    End Sub
 End Class
