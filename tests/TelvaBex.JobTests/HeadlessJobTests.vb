@@ -25,6 +25,9 @@ Public Class HeadlessJobTests
             status = SilaResidentServiceHost.StatusText()
             host.GetMethod("StopCompany", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
         End Using
+        ' The desktop's screens of the later tests in this process show their messages again.
+        host.GetField("_isHeadless", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+        Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
         Assert.Contains("خدمات الجهاز الرئيسي تعمل لهذه الشركة", status)
         Assert.EndsWith("STATE متوقفة", IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single()).TrimEnd())
     End Sub
