@@ -5,22 +5,46 @@ Imports TelvaBex
 ' The CRM, shift and payroll jobs as a user runs them, signed in on a company made from the template (SignedInCompany).
 Public Class CrmHrJobTests
 
+    Private Shared depth As Integer
+
     ''' <summary>Runs act; each window opened meanwhile is handed once to answer, which fills it in and closes it
-    ''' (returning True), else its caption is noted and it is closed.</summary>
+    ''' (returning True), else its caption is noted and it is closed; the program's wait windows close themselves. Only the innermost Answering answers; a window
+    ''' still modal after its answer (closed before its modal loop ran) is closed again, and at last disposed.</summary>
     Private Shared Function Answering(act As Action, answer As Func(Of Form, Boolean)) As List(Of String)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
-        Dim seen As New HashSet(Of Form), noted As New List(Of String)
+        Dim tries As New Dictionary(Of Form, Integer), busy As New HashSet(Of Form), noted As New List(Of String)
+        depth += 1
+        Dim mine = depth
         Using timer As New Timer With {.Interval = 100}
             AddHandler timer.Tick, Sub()
-                                       For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) Not before.Contains(x) AndAlso x.Visible AndAlso seen.Add(x)).ToList()
-                                           If Not answer(f) Then noted.Add(f.Text & ": " & String.Join(" ", Inside(f).OfType(Of Label)().Select(Function(l) l.Text))) : f.Close()
+                                       If mine <> depth Then Return
+                                       For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) Not before.Contains(x) AndAlso x.Visible AndAlso Not busy.Contains(x) AndAlso TypeOf x IsNot DevExpress.XtraWaitForm.WaitForm).ToList()
+                                           If tries.ContainsKey(f) Then
+                                               If Not f.Modal Then Continue For
+                                               tries(f) += 1
+                                               If tries(f) > 30 Then f.Dispose() Else f.Close()
+                                               Continue For
+                                           End If
+                                           tries(f) = 0 : busy.Add(f)
+                                           If Not answer(f) Then noted.Add(Told(f)) : f.Close()
+                                           busy.Remove(f)
                                        Next
                                    End Sub
             timer.Start()
-            act()
-            Application.DoEvents()
+            Try
+                act()
+                Application.DoEvents()
+            Finally
+                depth -= 1
+            End Try
         End Using
         Return noted
+    End Function
+
+    ''' <summary>A window's caption and text: its labels', or a plain message box's (Mono draws that text itself).</summary>
+    Private Shared Function Told(f As Form) As String
+        Dim box = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return f.Text & ": " & If(box Is Nothing, "", CStr(box.GetValue(f)) & " ") & String.Join(" ", Inside(f).OfType(Of Label)().Select(Function(l) l.Text))
     End Function
 
     Private Shared Function Inside(root As Control) As IEnumerable(Of Control)
@@ -41,14 +65,23 @@ Public Class CrmHrJobTests
     ''' <summary>Fills a CRM record card: the values given, then its save button; then closes it.</summary>
     Private Shared ReadOnly Saved As New List(Of String)
 
-    Private Shared Function Fill(f As Form, values As Dictionary(Of String, Object), Optional close As Boolean = True) As Boolean
-        Dim editors = CType(Member(f, "editors"), IDictionary)
+    Private Shared Function Fill(f As Form, values As Dictionary(Of String, Object)) As Boolean
+        Dim editors = Fields(f)
         For Each pair In values
             CType(editors(pair.Key), DevExpress.XtraEditors.BaseEdit).EditValue = pair.Value
         Next
         Saved.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
-        If close Then f.Close()
+        f.Close()
         Return True
+    End Function
+
+    ''' <summary>A CRM card's editors by field, once built: the card builds them when first shown, which may come after the window is.</summary>
+    Private Shared Function Fields(f As Form) As IDictionary
+        Dim editors = CType(Member(f, "editors"), IDictionary), until = Now.AddSeconds(20)
+        Do While editors.Count = 0 AndAlso Now < until
+            Application.DoEvents() : Threading.Thread.Sleep(20)
+        Loop
+        Return editors
     End Function
 
     Private Shared Sub Handler(target As Object, name As String, ParamArray args() As Object)
@@ -58,6 +91,19 @@ Public Class CrmHrJobTests
     <Fact>
     Public Sub CrmDealMovesThroughItsStagesAndACaseIsSolved()
         SignedInCompany.Ensure()
+        ' The desktop's screens: where an earlier test in this process left the headless company host's flag set, the
+        ' program logs the cards' refusals instead of showing them; the desktop's state is set for this test and put back.
+        Dim headless = GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True).GetField("_isHeadless", BindingFlags.Static Or BindingFlags.NonPublic)
+        Dim wasHeadless = headless.GetValue(Nothing)
+        headless.SetValue(Nothing, False)
+        Try
+            DealAndCase()
+        Finally
+            headless.SetValue(Nothing, wasHeadless)
+        End Try
+    End Sub
+
+    Private Shared Sub DealAndCase()
         ' The CRM buttons' own licence check refuses here (SilaCrmDesktop.Available): the try begins behind it, with the
         ' service SilaCrmDesktop.CreateService makes, short of its licence guard.
         Dim user = CLng(SignedInCompany.Session("User"))
@@ -76,6 +122,7 @@ Public Class CrmHrJobTests
         Dim noted = Answering(Sub() CType(Member(deals, "BtnNewDeal"), Button).PerformClick(),
             Function(f)
                 If TypeOf f IsNot FrmCrmEditor Then Return False
+                Fields(f)
                 Dim kind = CStr(Member(f, "kind"))
                 If kind = "Party" Then
                     mistakes.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
@@ -94,8 +141,12 @@ Public Class CrmHrJobTests
         Next
         Answering(Sub() Handler(deals, "Board_CardActivated", deal),
             Function(f)
-                mistakes.AddRange(Answering(Sub() Fill(f, New Dictionary(Of String, Object) From {{"Status", "Won"}, {"IsQualified", True}}, False), Function(x) False))
-                CType(CType(Member(f, "editors"), IDictionary)("Agreement"), DevExpress.XtraEditors.BaseEdit).EditValue = "عقد موقع 2026/12"
+                If TypeOf f IsNot FrmCrmEditor Then Return False
+                Dim editors = Fields(f)
+                CType(editors("Status"), DevExpress.XtraEditors.BaseEdit).EditValue = "Won"
+                CType(editors("IsQualified"), DevExpress.XtraEditors.BaseEdit).EditValue = True
+                mistakes.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
+                CType(editors("Agreement"), DevExpress.XtraEditors.BaseEdit).EditValue = "عقد موقع 2026/12"
                 Saved.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
                 f.Close() : Return True
             End Function)
@@ -106,9 +157,9 @@ Public Class CrmHrJobTests
         ' A service case for the same customer: new, taken up, then solved with its solution.
         Dim party = service.List("Party").Rows(0)
         Dim cases As New FrmCrmCases(service)
-        Answering(AddressOf cases.Show, Function(f) False)
+        Answering(AddressOf cases.Show, Function(f) f Is cases)
         Answering(Sub() CType(Member(cases, "BtnNewCase"), Button).PerformClick(),
-            Function(f) Fill(f, New Dictionary(Of String, Object) From {{"PartyId", party("ID")}, {"Name", "كسر في لوح"}, {"Description", "لوح مكسور عند التسليم"}, {"DueDate", Date.Today.AddDays(2)}}))
+            Function(f) TypeOf f Is FrmCrmEditor AndAlso Fill(f, New Dictionary(Of String, Object) From {{"PartyId", party("ID")}, {"Name", "كسر في لوح"}, {"Description", "لوح مكسور عند التسليم"}, {"DueDate", Date.Today.AddDays(2)}}))
         CType(Member(cases, "BtnWorking"), Button).PerformClick()
         Answering(Sub() CType(Member(cases, "BtnSolved"), Button).PerformClick(),
             Function(f)
@@ -123,5 +174,85 @@ Public Class CrmHrJobTests
         Assert.Equal(2, mistakes.Count)
         Assert.Contains(mistakes, Function(m) m.Contains("الاسم أو الموضوع مطلوب"))
         Assert.Contains(mistakes, Function(m) m.Contains("توثيق الاتفاق مطلوب"))
+    End Sub
+
+    ''' <summary>Runs act behind the licence check: the licence answers yes for the modules named, as an activated one would.</summary>
+    Private Shared Sub Behind(licensed As String(), act As Action)
+        Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
+        answer.SetValue(Nothing, New Func(Of String, Boolean?)(Function(tag) licensed.Contains(tag)))
+        Try
+            act()
+        Finally
+            answer.SetValue(Nothing, Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>On the users screen: the admin read back, made a shift employee (or not), saved and the change confirmed.</summary>
+    Private Shared Function ShiftEmployee(isOn As Boolean) As List(Of String)
+        Using users As New FrmUser()
+            Answering(AddressOf users.Show, Function(f) f Is users)
+            Dim loaded = users.GetType().GetMethod("LoadUserByNumber", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(users, {1L, "المدير"})
+            CType(Member(users, "IsShiftEmployee"), DevExpress.XtraEditors.ToggleSwitch).IsOn = isOn
+            Dim noted = Answering(Sub() CType(Member(users, "BtnSave"), Button).PerformClick(),
+                Function(f)
+                    If f.Text <> "تأكيد الـتـعـديـل" Then Return False
+                    f.DialogResult = DialogResult.Yes : Return True
+                End Function)
+            users.Close()
+            Return noted
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ShiftOpensFromTheRibbonAndClosesWithItsCountedShortage()
+        SignedInCompany.Ensure()
+        Dim told As New List(Of String)
+        Behind({VelratoModuleAccessService.LicenseAccounting}, Sub()
+            told.AddRange(ShiftEmployee(True))
+            Try
+                Using main As New FrmMain()
+                    Answering(AddressOf main.Show, Function(f) f Is main)
+                    ' The session's start reads the user's rights again; the shift is opened from the ribbon with 250 in the cash box (first with none).
+                    Handler(main, "PrepareCriticalUserServicesBeforeDisplay")
+                    told.AddRange(Answering(Sub() CType(Member(main, "BarShiftOpen"), DevExpress.XtraBars.BarItem).PerformClick(),
+                        Function(f)
+                            If TypeOf f IsNot FrmShiftOpen Then Return False
+                            told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
+                            CType(Member(f, "TxtOpeningCash"), Control).Text = "250"
+                            told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
+                            Return True
+                        End Function))
+                    Dim shift = SilaShiftService.GetOpenShiftID(-1)
+                    Assert.NotEqual(0L, shift)
+                    ' Closed from the ribbon: the cash box counted 240 against its book balance of 250, the shortage noted.
+                    told.AddRange(Answering(Sub() CType(Member(main, "BarShiftClose"), DevExpress.XtraBars.BarItem).PerformClick(),
+                        Function(f)
+                            If TypeOf f IsNot FrmShiftClose Then Return False
+                            Dim rows = CType(Member(f, "AccountCloseRows"), DataTable)
+                            rows.Rows(0)("ActualAmount") = 240D
+                            rows.Rows(0)("AccountNote") = "نقص 10 عند العد"
+                            told.AddRange(Answering(Sub()
+                                                        CType(Member(f, "BtnSave"), Button).PerformClick()
+                                                        Dim until = Now.AddSeconds(60)
+                                                        Do While f.Visible AndAlso Now < until
+                                                            Application.DoEvents() : Threading.Thread.Sleep(20)
+                                                        Loop
+                                                    End Sub, Function(x) False))
+                            Return True
+                        End Function))
+                    Dim closed = SilaShiftService.GetShiftRow(shift)
+                    Assert.Equal({1D, 250D, 250D, 240D, -10D}, {"ShiftStatus", "OpeningCash", "ExpectedBeforeSettlement", "ActualBeforeSettlement", "ShiftDifference"}.Select(Function(c) CDec(closed(c))))
+                    Assert.NotEqual(0L, CLng(closed("CashSettlementQaidID")))
+                    Assert.Equal(0L, SilaShiftService.GetOpenShiftID(-1))
+                End Using
+            Finally
+                told.AddRange(ShiftEmployee(False))
+                SilaShiftService.RefreshCurrentUserSecurity()
+            End Try
+        End Sub)
+        ' The screens' own checks and answers: the opening cash asked for, then the shift opened and closed.
+        Assert.Contains(told, Function(t) t.Contains("يجب إدخال الرصيد الافتتاحي للخزينة"))
+        Assert.Contains(told, Function(t) t.Contains("تم فتح الوردية بنجاح"))
+        Assert.Contains(told, Function(t) t.Contains("تم إقفال الوردية بنجاح"))
     End Sub
 End Class
