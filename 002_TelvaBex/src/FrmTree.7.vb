@@ -15,7 +15,7 @@ Partial Public Class FrmTree
                 .TreeID = OBJ.ToDec(TreeID.Text, Nothing),
                 .TreeName = TreeName.Text.Trim(),
                 .Owner = Me
-            }, "BarTree")
+            }, {"BarTree"})
 
             If TempParentTreeID = 0 Then
                 If Not GlobalVariables.FormAccess(Me.Tag, False) Then

@@ -26,7 +26,7 @@ Public Class CrmHrJobTests
                                                Continue For
                                            End If
                                            tries(f) = 0 : busy.Add(f)
-                                           If Not answer(f) Then noted.Add(Told(f)) : f.Close()
+                                           If Not answer(f) Then noted.Add(Said(f)) : f.Close()
                                            busy.Remove(f)
                                        Next
                                    End Sub
@@ -42,7 +42,7 @@ Public Class CrmHrJobTests
     End Function
 
     ''' <summary>A window's caption and text: its labels', or a plain message box's (Mono draws that text itself).</summary>
-    Private Shared Function Told(f As Form) As String
+    Private Shared Function Said(f As Form) As String
         Dim box = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
         Return f.Text & ": " & If(box Is Nothing, "", CStr(box.GetValue(f)) & " ") & String.Join(" ", Inside(f).OfType(Of Label)().Select(Function(l) l.Text))
     End Function
@@ -254,5 +254,40 @@ Public Class CrmHrJobTests
         Assert.Contains(told, Function(t) t.Contains("يجب إدخال الرصيد الافتتاحي للخزينة"))
         Assert.Contains(told, Function(t) t.Contains("تم فتح الوردية بنجاح"))
         Assert.Contains(told, Function(t) t.Contains("تم إقفال الوردية بنجاح"))
+    End Sub
+
+    <Fact>
+    Public Sub PayrollDraftPaysTheSalaryOfAnEmployeeMadeOnTheEmployeeCard()
+        SignedInCompany.Ensure()
+        Dim told As New List(Of String)
+        Behind({VelratoModuleAccessService.LicenseAccounting, VelratoModuleAccessService.LicensePayroll}, Sub()
+            Using main As New FrmMain()
+                Answering(AddressOf main.Show, Function(f) f Is main)
+                ' The employee card from the ribbon: a new employee paid 900 a month.
+                told.AddRange(Answering(Sub() CType(Member(main, "BarEmployee"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) f.GetType().Name = "FrmAccountCard"))
+                Dim card = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
+                card.Controls.Find("TreeName", True).Single().Text = "سامر الحداد"
+                card.Controls.Find("EmpMoratab", True).Single().Text = "900"
+                told.AddRange(Answering(Sub() CType(Member(card, "SaveAccount"), Button).PerformClick(), Function(f) False))
+                card.Close()
+                ' The payroll run from the ribbon: this month's draft.
+                told.AddRange(Answering(Sub() CType(Member(main, "BarPayrollRun"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) TypeOf f Is FrmPayrollRun))
+                Dim run = Application.OpenForms.OfType(Of FrmPayrollRun)().Single()
+                ' No attendance devices here: the run offers the draft from the program's own salaries, which is taken.
+                Dim offered As String = Nothing
+                told.AddRange(Answering(Sub() CType(Member(run, "BtnPreview"), Button).PerformClick(),
+                    Function(f)
+                        If f.Text <> "كشف المرتبات" Then Return False
+                        offered = Said(f) : f.DialogResult = DialogResult.Yes : Return True
+                    End Function))
+                Dim lines = CType(Member(run, "_currentLines"), DataTable), components = CType(Member(run, "_currentComponents"), DataTable)
+                Dim line = lines.Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("EmployeeName")) = "سامر الحداد")
+                Assert.Equal({900D, 900D}, {CDec(line("BaseSalary")), CDec(line("FinalNetSalary"))})
+                Dim basic = components.Rows.Cast(Of DataRow)().Single(Function(r) CLng(r("TreeID")) = CLng(line("TreeID")))
+                Assert.Equal({"SILA_BASE", "Earning", "900.000"}, {CStr(basic("ComponentCode")), CStr(basic("ComponentDirection")), CDec(basic("Amount")).ToString("0.000", Globalization.CultureInfo.InvariantCulture)})
+                Assert.Contains("إعدادات قاعدة البصمة غير مكتملة", offered)
+                run.Close()
+            End Using
+        End Sub)
     End Sub
 End Class

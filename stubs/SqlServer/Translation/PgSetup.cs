@@ -20,6 +20,13 @@ SET search_path = dbo, public;
 -- bit is boolean: integers compare with it and are stored into it as SQL Server converts them.
 UPDATE pg_catalog.pg_cast SET castcontext = 'a'
  WHERE (castsource, casttarget) IN (('integer'::regtype, 'boolean'::regtype), ('boolean'::regtype, 'integer'::regtype)) AND castcontext = 'e';
+-- A bigint (a parameter SqlClient sends as BigInt) is stored into a bit as SQL Server converts it: nonzero is 1.
+CREATE OR REPLACE FUNCTION tsql.bigint_to_bit(bigint) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> 0';
+DO $$ BEGIN
+  IF NOT EXISTS (SELECT 1 FROM pg_catalog.pg_cast WHERE castsource = 'bigint'::regtype AND casttarget = 'boolean'::regtype) THEN
+    CREATE CAST (bigint AS boolean) WITH FUNCTION tsql.bigint_to_bit(bigint) AS ASSIGNMENT;
+  END IF;
+END $$;
 CREATE OR REPLACE FUNCTION tsql.bool_eq_int(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = ($2 <> 0)';
 CREATE OR REPLACE FUNCTION tsql.int_eq_bool(integer, boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT ($1 <> 0) = $2';
 CREATE OR REPLACE FUNCTION tsql.bool_ne_int(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> ($2 <> 0)';
