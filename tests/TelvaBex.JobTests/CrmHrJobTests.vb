@@ -93,11 +93,12 @@ Public Class CrmHrJobTests
         SignedInCompany.Ensure()
         ' The desktop's screens: where an earlier test in this process left the headless company host's flag set, the
         ' program logs the cards' refusals instead of showing them; the desktop's state is set for this test and put back.
+        ' The customer card reads the account's side behind the accounting licence, which answers yes here as an activated one would.
         Dim headless = GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True).GetField("_isHeadless", BindingFlags.Static Or BindingFlags.NonPublic)
         Dim wasHeadless = headless.GetValue(Nothing)
         headless.SetValue(Nothing, False)
         Try
-            DealAndCase()
+            Behind({VelratoModuleAccessService.LicenseAccounting}, AddressOf DealAndCase)
         Finally
             headless.SetValue(Nothing, wasHeadless)
         End Try
@@ -170,7 +171,8 @@ Public Class CrmHrJobTests
         Dim solved = service.List("Case").Rows.Cast(Of DataRow)().Single()
         Assert.Equal({"كسر في لوح", "Solved", "استبدال اللوح"}, {solved("Name"), solved("Status"), solved("Solution")})
         cases.Close()
-        ' The customer card's and the won deal's own checks answered the mistakes.
+        ' The cards' saves told of nothing else; the customer card's and the won deal's own checks answered the mistakes.
+        Assert.Empty(Saved)
         Assert.Equal(2, mistakes.Count)
         Assert.Contains(mistakes, Function(m) m.Contains("الاسم أو الموضوع مطلوب"))
         Assert.Contains(mistakes, Function(m) m.Contains("توثيق الاتفاق مطلوب"))
@@ -273,7 +275,7 @@ Public Class CrmHrJobTests
                 ' The payroll run from the ribbon: this month's draft.
                 told.AddRange(Answering(Sub() CType(Member(main, "BarPayrollRun"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) TypeOf f Is FrmPayrollRun))
                 Dim run = Application.OpenForms.OfType(Of FrmPayrollRun)().Single()
-                ' No attendance devices here: the run offers the draft from the program's own salaries, which is taken.
+                ' The attendance database is not set (or not reached) here: the run offers the draft from the program's own salaries, which is taken.
                 Dim offered As String = Nothing
                 told.AddRange(Answering(Sub() CType(Member(run, "BtnPreview"), Button).PerformClick(),
                     Function(f)
@@ -285,7 +287,7 @@ Public Class CrmHrJobTests
                 Assert.Equal({900D, 900D}, {CDec(line("BaseSalary")), CDec(line("FinalNetSalary"))})
                 Dim basic = components.Rows.Cast(Of DataRow)().Single(Function(r) CLng(r("TreeID")) = CLng(line("TreeID")))
                 Assert.Equal({"SILA_BASE", "Earning", "900.000"}, {CStr(basic("ComponentCode")), CStr(basic("ComponentDirection")), CDec(basic("Amount")).ToString("0.000", Globalization.CultureInfo.InvariantCulture)})
-                Assert.Contains("إعدادات قاعدة البصمة غير مكتملة", offered)
+                Assert.Contains("تعذر استخدام البصمة، هل تريد إنشاء الكشف من رواتب سيلا فقط؟", offered)
                 run.Close()
             End Using
         End Sub)

@@ -176,7 +176,8 @@ namespace DevExpress.XtraGrid
                 if (filterRow.Visible) LayoutFilterRow();
                 bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows != DefaultBoolean.False;
                 hasNewItemRow = allowAdd;
-                int count = cv.RowCount + (allowAdd ? 1 : 0);
+                // A grid without columns holds no rows (Mono's grid throws on a row count then, e.g. while the view's columns are cleared).
+                int count = grid.Columns.Count == 0 ? 0 : cv.RowCount + (allowAdd ? 1 : 0);
                 if (grid.RowCount != count)
                 {
                     if (inplace != null && editRow >= count) CloseInplaceEditor(false);
