@@ -8,8 +8,9 @@ Public Class CrmHrJobTests
     Private Shared depth As Integer
 
     ''' <summary>Runs act; each window opened meanwhile is handed once to answer, which fills it in and closes it
-    ''' (returning True), else its caption is noted and it is closed; the program's wait windows close themselves. Only the innermost Answering answers; a window
-    ''' still modal after its answer (closed before its modal loop ran) is closed again, and at last disposed.</summary>
+    ''' (returning True), else what it says is noted and it is closed; the program's wait windows close themselves.
+    ''' Only the innermost Answering answers; a window still modal after its answer (closed before its modal loop
+    ''' ran) is closed again, and at last disposed, so no dialog waits forever.</summary>
     Private Shared Function Answering(act As Action, answer As Func(Of Form, Boolean)) As List(Of String)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Dim tries As New Dictionary(Of Form, Integer), busy As New HashSet(Of Form), noted As New List(Of String)
