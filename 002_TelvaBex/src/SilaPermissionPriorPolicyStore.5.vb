@@ -114,7 +114,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     Private Shared Function ValidateReplacement(records As IDictionary(Of String, SilaPermissionPriorMetadata), groupNo As Long, instance As String) As SilaPermissionPriorMetadata
         Dim head As SilaPermissionPriorMetadata = Nothing
         records.TryGetValue(IndexPrefix(1, groupNo) & SilaPermissionPriorPolicy.StorageKey("LH", String.Empty, instance), head)
-        Dim actions = records.Values.Where(Function(item) item.IsCurrent AndAlso item.PrincipalType = 1 AndAlso item.PrincipalID = groupNo AndAlso item.Kind = "RA" AndAlso item.State = SilaPermissionPriorPolicy.ActiveState AndAlso item.Fields("inst") = instance).ToList()
+        Dim actions = records.Values.Where(Function(item) item.IsCurrent AndAlso item.PrincipalType = 1 AndAlso item.PrincipalID = groupNo AndAlso item.Kind = "RA" AndAlso item.State = SilaPermissionPriorPolicy.ActiveState AndAlso item.Fields("r") = instance).ToList()
         If head Is Nothing Then
             ' Actions without an LH head are orphans and are refused.
             If actions.Count <> 0 Then Throw Invalid("ORPHAN_REPLACEMENT_AUTHORITY")
@@ -125,7 +125,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         ' Example: head keys 3 with role head keys 2 needs exactly three actions, and either two
         ' actions or head keys 1 fails. Actions may not carry cmp or page fields.
         If actions.Count <> expectedKeys OrElse expectedKeys < Integer.Parse(roleHead.Fields("keys"), CultureInfo.InvariantCulture) OrElse actions.Any(Function(item) item.Fields.ContainsKey("cmp") OrElse item.Fields.ContainsKey("page")) Then Throw Invalid("REPLACEMENT_INCOMPLETE")
-        For Each action In records.Values.Where(Function(item) item.IsCurrent AndAlso item.PrincipalType = 1 AndAlso item.PrincipalID = groupNo AndAlso item.Kind = "RA" AndAlso item.State = SilaPermissionPriorPolicy.ActiveState AndAlso item.Fields("inst") = instance)
+        For Each action In records.Values.Where(Function(item) item.IsCurrent AndAlso item.PrincipalType = 1 AndAlso item.PrincipalID = groupNo AndAlso item.Kind = "RA" AndAlso item.State = SilaPermissionPriorPolicy.ActiveState AndAlso item.Fields("r") = instance)
             ' Each action's record at its own key must point at the current head revision.
             If RequireRecord(records, 1, groupNo, SilaPermissionPriorPolicy.StorageKey("RA", action.Fields("key"), instance)).Fields("head") <> head.Revision.ToString(CultureInfo.InvariantCulture) Then Throw Invalid("REPLACEMENT_REVISION")
         Next

@@ -473,10 +473,8 @@ Public NotInheritable Class SilaPermissionV2Repository
             command.Parameters.AddWithValue("@count", allowed.Count.ToString(Globalization.CultureInfo.InvariantCulture))
             command.ExecuteNonQuery()
         End Using
-        ' Key-only verification and the generation advance come after every write and before the
-        ' final witness comparison.
+        ' Key-only verification comes after every write and before the final witness comparison.
         SilaPermissionPriorPolicyStore.VerifyRoleKeyOnlyChanges(connection, transaction, groupNo, keyOnlyChanges, expectedRoleStamp)
-        SilaPermissionPriorPolicyStore.AdvanceGeneration(connection, transaction)
         ' Both witnesses are recomputed here. Any difference throws, and rollback is left to the
         ' caller's transaction.
         If expectedUntouchedStamp.Item2 <> SilaPermissionPriorPolicyStore.ManagedUntouchedWitness(
@@ -485,6 +483,9 @@ Public NotInheritable Class SilaPermissionV2Repository
                 connection, transaction, groupNo, keyOnlyChanges, expectedRoleStamp) Then
             Throw New InvalidOperationException("PERMISSION_PRIOR_MANAGED_UNTOUCHED_STATE_CHANGED")
         End If
+        ' The generation advance rewrites the company's generation row, which both witnesses read,
+        ' so it comes after their comparison.
+        SilaPermissionPriorPolicyStore.AdvanceGeneration(connection, transaction)
         ' This holds new profile versions for reviewed resources only.
         Return writtenVersions
     End Function

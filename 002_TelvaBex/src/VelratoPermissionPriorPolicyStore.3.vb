@@ -498,7 +498,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                FingerprintExcept(ReadTable(connection, transaction, "TblSecurityPermission"),
                                  Function(row) CLng(row("GroupNo")) = groupNo) & ":" &
                FingerprintExcept(ReadTable(connection, transaction, SeededTable),
-                                 Function(row) CLng(row("GroupNo")) = groupNo)
+                                 Function(row) CInt(row("PrincipalType")) = 1 AndAlso CLng(row("PrincipalID")) = groupNo)
     End Function
 
 End Class
