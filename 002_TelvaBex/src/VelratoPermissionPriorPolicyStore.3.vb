@@ -440,9 +440,9 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                                                    groupNo As Long,
                                                    touchedKeys As ISet(Of String),
                                                    allowedMetadata As ISet(Of String)) As String
-        ' Leaves out this group's grant rows for touched keys and FK rows whose storage key is
-        ' allowed. Any other difference in either table changes the witness. Touched keys match
-        ' with the caller's set comparer.
+        ' Leaves out this group's grant rows for touched keys and its scope rows whose storage key
+        ' is allowed (reviewed resources and their RF, RK and AC records). Any other difference in
+        ' either table changes the witness. Touched keys match with the caller's set comparer.
         Return FingerprintExcept(
             ReadTable(connection, transaction, "TblSecurityPermission"),
             Function(row) _
@@ -452,7 +452,6 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                FingerprintExcept(
             ReadTable(connection, transaction, SeededTable),
             Function(row) _
-                SilaPermissionPriorPolicy.Kind(row) = "FK" AndAlso
                 allowedMetadata.Contains(
                     SilaPermissionPriorPolicy.StorageKey(row, 1, groupNo)))
     End Function

@@ -251,10 +251,10 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                 Where(Function(item) item.Actions.HasFlag(VelratoPermissionAction.Review)).ToList()
             ' A resource with no Review-capable definitions is rejected.
             If definitions.Count = 0 Then Throw Invalid("UNMANAGED_RESOURCE")
-            ' SingleOrDefault throws if more than one scope row matches the resource, ignoring
-            ' case.
+            ' SingleOrDefault throws if more than one of the group's scope rows matches the resource,
+            ' ignoring case.
             Dim scopeRow = currentScopes.AsEnumerable().
-                SingleOrDefault(Function(row) String.Equals(ReadText(row, "Resource"), resource, StringComparison.OrdinalIgnoreCase))
+                SingleOrDefault(Function(row) ReadLong(row, "PrincipalType") = 1 AndAlso ReadLong(row, "PrincipalID") = groupNo AndAlso String.Equals(ReadText(row, "ResourceKey"), resource, StringComparison.OrdinalIgnoreCase))
             ' A ProfileReady resource has already been frozen and is skipped.
             If scopeRow IsNot Nothing AndAlso Convert.ToBoolean(scopeRow("ProfileReady"), CultureInfo.InvariantCulture) Then Continue For
             For Each definition In definitions
@@ -301,12 +301,12 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                     oldView0 = SilaPermissionV2SchemaService.LegacyAllowed(roleRow, definition, False)
                     oldView1 = SilaPermissionV2SchemaService.LegacyAllowed(roleRow, definition, True)
                 End If
-                ' With an RA record, each old view survives only if some permission row's trimmed
-                ' Resource equals the capacity basis key.
+                ' With an RA record, each old view survives only if one of the group's permission rows
+                ' has the capacity basis key (trimmed).
                 If capacityRecord IsNot Nothing Then
                     ' Role edges travel in one atomic replacement; stale capacity witnesses must not regrant Apply.
                     Dim replacementEdge = currentPermissions.AsEnumerable().
-                        Any(Function(row) ReadText(row, "Resource").Trim() =
+                        Any(Function(row) ReadLong(row, "GroupNo") = groupNo AndAlso ReadText(row, "PermissionKey").Trim() =
                                 SilaPermissionCatalog.CapacityBasisKey(definition))
                     oldView0 = oldView0 AndAlso replacementEdge
                     oldView1 = oldView1 AndAlso replacementEdge

@@ -76,4 +76,68 @@ Public Class AdminJobTests
         Assert.Equal("from the query screen", CStr(view.GetRowCellValue(0, "AdminNote")))
         query.Close()
     End Sub
+    ''' <summary>Signs a user in through FrmLogin as the startup coordinator opens it.</summary>
+    Private Shared Function SignIn(user As String, password As String) As List(Of String)
+        Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
+            Noting(login, AddressOf login.Show)
+            login.Controls.Find("UserNo", True).Single().Text = user
+            login.Controls.Find("UserPass", True).Single().Text = password
+            Dim shown = Noting(login, Sub() Click(login, "BtnEnter"))
+            shown.Add(login.DialogResult.ToString())
+            Return shown
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub UserOfAGroupWithFewerPermissionsSignsInWithoutTheSecurityScreen()
+        SignedInCompany.Ensure()
+        Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
+        answer.SetValue(Nothing, New Func(Of String, Boolean?)(Function(tag) True))
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Try
+            Dim security As New FrmSecurity()
+            Boxes(AddressOf security.Show)
+            Find(Of Control)(security, "GroupName").Text = "Limited"
+            ' The settings screen's access only, as a tick in its cell sets it (Access and Allowed).
+            For Each row As DataRow In CType(GetType(FrmSecurity).GetField("PermissionTreeData", flags).GetValue(security), DataTable).Rows
+                If row("AccessKey").ToString() = "settings.system.access" Then row("Access") = True : row("Allowed") = True
+            Next
+            Dim saved = Boxes(Sub() Click(security, "BtnSave"))
+            Assert.True(Val(Find(Of Control)(security, "GroupNo").Text) > 0, String.Join(" | ", saved) & CStr(GetType(FrmSecurity).GetField("SaveSecurityGroupPriorCode", flags).GetValue(security)))
+            Boxes(Sub() Click(security, "btn_add_user"), GetType(FrmUser))
+            Dim card = Application.OpenForms.OfType(Of FrmUser)().Single()
+            Find(Of Control)(card, "UserName").Text = "Clerk"
+            Find(Of Control)(card, "UserPassword").Text = "11"
+            saved = Boxes(Sub() Click(card, "BtnSave"))
+            Dim clerk = Find(Of Control)(card, "UserNo").Text
+            card.Close()
+            security.Close()
+            Assert.True(Val(clerk) > 1, String.Join(" | ", saved))
+            Using connection As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString)
+                connection.Open()
+                Dim granted As New SqlClient.SqlCommand("SELECT PermissionKey FROM dbo.TblSecurityPermission p JOIN dbo.TblUser u ON u.GroupNo=p.GroupNo WHERE u.UserNo=@user AND p.IsAllowed=1 AND p.PermissionKey LIKE N'settings.%'", connection)
+                granted.Parameters.AddWithValue("@user", CLng(clerk))
+                Assert.Equal("settings.system.access", CStr(granted.ExecuteScalar()))
+            End Using
+            Dim signedIn = SignIn(clerk, "11")
+            Try
+                Assert.True(signedIn.Last() = "OK", String.Join(" | ", signedIn))
+                Assert.Equal(clerk, CStr(SignedInCompany.Session("User")))
+                Using main As New FrmMain()
+                    Noting(main, AddressOf main.Show)
+                    GetType(FrmMain).GetMethod("PrepareCriticalUserServicesBeforeDisplay", flags).Invoke(main, Nothing)
+                    Dim shell = main.ApplyAuthenticatedShellForLoginAsync(VelratoMainShellModeResolver.Resolve())
+                    While Not shell.IsCompleted : Application.DoEvents() : End While
+                    shell.GetAwaiter().GetResult()
+                    Dim item = Function(name As String) CType(GetType(FrmMain).GetProperty(name, flags).GetValue(main), DevExpress.XtraBars.BarItem).Visibility
+                    Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Never, item("BarSecurity"))
+                End Using
+            Finally
+                signedIn = SignIn(SignedInCompany.AdminUser, SignedInCompany.AdminPassword)
+                Assert.True(signedIn.Last() = "OK", String.Join(" | ", signedIn))
+            End Try
+        Finally
+            answer.SetValue(Nothing, Nothing)
+        End Try
+    End Sub
 End Class
