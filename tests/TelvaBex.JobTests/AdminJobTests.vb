@@ -140,4 +140,77 @@ Public Class AdminJobTests
             answer.SetValue(Nothing, Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub BackupTakenInTheBackupScreenRestoresAsAnotherCompany()
+        Dim database = SignedInCompany.Ensure()
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "backup-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim file = IO.Path.Combine(folder, "company.bak")
+        ' The backup screen on the signed-in company: its backup button, then the copy restored as another company.
+        Dim backup As New FrmBackup()
+        Boxes(AddressOf backup.Show)
+        ' The server's folder is asked for (the stand-in names no machine): the path is typed and OK pressed; other boxes are noted and closed.
+        Dim shown As New List(Of String)
+        Using filler As New Timer With {.Interval = 100}
+            AddHandler filler.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            Dim edit = Descendants(box).OfType(Of TextBox)().FirstOrDefault()
+                                            shown.Add(box.Text & ": " & String.Join(";", Texts(box)))
+                                            If edit IsNot Nothing Then
+                                                edit.Text = file
+                                                box.DialogResult = DialogResult.OK
+                                            Else
+                                                box.Close()
+                                            End If
+                                        Next
+                                    End Sub
+            filler.Start()
+            Find(Of Button)(backup, "btn_Backup").PerformClick()
+            Application.DoEvents()
+        End Using
+        backup.Close()
+        ' The screen's backup service writes the copy under a name of its own in the folder given.
+        Dim written = IO.Directory.GetFiles(folder, "*.bak")
+        Assert.True(written.Length = 1, String.Join(" | ", shown) & CStr(SignedInCompany.Session("ERR")))
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Dim company = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
+        Dim copy = database & "B"
+        VelratoPortableRestoreService.Restore(company, written(0), copy, "Restored", False, "A_TelvaBex")
+        Using connection As New SqlClient.SqlConnection(New SqlClient.SqlConnectionStringBuilder(company) With {.InitialCatalog = copy}.ConnectionString)
+            connection.Open()
+            Assert.Equal("المدير", CStr(New SqlClient.SqlCommand("SELECT UserName FROM dbo.TblUser WHERE UserNo=1", connection).ExecuteScalar()))
+        End Using
+        Using connection As New SqlClient.SqlConnection(company)
+            connection.Open()
+            Call New SqlClient.SqlCommand("USE master; DROP DATABASE [" & copy & "]", connection).ExecuteNonQuery()
+        End Using
+        IO.Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub AssistantRequestGoesToTheCloudServiceTheSettingNames()
+        SignedInCompany.Ensure()
+        Dim program = GetType(FrmLogin).Assembly
+        Dim cloud = program.GetType("TelvaBex.SilaCloudRuntime", True)
+        cloud.GetMethod("Initialize").Invoke(Nothing, Nothing)
+        Dim binding = CType(cloud.GetField("_binding", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), VelratoCloudBinding)
+        Dim was = binding.ServiceUrl
+        ' No company key: the assistant's route is the cloud service of the company's binding; here this machine, where nothing answers.
+        binding.ServiceUrl = "https://127.0.0.1:9/"
+        Try
+            Dim body = Newtonsoft.Json.Linq.JObject.Parse("{""model"":""m"",""max_tokens"":10,""messages"":[{""role"":""user"",""content"":""x""}]}")
+            Dim sent = CType(program.GetType("TelvaBex.SilaAiClaudeClient", True).GetMethod("SendAsync", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {body, Nothing, Threading.CancellationToken.None, Nothing}), Threading.Tasks.Task)
+            Assert.True(sent.Wait(60000))
+            Dim result = sent.GetType().GetProperty("Result").GetValue(sent)
+            Dim value = Function(name As String) CStr(result.GetType().GetProperty(name).GetValue(result))
+            Assert.True(value("Route") = "gateway" AndAlso value("ErrorCode") = "network", value("Route") & " " & value("ErrorCode") & " " & value("Text"))
+        Finally
+            binding.ServiceUrl = was
+        End Try
+    End Sub
+
+    Private Shared Function Descendants(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
+    End Function
 End Class

@@ -416,6 +416,10 @@ namespace SqlServerStandIn.Translation
                 case "CRYPT_GEN_RANDOM": return "tsql.crypt_gen_random(" + A(0) + ")";
                 case "DATABASE_PRINCIPAL_ID": return "tsql.database_principal_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "HASHBYTES": return "tsql.hashbytes(" + A(0) + ", " + A(1) + ")";
+                // JSON_VALUE: the scalar at the path ('lax'/'strict' prefix dropped), NULL for an object or array.
+                case "JSON_VALUE":
+                    return "CAST((SELECT CASE WHEN jsonb_typeof(j.v) IN ('object', 'array') THEN NULL ELSE j.v #>> '{}' END FROM (SELECT jsonb_path_query_first(CAST(" + A(0) +
+                           " AS jsonb), CAST(regexp_replace(CAST(" + A(1) + " AS text), '^\\s*(lax|strict)\\s+', '') AS jsonpath)) AS v) j) AS citext)";
             }
             throw new UnsupportedSqlException(195, name, "'" + name + "' is not a recognized built-in function name.");
         }
