@@ -5380,12 +5380,14 @@ IF OBJECT_ID(N'dbo.TblScanner', N'U') IS NULL CREATE TABLE [dbo].[TblScanner] (
     [DeleteUser] bigint NULL DEFAULT 0,
     [DelNote] nvarchar(max) NULL,
     [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentImage] varbinary(max) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
-    [FileData] nvarchar(250) NULL,
+    [FileData] varbinary(max) NULL,
     [FileGroup] nvarchar(250) NULL,
     [FileName] nvarchar(250) NULL,
-    [FileType] bigint NULL DEFAULT 0,
+    [FileType] nvarchar(50) NULL,
     [MedicalServiceID] uniqueidentifier NULL,
+    [QRCodeID] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -5397,11 +5399,13 @@ IF COL_LENGTH(N'dbo.TblScanner', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblSc
 IF COL_LENGTH(N'dbo.TblScanner', N'DelNote') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DelNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblScanner', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DocumentType] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblScanner', N'FileData') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [FileData] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblScanner', N'DocumentImage') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [DocumentImage] varbinary(max) NULL
+IF COL_LENGTH(N'dbo.TblScanner', N'FileData') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [FileData] varbinary(max) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'FileGroup') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [FileGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'FileName') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [FileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblScanner', N'FileType') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [FileType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblScanner', N'FileType') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [FileType] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [MedicalServiceID] uniqueidentifier NULL
+IF COL_LENGTH(N'dbo.TblScanner', N'QRCodeID') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [QRCodeID] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblScanner', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblScanner] ADD [SaveUser] bigint NULL DEFAULT 0
