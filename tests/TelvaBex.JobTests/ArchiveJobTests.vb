@@ -1,0 +1,151 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports TelvaBex
+
+' The archive, branch and support jobs as a signed-in user runs them, on a company made from the template on the SQL
+' Server stand-in. The licence check (which refuses here) stays in the program; a test begins behind it with the
+' licence's answer for its own module, reset after.
+Public Class ArchiveJobTests
+    Private Shared Sub Licence(answer As Func(Of String, Boolean?))
+        GetType(FrmMain).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
+    End Sub
+
+    Private Shared Function All(c As Control) As IEnumerable(Of Control)
+        Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
+    End Function
+
+    Private Shared Function Field(Of T As Control)(form As Control, name As String) As T
+        Return CType(form.Controls.Find(name, True).First(), T)
+    End Function
+
+    Private Shared Function Member(target As Object, name As String) As Object
+        Dim t = target.GetType()
+        Do
+            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If f IsNot Nothing Then Return f.GetValue(target)
+            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If p IsNot Nothing Then Return p.GetValue(target)
+            t = t.BaseType
+        Loop
+    End Function
+
+    ''' <summary>Runs act while answering the windows it opens: a form of a type in answers gets its answer (posted once);
+    ''' any other is noted (its texts) and closed. Returns the noted texts.</summary>
+    Private Shared Function Windows(act As Action, Optional answers As Dictionary(Of Type, Action(Of Form)) = Nothing) As List(Of String)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Dim handled As New HashSet(Of Form)
+        Dim seen As New List(Of String)
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) Not before.Contains(o) AndAlso o.Modal AndAlso Not handled.Contains(o)).ToList()
+                                            Dim answer As Action(Of Form) = Nothing
+                                            If answers IsNot Nothing AndAlso answers.TryGetValue(f.GetType(), answer) Then
+                                                handled.Add(f)
+                                                f.BeginInvoke(Sub()
+                                                                  Try
+                                                                      answer(f)
+                                                                  Catch ex As Exception
+                                                                      seen.Add(f.Text & ": " & ex.Message)
+                                                                      f.Close()
+                                                                  End Try
+                                                              End Sub)
+                                            Else
+                                                seen.Add(f.Text & ": " & String.Join(" ", f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) x.GetValue(f)).Concat(All(f).Select(Function(c) c.Text))))
+                                                f.Close()
+                                            End If
+                                        Next
+                                    End Sub
+            closer.Start()
+            act()
+            Application.DoEvents()
+        End Using
+        Return seen
+    End Function
+
+    Private Shared Sub WaitFor(done As Func(Of Boolean), Optional seconds As Integer = 30)
+        Dim until = Now.AddSeconds(seconds)
+        While Not done() AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+    End Sub
+
+    ''' <summary>The archive record of account 1 as SilaArchiveLauncher opens it from the account card, shown until ready.</summary>
+    Private Shared Function OpenArchive(seen As List(Of String)) As FrmArchiveRecord
+        Dim record As New FrmArchiveRecord With {.CheckQRCode = False, .TempDocumentID = 1, .TempDocumentType = 7777777, .IsDocumentDon = False, .TempLblTitel = "بيانات حسـاب"}
+        Dim ready = False
+        AddHandler record.ArchiveReady, Sub() ready = True
+        seen.AddRange(Windows(Sub()
+                                  record.Show()
+                                  WaitFor(Function() ready OrElse record.IsDisposed)
+                              End Sub))
+        Return record
+    End Function
+
+    ''' <summary>The user picks the first file's tile.</summary>
+    Private Shared Sub PickFirstFile(record As FrmArchiveRecord)
+        Dim tiles = CType(CType(Member(record, "FilesGrid"), DevExpress.XtraGrid.GridControl).MainView, DevExpress.XtraGrid.Views.Base.ColumnView)
+        tiles.FocusedRowHandle = DevExpress.XtraGrid.GridControl.InvalidRowHandle : tiles.FocusedRowHandle = 0
+        WaitFor(Function() Member(record, "currentEntry") IsNot Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub DocumentArchivedWithAnEditedVersionIsShownAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim seen As New List(Of String), record As FrmArchiveRecord = Nothing
+        Try
+            record = OpenArchive(seen)
+            Assert.False(record.IsDisposed, String.Join(" | ", seen))
+            Dim grid = Field(Of Control)(record, "FilesGrid")
+            Dim drop = Sub(data As IDataObject) grid.GetType().GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+            ' Dropped text is no attachment: the screen says so.
+            seen.AddRange(Windows(Sub() drop(New DataObject(DataFormats.UnicodeText, "not a file"))))
+            WaitFor(Function() Field(Of Control)(record, "StatusLabel").Text.Contains("ليست مرفقات"), 5)
+            Assert.Contains("ليست مرفقات", Field(Of Control)(record, "StatusLabel").Text)
+            ' A scanned page dropped as a file is archived.
+            Dim page = IO.Path.Combine(IO.Path.GetTempPath(), "Contract page 1.png")
+            Using picture As New Drawing.Bitmap(40, 30) : picture.Save(page, Drawing.Imaging.ImageFormat.Png) : End Using
+            Dim files As New DataObject(DataFormats.FileDrop, New String() {page})
+            Dim entries = CType(Member(record, "entries"), System.ComponentModel.IBindingList)
+            seen.AddRange(Windows(Sub()
+                                      drop(files)
+                                      WaitFor(Function() entries.Cast(Of Object)().Any(Function(x) CLng(Member(x, "IDNumber")) > 0 AndAlso Not CBool(Member(record, "busy"))))
+                                  End Sub))
+            Assert.True(entries.Cast(Of Object)().Any(Function(x) CLng(Member(x, "IDNumber")) > 0), String.Join(" | ", seen) & " / " & Field(Of Control)(record, "StatusLabel").Text)
+            ' An edit without a description is refused by the editor; with one (a turn of the page) it becomes version 1.
+            Dim answers As New Dictionary(Of Type, Action(Of Form)) From {
+                {GetType(FrmArchivePrepareBatch), Sub(f) f.Close()},
+                {GetType(FrmArchiveEditor), Sub(f)
+                                                CType(Member(f, "EditSave"), Button).PerformClick()
+                                                CType(Member(f, "EditDescription"), Control).Text = "Turned upright"
+                                                CType(Member(f, "EditRotate"), Button).PerformClick()
+                                                CType(Member(f, "EditSave"), Button).PerformClick()
+                                            End Sub}}
+            Dim status = Field(Of Control)(record, "StatusLabel")
+            PickFirstFile(record)
+            seen.AddRange(Windows(Sub()
+                                      CType(Member(record, "MenuEdit"), DevExpress.XtraBars.BarItem).PerformClick()
+                                      WaitFor(Function() status.Text.Contains("الإصدار"))
+                                  End Sub, answers))
+            Assert.Contains(seen, Function(b) b.Contains("اكتب وصفًا مختصرًا للتعديل"))
+            Assert.True(status.Text.Contains("حُفظ الإصدار الجديد — Turned upright"), String.Join(" | ", seen) & " / " & status.Text)
+            record.Close()
+            ' Opened again, the file shows its version, and the versions window lists it beside the original.
+            record = OpenArchive(seen)
+            entries = CType(Member(record, "entries"), System.ComponentModel.IBindingList)
+            Assert.Equal("إصدار 1 — ", Left(CStr(Member(entries(0), "RevisionCaption")), 10))
+            PickFirstFile(record)
+            Dim versions As New List(Of String)
+            seen.AddRange(Windows(Sub()
+                                      CType(Member(record, "MenuVersions"), DevExpress.XtraBars.BarItem).PerformClick()
+                                      WaitFor(Function() versions.Count > 0)
+                                  End Sub, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchiveVersions), Sub(f)
+                                                                                                                             Dim table = CType(CType(Member(f, "VersionsGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                                                                                             versions.AddRange(table.AsEnumerable().Select(Function(r) CStr(r("Description"))))
+                                                                                                                             f.Close()
+                                                                                                                         End Sub}}))
+            Assert.Equal({"Turned upright", "الملف الأصلي دون تعديل"}, versions)
+        Finally
+            If record IsNot Nothing Then record.Close() : record.Dispose()
+            Licence(Nothing)
+        End Try
+    End Sub
+End Class
