@@ -71,7 +71,8 @@ Public Class FrmCheckUpdate
                 Return
             End If
 
-            Dim versionRequest As HttpWebRequest = CType(WebRequest.Create("https://updates.example/VersionNumber.txt"), HttpWebRequest)
+            ' The update server's host is the UpdateServerHost setting of App.config where it is set.
+            Dim versionRequest As HttpWebRequest = CType(WebRequest.Create("https://" & If(System.Configuration.ConfigurationManager.AppSettings("UpdateServerHost"), "updates.example") & "/VersionNumber.txt"), HttpWebRequest)
             ' Connecting and reading each give up after 15 seconds.
             versionRequest.Timeout = 15000
             versionRequest.ReadWriteTimeout = 15000

@@ -148,4 +148,17 @@ Public Class ArchiveJobTests
             Licence(Nothing)
         End Try
     End Sub
+    <Fact>
+    Public Sub UpdateCheckEndsInItsOwnMessageWhereNoUpdateServerAnswers()
+        SignedInCompany.Ensure()
+        Dim main As New FrmMain()
+        Try
+            ' The update server's setting names this machine, where none answers: the check ends in its own message.
+            Dim shown = Windows(AddressOf CType(Member(main, "BarUpdate"), DevExpress.XtraBars.BarItem).PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmCheckUpdate), Sub(f)
+                                                                                                                                                                                          End Sub}})
+            Assert.Contains(shown, Function(b) b.Contains("تعذر إكمال فحص التحديث"))
+        Finally
+            main.Dispose()
+        End Try
+    End Sub
 End Class
