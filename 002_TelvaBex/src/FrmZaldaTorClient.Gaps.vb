@@ -61,6 +61,42 @@ Partial Public Class FrmZaldaTorClient
         VelratoScreenLayoutService.RestoreDefaultLayout(VelratoScreenLayoutService.CreateContext(Me, viewTickets, "GridView", gridTickets.Name, viewTickets.Name))
     End Sub
 
+    ''' <summary>
+    ''' Sends the new request (requester, subject, description, category, priority and the staged files, with the
+    ''' environment snapshot unless the problem file already holds one) through the workflow under the problem
+    ''' bundle's id, then clears the form and reads the list again; a failure is shown and the request stays.
+    ''' </summary>
+    Private Async Sub btnSubmit_Click(sender As Object, e As EventArgs) Handles btnSubmit.Click
+        If String.IsNullOrWhiteSpace(txtSubject.Text) OrElse String.IsNullOrWhiteSpace(memoDescription.Text) Then
+            DevExpress.XtraEditors.XtraMessageBox.Show(Me, "اكتب عنوان الطلب ووصف المشكلة ثم أرسل.", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Return
+        End If
+        If Not Await BeginOperationAsync() Then Return
+        Try
+            Dim draft As New ZaldaTorTicketDraft() With {
+                .ClientRequestId = _problemBundleID, .LocalCompanyKey = _companyKey, .LocalCompanyName = _companyName,
+                .RequesterName = txtRequesterName.Text.Trim(), .RequesterContact = txtRequesterContact.Text.Trim(),
+                .Subject = txtSubject.Text.Trim(), .Description = memoDescription.Text.Trim(),
+                .Category = CategoryCode(cmbCategory.SelectedIndex), .Department = txtDepartment.Text.Trim(),
+                .Priority = CType(Math.Max(0, cmbPriority.SelectedIndex), SupportPriority), .EntryPoint = _entryPoint,
+                .Attachments = New List(Of ZaldaTorPendingAttachment)(_stagedAttachments)}
+            Dim snapshot = If(_environmentSnapshotAttached, Nothing, ZaldaTorEnvironmentSnapshot.CaptureRequest())
+            Dim systemType = Convert.ToString(TelvaBexModule.SystemTypeName), planCode = Convert.ToString(TelvaBexModule.VelratoName)
+            Dim result = Await Task.Run(Function()
+                                            AppendEnvironmentSnapshot(draft, snapshot)
+                                            Return _workflow.Submit(systemType, planCode, draft)
+                                        End Function, _lifetimeCancellation.Token)
+            If Not CanContinue() OrElse result.IsDisabled Then Return
+            ClearNewRequest()
+            Await RefreshTicketsCoreAsync(True, False)
+        Catch ex As OperationCanceledException
+        Catch ex As Exception
+            If CanContinue() Then PresentSupportException(ex, "إرسال الطلب", True)
+        Finally
+            EndOperation(ZaldaTorOperationKind.UserAction)
+        End Try
+    End Sub
+
     Private Async Sub btnRefresh_Click(sender As Object, e As EventArgs) Handles btnRefresh.Click
         If Not Await BeginOperationAsync() Then Return
         Try

@@ -161,4 +161,37 @@ Public Class ArchiveJobTests
             main.Dispose()
         End Try
     End Sub
+    <Fact>
+    Public Sub SupportTicketTypedInEndsInTheSupportScreensOwnMessageWhereNoSupportServerAnswers()
+        SignedInCompany.Ensure()
+        ' What the company screen sets for a company of the product with support; its server is the stand-in.
+        Dim product = Session("SystemTypeName"), server = Session("ServerConnectionString")
+        Dim moduleType = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True)
+        moduleType.GetField("SystemTypeName").SetValue(Nothing, Session("VelratoName"))
+        moduleType.GetField("ServerConnectionString").SetValue(Nothing, "Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";Database=dbVelratoActivation;User Id=Velrato;Password=x;")
+        Dim main As New FrmMain()
+        Try
+            Dim shown = Windows(AddressOf CType(Member(main, "BarHelp"), DevExpress.XtraBars.BarItem).PerformClick)
+            Dim screen = Application.OpenForms.OfType(Of FrmZaldaTorClient)().Single()
+            WaitFor(Function() CType(Member(screen, "btnSubmit"), Control).Enabled, 20)
+            Dim submit = CType(Member(screen, "btnSubmit"), Button)
+            CType(Member(screen, "memoDescription"), Control).Text = "The stock balance report shows last month's totals."
+            shown.AddRange(Windows(AddressOf submit.PerformClick))
+            Assert.Contains(shown, Function(b) b.Contains("اكتب عنوان الطلب ووصف المشكلة"))
+            Dim subject = CType(Member(screen, "txtSubject"), Control)
+            subject.Text = "Stock report totals"
+            ' The support server (the stand-in here) refuses the maker's login: the screen says so and keeps the request.
+            shown.AddRange(Windows(Sub()
+                                       submit.PerformClick()
+                                       WaitFor(Function() Member(screen, "_lastSupportFailure") IsNot Nothing OrElse subject.Text = "")
+                                   End Sub))
+            Assert.Contains(shown, Function(b) b.Contains("تعذر إكمال إرسال الطلب"))
+            Assert.Equal("Stock report totals", subject.Text)
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmZaldaTorClient)().ToList() : f.Close() : Next
+            main.Dispose()
+            moduleType.GetField("SystemTypeName").SetValue(Nothing, product)
+            moduleType.GetField("ServerConnectionString").SetValue(Nothing, server)
+        End Try
+    End Sub
 End Class
