@@ -194,4 +194,40 @@ Public Class ArchiveJobTests
             moduleType.GetField("ServerConnectionString").SetValue(Nothing, server)
         End Try
     End Sub
+    <Fact>
+    Public Sub BranchCardSavedIsListedAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "إدارة الفروع" OrElse tag = "مراكز التكلفة", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain()
+        Try
+            Dim open = Function()
+                           Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
+                           Return Application.OpenForms.OfType(Of FrmBranch)().Single()
+                       End Function
+            Dim card = open()
+            Dim status = CType(Member(card, "StatusLabel"), Control)
+            ' Setting up a branch that isn't saved yet: the card says to save it first.
+            Windows(AddressOf CType(Member(card, "BtnSetupBranch"), Button).PerformClick)
+            Assert.Contains("احفظ الفرع أو اختره من القائمة أولًا", status.Text)
+            CType(Member(card, "BranchName"), Control).Text = "Alexandria branch"
+            CType(Member(card, "BranchNo"), Control).Text = "2"
+            CType(Member(card, "BranchAddress"), Control).Text = "12 Corniche Rd"
+            ' Saved; the offer to set its books up now is declined.
+            Dim asked = Windows(AddressOf CType(Member(card, "BtnSave"), Button).PerformClick)
+            Assert.Contains("حُفظ الفرع «Alexandria branch» بالكود 2", status.Text)
+            Assert.Contains(asked, Function(b) b.Contains("هل تهيّئ الفرع الآن"))
+            card.Close()
+            Dim view = CType(Member(open(), "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Assert.Contains("Alexandria branch", Enumerable.Range(0, view.RowCount).Select(Function(r) CStr(view.GetRowCellValue(r, "BranchName"))))
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmBranch)().ToList() : f.Close() : Next
+            main.Dispose()
+            Licence(Nothing)
+            ' The first branch saved turns the company's branches on and starts a branch session: both put back.
+            Using connection As New Data.SqlClient.SqlConnection(Session("OBJ").SQLconn.ConnectionString), off As New Data.SqlClient.SqlCommand("UPDATE dbo.TblProgSetting SET UseBranches = 0", connection)
+                connection.Open() : off.ExecuteNonQuery()
+            End Using
+            SilaBranchSession.Reset()
+        End Try
+    End Sub
 End Class
