@@ -67,10 +67,6 @@ Partial Public Class FrmZaldaTorClient
     ''' bundle's id, then clears the form and reads the list again; a failure is shown and the request stays.
     ''' </summary>
     Private Async Sub btnSubmit_Click(sender As Object, e As EventArgs) Handles btnSubmit.Click
-        If String.IsNullOrWhiteSpace(txtSubject.Text) OrElse String.IsNullOrWhiteSpace(memoDescription.Text) Then
-            DevExpress.XtraEditors.XtraMessageBox.Show(Me, "اكتب عنوان الطلب ووصف المشكلة ثم أرسل.", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
-            Return
-        End If
         If Not Await BeginOperationAsync() Then Return
         Try
             Dim draft As New ZaldaTorTicketDraft() With {

@@ -176,8 +176,6 @@ Public Class ArchiveJobTests
             WaitFor(Function() CType(Member(screen, "btnSubmit"), Control).Enabled, 20)
             Dim submit = CType(Member(screen, "btnSubmit"), Button)
             CType(Member(screen, "memoDescription"), Control).Text = "The stock balance report shows last month's totals."
-            shown.AddRange(Windows(AddressOf submit.PerformClick))
-            Assert.Contains(shown, Function(b) b.Contains("اكتب عنوان الطلب ووصف المشكلة"))
             Dim subject = CType(Member(screen, "txtSubject"), Control)
             subject.Text = "Stock report totals"
             ' The support server (the stand-in here) refuses the maker's login: the screen says so and keeps the request.
