@@ -2055,6 +2055,16 @@ IF COL_LENGTH(N'dbo.TblItem', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblItem]
 IF COL_LENGTH(N'dbo.TblItem', N'EditDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblItem', N'EditTime') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'EditUser') IS NULL ALTER TABLE [dbo].[TblItem] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblItem', N'ItemAlmaqas') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlmaqas] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemAlraqmAltejary') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemAlraqmAltejary] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemCarModel') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCarModel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemCarName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemCarName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemGlassColor') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemGlassColor] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemGlassType') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemGlassType] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemMadeYear') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemMadeYear] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemModel') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemModel] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemPartNumber') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemPartNumber] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblItem', N'ItemStoreName') IS NULL ALTER TABLE [dbo].[TblItem] ADD [ItemStoreName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblItem', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblItem', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblItem] ADD [SaveUser] bigint NULL DEFAULT 0

@@ -34,8 +34,43 @@ Partial Public Class SilaDataAccess
         End If
         If value IsNot Nothing AndAlso Not TypeOf value Is IConvertible AndAlso Not TypeOf value Is Byte() Then value = value.ToString()
         If value Is Nothing OrElse (TypeOf value Is String AndAlso column.DataType IsNot GetType(String) AndAlso CStr(value).Trim() = "") Then value = DBNull.Value
+        ' A flag box holds "0"/"1"; a bit column takes it as a number (not 0 is true).
+        If column.DataType Is GetType(Boolean) AndAlso TypeOf value Is String AndAlso IsNumeric(value) Then value = CDec(value) <> 0
         row(column) = value
     End Sub
+
+    ' One new row of the table, filled by fill on the calling thread (AddFieldRowAsync and
+    ' AddNewRowAsync call it on a pool thread), in one transaction: an invoice line goes through the
+    ' guarded line insert, any other row through the plain insert. "" means saved; otherwise the
+    ' failure text, and the cached schema is dropped so the next insert reads it again.
+    Friend Overloads Function AddNewRow(tableName As String, fill As Action(Of DataRow)) As String
+        Dim safeTable = NormalizeSqlIdentifierPath(tableName)
+        Dim quotedTable = QuoteSqlIdentifierPath(safeTable)
+        Dim cacheKey = SQLconn.ConnectionString & vbNullChar & safeTable.ToUpperInvariant()
+        Try
+            Dim schema = GetCachedLegacyInsertSchema(safeTable, Threading.CancellationToken.None)
+            If schema Is Nothing OrElse schema.Rows.Count = 0 Then Throw New InvalidOperationException("تعذر قراءة بنية جدول الحفظ.")
+            Using conn As New SqlConnection(SQLconn.ConnectionString)
+                conn.Open()
+                Using table = CreateLegacyInsertTable(schema), transaction = conn.BeginTransaction()
+                    Dim row = table.NewRow()
+                    fill(row)
+                    table.Rows.Add(row)
+                    If Not String.Equals(safeTable.Split("."c).Last(), "TblFatoraHaraka", StringComparison.OrdinalIgnoreCase) OrElse
+                       Not TryInsertInvoiceLineWithGuard(quotedTable, schema, row, conn, transaction) Then
+                        Using command = CreateLegacyInsertCommand(quotedTable, schema, row, conn, transaction)
+                            command.ExecuteNonQuery()
+                        End Using
+                    End If
+                    transaction.Commit()
+                End Using
+            End Using
+            Return ""
+        Catch ex As Exception
+            RemoveCachedLegacyInsertSchema(cacheKey)
+            Return ex.Message
+        End Try
+    End Function
 
     ' The invoice-line batch: every row, a legacy "Field=value, ..." list, goes into TblFatoraHaraka
     ' in one transaction through the guarded line insert, so one refused or failed line leaves none

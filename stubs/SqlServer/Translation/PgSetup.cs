@@ -101,6 +101,11 @@ BEGIN
       EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean)', t, replace(t, ' ', '_'));
     END IF;
   END LOOP;
+  -- and a decimal is stored into bit as SQL Server stores it (not 0 is 1), e.g. OUTPUT inserted.<decimal> INTO @t(<bit>)
+  CREATE OR REPLACE FUNCTION tsql.numeric_to_bit(numeric) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> 0';
+  IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'numeric'::regtype AND casttarget = 'boolean'::regtype) THEN
+    CREATE CAST (numeric AS boolean) WITH FUNCTION tsql.numeric_to_bit(numeric) AS ASSIGNMENT;
+  END IF;
 END $$;
 
 -- built-in functions
