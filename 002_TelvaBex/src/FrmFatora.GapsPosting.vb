@@ -57,10 +57,12 @@ Partial Public Class FrmFatora
             ' Sales and sales returns, and any staged posting, stage their legs and commit them in
             ' one transaction (which also refreshes the balances and stock), checked against the
             ' invoice as it stands now and with the marble postings run inside it. Other forms
-            ' write their legs directly and their callers refresh the stock.
+            ' write their legs directly and their callers refresh the stock. A staged posting's
+            ' Prepare writes the header first and checks its own opening stamp, so its run takes no
+            ' snapshot (one taken now would not match the header Prepare wrote).
             writer.BeginInvoiceJournalBatch()
             Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
-            job.vln = Task.Run(New Func(Of String)(AddressOf snapshot.uyb))
+            job.vln = If(job.vlo Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
             job.vnl = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
         Else
             job.vln = Task.FromResult(Of String)(Nothing)

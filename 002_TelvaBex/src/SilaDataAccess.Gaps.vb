@@ -322,7 +322,8 @@ Partial Public Class SilaDataAccess
                 Else
                     command.Parameters.Add(keyParameter)
                 End If
-                conditions.Add(quotedColumn & "=" & keyParameter.ParameterName)
+                ' A key may be NULL (a header saved without a CompanyID): it matches NULL.
+                conditions.Add("(" & quotedColumn & "=" & keyParameter.ParameterName & " OR " & quotedColumn & " IS NULL AND " & keyParameter.ParameterName & " IS NULL)")
                 keys.Remove(columnName)
             ElseIf values.TryGetValue(columnName, value) AndAlso
                    Not (SchemaBoolean(columnRow, "IsIdentity") OrElse SchemaBoolean(columnRow, "IsAutoIncrement") OrElse
@@ -378,7 +379,7 @@ Partial Public Class SilaDataAccess
                     Try
                         Dim current As New DataTable()
                         Using read As New SqlCommand(
-                            "SELECT * FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND CompanyID=@company AND DocumentType=@sheet",
+                            "SELECT * FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND (CompanyID=@company OR CompanyID IS NULL AND @company IS NULL) AND DocumentType=@sheet",
                             connection, transaction)
                             read.Parameters.AddWithValue("@invoice", If(fatoraId, DBNull.Value))
                             read.Parameters.AddWithValue("@company", If(companyId, DBNull.Value))

@@ -142,6 +142,8 @@ CREATE OR REPLACE FUNCTION tsql.replace(text, text, text) RETURNS citext LANGUAG
   $f$SELECT CASE WHEN $2 = '' THEN $1 ELSE regexp_replace($1, regexp_replace($2, '([\\.^$|?*+()\[\]{}])', '\\\1', 'g'), replace($3, '\', '\\'), 'gi') END::citext$f$;
 CREATE OR REPLACE FUNCTION tsql.charindex(text, text, integer DEFAULT 1) RETURNS integer LANGUAGE sql IMMUTABLE AS
   'SELECT CASE WHEN $1 IS NULL OR $2 IS NULL THEN NULL WHEN strpos(substr(lower($2), greatest($3, 1)), lower($1)) = 0 THEN 0 ELSE strpos(substr(lower($2), greatest($3, 1)), lower($1)) + greatest($3, 1) - 1 END';
+-- a decimal searched as text, as SQL Server converts it (CHARINDEX('%', <decimal column>))
+CREATE OR REPLACE FUNCTION tsql.charindex(text, numeric, integer DEFAULT 1) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT tsql.charindex($1, $2::text, $3)';
 CREATE OR REPLACE FUNCTION tsql.patindex(text, text) RETURNS integer LANGUAGE plpgsql IMMUTABLE AS $f$
 DECLARE p text := $1; re text := ''; i int := 1; ch text; lead boolean; tail boolean; x text[];
 BEGIN
