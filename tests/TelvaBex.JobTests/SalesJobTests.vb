@@ -7,34 +7,130 @@ Imports TelvaBex
 ' they open is what an activated licence gives.
 Public Class SalesJobTests
 
+    Private Shared Sub Licence(answer As Func(Of String, Boolean?))
+        GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
+    End Sub
+
+    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens (Yes/OK, or the answer given) and returns their texts.</summary>
+    Private Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes) As String
+        Dim seen As New List(Of String)
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
+                                            box.DialogResult = If(box.AcceptButton IsNot Nothing AndAlso answer = DialogResult.Yes, DialogResult.OK, answer)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            act()
+            Dim start = Now
+            Do : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop Until Now > start.AddSeconds(20) OrElse Now > start.AddSeconds(0.5) AndAlso (done Is Nothing OrElse done())
+        End Using
+        Return String.Join(" | ", seen)
+    End Function
+
+    Private Shared Function All(c As Control) As IEnumerable(Of Control)
+        Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
+    End Function
+
+    Private Shared Function Open(Of T As Form)(main As FrmMain, bar As String) As T
+        Dim item = CType(GetType(FrmMain).GetProperty(bar, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
+        Dim shown = Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of T)().Any())
+        Dim form = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+        If form Is Nothing Then Throw New InvalidOperationException(bar & ": " & shown)
+        Return form
+    End Function
+
+    Private Shared Function Field(form As Control, name As String) As Control
+        Return form.Controls.Find(name, True).First()
+    End Function
+
+    Private Shared Function Click(form As Control, button As String, Optional done As Func(Of Boolean) = Nothing) As String
+        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, done)
+    End Function
+
+    ''' <summary>Enter pressed in a box of the form.</summary>
+    Private Shared Function Enter(form As Control, box As String, Optional done As Func(Of Boolean) = Nothing) As String
+        Dim c = Field(form, box)
+        Return Boxes(Sub() c.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(Keys.Enter)}), done)
+    End Function
+
     <Fact>
     Public Sub SalesInvoiceOpensFromTheRibbonOnTheBooksStoreAndToday()
         SignedInCompany.Ensure()
-        Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
-        answer.SetValue(Nothing, New Func(Of String, Boolean?)(Function(tag) True))
+        Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                Dim item = CType(GetType(FrmMain).GetProperty("BarFatoraPay", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
-                ' The boxes it shows (modal) are closed; the invoice screen stays open.
-                Using closer As New Timer With {.Interval = 100}
-                    AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
-                    closer.Start()
-                    item.PerformClick()
-                    Dim until = Now.AddSeconds(3)
-                    While Now < until : Application.DoEvents() : End While
-                End Using
-                Dim invoice = Application.OpenForms.OfType(Of FrmFatora)().Single()
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
                 Try
-                    Dim field = Function(name As String) invoice.Controls.Find(name, True).Single().Text
-                    Assert.Equal("فاتورة مبيعات", field("LblTitel"))
-                    Assert.Equal("1", field("StoreID"))
-                    Assert.Equal(Date.Today, CType(invoice.Controls.Find("DocumentDate", True).Single(), DevExpress.XtraEditors.DateEdit).DateTime.Date)
+                    Assert.Equal("فاتورة مبيعات", Field(invoice, "LblTitel").Text)
+                    Assert.Equal("1", Field(invoice, "StoreID").Text)
+                    Assert.Equal(Date.Today, CType(Field(invoice, "DocumentDate"), DevExpress.XtraEditors.DateEdit).DateTime.Date)
                 Finally
                     invoice.Close()
                 End Try
             End Using
         Finally
-            answer.SetValue(Nothing, Nothing)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SalesInvoiceSavesTwoItemsWithUnitsAndPricesAndShowsThemAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                ' The items come from the item card: name, unit, sale price and barcode.
+                Dim card = Open(Of FrmItem)(main, "BarItem")
+                For Each item In {({"Rice bag 5kg", "كيس", "30", "6221000000042"}), ({"Olive oil 1L", "زجاجة", "45", "6221000000059"})}
+                    Click(card, "BtnNew") : Click(card, "BtnNew")
+                    Field(card, "ItemName").Text = item(0) : Field(card, "DefultUnitName").Text = item(1)
+                    Field(card, "ItemSar").Text = item(2) : Field(card, "ItemBarcode").Text = item(3)
+                    Assert.Equal("", Click(card, "BtnSave"))
+                Next
+                card.Close()
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Dim idle = Function() Not CBool(busy.GetValue(invoice))
+                    ' A barcode no item has is refused with the screen's own message.
+                    Field(invoice, "ItemBarcode").Text = "6221000009999"
+                    Assert.Contains("هذا الصنف غير موجود, الرجاء التأكد من رقم الباركود", Enter(invoice, "ItemBarcode", idle))
+                    Assert.Equal("", Field(invoice, "ItemID").Text)
+                    ' Each barcode brings its item with the card's unit and price; quantity and price are typed, the line saved
+                    ' (the stock warning, none being in store, is answered Yes).
+                    For Each line In {({"6221000000042", "كيس", "30", "3", "29.5"}), ({"6221000000059", "زجاجة", "45", "2", "44"})}
+                        Field(invoice, "ItemBarcode").Text = line(0)
+                        Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
+                        Assert.Equal({line(1), line(2)}, {Field(invoice, "UnitName").Text, CDec(Field(invoice, "CurrSar").Text).ToString("0.##")})
+                        Field(invoice, "FatoraKmia").Text = line(3) : Field(invoice, "CurrSar").Text = line(4)
+                        Assert.DoesNotContain("تعذر", Click(invoice, "BtnSaveItem", Function() idle() AndAlso Field(invoice, "ItemID").Text = ""))
+                    Next
+                    ' Approving posts it (its journal in the same step) and leaves it no longer waiting.
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    Assert.Equal("0", Field(invoice, "DocumentWait").Text)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' A new invoice screen's "previous" shows it again, lines and total as saved.
+                invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Dim grid = CType(GetType(FrmFatora).GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(invoice), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim prev = Field(invoice, "BtnPrev")
+                    Dim shown = Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() grid.RowCount = 2)
+                    Assert.True(grid.RowCount = 2, shown & " | invoice " & Field(invoice, "FatoraID").Text)
+                    Assert.Equal({"Rice bag 5kg كيس 3 29.5 88.5", "Olive oil 1L زجاجة 2 44 88"},
+                                 Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CStr(grid.GetRowCellValue(r, "UnitName")) & " " &
+                                     String.Join(" ", {"FatoraKmia", "CurrSar", "Sum"}.Select(Function(c) CDec(grid.GetRowCellValue(r, c)).ToString("0.##")))))
+                    Assert.Equal(176.5D, CDec(Field(invoice, "CurrFatoraTotal").Text))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
         End Try
     End Sub
 End Class
