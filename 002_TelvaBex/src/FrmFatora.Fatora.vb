@@ -69,11 +69,12 @@ Partial Public Class FrmFatora
             .Cursor = Cursors.HSplit,
             .Tag = "SkipDirtyEvent"
         }
-        Controls.Add(_expenseSplitter)
-        ' Giving the splitter PanelTop's child index puts it just ahead of PanelTop in docking
-        ' order. PanelTop then docks first at the top and the splitter docks directly below it.
-        ' Left at the end of the collection, it would dock above PanelTop.
-        Controls.SetChildIndex(_expenseSplitter, Controls.GetChildIndex(PanelTop))
+        PanelTop.Parent.Controls.Add(_expenseSplitter)
+        ' Giving the splitter PanelTop's child index (in PanelTop's container, where it splits it)
+        ' puts it just ahead of PanelTop in docking order. PanelTop then docks first at the top
+        ' and the splitter docks directly below it. Left at the end of the collection, it would
+        ' dock above PanelTop.
+        PanelTop.Parent.Controls.SetChildIndex(_expenseSplitter, PanelTop.Parent.Controls.GetChildIndex(PanelTop))
         AddHandler _expenseSplitter.SplitterMoved, AddressOf InvoiceExpenseSplitterMoved
         AddHandler PanelTop.SizeChanged, AddressOf InvoiceExpensePanelSizeChanged
         AddHandler XtraTabControl1.SelectedPageChanged, AddressOf InvoiceExpenseSelectedPageChanged

@@ -56,6 +56,22 @@ Public Class SalesJobTests
         Return Boxes(Sub() c.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(Keys.Enter)}), done)
     End Function
 
+    Private Shared _itemsMade As Boolean
+
+    ''' <summary>The two items the invoices sell and buy, made once on the item card: name, unit, sale price and barcode.</summary>
+    Private Shared Sub EnsureItems(main As FrmMain)
+        If _itemsMade Then Return
+        Dim card = Open(Of FrmItem)(main, "BarItem")
+        For Each item In {({"Rice bag 5kg", "كيس", "30", "6221000000042"}), ({"Olive oil 1L", "زجاجة", "45", "6221000000059"})}
+            Click(card, "BtnNew") : Click(card, "BtnNew")
+            Field(card, "ItemName").Text = item(0) : Field(card, "DefultUnitName").Text = item(1)
+            Field(card, "ItemSar").Text = item(2) : Field(card, "ItemBarcode").Text = item(3)
+            Assert.Equal("", Click(card, "BtnSave"))
+        Next
+        card.Close()
+        _itemsMade = True
+    End Sub
+
     <Fact>
     Public Sub SalesInvoiceOpensFromTheRibbonOnTheBooksStoreAndToday()
         SignedInCompany.Ensure()
@@ -82,15 +98,7 @@ Public Class SalesJobTests
         Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                ' The items come from the item card: name, unit, sale price and barcode.
-                Dim card = Open(Of FrmItem)(main, "BarItem")
-                For Each item In {({"Rice bag 5kg", "كيس", "30", "6221000000042"}), ({"Olive oil 1L", "زجاجة", "45", "6221000000059"})}
-                    Click(card, "BtnNew") : Click(card, "BtnNew")
-                    Field(card, "ItemName").Text = item(0) : Field(card, "DefultUnitName").Text = item(1)
-                    Field(card, "ItemSar").Text = item(2) : Field(card, "ItemBarcode").Text = item(3)
-                    Assert.Equal("", Click(card, "BtnSave"))
-                Next
-                card.Close()
+                EnsureItems(main)
                 Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
                 Try
                     Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
@@ -125,6 +133,35 @@ Public Class SalesJobTests
                                  Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CStr(grid.GetRowCellValue(r, "UnitName")) & " " &
                                      String.Join(" ", {"FatoraKmia", "CurrSar", "Sum"}.Select(Function(c) CDec(grid.GetRowCellValue(r, c)).ToString("0.##")))))
                     Assert.Equal(176.5D, CDec(Field(invoice, "CurrFatoraTotal").Text))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseInvoiceOpensOnItsBookTakesAnItemAndRefusesAZeroQuantity()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra")
+                Try
+                    Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Dim idle = Function() Not CBool(busy.GetValue(invoice))
+                    Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
+                    Assert.Equal({"فاتورة مشتريات", "1"}, {Field(invoice, "LblTitel").Text, Field(invoice, "StoreID").Text})
+                    Field(invoice, "ItemBarcode").Text = "6221000000042"
+                    Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
+                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
+                    ' A quantity of 0 is refused with the screen's message, the item staying on the entry line.
+                    Field(invoice, "FatoraKmia").Text = "0" : Field(invoice, "CurrSar").Text = "25"
+                    Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", Click(invoice, "BtnSaveItem", idle))
+                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try

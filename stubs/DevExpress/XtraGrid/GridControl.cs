@@ -183,6 +183,8 @@ namespace DevExpress.XtraGrid
                     // Dropping rows one by one is slow, so fewer rows start from an empty grid.
                     try { if (count < grid.RowCount) grid.Rows.Clear(); grid.RowCount = count; }
                     catch (InvalidOperationException) { grid.CurrentCell = null; grid.Rows.Clear(); grid.RowCount = count; }
+                    // Mono's grid can fail to lay out the new rows' heights (a column added to an empty view); the rows are then set again from empty.
+                    catch (ArgumentOutOfRangeException) { grid.CurrentCell = null; grid.Rows.Clear(); if (grid.RowCount != count) grid.RowCount = count; }
                 }
                 grid.Invalidate();
             }
