@@ -5,7 +5,7 @@ Imports TelvaBex
 ' coordinator opens it, then the main window as the coordinator prepares it for the signed-in user.
 Public Class SignInTests
 
-    <Fact(Skip:="After the other job tests in the same run the wrong password gives no message box (session left by SignedInCompany); open")>
+    <Fact>
     Public Sub AdminSignsInAfterAWrongPasswordAndTheMainWindowShowsTheRibbonOfTheirPermissions()
         SignedInCompany.Ensure()
         Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}

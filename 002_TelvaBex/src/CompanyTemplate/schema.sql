@@ -1189,6 +1189,7 @@ CREATE TABLE [dbo].[TblItem] (
     [ItemStopHaraka] decimal(18,3) NULL DEFAULT 0,
     [ItemStopPay] decimal(18,3) NULL DEFAULT 0,
     [ItemTalabyaPrinter] nvarchar(250) NULL,
+    [ItemTreeID] bigint NULL,
     [ItemType] bigint NULL DEFAULT 0,
     [ItemWarning] nvarchar(250) NULL,
     [KeyName] nvarchar(250) NULL,

@@ -675,6 +675,9 @@ CREATE OR REPLACE VIEW sys.database_files AS
          current_setting('data_directory')::citext AS physical_name, (pg_database_size(current_database()) / 8192)::int AS size, 0::smallint AS state, 'ONLINE'::citext AS state_desc
   UNION ALL
   SELECT 2, 1::smallint, 'LOG'::citext, (current_database() || '_log')::citext, current_setting('data_directory')::citext, 128, 0::smallint, 'ONLINE'::citext;
+-- IDENTITY_CACHE is off: PostgreSQL's identity sequences (cache 1) leave no gaps behind a restart
+CREATE OR REPLACE VIEW sys.database_scoped_configurations AS
+  SELECT 6 AS configuration_id, 'IDENTITY_CACHE'::citext AS name, 0::bigint AS value, NULL::bigint AS value_for_secondary, false AS is_value_default;
 CREATE OR REPLACE VIEW sys.master_files AS
   SELECT d.database_id, f.file_id, f.type, f.type_desc, (d.name || CASE WHEN f.type = 1 THEN '_log' ELSE '' END)::citext AS name, f.physical_name, f.size, f.state, f.state_desc
     FROM sys.databases d CROSS JOIN (SELECT file_id, type, type_desc, physical_name, size, state, state_desc FROM sys.database_files) f;

@@ -159,6 +159,18 @@ namespace SqlServerStandIn.Translation
             return found;
         }
 
+        /// <summary>The statement's CTE that the target names, where it selects (no DISTINCT, no column list) from one table: that table.</summary>
+        static CommonTableExpression CteOverOneTable(WithCtesAndXmlNamespaces w, TableReference target, FromClause from, out NamedTableReference table)
+        {
+            table = null;
+            if (w == null || from != null || target is not NamedTableReference nt || nt.SchemaObject.SchemaIdentifier != null) return null;
+            var cte = w.CommonTableExpressions.FirstOrDefault(c => c.ExpressionName.Value.Equals(nt.SchemaObject.BaseIdentifier.Value, StringComparison.OrdinalIgnoreCase));
+            if (cte == null || cte.Columns.Count > 0 || cte.QueryExpression is not QuerySpecification q || q.UniqueRowFilter == UniqueRowFilter.Distinct
+                || q.FromClause?.TableReferences.Count != 1 || q.FromClause.TableReferences[0] is not NamedTableReference one) return null;
+            table = one;
+            return cte;
+        }
+
         /// <summary>SET @v = col = expr / SET @v = expr in an UPDATE: the variables take the updated row's values (RETURNING).</summary>
         readonly List<string> varReturns = new List<string>();
 
@@ -282,7 +294,20 @@ namespace SqlServerStandIn.Translation
             string sql;
             List<string> conds = null;
             string rest = null;
-            if (found != null && DetachFrom(u.FromClause, found, out rest, out conds))
+            var cte = CteOverOneTable(st.WithCtesAndXmlNamespaces, u.Target, u.FromClause, out var cteTable);
+            if (cte != null)
+            {
+                // UPDATE through a CTE over one table (WITH ranked AS (SELECT … FROM t) UPDATE ranked SET … WHERE rn > 1): the
+                // table's rows that the CTE's chosen rows stand for (their ctid), each set from its CTE row.
+                var name = Q(cte.ExpressionName.Value);
+                ctes = ctes.Replace(name + " AS (SELECT ", name + " AS (SELECT ctid AS \"__ctid\", ");
+                outputQualifier = "\"__target\"";
+                Assignments(u.SetClauses, out var cols, out var values);
+                sql = "UPDATE " + Obj(cteTable.SchemaObject) + " AS \"__target\" SET " + (cols.Count == 1 ? cols[0] : "(" + string.Join(", ", cols) + ")")
+                    + " = (SELECT " + string.Join(", ", values) + " FROM " + name + " WHERE " + name + ".\"__ctid\" = \"__target\".ctid)"
+                    + " WHERE \"__target\".ctid IN (SELECT \"__ctid\" FROM " + name + FromWhere(null, u.WhereClause) + (u.TopRowFilter != null ? Top(u.TopRowFilter, false) : "") + ")";
+            }
+            else if (found != null && DetachFrom(u.FromClause, found, out rest, out conds))
             {
                 // The target stands in the FROM clause on the inner side of its joins: PostgreSQL's UPDATE … FROM the other tables.
                 var alias = found.Alias != null ? " AS " + Q(found.Alias.Value) : "";
