@@ -1,22 +1,60 @@
 Imports System.Configuration
 Imports System.Data.SqlClient
+Imports System.Windows.Forms
 Imports TelvaBex
 
 Public Class CompanyRegistryTests
-    ' The SQL Server that .ci/run starts on this machine (127.0.0.1, login sa).
-    Private Const Master = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;password=Telva.Local1;Integrated Security=false"
+    ' The SQL Server that .ci/run starts on this machine (127.0.0.1, login sa; start.sh's SQLSERVER_PORT where one is set).
+    Private Shared ReadOnly Server As String = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
+    Private Shared ReadOnly Master As String = "Data Source=" & Server & ";Initial Catalog=master;User ID=sa;password=Telva.Local1;Integrated Security=false"
 
     ' A registry made as the new company wizard makes it, and a company registered in it, come back in the company
     ' screen's list.
     <Fact>
     Public Sub CompanyScreenListsTheCompanyRegisteredInANewRegistry()
+        Dim company = InNewRegistry(Function(registry) ShowCompanies(registry).Grid).Rows.Cast(Of DataRow)().Single()
+        Assert.Equal("شركة الاختبار", company("COMPANY"))
+        Assert.Equal("TestCompany_db", company("databasename"))
+    End Sub
+
+    ' The company screen's edit renames the focused company in the registry (its rename screen, saved), and the list
+    ' shows the new name.
+    <Fact>
+    Public Sub CompanyScreenRenamesTheFocusedCompany()
+        Dim renamed = InNewRegistry(Function(registry) ShowCompanies(registry, "BtnEditDB", Sub(box)
+                                                                                             If TypeOf box Is Frm_UpdateNameCompany AndAlso box.Tag Is Nothing Then
+                                                                                                 box.Tag = "renamed"
+                                                                                                 box.Controls.Find("COMPANY", True).Single().Text = "شركة بعد التعديل"
+                                                                                                 CType(box.Controls.Find("BtnSave", True).Single(), Button).PerformClick()
+                                                                                             Else
+                                                                                                 box.Close()
+                                                                                             End If
+                                                                                         End Sub).Grid)
+        Dim company = renamed.Rows.Cast(Of DataRow)().Single()
+        Assert.Equal("شركة بعد التعديل", company("COMPANY"))
+        Assert.Equal("TestCompany_db", company("databasename"))
+    End Sub
+
+    ' The company screen's delete asks first, then takes the focused company off the list.
+    <Fact>
+    Public Sub CompanyScreenDeletesTheFocusedCompanyAfterAsking()
+        Dim asked As New List(Of String)
+        Dim left = InNewRegistry(Function(registry) ShowCompanies(registry, "BtnDeleteDB", Sub(box)
+                                                                                              asked.Add(box.Text)
+                                                                                              box.DialogResult = DialogResult.Yes
+                                                                                              box.Close()
+                                                                                          End Sub).Grid)
+        Assert.Equal({"حذف الشركة"}, asked)
+        Assert.Equal(0, left.Rows.Count)
+    End Sub
+
+    ''' <summary>Runs act on a new registry (made as the new company wizard makes it) that lists one company; the registry is dropped after.</summary>
+    Private Shared Function InNewRegistry(Of T)(act As Func(Of String, T)) As T
         Dim registry = "TestRegistry_" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Try
             SilaCompanyRegistryProvisioning.EnsureRegistry(Master, registry)
             VelratoCompanyBusinessRegistry.RegisterNewBusiness(New SqlConnectionStringBuilder(Master) With {.InitialCatalog = registry}.ConnectionString, "TestCompany_db", "شركة الاختبار")
-            Dim company = ShowCompanies(registry).Grid.Rows.Cast(Of DataRow)().Single()
-            Assert.Equal("شركة الاختبار", company("COMPANY"))
-            Assert.Equal("TestCompany_db", company("databasename"))
+            Return act(registry)
         Finally
             SqlConnection.ClearAllPools()
             Using connection As New SqlConnection(Master), drop As New SqlCommand("IF DB_ID(N'" & registry & "') IS NOT NULL DROP DATABASE [" & registry & "]", connection)
@@ -24,7 +62,7 @@ Public Class CompanyRegistryTests
                 drop.ExecuteNonQuery()
             End Using
         End Try
-    End Sub
+    End Function
 
     ' A registry database that the server confirms absent (error 4060, then the check in master) is an empty list
     ' with the screen's own hint, not a failure.
@@ -35,20 +73,36 @@ Public Class CompanyRegistryTests
         Assert.StartsWith("لا يوجد سجل أنشطة على هذا الخادم بعد", shown.Status)
     End Sub
 
-    ''' <summary>The company screen's list and status with the connection settings pointing at the registry (put back after).</summary>
-    Private Shared Function ShowCompanies(registry As String) As (Grid As DataTable, Status As String)
+    ''' <summary>The company screen's list and status with the connection settings pointing at the registry (put back after).
+    ''' With a button: the screen shown, the button pressed on the focused company, each box it opens given to answer.</summary>
+    Private Shared Function ShowCompanies(registry As String, Optional button As String = Nothing, Optional answer As Action(Of Form) = Nothing) As (Grid As DataTable, Status As String)
         Dim settings = CType(GetType(FrmChoseCombany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
         Dim names = {"server_name", "name_sa", "pas_sa", "Company_db"}
         Dim saved = names.Select(Function(n) settings(n)).ToList()
+        Dim culture = Threading.Thread.CurrentThread.CurrentUICulture
         Try
-            settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = registry
+            settings("server_name") = Server : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = registry
             Using form As New FrmChoseCombany()
-                form.show_company(True)
+                If button Is Nothing Then
+                    form.show_company(True)
+                Else
+                    Noting(form, AddressOf form.Show)
+                    form.Enabled = True
+                    form.Controls.Find("SidebarTools", True).Single().Visible = True
+                    Using answering As New Timer With {.Interval = 100}
+                        AddHandler answering.Tick, Sub()
+                                                       For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList() : answer(box) : Next
+                                                   End Sub
+                        answering.Start()
+                        CType(form.Controls.Find(button, True).Single(), Button).PerformClick()
+                    End Using
+                End If
                 Dim grid = CType(form.Controls.Find("GridControl1", True).Single(), DevExpress.XtraGrid.GridControl)
                 Return (CType(grid.DataSource, DataTable), form.Controls.Find("ResidentStartupStatus", True).Single().Text)
             End Using
         Finally
             For i = 0 To names.Length - 1 : settings(names(i)) = saved(i) : Next
+            Threading.Thread.CurrentThread.CurrentUICulture = culture
         End Try
     End Function
 End Class

@@ -20,12 +20,7 @@ Public Class SignInTests
             Noting(login, AddressOf enter.PerformClick)
             Assert.Equal(DialogResult.OK, login.DialogResult)
         End Using
-        Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
-        ' The user history row is written in the background.
-        Dim logged = Function() data.CheckRecordExsist("SELECT TOP(1) UserNo FROM TblUserHitory WHERE UserNo=1 AND HarakaType=N'تسجيل الدخول'")
-        Dim until = Now.AddSeconds(10)
-        While Not logged() AndAlso Now < until : Threading.Thread.Sleep(200) : End While
-        Assert.True(logged())
+        Assert.True(Logged("تسجيل الدخول"))
 
         Using main As New FrmMain()
             Noting(main, AddressOf main.Show)
@@ -39,4 +34,48 @@ Public Class SignInTests
             Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Always, security.Visibility)
         End Using
     End Sub
+
+    ' Logout asks first, writes the user history, hides the main window and opens the login again; the licence check
+    ' (which refuses here) closes that login and takes the user back to the company screen.
+    <Fact>
+    Public Sub LogoutAsksWritesTheHistoryAndTheRefusedLicenceEndsAtTheCompanyScreen()
+        SignedInCompany.Ensure()
+        Dim asked As New List(Of String), companyScreen = False
+        Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        ' The program's awaits go on on its window thread, as under Application.Run.
+        Dim context = Threading.SynchronizationContext.Current
+        Using main As New FrmMain(), answering As New Timer With {.Interval = 100}
+            Noting(main, AddressOf main.Show)
+            AddHandler answering.Tick, Sub()
+                                           For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot main).ToList()
+                                               companyScreen = companyScreen OrElse TypeOf f Is FrmChoseCombany
+                                               If f.Modal AndAlso TypeOf f IsNot FrmLogin Then asked.Add(f.Text) : f.DialogResult = DialogResult.Yes
+                                               f.Close()
+                                           Next
+                                       End Sub
+            answering.Start()
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+            Try
+                CType(GetType(FrmMain).GetProperty("BarLogout", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem).PerformClick()
+                Dim until = Now.AddSeconds(60)
+                While (Not companyScreen OrElse CBool(busy.GetValue(Nothing))) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+                For i = 1 To 10 : Application.DoEvents() : Threading.Thread.Sleep(50) : Next
+            Finally
+                Threading.SynchronizationContext.SetSynchronizationContext(context)
+            End Try
+            Assert.False(main.Visible)
+        End Using
+        Assert.Equal("تسجيل الخروج", asked.First())
+        Assert.True(companyScreen)
+        Assert.True(Logged("تسجيل الخروج"))
+    End Sub
+
+    ''' <summary>Whether the admin's user history has a row of the kind (written in the background: waited for up to 10 s).</summary>
+    Private Shared Function Logged(kind As String) As Boolean
+        Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
+        Dim found = Function() data.CheckRecordExsist("SELECT TOP(1) UserNo FROM TblUserHitory WHERE UserNo=1 AND HarakaType=N'" & kind & "'")
+        Dim until = Now.AddSeconds(10)
+        While Not found() AndAlso Now < until : Threading.Thread.Sleep(200) : End While
+        Return found()
+    End Function
 End Class
