@@ -48,6 +48,18 @@ Public Class CompanyRegistryTests
         Assert.Equal(0, left.Rows.Count)
     End Sub
 
+    ' The new company wizard stays on its first step, with its own message, while the company's name is empty.
+    <Fact>
+    Public Sub NewCompanyWizardAsksForTheNameBeforeItsNextStep()
+        Using wizard As New FrmNewCompany()
+            Noting(wizard, AddressOf wizard.Show)
+            wizard.Controls.Find("TXT_NAME", True).Single().Text = ""
+            CType(wizard.Controls.Find("NextButton", True).Single(), Button).PerformClick()
+            Assert.Equal("اكتب اسم الشركة أولًا.", wizard.Controls.Find("StatusLabel", True).Single().Text)
+            Assert.Equal(0, CType(wizard.Controls.Find("Steps", True).Single(), DevExpress.XtraTab.XtraTabControl).SelectedTabPageIndex)
+        End Using
+    End Sub
+
     ''' <summary>Runs act on a new registry (made as the new company wizard makes it) that lists one company; the registry is dropped after.</summary>
     Private Shared Function InNewRegistry(Of T)(act As Func(Of String, T)) As T
         Dim registry = "TestRegistry_" & Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -7,7 +7,10 @@ Public Class SignInTests
 
     <Fact>
     Public Sub AdminSignsInAfterAWrongPasswordAndTheMainWindowShowsTheRibbonOfTheirPermissions()
-        SignedInCompany.Ensure()
+        ' What the company screen's open leaves for the login: the company's settings and no connection, so the login
+        ' connects from them as at a start (another job test may have pointed the session elsewhere meanwhile).
+        SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())
+        CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.Close()
         Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
             Noting(login, AddressOf login.Show)
             login.Controls.Find("UserNo", True).Single().Text = SignedInCompany.AdminUser
@@ -17,8 +20,8 @@ Public Class SignInTests
             Assert.Equal({"تسجيل الدخول"}, Noting(login, AddressOf enter.PerformClick))
             Assert.True(login.Visible)
             pass.Text = SignedInCompany.AdminPassword
-            Noting(login, AddressOf enter.PerformClick)
-            Assert.Equal(DialogResult.OK, login.DialogResult)
+            Dim signIn = Noting(login, AddressOf enter.PerformClick)
+            Assert.True(login.DialogResult = DialogResult.OK, String.Join(" | ", signIn))
         End Using
         Assert.True(Logged("تسجيل الدخول"))
 

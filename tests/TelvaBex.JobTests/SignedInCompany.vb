@@ -25,13 +25,21 @@ Friend Module SignedInCompany
         Return If(f IsNot Nothing, f.GetValue(Nothing), t.GetProperty(name).GetValue(Nothing))
     End Function
 
-    Friend Function Ensure() As String
-        If _database IsNot Nothing Then Return _database
+    ''' <summary>The connection settings as the connection screen saves them for the stand-in (a test may have changed
+    ''' or reloaded them since), with the company that the company screen's open sets where one is given.</summary>
+    Friend Function ConnectionSettings(Optional database As String = Nothing) As ApplicationSettingsBase
         Dim settings = CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
         ' The stand-in's port is start.sh's SQLSERVER_PORT where one is set.
         Dim server = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
         settings("server_name") = server : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
         settings("serverCn") = "Data Source=" & server & ";User ID=sa;Password=Telva.Local1"
+        If database IsNot Nothing Then settings("Database") = database
+        Return settings
+    End Function
+
+    Friend Function Ensure() As String
+        If _database IsNot Nothing Then Return _database
+        Dim settings = ConnectionSettings()
         ' The program reads its update script beside its executable; under the test host that is the host's folder, shared by
         ' every checkout: this build's script replaces one another build left there.
         Dim script = IO.Path.Combine(Application.StartupPath, "AlterSQLTelvaBexTables.sql"), built = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlterSQLTelvaBexTables.sql")
