@@ -8,8 +8,10 @@ Public Class SignInTests
     <Fact>
     Public Sub AdminSignsInAfterAWrongPasswordAndTheMainWindowShowsTheRibbonOfTheirPermissions()
         ' What the company screen's open leaves for the login: the company's settings and no connection, so the login
-        ' connects from them as at a start (another job test may have pointed the session elsewhere meanwhile).
-        SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())
+        ' connects from them as at a start (another job test may have pointed the session elsewhere meanwhile); the
+        ' port setting, read at start, is empty (the server name carries the stand-in's port).
+        SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("AccessPort") = ""
+        GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort").SetValue(Nothing, "")
         CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.Close()
         Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
             Noting(login, AddressOf login.Show)
