@@ -182,6 +182,15 @@ END $f$;
 CREATE OR REPLACE FUNCTION tsql.hashbytes(text, text) RETURNS bytea LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE upper($1) WHEN 'MD5' THEN decode(md5(convert_to($2, 'UTF16LE')), 'hex') WHEN 'SHA2_512' THEN sha512(convert_to($2, 'UTF8')) ELSE sha256(convert_to($2, 'UTF8')) END $f$;
 
+CREATE OR REPLACE FUNCTION tsql.hashbytes(text, bytea) RETURNS bytea LANGUAGE sql IMMUTABLE AS $f$
+  SELECT CASE upper($1) WHEN 'MD5' THEN decode(md5($2), 'hex') WHEN 'SHA2_512' THEN sha512($2) ELSE sha256($2) END $f$;
+-- CONVERT(uniqueidentifier, binary): the first 16 bytes (zeros after a shorter value), its first three groups little-endian as SQL Server reads them
+CREATE OR REPLACE FUNCTION tsql.bytea_uuid(bytea) RETURNS uuid LANGUAGE sql IMMUTABLE STRICT AS $f$
+  SELECT encode(substr(b, 4, 1) || substr(b, 3, 1) || substr(b, 2, 1) || substr(b, 1, 1) || substr(b, 6, 1) || substr(b, 5, 1)
+                || substr(b, 8, 1) || substr(b, 7, 1) || substr(b, 9, 8), 'hex')::uuid
+    FROM (SELECT $1 || '\x00000000000000000000000000000000'::bytea AS b) x $f$;
+DROP CAST IF EXISTS (bytea AS uuid);
+CREATE CAST (bytea AS uuid) WITH FUNCTION tsql.bytea_uuid(bytea);
 CREATE OR REPLACE FUNCTION tsql.crypt_gen_random(integer) RETURNS bytea LANGUAGE sql VOLATILE AS
   $f$SELECT decode(string_agg(lpad(to_hex(floor(random() * 256)::int), 2, '0'), ''), 'hex') FROM generate_series(1, $1)$f$;
 -- (no sequence: SCOPE_IDENTITY() is PostgreSQL's lastval(), which a rowversion default must not move)
