@@ -17,6 +17,25 @@ Public Class CompanyRegistryTests
         Assert.Equal("TestCompany_db", company("databasename"))
     End Sub
 
+    ' The company screen's connection settings (its connection screen, saved) point it at a registry, whose company it
+    ' then lists.
+    <Fact>
+    Public Sub ConnectionSettingsSavedFromTheCompanyScreenListTheRegistrysCompanies()
+        Dim listed = InNewRegistry(Function(registry) ShowCompanies("TestRegistry_absent", "BtnSQL", Sub(box)
+                                                                                                        If TypeOf box Is FrmConnectServer AndAlso box.Tag Is Nothing Then
+                                                                                                            box.Tag = "typed"
+                                                                                                            box.Controls.Find("ServerName", True).Single().Text = Server
+                                                                                                            box.Controls.Find("LoginName", True).Single().Text = "sa"
+                                                                                                            box.Controls.Find("LoginPassword", True).Single().Text = "Telva.Local1"
+                                                                                                            box.Controls.Find("CompanyDb", True).Single().Text = registry
+                                                                                                            CType(box.Controls.Find("BtnSave", True).Single(), Button).PerformClick()
+                                                                                                        Else
+                                                                                                            box.Close()
+                                                                                                        End If
+                                                                                                    End Sub).Grid)
+        Assert.Equal("TestCompany_db", listed.Rows.Cast(Of DataRow)().Single()("databasename"))
+    End Sub
+
     ' The company screen's edit renames the focused company in the registry (its rename screen, saved), and the list
     ' shows the new name.
     <Fact>
@@ -89,8 +108,9 @@ Public Class CompanyRegistryTests
     ''' With a button: the screen shown, the button pressed on the focused company, each box it opens given to answer.</summary>
     Private Shared Function ShowCompanies(registry As String, Optional button As String = Nothing, Optional answer As Action(Of Form) = Nothing) As (Grid As DataTable, Status As String)
         Dim settings = CType(GetType(FrmChoseCombany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
-        Dim names = {"server_name", "name_sa", "pas_sa", "Company_db"}
-        Dim saved = names.Select(Function(n) settings(n)).ToList()
+        ' Every setting is kept, as a saved connection screen reloads them all from the file (one read loads them first).
+        settings("server_name").ToString()
+        Dim saved = settings.PropertyValues.Cast(Of SettingsPropertyValue)().ToDictionary(Function(p) p.Name, Function(p) p.PropertyValue)
         Dim culture = Threading.Thread.CurrentThread.CurrentUICulture
         Try
             settings("server_name") = Server : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = registry
@@ -113,7 +133,9 @@ Public Class CompanyRegistryTests
                 Return (CType(grid.DataSource, DataTable), form.Controls.Find("ResidentStartupStatus", True).Single().Text)
             End Using
         Finally
-            For i = 0 To names.Length - 1 : settings(names(i)) = saved(i) : Next
+            For Each value In saved : settings(value.Key) = value.Value : Next
+            ' A saved connection screen wrote the user's settings file: it gets them back too.
+            If button = "BtnSQL" Then settings.Save()
             Threading.Thread.CurrentThread.CurrentUICulture = culture
         End Try
     End Function
