@@ -1201,6 +1201,7 @@ CREATE TABLE [dbo].[TblItem] (
     [ItemStopPay] decimal(18,3) NULL DEFAULT 0,
     [ItemStoreName] nvarchar(250) NULL,
     [ItemTalabyaPrinter] nvarchar(250) NULL,
+    [ItemTreeID] bigint NULL,
     [ItemType] bigint NULL DEFAULT 0,
     [ItemWarning] nvarchar(250) NULL,
     [KeyName] nvarchar(250) NULL,

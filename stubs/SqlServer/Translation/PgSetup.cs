@@ -196,6 +196,15 @@ END $f$;
 CREATE OR REPLACE FUNCTION tsql.hashbytes(text, text) RETURNS bytea LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE upper($1) WHEN 'MD5' THEN decode(md5(convert_to($2, 'UTF16LE')), 'hex') WHEN 'SHA2_512' THEN sha512(convert_to($2, 'UTF8')) ELSE sha256(convert_to($2, 'UTF8')) END $f$;
 
+CREATE OR REPLACE FUNCTION tsql.hashbytes(text, bytea) RETURNS bytea LANGUAGE sql IMMUTABLE AS $f$
+  SELECT CASE upper($1) WHEN 'MD5' THEN decode(md5($2), 'hex') WHEN 'SHA2_512' THEN sha512($2) ELSE sha256($2) END $f$;
+-- CONVERT(uniqueidentifier, binary): the first 16 bytes (zeros after a shorter value), its first three groups little-endian as SQL Server reads them
+CREATE OR REPLACE FUNCTION tsql.bytea_uuid(bytea) RETURNS uuid LANGUAGE sql IMMUTABLE STRICT AS $f$
+  SELECT encode(substr(b, 4, 1) || substr(b, 3, 1) || substr(b, 2, 1) || substr(b, 1, 1) || substr(b, 6, 1) || substr(b, 5, 1)
+                || substr(b, 8, 1) || substr(b, 7, 1) || substr(b, 9, 8), 'hex')::uuid
+    FROM (SELECT $1 || '\x00000000000000000000000000000000'::bytea AS b) x $f$;
+DROP CAST IF EXISTS (bytea AS uuid);
+CREATE CAST (bytea AS uuid) WITH FUNCTION tsql.bytea_uuid(bytea);
 CREATE OR REPLACE FUNCTION tsql.crypt_gen_random(integer) RETURNS bytea LANGUAGE sql VOLATILE AS
   $f$SELECT decode(string_agg(lpad(to_hex(floor(random() * 256)::int), 2, '0'), ''), 'hex') FROM generate_series(1, $1)$f$;
 -- (no sequence: SCOPE_IDENTITY() is PostgreSQL's lastval(), which a rowversion default must not move)
@@ -711,6 +720,9 @@ CREATE OR REPLACE VIEW sys.database_files AS
          current_setting('data_directory')::citext AS physical_name, (pg_database_size(current_database()) / 8192)::int AS size, 0::smallint AS state, 'ONLINE'::citext AS state_desc
   UNION ALL
   SELECT 2, 1::smallint, 'LOG'::citext, (current_database() || '_log')::citext, current_setting('data_directory')::citext, 128, 0::smallint, 'ONLINE'::citext;
+-- IDENTITY_CACHE is off: PostgreSQL's identity sequences (cache 1) leave no gaps behind a restart
+CREATE OR REPLACE VIEW sys.database_scoped_configurations AS
+  SELECT 6 AS configuration_id, 'IDENTITY_CACHE'::citext AS name, 0::bigint AS value, NULL::bigint AS value_for_secondary, false AS is_value_default;
 CREATE OR REPLACE VIEW sys.master_files AS
   SELECT d.database_id, f.file_id, f.type, f.type_desc, (d.name || CASE WHEN f.type = 1 THEN '_log' ELSE '' END)::citext AS name, f.physical_name, f.size, f.state, f.state_desc
     FROM sys.databases d CROSS JOIN (SELECT file_id, type, type_desc, physical_name, size, state, state_desc FROM sys.database_files) f;
