@@ -13,6 +13,10 @@ Public Class HeadlessJobTests
         Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
         Call New VelratoServiceConnectionConfig With {.ServerName = "127.0.0.1", .AccessPort = If(port, ""), .UserName = "sa", .Password = "Telva.Local1", .RegistryDatabase = "A_TelvaBex"}.Save()
         Dim host = GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True)
+        ' The host takes the service's connection into the program's settings; the port setting is put back after.
+        Dim settings = CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim modulePort = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort")
+        Dim ports = {settings("AccessPort"), modulePort.GetValue(Nothing)}
         Dim args As Object() = {New ReadOnlyCollection(Of String)({"--sila-service-company", database}), 0}
         Assert.True(CBool(host.GetMethod("TryHandle").Invoke(Nothing, args)))
         Dim log = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single())
@@ -27,6 +31,7 @@ Public Class HeadlessJobTests
         End Using
         ' The desktop's screens of the later tests in this process show their messages again.
         host.GetField("_isHeadless", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+        settings("AccessPort") = ports(0) : modulePort.SetValue(Nothing, ports(1))
         Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
         Assert.Contains("خدمات الجهاز الرئيسي تعمل لهذه الشركة", status)
         Assert.EndsWith("STATE متوقفة", IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single()).TrimEnd())
