@@ -599,7 +599,7 @@ CREATE OR REPLACE VIEW sys.columns AS
     FROM pg_attribute a
     JOIN pg_class c ON c.oid = a.attrelid AND c.relkind IN ('r', 'p', 'v', 'm')
     CROSS JOIN LATERAL (SELECT tsql.column_type(a.attrelid, a.attnum) AS ty) ct
-    LEFT JOIN sys.types t ON t.name = tsql.type_base(ct.ty)
+    LEFT JOIN sys.types t ON t.name = (CASE tsql.type_base(ct.ty) WHEN 'rowversion' THEN 'timestamp' ELSE tsql.type_base(ct.ty) END)
    WHERE a.attnum > 0 AND NOT a.attisdropped;
 CREATE OR REPLACE VIEW sys.all_columns AS SELECT * FROM sys.columns;
 CREATE OR REPLACE VIEW sys.identity_columns AS
