@@ -2837,7 +2837,7 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblL
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [TemplateKind] bigint NULL DEFAULT 0,
+    [TemplateKind] nvarchar(30) NULL,
     [TemplateName] nvarchar(250) NULL,
     [TemplateTitle] nvarchar(250) NULL,
     [TubeTypeID] bigint NULL DEFAULT 0)
@@ -2850,7 +2850,7 @@ IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'PrintNote') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'TemplateKind') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [TemplateKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'TemplateKind') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [TemplateKind] nvarchar(30) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'TemplateName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [TemplateName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'TemplateTitle') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [TemplateTitle] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'TubeTypeID') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [TubeTypeID] bigint NULL DEFAULT 0

@@ -1642,7 +1642,7 @@ CREATE TABLE [dbo].[TblLabResultTemplate] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [TemplateKind] bigint NULL DEFAULT 0,
+    [TemplateKind] nvarchar(30) NULL,
     [TemplateName] nvarchar(250) NULL,
     [TemplateTitle] nvarchar(250) NULL,
     [TubeTypeID] bigint NULL DEFAULT 0
