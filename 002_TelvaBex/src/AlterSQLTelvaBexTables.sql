@@ -516,14 +516,14 @@ IF COL_LENGTH(N'dbo.TblDocEiada', N'ItemID') IS NULL ALTER TABLE [dbo].[TblDocEi
 
 --[TblDoctor]
 IF OBJECT_ID(N'dbo.TblDoctor', N'U') IS NULL CREATE TABLE [dbo].[TblDoctor] (
-    [CallNisba] decimal(18,3) NULL DEFAULT 0,
+    [CallNisba] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocCallNisba] decimal(18,3) NULL DEFAULT 0,
+    [DocCallNisba] nvarchar(250) NULL,
     [DocName] nvarchar(250) NULL,
     [DocNisba] nvarchar(250) NULL,
-    [DocNo] bigint NULL DEFAULT 0,
+    [DocNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -535,11 +535,11 @@ IF OBJECT_ID(N'dbo.TblDoctor', N'U') IS NULL CREATE TABLE [dbo].[TblDoctor] (
     [SaveUser] bigint NULL DEFAULT 0,
     [Takhasos] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblDoctor', N'CallNisba') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [CallNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctor', N'CallNisba') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [CallNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctor', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctor', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblDoctor', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDoctor', N'DocCallNisba') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DocCallNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctor', N'DocCallNisba') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DocCallNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctor', N'DocName') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DocName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctor', N'DocNisba') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DocNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctor', N'DocNo') IS NULL ALTER TABLE [dbo].[TblDoctor] ADD [DocNo] bigint NULL DEFAULT 0
@@ -1036,7 +1036,7 @@ IF OBJECT_ID(N'dbo.TblEwa', N'U') IS NULL CREATE TABLE [dbo].[TblEwa] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EnterDate] datetime NULL,
-    [EnterNo] bigint NULL DEFAULT 0,
+    [EnterNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EnterTime] datetime NULL,
     [ExitDate] datetime NULL,
     [ExitTime] datetime NULL,

@@ -317,14 +317,14 @@ CREATE TABLE [dbo].[TblDocEiada] (
 GO
 
 CREATE TABLE [dbo].[TblDoctor] (
-    [CallNisba] decimal(18,3) NULL DEFAULT 0,
+    [CallNisba] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocCallNisba] decimal(18,3) NULL DEFAULT 0,
+    [DocCallNisba] nvarchar(250) NULL,
     [DocName] nvarchar(250) NULL,
     [DocNisba] nvarchar(250) NULL,
-    [DocNo] bigint NULL DEFAULT 0,
+    [DocNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -618,7 +618,7 @@ CREATE TABLE [dbo].[TblEwa] (
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
     [EnterDate] datetime NULL,
-    [EnterNo] bigint NULL DEFAULT 0,
+    [EnterNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EnterTime] datetime NULL,
     [ExitDate] datetime NULL,
     [ExitTime] datetime NULL,
