@@ -5485,10 +5485,10 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
-    [NumberPadding] nvarchar(250) NULL,
+    [NumberPadding] int NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
-    [NumberYearly] decimal(18,3) NULL DEFAULT 0,
+    [NumberYearly] bit NULL DEFAULT 0,
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
@@ -5602,10 +5602,10 @@ IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] 
 IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] int NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPrefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPrefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberYear') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYear] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningBank] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
@@ -6258,7 +6258,6 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeCurrID] bigint NULL DEFAULT 0,
     [TreeDetails] nvarchar(max) NULL,
     [TreeGroup] nvarchar(250) NULL,
-    [TreeID_1] bigint NULL DEFAULT 0,
     [TreeIdNumber] nvarchar(250) NULL,
     [TreeIdType] nvarchar(250) NULL,
     [TreeLevel] bigint NULL DEFAULT 0,
@@ -6333,7 +6332,6 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTree]
 IF COL_LENGTH(N'dbo.TblTree', N'TreeCurrID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeDetails') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'TreeID_1') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeID_1] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0

@@ -60,7 +60,12 @@ Partial Public Class FrmSearchTree
         ' This reuses the unpaged grid body with the account number as the search text.
         ' Availability is therefore judged by the same scope, permission and sub-ledger predicates
         ' as the grid.
-        Return BuildAccountSql(Function() "SELECT COUNT(*) AS N FROM (" & BuildAccountGridBody(AccountNumberSearchText(id), False) & ") scoped")
+        ' The body's closing ORDER BY and OPTION can't stand inside a derived table: the count leaves them out and
+        ' takes the OPTION itself.
+        Return BuildAccountSql(Function()
+                                   Dim body = BuildAccountGridBody(AccountNumberSearchText(id), False)
+                                   Return "SELECT COUNT(*) AS N FROM (" & body.Substring(0, body.LastIndexOf(" ORDER BY ", StringComparison.Ordinal)) & ") scoped OPTION(MAXRECURSION 100)"
+                               End Function)
     End Function
 
     ' The account's number as search text. An account that no longer exists gets a word that
