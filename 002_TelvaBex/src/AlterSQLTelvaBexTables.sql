@@ -5127,18 +5127,18 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Family] nvarchar(250) NULL,
-    [IsQaidFirst] bit NULL DEFAULT 0,
+    [IsQaidFirst] bigint NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidDate] datetime NULL,
-    [QaidDon] decimal(18,3) NULL DEFAULT 0,
+    [QaidDon] int NULL DEFAULT 0,
     [QaidNote] nvarchar(max) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
     [ReminderNote] nvarchar(max) NULL,
-    [ReminderTime] datetime NULL,
+    [ReminderTime] time NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
@@ -5160,18 +5160,18 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'EditDate') IS NULL ALTER TABLE [dbo].[TblQaidN
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'Family') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [Family] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidLast') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidLast] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidNote') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderNote') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderTime] datetime NULL
+IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderTime] time NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'RolloverID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [RolloverID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [SaveTime] time NULL

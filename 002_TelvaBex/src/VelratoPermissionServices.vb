@@ -327,7 +327,7 @@ Public NotInheritable Class VelratoJournalCommandRecordContext
         Try
             Dim values As New Dictionary(Of String, Long)(StringComparer.OrdinalIgnoreCase)
             ' All eight columns must exist. A missing column fails construction.
-            For Each name In {"QaidID", "DocumentType", "DocumentID", "SaveUser", "DocumentWait", "Del", "QaidDon", "__VelratoJournalType"}
+            For Each name In {"QaidID", "DocumentType", "DocumentID", "SaveUser", "DocumentWait", "Del", "QaidDon", "__SilaJournalType"}
                 If Not row.Table.Columns.Contains(name) Then
                     Return False
                 End If
@@ -349,7 +349,7 @@ Public NotInheritable Class VelratoJournalCommandRecordContext
             If values("QaidID") <> expectedQaid OrElse values("DocumentType") <= 0 OrElse
                (expectedSheet > 0 AndAlso values("DocumentType") <> expectedSheet) OrElse
                values("DocumentID") <= 0 OrElse values("SaveUser") < 0 OrElse
-               values("__VelratoJournalType") <> 11 Then
+               values("__SilaJournalType") <> 11 Then
                 Return False
             End If
             ' Control states must be 0 or 1. This also keeps the CInt conversions below in range.

@@ -55,4 +55,87 @@ Public Class AccountsJobTests
                                          End Using
                                      End Sub)
     End Sub
+    ''' <summary>Runs act; answers each box it opens (Yes/OK), picks the account in an account search, and returns the boxes' texts.</summary>
+    Private Shared Function Boxes(act As Action, Optional account As String = "") As String
+        Dim seen As New List(Of String), picked = False, searched = Date.MinValue
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            If TypeOf box Is FrmSearchTree AndAlso picked Then
+                                                seen.Add("search left open") : box.Close() : Continue For
+                                            ElseIf TypeOf box Is FrmSearchTree Then
+                                                Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                Dim search = box.Controls.Find("TxtSearch", True).Single()
+                                                If list.RowCount = 0 AndAlso Now > searched.AddSeconds(3) Then
+                                                    searched = Now
+                                                    search.Text = account
+                                                    Press(search, Keys.Enter)
+                                                End If
+                                                Dim found = Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "TreeNum")) = account).ToList()
+                                                If found.Count = 0 Then Continue For
+                                                list.FocusedRowHandle = found(0)
+                                                picked = True
+                                                box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                                                Continue For
+                                            End If
+                                            seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
+                                            box.DialogResult = If(box.AcceptButton IsNot Nothing, DialogResult.OK, DialogResult.Yes)
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            act()
+            Application.DoEvents()
+        End Using
+        Return String.Join(" | ", seen)
+    End Function
+
+    Private Shared Function All(c As Control) As IEnumerable(Of Control)
+        Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
+    End Function
+
+    Private Shared Function Prop(o As Object, name As String) As Object
+        Return o.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
+    End Function
+
+    ' Types one line on the journal's entry row: the amount on its side, then Enter on the account cell picks the account
+    ' in the search, and the line saves itself.
+    Private Shared Function TypeLine(journal As FrmQaidMaly, account As String, side As String, amount As Decimal) As String
+        Dim grid = CType(Prop(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+        Dim row = grid.RowCount - 1
+        grid.FocusedRowHandle = row
+        grid.SetRowCellValue(row, side, amount)
+        grid.FocusedColumn = grid.Columns("TreeName")
+        Dim control = CType(Prop(journal, "GridControl1"), Control)
+        Return Boxes(Sub() Press(control, Keys.Enter), account)
+    End Function
+
+    Private Shared Sub Press(control As Control, key As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, {New KeyEventArgs(key)})
+    End Sub
+
+    <Fact>
+    Public Sub JournalEntryTypedInSavesWithTheAllocatorsNumberAndRefusesPostingUnbalanced()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية"}, Sub()
+                                         Using main As New FrmMain()
+                                             Noting(main, AddressOf main.Show)
+                                             Dim item = CType(GetType(FrmMain).GetProperty("BarQaidMaly", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
+                                             ClosingBoxes(Sub() item.PerformClick())
+                                             Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single()
+                                             Try
+                                                 ' Salaries 100 on the debit side; the line saves itself once its account is picked.
+                                                 journal.Controls.Find("QaidNote", True).Single().Text = "December salaries paid from the main cash box"
+                                                 Assert.Equal("", TypeLine(journal, "3111", "Currma", 100D))
+                                                 Assert.True(CLng(journal.Controls.Find("QaidID", True).Single().Text) > 0)
+                                                 Assert.Equal("1", journal.Controls.Find("QaidMalyID", True).Single().Text)
+                                                 ' Posting it with one side only is refused with the screen's own message.
+                                                 Assert.Contains("القـيـد غير متوازن", Boxes(AddressOf CType(journal.Controls.Find("BtnQaidDon", True).Single(), Button).PerformClick))
+                                                 Assert.Equal("1", journal.Controls.Find("DocumentWait", True).Single().Text)
+                                             Finally
+                                                 Boxes(AddressOf journal.Close)
+                                             End Try
+                                         End Using
+                                     End Sub)
+    End Sub
 End Class

@@ -306,6 +306,8 @@ namespace SqlServerStandIn.Translation
                     return "hashtext(concat_ws('|', " + (args.Count == 1 && args[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard } ? "*" : All()) + "))";
 
                 // null handling
+                // a text literal first is never NULL: ISNULL(N'', '') is that text (PostgreSQL can't type two untyped literals)
+                case "ISNULL" when args[0] is StringLiteral: return "CAST(" + A(0) + " AS citext)";
                 case "ISNULL": return "tsql.isnull(" + string.Join(", ", Results(args)) + ")";
 
                 // strings
