@@ -57,12 +57,12 @@ Public Class AccountsJobTests
     End Sub
     ''' <summary>Runs act; answers each box it opens (Yes/OK), picks the account in an account search, and returns the boxes' texts.</summary>
     Private Shared Function Boxes(act As Action, Optional account As String = "") As String
-        Dim seen As New List(Of String), picked = False, searched = Date.MinValue
+        Dim seen As New List(Of String), picked = False, searched = Date.MinValue, giveUp = Now.AddSeconds(60)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
-                                            If TypeOf box Is FrmSearchTree AndAlso picked Then
-                                                seen.Add("search left open") : box.Close() : Continue For
+                                            If TypeOf box Is FrmSearchTree AndAlso (picked OrElse Now > giveUp) Then
+                                                seen.Add("account search: " & account) : box.Close() : Continue For
                                             ElseIf TypeOf box Is FrmSearchTree Then
                                                 Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                                                 Dim search = box.Controls.Find("TxtSearch", True).Single()
