@@ -5139,18 +5139,18 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [Family] nvarchar(250) NULL,
-    [IsQaidFirst] bit NULL DEFAULT 0,
+    [IsQaidFirst] bigint NULL DEFAULT 0,
     [IsQaidLast] bigint NULL DEFAULT 0,
     [KeyId] bigint NULL DEFAULT 0,
     [ProjectID] bigint NULL DEFAULT 0,
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidDate] datetime NULL,
-    [QaidDon] decimal(18,3) NULL DEFAULT 0,
+    [QaidDon] int NULL DEFAULT 0,
     [QaidNote] nvarchar(max) NULL,
     [QaidSheetID] bigint NULL DEFAULT 0,
     [ReminderDate] datetime NULL,
     [ReminderNote] nvarchar(max) NULL,
-    [ReminderTime] datetime NULL,
+    [ReminderTime] time NULL,
     [RolloverID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time NULL,
@@ -5172,18 +5172,18 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'EditDate') IS NULL ALTER TABLE [dbo].[TblQaidN
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'EditUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'Family') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [Family] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidFirst') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidFirst] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'IsQaidLast') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [IsQaidLast] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'KeyId') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [KeyId] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDate] datetime NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidDon') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidDon] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidNote') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'QaidSheetID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [QaidSheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderNote') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderTime] datetime NULL
+IF COL_LENGTH(N'dbo.TblQaidNo', N'ReminderTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [ReminderTime] time NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'RolloverID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [RolloverID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [SaveTime] time NULL
@@ -5501,10 +5501,10 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [Name] nvarchar(250) NULL,
     [NewAfterSave] bit NULL DEFAULT 0,
     [NextNumber] bigint NULL DEFAULT 0,
-    [NumberPadding] nvarchar(250) NULL,
+    [NumberPadding] int NULL,
     [NumberPrefix] nvarchar(250) NULL,
     [NumberYear] int NULL DEFAULT 0,
-    [NumberYearly] decimal(18,3) NULL DEFAULT 0,
+    [NumberYearly] bit NULL DEFAULT 0,
     [OpeningBank] decimal(18,3) NULL DEFAULT 0,
     [OpeningCash] decimal(18,3) NULL DEFAULT 0,
     [OrderWorkflow] decimal(18,3) NULL DEFAULT 0,
@@ -5618,10 +5618,10 @@ IF COL_LENGTH(N'dbo.TblSheet', N'LoanUtc') IS NULL ALTER TABLE [dbo].[TblSheet] 
 IF COL_LENGTH(N'dbo.TblSheet', N'Name') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NewAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NewAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'NextNumber') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NextNumber] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSheet', N'NumberPadding') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPadding] int NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberPrefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberPrefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'NumberYear') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYear] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'NumberYearly') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [NumberYearly] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningBank') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningBank] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OpeningCash') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OpeningCash] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'OrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [OrderWorkflow] decimal(18,3) NULL DEFAULT 0
@@ -6274,7 +6274,6 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [TreeCurrID] bigint NULL DEFAULT 0,
     [TreeDetails] nvarchar(max) NULL,
     [TreeGroup] nvarchar(250) NULL,
-    [TreeID_1] bigint NULL DEFAULT 0,
     [TreeIdNumber] nvarchar(250) NULL,
     [TreeIdType] nvarchar(250) NULL,
     [TreeLevel] bigint NULL DEFAULT 0,
@@ -6349,7 +6348,6 @@ IF COL_LENGTH(N'dbo.TblTree', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblTree]
 IF COL_LENGTH(N'dbo.TblTree', N'TreeCurrID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeCurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeDetails') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeDetails] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeGroup') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeGroup] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'TreeID_1') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeID_1] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'TreeIdNumber') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdNumber] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeIdType') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeIdType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'TreeLevel') IS NULL ALTER TABLE [dbo].[TblTree] ADD [TreeLevel] bigint NULL DEFAULT 0

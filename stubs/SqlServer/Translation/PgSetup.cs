@@ -20,13 +20,6 @@ SET search_path = dbo, public;
 -- bit is boolean: integers compare with it and are stored into it as SQL Server converts them.
 UPDATE pg_catalog.pg_cast SET castcontext = 'a'
  WHERE (castsource, casttarget) IN (('integer'::regtype, 'boolean'::regtype), ('boolean'::regtype, 'integer'::regtype)) AND castcontext = 'e';
--- A bigint (a parameter SqlClient sends as BigInt) is stored into a bit as SQL Server converts it: nonzero is 1.
-CREATE OR REPLACE FUNCTION tsql.bigint_to_bit(bigint) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> 0';
-DO $$ BEGIN
-  IF NOT EXISTS (SELECT 1 FROM pg_catalog.pg_cast WHERE castsource = 'bigint'::regtype AND casttarget = 'boolean'::regtype) THEN
-    CREATE CAST (bigint AS boolean) WITH FUNCTION tsql.bigint_to_bit(bigint) AS ASSIGNMENT;
-  END IF;
-END $$;
 CREATE OR REPLACE FUNCTION tsql.bool_eq_int(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = ($2 <> 0)';
 CREATE OR REPLACE FUNCTION tsql.int_eq_bool(integer, boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT ($1 <> 0) = $2';
 CREATE OR REPLACE FUNCTION tsql.bool_ne_int(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> ($2 <> 0)';
@@ -108,11 +101,13 @@ BEGIN
       EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean)', t, replace(t, ' ', '_'));
     END IF;
   END LOOP;
-  -- and a decimal is stored into bit as SQL Server stores it (not 0 is 1), e.g. OUTPUT inserted.<decimal> INTO @t(<bit>)
-  CREATE OR REPLACE FUNCTION tsql.numeric_to_bit(numeric) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 <> 0';
-  IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'numeric'::regtype AND casttarget = 'boolean'::regtype) THEN
-    CREATE CAST (numeric AS boolean) WITH FUNCTION tsql.numeric_to_bit(numeric) AS ASSIGNMENT;
-  END IF;
+  -- and a number stored in a bit column (INSERT/UPDATE, OUTPUT INTO) becomes 0/1 as SQL Server converts it
+  FOREACH t IN ARRAY ARRAY['bigint', 'smallint', 'numeric'] LOOP
+    EXECUTE format('CREATE OR REPLACE FUNCTION tsql.%s_to_bit(%s) RETURNS boolean LANGUAGE sql IMMUTABLE AS %L', t, t, 'SELECT $1 <> 0');
+    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = t::regtype AND casttarget = 'boolean'::regtype) THEN
+      EXECUTE format('CREATE CAST (%s AS boolean) WITH FUNCTION tsql.%s_to_bit(%s) AS ASSIGNMENT', t, t, t);
+    END IF;
+  END LOOP;
 END $$;
 
 -- built-in functions
