@@ -252,6 +252,8 @@ Partial Public Class FrmItemJard
         ' after that scope ends.
         Using SaveStatus.BeginLoading()
             OBJ.ClearControls(Me, "CLEAR")
+            ' The ids of the count saved last don't carry over: the next save is a new count.
+            FatoraID.Text = "" : QaidID.Text = ""
             ClassificationEditor.Level = SilaDocumentClassificationLevel.Normal
             DocumentType.Text = DocumentType_Sheet
             ShiftID.Text = 0

@@ -353,7 +353,6 @@ Partial Class FrmItemJard
         Me.StoreID.Size = New System.Drawing.Size(12, 22)
         Me.StoreID.TabIndex = 14
         Me.StoreID.TabStop = False
-        Me.StoreID.Tag = "CLEAR"
         Me.StoreID.Visible = False
         '
         'LabelControl16
@@ -379,7 +378,6 @@ Partial Class FrmItemJard
         Me.StoreName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
         Me.StoreName.Size = New System.Drawing.Size(173, 22)
         Me.StoreName.TabIndex = 6
-        Me.StoreName.Tag = "CLEAR"
         '
         'SearchedItemID
         '

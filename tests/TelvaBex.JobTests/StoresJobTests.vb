@@ -37,6 +37,10 @@ Public Class StoresJobTests
         Return String.Join(" | ", seen)
     End Function
 
+    Private Shared Sub Dbg(t As String)
+        IO.File.AppendAllText("/tmp/st2dbg.txt", Now.ToString("HH:mm:ss ") & t & vbLf)
+    End Sub
+
     Private Shared Function All(c As Control) As IEnumerable(Of Control)
         Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
     End Function
@@ -73,11 +77,63 @@ Public Class StoresJobTests
             Dim list = CType(card.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(card), DevExpress.XtraGrid.Views.Grid.GridView)
             Dim until = Now.AddSeconds(20)
             While list.RowCount < 2 AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
-            Assert.Equal({"Cement bag 50kg", "Steel rod 12mm"}, Enumerable.Range(0, list.RowCount).Select(Function(r) CStr(list.GetRowCellValue(r, "ItemName"))).OrderBy(Function(n) n))
+            Assert.Subset(Enumerable.Range(0, list.RowCount).Select(Function(r) CStr(list.GetRowCellValue(r, "ItemName"))).ToHashSet(), New HashSet(Of String) From {"Cement bag 50kg", "Steel rod 12mm"})
             Click(card, "BtnNew") : Click(card, "BtnNew")
             Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), "6221000000011")
             Assert.Equal("Cement bag 50kg", Field(card, "ItemName").Text)
             Assert.Equal(12.5D, CDec(Field(card, "ItemSar").Text))
+            card.Close()
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    Private Shared Sub Raise(form As Control, name As String, [event] As String, Optional typed As String = "")
+        Dim c = Field(form, name)
+        Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed)
+    End Sub
+
+    ''' <summary>The rows of a screen's list that name the item: the columns' values, one string a row.</summary>
+    Private Shared Function Rows(form As Form, item As String, ParamArray columns() As String) As String()
+        Dim list = CType(form.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), DevExpress.XtraGrid.Views.Grid.GridView)
+        Return Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "ItemName")) = item).Select(Function(r) String.Join(" ", columns.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
+    End Function
+
+    Private Shared Sub SaveItem(main As FrmMain, name As String, cost As String, barcode As String)
+        Dim card = Open(Of FrmItem)(main, "BarItem")
+        Click(card, "BtnNew") : Click(card, "BtnNew")
+        Field(card, "ItemName").Text = name : Field(card, "DefultUnitName").Text = "متر"
+        Field(card, "ItemCost").Text = cost : Field(card, "ItemBarcode").Text = barcode
+        Assert.Equal("", Click(card, "BtnSave"))
+        card.Close()
+    End Sub
+
+    ''' <summary>Counts the barcode's item on the stock count screen: the quantity typed, then saved; returns the shortage or
+    ''' surplus the screen worked out and its value.</summary>
+    Private Shared Function Count(screen As FrmItemJard, barcode As String, quantity As String) As String
+        Raise(screen, "TxtItemBarcode", "Click", barcode)
+        Field(screen, "FatoraKmia").Text = quantity
+        Raise(screen, "FatoraKmia", "Leave")
+        Dim worked = String.Join(" ", {"KmiaType", "Ajez", "Zyada", "AljardQema"}.Select(Function(f) Field(screen, f).Text))
+        Assert.Equal("", Click(screen, "BtnSave"))
+        Return worked
+    End Function
+
+    <Fact>
+    Public Sub StockCountPostsTheSurplusThenTheShortageAtTheItemsCost()
+        Dim main = SignedInMain()
+        Try
+            SaveItem(main, "Marble slab 2cm", "250", "6221000000035")
+            Dim screen = Open(Of FrmItemJard)(main, "BarItemJard")
+            Try
+                Assert.Contains("خطـأ في إدخال الصنــف", Click(screen, "BtnSave"))
+                Assert.Equal("زيـادة 0.000 40.000 10000.000", Count(screen, "6221000000035", "40"))
+                Assert.Equal("عـجـز 5.000 0.000 1250.000", Count(screen, "6221000000035", "35"))
+                ' The screen's list of counts: counted, surplus (in), shortage (out), value.
+                Assert.Equal({"زيادة 40.000 40.000 0.000 10000.000", "عجز 35.000 0.000 5.000 1250.000"}, Rows(screen, "Marble slab 2cm", "Note", "KmiaJard", "KmiaShra", "KmiaPay", "Sum"))
+            Finally
+                screen.Close()
+            End Try
         Finally
             Licence(Nothing)
         End Try

@@ -101,6 +101,13 @@ BEGIN
       EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean)', t, replace(t, ' ', '_'));
     END IF;
   END LOOP;
+  -- and a number of every type is stored into bit as SQL Server stores it (not 0 is 1)
+  FOREACH t IN ARRAY ARRAY['bigint', 'smallint', 'numeric'] LOOP
+    EXECUTE format('CREATE OR REPLACE FUNCTION tsql.%s_to_bit(%s) RETURNS boolean LANGUAGE sql IMMUTABLE AS %L', t, t, 'SELECT $1 <> 0');
+    IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = t::regtype AND casttarget = 'boolean'::regtype) THEN
+      EXECUTE format('CREATE CAST (%s AS boolean) WITH FUNCTION tsql.%s_to_bit(%s) AS ASSIGNMENT', t, t, t);
+    END IF;
+  END LOOP;
 END $$;
 
 -- built-in functions
