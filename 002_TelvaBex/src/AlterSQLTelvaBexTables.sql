@@ -1410,7 +1410,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [VelratoLineOrder] bigint NULL DEFAULT 0,
-    [WasteOfIDNumber] bigint NULL DEFAULT 0,
+    [WasteOfIDNumber] bigint NULL,
     [WastePercent] decimal(18,3) NULL DEFAULT 0,
     [WorkspaceMovement] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Aladad') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
@@ -1486,7 +1486,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'TreeCostID') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'VelratoLineOrder') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [VelratoLineOrder] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WasteOfIDNumber') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WasteOfIDNumber] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WasteOfIDNumber') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WasteOfIDNumber] bigint NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WastePercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WastePercent] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WorkspaceMovement') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WorkspaceMovement] nvarchar(250) NULL
 
@@ -5831,12 +5831,10 @@ IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblSto
 --[TblStoreItem]
 IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'Qty') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0

@@ -17,8 +17,9 @@ Public Class StoresJobTests
         GetType(FrmMain).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act; answers each box it opens (Yes/OK; an input box gets typed first) and returns their texts.</summary>
-    Private Shared Function Boxes(act As Action, Optional typed As String = "") As String
+    ''' <summary>Runs act and waits until done (a screen's search runs on); answers each box it opens (Yes/OK; an input box
+    ''' gets typed first) and returns their texts.</summary>
+    Private Shared Function Boxes(act As Action, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
@@ -32,14 +33,11 @@ Public Class StoresJobTests
                                     End Sub
             closer.Start()
             act()
-            Application.DoEvents()
+            Dim limit = Now.AddSeconds(20)
+            Do : Application.DoEvents() : Loop Until done Is Nothing OrElse done() OrElse Now > limit
         End Using
         Return String.Join(" | ", seen)
     End Function
-
-    Private Shared Sub Dbg(t As String)
-        IO.File.AppendAllText("/tmp/st2dbg.txt", Now.ToString("HH:mm:ss ") & t & vbLf)
-    End Sub
 
     Private Shared Function All(c As Control) As IEnumerable(Of Control)
         Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
@@ -57,8 +55,8 @@ Public Class StoresJobTests
         Return form.Controls.Find(name, True).First()
     End Function
 
-    Private Shared Function Click(form As Control, button As String, Optional typed As String = "") As String
-        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed)
+    Private Shared Function Click(form As Control, button As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing) As String
+        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed, done)
     End Function
 
     <Fact>
@@ -88,15 +86,15 @@ Public Class StoresJobTests
         End Try
     End Sub
 
-    Private Shared Sub Raise(form As Control, name As String, [event] As String, Optional typed As String = "")
+    Private Shared Sub Raise(form As Control, name As String, [event] As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing)
         Dim c = Field(form, name)
-        Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed)
+        Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed, done)
     End Sub
 
     ''' <summary>The rows of a screen's list that name the item: the columns' values, one string a row.</summary>
     Private Shared Function Rows(form As Form, item As String, ParamArray columns() As String) As String()
         Dim list = CType(form.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), DevExpress.XtraGrid.Views.Grid.GridView)
-        Return Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "ItemName")) = item).Select(Function(r) String.Join(" ", columns.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
+        Return Enumerable.Range(0, list.RowCount).Where(Function(r) item Is Nothing OrElse CStr(list.GetRowCellValue(r, "ItemName")) = item).Select(Function(r) String.Join(" ", columns.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
     End Function
 
     Private Shared Sub SaveItem(main As FrmMain, name As String, cost As String, barcode As String)
@@ -119,6 +117,14 @@ Public Class StoresJobTests
         Return worked
     End Function
 
+    ''' <summary>A new item (cost 250) counted at 40, then at 35.</summary>
+    Private Shared Sub Counted(main As FrmMain, name As String, barcode As String)
+        SaveItem(main, name, "250", barcode)
+        Dim screen = Open(Of FrmItemJard)(main, "BarItemJard")
+        Count(screen, barcode, "40") : Count(screen, barcode, "35")
+        screen.Close()
+    End Sub
+
     <Fact>
     Public Sub StockCountPostsTheSurplusThenTheShortageAtTheItemsCost()
         Dim main = SignedInMain()
@@ -133,6 +139,51 @@ Public Class StoresJobTests
                 Assert.Equal({"زيادة 40.000 40.000 0.000 10000.000", "عجز 35.000 0.000 5.000 1250.000"}, Rows(screen, "Marble slab 2cm", "Note", "KmiaJard", "KmiaShra", "KmiaPay", "Sum"))
             Finally
                 screen.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemMovementShowsTheCountsInAndOutWithTheRunningBalance()
+        Dim main = SignedInMain()
+        Try
+            Counted(main, "Marble slab 3cm", "6221000000042")
+            Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+            Try
+                Assert.Contains("اختر الصنف أولاً.", Click(report, "BtnSearch"))
+                Raise(report, "TxtItemBarcode", "Click", "6221000000042", Function() Field(report, "ItemName").Text <> "")
+                Click(report, "BtnSearch", done:=Function() Rows(report, Nothing).Length > 0)
+                ' The balance brought forward, then each count in or out with the balance after it.
+                Assert.Equal({"رصيد سابق 0 0 0", "تسويات جردية 40.000 0.000 40.000", "تسويات جردية 0.000 5.000 35.000"}, Rows(report, Nothing, "DocumentTypeName", "KmiaShra", "KmiaPay", "Melsavel"))
+            Finally
+                report.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemBalancesShowTheCountedBalanceAndItsValue()
+        Dim main = SignedInMain()
+        Try
+            Counted(main, "Marble slab 4cm", "6221000000059")
+            Dim report = Open(Of FrmMakhzonMelsavel)(main, "BarItemMelsavel")
+            Try
+                Boxes(Sub() Application.DoEvents(), done:=Function() Rows(report, "Marble slab 4cm").Length > 0)
+                ' The items in stock as the screen opens: the counted balance, the item's cost, the stock value, the store.
+                Assert.Equal({"35.000 250.000000 8750.0000 المخزن الرئيسي"}, Rows(report, "Marble slab 4cm", "ItemMelsavel", "ItemCost", "ItemQema", "StoreName"))
+                ' Balances over a figure: a word is refused with the screen's message; over 35 leaves the item out.
+                CType(Field(report, "CmbItemMelsavel"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 4
+                Field(report, "TxtItemMelsavel").Text = "thirty"
+                Assert.Contains("أدخل قيمة رقمية لمقارنة الرصيد", Click(report, "BtnSearch"))
+                Field(report, "TxtItemMelsavel").Text = "35"
+                Click(report, "BtnSearch", done:=Function() Rows(report, "Marble slab 4cm").Length = 0)
+                Assert.Empty(Rows(report, "Marble slab 4cm"))
+            Finally
+                report.Close()
             End Try
         Finally
             Licence(Nothing)

@@ -847,7 +847,7 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [VelratoLineOrder] bigint NULL DEFAULT 0,
-    [WasteOfIDNumber] bigint NULL DEFAULT 0,
+    [WasteOfIDNumber] bigint NULL,
     [WastePercent] decimal(18,3) NULL DEFAULT 0,
     [WorkspaceMovement] nvarchar(250) NULL
 )
@@ -3648,7 +3648,6 @@ GO
 
 CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,

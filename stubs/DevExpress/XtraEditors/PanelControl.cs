@@ -104,5 +104,16 @@ namespace DevExpress.XtraEditors
         public bool AllowTouchScroll { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
+
+        /// <summary>Mono's ScrollableControl leaves a scroll bar's Maximum at -1 when the control was narrower (lower) than the
+        /// other bar with nothing to scroll that way; the next layout that hides the bar sets its Value to 0 and throws. The
+        /// Maximum is kept at 0 or more.</summary>
+        protected override void OnLayout(LayoutEventArgs levent)
+        {
+            foreach (var name in new[] { "hscrollbar", "vscrollbar" })
+                if (typeof(ScrollableControl).GetField(name, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(this) is ScrollBar bar && bar.Maximum < 0)
+                    bar.Maximum = 0;
+            base.OnLayout(levent);
+        }
     }
 }
