@@ -10,7 +10,8 @@ Partial Public Class SilaDataAccess
     Private ReadOnly CulterUIInfo As Globalization.CultureInfo = Globalization.CultureInfo.CurrentUICulture
 
     ' One control's value into the row's column of the same name, by the legacy save rules: Tag
-    ' "SKIP_Save" keeps the control out; images go in as JPEG bytes, editors as their EditValue,
+    ' "SKIP_Save" keeps the control out; images go in as JPEG bytes, a combo box tagged "index" as
+    ' its selected index, editors as their EditValue,
     ' check boxes as their state, pickers and number boxes as their value, bound combo boxes as
     ' their SelectedValue, other controls as their text. An empty value goes in as DBNull (a blank
     ' text too, unless the column is text).
@@ -19,6 +20,8 @@ Partial Public Class SilaDataAccess
         Dim value As Object
         If TypeOf control Is Windows.Forms.PictureBox OrElse TypeOf control Is DevExpress.XtraEditors.PictureEdit Then
             value = EncyrptImge(control)
+        ElseIf String.Equals(Convert.ToString(control.Tag, Globalization.CultureInfo.InvariantCulture), "index", StringComparison.Ordinal) AndAlso TypeOf control Is DevExpress.XtraEditors.ComboBoxEdit Then
+            value = CType(control, DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex
         ElseIf TypeOf control Is DevExpress.XtraEditors.BaseEdit Then
             value = CType(control, DevExpress.XtraEditors.BaseEdit).EditValue
         ElseIf TypeOf control Is Windows.Forms.CheckBox Then

@@ -4,12 +4,12 @@ Imports TelvaBex
 
 ' The stores jobs as a user runs them: signed in on a company made from the template (SignedInCompany), each screen
 ' opened from FrmMain's ribbon item, on the SQL Server stand-in. The licence check (which refuses here) stays in the
-' program; the tests begin behind it, with the licence's answer for the inventory module.
+' program; the tests begin behind it, with the licence's answer for the inventory and work-order modules.
 Public Class StoresJobTests
 
     Private Shared Function SignedInMain() As FrmMain
         SignedInCompany.Ensure()
-        Licence(Function(tag) If(tag = "المخزون", True, CType(Nothing, Boolean?)))
+        Licence(Function(tag) If(tag = "المخزون" OrElse tag = "أوامر العمل", True, CType(Nothing, Boolean?)))
         Return New FrmMain()
     End Function
 
@@ -184,6 +184,27 @@ Public Class StoresJobTests
                 Assert.Empty(Rows(report, "Marble slab 4cm"))
             Finally
                 report.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WorkOrderSavesAndIsListedPending()
+        Dim main = SignedInMain()
+        Try
+            Dim order = Open(Of FrmGarmetraAmal)(main, "BarGarmetraAmal")
+            Try
+                ' The order's own page (the screen opens on its costs page).
+                CType(Field(order, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Field(order, "XtraTabPageGarmetraAmal"), DevExpress.XtraTab.XtraTabPage)
+                Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(order, "BtnSave"))
+                Field(order, "GarmetraAmalName").Text = "Kitchen worktop, villa 7"
+                Assert.Equal("", Click(order, "BtnSave"))
+                ' The screen's list of open orders: name, state and type.
+                Assert.Contains("Kitchen worktop, villa 7 أمر عمل معلق أمر عمل صناعي", Rows(order, Nothing, "GarmetraAmalName", "GarmetraAmalStateName", "GarmetraAmalTypeName"))
+            Finally
+                order.Close()
             End Try
         Finally
             Licence(Nothing)

@@ -945,6 +945,8 @@ CREATE TABLE [dbo].[TblGarmetraAmal] (
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
