@@ -47,7 +47,7 @@ Public Class StoresJobTests
         Dim item = CType(GetType(FrmMain).GetProperty(bar, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
         Dim shown = Boxes(AddressOf item.PerformClick)
         Dim form = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-        If form Is Nothing Then Throw New InvalidOperationException(bar & ": " & shown)
+        If form Is Nothing OrElse Not form.Visible Then Throw New InvalidOperationException(bar & ": " & shown)
         Return form
     End Function
 
@@ -75,7 +75,7 @@ Public Class StoresJobTests
             Dim list = CType(card.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(card), DevExpress.XtraGrid.Views.Grid.GridView)
             Dim until = Now.AddSeconds(20)
             While list.RowCount < 2 AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
-            Assert.Subset(Enumerable.Range(0, list.RowCount).Select(Function(r) CStr(list.GetRowCellValue(r, "ItemName"))).ToHashSet(), New HashSet(Of String) From {"Cement bag 50kg", "Steel rod 12mm"})
+            Assert.Subset(Enumerable.Range(0, list.RowCount).Select(Function(r) Convert.ToString(list.GetRowCellValue(r, "ItemName"))).ToHashSet(), New HashSet(Of String) From {"Cement bag 50kg", "Steel rod 12mm"})
             Click(card, "BtnNew") : Click(card, "BtnNew")
             Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), "6221000000011")
             Assert.Equal("Cement bag 50kg", Field(card, "ItemName").Text)
@@ -91,10 +91,10 @@ Public Class StoresJobTests
         Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed, done)
     End Sub
 
-    ''' <summary>The rows of a screen's list that name the item: the columns' values, one string a row.</summary>
+    ''' <summary>The rows of a screen's list that name the item (all with Nothing): the columns' values, one string a row.</summary>
     Private Shared Function Rows(form As Form, item As String, ParamArray columns() As String) As String()
         Dim list = CType(form.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), DevExpress.XtraGrid.Views.Grid.GridView)
-        Return Enumerable.Range(0, list.RowCount).Where(Function(r) item Is Nothing OrElse CStr(list.GetRowCellValue(r, "ItemName")) = item).Select(Function(r) String.Join(" ", columns.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
+        Return Enumerable.Range(0, list.RowCount).Where(Function(r) item Is Nothing OrElse Convert.ToString(list.GetRowCellValue(r, "ItemName")) = item).Select(Function(r) String.Join(" ", columns.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
     End Function
 
     Private Shared Sub SaveItem(main As FrmMain, name As String, cost As String, barcode As String)
@@ -172,7 +172,8 @@ Public Class StoresJobTests
             Counted(main, "Marble slab 4cm", "6221000000059")
             Dim report = Open(Of FrmMakhzonMelsavel)(main, "BarItemMelsavel")
             Try
-                Boxes(Sub() Application.DoEvents(), done:=Function() Rows(report, "Marble slab 4cm").Length > 0)
+                ' (the search the screen starts as it opens keeps its inputs off until it ends)
+                Assert.Equal("", Click(report, "BtnSearch", done:=Function() Field(report, "BtnSearch").Enabled AndAlso Rows(report, "Marble slab 4cm").Length > 0))
                 ' The items in stock as the screen opens: the counted balance, the item's cost, the stock value, the store.
                 Assert.Equal({"35.000 250.000000 8750.0000 المخزن الرئيسي"}, Rows(report, "Marble slab 4cm", "ItemMelsavel", "ItemCost", "ItemQema", "StoreName"))
                 ' Balances over a figure: a word is refused with the screen's message; over 35 leaves the item out.
