@@ -1412,7 +1412,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [UnitID] bigint NULL DEFAULT 0,
     [UnitKmia] decimal(18,3) NULL DEFAULT 0,
     [VelratoLineOrder] bigint NULL DEFAULT 0,
-    [WasteOfIDNumber] bigint NULL DEFAULT 0,
+    [WasteOfIDNumber] bigint NULL,
     [WastePercent] decimal(18,3) NULL DEFAULT 0,
     [WorkspaceMovement] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'Aladad') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [Aladad] decimal(18,3) NULL DEFAULT 0
@@ -1488,7 +1488,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'TreeCostID') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'UnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [UnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'VelratoLineOrder') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [VelratoLineOrder] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WasteOfIDNumber') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WasteOfIDNumber] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WasteOfIDNumber') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WasteOfIDNumber] bigint NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WastePercent') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WastePercent] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'WorkspaceMovement') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [WorkspaceMovement] nvarchar(250) NULL
 
@@ -1631,6 +1631,8 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [ProjectItemID] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0,
     [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [TreeCostID] bigint NULL DEFAULT 0,
@@ -1663,6 +1665,8 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'ProjectItemID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [ProjectItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalClose') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalClose] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'QaidID_GarmetraAmalCost') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [QaidID_GarmetraAmalCost] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'StoreID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [StoreID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [TreeCostID] bigint NULL DEFAULT 0
@@ -5847,12 +5851,10 @@ IF COL_LENGTH(N'dbo.TblStore', N'StoreTreeID') IS NULL ALTER TABLE [dbo].[TblSto
 --[TblStoreItem]
 IF OBJECT_ID(N'dbo.TblStoreItem', N'U') IS NULL CREATE TABLE [dbo].[TblStoreItem] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ItemCost] decimal(21,6) NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
     [Qty] decimal(18,3) NULL DEFAULT 0,
     [StoreID] bigint NULL DEFAULT 0,
     [StoreMelsavel] decimal(18,3) NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemCost') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemCost] decimal(21,6) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'ItemID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'Qty') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [Qty] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreID') IS NULL ALTER TABLE [dbo].[TblStoreItem] ADD [StoreID] bigint NULL DEFAULT 0

@@ -4,12 +4,12 @@ Imports TelvaBex
 
 ' The stores jobs as a user runs them: signed in on a company made from the template (SignedInCompany), each screen
 ' opened from FrmMain's ribbon item, on the SQL Server stand-in. The licence check (which refuses here) stays in the
-' program; the tests begin behind it, with the licence's answer for the inventory module.
+' program; the tests begin behind it, with the licence's answer for the inventory and work-order modules.
 Public Class StoresJobTests
 
     Private Shared Function SignedInMain() As FrmMain
         SignedInCompany.Ensure()
-        Licence(Function(tag) If(tag = "المخزون", True, CType(Nothing, Boolean?)))
+        Licence(Function(tag) If(tag = "المخزون" OrElse tag = "أوامر العمل", True, CType(Nothing, Boolean?)))
         Return New FrmMain()
     End Function
 
@@ -17,8 +17,9 @@ Public Class StoresJobTests
         GetType(FrmMain).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act; answers each box it opens (Yes/OK; an input box gets typed first) and returns their texts.</summary>
-    Private Shared Function Boxes(act As Action, Optional typed As String = "") As String
+    ''' <summary>Runs act and waits until done (a screen's search runs on); answers each box it opens (Yes/OK; an input box
+    ''' gets typed first) and returns their texts.</summary>
+    Private Shared Function Boxes(act As Action, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
@@ -32,7 +33,8 @@ Public Class StoresJobTests
                                     End Sub
             closer.Start()
             act()
-            Application.DoEvents()
+            Dim limit = Now.AddSeconds(20)
+            Do : Application.DoEvents() : Loop Until done Is Nothing OrElse done() OrElse Now > limit
         End Using
         Return String.Join(" | ", seen)
     End Function
@@ -45,7 +47,7 @@ Public Class StoresJobTests
         Dim item = CType(GetType(FrmMain).GetProperty(bar, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
         Dim shown = Boxes(AddressOf item.PerformClick)
         Dim form = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-        If form Is Nothing Then Throw New InvalidOperationException(bar & ": " & shown)
+        If form Is Nothing OrElse Not form.Visible Then Throw New InvalidOperationException(bar & ": " & shown)
         Return form
     End Function
 
@@ -53,8 +55,8 @@ Public Class StoresJobTests
         Return form.Controls.Find(name, True).First()
     End Function
 
-    Private Shared Function Click(form As Control, button As String, Optional typed As String = "") As String
-        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed)
+    Private Shared Function Click(form As Control, button As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing) As String
+        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed, done)
     End Function
 
     <Fact>
@@ -73,11 +75,138 @@ Public Class StoresJobTests
             Dim list = CType(card.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(card), DevExpress.XtraGrid.Views.Grid.GridView)
             Dim until = Now.AddSeconds(20)
             While list.RowCount < 2 AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
-            Assert.Equal({"Cement bag 50kg", "Steel rod 12mm"}, Enumerable.Range(0, list.RowCount).Select(Function(r) CStr(list.GetRowCellValue(r, "ItemName"))).OrderBy(Function(n) n))
+            Assert.Subset(Enumerable.Range(0, list.RowCount).Select(Function(r) Convert.ToString(list.GetRowCellValue(r, "ItemName"))).ToHashSet(), New HashSet(Of String) From {"Cement bag 50kg", "Steel rod 12mm"})
             Click(card, "BtnNew") : Click(card, "BtnNew")
             Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), "6221000000011")
             Assert.Equal("Cement bag 50kg", Field(card, "ItemName").Text)
             Assert.Equal(12.5D, CDec(Field(card, "ItemSar").Text))
+            card.Close()
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    Private Shared Sub Raise(form As Control, name As String, [event] As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing)
+        Dim c = Field(form, name)
+        Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed, done)
+    End Sub
+
+    ''' <summary>The rows of a screen's list that name the item (all with Nothing): the columns' values, one string a row.</summary>
+    Private Shared Function Rows(form As Form, item As String, ParamArray columns() As String) As String()
+        Dim list = CType(form.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), DevExpress.XtraGrid.Views.Grid.GridView)
+        Return Enumerable.Range(0, list.RowCount).Where(Function(r) item Is Nothing OrElse Convert.ToString(list.GetRowCellValue(r, "ItemName")) = item).Select(Function(r) String.Join(" ", columns.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
+    End Function
+
+    Private Shared Sub SaveItem(main As FrmMain, name As String, cost As String, barcode As String)
+        Dim card = Open(Of FrmItem)(main, "BarItem")
+        Click(card, "BtnNew") : Click(card, "BtnNew")
+        Field(card, "ItemName").Text = name : Field(card, "DefultUnitName").Text = "متر"
+        Field(card, "ItemCost").Text = cost : Field(card, "ItemBarcode").Text = barcode
+        Assert.Equal("", Click(card, "BtnSave"))
+        card.Close()
+    End Sub
+
+    ''' <summary>Counts the barcode's item on the stock count screen: the quantity typed, then saved; returns the shortage or
+    ''' surplus the screen worked out and its value.</summary>
+    Private Shared Function Count(screen As FrmItemJard, barcode As String, quantity As String) As String
+        Raise(screen, "TxtItemBarcode", "Click", barcode)
+        Field(screen, "FatoraKmia").Text = quantity
+        Raise(screen, "FatoraKmia", "Leave")
+        Dim worked = String.Join(" ", {"KmiaType", "Ajez", "Zyada", "AljardQema"}.Select(Function(f) Field(screen, f).Text))
+        Assert.Equal("", Click(screen, "BtnSave"))
+        Return worked
+    End Function
+
+    ''' <summary>A new item (cost 250) counted at 40, then at 35.</summary>
+    Private Shared Sub Counted(main As FrmMain, name As String, barcode As String)
+        SaveItem(main, name, "250", barcode)
+        Dim screen = Open(Of FrmItemJard)(main, "BarItemJard")
+        Count(screen, barcode, "40") : Count(screen, barcode, "35")
+        screen.Close()
+    End Sub
+
+    <Fact>
+    Public Sub StockCountPostsTheSurplusThenTheShortageAtTheItemsCost()
+        Dim main = SignedInMain()
+        Try
+            SaveItem(main, "Marble slab 2cm", "250", "6221000000035")
+            Dim screen = Open(Of FrmItemJard)(main, "BarItemJard")
+            Try
+                Assert.Contains("خطـأ في إدخال الصنــف", Click(screen, "BtnSave"))
+                Assert.Equal("زيـادة 0.000 40.000 10000.000", Count(screen, "6221000000035", "40"))
+                Assert.Equal("عـجـز 5.000 0.000 1250.000", Count(screen, "6221000000035", "35"))
+                ' The screen's list of counts: counted, surplus (in), shortage (out), value.
+                Assert.Equal({"زيادة 40.000 40.000 0.000 10000.000", "عجز 35.000 0.000 5.000 1250.000"}, Rows(screen, "Marble slab 2cm", "Note", "KmiaJard", "KmiaShra", "KmiaPay", "Sum"))
+            Finally
+                screen.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemMovementShowsTheCountsInAndOutWithTheRunningBalance()
+        Dim main = SignedInMain()
+        Try
+            Counted(main, "Marble slab 3cm", "6221000000042")
+            Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+            Try
+                Assert.Contains("اختر الصنف أولاً.", Click(report, "BtnSearch"))
+                Raise(report, "TxtItemBarcode", "Click", "6221000000042", Function() Field(report, "ItemName").Text <> "")
+                Click(report, "BtnSearch", done:=Function() Rows(report, Nothing).Length > 0)
+                ' The balance brought forward, then each count in or out with the balance after it.
+                Assert.Equal({"رصيد سابق 0 0 0", "تسويات جردية 40.000 0.000 40.000", "تسويات جردية 0.000 5.000 35.000"}, Rows(report, Nothing, "DocumentTypeName", "KmiaShra", "KmiaPay", "Melsavel"))
+            Finally
+                report.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemBalancesShowTheCountedBalanceAndItsValue()
+        Dim main = SignedInMain()
+        Try
+            Counted(main, "Marble slab 4cm", "6221000000059")
+            Dim report = Open(Of FrmMakhzonMelsavel)(main, "BarItemMelsavel")
+            Try
+                ' (the search the screen starts as it opens keeps its inputs off until it ends)
+                Assert.Equal("", Click(report, "BtnSearch", done:=Function() Field(report, "BtnSearch").Enabled AndAlso Rows(report, "Marble slab 4cm").Length > 0))
+                ' The items in stock as the screen opens: the counted balance, the item's cost, the stock value, the store.
+                Assert.Equal({"35.000 250.000000 8750.0000 المخزن الرئيسي"}, Rows(report, "Marble slab 4cm", "ItemMelsavel", "ItemCost", "ItemQema", "StoreName"))
+                ' Balances over a figure: a word is refused with the screen's message; over 35 leaves the item out.
+                CType(Field(report, "CmbItemMelsavel"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 4
+                Field(report, "TxtItemMelsavel").Text = "thirty"
+                Assert.Contains("أدخل قيمة رقمية لمقارنة الرصيد", Click(report, "BtnSearch"))
+                Field(report, "TxtItemMelsavel").Text = "35"
+                Click(report, "BtnSearch", done:=Function() Rows(report, "Marble slab 4cm").Length = 0)
+                Assert.Empty(Rows(report, "Marble slab 4cm"))
+            Finally
+                report.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WorkOrderSavesAndIsListedPending()
+        Dim main = SignedInMain()
+        Try
+            Dim order = Open(Of FrmGarmetraAmal)(main, "BarGarmetraAmal")
+            Try
+                ' The order's own page (the screen opens on its costs page).
+                CType(Field(order, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Field(order, "XtraTabPageGarmetraAmal"), DevExpress.XtraTab.XtraTabPage)
+                Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(order, "BtnSave"))
+                Field(order, "GarmetraAmalName").Text = "Kitchen worktop, villa 7"
+                Assert.Equal("", Click(order, "BtnSave"))
+                ' The screen's list of open orders: name, state and type.
+                Assert.Contains("Kitchen worktop, villa 7 أمر عمل معلق أمر عمل صناعي", Rows(order, Nothing, "GarmetraAmalName", "GarmetraAmalStateName", "GarmetraAmalTypeName"))
+            Finally
+                order.Close()
+            End Try
         Finally
             Licence(Nothing)
         End Try
