@@ -14,7 +14,8 @@ Public Class HospitalCompany
     Friend ReadOnly Made As String
 
     Public Sub New()
-        SignedInCompany.Ensure()
+        ' The wizard works on the connection settings the company screen keeps (an earlier test may have reloaded them).
+        SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())
         Using wizard As New FrmNewCompany()
             ClinicJobTests.Boxes(AddressOf wizard.Show)
             wizard.Controls.Find("TXT_NAME", True).Single().Text = "Clinic job test"

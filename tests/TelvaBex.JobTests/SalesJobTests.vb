@@ -62,7 +62,7 @@ Public Class SalesJobTests
     Private Shared Sub EnsureItems(main As FrmMain)
         If _itemsMade Then Return
         Dim card = Open(Of FrmItem)(main, "BarItem")
-        For Each item In {({"Rice bag 5kg", "كيس", "30", "6221000000042"}), ({"Olive oil 1L", "زجاجة", "45", "6221000000059"})}
+        For Each item In {({"Rice bag 5kg", "كيس", "30", "6221000000066"}), ({"Olive oil 1L", "زجاجة", "45", "6221000000073"})}
             Click(card, "BtnNew") : Click(card, "BtnNew")
             Field(card, "ItemName").Text = item(0) : Field(card, "DefultUnitName").Text = item(1)
             Field(card, "ItemSar").Text = item(2) : Field(card, "ItemBarcode").Text = item(3)
@@ -109,7 +109,7 @@ Public Class SalesJobTests
                     Assert.Equal("", Field(invoice, "ItemID").Text)
                     ' Each barcode brings its item with the card's unit and price; quantity and price are typed, the line saved
                     ' (the stock warning, none being in store, is answered Yes).
-                    For Each line In {({"6221000000042", "كيس", "30", "3", "29.5"}), ({"6221000000059", "زجاجة", "45", "2", "44"})}
+                    For Each line In {({"6221000000066", "كيس", "30", "3", "29.5"}), ({"6221000000073", "زجاجة", "45", "2", "44"})}
                         Field(invoice, "ItemBarcode").Text = line(0)
                         Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
                         Assert.Equal({line(1), line(2)}, {Field(invoice, "UnitName").Text, CDec(Field(invoice, "CurrSar").Text).ToString("0.##")})
@@ -155,7 +155,7 @@ Public Class SalesJobTests
                     Dim idle = Function() Not CBool(busy.GetValue(invoice))
                     Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
                     Assert.Equal({"فاتورة مشتريات", "1"}, {Field(invoice, "LblTitel").Text, Field(invoice, "StoreID").Text})
-                    Field(invoice, "ItemBarcode").Text = "6221000000042"
+                    Field(invoice, "ItemBarcode").Text = "6221000000066"
                     Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
                     Assert.Equal("كيس", Field(invoice, "UnitName").Text)
                     ' A quantity of 0 is refused with the screen's message, the item staying on the entry line.
