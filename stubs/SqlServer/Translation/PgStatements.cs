@@ -84,12 +84,13 @@ namespace SqlServerStandIn.Translation
             }
             var names = s.Permissions.Select(p => Lit(string.Join(" ", p.Identifiers.Select(i => i.Value.ToUpperInvariant()))));
             var grantees = s.Principals.Select(p => Lit(p.Identifier?.Value ?? "public"));
-            var rows = "SELECT " + cls + ", " + major + ", x.g, y.n FROM unnest(ARRAY[" + string.Join(", ", grantees) + "]::citext[]) AS x (g), unnest(ARRAY["
-                + string.Join(", ", names) + "]::citext[]) AS y (n) WHERE " + major + " IS NOT NULL";
+            // one row per grantee and permission, on a target that exists
+            var rows = "(SELECT " + cls + ", " + major + ", x.g, y.n FROM unnest(ARRAY[" + string.Join(", ", grantees) + "]::citext[]) AS x (g), unnest(ARRAY["
+                + string.Join(", ", names) + "]::citext[]) AS y (n)) AS r (c, m, g, n)";
             if (state == null)
-                return "DELETE FROM tsql.permissions t USING (" + rows + ") AS r (c, m, g, n) WHERE t.class = r.c AND t.major_id = r.m AND t.grantee = r.g AND t.permission_name = r.n";
-            return "INSERT INTO tsql.permissions (class, major_id, grantee, permission_name, state) SELECT r.*, " + Lit(state) + " FROM (" + rows
-                + ") AS r ON CONFLICT (class, major_id, grantee, permission_name) DO UPDATE SET state = EXCLUDED.state";
+                return "DELETE FROM tsql.permissions t USING " + rows + " WHERE t.class = r.c AND t.major_id = r.m AND t.grantee = r.g AND t.permission_name = r.n";
+            return "INSERT INTO tsql.permissions (class, major_id, grantee, permission_name, state) SELECT r.*, " + Lit(state) + " FROM " + rows
+                + " WHERE r.m IS NOT NULL ON CONFLICT (class, major_id, grantee, permission_name) DO UPDATE SET state = EXCLUDED.state";
         }
 
         /// <summary>A security policy's filter predicates as row-level security policies of the same name: the rows
