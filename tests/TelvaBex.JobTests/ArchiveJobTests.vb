@@ -18,17 +18,6 @@ Public Class ArchiveJobTests
         Return CType(form.Controls.Find(name, True).First(), T)
     End Function
 
-    Private Shared Function Member(target As Object, name As String) As Object
-        Dim t = target.GetType()
-        Do
-            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If f IsNot Nothing Then Return f.GetValue(target)
-            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If p IsNot Nothing Then Return p.GetValue(target)
-            t = t.BaseType
-        Loop
-    End Function
-
     ''' <summary>Runs act while answering the windows it opens: a form of a type in answers gets its answer (posted once);
     ''' any other is noted (its texts) and closed. Returns the noted texts.</summary>
     Private Shared Function Windows(act As Action, Optional answers As Dictionary(Of Type, Action(Of Form)) = Nothing) As List(Of String)

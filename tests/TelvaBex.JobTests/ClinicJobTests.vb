@@ -84,10 +84,6 @@ Public Class ClinicJobTests
         Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
     End Function
 
-    Private Shared Function Field(form As Control, name As String) As Control
-        Return form.Controls.Find(name, True).First()
-    End Function
-
     Private Shared Function Click(form As Control, button As String) As String
         Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick)
     End Function

@@ -52,17 +52,6 @@ Public Class CrmHrJobTests
         Return root.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Inside(c)))
     End Function
 
-    Private Shared Function Member(target As Object, name As String) As Object
-        Dim t = target.GetType()
-        Do
-            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If f IsNot Nothing Then Return f.GetValue(target)
-            Dim p = t.GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If p IsNot Nothing Then Return p.GetValue(target)
-            t = t.BaseType
-        Loop
-    End Function
-
     ''' <summary>Fills a CRM record card: the values given, then its save button; then closes it.</summary>
     Private Shared ReadOnly Saved As New List(Of String)
 

@@ -41,7 +41,7 @@ Public Class ModuleScriptTests
             wizard.Controls.Find("TXT_DATABASE", True).Single().Text = database
             CType(wizard.Controls.Find("SystemType", True).Single(), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
             CType(wizard.Controls.Find("NextButton", True).Single(), Windows.Forms.Button).PerformClick()
-            For Each field In {"Txt_UserName", "TXT_PASS", "TxtPassConfirm"}
+            For Each field As String In {"Txt_UserName", "TXT_PASS", "TxtPassConfirm"}
                 wizard.Controls.Find(field, True).Single().Text = If(field = "Txt_UserName", "admin", "Telva.Local1")
             Next
             Dim opened = Noting(wizard, Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Windows.Forms.Button).PerformClick())

@@ -42,10 +42,6 @@ Public Class SalesJobTests
         Return form
     End Function
 
-    Private Shared Function Field(form As Control, name As String) As Control
-        Return form.Controls.Find(name, True).First()
-    End Function
-
     Private Shared Function Click(form As Control, button As String, Optional done As Func(Of Boolean) = Nothing) As String
         Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, done)
     End Function

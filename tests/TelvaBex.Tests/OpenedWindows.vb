@@ -18,4 +18,22 @@ Friend Module OpenedWindows
         End Using
         Return opened
     End Function
+
+    ''' <summary>The first control of the name on the form, however deep.</summary>
+    Friend Function Field(form As Control, name As String) As Control
+        Return form.Controls.Find(name, True).First()
+    End Function
+
+    ''' <summary>A field or property of the object, of its class or a base class, whatever its access.</summary>
+    Friend Function Member(target As Object, name As String) As Object
+        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+        Dim t = target.GetType()
+        Do
+            Dim f = t.GetField(name, flags)
+            If f IsNot Nothing Then Return f.GetValue(target)
+            Dim p = t.GetProperty(name, flags)
+            If p IsNot Nothing Then Return p.GetValue(target)
+            t = t.BaseType
+        Loop
+    End Function
 End Module
