@@ -6,6 +6,9 @@ Imports TelvaBex
 ' then read back by the sign-in's settings reads.
 Public Class CompanyTemplateTests
 
+    ' The stand-in's port is start.sh's SQLSERVER_PORT where one is set.
+    Private Shared ReadOnly Server As String = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
+
     Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
         Return CType(form.Controls.Find(name, True).Single(), T)
     End Function
@@ -28,8 +31,8 @@ Public Class CompanyTemplateTests
         Dim sessionSaved = sessionNames.Select(Function(n) Member(n)).ToList()
         Dim signedIn = CType(Member("OBJ"), SilaDataAccess).SQLconn.ConnectionString, wasOpen = CType(Member("OBJ"), SilaDataAccess).SQLconn.State = ConnectionState.Open
         Try
-            settings("server_name") = "127.0.0.1" : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
-            settings("serverCn") = "Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+            settings("server_name") = Server : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
+            settings("serverCn") = "Data Source=" & Server & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"
             Using wizard As New FrmNewCompany()
                 Noting(wizard, AddressOf wizard.Show)
                 Find(Of Control)(wizard, "TXT_NAME").Text = "Template test"
@@ -42,7 +45,7 @@ Public Class CompanyTemplateTests
 
             Dim data = CType(Member("OBJ"), SilaDataAccess)
             If data.SQLconn.State <> ConnectionState.Closed Then data.SQLconn.Close()
-            data.LocalConnection("127.0.0.1", database, "sa", "Telva.Local1", False)
+            data.LocalConnection(Server, database, "sa", "Telva.Local1", False)
             Assert.Equal(ConnectionState.Open, data.SQLconn.State)
             Using login As New FrmLogin()
                 Find(Of Control)(login, "UserNo").Text = "1"
@@ -66,7 +69,7 @@ Public Class CompanyTemplateTests
                 Dim field = Session.GetField(sessionNames(i))
                 If field IsNot Nothing Then field.SetValue(Nothing, sessionSaved(i)) Else Session.GetProperty(sessionNames(i)).SetValue(Nothing, sessionSaved(i))
             Next
-            Using connection As New SqlClient.SqlConnection("Data Source=127.0.0.1;Initial Catalog=master;User ID=sa;Password=Telva.Local1"),
+            Using connection As New SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"),
                   drop As New SqlClient.SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", connection)
                 drop.Parameters.AddWithValue("@Name", database)
                 connection.Open()
