@@ -52,4 +52,30 @@ Public Class StartTests
             End Try
         End Using
     End Sub
+
+    ' The connection settings saved from the connection screen are what the next start reads (a new settings
+    ' instance reads the user's file); they are put back after.
+    <Fact>
+    Public Sub ConnectionSettingsSavedFromTheConnectionScreenAreReadAtTheNextStart()
+        Dim settingsType = GetType(FrmConnectServer).Assembly.GetType("TelvaBex.My.MySettings", True)
+        Dim settings = CType(settingsType.GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim names = {"server_name", "name_sa", "pas_sa", "Company_db", "serverCn", "CnServer"}
+        settings.Reload()
+        Dim saved = names.Select(Function(n) settings(n)).ToList()
+        Try
+            Using screen As New FrmConnectServer()
+                Noting(screen, AddressOf screen.Show)
+                screen.Controls.Find("ServerName", True).Single().Text = "127.0.0.1,1"
+                screen.Controls.Find("LoginName", True).Single().Text = "sa"
+                screen.Controls.Find("CompanyDb", True).Single().Text = "A_Saved"
+                CType(screen.Controls.Find("BtnSave", True).Single(), Button).PerformClick()
+            End Using
+            Dim nextStart = CType(Activator.CreateInstance(settingsType, True), Configuration.ApplicationSettingsBase)
+            Assert.Equal("127.0.0.1,1", CStr(nextStart("server_name")))
+            Assert.Equal("A_Saved", CStr(nextStart("Company_db")))
+        Finally
+            For i = 0 To names.Length - 1 : settings(names(i)) = saved(i) : Next
+            settings.Save()
+        End Try
+    End Sub
 End Class
