@@ -70,7 +70,7 @@ Public Class CompanyTemplateTests
                 If field IsNot Nothing Then field.SetValue(Nothing, sessionSaved(i)) Else Session.GetProperty(sessionNames(i)).SetValue(Nothing, sessionSaved(i))
             Next
             Using connection As New SqlClient.SqlConnection("Data Source=" & Server & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"),
-                  drop As New SqlClient.SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", connection)
+                  drop As New SqlClient.SqlCommand("IF DB_ID(N'A_TelvaBex') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", connection)
                 drop.Parameters.AddWithValue("@Name", database)
                 connection.Open()
                 drop.ExecuteNonQuery()
