@@ -46,6 +46,15 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub ModuleDashboardIsBuiltWithItsFilterBarOnThisWeek()
+        Using board As New UcWorkspaceModuleDashboard()
+            board.InitializeDashboard("المبيعات", Drawing.Color.SteelBlue, True)
+            Dim bar = CType(board.Controls.Find("workspaceFilterBar", True).Single(), UcSilaWorkspaceFilterBar)
+            Assert.Equal(VelratoWorkspaceDateRangeHelper.CurrentWeek().FromDate, bar.CurrentDateRangeSelection.FromDate)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PartySearchWithoutCrmAccessTellsTheUserAndHandsBackNoParty()
         Using picker As New FrmCrmPartySearch(), closer As New Timer With {.Interval = 200, .Enabled = True}
             Dim told As String = Nothing

@@ -193,7 +193,7 @@ namespace DevExpress.XtraLayout
         public AppearanceObject ControlDisabled { get; } = new AppearanceObject();
     }
 
-    public class LayoutControl : Panel, ISupportInitialize
+    public class LayoutControl : Panel, ISupportInitialize, DevExpress.XtraEditors.IStyleController
     {
         private LayoutControlGroup root;
         private int updating;
