@@ -261,6 +261,8 @@ Partial Public Class FrmFatora
             Return
         End If
         If OBJ.ToDec(FatoraID.Text, Nothing) <= 0 AndAlso Not Await CreateInvoiceHeaderAsync(useAsyncHeader) Then Return
+        ' The state a purchase line's whole-document commit expects back (AddItemEntryFieldRowAsync).
+        _purchaseItemCheckpointOriginalWait = CInt(OBJ.ToDec(DocumentWait.Text, Nothing))
         Dim lineItem = CLng(OBJ.ToDec(ItemID.Text, Nothing))
         If lineItem = 0 Then Return
 

@@ -11,12 +11,14 @@ Public Class SalesJobTests
         GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens (Yes/OK, or the answer given) and returns their texts.</summary>
-    Private Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes) As String
+    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens (Yes/OK, or the answer given; an input box gets typed first) and returns their texts.</summary>
+    Private Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes, Optional typed As String = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            Dim input = All(box).OfType(Of TextBox)().FirstOrDefault()
+                                            If typed IsNot Nothing AndAlso input IsNot Nothing Then input.Text = typed
                                             seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
                                             box.DialogResult = If(box.AcceptButton IsNot Nothing AndAlso answer = DialogResult.Yes, DialogResult.OK, answer)
                                             box.Close()
@@ -139,7 +141,7 @@ Public Class SalesJobTests
     End Sub
 
     <Fact>
-    Public Sub PurchaseInvoiceOpensOnItsBookTakesAnItemAndRefusesAZeroQuantity()
+    Public Sub PurchaseInvoiceRefusesAZeroQuantitySavesTwoItemsAndRaisesTheStock()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
         Try
@@ -151,15 +153,33 @@ Public Class SalesJobTests
                     Dim idle = Function() Not CBool(busy.GetValue(invoice))
                     Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
                     Assert.Equal({"فاتورة مشتريات", "1"}, {Field(invoice, "LblTitel").Text, Field(invoice, "StoreID").Text})
-                    Field(invoice, "ItemBarcode").Text = "6221000000066"
-                    Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
-                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
-                    ' A quantity of 0 is refused with the screen's message, the item staying on the entry line.
-                    Field(invoice, "FatoraKmia").Text = "0" : Field(invoice, "CurrSar").Text = "25"
-                    Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", Click(invoice, "BtnSaveItem", idle))
-                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
+                    For Each line In {({"6221000000066", "0", "25"}), ({"6221000000066", "10", "20"}), ({"6221000000073", "4", "35"})}
+                        Field(invoice, "ItemBarcode").Text = line(0)
+                        Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
+                        Field(invoice, "FatoraKmia").Text = line(1) : Field(invoice, "CurrSar").Text = line(2)
+                        Dim said = Click(invoice, "BtnSaveItem", Function() idle() AndAlso (line(1) = "0" OrElse Field(invoice, "ItemID").Text = ""))
+                        ' A quantity of 0 is refused with the screen's message, the item staying on the entry line.
+                        If line(1) = "0" Then Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said) : Assert.Equal("كيس", Field(invoice, "UnitName").Text) Else Assert.True(said = "", said)
+                    Next
+                    ' Approving posts it: the total owed, the journal entry numbered on the invoice.
+                    Dim approved = Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0")
+                    Assert.True(Field(invoice, "DocumentWait").Text = "0", approved)
+                    Assert.Equal(340D, CDec(Field(invoice, "CurrFatoraTotal").Text))
+                    Assert.NotEqual(0D, CDec("0" & Field(invoice, "QaidID").Text))
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' The item movement shows the purchase coming into the store.
+                Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+                Try
+                    Dim list = CType(GetType(FrmItemHaraka).GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(report), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim pick = Field(report, "TxtItemBarcode")
+                    Boxes(Sub() pick.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {EventArgs.Empty}), Function() Field(report, "ItemName").Text <> "", typed:="6221000000066")
+                    Click(report, "BtnSearch", Function() list.RowCount > 1)
+                    Dim rows = Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"DocumentTypeName", "KmiaShra", "KmiaPay"}.Select(Function(c) list.GetRowCellValue(r, c))))
+                    Assert.True(rows.Contains("فاتورة مشتريات 10.000 0.000"), String.Join(" | ", rows))
+                Finally
+                    report.Close()
                 End Try
             End Using
         Finally
