@@ -3118,7 +3118,7 @@ Partial Class FrmFatora
         '
         'colItemID_Mardod
         '
-        Me.colItemID_Mardod.FieldName = "ItemID_Mardod"
+        Me.colItemID_Mardod.FieldName = "ItemID"
         Me.colItemID_Mardod.Name = "colItemID_Mardod"
         Me.colItemID_Mardod.Visible = True
         Me.colItemID_Mardod.VisibleIndex = 2
@@ -3139,7 +3139,7 @@ Partial Class FrmFatora
         '
         'colUnitID_Mardod
         '
-        Me.colUnitID_Mardod.FieldName = "UnitID_Mardod"
+        Me.colUnitID_Mardod.FieldName = "UnitID"
         Me.colUnitID_Mardod.Name = "colUnitID_Mardod"
         Me.colUnitID_Mardod.Visible = True
         Me.colUnitID_Mardod.VisibleIndex = 5
@@ -3153,14 +3153,14 @@ Partial Class FrmFatora
         '
         'colUnitKmia_Mardod
         '
-        Me.colUnitKmia_Mardod.FieldName = "UnitKmia_Mardod"
+        Me.colUnitKmia_Mardod.FieldName = "UnitKmia"
         Me.colUnitKmia_Mardod.Name = "colUnitKmia_Mardod"
         Me.colUnitKmia_Mardod.Visible = True
         Me.colUnitKmia_Mardod.VisibleIndex = 7
         '
         'colFatoraKmia_Mardod
         '
-        Me.colFatoraKmia_Mardod.FieldName = "FatoraKmia_Mardod"
+        Me.colFatoraKmia_Mardod.FieldName = "FatoraKmia"
         Me.colFatoraKmia_Mardod.Name = "colFatoraKmia_Mardod"
         Me.colFatoraKmia_Mardod.Visible = True
         Me.colFatoraKmia_Mardod.VisibleIndex = 8
@@ -3174,7 +3174,7 @@ Partial Class FrmFatora
         '
         'colSar_Mardod
         '
-        Me.colSar_Mardod.FieldName = "Sar_Mardod"
+        Me.colSar_Mardod.FieldName = "Sar"
         Me.colSar_Mardod.Name = "colSar_Mardod"
         Me.colSar_Mardod.Visible = True
         Me.colSar_Mardod.VisibleIndex = 10

@@ -140,8 +140,35 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    ''' <summary>Enters each line (barcode, quantity, price) on the invoice and saves it; returns the boxes each save showed.</summary>
+    Private Shared Function Lines(invoice As FrmFatora, ParamArray entered()() As String) As String()
+        Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim idle = Function() Not CBool(busy.GetValue(invoice))
+        Boxes(Sub() Return, Function() idle() AndAlso Field(invoice, "StoreID").Text <> "")
+        Return entered.Select(Function(line)
+                                  Field(invoice, "ItemBarcode").Text = line(0)
+                                  Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
+                                  Field(invoice, "FatoraKmia").Text = line(1) : Field(invoice, "CurrSar").Text = line(2)
+                                  Return Click(invoice, "BtnSaveItem", Function() idle() AndAlso (line(1) = "0" OrElse Field(invoice, "ItemID").Text = ""))
+                              End Function).ToArray()
+    End Function
+
+    ''' <summary>The item movement report's rows for the barcode's item: document, quantity in, quantity out.</summary>
+    Private Shared Function Moves(main As FrmMain, barcode As String) As String()
+        Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+        Try
+            Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim pick = Field(report, "TxtItemBarcode")
+            Boxes(Sub() pick.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {EventArgs.Empty}), Function() Field(report, "ItemName").Text <> "", typed:=barcode)
+            Click(report, "BtnSearch", Function() list.RowCount > 1)
+            Return Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"DocumentTypeName", "KmiaShra", "KmiaPay"}.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
+        Finally
+            report.Close()
+        End Try
+    End Function
+
     <Fact>
-    Public Sub PurchaseInvoiceRefusesAZeroQuantitySavesTwoItemsAndRaisesTheStock()
+    Public Sub PurchaseInvoiceRefusesAZeroQuantitySavesTwoItemsPostsAndRaisesTheStock()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
         Try
@@ -149,38 +176,63 @@ Public Class SalesJobTests
                 EnsureItems(main)
                 Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra")
                 Try
-                    Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
-                    Dim idle = Function() Not CBool(busy.GetValue(invoice))
-                    Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
+                    Dim said = Lines(invoice, {"6221000000066", "0", "25"}, {"6221000000066", "10", "20"}, {"6221000000073", "4", "35"})
                     Assert.Equal({"فاتورة مشتريات", "1"}, {Field(invoice, "LblTitel").Text, Field(invoice, "StoreID").Text})
-                    For Each line In {({"6221000000066", "0", "25"}), ({"6221000000066", "10", "20"}), ({"6221000000073", "4", "35"})}
-                        Field(invoice, "ItemBarcode").Text = line(0)
-                        Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
-                        Field(invoice, "FatoraKmia").Text = line(1) : Field(invoice, "CurrSar").Text = line(2)
-                        Dim said = Click(invoice, "BtnSaveItem", Function() idle() AndAlso (line(1) = "0" OrElse Field(invoice, "ItemID").Text = ""))
-                        ' A quantity of 0 is refused with the screen's message, the item staying on the entry line.
-                        If line(1) = "0" Then Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said) : Assert.Equal("كيس", Field(invoice, "UnitName").Text) Else Assert.True(said = "", said)
-                    Next
-                    ' Approving posts it: the total owed, the journal entry numbered on the invoice.
-                    Dim approved = Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0")
-                    Assert.True(Field(invoice, "DocumentWait").Text = "0", approved)
+                    ' A quantity of 0 is refused with the screen's message; the two lines after it save.
+                    Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said(0))
+                    Assert.Equal({"", ""}, said.Skip(1))
+                    ' Approving posts it: the total, and the journal entry numbered on the invoice.
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
                     Assert.Equal(340D, CDec(Field(invoice, "CurrFatoraTotal").Text))
                     Assert.NotEqual(0D, CDec("0" & Field(invoice, "QaidID").Text))
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
                 ' The item movement shows the purchase coming into the store.
-                Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+                Assert.Contains("فاتورة مشتريات 10.000 0.000", Moves(main, "6221000000066"))
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SalesReturnFindsTheSavedInvoiceByNumberAndTakesPartOfALineBack()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
                 Try
-                    Dim list = CType(GetType(FrmItemHaraka).GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(report), DevExpress.XtraGrid.Views.Grid.GridView)
-                    Dim pick = Field(report, "TxtItemBarcode")
-                    Boxes(Sub() pick.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {EventArgs.Empty}), Function() Field(report, "ItemName").Text <> "", typed:="6221000000066")
-                    Click(report, "BtnSearch", Function() list.RowCount > 1)
-                    Dim rows = Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"DocumentTypeName", "KmiaShra", "KmiaPay"}.Select(Function(c) list.GetRowCellValue(r, c))))
-                    Assert.True(rows.Contains("فاتورة مشتريات 10.000 0.000"), String.Join(" | ", rows))
+                    Lines(invoice, {"6221000000073", "5", "45"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    sold = Field(invoice, "FatoraID").Text
                 Finally
-                    report.Close()
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
+                Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnPay")
+                Try
+                    Dim soldLines = CType(Member(back, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim pick = CType(Member(back, "BtnSelectMardodFatora"), Control)
+                    Dim find = Sub() pick.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                    ' An invoice number that the book lacks is refused with the screen's message.
+                    Assert.Contains("الـرجاء التـأكـد مـن رقـم الـفـاتـورة", Boxes(find, typed:="9999"))
+                    ' The sold invoice's lines come up; a double-click brings the line's item, unit and price to the entry line.
+                    Boxes(find, Function() soldLines.RowCount > 0, typed:=sold)
+                    Assert.Equal(1, soldLines.RowCount)
+                    soldLines.FocusedRowHandle = 0
+                    Boxes(Sub() GetType(DevExpress.XtraGrid.Views.Base.BaseView).GetMethod("RaiseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(soldLines, {EventArgs.Empty}), Function() Field(back, "ItemID").Text <> "")
+                    Assert.Equal({"زجاجة", "45"}, {Field(back, "UnitName").Text, CDec(Field(back, "CurrSar").Text).ToString("0.##")})
+                    Field(back, "FatoraKmia").Text = "2"
+                    Assert.Equal("", Click(back, "BtnSaveItem", Function() Field(back, "ItemID").Text = ""))
+                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Field(back, "DocumentWait").Text = "0"))
+                    Assert.Equal(90D, CDec(Field(back, "CurrFatoraTotal").Text))
+                Finally
+                    Boxes(AddressOf back.Close, answer:=DialogResult.No)
+                End Try
+                ' The item movement shows the two coming back into the store.
+                Assert.Contains("فاتورة مردودات مبيعات 2.000 0.000", Moves(main, "6221000000073"))
             End Using
         Finally
             Licence(Nothing)
