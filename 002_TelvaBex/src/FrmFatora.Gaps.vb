@@ -411,7 +411,7 @@ Partial Public Class FrmFatora
             Using con As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
                 con.Open()
                 Using tx = con.BeginTransaction()
-                    Dim book = ReadCopyTable(con, tx, "SELECT DocumentType, TblNoName FROM TblSheet WHERE Del<>1 AND SheetID=@p0", targetSheet)
+                    Dim book = ReadCopyTable(con, tx, "SELECT DocumentType, TblNoName, SheetName FROM TblSheet WHERE Del<>1 AND SheetID=@p0", targetSheet)
                     If book.Rows.Count = 0 Then Throw New InvalidOperationException("يجـب إخـتـيار دفـتـر أولا")
                     targetFormType = CLng(OBJ.ToDec(book.Rows(0)("DocumentType"), Nothing))
                     Using numberCommand As New SqlClient.SqlCommand("INSERT INTO [" & CStr(book.Rows(0)("TblNoName")).Replace("]", "]]") & "](SaveUser) VALUES(@user); SELECT CAST(SCOPE_IDENTITY() AS bigint)", con, tx)
@@ -437,6 +437,17 @@ Partial Public Class FrmFatora
                         stamp("KmiaPay") = If(paysOut, quantity, 0D)
                         InsertCopiedRow(con, tx, "TblFatoraHaraka", line, stamp)
                     Next
+                    ' A proforma saved as final is closed as converted (Del 2), its note naming the invoice it became;
+                    ' ApplyProformaConversionState and ProformaConvertGate read that back.
+                    If mode.StartsWith("FinalFatora", StringComparison.Ordinal) AndAlso IsProformaBook() Then
+                        _convertedTargetSheetName = Convert.ToString(book.Rows(0)("SheetName")) : _convertedTargetFatora = newInvoice
+                        Dim note = Convert.ToString(header.Rows(0)("FatoraNote")).Trim()
+                        Using mark As New SqlClient.SqlCommand("UPDATE TblFatora SET Del=2, FatoraType=1, FatoraNote=@note WHERE FatoraID=@invoice AND DocumentType=@sheet", con, tx)
+                            mark.Parameters.AddWithValue("@note", If(note = "", "", note & Environment.NewLine) & ConvertedLine())
+                            mark.Parameters.AddWithValue("@invoice", sourceInvoice) : mark.Parameters.AddWithValue("@sheet", sourceSheet)
+                            mark.ExecuteNonQuery()
+                        End Using
+                    End If
                     tx.Commit()
                 End Using
             End Using

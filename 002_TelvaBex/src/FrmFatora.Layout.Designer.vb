@@ -2178,7 +2178,7 @@ Partial Class FrmFatora
         Me.FatoraItemCount.Size = New System.Drawing.Size(170, 24)
         Me.LabelReminderNote.Location = New System.Drawing.Point(10, 243)
         Me.LabelReminderNote.Name = "LabelReminderNote"
-        Me.BtnSaveAsFinalFatora.Location = New System.Drawing.Point(10, 264)
+        Me.BtnSaveAsFinalFatora.Location = New System.Drawing.Point(1000, 138)
         Me.BtnSaveAsFinalFatora.Name = "BtnSaveAsFinalFatora"
         Me.BtnSaveAsFinalFatora.Size = New System.Drawing.Size(104, 28)
         Me.BtnCopyFatora.Location = New System.Drawing.Point(120, 264)
@@ -2187,10 +2187,10 @@ Partial Class FrmFatora
         Me.DonDocumentLable.Location = New System.Drawing.Point(230, 264)
         Me.DonDocumentLable.Name = "DonDocumentLable"
         Me.DonDocumentLable.Size = New System.Drawing.Size(104, 28)
-        Me.BtnConvertedLink.Location = New System.Drawing.Point(10, 298)
+        Me.BtnConvertedLink.Location = New System.Drawing.Point(1000, 104)
         Me.BtnConvertedLink.Name = "BtnConvertedLink"
         Me.BtnConvertedLink.Size = New System.Drawing.Size(104, 28)
-        Me.BtnUndoConversion.Location = New System.Drawing.Point(120, 298)
+        Me.BtnUndoConversion.Location = New System.Drawing.Point(1110, 138)
         Me.BtnUndoConversion.Name = "BtnUndoConversion"
         Me.BtnUndoConversion.Size = New System.Drawing.Size(104, 28)
         Me.GroupItemCost.Controls.Add(Me.LabelControl13)
@@ -2206,11 +2206,8 @@ Partial Class FrmFatora
         Me.GroupItemCost.Controls.Add(Me.LabelReminderDate)
         Me.GroupItemCost.Controls.Add(Me.FatoraItemCount)
         Me.GroupItemCost.Controls.Add(Me.LabelReminderNote)
-        Me.GroupItemCost.Controls.Add(Me.BtnSaveAsFinalFatora)
         Me.GroupItemCost.Controls.Add(Me.BtnCopyFatora)
         Me.GroupItemCost.Controls.Add(Me.DonDocumentLable)
-        Me.GroupItemCost.Controls.Add(Me.BtnConvertedLink)
-        Me.GroupItemCost.Controls.Add(Me.BtnUndoConversion)
         Me.GroupItemCost.Location = New System.Drawing.Point(10, 1914)
         Me.GroupItemCost.Name = "GroupItemCost"
         Me.GroupItemCost.Size = New System.Drawing.Size(340, 340)
@@ -2503,6 +2500,9 @@ Partial Class FrmFatora
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnShorCut)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnClearItemDetails)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnWaithigFatoraMesg)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnSaveAsFinalFatora)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnConvertedLink)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnUndoConversion)
         Me.InvoiceServiceCommands.Location = New System.Drawing.Point(10, 96)
         Me.InvoiceServiceCommands.Name = "InvoiceServiceCommands"
         Me.InvoiceServiceCommands.Size = New System.Drawing.Size(1240, 180)

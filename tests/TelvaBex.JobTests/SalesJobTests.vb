@@ -238,4 +238,35 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub QuotationSavedAsFinalBecomesASalesInvoiceAndIsClosedAsConverted()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim quote = Open(Of FrmFatora)(main, "BarFatoraTempPay"), made As FrmFatora = Nothing
+                Try
+                    Assert.Equal({"", ""}, Lines(quote, {"6221000000066", "3", "31"}, {"6221000000073", "1", "46"}))
+                    ' Saved as final (the question answered Yes): a sales invoice opens with the quotation's lines as a draft.
+                    Dim shown = Click(quote, "BtnSaveAsFinalFatora", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot quote))
+                    made = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) f IsNot quote)
+                    Assert.True(made IsNot Nothing, shown)
+                    Dim grid = CType(Member(made, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Boxes(Sub() Return, Function() grid.RowCount = 2)
+                    Assert.Equal({"فاتورة مبيعات", "1", "139"}, {Field(made, "LblTitel").Text, Field(made, "DocumentWait").Text, CDec(Field(made, "CurrFatoraTotal").Text).ToString("0.##")})
+                    Assert.Equal({"Rice bag 5kg 3 31", "Olive oil 1L 1 46"}, Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(r, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(r, "CurrSar")).ToString("0.##")))
+                    ' The quotation now names the invoice it became and can't be saved as final again.
+                    Assert.Equal("رُحّلت إلى فاتورة مبيعات رقم " & Field(made, "FatoraID").Text, CType(Member(quote, "BtnConvertedLink"), Control).Text)
+                    Assert.False(CType(Member(quote, "BtnSaveAsFinalFatora"), Control).Enabled)
+                Finally
+                    If made IsNot Nothing Then Boxes(AddressOf made.Close, answer:=DialogResult.No)
+                    Boxes(AddressOf quote.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class
