@@ -269,4 +269,40 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub InvoiceMovementListsTheApprovedSalesInvoiceWithItsTotal()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
+                Try
+                    Lines(invoice, {"6221000000066", "4", "30"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    sold = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim report = Open(Of FrmFatoraHaraka)(main, "BarFatoraHaraka")
+                Try
+                    Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim kinds = CType(Field(report, "DocumentTypeName"), DevExpress.XtraEditors.ComboBoxEdit)
+                    Boxes(Sub() Return, Function() kinds.Properties.Items.Count > 0)
+                    ' With no document type chosen the search is refused with the screen's message.
+                    kinds.SelectedIndex = -1
+                    Assert.Contains("اختر نوع المستند أو دفترًا قبل البحث", Click(report, "BtnSearch"))
+                    kinds.SelectedIndex = Enumerable.Range(0, kinds.Properties.Items.Count).First(Function(i) kinds.Properties.Items(i).ToString() = "فاتورة مبيعات")
+                    Dim shown = Click(report, "BtnSearch", Function() list.RowCount > 0)
+                    Dim rows = Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"FatoraID", "DocumentTypeName", "FatoraTotal"}.Select(Function(c) list.GetRowCellValue(r, c))))
+                    Assert.True(rows.Any(Function(r) r.StartsWith(sold & " فاتورة مبيعات 120")), shown & " | " & String.Join(" | ", rows))
+                Finally
+                    report.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class

@@ -254,6 +254,8 @@ namespace SqlServerStandIn.Translation
         string DateArg(ScalarExpression e)
         {
             if (IsStringLiteral(e) || (IsParam(e) && IsStringVar(e))) return "tsql.to_datetime(CAST(" + Expr(e) + " AS text), 0)";
+            // A whole number as a date is that many days after 1900-01-01 (DATEDIFF(SECOND, 0, t)).
+            if (e is IntegerLiteral) return "('1900-01-01'::timestamp + " + Expr(e) + " * interval '1 day')";
             return Expr(e);
         }
 

@@ -246,6 +246,10 @@ CREATE OR REPLACE FUNCTION tsql.datediff(text, timestamp, timestamp) RETURNS int
     ELSE $3::date - $2::date END $f$;
 CREATE OR REPLACE FUNCTION tsql.datediff(text, time, time) RETURNS integer LANGUAGE sql IMMUTABLE AS
   'SELECT tsql.datediff($1, ''1900-01-01''::date + $2, ''1900-01-01''::date + $3)';
+CREATE OR REPLACE FUNCTION tsql.datediff(text, timestamp, time) RETURNS integer LANGUAGE sql IMMUTABLE AS
+  'SELECT tsql.datediff($1, $2, ''1900-01-01''::date + $3)';
+CREATE OR REPLACE FUNCTION tsql.datediff(text, time, timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS
+  'SELECT tsql.datediff($1, ''1900-01-01''::date + $2, $3)';
 CREATE OR REPLACE FUNCTION tsql.eomonth(timestamp, integer DEFAULT 0) RETURNS date LANGUAGE sql IMMUTABLE AS
   'SELECT (date_trunc(''month'', $1) + ($2 + 1) * interval ''1 month'' - interval ''1 day'')::date';
 -- text -> datetime as SQL Server reads it (style 103/104/105 day first, 101/110 month first, else ISO/US forms).
