@@ -11,12 +11,14 @@ Public Class SalesJobTests
         GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens (Yes/OK, or the answer given) and returns their texts.</summary>
-    Private Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes) As String
+    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens (Yes/OK, or the answer given; an input box gets typed first) and returns their texts.</summary>
+    Private Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes, Optional typed As String = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            Dim input = All(box).OfType(Of TextBox)().FirstOrDefault()
+                                            If typed IsNot Nothing AndAlso input IsNot Nothing Then input.Text = typed
                                             seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
                                             box.DialogResult = If(box.AcceptButton IsNot Nothing AndAlso answer = DialogResult.Yes, DialogResult.OK, answer)
                                             box.Close()
@@ -138,8 +140,35 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    ''' <summary>Enters each line (barcode, quantity, price) on the invoice and saves it; returns the boxes each save showed.</summary>
+    Private Shared Function Lines(invoice As FrmFatora, ParamArray entered()() As String) As String()
+        Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim idle = Function() Not CBool(busy.GetValue(invoice))
+        Boxes(Sub() Return, Function() idle() AndAlso Field(invoice, "StoreID").Text <> "")
+        Return entered.Select(Function(line)
+                                  Field(invoice, "ItemBarcode").Text = line(0)
+                                  Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
+                                  Field(invoice, "FatoraKmia").Text = line(1) : Field(invoice, "CurrSar").Text = line(2)
+                                  Return Click(invoice, "BtnSaveItem", Function() idle() AndAlso (line(1) = "0" OrElse Field(invoice, "ItemID").Text = ""))
+                              End Function).ToArray()
+    End Function
+
+    ''' <summary>The item movement report's rows for the barcode's item: document, quantity in, quantity out.</summary>
+    Private Shared Function Moves(main As FrmMain, barcode As String) As String()
+        Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+        Try
+            Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim pick = Field(report, "TxtItemBarcode")
+            Boxes(Sub() pick.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {EventArgs.Empty}), Function() Field(report, "ItemName").Text <> "", typed:=barcode)
+            Click(report, "BtnSearch", Function() list.RowCount > 1)
+            Return Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"DocumentTypeName", "KmiaShra", "KmiaPay"}.Select(Function(c) list.GetRowCellValue(r, c)))).ToArray()
+        Finally
+            report.Close()
+        End Try
+    End Function
+
     <Fact>
-    Public Sub PurchaseInvoiceOpensOnItsBookTakesAnItemAndRefusesAZeroQuantity()
+    Public Sub PurchaseInvoiceRefusesAZeroQuantitySavesTwoItemsPostsAndRaisesTheStock()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
         Try
@@ -147,19 +176,129 @@ Public Class SalesJobTests
                 EnsureItems(main)
                 Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra")
                 Try
-                    Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
-                    Dim idle = Function() Not CBool(busy.GetValue(invoice))
-                    Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
+                    Dim said = Lines(invoice, {"6221000000066", "0", "25"}, {"6221000000066", "10", "20"}, {"6221000000073", "4", "35"})
                     Assert.Equal({"فاتورة مشتريات", "1"}, {Field(invoice, "LblTitel").Text, Field(invoice, "StoreID").Text})
-                    Field(invoice, "ItemBarcode").Text = "6221000000066"
-                    Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
-                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
-                    ' A quantity of 0 is refused with the screen's message, the item staying on the entry line.
-                    Field(invoice, "FatoraKmia").Text = "0" : Field(invoice, "CurrSar").Text = "25"
-                    Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", Click(invoice, "BtnSaveItem", idle))
-                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
+                    ' A quantity of 0 is refused with the screen's message; the two lines after it save.
+                    Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said(0))
+                    Assert.Equal({"", ""}, said.Skip(1))
+                    ' Approving posts it: the total, and the journal entry numbered on the invoice.
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    Assert.Equal(340D, CDec(Field(invoice, "CurrFatoraTotal").Text))
+                    Assert.NotEqual(0D, CDec("0" & Field(invoice, "QaidID").Text))
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' The item movement shows the purchase coming into the store.
+                Assert.Contains("فاتورة مشتريات 10.000 0.000", Moves(main, "6221000000066"))
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SalesReturnFindsTheSavedInvoiceByNumberAndTakesPartOfALineBack()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
+                Try
+                    Lines(invoice, {"6221000000073", "5", "45"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    sold = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnPay")
+                Try
+                    Dim soldLines = CType(Member(back, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim pick = CType(Member(back, "BtnSelectMardodFatora"), Control)
+                    Dim find = Sub() pick.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                    ' An invoice number that the book lacks is refused with the screen's message.
+                    Assert.Contains("الـرجاء التـأكـد مـن رقـم الـفـاتـورة", Boxes(find, typed:="9999"))
+                    ' The sold invoice's lines come up; a double-click brings the line's item, unit and price to the entry line.
+                    Boxes(find, Function() soldLines.RowCount > 0, typed:=sold)
+                    Assert.Equal(1, soldLines.RowCount)
+                    soldLines.FocusedRowHandle = 0
+                    Boxes(Sub() GetType(DevExpress.XtraGrid.Views.Base.BaseView).GetMethod("RaiseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(soldLines, {EventArgs.Empty}), Function() Field(back, "ItemID").Text <> "")
+                    Assert.Equal({"زجاجة", "45"}, {Field(back, "UnitName").Text, CDec(Field(back, "CurrSar").Text).ToString("0.##")})
+                    Field(back, "FatoraKmia").Text = "2"
+                    Assert.Equal("", Click(back, "BtnSaveItem", Function() Field(back, "ItemID").Text = ""))
+                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Field(back, "DocumentWait").Text = "0"))
+                    Assert.Equal(90D, CDec(Field(back, "CurrFatoraTotal").Text))
+                Finally
+                    Boxes(AddressOf back.Close, answer:=DialogResult.No)
+                End Try
+                ' The item movement shows the two coming back into the store.
+                Assert.Contains("فاتورة مردودات مبيعات 2.000 0.000", Moves(main, "6221000000073"))
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub QuotationSavedAsFinalBecomesASalesInvoiceAndIsClosedAsConverted()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim quote = Open(Of FrmFatora)(main, "BarFatoraTempPay"), made As FrmFatora = Nothing
+                Try
+                    Assert.Equal({"", ""}, Lines(quote, {"6221000000066", "3", "31"}, {"6221000000073", "1", "46"}))
+                    ' Saved as final (the question answered Yes): a sales invoice opens with the quotation's lines as a draft.
+                    Dim shown = Click(quote, "BtnSaveAsFinalFatora", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot quote))
+                    made = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) f IsNot quote)
+                    Assert.True(made IsNot Nothing, shown)
+                    Dim grid = CType(Member(made, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Boxes(Sub() Return, Function() grid.RowCount = 2)
+                    Assert.Equal({"فاتورة مبيعات", "1", "139"}, {Field(made, "LblTitel").Text, Field(made, "DocumentWait").Text, CDec(Field(made, "CurrFatoraTotal").Text).ToString("0.##")})
+                    Assert.Equal({"Rice bag 5kg 3 31", "Olive oil 1L 1 46"}, Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(r, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(r, "CurrSar")).ToString("0.##")))
+                    ' The quotation now names the invoice it became and can't be saved as final again.
+                    Assert.Equal("رُحّلت إلى فاتورة مبيعات رقم " & Field(made, "FatoraID").Text, CType(Member(quote, "BtnConvertedLink"), Control).Text)
+                    Assert.False(CType(Member(quote, "BtnSaveAsFinalFatora"), Control).Enabled)
+                Finally
+                    If made IsNot Nothing Then Boxes(AddressOf made.Close, answer:=DialogResult.No)
+                    Boxes(AddressOf quote.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceMovementListsTheApprovedSalesInvoiceWithItsTotal()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
+                Try
+                    Lines(invoice, {"6221000000066", "4", "30"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    sold = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim report = Open(Of FrmFatoraHaraka)(main, "BarFatoraHaraka")
+                Try
+                    Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim kinds = CType(Field(report, "DocumentTypeName"), DevExpress.XtraEditors.ComboBoxEdit)
+                    Boxes(Sub() Return, Function() kinds.Properties.Items.Count > 0)
+                    ' With no document type chosen the search is refused with the screen's message.
+                    kinds.SelectedIndex = -1
+                    Assert.Contains("اختر نوع المستند أو دفترًا قبل البحث", Click(report, "BtnSearch"))
+                    kinds.SelectedIndex = Enumerable.Range(0, kinds.Properties.Items.Count).First(Function(i) kinds.Properties.Items(i).ToString() = "فاتورة مبيعات")
+                    Dim shown = Click(report, "BtnSearch", Function() list.RowCount > 0)
+                    Dim rows = Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"FatoraID", "DocumentTypeName", "FatoraTotal"}.Select(Function(c) list.GetRowCellValue(r, c))))
+                    Assert.True(rows.Any(Function(r) r.StartsWith(sold & " فاتورة مبيعات 120")), shown & " | " & String.Join(" | ", rows))
+                Finally
+                    report.Close()
                 End Try
             End Using
         Finally
