@@ -55,7 +55,7 @@ Public Class StoresJobTests
         Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed, done)
     End Function
 
-    <Fact(Skip:="In a full run of the job tests the list misses the items saved (passes with the stores tests; the sales tests make their items on the same card); open")>
+    <Fact>
     Public Sub ItemCardSavesTwoItemsWithUnitBarcodeAndPriceAndFindsThemAgain()
         Dim main = SignedInMain()
         Try
@@ -69,9 +69,11 @@ Public Class StoresJobTests
             Next
             ' The list shows both; the barcode search brings the first back onto the card with its price.
             Dim list = CType(card.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(card), DevExpress.XtraGrid.Views.Grid.GridView)
+            ' (the list refreshes after the save runs on; items other tests saved may be listed already)
+            Dim names = Function() Enumerable.Range(0, list.RowCount).Select(Function(r) Convert.ToString(list.GetRowCellValue(r, "ItemName"))).ToHashSet()
             Dim until = Now.AddSeconds(20)
-            While list.RowCount < 2 AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
-            Assert.Subset(Enumerable.Range(0, list.RowCount).Select(Function(r) Convert.ToString(list.GetRowCellValue(r, "ItemName"))).ToHashSet(), New HashSet(Of String) From {"Cement bag 50kg", "Steel rod 12mm"})
+            While Not names().IsSupersetOf({"Cement bag 50kg", "Steel rod 12mm"}) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+            Assert.Subset(names(), New HashSet(Of String) From {"Cement bag 50kg", "Steel rod 12mm"})
             Click(card, "BtnNew") : Click(card, "BtnNew")
             Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), "6221000000011")
             Assert.Equal("Cement bag 50kg", Field(card, "ItemName").Text)
