@@ -610,7 +610,7 @@ Partial Public Class FrmFatora
     ' Until the first grid fill there is nothing whose presentation could have failed.
     Friend _gridPresentationTask As Task(Of Boolean) = Task.FromResult(True)
     Private FillFatoraListGridVersion As Integer
-    Private JournalSaveTail As Task
+    Private JournalSaveTail As Task = Task.CompletedTask
     ''' <summary>
     ''' Dictionary is not safe for concurrent use. Touch these three maps only from the UI thread or
     ''' under one common lock, including from task continuations that may run elsewhere.

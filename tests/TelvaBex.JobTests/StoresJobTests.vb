@@ -209,4 +209,61 @@ Public Class StoresJobTests
             Licence(Nothing)
         End Try
     End Sub
+
+    ''' <summary>A stock document (FrmFatora) opened from its ribbon item: a line for each barcode with the quantity typed,
+    ''' then approved.</summary>
+    Private Shared Sub Document(main As FrmMain, bar As String, ParamArray lines()() As String)
+        Dim doc = Open(Of FrmFatora)(main, bar)
+        Try
+            Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Dim idle = Function() Not CBool(busy.GetValue(doc))
+            Dim box = Field(doc, "ItemBarcode")
+            Dim enter = Function(barcode As String, found As Boolean)
+                            box.Text = barcode
+                            Return Boxes(Sub() box.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {New KeyEventArgs(Keys.Enter)}), done:=Function() idle() AndAlso (Not found OrElse Field(doc, "ItemID").Text <> ""))
+                        End Function
+            ' A barcode no item has is refused with the screen's message.
+            Assert.Contains("هذا الصنف غير موجود", enter("6221000009999", False))
+            For Each line In lines
+                enter(line(0), True)
+                Field(doc, "FatoraKmia").Text = line(1)
+                Dim saved = Click(doc, "BtnSaveItem", done:=Function() idle() AndAlso Field(doc, "ItemID").Text = "") : Assert.True(saved = "", saved)
+            Next
+            Dim approved = Click(doc, "BtnFatoraDon", done:=Function() Field(doc, "DocumentWait").Text = "0") : Assert.True(approved = "", approved)
+        Finally
+            Boxes(AddressOf doc.Close)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StockDocumentsMoveTheQuantitiesThatTheItemMovementAndBalancesShow()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True) ' (the opening stock screen asks the licence by its own tag)
+        Try
+            SaveItem(main, "Granite tile 60x60", "100", "6221000000097")
+            SaveItem(main, "Tile adhesive 25kg", "40", "6221000000103")
+            Document(main, "BarFatoraFirst", {"6221000000097", "50"}, {"6221000000103", "30"})
+            Document(main, "BarFatoraSarf", {"6221000000097", "20"})
+            Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+            Try
+                Raise(report, "TxtItemBarcode", "Click", "6221000000097", Function() Field(report, "ItemName").Text <> "")
+                Click(report, "BtnSearch", done:=Function() Rows(report, Nothing).Length > 2)
+                ' Brought forward, the opening stock in, the issue permit out, each with the balance after it.
+                Assert.Equal({"رصيد سابق 0 0 0", "مخزون أول المدة 50.000 0.000 50.000", "إذن صرف 0.000 20.000 30.000"}, Rows(report, Nothing, "DocumentTypeName", "KmiaShra", "KmiaPay", "Melsavel"))
+            Finally
+                report.Close()
+            End Try
+            Dim balances = Open(Of FrmMakhzonMelsavel)(main, "BarItemMelsavel")
+            Try
+                Click(balances, "BtnSearch", done:=Function() Field(balances, "BtnSearch").Enabled AndAlso Rows(balances, "Tile adhesive 25kg").Length > 0)
+                ' Each item's balance in the store at its cost, and the stock value.
+                Assert.Equal({"30.000 100.000000 3000.0000 المخزن الرئيسي", "30.000 40.000000 1200.0000 المخزن الرئيسي"},
+                             {"Granite tile 60x60", "Tile adhesive 25kg"}.SelectMany(Function(item) Rows(balances, item, "ItemMelsavel", "ItemCost", "ItemQema", "StoreName")))
+            Finally
+                balances.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class
