@@ -25,7 +25,7 @@ namespace DevExpress.Utils
         {
             var a = appearance;
             if (!a.ForeColor.IsEmpty) { control.ForeColor = a.ForeColor; lastFore = a.ForeColor; }
-            else if (!lastFore.IsEmpty) { if (control.ForeColor == lastFore) control.ForeColor = Color.Empty; lastFore = Color.Empty; }
+            else if (!lastFore.IsEmpty) { if (control.ForeColor == lastFore) control.ForeColor = Cleared(false); lastFore = Color.Empty; }
             if (!a.BackColor.IsEmpty)
             {
                 // A control that can't take a see-through colour shows its parent's colour instead.
@@ -33,11 +33,15 @@ namespace DevExpress.Utils
                 catch (ArgumentException) { control.BackColor = control.Parent?.BackColor ?? Color.Empty; }
                 lastBack = a.BackColor;
             }
-            else if (!lastBack.IsEmpty) { if (control.BackColor == lastBack) control.BackColor = Color.Empty; lastBack = Color.Empty; }
+            else if (!lastBack.IsEmpty) { if (control.BackColor == lastBack) control.BackColor = Cleared(true); lastBack = Color.Empty; }
             if (a.HasFont) { var f = a.Font; if (!f.Equals(control.Font)) control.Font = f; lastFont = f; }
             else if (lastFont != null) { if (control.Font == lastFont) control.Font = null; lastFont = null; }
             extra?.Invoke();
             control.Invalidate();
         }
+
+        /// <summary>A text box keeps colours of its own (the editor around it asks it for them), so a cleared colour is its
+        /// default; an empty one would send it to its parent, the editor, and back.</summary>
+        private Color Cleared(bool back) => control is TextBoxBase ? (back ? SystemColors.Window : SystemColors.WindowText) : Color.Empty;
     }
 }
