@@ -274,9 +274,16 @@ namespace SqlServerStandIn
             foreach (var row in r.Rows) _w.Row(r.Columns, row);
         }
 
-        PgResult Run(PgCommand cmd) =>
-            _s.Run(cmd.TargetDatabase == null ? null : _s.Resolve(cmd.TargetDatabase) ?? throw new SqlError(911, $"Database '{cmd.TargetDatabase}' does not exist. Make sure that the name is entered correctly."),
+        PgResult Run(PgCommand cmd)
+        {
+            var r = _s.Run(cmd.TargetDatabase == null ? null : _s.Resolve(cmd.TargetDatabase) ?? throw new SqlError(911, $"Database '{cmd.TargetDatabase}' does not exist. Make sure that the name is entered correctly."),
                 cmd.Sql, cmd.Parameters.Select(Param).ToList(), cmd.ColumnNames);
+            // PostgreSQL folds an alias beside a * to lower case; it answers as written.
+            if (cmd.StarAliases != null && r?.Columns != null)
+                foreach (var col in r.Columns)
+                    col.Name = cmd.StarAliases.FirstOrDefault(a => a.ToLowerInvariant() == col.Name) ?? col.Name;
+            return r;
+        }
 
         TranslationContext Context()
         {

@@ -30,6 +30,8 @@ namespace SqlServerStandIn.Translation
         public string TargetDatabase { get; set; }
         /// <summary>Result column names as the T-SQL statement gives them, where PostgreSQL would lose their case; null to keep PostgreSQL's.</summary>
         public List<string> ColumnNames { get; set; }
+        /// <summary>Aliases written beside a * in the select list (ColumnNames null): their result columns answer as written.</summary>
+        public List<string> StarAliases { get; set; }
     }
 
     /// <summary>A construct the stand-in does not translate: answered with SQL Server's error number for it.</summary>

@@ -129,6 +129,8 @@ namespace SqlServerStandIn.Translation
                 Cmd.ReturnsRows = true;
                 var first = First(q);
                 if (first != null) Cmd.ColumnNames = NamesOf(first.SelectElements);
+                if (first != null && Cmd.ColumnNames == null)
+                    Cmd.StarAliases = first.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value).ToList();
             }
             return sql;
         }
