@@ -140,4 +140,70 @@ Public Class AccountsJobTests
                                          End Using
                                      End Sub)
     End Sub
+    Private Shared Function Ribbon(main As FrmMain, name As String) As DevExpress.XtraBars.BarItem
+        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
+    End Function
+
+    ' Clicks a screen's button whose work runs on after the click (async), until the button is back on or the rows came.
+    Private Shared Function Shown(screen As Form, button As String, view As String) As DevExpress.XtraGrid.Views.Grid.GridView
+        Dim grid = CType(Prop(screen, view), DevExpress.XtraGrid.Views.Grid.GridView), click = CType(screen.Controls.Find(button, True).Single(), Button)
+        Boxes(Sub()
+                  click.PerformClick()
+                  Dim giveUp = Now.AddSeconds(60)
+                  Do
+                      Application.DoEvents() : Threading.Thread.Sleep(20)
+                  Loop Until click.Enabled AndAlso grid.RowCount > 0 OrElse Now > giveUp
+              End Sub)
+        Return grid
+    End Function
+
+    Private Shared Function Rows(view As DevExpress.XtraGrid.Views.Grid.GridView, column As String, value As String) As List(Of Integer)
+        Return Enumerable.Range(0, view.RowCount).Where(Function(r) Convert.ToString(view.GetRowCellValue(r, column)) = value).ToList()
+    End Function
+
+    <Fact>
+    Public Sub BalancedJournalEntryPostsAndShowsInTheStatementAndTheTrialBalance()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
+                                                         Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single(), number As String
+                                                         Try
+                                                             ' Cash bonuses 250 paid from the main cash box: two lines, each saved as its account is picked.
+                                                             journal.Controls.Find("QaidNote", True).Single().Text = "December cash bonuses"
+                                                             Assert.Equal("", TypeLine(journal, "3112", "Currma", 250D))
+                                                             Assert.Equal("", TypeLine(journal, "1111", "Currda", 250D))
+                                                             number = journal.Controls.Find("DocumentNo", True).Single().Text
+                                                             Assert.StartsWith("JV-", number)
+                                                             Assert.Contains("هـل تريد تأكيد ترحيل القيـد", Boxes(AddressOf CType(journal.Controls.Find("BtnQaidDon", True).Single(), Button).PerformClick))
+                                                             Assert.Equal("0", journal.Controls.Find("DocumentWait", True).Single().Text)
+                                                         Finally
+                                                             Boxes(AddressOf journal.Close)
+                                                         End Try
+                                                         ' The account statement of the bonuses account shows the entry by its number, its debit and the balance.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                                                         Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                         Try
+                                                             Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "3112")
+                                                             Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                             Dim line = Rows(lines, "DocumentNo", number).Single()
+                                                             Assert.Equal(250D, CDec(lines.GetRowCellValue(line, "ma")))
+                                                             Assert.Equal(250D, CDec(lines.GetRowCellValue(line, "Melsavel")))
+                                                         Finally
+                                                             Boxes(AddressOf statement.Close)
+                                                         End Try
+                                                         ' The trial balance shows it in the period's debit of the account.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarMezanAlmoraja").PerformClick)
+                                                         Dim balance = Application.OpenForms.OfType(Of FrmMezanAlmoraja)().Single()
+                                                         Try
+                                                             Dim accounts = Shown(balance, "BtnSearch", "GridView1")
+                                                             Dim account = Rows(accounts, "TreeNum", "3112").Single()
+                                                             Assert.Equal(250D, CDec(accounts.GetRowCellValue(account, "ma")))
+                                                         Finally
+                                                             Boxes(AddressOf balance.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
 End Class
