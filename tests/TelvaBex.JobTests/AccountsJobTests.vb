@@ -66,12 +66,13 @@ Public Class AccountsJobTests
                                             ElseIf TypeOf box Is FrmSearchTree Then
                                                 Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                                                 Dim search = box.Controls.Find("TxtSearch", True).Single()
-                                                If list.RowCount = 0 AndAlso Now > searched.AddSeconds(3) Then
+                                                ' The search may open on the rows of the text it remembers: the account is searched for where they lack it.
+                                                Dim found = Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "TreeNum")) = account).ToList()
+                                                If found.Count = 0 AndAlso Now > searched.AddSeconds(3) Then
                                                     searched = Now
                                                     search.Text = account
                                                     Press(search, Keys.Enter)
                                                 End If
-                                                Dim found = Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "TreeNum")) = account).ToList()
                                                 If found.Count = 0 Then Continue For
                                                 list.FocusedRowHandle = found(0)
                                                 picked = True
@@ -205,5 +206,54 @@ Public Class AccountsJobTests
                                                          End Try
                                                      End Using
                                                  End Sub)
+    End Sub
+    ' Opens a voucher from the ribbon, picks its debit (ma) and credit (da) accounts, types the amount and approves it; returns its number.
+    Private Shared Function Voucher(main As FrmMain, item As String, debit As String, credit As String, amount As String, note As String) As String
+        ClosingBoxes(AddressOf Ribbon(main, item).PerformClick)
+        Dim esal = Application.OpenForms.OfType(Of FrmEsal)().Single(), approve = CType(esal.Controls.Find("ReceiptPostingAction", True).Single(), Button)
+        Dim T = Function(name As String) esal.Controls.Find(name, True).Single()
+        Try
+            ' A payment's credit side comes as the user's cash box; Enter on a filled account keeps it.
+            Boxes(Sub() Press(T("TreeName_ma"), Keys.Enter), debit)
+            Boxes(Sub() Press(T("TreeName_da"), Keys.Enter), credit)
+            ' Approving it without an amount is refused with the screen's own message.
+            Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Boxes(AddressOf approve.PerformClick))
+            T("CurrEsalAlQema").Text = amount
+            T("EsalNote").Text = note
+            Assert.Equal("", Boxes(AddressOf approve.PerformClick))
+            Assert.Equal("0", T("DocumentWait").Text)
+            Assert.NotEqual("", T("QaidID").Text)
+            Return T("DocumentNo").Text
+        Finally
+            Boxes(AddressOf esal.Close)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub ReceiptAndPaymentVouchersMoveTheCashBox()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      ' 300 received for scrap into the main cash box, 120 paid from it for advertising.
+                                                                      Dim receipt = Voucher(main, "BarEsalQabd", "1111", "4211", "300", "Scrap sold")
+                                                                      Dim payment = Voucher(main, "BarEsalSarf", "3122", "1111", "120", "Leaflets printed")
+                                                                      Assert.StartsWith("RV-", receipt)
+                                                                      ' The cash-box statement shows the receipt in, the payment out, and the balance going down by 120 between them.
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarTreeHarakaKhazena").PerformClick)
+                                                                      Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                      Try
+                                                                          Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "1111")
+                                                                          Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Dim inLine = Rows(lines, "DocumentNo", receipt).Single(), outLine = Rows(lines, "DocumentNo", payment).Single()
+                                                                          Assert.Equal(300D, CDec(lines.GetRowCellValue(inLine, "ma")))
+                                                                          Assert.Equal(120D, CDec(lines.GetRowCellValue(outLine, "da")))
+                                                                          Assert.Equal(inLine + 1, outLine)
+                                                                          Assert.Equal(CDec(lines.GetRowCellValue(inLine, "Melsavel")) - 120D, CDec(lines.GetRowCellValue(outLine, "Melsavel")))
+                                                                      Finally
+                                                                          Boxes(AddressOf statement.Close)
+                                                                      End Try
+                                                                  End Using
+                                                              End Sub)
     End Sub
 End Class
