@@ -66,12 +66,13 @@ Public Class AccountsJobTests
                                             ElseIf TypeOf box Is FrmSearchTree Then
                                                 Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                                                 Dim search = box.Controls.Find("TxtSearch", True).Single()
-                                                If list.RowCount = 0 AndAlso Now > searched.AddSeconds(3) Then
+                                                ' The search may open on the rows of the text it remembers: the account is searched for where they lack it.
+                                                Dim found = Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "TreeNum")) = account).ToList()
+                                                If found.Count = 0 AndAlso Now > searched.AddSeconds(3) Then
                                                     searched = Now
                                                     search.Text = account
                                                     Press(search, Keys.Enter)
                                                 End If
-                                                Dim found = Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "TreeNum")) = account).ToList()
                                                 If found.Count = 0 Then Continue For
                                                 list.FocusedRowHandle = found(0)
                                                 picked = True
@@ -139,5 +140,120 @@ Public Class AccountsJobTests
                                              End Try
                                          End Using
                                      End Sub)
+    End Sub
+    Private Shared Function Ribbon(main As FrmMain, name As String) As DevExpress.XtraBars.BarItem
+        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
+    End Function
+
+    ' Clicks a screen's button whose work runs on after the click (async), until the button is back on or the rows came.
+    Private Shared Function Shown(screen As Form, button As String, view As String) As DevExpress.XtraGrid.Views.Grid.GridView
+        Dim grid = CType(Prop(screen, view), DevExpress.XtraGrid.Views.Grid.GridView), click = CType(screen.Controls.Find(button, True).Single(), Button)
+        Boxes(Sub()
+                  click.PerformClick()
+                  Dim giveUp = Now.AddSeconds(60)
+                  Do
+                      Application.DoEvents() : Threading.Thread.Sleep(20)
+                  Loop Until click.Enabled AndAlso grid.RowCount > 0 OrElse Now > giveUp
+              End Sub)
+        Return grid
+    End Function
+
+    Private Shared Function Rows(view As DevExpress.XtraGrid.Views.Grid.GridView, column As String, value As String) As List(Of Integer)
+        Return Enumerable.Range(0, view.RowCount).Where(Function(r) Convert.ToString(view.GetRowCellValue(r, column)) = value).ToList()
+    End Function
+
+    <Fact>
+    Public Sub BalancedJournalEntryPostsAndShowsInTheStatementAndTheTrialBalance()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
+                                                         Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single(), number As String
+                                                         Try
+                                                             ' Cash bonuses 250 paid from the main cash box: two lines, each saved as its account is picked.
+                                                             journal.Controls.Find("QaidNote", True).Single().Text = "December cash bonuses"
+                                                             Assert.Equal("", TypeLine(journal, "3112", "Currma", 250D))
+                                                             Assert.Equal("", TypeLine(journal, "1111", "Currda", 250D))
+                                                             number = journal.Controls.Find("DocumentNo", True).Single().Text
+                                                             Assert.StartsWith("JV-", number)
+                                                             Assert.Contains("هـل تريد تأكيد ترحيل القيـد", Boxes(AddressOf CType(journal.Controls.Find("BtnQaidDon", True).Single(), Button).PerformClick))
+                                                             Assert.Equal("0", journal.Controls.Find("DocumentWait", True).Single().Text)
+                                                         Finally
+                                                             Boxes(AddressOf journal.Close)
+                                                         End Try
+                                                         ' The account statement of the bonuses account shows the entry by its number, its debit and the balance.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                                                         Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                         Try
+                                                             Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "3112")
+                                                             Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                             Dim line = Rows(lines, "DocumentNo", number).Single()
+                                                             Assert.Equal(250D, CDec(lines.GetRowCellValue(line, "ma")))
+                                                             Assert.Equal(250D, CDec(lines.GetRowCellValue(line, "Melsavel")))
+                                                         Finally
+                                                             Boxes(AddressOf statement.Close)
+                                                         End Try
+                                                         ' The trial balance shows it in the period's debit of the account.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarMezanAlmoraja").PerformClick)
+                                                         Dim balance = Application.OpenForms.OfType(Of FrmMezanAlmoraja)().Single()
+                                                         Try
+                                                             Dim accounts = Shown(balance, "BtnSearch", "GridView1")
+                                                             Dim account = Rows(accounts, "TreeNum", "3112").Single()
+                                                             Assert.Equal(250D, CDec(accounts.GetRowCellValue(account, "ma")))
+                                                         Finally
+                                                             Boxes(AddressOf balance.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    ' Opens a voucher from the ribbon, picks its debit (ma) and credit (da) accounts, types the amount and approves it; returns its number.
+    Private Shared Function Voucher(main As FrmMain, item As String, debit As String, credit As String, amount As String, note As String) As String
+        ClosingBoxes(AddressOf Ribbon(main, item).PerformClick)
+        Dim esal = Application.OpenForms.OfType(Of FrmEsal)().Single(), approve = CType(esal.Controls.Find("ReceiptPostingAction", True).Single(), Button)
+        Dim T = Function(name As String) esal.Controls.Find(name, True).Single()
+        Try
+            ' A payment's credit side comes as the user's cash box; Enter on a filled account keeps it.
+            Boxes(Sub() Press(T("TreeName_ma"), Keys.Enter), debit)
+            Boxes(Sub() Press(T("TreeName_da"), Keys.Enter), credit)
+            ' Approving it without an amount is refused with the screen's own message.
+            Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Boxes(AddressOf approve.PerformClick))
+            T("CurrEsalAlQema").Text = amount
+            T("EsalNote").Text = note
+            Assert.Equal("", Boxes(AddressOf approve.PerformClick))
+            Assert.Equal("0", T("DocumentWait").Text)
+            Assert.NotEqual("", T("QaidID").Text)
+            Return T("DocumentNo").Text
+        Finally
+            Boxes(AddressOf esal.Close)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub ReceiptAndPaymentVouchersMoveTheCashBox()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      ' 300 received for scrap into the main cash box, 120 paid from it for advertising.
+                                                                      Dim receipt = Voucher(main, "BarEsalQabd", "1111", "4211", "300", "Scrap sold")
+                                                                      Dim payment = Voucher(main, "BarEsalSarf", "3122", "1111", "120", "Leaflets printed")
+                                                                      Assert.StartsWith("RV-", receipt)
+                                                                      ' The cash-box statement shows the receipt in, the payment out, and the balance going down by 120 between them.
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarTreeHarakaKhazena").PerformClick)
+                                                                      Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                      Try
+                                                                          Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "1111")
+                                                                          Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Dim inLine = Rows(lines, "DocumentNo", receipt).Single(), outLine = Rows(lines, "DocumentNo", payment).Single()
+                                                                          Assert.Equal(300D, CDec(lines.GetRowCellValue(inLine, "ma")))
+                                                                          Assert.Equal(120D, CDec(lines.GetRowCellValue(outLine, "da")))
+                                                                          Assert.Equal(inLine + 1, outLine)
+                                                                          Assert.Equal(CDec(lines.GetRowCellValue(inLine, "Melsavel")) - 120D, CDec(lines.GetRowCellValue(outLine, "Melsavel")))
+                                                                      Finally
+                                                                          Boxes(AddressOf statement.Close)
+                                                                      End Try
+                                                                  End Using
+                                                              End Sub)
     End Sub
 End Class
