@@ -280,6 +280,10 @@ namespace SqlServerStandIn.Translation
                         Cmd.TargetDatabase = ids[ids.Count - 2].Value;
                     return Q(ids[ids.Count - 1].Value) + "." + Q(name) + "(" + All() + ")";
                 }
+                // (SELECT … FOR XML PATH(''), TYPE).value('.', 'nvarchar(max)'): the subquery already gives the joined text
+                if (f.CallTarget is ExpressionCallTarget et && name.Equals("value", StringComparison.OrdinalIgnoreCase) && args.Count == 2
+                    && args[0] is StringLiteral { Value: "." } && et.Expression is ScalarSubquery { QueryExpression: QuerySpecification { ForClause: XmlForClause } })
+                    return Expr(et.Expression);
                 throw Unsupported(f, "method call ." + name);
             }
             var upper = name.ToUpperInvariant();
