@@ -137,6 +137,7 @@ WITH AccountRows AS (
            q.TreeID,
            COALESCE(NULLIF(CONVERT(nvarchar(100), t.TreeNum), N''), N'') AS TreeNum,
            COALESCE(NULLIF(CONVERT(nvarchar(300), t.TreeName), N''), N'') AS TreeNameOnly,
+           ISNULL(p.TreeID,0) AS ParentTreeID,
            COALESCE(NULLIF(CONVERT(nvarchar(100), p.TreeNum), N''), N'') AS ParentTreeNum,
            COALESCE(NULLIF(CONVERT(nvarchar(300), p.TreeName), N''), N'') AS ParentTreeName,
            (COALESCE(NULLIF(CONVERT(nvarchar(100), t.TreeNum), N''), N'') + N'-' + COALESCE(NULLIF(CONVERT(nvarchar(300), t.TreeName), N''), N'')) AS TreeName,
