@@ -195,61 +195,127 @@ Public Class CrmHrJobTests
         End Using
     End Function
 
+    ''' <summary>Signs a user in through FrmLogin as the startup coordinator opens it.</summary>
+    Private Shared Function SignIn(user As String, password As String) As List(Of String)
+        Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
+            Answering(AddressOf login.Show, Function(f) f Is login)
+            login.Controls.Find("UserNo", True).Single().Text = user
+            login.Controls.Find("UserPass", True).Single().Text = password
+            Dim shown = Answering(Sub() CType(login.Controls.Find("BtnEnter", True).Single(), Button).PerformClick(), Function(f) False)
+            Assert.True(login.DialogResult = DialogResult.OK, String.Join(" | ", shown))
+            Return shown
+        End Using
+    End Function
+
+    ''' <summary>Runs act on FrmMain as the signed-in user sees it once the session's start has read the user's rights.</summary>
+    Private Shared Sub OnMain(act As Action(Of FrmMain))
+        Using main As New FrmMain()
+            Answering(AddressOf main.Show, Function(f) f Is main)
+            Handler(main, "PrepareCriticalUserServicesBeforeDisplay")
+            act(main)
+        End Using
+    End Sub
+
+    ''' <summary>On the users screen: a new cashier in the admin group (picked in the group search), a shift employee on the admin's cash box.</summary>
+    Private Shared Function NewCashier() As String
+        Using card As New FrmUser()
+            Answering(AddressOf card.Show, Function(f) f Is card)
+            CType(Member(card, "UserName"), Control).Text = "أمين الصندوق"
+            CType(Member(card, "UserPassword"), Control).Text = "22"
+            Answering(Sub() Handler(card, "GroupNo_ButtonClick", Nothing, Nothing),
+                Function(f)
+                    If TypeOf f IsNot FrmSearch Then Return False
+                    Dim list = CType(Member(f, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), until = Now.AddSeconds(20)
+                    Do While (CBool(Member(f, "_isLoading")) OrElse list.RowCount = 0) AndAlso Now < until
+                        Application.DoEvents() : Threading.Thread.Sleep(20)
+                    Loop
+                    list.FocusedRowHandle = Enumerable.Range(0, list.RowCount).Single(Function(r) CLng(list.GetRowCellValue(r, "no")) = 1)
+                    Handler(f, "GridView1_KeyDown", Nothing, Nothing)
+                    Return True
+                End Function)
+            ' The cash box as the account search fills it: the admin's.
+            CType(Member(card, "KhazenaID"), Control).Text = CStr(SilaShiftService.GetUserKhazenaID(1))
+            CType(Member(card, "KhazenaName"), Control).Text = SilaShiftService.GetUserKhazenaName(1)
+            CType(Member(card, "IsShiftEmployee"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+            Dim noted = Answering(Sub() CType(Member(card, "BtnSave"), Button).PerformClick(), Function(f) False)
+            Dim number = CType(Member(card, "UserNo"), Control).Text
+            Assert.True(Val(number) > 1, String.Join(" | ", noted))
+            card.Close()
+            Return number
+        End Using
+    End Function
+
     <Fact>
-    Public Sub ShiftOpensFromTheRibbonAndClosesWithItsCountedShortage()
+    Public Sub ShiftOpensIsJoinedByASecondUserAndClosesWithItsCountedShortage()
         SignedInCompany.Ensure()
         Dim told As New List(Of String)
         Behind({VelratoModuleAccessService.LicenseAccounting}, Sub()
             told.AddRange(ShiftEmployee(True))
+            Dim cashier = NewCashier()
             Try
-                Using main As New FrmMain()
-                    Answering(AddressOf main.Show, Function(f) f Is main)
-                    ' The session's start reads the user's rights again; the shift is opened from the ribbon with 250 in the cash box (first with none).
-                    Handler(main, "PrepareCriticalUserServicesBeforeDisplay")
-                    told.AddRange(Answering(Sub() CType(Member(main, "BarShiftOpen"), DevExpress.XtraBars.BarItem).PerformClick(),
-                        Function(f)
-                            If TypeOf f IsNot FrmShiftOpen Then Return False
-                            told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
-                            CType(Member(f, "TxtOpeningCash"), Control).Text = "250"
-                            told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
-                            Return True
-                        End Function))
-                    Dim shift = SilaShiftService.GetOpenShiftID(-1)
-                    Assert.NotEqual(0L, shift)
-                    ' Closed from the ribbon: the cash box counted 240 against its book balance of 250, the shortage noted.
-                    told.AddRange(Answering(Sub() CType(Member(main, "BarShiftClose"), DevExpress.XtraBars.BarItem).PerformClick(),
-                        Function(f)
-                            If TypeOf f IsNot FrmShiftClose Then Return False
-                            Dim rows = CType(Member(f, "AccountCloseRows"), DataTable)
-                            rows.Rows(0)("ActualAmount") = 240D
-                            rows.Rows(0)("AccountNote") = "نقص 10 عند العد"
-                            told.AddRange(Answering(Sub()
-                                                        CType(Member(f, "BtnSave"), Button).PerformClick()
-                                                        Dim until = Now.AddSeconds(60)
-                                                        Do While f.Visible AndAlso Now < until
-                                                            Application.DoEvents() : Threading.Thread.Sleep(20)
-                                                        Loop
-                                                    End Sub, Function(x) False))
-                            Return True
-                        End Function))
-                    Dim closed = SilaShiftService.GetShiftRow(shift)
-                    Assert.Equal({1D, 250D, 250D, 240D, -10D}, {"ShiftStatus", "OpeningCash", "ExpectedBeforeSettlement", "ActualBeforeSettlement", "ShiftDifference"}.Select(Function(c) CDec(closed(c))))
-                    Assert.NotEqual(0L, CLng(closed("CashSettlementQaidID")))
-                    Assert.Equal(0L, SilaShiftService.GetOpenShiftID(-1))
-                End Using
+                ' The shift is opened from the ribbon with 250 in the cash box (first with none).
+                OnMain(Sub(main) told.AddRange(Answering(Sub() CType(Member(main, "BarShiftOpen"), DevExpress.XtraBars.BarItem).PerformClick(),
+                    Function(f)
+                        If TypeOf f IsNot FrmShiftOpen Then Return False
+                        told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
+                        CType(Member(f, "TxtOpeningCash"), Control).Text = "250"
+                        told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
+                        Return True
+                    End Function)))
+                Dim shift = SilaShiftService.GetOpenShiftID(-1)
+                Assert.NotEqual(0L, shift)
+                ' The cashier signs in and joins it from the ribbon: the open shift listed with its owner.
+                told.AddRange(SignIn(cashier, "22"))
+                Dim listed As DataRow = Nothing
+                OnMain(Sub(main) told.AddRange(Answering(Sub() CType(Member(main, "BarShiftJoin"), DevExpress.XtraBars.BarItem).PerformClick(),
+                    Function(f)
+                        If TypeOf f IsNot FrmShiftOpen Then Return False
+                        listed = CType(Member(f, "GridViewOpenShifts"), DevExpress.XtraGrid.Views.Grid.GridView).GetFocusedDataRow()
+                        told.AddRange(Answering(Sub() CType(Member(f, "BtnJoin"), Button).PerformClick(), Function(x) False))
+                        Return True
+                    End Function)))
+                Assert.True(listed IsNot Nothing, String.Join(" | ", told))
+                Assert.Equal({CObj(shift), "المدير"}, {listed("ShiftID"), listed("UserName")})
+                Assert.Equal(shift, SilaShiftService.GetOpenShiftID(CLng(cashier)))
+            Finally
+                told.AddRange(SignIn(SignedInCompany.AdminUser, SignedInCompany.AdminPassword))
+            End Try
+            Try
+                Dim shift = SilaShiftService.GetOpenShiftID(-1)
+                ' Closed from the ribbon: the cash box counted 240 against its book balance of 250, the shortage noted.
+                OnMain(Sub(main) told.AddRange(Answering(Sub() CType(Member(main, "BarShiftClose"), DevExpress.XtraBars.BarItem).PerformClick(),
+                    Function(f)
+                        If TypeOf f IsNot FrmShiftClose Then Return False
+                        Dim rows = CType(Member(f, "AccountCloseRows"), DataTable)
+                        rows.Rows(0)("ActualAmount") = 240D
+                        rows.Rows(0)("AccountNote") = "نقص 10 عند العد"
+                        told.AddRange(Answering(Sub()
+                                                    CType(Member(f, "BtnSave"), Button).PerformClick()
+                                                    Dim until = Now.AddSeconds(60)
+                                                    Do While f.Visible AndAlso Now < until
+                                                        Application.DoEvents() : Threading.Thread.Sleep(20)
+                                                    Loop
+                                                End Sub, Function(x) False))
+                        Return True
+                    End Function)))
+                Dim closed = SilaShiftService.GetShiftRow(shift)
+                Assert.Equal({1D, 250D, 250D, 240D, -10D}, {"ShiftStatus", "OpeningCash", "ExpectedBeforeSettlement", "ActualBeforeSettlement", "ShiftDifference"}.Select(Function(c) CDec(closed(c))))
+                Assert.NotEqual(0L, CLng(closed("CashSettlementQaidID")))
+                Assert.Equal({0L, 0L}, {SilaShiftService.GetOpenShiftID(-1), SilaShiftService.GetOpenShiftID(CLng(cashier))})
             Finally
                 told.AddRange(ShiftEmployee(False))
                 SilaShiftService.RefreshCurrentUserSecurity()
             End Try
         End Sub)
-        ' The screens' own checks and answers: the opening cash asked for, then the shift opened and closed.
+        ' The screens' own checks and answers: the opening cash asked for, then the shift opened, joined and closed.
         Assert.Contains(told, Function(t) t.Contains("يجب إدخال الرصيد الافتتاحي للخزينة"))
         Assert.Contains(told, Function(t) t.Contains("تم فتح الوردية بنجاح"))
+        Assert.Contains(told, Function(t) t.Contains("تم الدخول في الوردية بنجاح"))
         Assert.Contains(told, Function(t) t.Contains("تم إقفال الوردية بنجاح"))
     End Sub
 
     <Fact>
-    Public Sub PayrollDraftPaysTheSalaryOfAnEmployeeMadeOnTheEmployeeCard()
+    Public Sub PayrollDraftPaysTheSalaryOfAnEmployeeMadeOnTheEmployeeCardWithItsComponents()
         SignedInCompany.Ensure()
         Dim told As New List(Of String)
         Behind({VelratoModuleAccessService.LicenseAccounting, VelratoModuleAccessService.LicensePayroll}, Sub()
@@ -278,8 +344,107 @@ Public Class CrmHrJobTests
                 Dim basic = components.Rows.Cast(Of DataRow)().Single(Function(r) CLng(r("TreeID")) = CLng(line("TreeID")))
                 Assert.Equal({"SILA_BASE", "Earning", "900.000"}, {CStr(basic("ComponentCode")), CStr(basic("ComponentDirection")), CDec(basic("Amount")).ToString("0.000", Globalization.CultureInfo.InvariantCulture)})
                 Assert.Contains("تعذر استخدام البصمة، هل تريد إنشاء الكشف من رواتب سيلا فقط؟", offered)
+                ' On his line a quick bonus of 150 (first saved without its amount), then the draft saved and read back with its components.
+                Dim view = CType(Member(run, "GridViewLines"), DevExpress.XtraGrid.Views.Grid.GridView)
+                view.FocusedRowHandle = view.LocateByValue("TreeID", line("TreeID"))
+                told.AddRange(Answering(Sub() CType(Member(run, "BtnQuickEarning"), Button).PerformClick(),
+                    Function(f)
+                        If TypeOf f IsNot FrmPayrollQuickComponent Then Return False
+                        told.AddRange(Answering(Sub() CType(Member(f, "BtnSave"), Button).PerformClick(), Function(x) False))
+                        CType(Member(f, "Amount"), Control).Text = "150"
+                        CType(Member(f, "BtnSave"), Button).PerformClick()
+                        Return True
+                    End Function))
+                told.AddRange(Answering(Sub() CType(Member(run, "BtnSaveDraft"), Button).PerformClick(), Function(f) False))
+                line = CType(Member(run, "_currentLines"), DataTable).Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("EmployeeName")) = "سامر الحداد")
+                Assert.Equal({150D, 1050D}, {"ManualIncrease", "FinalNetSalary"}.Select(Function(c) CDec(line(c))))
+                Dim saved = CType(Member(run, "_currentComponents"), DataTable).Rows.Cast(Of DataRow)().Where(Function(r) CLng(r("TreeID")) = CLng(line("TreeID")))
+                Assert.Equal({"SILA_BASE 900", "Manual 150"}, saved.Select(Function(r) If(CStr(r("ComponentSource")) = "Manual", "Manual", CStr(r("ComponentCode"))) & " " & CDec(r("Amount")).ToString("0")).OrderByDescending(Function(t) t.StartsWith("SILA")))
+                Assert.Contains(told, Function(t) t.Contains("الرجاء إدخال قيمة أكبر من صفر."))
+                Assert.Contains(told, Function(t) t.Contains("تم حفظ مسودة كشف المرتبات رقم"))
                 run.Close()
             End Using
         End Sub)
+    End Sub
+    ''' <summary>On the settings screen from the ribbon: the fingerprint database's connection, saved. Its page (BioTime) sits
+    ''' on the system page that the screen shows to the maintenance session (user 0) only: the session is that one meanwhile.</summary>
+    Private Shared Function BioTimeSettings(main As FrmMain, server As String, database As String, password As String) As List(Of String)
+        Dim user = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetProperty("User"), was = user.GetValue(Nothing)
+        user.SetValue(Nothing, "0")
+        Try
+            Dim noted = Answering(Sub() CType(Member(main, "BarSetting"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) TypeOf f Is FrmSetting)
+            Dim setting = Application.OpenForms.OfType(Of FrmSetting)().Single()
+            For Each pair In {({"BioServerName", server}), ({"BioDatabaseName", database}), ({"BioUserName", If(server = "", "", "sa")}), ({"BioPassword", password})}
+                CType(Member(setting, pair(0)), Control).Text = pair(1)
+            Next
+            noted.AddRange(Answering(Sub() CType(Member(setting, "btn_save"), Button).PerformClick(), Function(x) False))
+            setting.Close()
+            Return noted
+        Finally
+            user.SetValue(Nothing, was)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub AttendanceRecordedByTheFingerprintSystemIsCheckedAndPaidByThePayrollDraft()
+        SignedInCompany.Ensure()
+        ' The fingerprint system's own database (BioTime on SQL Server, outside the program): its clock recorded code 7001
+        ' checking in at 08:00 and out at 16:30 today, and it counted the day's 510 minutes worked.
+        Dim server = CStr(SignedInCompany.ConnectionSettings()("server_name")), bio = "BioTime" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim money = Function(names As String) String.Join(", ", names.Split(" "c).Select(Function(c) c & " decimal(18,3)"))
+        Using cn As New SqlClient.SqlConnection("Data Source=" & server & ";User ID=sa;Password=Telva.Local1")
+            cn.Open()
+            For Each statement In {"CREATE DATABASE " & bio, "USE " & bio,
+                             "CREATE TABLE personnel_employee (id int, emp_code nvarchar(20))",
+                             "CREATE TABLE payroll_payrollpayload (employee_id int, calc_time datetime, calc_end_time datetime, " & money("net_pay total_salary basic_salary increase deduction extra_increase extra_deduction total_increase total_deduction loan_deduction advance_deduction reimbursement tax_deduction social_security_deduction") & ")",
+                             "CREATE TABLE att_payloadbase (emp_id int, att_date date, " & money("actual_worked total_worked duty_worked late early_leave short absent [leave] work_day") & ")",
+                             "CREATE TABLE att_payloadpaycode (emp_id int, pay_code_id int, att_date date, " & money("workday minutes hours duration") & ")",
+                             "CREATE TABLE att_paycode (id int, code nvarchar(10))",
+                             "CREATE TABLE iclock_transaction (emp_id int, emp_code nvarchar(20), punch_time datetime, is_attendance int)",
+                             "INSERT INTO personnel_employee VALUES (1, N'7001')",
+                             "INSERT INTO iclock_transaction VALUES (1, N'7001', @in, 1), (1, N'7001', @out, 1)",
+                             "INSERT INTO att_payloadbase (emp_id, att_date, actual_worked, total_worked, duty_worked, work_day) VALUES (1, @day, 510, 510, 510, 1)"}
+                Using cmd As New SqlClient.SqlCommand(statement, cn)
+                    cmd.Parameters.AddWithValue("@in", Date.Today.AddHours(8)) : cmd.Parameters.AddWithValue("@out", Date.Today.AddHours(16.5)) : cmd.Parameters.AddWithValue("@day", Date.Today)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        Dim told As New List(Of String), checks As New List(Of String)
+        Behind({VelratoModuleAccessService.LicenseAccounting, VelratoModuleAccessService.LicensePayroll}, Sub()
+            Using main As New FrmMain()
+                Answering(AddressOf main.Show, Function(f) f Is main)
+                ' The employee card: code 7001 on the fingerprint system, 1200 a month for 240 hours.
+                told.AddRange(Answering(Sub() CType(Member(main, "BarEmployee"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) f.GetType().Name = "FrmAccountCard"))
+                Dim card = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
+                For Each pair In {({"TreeName", "ليلى ناصر"}), ({"EmpMoratab", "1200"}), ({"EmpHoures", "240"}), ({"EmpBioID", "7001"})}
+                    card.Controls.Find(pair(0), True).Single().Text = pair(1)
+                Next
+                told.AddRange(Answering(Sub() CType(Member(card, "SaveAccount"), Button).PerformClick(), Function(f) False))
+                card.Close()
+                Try
+                    ' The fingerprint database set in the settings, first without its password; the payroll run's fingerprint check each time.
+                    For Each password In {"", "Telva.Local1"}
+                        told.AddRange(BioTimeSettings(main, server, bio, password))
+                        told.AddRange(Answering(Sub() CType(Member(main, "BarPayrollRun"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) TypeOf f Is FrmPayrollRun))
+                        Dim run = Application.OpenForms.OfType(Of FrmPayrollRun)().Single()
+                        checks.AddRange(Answering(Sub() CType(Member(run, "BtnBioTimeCheck"), Button).PerformClick(), Function(f) False))
+                        If password = "" Then run.Close() : Continue For
+                        ' The draft takes her hours from the fingerprint system: 8.5 hours at 5 an hour.
+                        told.AddRange(Answering(Sub() CType(Member(run, "BtnPreview"), Button).PerformClick(), Function(f) False))
+                        Dim line = CType(Member(run, "_currentLines"), DataTable).Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("EmployeeName")) = "ليلى ناصر")
+                        Assert.Equal({510D, 5D, 42.5D, 42.5D}, {"ActualWorkedMinutes", "HourlySalaryRate", "AttendanceNetSalary", "FinalNetSalary"}.Select(Function(c) CDec(line(c))))
+                        Assert.Equal("AttendanceHoursDiff", CStr(line("SalaryCalcMode")))
+                        run.Close()
+                    Next
+                Finally
+                    told.AddRange(BioTimeSettings(main, "", "", ""))
+                End Try
+            End Using
+        End Sub)
+        Assert.Contains("إعدادات قاعدة البصمة غير مكتملة: كلمة مرور قاعدة البصمة.", checks(0))
+        Assert.Contains("البصمات الخام للفحص فقط: 2", checks(1))
+        Assert.Contains("صفوف الحضور المحسوب: 1", checks(1))
+        Assert.Contains("الأكواد المطابقة: 1", checks(1))
     End Sub
 End Class
