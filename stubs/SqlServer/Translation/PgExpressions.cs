@@ -298,6 +298,9 @@ namespace SqlServerStandIn.Translation
                     return "count(" + distinct + (args.Count == 0 || args[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard } && distinct == "" ? "*" : A(0)) + ")" + over;
                 case "SUM": case "MIN": case "MAX": case "AVG": case "STDEV": case "STDEVP": case "VAR": case "VARP":
                     var agg = upper switch { "STDEV" => "stddev_samp", "STDEVP" => "stddev_pop", "VAR" => "var_samp", "VARP" => "var_pop", _ => upper.ToLowerInvariant() };
+                    // SUM(CASE … THEN 1 ELSE 0 END) is an int in SQL Server (PostgreSQL's sum of integers is bigint)
+                    if (upper == "SUM" && args[0] is SearchedCaseExpression sc && sc.ElseExpression is IntegerLiteral && sc.WhenClauses.All(w => w.ThenExpression is IntegerLiteral))
+                        return "CAST(sum(" + distinct + A(0) + ")" + over + " AS integer)";
                     return agg + "(" + distinct + A(0) + ")" + over;
                 case "ROW_NUMBER": case "RANK": case "DENSE_RANK": case "NTILE": case "PERCENT_RANK": case "CUME_DIST":
                 case "LAG": case "LEAD": case "FIRST_VALUE": case "LAST_VALUE":
