@@ -175,12 +175,17 @@ namespace DevExpress.XtraEditors
             var info = new ViewInfo.ButtonEditViewInfo(this);
             foreach (Control c in buttonsPanel.Controls)
             {
-                if (!(c.Tag is EditorButton b)) continue;
+                if (!(c is EditorButtonControl bc)) continue;
+                var b = bc.Button;
                 var args = new ViewInfo.EditorButtonObjectInfoArgs(b, new Rectangle(buttonsPanel.Left + c.Left, buttonsPanel.Top + c.Top, c.Width, c.Height));
                 (b.IsLeft ? info.LeftButtons : info.RightButtons).Add(args);
             }
             return info;
         }
+
+        // The editor's buttons are no child controls under DevExpress, so their Tag stays free for the program's own walks
+        // of Controls (a required-field check compares each Tag with text): the button they stand for is kept here.
+        private sealed class EditorButtonControl : Button { public EditorButton Button; }
 
         private void RebuildButtons()
         {
@@ -189,7 +194,7 @@ namespace DevExpress.XtraEditors
             foreach (EditorButton b in Properties.Buttons)
             {
                 if (!b.Visible) continue;
-                var btn = new Button { Text = Glyph(b), Enabled = b.Enabled, Width = b.Width > 0 ? b.Width : 20, Height = 20, Margin = Padding.Empty, FlatStyle = FlatStyle.Flat, TabStop = false, Tag = b };
+                var btn = new EditorButtonControl { Text = Glyph(b), Enabled = b.Enabled, Width = b.Width > 0 ? b.Width : 20, Height = 20, Margin = Padding.Empty, FlatStyle = FlatStyle.Flat, TabStop = false, Button = b };
                 if (!string.IsNullOrEmpty(b.ToolTip)) SharedTips.SetToolTip(btn, b.ToolTip);
                 var eb = b;
                 btn.Click += (s, e) => PerformClick(eb);
