@@ -88,7 +88,7 @@ Public Class AdminJobTests
         End Using
     End Function
 
-    <Fact(Skip:="In a full run of the job tests the clerk's ribbon keeps the security item (passes alone and after the sign-in and other admin tests); open")>
+    <Fact>
     Public Sub UserOfAGroupWithFewerPermissionsSignsInWithoutTheSecurityScreen()
         SignedInCompany.Ensure()
         Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
@@ -188,7 +188,7 @@ Public Class AdminJobTests
         IO.Directory.Delete(folder, True)
     End Sub
 
-    <Fact(Skip:="In a full run of the job tests the assistant answers not_configured (passes alone and with the admin tests); open")>
+    <Fact>
     Public Sub AssistantRequestGoesToTheCloudServiceTheSettingNames()
         SignedInCompany.Ensure()
         Dim program = GetType(FrmLogin).Assembly

@@ -13,10 +13,12 @@ Public Class ModuleScriptTests
     Private Shared ReadOnly Server As String = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
     Private ReadOnly _saved As List(Of Object) = Names.Select(Function(n) Settings(n)).ToList()
     Private ReadOnly _databases As New List(Of String)
+    Private ReadOnly _product As Object = SignedInCompany.Session("SystemTypeName")
 
-    ' The settings go back and each company made is dropped and unregistered.
+    ' The settings and the product go back and each company made is dropped and unregistered.
     Public Sub Dispose() Implements IDisposable.Dispose
         For i = 0 To Names.Length - 1 : Settings(Names(i)) = _saved(i) : Next
+        GetType(FrmNewCompany).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("SystemTypeName").SetValue(Nothing, _product)
         SqlConnection.ClearAllPools()
         Using c As New SqlConnection("Data Source=" & Server & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"), drop As New SqlCommand("IF OBJECT_ID(N'A_TelvaBex.dbo.COMPANY') IS NOT NULL DELETE A_TelvaBex.dbo.COMPANY WHERE databasename = @Name; IF DB_ID(@Name) IS NOT NULL EXEC(N'DROP DATABASE [' + @Name + N']')", c)
             Dim name = drop.Parameters.Add("@Name", SqlDbType.NVarChar, 128)

@@ -48,7 +48,7 @@ Public Class SignInTests
         Dim asked As New List(Of String), companyScreen = False
         Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
         ' The program's awaits go on on its window thread, as under Application.Run.
-        Dim context = Threading.SynchronizationContext.Current
+        Dim context = Threading.SynchronizationContext.Current, finalExit = VelratoStartupCoordinator.IsFinalExitRequested
         Using main As New FrmMain(), answering As New Timer With {.Interval = 100}
             Noting(main, AddressOf main.Show)
             AddHandler answering.Tick, Sub()
@@ -67,6 +67,8 @@ Public Class SignInTests
                 For i = 1 To 10 : Application.DoEvents() : Threading.Thread.Sleep(50) : Next
             Finally
                 Threading.SynchronizationContext.SetSynchronizationContext(context)
+                ' The company screen closed here would end the program (final exit); the later tests' sign-ins go on.
+                VelratoStartupCoordinator.IsFinalExitRequested = finalExit
             End Try
             Assert.False(main.Visible)
         End Using

@@ -6,6 +6,13 @@ Imports TelvaBex
 ' program runs them, on a new company made from the company template on the SQL Server replacement
 ' (stubs/SqlServer). The classification test is skipped until the replacement takes what its row filter needs.
 Public Class WebScriptTests
+    Implements IDisposable
+    Private ReadOnly _product As Object = SignedInCompany.Session("SystemTypeName")
+
+    ' The product that NewCompany sets goes back, so the later tests run under the signed-in company's.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        GetType(SilaWebRepository).Assembly.GetType("TelvaBex.TelvaBexModule").GetField("SystemTypeName").SetValue(Nothing, _product)
+    End Sub
 
     ' A new company as the program makes one, under the system for which Sila Web is on.
     Private Shared Function NewCompany(name As String) As String

@@ -74,7 +74,8 @@ BEGIN
 END
 GO
 -- The saved-report library. Answers one JSON object: the user's reports for list, a report's
--- current definition for get/read, the new revision for save, the mark for favourite.
+-- current definition for get/read, the new revision for save, the mark for favourite, and for sharing
+-- the users and groups a report can be shared with.
 CREATE OR ALTER PROCEDURE sila_web.report_studio_library
     @UserNo bigint,@CanAdmin bit,@Action varchar(32),@Payload nvarchar(max),@RequestID uniqueidentifier
 AS
@@ -126,6 +127,14 @@ BEGIN
         WHERE ReportID=@report AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo);
         IF @@ROWCOUNT<>1 THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
         SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N'}';
+        RETURN;
+    END;
+    IF @Action='sharing'
+    BEGIN
+        SELECT N'{"users":['+ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"id":"'+CONVERT(nvarchar(20),UserNo)+N'","name":"'+STRING_ESCAPE(ISNULL(UserName,N''),'json')+N'"}'),N',')
+                                     FROM dbo.TblUser),N'')
+              +N'],"groups":['+ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"id":"'+CONVERT(nvarchar(20),GroupNo)+N'","name":"'+STRING_ESCAPE(ISNULL(GroupName,N''),'json')+N'"}'),N',')
+                                     FROM dbo.TblSecurity),N'')+N']}';
         RETURN;
     END;
     THROW 51450,'REPORT_STUDIO_ACTION_UNAVAILABLE',1;
