@@ -210,6 +210,33 @@ Public Class AdminJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ReportStudioOpensOnTheCompanysCatalogFromTheRibbon()
+        SignedInCompany.Ensure()
+        ' The studio is the Sila product's: the product as the company screen sets it for such a company, only inside the test.
+        Dim product = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("SystemTypeName"), was = product.GetValue(Nothing)
+        product.SetValue(Nothing, SignedInCompany.Session("VelratoName"))
+        ' Sila Web on: its schema, with the studio's library, as turning it on installs it.
+        Call New SilaWebRepository(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, 0).Install()
+        Dim main As New FrmMain()
+        Try
+            Dim shown = Boxes(AddressOf CType(Member(main, "BarReportStudio"), DevExpress.XtraBars.BarItem).PerformClick, GetType(FrmSilaStudio))
+            Dim studio = Application.OpenForms.OfType(Of FrmSilaStudio)().SingleOrDefault()
+            Assert.True(studio IsNot Nothing, String.Join(" | ", shown))
+            Dim until = Now.AddSeconds(60)
+            While CBool(Member(studio, "busy")) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
+            Dim failure = CType(Member(studio, "loadFailure"), Exception)
+            Assert.True(failure Is Nothing, String.Join(" | ", shown) & If(failure Is Nothing, "", failure.ToString()))
+            ' The catalog (with the library's sharing list, asked for the admin) lists the ready reports on the company.
+            Dim ready = CType(Member(studio, "readyRows"), DataTable)
+            Assert.Contains("ميزان المراجعة", ready.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("title"))))
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmSilaStudio)().ToList() : f.Close() : Next
+            main.Dispose()
+            product.SetValue(Nothing, was)
+        End Try
+    End Sub
+
     Private Shared Function Descendants(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
     End Function
