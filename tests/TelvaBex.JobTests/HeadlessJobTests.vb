@@ -91,4 +91,43 @@ Public Class HeadlessJobTests
             Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub UninstallService_EndsInTheInstallersFailureWhereNoServiceManagerIs()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "installer-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", root)
+        Try
+            ' As `TelvaBex.exe --uninstall-service` runs it: the service list can't be read here, the installer logs and exits 6.
+            Dim args As Object() = {New ReadOnlyCollection(Of String)({"--uninstall-service"}), 0}
+            Assert.True(CBool(GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True).GetMethod("TryHandle").Invoke(Nothing, args)))
+            Assert.Equal(6, CInt(args(1)))
+            Assert.Contains("UNINSTALL_FAILED", IO.File.ReadAllText(IO.Path.Combine(root, "logs", "installer.log")))
+            Assert.StartsWith("تعذر إكمال العملية", VelratoServiceInstaller.ResultCaption(6))
+        Finally
+            Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CashierAgent_AnswersItsStatusAndEndsAPairingAtTheUnreachableWebServer()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "cashier-" & Guid.NewGuid().ToString("N"))
+        ' `TelvaBex.exe --cashier-agent` in a folder of its own (--cashier-agent-test-root: no tray), stopped after.
+        ' A port still held by a run just before is retried by the agent after a minute.
+        Using agent = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TelvaBex.exe") & """ --cashier-agent --cashier-agent-test-root """ & root & """") With {.UseShellExecute = False})
+            Try
+                Dim log = IO.Path.Combine(root, "agent.log"), until = Now.AddSeconds(90)
+                While Not (IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains("LISTEN")) AndAlso Now < until : Threading.Thread.Sleep(200) : End While
+                Using web As New Net.Http.HttpClient()
+                    Assert.Contains("""paired"":false", web.GetStringAsync("http://127.0.0.1:9471/v1/status").Result)
+                    ' The web page pairs it with a code; the Sila Web server it names (this machine, nothing answers) can't be reached.
+                    Dim pair = "{""origin"":""http://127.0.0.1:9"",""apiBase"":""http://127.0.0.1:9/api"",""code"":""123456"",""deviceKey"":""" & Guid.NewGuid().ToString() & """}"
+                    Dim answer = web.PostAsync("http://127.0.0.1:9471/v1/pair", New Net.Http.StringContent(pair)).Result
+                    Assert.Equal(502, CInt(answer.StatusCode))
+                    Assert.Contains("تعذر الوصول إلى خادم سيلا ويب", answer.Content.ReadAsStringAsync().Result)
+                End Using
+            Finally
+                agent.Kill()
+            End Try
+        End Using
+    End Sub
 End Class
