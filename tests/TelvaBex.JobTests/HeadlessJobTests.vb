@@ -1,4 +1,5 @@
 Imports System.Collections.ObjectModel
+Imports System.Windows.Forms
 Imports TelvaBex
 Imports Xunit
 
@@ -129,5 +130,50 @@ Public Class HeadlessJobTests
                 agent.Kill()
             End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub MainServerStartup_OpensTheDefaultCompanyAtItsLicenceCheck()
+        Dim database = SignedInCompany.Ensure()
+        Dim settings = ConnectionSettings()
+        Dim saved = settings.PropertyValues.Cast(Of Configuration.SettingsPropertyValue)().ToDictionary(Function(p) p.Name, Function(p) p.PropertyValue)
+        Dim policy = GetType(FrmChoseCombany).GetField("ResidentStartup", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim started = policy.GetValue(Nothing), context = Threading.SynchronizationContext.Current
+        Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Try
+            settings("IsMainServer") = True
+            ' On the main server the company screen's default button saves the focused company for this device.
+            Using chooser As New FrmChoseCombany()
+                Noting(chooser, AddressOf chooser.Show)
+                Field(chooser, "SidebarTools").Visible = True
+                Dim view = CType(Member(chooser, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                view.FocusedRowHandle = view.LocateByValue("databasename", database)
+                CType(Member(chooser, "BtnResidentDefault"), Button).PerformClick()
+                Assert.Equal("تم حفظ الشركة المحددة للتشغيل التلقائي على هذا الجهاز.", Field(chooser, "ResidentStartupStatus").Text)
+            End Using
+            ' Started with --main-server-startup: the screen's policy as the switch sets it, its minute's wait over.
+            policy.SetValue(Nothing, New SilaResidentStartupPolicy(True, True, Date.UtcNow.AddMinutes(-1)))
+            Dim hidden = False, seen As New List(Of String)
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+            Using chooser As New FrmChoseCombany(), answering As New Timer With {.Interval = 100}
+                AddHandler chooser.VisibleChanged, Sub() hidden = hidden OrElse Not chooser.Visible
+                AddHandler answering.Tick, Sub()
+                                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Modal).ToList() : seen.Add(f.Text) : f.Close() : Next
+                                           End Sub
+                answering.Start()
+                chooser.Show()
+                Dim until = Now.AddSeconds(60)
+                While Not (hidden AndAlso chooser.Visible AndAlso Not CBool(busy.GetValue(Nothing))) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+                ' It opened the default company (hiding the company screen); the licence check refused it (the activation
+                ' screen) and the company screen is back.
+                Assert.True(hidden AndAlso chooser.Visible, String.Join(" | ", seen) & " / " & Field(chooser, "ResidentStartupStatus").Text)
+                Assert.Contains(seen, Function(t) t.EndsWith("التفعيل"))
+                Assert.False(CType(policy.GetValue(Nothing), SilaResidentStartupPolicy).Pending)
+            End Using
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            policy.SetValue(Nothing, started)
+            For Each value In saved : settings(value.Key) = value.Value : Next
+        End Try
     End Sub
 End Class
