@@ -217,4 +217,34 @@ Public Class ArchiveJobTests
             SilaBranchSession.Reset()
         End Try
     End Sub
+    <Fact>
+    Public Sub BranchServerSetupChecksTheEngineTypedInItsAdvancedSettings()
+        SignedInCompany.Ensure()
+        Dim setup As New FrmBranchServerSetup()
+        Try
+            Windows(Sub()
+                        setup.Show()
+                        WaitFor(Function() Not CBool(Member(setup, "_busy")), 60)
+                    End Sub)
+            Dim status = CType(Member(setup, "StatusLine"), Control)
+            ' No engine answers here under the usual local names: the check says so.
+            Assert.Contains("لا يوجد SQL Server يعمل على هذا الجهاز", status.Text)
+            ' The technician types this machine's engine (the stand-in) and its SQL login under «إعدادات متقدمة», then goes back.
+            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Member(setup, "LinkAdvanced"), {EventArgs.Empty})
+            CType(Member(setup, "UseWindows"), DevExpress.XtraEditors.CheckEdit).Checked = False
+            CType(Member(setup, "SqlUser"), Control).Text = "sa"
+            CType(Member(setup, "SqlPassword"), Control).Text = "Telva.Local1"
+            CType(Member(setup, "ServerName"), Control).Text = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433")
+            Windows(Sub()
+                        CType(Member(setup, "BtnBack"), Button).PerformClick()
+                        WaitFor(Function() status.Text.StartsWith("ينقص هذا الجهاز"), 60)
+                    End Sub)
+            ' Checked again: the engine and its SQL sign-in are ready; network access, a fixed port and the firewall rule are
+            ' what the device still lacks.
+            Assert.Contains("جاهز — محرك قاعدة البيانات: SQL Server 2022", CType(Member(setup, "CheckMemo"), Control).Text)
+            Assert.StartsWith("ينقص هذا الجهاز: تفعيل اتصال الشبكة، ومنفذ ثابت، وقاعدة الجدار الناري.", status.Text)
+        Finally
+            setup.Close()
+        End Try
+    End Sub
 End Class

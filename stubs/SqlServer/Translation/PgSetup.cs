@@ -503,6 +503,7 @@ CREATE OR REPLACE FUNCTION tsql.serverproperty(text) RETURNS text LANGUAGE sql S
     WHEN 'productversion' THEN '16.0.1000.6' WHEN 'productmajorversion' THEN '16' WHEN 'productminorversion' THEN '0'
     WHEN 'productlevel' THEN 'RTM' WHEN 'edition' THEN 'Developer Edition (64-bit)' WHEN 'engineedition' THEN '3' WHEN 'editionid' THEN '-2117995310'
     WHEN 'machinename' THEN coalesce(nullif(current_setting('tsql.server_name', true), ''), 'localhost')
+    WHEN 'computernamephysicalnetbios' THEN coalesce(nullif(current_setting('tsql.server_name', true), ''), 'localhost')
     WHEN 'servername' THEN coalesce(nullif(current_setting('tsql.server_name', true), ''), 'localhost')
     WHEN 'instancename' THEN NULL WHEN 'collation' THEN 'Arabic_CI_AS' WHEN 'isintegratedsecurityonly' THEN '0'
     WHEN 'isclustered' THEN '0' WHEN 'ishadrenabled' THEN '0' WHEN 'isfulltextinstalled' THEN '0' WHEN 'processid' THEN pg_backend_pid()::text
