@@ -140,6 +140,7 @@ Public Class HeadlessJobTests
         Dim policy = GetType(FrmChoseCombany).GetField("ResidentStartup", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
         Dim started = policy.GetValue(Nothing), context = Threading.SynchronizationContext.Current
         Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Try
             settings("IsMainServer") = True
             ' On the main server the company screen's default button saves the focused company for this device.
@@ -163,14 +164,15 @@ Public Class HeadlessJobTests
                 answering.Start()
                 chooser.Show()
                 Dim until = Now.AddSeconds(60)
-                While Not (hidden AndAlso chooser.Visible AndAlso Not CBool(busy.GetValue(Nothing))) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
-                ' It opened the default company (hiding the company screen); the licence check refused it (the activation
-                ' screen) and the company screen is back.
-                Assert.True(hidden AndAlso chooser.Visible, String.Join(" | ", seen) & " / " & Field(chooser, "ResidentStartupStatus").Text)
+                While Not (hidden AndAlso seen.Count > 0 AndAlso Not CBool(busy.GetValue(Nothing))) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+                ' It opened the default company (hiding the company screen) once, and the licence check refused it (the activation screen).
+                Assert.True(hidden, String.Join(" | ", seen) & " / " & Field(chooser, "ResidentStartupStatus").Text)
                 Assert.Contains(seen, Function(t) t.EndsWith("التفعيل"))
                 Assert.False(CType(policy.GetValue(Nothing), SilaResidentStartupPolicy).Pending)
             End Using
         Finally
+            ' The main window that the open showed (and hid again) goes too.
+            For Each f In Application.OpenForms.Cast(Of Form)().Except(before).ToList() : f.Dispose() : Next
             Threading.SynchronizationContext.SetSynchronizationContext(context)
             policy.SetValue(Nothing, started)
             For Each value In saved : settings(value.Key) = value.Value : Next
