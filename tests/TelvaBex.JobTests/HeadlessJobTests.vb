@@ -19,7 +19,10 @@ Public Class HeadlessJobTests
         Dim modulePort = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort")
         Dim ports = {settings("AccessPort"), modulePort.GetValue(Nothing)}
         Dim args As Object() = {New ReadOnlyCollection(Of String)({"--sila-service-company", database}), 0}
+        Dim context = Threading.SynchronizationContext.Current
         Assert.True(CBool(host.GetMethod("TryHandle").Invoke(Nothing, args)))
+        ' The host leaves its message loop's context on the thread: put back, so the later tests' awaits go on.
+        Threading.SynchronizationContext.SetSynchronizationContext(context)
         Dim log = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single())
         Assert.True(3 = CInt(args(1)), log)
         ' Behind the licence check: the company's workers start as the host starts them, and stop.
