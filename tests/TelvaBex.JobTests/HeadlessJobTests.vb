@@ -1,4 +1,5 @@
 Imports System.Collections.ObjectModel
+Imports System.Windows.Forms
 Imports TelvaBex
 Imports Xunit
 
@@ -18,7 +19,10 @@ Public Class HeadlessJobTests
         Dim modulePort = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort")
         Dim ports = {settings("AccessPort"), modulePort.GetValue(Nothing)}
         Dim args As Object() = {New ReadOnlyCollection(Of String)({"--sila-service-company", database}), 0}
+        Dim context = Threading.SynchronizationContext.Current
         Assert.True(CBool(host.GetMethod("TryHandle").Invoke(Nothing, args)))
+        ' The host leaves its message loop's context on the thread: put back, so the later tests' awaits go on.
+        Threading.SynchronizationContext.SetSynchronizationContext(context)
         Dim log = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single())
         Assert.True(3 = CInt(args(1)), log)
         ' Behind the licence check: the company's workers start as the host starts them, and stop.
@@ -89,6 +93,92 @@ Public Class HeadlessJobTests
             Assert.Contains(database & " [رئيسي، يعمل]", status)
         Finally
             Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UninstallService_EndsInTheInstallersFailureWhereNoServiceManagerIs()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "installer-" & Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", root)
+        Try
+            ' As `TelvaBex.exe --uninstall-service` runs it: the service list can't be read here, the installer logs and exits 6.
+            Dim args As Object() = {New ReadOnlyCollection(Of String)({"--uninstall-service"}), 0}
+            Assert.True(CBool(GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True).GetMethod("TryHandle").Invoke(Nothing, args)))
+            Assert.Equal(6, CInt(args(1)))
+            Assert.Contains("UNINSTALL_FAILED", IO.File.ReadAllText(IO.Path.Combine(root, "logs", "installer.log")))
+            Assert.StartsWith("تعذر إكمال العملية", VelratoServiceInstaller.ResultCaption(6))
+        Finally
+            Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CashierAgent_AnswersItsStatusAndEndsAPairingAtTheUnreachableWebServer()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "cashier-" & Guid.NewGuid().ToString("N"))
+        ' `TelvaBex.exe --cashier-agent` in a folder of its own (--cashier-agent-test-root: no tray), stopped after.
+        ' A port still held by a run just before is retried by the agent after a minute.
+        Using agent = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TelvaBex.exe") & """ --cashier-agent --cashier-agent-test-root """ & root & """") With {.UseShellExecute = False})
+            Try
+                Dim log = IO.Path.Combine(root, "agent.log"), until = Now.AddSeconds(90)
+                While Not (IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains("LISTEN")) AndAlso Now < until : Threading.Thread.Sleep(200) : End While
+                Using web As New Net.Http.HttpClient()
+                    Assert.Contains("""paired"":false", web.GetStringAsync("http://127.0.0.1:9471/v1/status").Result)
+                    ' The web page pairs it with a code; the Sila Web server it names (this machine, nothing answers) can't be reached.
+                    Dim pair = "{""origin"":""http://127.0.0.1:9"",""apiBase"":""http://127.0.0.1:9/api"",""code"":""123456"",""deviceKey"":""" & Guid.NewGuid().ToString() & """}"
+                    Dim answer = web.PostAsync("http://127.0.0.1:9471/v1/pair", New Net.Http.StringContent(pair)).Result
+                    Assert.Equal(502, CInt(answer.StatusCode))
+                    Assert.Contains("تعذر الوصول إلى خادم سيلا ويب", answer.Content.ReadAsStringAsync().Result)
+                End Using
+            Finally
+                agent.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MainServerStartup_OpensTheDefaultCompanyAtItsLicenceCheck()
+        Dim database = SignedInCompany.Ensure()
+        Dim settings = ConnectionSettings()
+        Dim saved = settings.PropertyValues.Cast(Of Configuration.SettingsPropertyValue)().ToDictionary(Function(p) p.Name, Function(p) p.PropertyValue)
+        Dim policy = GetType(FrmChoseCombany).GetField("ResidentStartup", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim started = policy.GetValue(Nothing), context = Threading.SynchronizationContext.Current
+        Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Try
+            settings("IsMainServer") = True
+            ' On the main server the company screen's default button saves the focused company for this device.
+            Using chooser As New FrmChoseCombany()
+                Noting(chooser, AddressOf chooser.Show)
+                Field(chooser, "SidebarTools").Visible = True
+                Dim view = CType(Member(chooser, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                view.FocusedRowHandle = view.LocateByValue("databasename", database)
+                CType(Member(chooser, "BtnResidentDefault"), Button).PerformClick()
+                Assert.Equal("تم حفظ الشركة المحددة للتشغيل التلقائي على هذا الجهاز.", Field(chooser, "ResidentStartupStatus").Text)
+            End Using
+            ' Started with --main-server-startup: the screen's policy as the switch sets it, its minute's wait over.
+            policy.SetValue(Nothing, New SilaResidentStartupPolicy(True, True, Date.UtcNow.AddMinutes(-1)))
+            Dim hidden = False, seen As New List(Of String)
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+            Using chooser As New FrmChoseCombany(), answering As New Timer With {.Interval = 100}
+                AddHandler chooser.VisibleChanged, Sub() hidden = hidden OrElse Not chooser.Visible
+                AddHandler answering.Tick, Sub()
+                                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Modal).ToList() : seen.Add(f.Text) : f.Close() : Next
+                                           End Sub
+                answering.Start()
+                chooser.Show()
+                Dim until = Now.AddSeconds(60)
+                While Not (hidden AndAlso seen.Count > 0 AndAlso Not CBool(busy.GetValue(Nothing))) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+                ' It opened the default company (hiding the company screen) once, and the licence check refused it (the activation screen).
+                Assert.True(hidden, String.Join(" | ", seen) & " / " & Field(chooser, "ResidentStartupStatus").Text)
+                Assert.Contains(seen, Function(t) t.EndsWith("التفعيل"))
+                Assert.False(CType(policy.GetValue(Nothing), SilaResidentStartupPolicy).Pending)
+            End Using
+        Finally
+            ' The main window that the open showed (and hid again) goes too.
+            For Each f In Application.OpenForms.Cast(Of Form)().Except(before).ToList() : f.Dispose() : Next
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            policy.SetValue(Nothing, started)
+            For Each value In saved : settings(value.Key) = value.Value : Next
         End Try
     End Sub
 End Class
