@@ -50,6 +50,7 @@ Partial Public Class FrmGarmetraAmal
         Dim CanReplaceSelection = VelratoItemPickerEditorSupport.CaptureSelectionGuard(ItemName, Function()
                                                                                                   Return True
                                                                                               End Function, New Control() {ItemID, UnitID, StoreID})
+        If TempFrmSearchItem Is Nothing OrElse TempFrmSearchItem.IsDisposed Then TempFrmSearchItem = New FrmSearchItem
         ' This is reset so that a cancelled dialog is not read as the previous pick.
         TempFrmSearchItem.ItemID = 0
         TempFrmSearchItem.RememberStateKey = "FrmGarmetraAmal"

@@ -19,11 +19,12 @@ Public Class StoresJobTests
 
     ''' <summary>Runs act and waits until done (a screen's search runs on); answers each box it opens (Yes/OK; an input box
     ''' gets typed first) and returns their texts.</summary>
-    Private Shared Function Boxes(act As Action, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing) As String
+    Private Shared Function Boxes(act As Action, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            If pick IsNot Nothing AndAlso pick(box) Then Continue For
                                             Dim input = All(box).OfType(Of TextBox)().FirstOrDefault()
                                             If input IsNot Nothing Then input.Text = typed
                                             seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
@@ -51,8 +52,8 @@ Public Class StoresJobTests
         Return form
     End Function
 
-    Private Shared Function Click(form As Control, button As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing) As String
-        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed, done)
+    Private Shared Function Click(form As Control, button As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing) As String
+        Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, typed, done, pick)
     End Function
 
     <Fact>
@@ -84,9 +85,9 @@ Public Class StoresJobTests
         End Try
     End Sub
 
-    Private Shared Sub Raise(form As Control, name As String, [event] As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing)
+    Private Shared Sub Raise(form As Control, name As String, [event] As String, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing)
         Dim c = Field(form, name)
-        Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed, done)
+        Boxes(Sub() c.GetType().GetMethod("On" & [event], BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty}), typed, done, pick)
     End Sub
 
     ''' <summary>The rows of a screen's list that name the item (all with Nothing): the columns' values, one string a row.</summary>
@@ -261,6 +262,55 @@ Public Class StoresJobTests
                              {"Granite tile 60x60", "Tile adhesive 25kg"}.SelectMany(Function(item) Rows(balances, item, "ItemMelsavel", "ItemCost", "ItemQema", "StoreName")))
             Finally
                 balances.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>A pick in a search box the screen opens: the row naming the item, else the first row, chosen with Enter.</summary>
+    Private Shared Function Pick(box As Form, item As String) As Boolean
+        If Not TypeOf box Is FrmSearchItem AndAlso Not TypeOf box Is FrmSearch Then Return False
+        Dim list = CType(box.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(box), DevExpress.XtraGrid.Views.Grid.GridView)
+        Dim row = Enumerable.Range(0, list.RowCount).Where(Function(r) TypeOf box Is FrmSearch OrElse Convert.ToString(list.GetRowCellValue(r, "ItemName")) = item).DefaultIfEmpty(-1).First()
+        If row < 0 AndAlso TypeOf box Is FrmSearchItem AndAlso Field(box, "ItemName").Text <> item Then
+            ' The name typed into the box's search field, then Enter.
+            Dim search = Field(box, "ItemName")
+            search.Text = item
+            search.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(search, {New KeyEventArgs(Keys.Enter)})
+        End If
+        If row < 0 Then Return True
+        list.FocusedRowHandle = row
+        GetType(DevExpress.XtraGrid.Views.Base.BaseView).GetMethod("RaiseKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(list, {New KeyEventArgs(Keys.Enter)})
+        Return True
+    End Function
+
+    <Fact>
+    Public Sub WorkOrderTakesItsProductFromTheSearchBoxAndIsNotCompletedWithoutTheFinishedGoodsStore()
+        Dim main = SignedInMain()
+        Try
+            SaveItem(main, "Vanity top 120cm", "0", "6221000000110")
+            Dim order = Open(Of FrmGarmetraAmal)(main, "BarGarmetraAmal")
+            Dim page = Sub() CType(Field(order, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Field(order, "XtraTabPageGarmetraAmal"), DevExpress.XtraTab.XtraTabPage)
+            Try
+                ' The order typed in: its name, the product picked in its search box, the quantity; saved.
+                page()
+                Field(order, "GarmetraAmalName").Text = "Vanity tops, hotel 3"
+                Raise(order, "BtnEntajSearchItem", "Click", pick:=Function(box) Pick(box, "Vanity top 120cm"), done:=Function() Field(order, "ItemName").Text <> "")
+                Assert.Equal("Vanity top 120cm", Field(order, "ItemName").Text)
+                Field(order, "FatoraKmia").Text = "4"
+                Assert.Equal("", Click(order, "BtnSave"))
+                ' Brought back with its product; completing it before the finished goods store is picked is refused with the
+                ' screen's message, and the store's search box then gives the store.
+                Click(order, "BtnPrev", done:=Function() Field(order, "GarmetraAmalID").Text <> "")
+                Assert.Equal({"Vanity tops, hotel 3", "Vanity top 120cm", "4", ""}, {"GarmetraAmalName", "ItemName", "FatoraKmia", "StoreName"}.Select(Function(f) Field(order, f).Text.Replace(".000", "")))
+                page()
+                Assert.Contains("الرجاء التأكد من إختيار مخزن الإنتاج التام أولا", Click(order, "BtnGarmetraAmalClose"))
+                Dim store = Field(order, "StoreName")
+                Boxes(Sub() store.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(store, {New KeyEventArgs(Keys.Down)}), pick:=Function(box) Pick(box, Nothing), done:=Function() Field(order, "StoreID").Text <> "")
+                Assert.Equal("المخزن الرئيسي", store.Text)
+            Finally
+                Boxes(AddressOf order.Close)
             End Try
         Finally
             Licence(Nothing)
