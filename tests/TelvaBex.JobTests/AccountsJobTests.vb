@@ -256,4 +256,58 @@ Public Class AccountsJobTests
                                                                   End Using
                                                               End Sub)
     End Sub
+    <Fact>
+    Public Sub DepreciationRunOfAFixedAssetPostsItsEntry()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
+                                                                       Using main As New FrmMain()
+                                                                           Noting(main, AddressOf main.Show)
+                                                                           ClosingBoxes(AddressOf Ribbon(main, "BarFixedAssetCard").PerformClick)
+                                                                           Dim card = Application.OpenForms.OfType(Of FrmFixedAssetCard)().Single()
+                                                                           Dim T = Function(name As String) card.Controls.Find(name, True).Single()
+                                                                           Try
+                                                                               ' Saving a card without a name is refused with the card's message.
+                                                                               Assert.Contains("الرجاء إدخال اسم الأصل", Boxes(AddressOf CType(T("BtnSave"), Button).PerformClick))
+                                                                               ' A van of 12,000 over 60 months, in service since the first of last month; the template's chart has no
+                                                                               ' depreciation accounts, so the provisions and bank charges accounts stand for them.
+                                                                               T("AssetName").Text = "Delivery van"
+                                                                               T("OriginalCost").Text = "12000"
+                                                                               T("UsefulLifeMonths").Text = "60"
+                                                                               CType(T("AcquisitionDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddDays(1 - Today.Day).AddMonths(-1)
+                                                                               CType(T("InServiceDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddDays(1 - Today.Day).AddMonths(-1)
+                                                                               Boxes(Sub() Press(T("AccumDepTreeName"), Keys.Down), "214")
+                                                                               Boxes(Sub() Press(T("DepExpenseTreeName"), Keys.Down), "3114")
+                                                                               Assert.Equal("", Boxes(AddressOf CType(T("BtnSave"), Button).PerformClick))
+                                                                               Assert.NotEqual("", T("FixedAssetID").Text)
+                                                                           Finally
+                                                                               Boxes(AddressOf card.Close)
+                                                                           End Try
+                                                                           ' This month's run: previewed at 200 (12,000 / 60), posted with its journal entry.
+                                                                           ClosingBoxes(AddressOf Ribbon(main, "BarFixedAssetDepreciation").PerformClick)
+                                                                           Dim run = Application.OpenForms.OfType(Of FrmFixedAssetDepreciation)().Single(), qaid As String
+                                                                           Try
+                                                                               Boxes(AddressOf CType(run.Controls.Find("BtnPreview", True).Single(), Button).PerformClick)
+                                                                               Dim lines = CType(Prop(run, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                                               Assert.Equal(200D, CDec(lines.GetRowCellValue(Rows(lines, "AssetName", "Delivery van").Single(), "DepreciationAmount")))
+                                                                               Assert.Contains("تم ترحيل الإهلاك بقيد رقم", Boxes(AddressOf CType(run.Controls.Find("BtnPost", True).Single(), Button).PerformClick))
+                                                                               Dim runs = CType(Prop(run, "GridView2"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                                               Dim posted = Rows(runs, "DepMonth", CStr(Today.Month)).Single()
+                                                                               Assert.Equal("Posted", runs.GetRowCellValue(posted, "RunStatus"))
+                                                                               qaid = Convert.ToString(runs.GetRowCellValue(posted, "QaidID"))
+                                                                           Finally
+                                                                               Boxes(AddressOf run.Close)
+                                                                           End Try
+                                                                           ' The entry shows in the expense account's statement.
+                                                                           ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                                                                           Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                           Try
+                                                                               Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "3114")
+                                                                               Dim entries = Shown(statement, "BtnSearch", "GridView1")
+                                                                               Assert.Equal(200D, CDec(entries.GetRowCellValue(Rows(entries, "QaidID", qaid).Single(), "ma")))
+                                                                           Finally
+                                                                               Boxes(AddressOf statement.Close)
+                                                                           End Try
+                                                                       End Using
+                                                                   End Sub)
+    End Sub
 End Class
