@@ -4514,7 +4514,7 @@ CREATE TABLE [dbo].[TblGarmetraAmalNo] (
 )
 GO
 
--- ViewTree: each account with its ancestors by level. TreeID_n/TreeName_n hold the account at TreeLevel n-1 on the path
+-- ViewTree: each account, with its stored balance (TreeMelsavel), and its ancestors by level. TreeID_n/TreeName_n hold the account at TreeLevel n-1 on the path
 -- from the root to the account (the account itself at its own level).
 CREATE VIEW [dbo].[ViewTree] AS
 WITH Chain AS (
@@ -4525,7 +4525,7 @@ WITH Chain AS (
     FROM Chain c JOIN dbo.TblTree p ON p.TreeID = c.NextID
     WHERE c.NextID <> 0 AND c.NextID <> c.AncestorID AND c.Steps < 12
 )
-SELECT t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del,
+SELECT t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del, t.TreeMelsavel,
     MAX(CASE WHEN c.AncestorLevel = 0 THEN c.AncestorID END) AS TreeID_1,
     MAX(CASE WHEN c.AncestorLevel = 1 THEN c.AncestorID END) AS TreeID_2,
     MAX(CASE WHEN c.AncestorLevel = 2 THEN c.AncestorID END) AS TreeID_3,
@@ -4547,7 +4547,7 @@ SELECT t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeTy
     MAX(CASE WHEN c.AncestorLevel = 8 THEN c.AncestorName END) AS TreeName_9,
     MAX(CASE WHEN c.AncestorLevel = 9 THEN c.AncestorName END) AS TreeName_10
 FROM dbo.TblTree t JOIN Chain c ON c.LeafID = t.TreeID
-GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del
+GROUP BY t.TreeID, t.TreeParentID, t.TreeNum, t.TreeNumDoted, t.TreeName, t.TreeType, t.TreeLevel, t.TreeGroup, t.HideTree, t.Del, t.TreeMelsavel
 GO
 
 -- ViewFatora: one row per invoice line with its invoice, item and account.
