@@ -163,7 +163,7 @@ Public Class AccountsJobTests
     End Function
 
     <Fact>
-    Public Sub BalancedJournalEntryPostsAndShowsInTheStatementAndTheTrialBalance()
+    Public Sub BalancedJournalEntryPostsAndShowsInTheStatementTheTrialBalanceAndTheFinalAccounts()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات"}, Sub()
                                                      Using main As New FrmMain()
@@ -203,6 +203,15 @@ Public Class AccountsJobTests
                                                              Assert.Equal(250D, CDec(accounts.GetRowCellValue(account, "ma")))
                                                          Finally
                                                              Boxes(AddressOf balance.Close)
+                                                         End Try
+                                                         ' The final accounts show it in the profit and loss account (the stock refresh they ask about first is answered yes).
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarFinalReport").PerformClick)
+                                                         Dim final = Application.OpenForms.OfType(Of FrmFinalReport)().Single()
+                                                         Try
+                                                             Dim profitAndLoss = Shown(final, "BtnSearch", "GridView2")
+                                                             Assert.Equal(250D, CDec(profitAndLoss.GetRowCellValue(Rows(profitAndLoss, "ArbahMaAlbayan", "مكافآت نقدية").Single(), "ArbahMa")))
+                                                         Finally
+                                                             Boxes(AddressOf final.Close)
                                                          End Try
                                                      End Using
                                                  End Sub)
