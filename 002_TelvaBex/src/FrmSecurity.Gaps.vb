@@ -17,9 +17,9 @@ Partial Public Class FrmSecurity
         Return String.Equals(item.ModuleKey, moduleDefinition.Key, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    ' A module's base is its Access container, the definition that carries the module's own key.
+    ' A module's base is its container (action Module), the definition that carries the module's own key.
     Private Shared Function PermissionIsModuleBase(item As VelratoPermissionDefinition, moduleDefinition As VelratoPermissionModulePresentation) As Boolean
-        Return item.IsContainer AndAlso String.Equals(item.ActionName, "Access", StringComparison.OrdinalIgnoreCase) AndAlso
+        Return item.IsContainer AndAlso String.Equals(item.ActionName, "Module", StringComparison.OrdinalIgnoreCase) AndAlso
             PermissionBelongsToModule(item, moduleDefinition)
     End Function
 End Class

@@ -40,7 +40,7 @@ Public Class AdminJobTests
     End Sub
 
     <Fact>
-    Public Sub SettingsSavedInTheSettingsScreenAreReadBack()
+    Public Sub SettingsSavedInTheSettingsScreenAreReadBackAndSetTheStatementsStart()
         SignedInCompany.Ensure()
         Dim setting As New FrmSetting()
         Dim shown = Boxes(AddressOf setting.Show)
@@ -49,7 +49,9 @@ Public Class AdminJobTests
         Dim start = year.EditValue
         year.EditValue = Nothing
         Assert.Contains(Boxes(Sub() Click(setting, "btn_save")), Function(b) b.Contains("العام المالي"))
-        year.EditValue = start
+        ' A year starting a month later, and the gift option turned over.
+        Dim later = CDate(start).AddMonths(1)
+        year.EditValue = later
         Dim gift = Find(Of DevExpress.XtraEditors.ToggleSwitch)(setting, "AllowGift")
         Dim wanted = Not gift.IsOn
         gift.IsOn = wanted
@@ -58,6 +60,25 @@ Public Class AdminJobTests
         setting = New FrmSetting()
         Boxes(AddressOf setting.Show)
         Assert.True(wanted = Find(Of DevExpress.XtraEditors.ToggleSwitch)(setting, "AllowGift").IsOn, String.Join(" | ", saved))
+        Assert.Equal(later, CDate(Find(Of DevExpress.XtraEditors.DateEdit)(setting, "YearStartDate").EditValue))
+        ' The account statement opened from the ribbon (behind the licence) starts at the year start saved.
+        Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
+        answer.SetValue(Nothing, New Func(Of String, Boolean?)(Function(tag) True))
+        Try
+            Using main As New FrmMain()
+                shown = Boxes(AddressOf CType(Member(main, "BarTreeHaraka"), DevExpress.XtraBars.BarItem).PerformClick, GetType(FrmTreeHaraka))
+                Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().SingleOrDefault()
+                Assert.True(statement IsNot Nothing, String.Join(" | ", shown))
+                Assert.Equal(later, CDate(Find(Of DevExpress.XtraEditors.DateEdit)(statement, "FromDate").EditValue))
+                statement.Close()
+            End Using
+        Finally
+            answer.SetValue(Nothing, Nothing)
+        End Try
+        ' The settings go back as they were.
+        Find(Of DevExpress.XtraEditors.DateEdit)(setting, "YearStartDate").EditValue = start
+        Find(Of DevExpress.XtraEditors.ToggleSwitch)(setting, "AllowGift").IsOn = Not wanted
+        Boxes(Sub() Click(setting, "btn_save"))
         setting.Close()
     End Sub
 
@@ -98,9 +119,9 @@ Public Class AdminJobTests
             Dim security As New FrmSecurity()
             Boxes(AddressOf security.Show)
             Find(Of Control)(security, "GroupName").Text = "Limited"
-            ' The settings screen's access only, as a tick in its cell sets it (Access and Allowed).
+            ' The settings page (its module), its settings group and screen only, as a tick in their cells sets them (Access and Allowed).
             For Each row As DataRow In CType(GetType(FrmSecurity).GetField("PermissionTreeData", flags).GetValue(security), DataTable).Rows
-                If row("AccessKey").ToString() = "settings.system.access" Then row("Access") = True : row("Allowed") = True
+                If {"module.settings.access", "settings.section.settings.access", "settings.system.access"}.Contains(row("AccessKey").ToString()) Then row("Access") = True : row("Allowed") = True
             Next
             Dim saved = Boxes(Sub() Click(security, "BtnSave"))
             Assert.True(Val(Find(Of Control)(security, "GroupNo").Text) > 0, String.Join(" | ", saved) & CStr(GetType(FrmSecurity).GetField("SaveSecurityGroupPriorCode", flags).GetValue(security)))
@@ -115,9 +136,9 @@ Public Class AdminJobTests
             Assert.True(Val(clerk) > 1, String.Join(" | ", saved))
             Using connection As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString)
                 connection.Open()
-                Dim granted As New SqlClient.SqlCommand("SELECT PermissionKey FROM dbo.TblSecurityPermission p JOIN dbo.TblUser u ON u.GroupNo=p.GroupNo WHERE u.UserNo=@user AND p.IsAllowed=1 AND p.PermissionKey LIKE N'settings.%'", connection)
+                Dim granted As New SqlClient.SqlCommand("SELECT STRING_AGG(PermissionKey,N',') FROM dbo.TblSecurityPermission p JOIN dbo.TblUser u ON u.GroupNo=p.GroupNo WHERE u.UserNo=@user AND p.IsAllowed=1 AND p.PermissionKey LIKE N'%settings.%'", connection)
                 granted.Parameters.AddWithValue("@user", CLng(clerk))
-                Assert.Equal("settings.system.access", CStr(granted.ExecuteScalar()))
+                Assert.Equal({"module.settings.access", "settings.section.settings.access", "settings.system.access"}, CStr(granted.ExecuteScalar()).Split(","c).OrderBy(Function(k) k))
             End Using
             Dim signedIn = SignIn(clerk, "11")
             Try
@@ -131,6 +152,7 @@ Public Class AdminJobTests
                     shell.GetAwaiter().GetResult()
                     Dim item = Function(name As String) CType(GetType(FrmMain).GetProperty(name, flags).GetValue(main), DevExpress.XtraBars.BarItem).Visibility
                     Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Never, item("BarSecurity"))
+                    Assert.Equal(DevExpress.XtraBars.BarItemVisibility.Always, item("BarSetting"))
                 End Using
             Finally
                 signedIn = SignIn(SignedInCompany.AdminUser, SignedInCompany.AdminPassword)
@@ -211,13 +233,22 @@ Public Class AdminJobTests
     End Sub
 
     <Fact>
-    Public Sub ReportStudioOpensOnTheCompanysCatalogFromTheRibbon()
+    Public Sub ReportRunInTheStudioPreviewsTheCompanysRows()
         SignedInCompany.Ensure()
         ' The studio is the Sila product's: the product as the company screen sets it for such a company, only inside the test.
         Dim product = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("SystemTypeName"), was = product.GetValue(Nothing)
         product.SetValue(Nothing, SignedInCompany.Session("VelratoName"))
         ' Sila Web on: its schema, with the studio's library, as turning it on installs it.
-        Call New SilaWebRepository(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, 0).Install()
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Call New SilaWebRepository(company, 0).Install()
+        ' A balanced entry of two lines (taken out again at the end).
+        Dim entry As New SqlClient.SqlCommand("DECLARE @q bigint; INSERT dbo.TblQaidNo (DocumentDate, Del, DocumentWait) VALUES (@day, 0, 0); SET @q = SCOPE_IDENTITY(); " &
+            "INSERT dbo.TblQaid (QaidID, TreeID, ma, da, Note, Del, DocumentWait) SELECT TOP (1) @q, TreeID, 10, 0, @note, 0, 0 FROM dbo.TblTree ORDER BY TreeID; " &
+            "INSERT dbo.TblQaid (QaidID, TreeID, ma, da, Note, Del, DocumentWait) SELECT TOP (1) @q, TreeID, 0, 10, @note, 0, 0 FROM dbo.TblTree ORDER BY TreeID DESC; SELECT @q", New SqlClient.SqlConnection(company))
+        entry.Parameters.AddWithValue("@day", Date.Today)
+        entry.Parameters.AddWithValue("@note", "Studio preview line")
+        entry.Connection.Open()
+        Dim qaid = entry.ExecuteScalar()
         Dim main As New FrmMain()
         Try
             Dim shown = Boxes(AddressOf CType(Member(main, "BarReportStudio"), DevExpress.XtraBars.BarItem).PerformClick, GetType(FrmSilaStudio))
@@ -230,10 +261,28 @@ Public Class AdminJobTests
             ' The catalog (with the library's sharing list, asked for the admin) lists the ready reports on the company.
             Dim ready = CType(Member(studio, "readyRows"), DataTable)
             Assert.Contains("ميزان المراجعة", ready.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("title"))))
+            ' The journal lines source chosen in «تقارير جاهزة» and run: a posted entry's lines, written into the company, come back.
+            CType(Member(studio, "Tabs"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(studio, "ReadyPage"), DevExpress.XtraTab.XtraTabPage)
+            Dim view = CType(Member(studio, "ReadyView"), DevExpress.XtraGrid.Views.Grid.GridView)
+            ' Run with no report chosen: the studio's own message.
+            view.FocusedRowHandle = DevExpress.XtraGrid.GridControl.InvalidRowHandle
+            CType(Member(studio, "RunButton"), Button).PerformClick()
+            Assert.Equal("حدد تقريرًا من القائمة أولًا.", CType(Member(studio, "StatusLabel"), Control).Text)
+            view.FocusedRowHandle = view.GetRowHandle(ready.Rows.IndexOf(ready.Select("title = 'سطور القيود'").First()))
+            CType(Member(studio, "RunButton"), Button).PerformClick()
+            until = Now.AddSeconds(60)
+            While (CBool(Member(studio, "busy")) OrElse Member(studio, "currentRun") Is Nothing) AndAlso Member(studio, "lastFailure") Is Nothing AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
+            Dim result = CType(Member(studio, "resultTable"), DataTable)
+            Assert.True(result IsNot Nothing, CStr(Member(studio, "lastFailure")))
+            Assert.Equal(2, result.Select("note = 'Studio preview line'").Length)
         Finally
             For Each f In Application.OpenForms.OfType(Of FrmSilaStudio)().ToList() : f.Close() : Next
             main.Dispose()
             product.SetValue(Nothing, was)
+            entry.CommandText = "DELETE dbo.TblQaid WHERE QaidID = @q; DELETE dbo.TblQaidNo WHERE QaidID = @q"
+            entry.Parameters.AddWithValue("@q", qaid)
+            entry.ExecuteNonQuery()
+            entry.Connection.Dispose()
         End Try
     End Sub
 
