@@ -158,7 +158,9 @@ Public Class ArchiveJobTests
         Dim moduleType = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True)
         moduleType.GetField("SystemTypeName").SetValue(Nothing, Session("VelratoName"))
         moduleType.GetField("ServerConnectionString").SetValue(Nothing, "Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";Database=dbVelratoActivation;User Id=Velrato;Password=x;")
-        Dim main As New FrmMain()
+        Dim main As New FrmMain(), context = Threading.SynchronizationContext.Current
+        ' The screen's awaits go on on its window thread, as under Application.Run.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Try
             Dim shown = Windows(AddressOf CType(Member(main, "BarHelp"), DevExpress.XtraBars.BarItem).PerformClick)
             Dim screen = Application.OpenForms.OfType(Of FrmZaldaTorClient)().Single()
@@ -177,6 +179,7 @@ Public Class ArchiveJobTests
         Finally
             For Each f In Application.OpenForms.OfType(Of FrmZaldaTorClient)().ToList() : f.Close() : Next
             main.Dispose()
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
             moduleType.GetField("SystemTypeName").SetValue(Nothing, product)
             moduleType.GetField("ServerConnectionString").SetValue(Nothing, server)
         End Try
