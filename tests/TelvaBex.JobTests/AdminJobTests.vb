@@ -99,6 +99,8 @@ Public Class AdminJobTests
     End Sub
     ''' <summary>Signs a user in through FrmLogin as the startup coordinator opens it.</summary>
     Private Shared Function SignIn(user As String, password As String) As List(Of String)
+        ' On the company's settings as the company screen keeps them (an earlier test may have reloaded them).
+        SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())
         Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
             Noting(login, AddressOf login.Show)
             login.Controls.Find("UserNo", True).Single().Text = user
@@ -166,6 +168,7 @@ Public Class AdminJobTests
     <Fact>
     Public Sub BackupTakenInTheBackupScreenRestoresAsAnotherCompany()
         Dim database = SignedInCompany.Ensure()
+        SignedInCompany.ConnectionSettings(database)
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "backup-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)
         Dim file = IO.Path.Combine(folder, "company.bak")
