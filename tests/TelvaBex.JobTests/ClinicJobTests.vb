@@ -153,4 +153,35 @@ Public Class ClinicJobTests
             Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub RoomsScreenMakesARoomThatItsListShowsWithBedsAndPrice()
+        Dim main = SignedInMain()
+        Dim rooms = Open(Of FrmRoom)(main, "BarHospitalRooms")
+        Try
+            Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(rooms, "BtnSave"))
+            Field(rooms, "ItemName").Text = "Ward A"
+            Field(rooms, "ItemNo").Text = "A101"
+            Field(rooms, "ItemSar").Text = "150"
+            ' A double room: the screen sets its two beds.
+            CType(Field(rooms, "RoomType"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
+            Assert.Equal("", Click(rooms, "BtnSave"))
+            ' The list is filled in the background after the save.
+            Dim list = CType(Member(rooms, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim listed = Function() Enumerable.Range(0, list.RowCount).Where(Function(r) CStr(list.GetRowCellValue(r, "ItemName")) = "Ward A").ToList()
+            Assert.Equal("", Boxes(Sub()
+                                       Dim until = Now.AddSeconds(20)
+                                       Do While Now < until AndAlso listed().Count = 0
+                                           Application.DoEvents()
+                                       Loop
+                                   End Sub))
+            Dim row = listed().Single()
+            Assert.Equal("A101", CStr(list.GetRowCellValue(row, "ItemNo")))
+            Assert.Equal(2D, CDec(list.GetRowCellValue(row, "RoomCount")))
+            Assert.Equal(150D, CDec(list.GetRowCellValue(row, "ItemSar")))
+        Finally
+            rooms.Close()
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class

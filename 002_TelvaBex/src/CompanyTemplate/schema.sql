@@ -312,6 +312,7 @@ CREATE TABLE [dbo].[TblDocEiada] (
     [DocNo] bigint NULL DEFAULT 0,
     [EiadaNo] bigint NULL DEFAULT 0,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [IDNumber] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0
 )
 GO
@@ -333,6 +334,7 @@ CREATE TABLE [dbo].[TblDoctor] (
     [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
     [PriceNo] decimal(18,3) NULL DEFAULT 0,
     [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [Takhasos] nvarchar(250) NULL,
     [TreeID] bigint NULL DEFAULT 0

@@ -32,6 +32,8 @@ CREATE OR REPLACE FUNCTION tsql.text_add(text, text) RETURNS text LANGUAGE sql I
 CREATE OR REPLACE FUNCTION tsql.citext_add(citext, citext) RETURNS citext LANGUAGE sql IMMUTABLE STRICT AS 'SELECT ($1::text || $2::text)::citext';
 CREATE OR REPLACE FUNCTION tsql.ts_add_days(timestamp, double precision) RETURNS timestamp LANGUAGE sql IMMUTABLE STRICT AS 'SELECT $1 + $2 * interval ''1 day''';
 CREATE OR REPLACE FUNCTION tsql.ts_sub_days(timestamp, double precision) RETURNS timestamp LANGUAGE sql IMMUTABLE STRICT AS 'SELECT $1 - $2 * interval ''1 day''';
+-- datetime + datetime adds the second as its distance from 1900-01-01 (a date plus a time cast to datetime)
+CREATE OR REPLACE FUNCTION tsql.ts_add_ts(timestamp, timestamp) RETURNS timestamp LANGUAGE sql IMMUTABLE STRICT AS 'SELECT $1 + ($2 - timestamp ''1900-01-01'')';
 DO $$
 DECLARE o record;
 BEGIN
@@ -41,7 +43,8 @@ BEGIN
       ('>', 'boolean', 'integer', 'tsql.bool_gt_int'), ('<', 'boolean', 'integer', 'tsql.bool_lt_int'),
       ('>=', 'boolean', 'integer', 'tsql.bool_ge_int'), ('<=', 'boolean', 'integer', 'tsql.bool_le_int'),
       ('+', 'text', 'text', 'tsql.text_add'), ('+', 'citext', 'citext', 'tsql.citext_add'),
-      ('+', 'timestamp', 'double precision', 'tsql.ts_add_days'), ('-', 'timestamp', 'double precision', 'tsql.ts_sub_days')) AS v(op, l, r, f)
+      ('+', 'timestamp', 'double precision', 'tsql.ts_add_days'), ('-', 'timestamp', 'double precision', 'tsql.ts_sub_days'),
+      ('+', 'timestamp', 'timestamp', 'tsql.ts_add_ts')) AS v(op, l, r, f)
   LOOP
     IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = o.op AND oprleft = o.l::regtype AND oprright = o.r::regtype) THEN
       EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = %s, RIGHTARG = %s, FUNCTION = %s)', o.op, o.l, o.r, o.f);
@@ -113,6 +116,8 @@ END $$;
 -- built-in functions
 CREATE OR REPLACE FUNCTION tsql.isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2)';
 CREATE OR REPLACE FUNCTION tsql.isnull(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2 <> 0)';
+-- a time in place of a datetime converts as SQL Server converts it: on 1900-01-01
+CREATE OR REPLACE FUNCTION tsql.isnull(timestamp, time) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, DATE ''1900-01-01'' + $2)';
 DROP FUNCTION IF EXISTS tsql.isnull(citext, anynonarray);
 CREATE OR REPLACE FUNCTION tsql.getdate() RETURNS timestamp(3) LANGUAGE sql STABLE AS 'SELECT statement_timestamp()::timestamp(3)';
 CREATE OR REPLACE FUNCTION tsql.to_bit(anyelement) RETURNS boolean LANGUAGE sql IMMUTABLE AS $f$
