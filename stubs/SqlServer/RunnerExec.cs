@@ -70,7 +70,11 @@ namespace SqlServerStandIn
                     {
                         string text = Text(args.ElementAtOrDefault(0)?.Value) ?? "";
                         var decls = Declarations(Text(args.ElementAtOrDefault(1)?.Value));
-                        return RunScope("", () => RunText(text), decls, args.Skip(2).ToList());
+                        // SET options made inside the call end with it, as under SQL Server: Mono's SqlClient reads a
+                        // parameterized query's schema as "SET FMTONLY ON; SELECT …" in one call and sends no OFF after it.
+                        bool fmtOnly = _s.FmtOnly, browseInfo = _s.BrowseInfo;
+                        try { return RunScope("", () => RunText(text), decls, args.Skip(2).ToList()); }
+                        finally { _s.FmtOnly = fmtOnly; _s.BrowseInfo = browseInfo; }
                     }
                 case "sp_getapplock": return GetAppLock(args);
                 case "sp_set_session_context": // SESSION_CONTEXT() reads tsql.session_context (the generator's setup) by backend

@@ -63,11 +63,12 @@ Public Class ClinicJobTests
     End Sub
 
     ''' <summary>Runs act; answers each box it shows (Yes where it asks, else OK; not the bootstrap's progress window) and returns their texts.</summary>
-    Friend Shared Function Boxes(act As Action) As String
+    Friend Shared Function Boxes(act As Action, Optional pick As Func(Of Form, Boolean) = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.GetType().Name <> "FrmHospitalBootstrapProgress").ToList()
+                                            If pick IsNot Nothing AndAlso pick(box) Then Continue For
                                             seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text)).Where(Function(t) t <> "")))
                                             Dim answer = All(box).OfType(Of Button)().Where(Function(b) b.Text = "Yes" OrElse b.Text = "OK").OrderBy(Function(b) b.Text).LastOrDefault()
                                             If answer IsNot Nothing Then answer.PerformClick() Else box.Close()
@@ -87,6 +88,23 @@ Public Class ClinicJobTests
     Private Shared Function Click(form As Control, button As String) As String
         Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick)
     End Function
+
+    ''' <summary>Runs handler of the form, which opens one of the program's list pickers, and picks there the row that shows
+    ''' text (Nothing: the first row); a picker that never shows it is closed after 20 seconds.</summary>
+    Private Shared Sub Picking(form As Control, handler As String, text As String)
+        Dim giveUp = Now.AddSeconds(20)
+        Boxes(Sub() form.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {Nothing, Nothing}),
+              Function(box)
+                  Dim list = TryCast(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                  If list Is Nothing OrElse list.Columns.Count = 0 Then Return False
+                  Dim row = Enumerable.Range(0, list.RowCount).Where(Function(r) text Is Nothing OrElse list.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Any(Function(c) Convert.ToString(list.GetRowCellValue(r, c)) = text)).DefaultIfEmpty(-1).First()
+                  If row < 0 Then Return Now < giveUp
+                  list.FocusedRowHandle = row
+                  list.SelectRow(row)
+                  If box.Controls.Find("BtnPick", True).Any() Then CType(Field(box, "BtnPick"), Button).PerformClick() Else box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                  Return True
+              End Function)
+    End Sub
 
     Private Shared Function SignedInMain() As FrmMain
         Licence(Function(tag) If(tag = "إدارة المستشفيات", True, CType(Nothing, Boolean?)))
@@ -181,6 +199,82 @@ Public Class ClinicJobTests
             Assert.Equal(150D, CDec(list.GetRowCellValue(row, "ItemSar")))
         Finally
             rooms.Close()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PatientIsAdmittedWithHisDoctorToABedOfARoomMadeOnTheRoomsScreen()
+        Dim main = SignedInMain()
+        Dim rooms = Open(Of FrmRoom)(main, "BarHospitalRooms")
+        Try
+            Field(rooms, "ItemName").Text = "Ward B"
+            Field(rooms, "ItemSar").Text = "200"
+            CType(Field(rooms, "RoomType"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
+            Assert.Equal("", Click(rooms, "BtnSave"))
+        Finally
+            rooms.Close()
+        End Try
+        Dim card = Open(Of FrmSick)(main, "BarHospitalSick")
+        Dim patient As String
+        Try
+            For Each part In {({"name_1", "Salma"}), ({"name_2", "Ali"}), ({"name_3", "Omar"}), ({"name_4", "Zawi"})}
+                Field(card, part(0)).Text = part(1)
+            Next
+            CType(Field(card, "Sex"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
+            CType(Field(card, "ChPrivate"), DevExpress.XtraEditors.CheckEdit).Checked = True
+            Field(card, "Mobile").Text = "0923456789"
+            Assert.Equal("", Click(card, "BtnSave"))
+            patient = Field(card, "SickNo").Text
+        Finally
+            card.Close()
+        End Try
+        Dim doctor = Open(Of FrmDoctor)(main, "BarHospitalDoctor")
+        Try
+            Field(doctor, "DocName").Text = "Dr. Karim Nouri"
+            Field(doctor, "takhasos").Text = "Internal medicine"
+            Click(doctor, "BtnSave")
+        Finally
+            doctor.Close()
+        End Try
+        ' The admission offers only the doctors linked to its department (FrmDocEiada).
+        Dim links = Open(Of FrmDocEiada)(main, "BarHospitalDoctorEiada")
+        Dim type, department As String
+        Try
+            Picking(links, "EiadaTypeName_ButtonClick", Nothing)
+            Picking(links, "EiadaName_ButtonClick", Nothing)
+            type = Field(links, "EiadaTypeName").Text : department = Field(links, "EiadaName").Text
+            Picking(links, "btn_add_doc_Click", "Dr. Karim Nouri")
+            Assert.Equal("", Click(links, "BtnSave"))
+            Dim linked = CType(Member(links, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Assert.Contains("Dr. Karim Nouri", Enumerable.Range(0, linked.RowCount).Select(Function(r) CStr(linked.GetRowCellValue(r, "DocName"))))
+        Finally
+            links.Close()
+        End Try
+        Dim file = Open(Of FrmSickEwa)(main, "BarHospitalFileEnter")
+        Try
+            Field(file, "SickNo").Text = patient
+            Key(file, "SickNo_KeyDown")
+            Picking(file, "EiadaTypeName_ButtonClick", type)
+            Picking(file, "EiadaName_ButtonClick", department)
+            Picking(file, "DocName_ButtonClick", "Dr. Karim Nouri")
+            Picking(file, "ItemName_ButtonClick", "Ward B")
+            Assert.Contains("يـجــب إدخـال رقـم الـسـريـر أولاً", Click(file, "BtnSave"))
+            Dim bed = CType(Member(file, "bed_no"), DevExpress.XtraEditors.ComboBoxEdit)
+            bed.SelectedIndex = 0
+            Dim chosen = bed.Text
+            Assert.Equal("", Click(file, "BtnSave"))
+            Dim admission = Field(file, "EnterNo").Text
+            Assert.NotEqual(0D, CDec(admission))
+            file.GetType().GetMethod("BtnNew_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(file, {Nothing, Nothing})
+            Field(file, "EnterNo").Text = admission
+            Key(file, "EnterNo_KeyDown")
+            Assert.Equal("Salma Ali Omar Zawi", Field(file, "SickName").Text)
+            Assert.Equal("Dr. Karim Nouri", Field(file, "DocName").Text)
+            Assert.Equal("Ward B", Field(file, "ItemName").Text)
+            Assert.Equal(chosen, bed.Text)
+        Finally
+            file.Close()
             Licence(Nothing)
         End Try
     End Sub
