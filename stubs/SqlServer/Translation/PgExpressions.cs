@@ -113,6 +113,8 @@ namespace SqlServerStandIn.Translation
             if (inOutput && (ids.Count == 2 || ids.Count == 1 && c.ColumnType == ColumnType.Wildcard)
                 && (ids[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || ids[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)))
             {
+                if (deletedRow != null && ids[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase))
+                    return c.ColumnType == ColumnType.Wildcard ? "(" + deletedRow + ").*" : "(" + deletedRow + ")." + Q(ids[1].Value);
                 // RETURNING sees the target row: named by the target, where FROM tables may have columns of the same name.
                 if (outputQualifier != null)
                     return c.ColumnType == ColumnType.Wildcard ? outputQualifier + ".*" : outputQualifier + "." + Q(ids[1].Value);

@@ -142,6 +142,8 @@ namespace SqlServerStandIn.Translation
         bool inOutput;
         /// <summary>The name RETURNING gives the target row by (its alias or table name).</summary>
         string outputQualifier;
+        // The row as it stood before an UPDATE, for OUTPUT deleted.… (RETURNING sees only the new row).
+        string deletedRow;
 
         public Gen(TranslationContext c) { ctx = c ?? new TranslationContext(); }
 

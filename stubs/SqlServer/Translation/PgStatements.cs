@@ -160,6 +160,9 @@ namespace SqlServerStandIn.Translation
             return " RETURNING " + list;
         }
 
+        static bool ReadsDeleted(TSqlFragment output) => output != null && output.ScriptTokenStream != null
+            && Enumerable.Range(output.FirstTokenIndex, output.LastTokenIndex - output.FirstTokenIndex + 1).Any(i => output.ScriptTokenStream[i].Text.Equals("deleted", StringComparison.OrdinalIgnoreCase));
+
         // The statement's own CTEs and the OUTPUT INTO's "__output" make one WITH list.
         static string WithOutput(string ctes, string intoPrefix) =>
             ctes != "" && intoPrefix != "" ? ctes.TrimEnd() + ", " + intoPrefix.Substring("WITH ".Length) : ctes + intoPrefix;
@@ -413,7 +416,14 @@ namespace SqlServerStandIn.Translation
                     return ctes + "SELECT " + string.Join(", ", varReturns) + " FROM " + target + FromWhere(null, u.WhereClause);
                 }
                 sql = "UPDATE " + target + " SET " + sets;
-                if (u.TopRowFilter != null)
+                if (u.FromClause == null && u.TopRowFilter == null && ReadsDeleted((TSqlFragment)u.OutputClause ?? u.OutputIntoClause))
+                {
+                    // OUTPUT deleted.…: each row joined to itself as it stood before (whole, so that its names don't clash).
+                    deletedRow = "\"__deleted\".\"__row\"";
+                    sql += " FROM (SELECT \"__old\".ctid AS \"__ctid\", \"__old\" AS \"__row\" FROM " + TableName(u.Target) + " AS \"__old\") AS \"__deleted\""
+                        + " WHERE " + outputQualifier + ".ctid = \"__deleted\".\"__ctid\"" + (u.WhereClause != null ? " AND (" + Bool(u.WhereClause.SearchCondition) + ")" : "");
+                }
+                else if (u.TopRowFilter != null)
                     sql += " WHERE ctid IN (SELECT ctid FROM " + TableName(u.Target) + FromWhere(null, u.WhereClause) + Top(u.TopRowFilter, false) + ")";
                 else
                 {
