@@ -6662,7 +6662,7 @@ IF OBJECT_ID(N'dbo.TblUserScreenOption', N'U') IS NULL CREATE TABLE [dbo].[TblUs
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [OptionKey] nvarchar(250) NULL,
-    [OptionValue] decimal(18,3) NULL DEFAULT 0,
+    [OptionValue] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -6673,7 +6673,7 @@ IF COL_LENGTH(N'dbo.TblUserScreenOption', N'EditDate') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblUserScreenOption', N'EditTime') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblUserScreenOption', N'EditUser') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblUserScreenOption', N'OptionKey') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [OptionKey] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblUserScreenOption', N'OptionValue') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [OptionValue] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblUserScreenOption', N'OptionValue') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [OptionValue] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblUserScreenOption', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblUserScreenOption', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblUserScreenOption', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblUserScreenOption] ADD [SaveUser] bigint NULL DEFAULT 0

@@ -4148,7 +4148,7 @@ CREATE TABLE [dbo].[TblUserScreenOption] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [OptionKey] nvarchar(250) NULL,
-    [OptionValue] decimal(18,3) NULL DEFAULT 0,
+    [OptionValue] nvarchar(max) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
