@@ -144,6 +144,8 @@ Public Class HeadlessJobTests
         Dim started = policy.GetValue(Nothing), context = Threading.SynchronizationContext.Current
         Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Const Defaults = "Software\TelvaBex\ResidentMainDevice"
+        Dim keptDefaults = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Defaults).GetSubKeyNames()
         Try
             settings("IsMainServer") = True
             ' On the main server the company screen's default button saves the focused company for this device.
@@ -179,6 +181,10 @@ Public Class HeadlessJobTests
             Threading.SynchronizationContext.SetSynchronizationContext(context)
             policy.SetValue(Nothing, started)
             For Each value In saved : settings(value.Key) = value.Value : Next
+            ' The device's default saved by the test goes; defaults saved before stay.
+            For Each made In Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Defaults).GetSubKeyNames().Except(keptDefaults)
+                Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Defaults & "\" & made)
+            Next
         End Try
     End Sub
 End Class
