@@ -319,6 +319,8 @@ namespace SqlServerStandIn.Translation
                 // null handling
                 // a text literal first is never NULL: ISNULL(N'', '') is that text (PostgreSQL can't type two untyped literals)
                 case "ISNULL" when args[0] is StringLiteral: return "CAST(" + A(0) + " AS citext)";
+                // a text literal second takes the first's type, as SQL Server converts it (ISNULL(datetime, '19000101'))
+                case "ISNULL" when args[1] is StringLiteral: return "COALESCE(" + A(0) + ", " + A(1) + ")";
                 case "ISNULL": return "tsql.isnull(" + string.Join(", ", Results(args)) + ")";
 
                 // strings
