@@ -82,7 +82,7 @@ Partial Public Class FrmBranchServerSetup
             Try
                 ' Open the access of the branch's machines to this instance.
                 Dim prepared = Await RunAsync(Of Boolean)("يُجهَّز دخول أجهزة الفرع إلى هذا الجهاز…",
-                    Function(say) SilaBranchSeedService.PrepareSeedDoor(cloudServer, companyDatabase, say))
+                    Function(say) SilaBranchSeedService.PrepareSeedDoor(cloudServer, databaseName, say))
                 ' A True result means a database of the same name exists that is not a branch
                 ' database, and the setup stops here.
                 If prepared Then
