@@ -50,14 +50,16 @@ Partial Public NotInheritable Class SilaBranchSeedService
 
     ''' <summary>
     ''' Fetches the branch's first copy from the company this program has open into the local
-    ''' database over the company connection, as a refresh of a copy that is not there yet.
+    ''' database over the company connection, as a refresh of a copy that is not there yet. The
+    ''' local engine is reached with the wizard's own sign-in.
     ''' </summary>
     Public Shared Function FetchCopy(ByVal serverConnectionString As String, ByVal companyDatabase As String,
             ByVal branchId As Long, ByVal branchName As String, ByVal database As String,
             ByVal progress As Action(Of String)) As VelratoBranchRemoteCopyResult
         Dim profile As New SilaBranchLocalProfile() With {
             .CompanyDatabase = companyDatabase, .Server = New SqlConnectionStringBuilder(serverConnectionString).DataSource,
-            .Database = database, .BranchID = CInt(branchId), .BranchName = branchName, .IsServerPc = True}
+            .Database = database, .BranchID = CInt(branchId), .BranchName = branchName, .IsServerPc = True,
+            .RestoreConnectionString = serverConnectionString}
         Return VelratoBranchRemoteCopy.PullAndRefresh(TelvaBexModule.OBJ.SQLconn.ConnectionString, profile,
             New Progress(Of String)(Sub(text) Say(progress, text)), CancellationToken.None)
     End Function

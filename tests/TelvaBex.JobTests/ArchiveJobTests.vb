@@ -250,4 +250,39 @@ Public Class ArchiveJobTests
             setup.Close()
         End Try
     End Sub
+    <Fact>
+    Public Sub BranchServerOfflineSetupOnTheCompanysEngineRunsUnderAnotherCopyName()
+        SignedInCompany.Ensure()
+        Dim setup As New FrmBranchServerSetup()
+        GetType(FrmBranchServerSetup).GetProperty("TestTargetDatabase", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(setup, "TelvaBexBranchCopy")
+        Try
+            Windows(Sub()
+                        setup.Show()
+                        WaitFor(Function() Not CBool(Member(setup, "_busy")), 60)
+                    End Sub)
+            Dim status = CType(Member(setup, "StatusLine"), Control)
+            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Member(setup, "LinkAdvanced"), {EventArgs.Empty})
+            CType(Member(setup, "UseWindows"), DevExpress.XtraEditors.CheckEdit).Checked = False
+            CType(Member(setup, "SqlUser"), Control).Text = "sa"
+            CType(Member(setup, "SqlPassword"), Control).Text = "Telva.Local1"
+            CType(Member(setup, "ServerName"), Control).Text = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433")
+            Windows(Sub()
+                        CType(Member(setup, "BtnBack"), Button).PerformClick()
+                        WaitFor(Function() status.Text.StartsWith("ينقص هذا الجهاز"), 60)
+                    End Sub)
+            ' «الإعداد بدون إنترنت» for the branch chosen, its copy under another name on the company's own engine.
+            Windows(Sub()
+                        CType(Member(setup, "BtnOffline"), Button).PerformClick()
+                        WaitFor(Function() Not CBool(Member(setup, "_running")) AndAlso Not CBool(Member(setup, "_busy")), 240)
+                    End Sub)
+            ' The copy's name is free on this engine, so the first step passes; the first copy is then fetched until the work
+            ' folder's access grant, which needs Windows.
+            Dim lines = CType(Member(setup, "_stepLines"), String())
+            Assert.Equal("1 - الجهاز: تم (localhost)", lines(0))
+            Assert.Equal("2 - النسخة الأولى من الشركة: تعذر", lines(1))
+            Assert.Equal("BRANCH_REMOTE_FAILED NotImplementedException", CallByName(GetType(FrmBranchServerSetup).GetProperty("LastRemote", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(setup), "Detail", CallType.Get))
+        Finally
+            setup.Close()
+        End Try
+    End Sub
 End Class
