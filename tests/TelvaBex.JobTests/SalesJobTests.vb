@@ -305,4 +305,44 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
+    <Fact>
+    Public Sub PurchaseReturnFindsTheApprovedPurchaseInvoiceAndSendsPartOfALineBack()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra"), bought As String
+                Try
+                    Lines(invoice, {"6221000000066", "8", "22"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    bought = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnShra")
+                Try
+                    Dim boughtLines = CType(Member(back, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim pick = CType(Member(back, "BtnSelectMardodFatora"), Control)
+                    Boxes(Sub() pick.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)}), Function() boughtLines.RowCount > 0, typed:=bought)
+                    Assert.Equal(1, boughtLines.RowCount)
+                    boughtLines.FocusedRowHandle = 0
+                    Boxes(Sub() GetType(DevExpress.XtraGrid.Views.Base.BaseView).GetMethod("RaiseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(boughtLines, {EventArgs.Empty}), Function() Field(back, "ItemID").Text <> "")
+                    Assert.Equal({"فاتورة مردودات مشتريات", "كيس", "22"}, {Field(back, "LblTitel").Text, Field(back, "UnitName").Text, CDec(Field(back, "CurrSar").Text).ToString("0.##")})
+                    Field(back, "FatoraKmia").Text = "3"
+                    Assert.Equal("", Click(back, "BtnSaveItem", Function() Field(back, "ItemID").Text = ""))
+                    ' Approving posts it: the total, and the journal entry numbered on the return.
+                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Field(back, "DocumentWait").Text = "0"))
+                    Assert.Equal(66D, CDec(Field(back, "CurrFatoraTotal").Text))
+                    Assert.NotEqual(0D, CDec("0" & Field(back, "QaidID").Text))
+                Finally
+                    Boxes(AddressOf back.Close, answer:=DialogResult.No)
+                End Try
+                ' The item movement shows the three going out of the store.
+                Assert.Contains("فاتورة مردودات مشتريات 0.000 3.000", Moves(main, "6221000000066"))
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class
