@@ -6220,7 +6220,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
-    [CardParentOverrideID] bigint NULL DEFAULT 0,
+    [CardParentOverrideID] bigint NULL,
     [CarEngine] nvarchar(250) NULL,
     [CarIDNo] nvarchar(250) NULL,
     [CarMeter] decimal(18,3) NULL DEFAULT 0,
@@ -6294,7 +6294,7 @@ IF COL_LENGTH(N'dbo.TblTree', N'AccountClassManual') IS NULL ALTER TABLE [dbo].[
 IF COL_LENGTH(N'dbo.TblTree', N'Amount') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Amount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'CarColor') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarColor] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarCountry') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarCountry] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'CardParentOverrideID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CardParentOverrideID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'CardParentOverrideID') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CardParentOverrideID] bigint NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarEngine') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarEngine] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarIDNo') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarIDNo] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'CarMeter') IS NULL ALTER TABLE [dbo].[TblTree] ADD [CarMeter] decimal(18,3) NULL DEFAULT 0

@@ -345,4 +345,46 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
+    ''' <summary>The customer card opened from the ribbon (the card router's FrmAccountCard, a Friend type).</summary>
+    Private Shared Function CustomerCard(main As FrmMain) As Form
+        Dim isCard = Function(f As Form) f.GetType().Name = "FrmAccountCard"
+        Dim bar = CType(Member(main, "BarCustomer"), DevExpress.XtraBars.BarItem)
+        Dim shown = Boxes(AddressOf bar.PerformClick, Function() Application.OpenForms.Cast(Of Form)().Any(isCard))
+        Dim card = Application.OpenForms.Cast(Of Form)().FirstOrDefault(isCard)
+        Assert.True(card IsNot Nothing, shown)
+        Return card
+    End Function
+
+    <Fact>
+    Public Sub CustomerCardRefusesANamelessCustomerSavesOneAndListsItWhenOpenedAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                Dim card = CustomerCard(main)
+                Try
+                    ' Saved without a name, the card asks for one; with a name it saves under the customers' root.
+                    Assert.Contains("أدخل اسم الحساب ونوعه.", Click(card, "SaveAccount"))
+                    Field(card, "TreeName").Text = "Nadia Salem Trading"
+                    Dim said = Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                    Assert.True(CDec("0" & Field(card, "TreeID").Text) <> 0, said)
+                Finally
+                    card.Close()
+                End Try
+                ' Opened again, the card's list of customers holds it, level 3 under the customers' root.
+                card = CustomerCard(main)
+                Try
+                    Dim list = CType(Member(card, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                    Boxes(Sub() Return, Function() list.FindNodeByFieldValue("TreeName", "Nadia Salem Trading") IsNot Nothing)
+                    Dim node = list.FindNodeByFieldValue("TreeName", "Nadia Salem Trading")
+                    Assert.True(node IsNot Nothing, String.Join(" | ", list.GetNodeList().Select(Function(n) n.GetValue("TreeName"))))
+                    Assert.Equal("3", CStr(node.GetValue("TreeLevel")))
+                Finally
+                    card.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class

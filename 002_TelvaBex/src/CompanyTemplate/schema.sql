@@ -3901,7 +3901,7 @@ CREATE TABLE [dbo].[TblTree] (
     [Amount] decimal(18,3) NULL DEFAULT 0,
     [CarColor] nvarchar(250) NULL,
     [CarCountry] nvarchar(250) NULL,
-    [CardParentOverrideID] bigint NULL DEFAULT 0,
+    [CardParentOverrideID] bigint NULL,
     [CarEngine] nvarchar(250) NULL,
     [CarIDNo] nvarchar(250) NULL,
     [CarMeter] decimal(18,3) NULL DEFAULT 0,
