@@ -387,4 +387,36 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
+    <Fact>
+    Public Sub InvoiceProfitShowsTheApprovedInvoicesSalesCostAndProfit()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
+                Try
+                    Lines(invoice, {"6221000000073", "2", "50"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    sold = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim report = Open(Of FrmMojmalDakhl)(main, "BarMojmalDakhl")
+                Try
+                    Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim shown = Click(report, "BtnSearch", Function() list.RowCount > 0)
+                    Dim r = Enumerable.Range(0, list.RowCount).Where(Function(i) CStr(list.GetRowCellValue(i, "ProfitInvoiceID")) = sold).DefaultIfEmpty(-1).First()
+                    Assert.True(r >= 0, shown & " | rows " & list.RowCount)
+                    ' Its line: sales 100, and the profit is the sales less the cost.
+                    Dim sales = CDec(list.GetRowCellValue(r, "Sar")), cost = CDec(list.GetRowCellValue(r, "KmiaCost"))
+                    Assert.Equal({100D, sales - cost}, {sales, CDec(list.GetRowCellValue(r, "Alrebah"))})
+                Finally
+                    report.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class
