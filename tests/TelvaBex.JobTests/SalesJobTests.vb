@@ -305,4 +305,118 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
+    <Fact>
+    Public Sub PurchaseReturnFindsTheApprovedPurchaseInvoiceAndSendsPartOfALineBack()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra"), bought As String
+                Try
+                    Lines(invoice, {"6221000000066", "8", "22"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    bought = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnShra")
+                Try
+                    Dim boughtLines = CType(Member(back, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim pick = CType(Member(back, "BtnSelectMardodFatora"), Control)
+                    Boxes(Sub() pick.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)}), Function() boughtLines.RowCount > 0, typed:=bought)
+                    Assert.Equal(1, boughtLines.RowCount)
+                    boughtLines.FocusedRowHandle = 0
+                    Boxes(Sub() GetType(DevExpress.XtraGrid.Views.Base.BaseView).GetMethod("RaiseDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(boughtLines, {EventArgs.Empty}), Function() Field(back, "ItemID").Text <> "")
+                    Assert.Equal({"فاتورة مردودات مشتريات", "كيس", "22"}, {Field(back, "LblTitel").Text, Field(back, "UnitName").Text, CDec(Field(back, "CurrSar").Text).ToString("0.##")})
+                    Field(back, "FatoraKmia").Text = "3"
+                    Assert.Equal("", Click(back, "BtnSaveItem", Function() Field(back, "ItemID").Text = ""))
+                    ' Approving posts it: the total, and the journal entry numbered on the return.
+                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Field(back, "DocumentWait").Text = "0"))
+                    Assert.Equal(66D, CDec(Field(back, "CurrFatoraTotal").Text))
+                    Assert.NotEqual(0D, CDec("0" & Field(back, "QaidID").Text))
+                Finally
+                    Boxes(AddressOf back.Close, answer:=DialogResult.No)
+                End Try
+                ' The item movement shows the three going out of the store.
+                Assert.Contains("فاتورة مردودات مشتريات 0.000 3.000", Moves(main, "6221000000066"))
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+    ''' <summary>The customer card opened from the ribbon (the card router's FrmAccountCard, a Friend type).</summary>
+    Private Shared Function CustomerCard(main As FrmMain) As Form
+        Dim isCard = Function(f As Form) f.GetType().Name = "FrmAccountCard"
+        Dim bar = CType(Member(main, "BarCustomer"), DevExpress.XtraBars.BarItem)
+        Dim shown = Boxes(AddressOf bar.PerformClick, Function() Application.OpenForms.Cast(Of Form)().Any(isCard))
+        Dim card = Application.OpenForms.Cast(Of Form)().FirstOrDefault(isCard)
+        Assert.True(card IsNot Nothing, shown)
+        Return card
+    End Function
+
+    <Fact>
+    Public Sub CustomerCardRefusesANamelessCustomerSavesOneAndListsItWhenOpenedAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                Dim card = CustomerCard(main)
+                Try
+                    ' Saved without a name, the card asks for one; with a name it saves under the customers' root.
+                    Assert.Contains("أدخل اسم الحساب ونوعه.", Click(card, "SaveAccount"))
+                    Field(card, "TreeName").Text = "Nadia Salem Trading"
+                    Dim said = Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                    Assert.True(CDec("0" & Field(card, "TreeID").Text) <> 0, said)
+                Finally
+                    card.Close()
+                End Try
+                ' Opened again, the card's list of customers holds it, level 3 under the customers' root.
+                card = CustomerCard(main)
+                Try
+                    Dim list = CType(Member(card, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                    Boxes(Sub() Return, Function() list.FindNodeByFieldValue("TreeName", "Nadia Salem Trading") IsNot Nothing)
+                    Dim node = list.FindNodeByFieldValue("TreeName", "Nadia Salem Trading")
+                    Assert.True(node IsNot Nothing, String.Join(" | ", list.GetNodeList().Select(Function(n) n.GetValue("TreeName"))))
+                    Assert.Equal("3", CStr(node.GetValue("TreeLevel")))
+                Finally
+                    card.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub InvoiceProfitShowsTheApprovedInvoicesSalesCostAndProfit()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
+                Try
+                    Lines(invoice, {"6221000000073", "2", "50"})
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    sold = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Dim report = Open(Of FrmMojmalDakhl)(main, "BarMojmalDakhl")
+                Try
+                    Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim shown = Click(report, "BtnSearch", Function() list.RowCount > 0)
+                    Dim r = Enumerable.Range(0, list.RowCount).Where(Function(i) CStr(list.GetRowCellValue(i, "ProfitInvoiceID")) = sold).DefaultIfEmpty(-1).First()
+                    Assert.True(r >= 0, shown & " | rows " & list.RowCount)
+                    ' Its line: sales 100, and the profit is the sales less the cost.
+                    Dim sales = CDec(list.GetRowCellValue(r, "Sar")), cost = CDec(list.GetRowCellValue(r, "KmiaCost"))
+                    Assert.Equal({100D, sales - cost}, {sales, CDec(list.GetRowCellValue(r, "Alrebah"))})
+                Finally
+                    report.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class
