@@ -319,4 +319,55 @@ Public Class AccountsJobTests
                                                                        End Using
                                                                    End Sub)
     End Sub
+    <Fact>
+    Public Sub CashTransferFromTheBankShowsInTheCashBoxAndBankStatements()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      ' 500 drawn from the bank account into the main cash box.
+                                                                      Dim transfer = Voucher(main, "BarEsalTahweel", "1111", "1122", "500", "Cash drawn from the bank")
+                                                                      ' The cash box's statement lists cash boxes only: the bank's side shows in the account statement.
+                                                                      For Each side In {({"1111", "ma", "BarTreeHarakaKhazena"}), ({"1122", "da", "BarTreeHaraka"})}
+                                                                          ClosingBoxes(AddressOf Ribbon(main, side(2)).PerformClick)
+                                                                          Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                          Try
+                                                                              ' The statement opens on the user's cash box; Down searches for another.
+                                                                              Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Down), side(0))
+                                                                              Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                              Assert.Equal(500D, CDec(lines.GetRowCellValue(Rows(lines, "DocumentNo", transfer).Single(), side(1))))
+                                                                          Finally
+                                                                              Boxes(AddressOf statement.Close)
+                                                                          End Try
+                                                                      Next
+                                                                  End Using
+                                                              End Sub)
+    End Sub
+    <Fact>
+    Public Sub CurrencyWithItsRateSavesAndShowsInTheList()
+        SignedInCompany.Ensure()
+        Behind({"تعدد العملات"}, Sub()
+                                    Using main As New FrmMain()
+                                        Noting(main, AddressOf main.Show)
+                                        ClosingBoxes(AddressOf Ribbon(main, "BarCurrencySarf").PerformClick)
+                                        Dim screen = Application.OpenForms.OfType(Of FrmCurrencySarf)().Single()
+                                        Dim T = Function(name As String) screen.Controls.Find(name, True).Single()
+                                        Try
+                                            ' Saving without a name is refused with the screen's own message.
+                                            T("CurrSarf").Text = "3.75"
+                                            Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Boxes(AddressOf CType(T("BtnSave"), Button).PerformClick))
+                                            T("CurrName").Text = "US dollar"
+                                            Assert.Equal("", Boxes(AddressOf CType(T("BtnSave"), Button).PerformClick))
+                                            ' The list shows it with its rate; opening it reads the rate back.
+                                            Dim list = CType(Prop(screen, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                            Dim row = Rows(list, "CurrName", "US dollar").Single()
+                                            Assert.Equal(3.75D, CDec(list.GetRowCellValue(row, "CurrSarf")))
+                                            screen.GetType().GetMethod("OpenArchiveRecord", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(screen, {CLng(list.GetRowCellValue(row, "CurrID"))})
+                                            Assert.Equal(3.75D, CDec(T("CurrSarf").Text))
+                                        Finally
+                                            Boxes(AddressOf screen.Close)
+                                        End Try
+                                    End Using
+                                End Sub)
+    End Sub
 End Class
