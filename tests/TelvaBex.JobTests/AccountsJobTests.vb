@@ -370,4 +370,24 @@ Public Class AccountsJobTests
                                     End Using
                                 End Sub)
     End Sub
+    <Fact>
+    Public Sub ForeignCurrencyPurchaseOpensOnItsBookAndRefusesApprovingWithoutAccounts()
+        SignedInCompany.Ensure()
+        Behind({"تعدد العملات"}, Sub()
+                                    Using main As New FrmMain()
+                                        Noting(main, AddressOf main.Show)
+                                        Dim opened = Boxes(AddressOf Ribbon(main, "BarCurrencyEsalShra").PerformClick)
+                                        Dim screen = Application.OpenForms.OfType(Of FrmCurrencyEsal)().Single()
+                                        Dim T = Function(name As String) screen.Controls.Find(name, True).Single()
+                                        Try
+                                            ' It opens on the template's purchase book, on the company's currency; approving it empty is refused.
+                                            Assert.Equal("", opened)
+                                            Assert.NotEqual("", T("CurrName_ma").Text)
+                                            Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Boxes(AddressOf CType(T("ReceiptPostingAction"), Button).PerformClick))
+                                        Finally
+                                            Boxes(AddressOf screen.Close)
+                                        End Try
+                                    End Using
+                                End Sub)
+    End Sub
 End Class
