@@ -871,6 +871,7 @@ Partial Class FrmGarmetraAmal
         Me.GarmetraAmalID.Size = New System.Drawing.Size(119, 22)
         Me.GarmetraAmalID.TabIndex = 0
         Me.GarmetraAmalID.TabStop = False
+        Me.GarmetraAmalID.Tag = "CLEAR"
         Me.GarmetraAmalID.ToolTip = "رقم العملية"
         Me.LabelControl12.Location = New System.Drawing.Point(899, 149)
         Me.LabelControl12.Margin = New System.Windows.Forms.Padding(5, 4, 5, 4)

@@ -302,6 +302,7 @@ Public Class StoresJobTests
                 Assert.Equal("", Click(order, "BtnSave"))
                 ' Brought back with its product; completing it before the finished goods store is picked is refused with the
                 ' screen's message, and the store's search box then gives the store.
+                page()
                 Click(order, "BtnPrev", done:=Function() Field(order, "GarmetraAmalID").Text <> "")
                 Assert.Equal({"Vanity tops, hotel 3", "Vanity top 120cm", "4", ""}, {"GarmetraAmalName", "ItemName", "FatoraKmia", "StoreName"}.Select(Function(f) Field(order, f).Text.Replace(".000", "")))
                 page()
@@ -309,6 +310,8 @@ Public Class StoresJobTests
                 Dim store = Field(order, "StoreName")
                 Boxes(Sub() store.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(store, {New KeyEventArgs(Keys.Down)}), pick:=Function(box) Pick(box, Nothing), done:=Function() Field(order, "StoreID").Text <> "")
                 Assert.Equal("المخزن الرئيسي", store.Text)
+                ' The store is saved onto the reopened order (asked first; its creator is the one loaded).
+                Assert.DoesNotContain("تغيرت هوية منشئ أمر العمل", Click(order, "BtnSave"))
             Finally
                 Boxes(AddressOf order.Close)
             End Try
