@@ -252,6 +252,7 @@ Public Class ClinicJobTests
             links.Close()
         End Try
         Dim file = Open(Of FrmSickEwa)(main, "BarHospitalFileEnter")
+        Dim admission As String
         Try
             Field(file, "SickNo").Text = patient
             Key(file, "SickNo_KeyDown")
@@ -264,7 +265,7 @@ Public Class ClinicJobTests
             bed.SelectedIndex = 0
             Dim chosen = bed.Text
             Assert.Equal("", Click(file, "BtnSave"))
-            Dim admission = Field(file, "EnterNo").Text
+            admission = Field(file, "EnterNo").Text
             Assert.NotEqual(0D, CDec(admission))
             file.GetType().GetMethod("BtnNew_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(file, {Nothing, Nothing})
             Field(file, "EnterNo").Text = admission
@@ -275,6 +276,25 @@ Public Class ClinicJobTests
             Assert.Equal(chosen, bed.Text)
         Finally
             file.Close()
+        End Try
+        ' His service invoice: the admission's number brings him; a service picked from the department's quick list becomes its line.
+        Dim bill = Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+        Try
+            Field(bill, "EnterNo").Text = admission
+            Key(bill, "EnterNo_KeyDown")
+            Assert.Equal("Salma Ali Omar Zawi", Field(bill, "SickName").Text)
+            Assert.Contains("يـجــب إخـتـيـار الـفـتـرة أولاً", Click(bill, "BtnSave"))
+            CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+            Picking(bill, "EiadaTypeName_ButtonClick", type)
+            Picking(bill, "EiadaName_ButtonClick", department)
+            Dim quick = CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit)
+            Dim service = CType(quick.Properties.DataSource, DataTable).Rows(0)
+            quick.EditValue = service("ItemID")
+            Assert.Equal("", Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing)))
+            Dim lines = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Assert.Equal(CStr(service("ItemName")), CStr(lines.GetRowCellValue(0, "ItemName")))
+        Finally
+            bill.Close()
             Licence(Nothing)
         End Try
     End Sub
