@@ -153,6 +153,18 @@ Public Class SalesJobTests
                               End Function).ToArray()
     End Function
 
+    ''' <summary>An invoice of one line typed in on the ribbon item's screen and approved; its number.</summary>
+    Private Shared Function Approved(main As FrmMain, bar As String, line As String()) As String
+        Dim invoice = Open(Of FrmFatora)(main, bar)
+        Try
+            Lines(invoice, line)
+            Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+            Return Field(invoice, "FatoraID").Text
+        Finally
+            Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+        End Try
+    End Function
+
     ''' <summary>The item movement report's rows for the barcode's item: document, quantity in, quantity out.</summary>
     Private Shared Function Moves(main As FrmMain, barcode As String) As String()
         Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
@@ -203,14 +215,7 @@ Public Class SalesJobTests
         Try
             Using main As New FrmMain()
                 EnsureItems(main)
-                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
-                Try
-                    Lines(invoice, {"6221000000073", "5", "45"})
-                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
-                    sold = Field(invoice, "FatoraID").Text
-                Finally
-                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
-                End Try
+                Dim sold = Approved(main, "BarFatoraPay", {"6221000000073", "5", "45"})
                 Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnPay")
                 Try
                     Dim soldLines = CType(Member(back, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
@@ -277,14 +282,7 @@ Public Class SalesJobTests
         Try
             Using main As New FrmMain()
                 EnsureItems(main)
-                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
-                Try
-                    Lines(invoice, {"6221000000066", "4", "30"})
-                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
-                    sold = Field(invoice, "FatoraID").Text
-                Finally
-                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
-                End Try
+                Dim sold = Approved(main, "BarFatoraPay", {"6221000000066", "4", "30"})
                 Dim report = Open(Of FrmFatoraHaraka)(main, "BarFatoraHaraka")
                 Try
                     Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
@@ -312,14 +310,7 @@ Public Class SalesJobTests
         Try
             Using main As New FrmMain()
                 EnsureItems(main)
-                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra"), bought As String
-                Try
-                    Lines(invoice, {"6221000000066", "8", "22"})
-                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
-                    bought = Field(invoice, "FatoraID").Text
-                Finally
-                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
-                End Try
+                Dim bought = Approved(main, "BarFatoraShra", {"6221000000066", "8", "22"})
                 Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnShra")
                 Try
                     Dim boughtLines = CType(Member(back, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
@@ -394,14 +385,7 @@ Public Class SalesJobTests
         Try
             Using main As New FrmMain()
                 EnsureItems(main)
-                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
-                Try
-                    Lines(invoice, {"6221000000073", "2", "50"})
-                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
-                    sold = Field(invoice, "FatoraID").Text
-                Finally
-                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
-                End Try
+                Dim sold = Approved(main, "BarFatoraPay", {"6221000000073", "2", "50"})
                 Dim report = Open(Of FrmMojmalDakhl)(main, "BarMojmalDakhl")
                 Try
                     Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
