@@ -56,6 +56,19 @@ Public Class ArchiveJobTests
         While Not done() AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
     End Sub
 
+    ''' <summary>The technician types this machine's engine (the stand-in) and its SQL login under «إعدادات متقدمة» and goes back; the check runs again.</summary>
+    Private Shared Sub TypeEngine(setup As FrmBranchServerSetup, status As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Member(setup, "LinkAdvanced"), {EventArgs.Empty})
+        CType(Member(setup, "UseWindows"), DevExpress.XtraEditors.CheckEdit).Checked = False
+        CType(Member(setup, "SqlUser"), Control).Text = "sa"
+        CType(Member(setup, "SqlPassword"), Control).Text = "Telva.Local1"
+        CType(Member(setup, "ServerName"), Control).Text = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433")
+        Windows(Sub()
+                    CType(Member(setup, "BtnBack"), Button).PerformClick()
+                    WaitFor(Function() status.Text.StartsWith("ينقص هذا الجهاز"), 60)
+                End Sub)
+    End Sub
+
     ''' <summary>The archive record of account 1 as SilaArchiveLauncher opens it from the account card, shown until ready.</summary>
     Private Shared Function OpenArchive(seen As List(Of String)) As FrmArchiveRecord
         Dim record As New FrmArchiveRecord With {.CheckQRCode = False, .TempDocumentID = 1, .TempDocumentType = 7777777, .IsDocumentDon = False, .TempLblTitel = "بيانات حسـاب"}
@@ -232,16 +245,7 @@ Public Class ArchiveJobTests
             Dim status = CType(Member(setup, "StatusLine"), Control)
             ' No engine answers here under the usual local names: the check says so.
             Assert.Contains("لا يوجد SQL Server يعمل على هذا الجهاز", status.Text)
-            ' The technician types this machine's engine (the stand-in) and its SQL login under «إعدادات متقدمة», then goes back.
-            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Member(setup, "LinkAdvanced"), {EventArgs.Empty})
-            CType(Member(setup, "UseWindows"), DevExpress.XtraEditors.CheckEdit).Checked = False
-            CType(Member(setup, "SqlUser"), Control).Text = "sa"
-            CType(Member(setup, "SqlPassword"), Control).Text = "Telva.Local1"
-            CType(Member(setup, "ServerName"), Control).Text = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433")
-            Windows(Sub()
-                        CType(Member(setup, "BtnBack"), Button).PerformClick()
-                        WaitFor(Function() status.Text.StartsWith("ينقص هذا الجهاز"), 60)
-                    End Sub)
+            TypeEngine(setup, status)
             ' Checked again: the engine and its SQL sign-in are ready; network access, a fixed port and the firewall rule are
             ' what the device still lacks.
             Assert.Contains("جاهز — محرك قاعدة البيانات: SQL Server 2022", CType(Member(setup, "CheckMemo"), Control).Text)
@@ -261,15 +265,7 @@ Public Class ArchiveJobTests
                         WaitFor(Function() Not CBool(Member(setup, "_busy")), 60)
                     End Sub)
             Dim status = CType(Member(setup, "StatusLine"), Control)
-            GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Member(setup, "LinkAdvanced"), {EventArgs.Empty})
-            CType(Member(setup, "UseWindows"), DevExpress.XtraEditors.CheckEdit).Checked = False
-            CType(Member(setup, "SqlUser"), Control).Text = "sa"
-            CType(Member(setup, "SqlPassword"), Control).Text = "Telva.Local1"
-            CType(Member(setup, "ServerName"), Control).Text = "127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433")
-            Windows(Sub()
-                        CType(Member(setup, "BtnBack"), Button).PerformClick()
-                        WaitFor(Function() status.Text.StartsWith("ينقص هذا الجهاز"), 60)
-                    End Sub)
+            TypeEngine(setup, status)
             ' «الإعداد بدون إنترنت» for the branch chosen, its copy under another name on the company's own engine.
             Windows(Sub()
                         CType(Member(setup, "BtnOffline"), Button).PerformClick()
