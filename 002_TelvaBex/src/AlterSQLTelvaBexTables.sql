@@ -70,7 +70,7 @@ IF COL_LENGTH(N'dbo.TblAccountTxnCategory', N'TreeID') IS NULL ALTER TABLE [dbo]
 IF OBJECT_ID(N'dbo.TblAlamalyat', N'U') IS NULL CREATE TABLE [dbo].[TblAlamalyat] (
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [Alqema] decimal(18,3) NULL DEFAULT 0,
-    [AmalyaNo] bigint NULL DEFAULT 0,
+    [AmalyaNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -120,14 +120,14 @@ IF OBJECT_ID(N'dbo.TblAlamalyatHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblAla
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AmalyaNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
-    [DocAlqema] nvarchar(250) NULL,
+    [DocAlqema] decimal(18,3) NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
-    [DocType] bigint NULL DEFAULT 0)
+    [DocType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'AmalyaNo') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [AmalyaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'Del') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'DocAlqema') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [DocAlqema] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'DocAlqema') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [DocAlqema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'DocNo') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [DocNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'DocType') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [DocType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblAlamalyatHaraka', N'DocType') IS NULL ALTER TABLE [dbo].[TblAlamalyatHaraka] ADD [DocType] nvarchar(250) NULL
 
 --[TblAlqesm]
 IF OBJECT_ID(N'dbo.TblAlqesm', N'U') IS NULL CREATE TABLE [dbo].[TblAlqesm] (
@@ -346,7 +346,7 @@ IF OBJECT_ID(N'dbo.TblClinicalRecordRevision', N'U') IS NULL CREATE TABLE [dbo].
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ActingDocNo] bigint NULL DEFAULT 0,
     [ActingUserNo] bigint NULL DEFAULT 0,
-    [ActionKind] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
     [CapturedSignedDate] datetime NULL,
     [CapturedSignedTime] datetime NULL,
     [CapturedSignedUser] nvarchar(250) NULL,
@@ -357,7 +357,7 @@ IF OBJECT_ID(N'dbo.TblClinicalRecordRevision', N'U') IS NULL CREATE TABLE [dbo].
     [OriginalAuthorDocNo] bigint NULL DEFAULT 0,
     [OriginalAuthorUserNo] bigint NULL DEFAULT 0,
     [RecordID] bigint NULL DEFAULT 0,
-    [RecordKind] bigint NULL DEFAULT 0,
+    [RecordKind] nvarchar(50) NULL,
     [RevisionNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -366,7 +366,7 @@ IF OBJECT_ID(N'dbo.TblClinicalRecordRevision', N'U') IS NULL CREATE TABLE [dbo].
     [SnapshotJson] nvarchar(max) NULL)
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'ActingDocNo') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [ActingDocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'ActingUserNo') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [ActingUserNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'ActionKind') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [ActionKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'ActionKind') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [ActionKind] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'CapturedSignedDate') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [CapturedSignedDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'CapturedSignedTime') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [CapturedSignedTime] datetime NULL
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'CapturedSignedUser') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [CapturedSignedUser] nvarchar(250) NULL
@@ -377,7 +377,7 @@ IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'FieldChangesJson') IS NULL ALT
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'OriginalAuthorDocNo') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [OriginalAuthorDocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'OriginalAuthorUserNo') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [OriginalAuthorUserNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'RecordID') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [RecordID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'RecordKind') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [RecordKind] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'RecordKind') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [RecordKind] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'RevisionNo') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [RevisionNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblClinicalRecordRevision', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblClinicalRecordRevision] ADD [SaveTime] time(7) NULL
@@ -397,7 +397,11 @@ IF OBJECT_ID(N'dbo.TblCompany', N'U') IS NULL CREATE TABLE [dbo].[TblCompany] (
     [EditUser] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [TreeID] bigint NULL DEFAULT 0)
+    [TreeID] bigint NULL DEFAULT 0,
+    [SaveTime] time(7) NULL,
+    [Mobile] nvarchar(250) NULL,
+    [MandobName] nvarchar(250) NULL,
+    [MandobMobile] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblCompany', N'ComName') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [ComName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCompany', N'ComNo') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [ComNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCompany', N'ComTamenName') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [ComTamenName] nvarchar(250) NULL
@@ -409,6 +413,10 @@ IF COL_LENGTH(N'dbo.TblCompany', N'EditUser') IS NULL ALTER TABLE [dbo].[TblComp
 IF COL_LENGTH(N'dbo.TblCompany', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblCompany', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCompany', N'TreeID') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [TreeID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCompany', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblCompany', N'Mobile') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [Mobile] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCompany', N'MandobName') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [MandobName] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblCompany', N'MandobMobile') IS NULL ALTER TABLE [dbo].[TblCompany] ADD [MandobMobile] nvarchar(250) NULL
 
 --[TblCurrency]
 IF OBJECT_ID(N'dbo.TblCurrency', N'U') IS NULL CREATE TABLE [dbo].[TblCurrency] (
@@ -474,21 +482,31 @@ IF OBJECT_ID(N'dbo.TblCustomerGroup', N'U') IS NULL CREATE TABLE [dbo].[TblCusto
     [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0,
-    [FatoraSarType] bigint NULL DEFAULT 0)
+    [FatoraAddSarNisba] nvarchar(50) NULL,
+    [FatoraSarType] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerEstehqaqDay') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerEstehqaqDay] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerGroupName') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerGroupName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'CustomerMaxMelsavel') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'Del') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteDate] date NULL
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'EditDate') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'EditTime') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'EditUser') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblCustomerGroup', N'FatoraAddSarNisba') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'FatoraAddSarNisba') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [FatoraAddSarNisba] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblCustomerGroup', N'FatoraSarType') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [FatoraSarType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblCustomerGroup', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblCustomerGroup] ADD [SaveUser] bigint NULL DEFAULT 0
 
 --[TblCustomerGroupTree]
 IF OBJECT_ID(N'dbo.TblCustomerGroupTree', N'U') IS NULL CREATE TABLE [dbo].[TblCustomerGroupTree] (
@@ -738,7 +756,7 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounterFieldValue', N'U') IS NULL CREATE TABLE [db
     [ValueDate] datetime NULL,
     [ValueNumber] decimal(18,3) NULL DEFAULT 0,
     [ValueText] nvarchar(max) NULL,
-    [ValueType] bigint NULL DEFAULT 0)
+    [ValueType] nvarchar(50) NULL)
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [DeleteTime] time(7) NULL
@@ -757,15 +775,15 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'SaveUser') IS NULL ALTER TA
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [ValueDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueNumber') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [ValueNumber] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [ValueText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [ValueType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterFieldValue', N'ValueType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterFieldValue] ADD [ValueType] nvarchar(50) NULL
 
 --[TblDocType]
 IF OBJECT_ID(N'dbo.TblDocType', N'U') IS NULL CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [DocType] bigint NULL DEFAULT 0)
+    [DocType] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblDocType', N'Del') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDocType', N'DocType') IS NULL ALTER TABLE [dbo].[TblDocType] ADD [DocType] nvarchar(250) NULL
 
 --[TblDocumentLink]
 IF OBJECT_ID(N'dbo.TblDocumentLink', N'U') IS NULL CREATE TABLE [dbo].[TblDocumentLink] (
@@ -1606,12 +1624,14 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EntajLine] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -1640,12 +1660,14 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [UnitID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'Del') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteDate] date NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentClassification] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'EditDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [EditDate] date NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'EditTime') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'EditUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'EntajLine') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [EntajLine] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [FatoraID] bigint NULL DEFAULT 0
@@ -1672,6 +1694,11 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'StoreID') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'TreeCostID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [TreeCostID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'TreeID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [TreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'UnitID') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [UnitID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'AltahmelQema') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [AltahmelQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'AmarAmalWasf') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [AmarAmalWasf] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'AsasAltahmel') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [AsasAltahmel] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalDateStart') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalDateStart] datetime NULL
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'GarmetraAmalTahmelValue') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [GarmetraAmalTahmelValue] decimal(18,3) NULL DEFAULT 0
 
 --[TblGarmetraAmalAndTree]
 IF OBJECT_ID(N'dbo.TblGarmetraAmalAndTree', N'U') IS NULL CREATE TABLE [dbo].[TblGarmetraAmalAndTree] (
@@ -1689,10 +1716,10 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmalAndTree', N'GarmetraAmalID') IS NULL ALTER TA
 IF OBJECT_ID(N'dbo.TblGeneralArchiveAcl', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveAcl] (
     [FolderID] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [Rights] decimal(18,3) NULL DEFAULT 0)
+    [Rights] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'FolderID') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [FolderID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'GroupNo') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [GroupNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'Rights') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [Rights] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGeneralArchiveAcl', N'Rights') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveAcl] ADD [Rights] int NULL DEFAULT 0
 
 --[TblGeneralArchiveFile]
 IF OBJECT_ID(N'dbo.TblGeneralArchiveFile', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveFile] (
@@ -1702,27 +1729,49 @@ IF OBJECT_ID(N'dbo.TblGeneralArchiveFile', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [DocumentType] bigint NULL DEFAULT 0,
     [FileGroup] nvarchar(250) NULL,
     [FileName] nvarchar(250) NULL,
-    [FileType] bigint NULL DEFAULT 0,
-    [SaveDate] date NULL)
+    [FileType] nvarchar(50) NULL,
+    [SaveDate] date NULL,
+    [FileData] varbinary(max) NULL,
+    [DocumentImage] varbinary(max) NULL,
+    [QRCodeID] nvarchar(255) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SaveTime] time NULL,
+    [DelNote] nvarchar(max) NULL,
+    [DeleteUser] bigint NULL,
+    [DeleteDate] date NULL,
+    [DeleteTime] time NULL)
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'Del') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'FileGroup') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [FileGroup] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'FileName') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [FileName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'FileType') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [FileType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'FileType') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [FileType] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'FileData') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [FileData] varbinary(max) NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DocumentImage') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DocumentImage] varbinary(max) NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'QRCodeID') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [QRCodeID] nvarchar(255) NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [SaveTime] time NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DelNote') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DelNote] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DeleteUser] bigint NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DeleteDate] date NULL
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFile', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFile] ADD [DeleteTime] time NULL
 
 --[TblGeneralArchiveFolder]
 IF OBJECT_ID(N'dbo.TblGeneralArchiveFolder', N'U') IS NULL CREATE TABLE [dbo].[TblGeneralArchiveFolder] (
     [FolderID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [InheritPermissions] nvarchar(250) NULL,
+    [InheritPermissions] bit NULL DEFAULT 1,
     [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
-    [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'InheritPermissions') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [InheritPermissions] nvarchar(250) NULL
+    [SaveUser] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2 NOT NULL DEFAULT SYSUTCDATETIME(),
+    [Version] rowversion NOT NULL)
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'InheritPermissions') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [InheritPermissions] bit NULL DEFAULT 1
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'Name') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [Name] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'ParentID') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [ParentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'CreatedAt') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [CreatedAt] datetime2 NOT NULL DEFAULT SYSUTCDATETIME()
+IF COL_LENGTH(N'dbo.TblGeneralArchiveFolder', N'Version') IS NULL ALTER TABLE [dbo].[TblGeneralArchiveFolder] ADD [Version] rowversion NOT NULL
 
 --[TblGroupAndSheet]
 IF OBJECT_ID(N'dbo.TblGroupAndSheet', N'U') IS NULL CREATE TABLE [dbo].[TblGroupAndSheet] (
@@ -2384,29 +2433,29 @@ IF OBJECT_ID(N'dbo.TblLabDeviceMessage', N'U') IS NULL CREATE TABLE [dbo].[TblLa
     [ErrorText] nvarchar(max) NULL,
     [HostMachine] nvarchar(250) NULL,
     [InstrumentID] bigint NULL DEFAULT 0,
-    [MessageControlID] bigint NULL DEFAULT 0,
-    [MessageType] bigint NULL DEFAULT 0,
+    [MessageControlID] nvarchar(100) NULL,
+    [MessageType] nvarchar(20) NULL,
     [ParsedAt] datetime NULL,
-    [ProcessingID] bigint NULL DEFAULT 0,
+    [ProcessingID] nvarchar(10) NULL,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
     [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
-    [SampleID] bigint NULL DEFAULT 0,
+    [SampleID] nvarchar(50) NULL,
     [Status] nvarchar(250) NULL,
     [TotalLength] decimal(18,3) NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ErrorText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ErrorText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'HostMachine') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [HostMachine] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'InstrumentID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [InstrumentID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'MessageControlID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [MessageControlID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'MessageType') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [MessageType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'MessageControlID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [MessageControlID] nvarchar(100) NULL
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'MessageType') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [MessageType] nvarchar(20) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ParsedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ParsedAt] datetime NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ProcessingID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ProcessingID] nvarchar(10) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawHash') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawHash] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RawText') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RawText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'ReceivedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [ReceivedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'RemoteIp') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [RemoteIp] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'SampleID') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [SampleID] nvarchar(50) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'Status') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceMessage', N'TotalLength') IS NULL ALTER TABLE [dbo].[TblLabDeviceMessage] ADD [TotalLength] decimal(18,3) NULL DEFAULT 0
 
@@ -2415,7 +2464,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
-    [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
+    [ConvertedValue] nvarchar(200) NULL,
     [DeviceCode] nvarchar(250) NULL,
     [DeviceName] nvarchar(250) NULL,
     [FieldKey] nvarchar(250) NULL,
@@ -2424,7 +2473,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [MedicalServiceID] uniqueidentifier NULL,
     [MessageID] bigint NULL DEFAULT 0,
     [RawUnit] nvarchar(250) NULL,
-    [RawValue] decimal(18,3) NULL DEFAULT 0,
+    [RawValue] nvarchar(200) NULL,
     [ReferenceText] nvarchar(max) NULL,
     [ResolvedAt] datetime NULL,
     [ResolvedBy] nvarchar(250) NULL,
@@ -2435,7 +2484,7 @@ IF OBJECT_ID(N'dbo.TblLabDeviceResult', N'U') IS NULL CREATE TABLE [dbo].[TblLab
     [TemplateFieldID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AnalyzedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AnalyzedAt] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'AppliedReportID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [AppliedReportID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ConvertedValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ConvertedValue] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ConvertedValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ConvertedValue] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'DeviceCode') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [DeviceCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'DeviceName') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [DeviceName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [FieldKey] nvarchar(250) NULL
@@ -2444,7 +2493,7 @@ IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'InstrumentID') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [MedicalServiceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'MessageID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [MessageID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'RawUnit') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [RawUnit] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'RawValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [RawValue] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'RawValue') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [RawValue] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ReferenceText') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ReferenceText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ResolvedAt') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ResolvedAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'ResolvedBy') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [ResolvedBy] nvarchar(250) NULL
@@ -2935,7 +2984,7 @@ IF OBJECT_ID(N'dbo.TblLabResultValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabR
     [ReagentLotName] nvarchar(250) NULL,
     [ReferenceEditedAt] datetime NULL,
     [ReferenceEditedBy] nvarchar(250) NULL,
-    [ReferenceIsOverride] nvarchar(250) NULL,
+    [ReferenceIsOverride] bit NULL DEFAULT 0,
     [ReferenceOriginalText] nvarchar(max) NULL,
     [ReportID] bigint NULL DEFAULT 0,
     [ResultFlag] bigint NULL DEFAULT 0,
@@ -2962,7 +3011,7 @@ IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReagentLotID') IS NULL ALTER TABLE [db
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReagentLotName') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReagentLotName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceEditedAt') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceEditedAt] datetime NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceEditedBy') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceEditedBy] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceIsOverride') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceIsOverride] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceIsOverride') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceIsOverride] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceOriginalText') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceOriginalText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReportID') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReportID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ResultFlag') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ResultFlag] bigint NULL DEFAULT 0
@@ -3232,14 +3281,14 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatch', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [DiscountPercent] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [RelativeValueAllocation] decimal(18,3) NULL DEFAULT 0,
+    [RelativeValueAllocation] bit NULL DEFAULT 0,
     [Version] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'AllocationMode') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [AllocationMode] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'AnchorMovementID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [AnchorMovementID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'DiscountPercent') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [DiscountPercent] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'RelativeValueAllocation') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [RelativeValueAllocation] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'RelativeValueAllocation') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [RelativeValueAllocation] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatch', N'Version') IS NULL ALTER TABLE [dbo].[TblManufacturingBatch] ADD [Version] nvarchar(250) NULL
 
 --[TblManufacturingBatchContribution]
@@ -3249,31 +3298,64 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchContribution', N'U') IS NULL CREATE TABL
     [ActualCost] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
+    [IsManual] bit NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [PlannedBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [Quantity] decimal(18,3) NULL DEFAULT 0,
+    [RawItemID] bigint NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
-    [RecipeLineID] bigint NULL DEFAULT 0)
+    [RawStoreID] bigint NULL DEFAULT 0,
+    [RawUnitFactor] decimal(18,3) NULL DEFAULT 0,
+    [RawUnitID] bigint NULL DEFAULT 0,
+    [RecipeLineID] bigint NULL DEFAULT 0,
+    [RecipeOutputBaseQuantity] decimal(18,3) NULL DEFAULT 0,
+    [RecipeRawQuantity] decimal(18,3) NULL DEFAULT 0,
+    [RowVersion] rowversion NOT NULL,
+    [SlahiaDate] date NULL)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'ActualCost') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [ActualCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [FatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'IsManual') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [IsManual] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [OutputLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'PlannedBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [PlannedBaseQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'Quantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [Quantity] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawItemID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawStoreID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawStoreID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawUnitFactor') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawUnitFactor] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RawUnitID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RawUnitID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeOutputBaseQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeOutputBaseQuantity] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RecipeRawQuantity') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RecipeRawQuantity] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [RowVersion] rowversion NOT NULL
+IF COL_LENGTH(N'dbo.TblManufacturingBatchContribution', N'SlahiaDate') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchContribution] ADD [SlahiaDate] date NULL
 
 --[TblManufacturingBatchExpenseOrigin]
 IF OBJECT_ID(N'dbo.TblManufacturingBatchExpenseOrigin', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingBatchExpenseOrigin] (
+    [ExpenseOriginID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [ExpenseID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
     [OutputLineID] bigint NULL DEFAULT 0,
-    [TemplateExpenseID] bigint NULL DEFAULT 0)
+    [SourceProductID] bigint NULL DEFAULT 0,
+    [SourceProductName] nvarchar(max) NULL,
+    [TemplateExpenseID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'CurrID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'Del') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [DocumentType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'ExpenseID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [ExpenseID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [FatoraID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'Note') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [Note] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [OutputLineID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'SourceProductID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [SourceProductID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'SourceProductName') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [SourceProductName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'TemplateExpenseID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [TemplateExpenseID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchExpenseOrigin', N'TreeID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchExpenseOrigin] ADD [TreeID] bigint NULL DEFAULT 0
 
 --[TblManufacturingBatchOutput]
 IF OBJECT_ID(N'dbo.TblManufacturingBatchOutput', N'U') IS NULL CREATE TABLE [dbo].[TblManufacturingBatchOutput] (
@@ -3285,7 +3367,8 @@ IF OBJECT_ID(N'dbo.TblManufacturingBatchOutput', N'U') IS NULL CREATE TABLE [dbo
     [ManualOverheadAmount] decimal(18,3) NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
     [OverheadPercent] decimal(18,3) NULL DEFAULT 0,
-    [RecipeLoaded] bigint NULL DEFAULT 0,
+    [RecipeLoaded] bit NULL DEFAULT 0,
+    [RowVersion] rowversion NOT NULL,
     [SharedMaterialCost] decimal(18,3) NULL DEFAULT 0,
     [SortOrder] int NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'Del') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [Del] int NULL DEFAULT 0
@@ -3296,7 +3379,8 @@ IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'FatoraID') IS NULL ALTER TAB
 IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'ManualOverheadAmount') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [ManualOverheadAmount] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'OutputLineID') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [OutputLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'OverheadPercent') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [OverheadPercent] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'RecipeLoaded') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [RecipeLoaded] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'RecipeLoaded') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [RecipeLoaded] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'SharedMaterialCost') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [SharedMaterialCost] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblManufacturingBatchOutput', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblManufacturingBatchOutput] ADD [SortOrder] int NULL DEFAULT 0
 
@@ -3523,7 +3607,7 @@ IF OBJECT_ID(N'dbo.TblMarbleDailyWage', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SourceID] bigint NULL DEFAULT 0,
+    [SourceID] uniqueidentifier NULL,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WorkDate] datetime NULL)
@@ -3542,7 +3626,7 @@ IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'QaidID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SaveUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SourceID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SourceID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'SourceID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [SourceID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleDailyWage', N'WorkDate') IS NULL ALTER TABLE [dbo].[TblMarbleDailyWage] ADD [WorkDate] datetime NULL
@@ -3630,7 +3714,7 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] decimal(18,3) NULL DEFAULT 0,
-    [WageCurrency] nvarchar(250) NULL,
+    [WageCurrency] decimal(18,3) NULL DEFAULT 0,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
     [WageRate] decimal(18,3) NULL DEFAULT 0,
@@ -3668,7 +3752,7 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'SketchMarkup') IS NULL ALTER TABLE [d
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'TechnicianName') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [TechnicianName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'TechnicianTreeID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [TechnicianTreeID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageBase') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageBase] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageCurrency] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageKind') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageKind] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'WageRate') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [WageRate] decimal(18,3) NULL DEFAULT 0
@@ -4150,8 +4234,8 @@ IF OBJECT_ID(N'dbo.TblOperationSchedule', N'U') IS NULL CREATE TABLE [dbo].[TblO
     [Status] nvarchar(250) NULL,
     [SurgeonDocNo] bigint NULL DEFAULT 0,
     [TeamText] nvarchar(max) NULL,
-    [TimeFrom] nvarchar(250) NULL,
-    [TimeTo] nvarchar(250) NULL)
+    [TimeFrom] time(7) NULL,
+    [TimeTo] time(7) NULL)
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'AlamalyaNo') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [AlamalyaNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'Del') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'EditDate') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [EditDate] date NULL
@@ -4172,8 +4256,8 @@ IF COL_LENGTH(N'dbo.TblOperationSchedule', N'SickNo') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'Status') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [Status] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'SurgeonDocNo') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [SurgeonDocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TeamText') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TeamText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TimeFrom') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TimeFrom] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TimeTo') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TimeTo] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TimeFrom') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TimeFrom] time(7) NULL
+IF COL_LENGTH(N'dbo.TblOperationSchedule', N'TimeTo') IS NULL ALTER TABLE [dbo].[TblOperationSchedule] ADD [TimeTo] time(7) NULL
 
 --[TblParty]
 IF OBJECT_ID(N'dbo.TblParty', N'U') IS NULL CREATE TABLE [dbo].[TblParty] (
@@ -4374,7 +4458,7 @@ IF OBJECT_ID(N'dbo.TblPatientClinicalFormValue', N'U') IS NULL CREATE TABLE [dbo
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ValueText] nvarchar(max) NULL,
-    [ValueType] bigint NULL DEFAULT 0)
+    [ValueType] nvarchar(50) NULL)
 IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [DeleteTime] time(7) NULL
@@ -4385,7 +4469,7 @@ IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'SaveDate') IS NULL ALTER TAB
 IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'ValueText') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [ValueText] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'ValueType') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [ValueType] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPatientClinicalFormValue', N'ValueType') IS NULL ALTER TABLE [dbo].[TblPatientClinicalFormValue] ADD [ValueType] nvarchar(50) NULL
 
 --[TblPatientProblemList]
 IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[TblPatientProblemList] (
@@ -4519,18 +4603,24 @@ IF OBJECT_ID(N'dbo.TblPrice', N'U') IS NULL CREATE TABLE [dbo].[TblPrice] (
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [PriceName] nvarchar(250) NULL,
-    [PriceNisba] decimal(18,3) NULL DEFAULT 0,
+    [PriceNisba] nvarchar(250) NULL,
     [SaveDate] date NULL,
-    [SaveUser] bigint NULL DEFAULT 0)
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SaveTime] time(7) NULL,
+    [EditTime] time(7) NULL,
+    [DeleteTime] time(7) NULL)
 IF COL_LENGTH(N'dbo.TblPrice', N'Del') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPrice', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblPrice', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPrice', N'EditDate') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblPrice', N'EditUser') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPrice', N'PriceName') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [PriceName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblPrice', N'PriceNisba') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [PriceNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPrice', N'PriceNisba') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [PriceNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPrice', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPrice', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPrice', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPrice', N'EditTime') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPrice', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPrice] ADD [DeleteTime] time(7) NULL
 
 --[TblPriceExam]
 IF OBJECT_ID(N'dbo.TblPriceExam', N'U') IS NULL CREATE TABLE [dbo].[TblPriceExam] (
@@ -4571,12 +4661,15 @@ IF OBJECT_ID(N'dbo.TblPriceExamNo', N'U') IS NULL CREATE TABLE [dbo].[TblPriceEx
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [PriceExamName] nvarchar(250) NULL,
-    [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
+    [PriceExamNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblPriceExamNo', N'ComNo') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [ComNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExamNo', N'Del') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [Del] int NULL DEFAULT 0
@@ -4588,6 +4681,9 @@ IF COL_LENGTH(N'dbo.TblPriceExamNo', N'PriceExamName') IS NULL ALTER TABLE [dbo]
 IF COL_LENGTH(N'dbo.TblPriceExamNo', N'PriceExamNo') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [PriceExamNo] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblPriceExamNo', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblPriceExamNo', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPriceExamNo', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPriceExamNo', N'EditTime') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPriceExamNo', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPriceExamNo] ADD [DeleteTime] time(7) NULL
 
 --[TblProgSetting]
 IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSetting] (
@@ -4660,9 +4756,9 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
     [HospitalStructuredPrescription] bit NULL DEFAULT 0,
     [KeyDr] nvarchar(250) NULL,
-    [LabExternalBilling] int NULL DEFAULT 0,
-    [LabExternalPostJournal] int NULL DEFAULT 0,
-    [LabExternalPriceSource] int NULL DEFAULT 0,
+    [LabExternalBilling] bit NULL DEFAULT 0,
+    [LabExternalPostJournal] bit NULL DEFAULT 0,
+    [LabExternalPriceSource] tinyint NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
     [LabLabelsAtReception] int NULL DEFAULT 0,
     [LegacyOrderLinkUi] int NULL DEFAULT 0,
@@ -4815,9 +4911,9 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalMedicationOverdueMinutes') IS NUL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalPharmacySheetID') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalPharmacySheetID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'HospitalStructuredPrescription') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [HospitalStructuredPrescription] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'KeyDr') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [KeyDr] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalBilling') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalBilling] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPostJournal') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPostJournal] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'LabExternalPriceSource') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabExternalPriceSource] tinyint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelPrinter') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelPrinter] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LabLabelsAtReception') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LabLabelsAtReception] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'LegacyOrderLinkUi') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [LegacyOrderLinkUi] int NULL DEFAULT 0
@@ -5453,7 +5549,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [ChEsalSarfDriver] bit NULL DEFAULT 0,
-    [ChFatoraBarcode] bit NULL DEFAULT 0,
+    [ChFatoraBarcode] decimal(18,3) NULL DEFAULT 0,
     [ChFatoraLiveEnter] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -5529,7 +5625,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [SheetName] nvarchar(max) NULL,
     [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
-    [ShowAlbaad] bit NULL DEFAULT 0,
+    [ShowAlbaad] decimal(18,3) NULL DEFAULT 0,
     [ShowMaxUnityKmia] bit NULL DEFAULT 0,
     [ShowSadadForm] bit NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
@@ -5570,7 +5666,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'BillingPolicy') IS NULL ALTER TABLE [dbo].[TblS
 IF COL_LENGTH(N'dbo.TblSheet', N'BranchID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [BranchID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'CardKhazenaID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [CardKhazenaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ChEsalSarfDriver') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChEsalSarfDriver] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraBarcode') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraBarcode] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraBarcode') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraBarcode] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ChFatoraLiveEnter') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ChFatoraLiveEnter] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'Del') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [DeleteDate] date NULL
@@ -5646,7 +5742,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSheet]
 IF COL_LENGTH(N'dbo.TblSheet', N'SheetName') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetName] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'SheetOrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetOrderWorkflow] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShiftID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowAlbaad] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowAlbaad] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowMaxUnityKmia] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowSadadForm] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
@@ -5717,6 +5813,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
     [EmpID] bigint NULL DEFAULT 0,
     [KafilMobile] nvarchar(250) NULL,
     [KafilName] nvarchar(250) NULL,
+    [MaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Mobile] nvarchar(250) NULL,
     [MotherName] nvarchar(250) NULL,
     [NatID] bigint NULL DEFAULT 0,
@@ -5728,7 +5825,7 @@ IF OBJECT_ID(N'dbo.TblSick', N'U') IS NULL CREATE TABLE [dbo].[TblSick] (
     [SickBarcode] nvarchar(250) NULL,
     [SickComID] bigint NULL DEFAULT 0,
     [SickName] nvarchar(250) NULL,
-    [SickNo] bigint NULL DEFAULT 0,
+    [SickNo] bigint NOT NULL PRIMARY KEY,
     [SickPlace] nvarchar(250) NULL,
     [StopCard] bit NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
@@ -5755,6 +5852,7 @@ IF COL_LENGTH(N'dbo.TblSick', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblSick] A
 IF COL_LENGTH(N'dbo.TblSick', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblSick] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblSick] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'Sex') IS NULL ALTER TABLE [dbo].[TblSick] ADD [Sex] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblSick', N'MaxMelsavel') IS NULL ALTER TABLE [dbo].[TblSick] ADD [MaxMelsavel] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'SickBarcode') IS NULL ALTER TABLE [dbo].[TblSick] ADD [SickBarcode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSick', N'SickComID') IS NULL ALTER TABLE [dbo].[TblSick] ADD [SickComID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSick', N'SickName') IS NULL ALTER TABLE [dbo].[TblSick] ADD [SickName] nvarchar(250) NULL
@@ -5863,17 +5961,17 @@ IF COL_LENGTH(N'dbo.TblStoreItem', N'StoreMelsavel') IS NULL ALTER TABLE [dbo].[
 --[TblStoreOrderNotice]
 IF OBJECT_ID(N'dbo.TblStoreOrderNotice', N'U') IS NULL CREATE TABLE [dbo].[TblStoreOrderNotice] (
     [NoticeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ConnectorID] bigint NULL DEFAULT 0,
+    [ConnectorID] uniqueidentifier NULL,
     [Del] int NULL DEFAULT 0,
-    [OrderID] bigint NULL DEFAULT 0,
+    [OrderID] nvarchar(100) NULL,
     [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0)
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ConnectorID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ConnectorID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'Del') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [Del] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'OrderID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [OrderID] nvarchar(100) NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'ReceivedAtUtc') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [ReceivedAtUtc] datetime2(7) NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'RequestID') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [RequestID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblStoreOrderNotice', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblStoreOrderNotice] ADD [SaveDate] date NULL
@@ -6024,15 +6122,17 @@ IF COL_LENGTH(N'dbo.TblTarkeba', N'UnitID') IS NULL ALTER TABLE [dbo].[TblTarkeb
 
 --[TblTarkebaExpense]
 IF OBJECT_ID(N'dbo.TblTarkebaExpense', N'U') IS NULL CREATE TABLE [dbo].[TblTarkebaExpense] (
+    [TemplateExpenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrID] bigint NULL DEFAULT 0,
     [MontajID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0,
-    [TemplateExpenseID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'CurrID') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [CurrID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'MontajID') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [MontajID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'Note') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [Note] nvarchar(max) NULL
+IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'RowVersion') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [RowVersion] rowversion NOT NULL
 IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'SortOrder') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [SortOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'TemplateExpenseID') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [TemplateExpenseID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTarkebaExpense', N'TreeID') IS NULL ALTER TABLE [dbo].[TblTarkebaExpense] ADD [TreeID] bigint NULL DEFAULT 0
@@ -6156,7 +6256,7 @@ IF OBJECT_ID(N'dbo.TblTelegramMessage', N'U') IS NULL CREATE TABLE [dbo].[TblTel
     [InputTokens] bigint NULL DEFAULT 0,
     [LatencyMs] bigint NULL DEFAULT 0,
     [OutputTokens] bigint NULL DEFAULT 0,
-    [RequestId] uniqueidentifier NULL,
+    [RequestId] nvarchar(64) NULL,
     [ResultClassification] nvarchar(250) NULL,
     [Role] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -6174,7 +6274,7 @@ IF COL_LENGTH(N'dbo.TblTelegramMessage', N'DeleteUser') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblTelegramMessage', N'InputTokens') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [InputTokens] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramMessage', N'LatencyMs') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [LatencyMs] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTelegramMessage', N'OutputTokens') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [OutputTokens] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblTelegramMessage', N'RequestId') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [RequestId] uniqueidentifier NULL
+IF COL_LENGTH(N'dbo.TblTelegramMessage', N'RequestId') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [RequestId] nvarchar(64) NULL
 IF COL_LENGTH(N'dbo.TblTelegramMessage', N'ResultClassification') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [ResultClassification] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramMessage', N'Role') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [Role] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTelegramMessage', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblTelegramMessage] ADD [SaveDate] date NULL
@@ -6945,7 +7045,9 @@ IF COL_LENGTH(N'dbo.TblWelvezoDriver', N'WelvezoDriverTreeID') IS NULL ALTER TAB
 --[TblWelvezoNaqlCity]
 IF OBJECT_ID(N'dbo.TblWelvezoNaqlCity', N'U') IS NULL CREATE TABLE [dbo].[TblWelvezoNaqlCity] (
     [WelvezoNaqlCityID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
     [WelvezoNaqlCityName] nvarchar(250) NULL)
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlCity', N'Del') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlCity] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlCity', N'WelvezoNaqlCityName') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlCity] ADD [WelvezoNaqlCityName] nvarchar(250) NULL
 
 --[TblWelvezoNaqlList]
@@ -6953,9 +7055,14 @@ IF OBJECT_ID(N'dbo.TblWelvezoNaqlList', N'U') IS NULL CREATE TABLE [dbo].[TblWel
     [WelvezoNaqlListID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoHajezType] bigint NULL DEFAULT 0,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,
@@ -6968,6 +7075,11 @@ IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteDate') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [DeleteTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'EditTime') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [EditTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [SaveUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoHajezKmia') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoHajezKmia] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoHajezType') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoHajezType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblWelvezoNaqlList', N'WelvezoNaqlCityID') IS NULL ALTER TABLE [dbo].[TblWelvezoNaqlList] ADD [WelvezoNaqlCityID] bigint NULL DEFAULT 0
@@ -7726,6 +7838,28 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'SubLedgerPickMode') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblSecurity', N'SwitchWorkBranch') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [SwitchWorkBranch] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'UserSarType') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSarType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'UserSkipItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [UserSkipItemMelsavel] bit NULL DEFAULT 0
+
+--[SilaAiSchedule]
+IF OBJECT_ID(N'dbo.SilaAiSchedule', N'U') IS NULL CREATE TABLE [dbo].[SilaAiSchedule] (
+    [ScheduleID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserNo] bigint NOT NULL,
+    [Title] nvarchar(200) NOT NULL,
+    [Definition] nvarchar(max) NOT NULL,
+    [Every] varchar(10) NOT NULL,
+    [AtTime] time(0) NOT NULL,
+    [WeekDayNo] tinyint NULL,
+    [MonthDayNo] tinyint NULL,
+    [Enabled] bit NULL,
+    [NextRunAt] datetime2(0) NULL,
+    [LastRunAt] datetime2(0) NULL,
+    [LastResult] nvarchar(400) NULL,
+    [SaveUser] bigint NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(0) NULL,
+    [Del] int NULL,
+    [DeleteUser] bigint NULL,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(0) NULL)
 
 --[ViewTree]
 IF OBJECT_ID(N'dbo.ViewTree') IS NULL EXEC(N'CREATE VIEW [dbo].[ViewTree] AS

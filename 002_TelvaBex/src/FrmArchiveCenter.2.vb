@@ -137,9 +137,8 @@ Partial Public Class FrmArchiveCenter
             End If
             Using dialog As New FrmArchiveRecord()
                 dialog.ConfigureCenter(store, target)
-                ' In add mode the dialog closes as soon as the archive is ready, instead of
-                ' waiting for the user.
-                If add Then AddHandler dialog.ArchiveReady, Sub(s, args) dialog.Close()
+                ' In add mode the file chooser opens as soon as the archive is ready.
+                If add Then AddHandler dialog.ArchiveReady, Sub(s, args) dialog.BtnAttachment_Click(dialog, EventArgs.Empty)
                 dialog.ShowDialog(Me)
             End Using
             ' Refreshes after every dialog close, whether or not anything changed.

@@ -61,7 +61,11 @@ Partial Public Class FrmArchiveCenter
                 .DocumentID = currentFilter.FolderID, .DocumentType = -2147483000L})
         If target Is Nothing Then Return
         Try
-            Await Task.Run(Sub() store.AuthorizeScope(Nothing, Nothing, target, "Add"))
+            Await Task.Run(Sub()
+                               Using connection = store.OpenConnection()
+                                   store.AuthorizeScope(connection, Nothing, target, "Add")
+                               End Using
+                           End Sub)
             If closed OrElse token <> generation Then Return
             RecordAudio.Visible = True
         Catch ex As Exception

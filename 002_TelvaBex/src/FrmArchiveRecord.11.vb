@@ -113,15 +113,8 @@ Partial Public Class FrmArchiveRecord
         If IsDisposed OrElse disposedArchive Then Return
         Try
             Dim source As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            phoneUploadAvailable = Await Task.Run(Function()
-                                                      Using check As New SqlClient.SqlConnection(source)
-                                                          Dim validation As New System.Data.SqlClient.SqlCommand("SELECT OBJECT_ID(N'dbo.VELRATO_ArchivePhoneSessions', N'U')", check)
-                                                          check.Open()
-                                                          ' OBJECT_ID returns NULL when no user table has that
-                                                          ' name.
-                                                          Return Not TypeOf validation.ExecuteScalar() Is DBNull
-                                                      End Using
-                                                  End Function)
+            ' The same check as the scanner and the attachments strip: the upload tables the dialog writes to.
+            phoneUploadAvailable = Await Task.Run(Function() SilaArchivePhoneUpload.Available(source))
         Catch
             ' Any connection or query failure counts as unavailable.
             phoneUploadAvailable = False

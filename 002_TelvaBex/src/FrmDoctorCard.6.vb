@@ -183,7 +183,7 @@ Partial Public Class FrmDoctorCard
             ' Falls back to "Doctor Visit" when HpVisitType is absent or empty.
             snapshot.EncounterType = If(fields.ContainsKey("HpVisitType") AndAlso fields("HpVisitType") <> "", fields("HpVisitType"), "Doctor Visit")
             Dim userNo = MedicalActor.CurrentUserNo()
-            CurrentEncounterID = GeneralHistoryPhysicalService.SaveContext(MedicalClinicalSql.ConnectionString(), CurrentVisit, snapshot, fields, userNo, If(completeEncounter, MedicalSaveIntent.CompleteVisit, MedicalSaveIntent.Draft), MedicalActor.ResolveActingDoctor(MedicalClinicalSql.ConnectionString(), userNo, WorkspaceSession.DoctorNo))
+            CurrentEncounterID = GeneralHistoryPhysicalService.SaveContext(MedicalClinicalSql.ConnectionString(), CurrentVisit, snapshot, fields, userNo, If(completeEncounter, MedicalSaveIntent.SaveAndComplete, MedicalSaveIntent.SaveDraft), MedicalActor.ResolveActingDoctor(MedicalClinicalSql.ConnectionString(), userNo, WorkspaceSession.DoctorNo))
             ' visit_don is "1" only when the visit reports IsCompleted as True, and "0" when it is
             ' False or Nothing.
             visit_don.Text = If(CurrentVisit.IsCompleted.GetValueOrDefault(), "1", "0")

@@ -93,7 +93,10 @@ Partial Public Class FrmFatora
     ''' </summary>
     Private Async Sub DispatchGridLinePriceUpdate(TempIDNumber As Long, NewCurrSar As Decimal, TempUnitKmia As Decimal, Optional offerSameItemPrice As Boolean = False)
         Await RunTrackedUserItemEntryAsync(
-            Function() SetKmiaCoreAsync(ShouldUseAsyncItemEntryIo(), TempIDNumber, TempIDNumber, NewCurrSar, TempUnitKmia, offerSameItemPrice)
+            Function()
+                SetSar(TempIDNumber, NewCurrSar, TempUnitKmia, False, True, False, offerSameItemPrice)
+                Return Task.CompletedTask
+            End Function
         )
     End Sub
 

@@ -265,6 +265,9 @@ Partial Public Class FrmFatora
             Else
                 CodeWhere &= SilaItemMasterQueryHelper.StandardItemFilter(OBJ.SQLconn.ConnectionString, "a")
             End If
+            ' On a hotel book the booked room is a line of the invoice (approval adds it by its number), so rooms stay in
+            ' the lookup there.
+            If Sheet_Fatora_Hotel = 1 AndAlso GlobalVariables.FormAccess("إدارة الغرف", False) Then CodeWhere = CodeWhere.Replace(" AND ISNULL(a.[IsRoom],0)=0", "")
 
             Dim LinesDtShowAlbaad = False
             hasItemEntryNameSearch = SearchedItemID = 0 AndAlso selectedSlab Is Nothing
@@ -321,7 +324,7 @@ Partial Public Class FrmFatora
                 If Sheet_ChFatoraBarcode = 1 Then
                     If Sheet_ShowCysarex = 1 Then
                         LinesDt = Await GetItemEntryDataTableAsync(useAsyncHeader,
-                                                                   "SELECT " & CodeColumn & " * FROM TblItem a JOIN TblBarcode b On a.ItemID=b.ItemID JOIN TblUnity c On ( a.ItemID=c.ItemID And UnitID=b.BarcodeUnitID ) LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE b.Alhozma=@sila_text" & CodeWhere,
+                                                                   "SELECT " & CodeColumn & " b.ItemBarcode, c.UnitID, * FROM TblItem a JOIN TblBarcode b On a.ItemID=b.ItemID JOIN TblUnity c On ( a.ItemID=c.ItemID And c.UnitID=b.BarcodeUnitID ) LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE b.Alhozma=@sila_text" & CodeWhere,
                                                                    cmd)
 
                         LinesDtShowAlbaad = True
@@ -335,7 +338,7 @@ Partial Public Class FrmFatora
                         If Sheet_ShowCysarex = 0 Then
                             LinesDt = Await GetItemEntryDataTableAsync(useAsyncHeader, BuildItemEntryLookupSql(CodeColumn, MaxColumn, CodeWhere, False, True, ItemEntryHasCode, itemEntryTextIsId), cmd)
                         Else
-                            LinesDt = Await GetItemEntryDataTableAsync(useAsyncHeader, "SELECT " & CodeColumn & MaxColumn & " FROM TblItem a JOIN TblBarcode b On a.ItemID=b.ItemID JOIN TblUnity c On ( a.ItemID=c.ItemID And UnitID=b.BarcodeUnitID ) LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE b.ItemBarcode=@sila_text" & CodeWhere, cmd)
+                            LinesDt = Await GetItemEntryDataTableAsync(useAsyncHeader, "SELECT " & CodeColumn & MaxColumn & " FROM TblItem a JOIN TblBarcode b On a.ItemID=b.ItemID JOIN TblUnity c On ( a.ItemID=c.ItemID And c.UnitID=b.BarcodeUnitID ) LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE b.ItemBarcode=@sila_text" & CodeWhere, cmd)
 
                             If Not IsNothing(LinesDt) AndAlso LinesDt.Rows.Count = 0 Then
                                 ' The "*, BarcodeSale=0, ..." list adds zero-valued slab columns.
@@ -401,7 +404,7 @@ Partial Public Class FrmFatora
                     Dim subPackParameters As New List(Of SqlClient.SqlParameter) From {
                         New SqlClient.SqlParameter("@sila_subpack", SqlDbType.NVarChar, 4000) With {.Value = CStr(LinesDt.Rows(0)("SubPackCode")).Trim()}}
                     Dim scannedLineDt As DataTable = Await GetItemEntryDataTableAsync(useAsyncHeader,
-                        "SELECT " & CodeColumn & " * FROM TblItem a JOIN TblBarcode b On a.ItemID=b.ItemID JOIN TblUnity c On ( a.ItemID=c.ItemID And UnitID=b.BarcodeUnitID ) LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE b.ItemID=" & CLng(OBJ.ToDec(LinesDt.Rows(0)("ItemID"))).ToString(CultureInfo.InvariantCulture) &
+                        "SELECT " & CodeColumn & " b.ItemBarcode, c.UnitID, * FROM TblItem a JOIN TblBarcode b On a.ItemID=b.ItemID JOIN TblUnity c On ( a.ItemID=c.ItemID And c.UnitID=b.BarcodeUnitID ) LEFT JOIN TblCurrency d ON a.ItemCurrID = d.CurrID WHERE b.ItemID=" & CLng(OBJ.ToDec(LinesDt.Rows(0)("ItemID"))).ToString(CultureInfo.InvariantCulture) &
                         " AND b.SubPackCode=@sila_subpack AND ISNULL(b.BarcodeSale,0)=0" & CodeWhere & " ORDER BY b.BarcodeID",
                         subPackParameters)
                     If Not IsNothing(scannedLineDt) AndAlso scannedLineDt.Rows.Count > 1 AndAlso scannedLineDt.Columns.Contains("BarcodeID") AndAlso scannedLineDt.AsEnumerable().Any(Function(row) OBJ.ToDec(row("BarcodeID")) <> scannedBarcodeID) Then

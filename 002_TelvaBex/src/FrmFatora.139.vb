@@ -52,7 +52,7 @@ Partial Public Class FrmFatora
                                                  "WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text, Nothing) & " AND DocumentType=" & DocumentType_Sheet &
                                                  If(HasSavedMarbleDetails(), " AND (TblFatoraHaraka.MarbleGroupID IS NULL OR NOT EXISTS(SELECT 1 FROM TblItem marbleCostItem WHERE marbleCostItem.ItemID=TblFatoraHaraka.ItemID AND TRY_CONVERT(int,marbleCostItem.ItemType)=1))", String.Empty)
 
-                    If ExecuteInvoiceDraftTool(saleFatoraDraft, updateCostSql) Then
+                    If ExecuteInvoiceDraftTool(saleFatoraDraft, {updateCostSql}) Then
                         ERR = ""
                         If ERR.Trim <> "" Then
                             FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.BtnSetFatoraItemCost_Click", Me, ERR, "")

@@ -67,7 +67,7 @@ Partial Public Class FrmFatora
     Public Property SelectedFatoraPayShraID As Long
     Public Property SelectedFatoraDocumentType As Long
     Public Property SelectedOldFatoraPayShraName As String
-    Public Property SelectedMardodFatoraID As String
+    Public Property SelectedMardodFatoraID As String = ""
     Public Property TempDocumentDateTaslem As DateTime
 
 #Region "BookBranch"

@@ -99,7 +99,7 @@ Partial Public Class FrmFatora
                 Dim InvoiceDraftTool = OpenInvoiceDraftTool()
                 ' If the draft tool cannot be opened or the update fails, approval stops before
                 ' any posting.
-                If InvoiceDraftTool Is Nothing OrElse Not ExecuteInvoiceDraftTool(InvoiceDraftTool, HajezStr) Then Return False
+                If InvoiceDraftTool Is Nothing OrElse Not ExecuteInvoiceDraftTool(InvoiceDraftTool, {HajezStr}) Then Return False
             End If
         Else
             ' Outside room management, the invoice must already be saved and hold at least one

@@ -615,7 +615,7 @@ Partial Public Class FrmFatora
                 VelratoWorkspaceThemeHelper.ApplySemanticBackground(LblTitel, Color.Orange)
                 TempTreeParentID = ""
                 GroupSar.Enabled = False
-                SidePanelBottom.Visible = False
+                GroupTotal.Visible = False : GroupDefultCurrQema.Visible = False
                 TreeCostName.Enabled = False
                 GroupStore.Left = 5
                 GroupStore.Top = 0
@@ -642,7 +642,7 @@ Partial Public Class FrmFatora
                 GroupSlahiaDate.Visible = False
                 GroupPrice.Visible = False
                 GroupItemCost.Visible = False
-                SidePanelBottom.Visible = False
+                GroupTotal.Visible = False
                 GridView1.Columns.ColumnByName(colCurrSar.Name).Visible = False
                 GridView1.Columns.ColumnByName(colCurrSar.Name).OptionsColumn.AllowShowHide = False
                 GridView1.Columns.ColumnByName(colSum.Name).Visible = False

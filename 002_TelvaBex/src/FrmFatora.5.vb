@@ -60,7 +60,7 @@ Partial Public Class FrmFatora
         Dim sheet = CLng(DocumentType_Sheet)
         Dim withDiscount = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0
         Return RunPostingOffUiThread(Of VelratoInventoryValuationPreview)(Function() _
-            SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(connection, invoice, sheet, proposedApproved),
+            SilaInventoryValuationReplayService.Preview(connection, invoice, sheet, proposedApproved, withDiscount),
             If(busyCaption, If(proposedApproved, "جارٍ الاعتماد…", "جارٍ إلغاء الاعتماد…")))
     End Function
     Friend Function ConfirmManufacturingValuationPreview(ByVal proposedApproved As Boolean, Optional ByVal independentCorrection As Boolean = False) As String

@@ -365,11 +365,13 @@ Partial Public Class FrmFatora
                 ' approval, so the tooltip can guide the user.
                 BtnOrderWfCreateOrder.Visible = isOpenForAction AndAlso isApproved AndAlso snapshot.RemainingToOrder > 0D AndAlso OrderWfCanCreate(orderType)
                 ' عروض الموردين (المرحلة الثانية): RFQ متعدد الموردين على طلب الشراء.
-                BtnOrderWfQuotes.Visible = isOpenForAction AndAlso snapshot.BookType = 13 AndAlso snapshot.RemainingToOrder > 0D AndAlso OrderWfCanCreate(orderType)
+                ' Kept in a local: while the strip itself is still hidden, the button's Visible reads False.
+                Dim quotesShown = isOpenForAction AndAlso snapshot.BookType = 13 AndAlso snapshot.RemainingToOrder > 0D AndAlso OrderWfCanCreate(orderType)
+                BtnOrderWfQuotes.Visible = quotesShown
                 ' Kept disabled whenever hidden.
-                BtnOrderWfQuotes.Enabled = If(BtnOrderWfQuotes.Visible, isApproved, False)
-                BtnOrderWfQuotes.ToolTip = If(BtnOrderWfQuotes.Visible AndAlso Not isApproved, "احفظ طلب الشراء نهائيًا أولًا ثم أضف عروض الموردين.", String.Empty)
-                If BtnOrderWfQuotes.Visible AndAlso snapshot.RfqSupplierCount > 0 Then
+                BtnOrderWfQuotes.Enabled = If(quotesShown, isApproved, False)
+                BtnOrderWfQuotes.ToolTip = If(quotesShown AndAlso Not isApproved, "احفظ طلب الشراء نهائيًا أولًا ثم أضف عروض الموردين.", String.Empty)
+                If quotesShown AndAlso snapshot.RfqSupplierCount > 0 Then
                     BtnOrderWfQuotes.Text = "عروض الموردين (" & snapshot.RfqSupplierCount & ")"
                 Else
                     BtnOrderWfQuotes.Text = "عروض الموردين"

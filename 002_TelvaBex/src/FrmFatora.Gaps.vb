@@ -331,6 +331,12 @@ Partial Public Class FrmFatora
         End If
 
         ERR = Await AddItemEntryFieldRowAsync(useAsyncHeader, "TblFatoraHaraka", fields)
+        ' A transfer line is a pair (BuildKmiaShraPayStatements): out of the source store, then, at the
+        ' next IDNumber, into the target store.
+        If ERR.Trim = "" AndAlso formType = 10 Then
+            Dim inward As New Dictionary(Of String, Object) From {{"StoreID", OBJ.ToDec(ToStoreID.Text)}, {"KmiaShra", baseQuantity}, {"KmiaPay", 0D}}
+            ERR = Await AddItemEntryFieldRowAsync(useAsyncHeader, "TblFatoraHaraka", fields.Select(Function(f) If(inward.ContainsKey(f.Key), New KeyValuePair(Of String, Object)(f.Key, inward(f.Key)), f)).ToList())
+        End If
         If ERR.Trim <> "" Then
             If Not SmartImportRejectLine("لم يُحفظ الصنف: " & ERR.Trim()) Then ShowWriterRefusal("FrmFatora.SaveItemCoreAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
             Return

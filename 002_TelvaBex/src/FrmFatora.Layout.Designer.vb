@@ -762,7 +762,9 @@ Partial Class FrmFatora
         Me.RoomStatus.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.RoomStatus.Location = New System.Drawing.Point(10, 120)
         Me.RoomStatus.Name = "RoomStatus"
+        Me.RoomStatus.Properties.Items.AddRange(New Object() {"حجز مبدئي", "محـجـوزة", "قيد التنظيف", "تحت الصيانة", "خارج الخدمة"})
         Me.RoomStatus.Size = New System.Drawing.Size(510, 24)
+        Me.RoomStatus.Tag = "index"
         Me.RoomID.Location = New System.Drawing.Point(10, 150)
         Me.RoomID.Name = "RoomID"
         Me.RoomID.Size = New System.Drawing.Size(60, 22)
@@ -1758,6 +1760,8 @@ Partial Class FrmFatora
         Me.FatoraType.Location = New System.Drawing.Point(10, 6)
         Me.FatoraType.Name = "FatoraType"
         Me.FatoraType.Size = New System.Drawing.Size(210, 24)
+        Me.FatoraType.Properties.Items.AddRange(New Object() {"خالص", "غير خالص", "فاتورة حجز", "في الطريق"})
+        Me.FatoraType.Tag = "index"
         Me.TreeCostID.Location = New System.Drawing.Point(10, 36)
         Me.TreeCostID.Name = "TreeCostID"
         Me.TreeCostID.Size = New System.Drawing.Size(60, 22)
@@ -2661,7 +2665,7 @@ Partial Class FrmFatora
         '
         'GridView1
         '
-        Me.GridView1.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.colItemPartNumber, Me.colItemModel, Me.colItemSecondName, Me.colItemMadeYear, Me.colItemStoreName2, Me.colItemAlraqmAltejary, Me.colItemCarName, Me.colItemCarModel, Me.colItemGlassType, Me.colItemGlassColor, Me.colItemAlmaqas, Me.colMontajItemNisba, Me.colItemOnPay, Me.colSmartDeviceID, Me.colAltol, Me.colAlard, Me.colAlertefa, Me.colAladad, Me.colAlhozma, Me.colCysarexBarcode, Me.colCysarexBarcodeID, Me.colItemBayan, Me.colItemImage, Me.colItemCurrID, Me.colKmia, Me.colGridIndex, Me.colUnitKmia, Me.colIDNumber, Me.colOrderWfBilled, Me.colEntrySave, Me.colUnitID, Me.colItemCost, Me.colStoreID, Me.colItemStoreName, Me.colStoreMelsavel, Me.GridItemAlKhasm, Me.colItemAlwasf, Me.colItemAltasnef, Me.colItemGroup, Me.colItemAledafat, Me.colItemSar, Me.colStoreName, Me.colCarIDNo, Me.colItemSarPay, Me.colItemSarPayJ, Me.colItemSarPayJJ, Me.colMaxUnitKmia, Me.colKmiaNisba, Me.colItemKmiaNisba, Me.colItemID, Me.colItemName, Me.colSlahiaDate, Me.colUnitName, Me.colFatoraKmia, Me.colCurrSar, Me.colSum, Me.colOrderWfFulfilled, Me.colOrderWfBilled, Me.colEntrySave, Me.colItemCurrName, Me.colItemCurrID})
+        Me.GridView1.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.colItemPartNumber, Me.colItemModel, Me.colItemSecondName, Me.colItemMadeYear, Me.colItemStoreName2, Me.colItemAlraqmAltejary, Me.colItemCarName, Me.colItemCarModel, Me.colItemGlassType, Me.colItemGlassColor, Me.colItemAlmaqas, Me.colMontajItemNisba, Me.colItemOnPay, Me.colSmartDeviceID, Me.colAltol, Me.colAlard, Me.colAlertefa, Me.colAladad, Me.colAlhozma, Me.colCysarexBarcode, Me.colCysarexBarcodeID, Me.colItemBayan, Me.colItemImage, Me.colItemCurrID, Me.colKmia, Me.colGridIndex, Me.colUnitKmia, Me.colIDNumber, Me.colOrderWfBilled, Me.colEntrySave, Me.colUnitID, Me.colItemCost, Me.colStoreID, Me.colItemStoreName, Me.colStoreMelsavel, Me.GridItemAlKhasm, Me.colItemAlwasf, Me.colItemAltasnef, Me.colItemGroup, Me.colItemAledafat, Me.colItemSar, Me.colStoreName, Me.colCarIDNo, Me.colItemSarPay, Me.colItemSarPayJ, Me.colItemSarPayJJ, Me.colMaxUnitKmia, Me.colKmiaNisba, Me.colItemKmiaNisba, Me.colItemID, Me.colItemName, Me.colSlahiaDate, Me.colUnitName, Me.colFatoraKmia, Me.colCurrSar, Me.colSum, Me.colOrderWfFulfilled, Me.colOrderWfBilled, Me.colEntrySave, Me.colItemCurrName, Me.colItemCurrID, Me.colDefultItemBarcode})
         '
         'colItemPartNumber
         '
@@ -3473,7 +3477,7 @@ Partial Class FrmFatora
         '
         'GridViewEwaa
         '
-        Me.GridViewEwaa.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.colEwaaItemName, Me.colEwaaQty, Me.colEwaaDose, Me.colEwaaPresNo, Me.colEwaaPresDate, Me.colDefultItemBarcode})
+        Me.GridViewEwaa.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.colEwaaItemName, Me.colEwaaQty, Me.colEwaaDose, Me.colEwaaPresNo, Me.colEwaaPresDate})
         '
         'colEwaaItemName
         '
@@ -3515,8 +3519,6 @@ Partial Class FrmFatora
         Me.colDefultItemBarcode.Caption = "الباركود"
         Me.colDefultItemBarcode.FieldName = "DefultItemBarcode"
         Me.colDefultItemBarcode.Name = "colDefultItemBarcode"
-        Me.colDefultItemBarcode.Visible = True
-        Me.colDefultItemBarcode.VisibleIndex = 5
         Me.GridControl1.RepositoryItems.AddRange(New DevExpress.XtraEditors.Repository.RepositoryItem() {Me.BtnImageEdit})
         Me.BtnImageEdit.Name = "BtnImageEdit"
         Me.BarMarblePrint.ItemLinks.Add(Me.BarMarblePrintCustomer)

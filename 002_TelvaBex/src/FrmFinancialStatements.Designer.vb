@@ -95,6 +95,7 @@ Partial Class FrmFinancialStatements
         Me.BtnExport = New DevExpress.XtraEditors.SimpleButton()
         Me.HideZeroLines = New DevExpress.XtraEditors.CheckEdit()
         Me.BranchLookup = New DevExpress.XtraEditors.LookUpEdit()
+        Me.ScopeLabel = New DevExpress.XtraEditors.LabelControl()
         CType(Me.BranchLookup.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.NoteStatus = New DevExpress.XtraGrid.Columns.GridColumn()
         Me.DiagAction = New DevExpress.XtraGrid.Columns.GridColumn()
@@ -967,6 +968,12 @@ Partial Class FrmFinancialStatements
         Me.ToDate.ToolTip = "إلى تاريخ"
         Me.ToDate.Visible = True
         Me.ToDate.Properties.AutoHeight = True
+        '
+        'ScopeLabel: the branch the statements are limited to, shown in single-branch scope
+        '
+        Me.ScopeLabel.Name = "ScopeLabel"
+        Me.ScopeLabel.Visible = False
+        Me.PanelActions.Controls.Add(Me.ScopeLabel)
         '
         'BranchLookup
         '

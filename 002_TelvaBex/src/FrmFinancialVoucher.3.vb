@@ -51,7 +51,7 @@ Partial Public Class FrmFinancialVoucher
         End Get
     End Property
 #Region "Common Declarations"
-    Private WithEvents _autoSaveTimer As System.Windows.Forms.Timer
+    Private WithEvents _autoSaveTimer As New System.Windows.Forms.Timer
 
 #End Region
 

@@ -117,7 +117,7 @@ Partial Public Class FrmFinancialVoucher
     Private _books As System.Data.DataTable
     Private _currencies As System.Data.DataTable
     Private _categories As System.Data.DataTable
-    Private _costNames As System.Collections.Generic.Dictionary(Of Long, String)
+    Private _costNames As New System.Collections.Generic.Dictionary(Of Long, String)
     Private _lines As System.Data.DataTable
     Private _baseCurrencyId As Long
     Private _currencyLicensed As Boolean

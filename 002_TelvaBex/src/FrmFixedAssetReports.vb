@@ -119,7 +119,9 @@ Public Class FrmFixedAssetReports
             table = FendaTraedAssetReportService.GetReconciliationReport(FendaTraedAssetUiSupport.DateValue(ToDate, Date.Today))
         End If
         ' If the report name matches none of the constants, table is still Nothing when it is
-        ' bound.
+        ' bound. Each report has its own columns, and the view makes them from the table only when
+        ' it holds none.
+        GridView1.Columns.Clear()
         FendaTraedAssetUiSupport.BindGrid(GridControl1, GridView1, table)
     End Sub
 

@@ -2445,6 +2445,7 @@ Partial Class FrmItem
         Me.ItemType.Location = New System.Drawing.Point(10, 210)
         Me.ItemType.Name = "ItemType"
         Me.ItemType.Tag = "CLEAR"
+        Me.ItemType.Properties.Items.AddRange(New Object() {"صنف", "خدمة", "مواد خام", "منتج", "إضافات"})
         Me.ItemType.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl2.Location = New System.Drawing.Point(590, 243)
         Me.LabelControl2.Name = "LabelControl2"

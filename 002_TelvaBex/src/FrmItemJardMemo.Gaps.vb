@@ -89,12 +89,12 @@ Partial Public Class FrmItemJardMemo
     End Sub
 
     ''' <summary>
-    ''' Counts are editable only on a saved draft that is not deleted; the header shows the memo's
-    ''' status and date.
+    ''' Counts are editable on a draft that is not deleted, and on a new memo, whose first saved count
+    ''' makes its draft (EnsureSession); the header shows the memo's status and date.
     ''' </summary>
     Private Sub UpdateFormState()
         Dim isDraft As Boolean = String.Equals(CurrentSessionStatus, "Draft", StringComparison.OrdinalIgnoreCase)
-        _canEditCounts = Not _noBook AndAlso Not CurrentSessionDeleted AndAlso isDraft AndAlso OBJ.ToDec(SessionID.Text, Nothing) <> 0
+        _canEditCounts = Not _noBook AndAlso Not CurrentSessionDeleted AndAlso (isDraft OrElse OBJ.ToDec(SessionID.Text, Nothing) = 0)
         SessionStatusName.Text = If(CurrentSessionDeleted, "محذوفة", If(isDraft, "مسودة", If(String.Equals(CurrentSessionStatus, "Approved", StringComparison.OrdinalIgnoreCase), "معتمدة", If(String.Equals(CurrentSessionStatus, "Cancelled", StringComparison.OrdinalIgnoreCase), "ملغاة", CurrentSessionStatus))))
         SessionDate.Text = CurrentSessionDateText
         UpdateCommandState()

@@ -346,6 +346,12 @@ Partial Public Class FrmMain
     Private Sub BarFatoraTempShra_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraTempShra.ItemClick
         ShowFatoraFromMain(13, SilaDocumentTypeNames.Name(13), False, False, 0, 0, Nothing)
     End Sub
+    Private Sub BarFatoraGarmetraPayNo_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraGarmetraPayNo.ItemClick
+        ShowFatoraFromMain(17, SilaDocumentTypeNames.Name(17), False, False, 0, 0, Nothing)
+    End Sub
+    Private Sub BarFatoraGarmetraShraNo_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraGarmetraShraNo.ItemClick
+        ShowFatoraFromMain(18, SilaDocumentTypeNames.Name(18), False, False, 0, 0, Nothing)
+    End Sub
     Private Sub BarFatoraStore_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraStore.ItemClick
         ShowFatoraFromMain(10, "مذكرة مخزون", False, False, 0, 0, Nothing)
     End Sub

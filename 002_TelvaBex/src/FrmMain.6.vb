@@ -64,8 +64,8 @@ Partial Public Class FrmMain
 
         Dim accountingGroups As New List(Of RibbonPageGroup)()
         If WorkspaceCatalogPageAvailable(RibbonPageHesabat) Then
-            ' The Branches group is left out because it already has its own module above.
-            accountingGroups.AddRange(SilaWorkspaceDynamicRibbonManager.GetGroups(RibbonPageHesabat).Where(Function(group As RibbonPageGroup) Not RibbonPageGroup_Branches Is Nothing AndAlso Not String.Equals(group.Name, RibbonPageGroup_Branches.Name, StringComparison.Ordinal)))
+            ' The Branches and Projects groups are left out because they already have their own modules above.
+            accountingGroups.AddRange(SilaWorkspaceDynamicRibbonManager.GetGroups(RibbonPageHesabat).Where(Function(group As RibbonPageGroup) Not RibbonPageGroup_Branches Is Nothing AndAlso Not String.Equals(group.Name, RibbonPageGroup_Branches.Name, StringComparison.Ordinal) AndAlso Not String.Equals(group.Name, RibbonPageGroup_Projects.Name, StringComparison.Ordinal)))
         End If
         If WorkspaceCatalogPageAvailable(RibbonPagePayroll) Then
             accountingGroups.AddRange(SilaWorkspaceDynamicRibbonManager.GetGroups(RibbonPagePayroll))

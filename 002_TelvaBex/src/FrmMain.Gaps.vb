@@ -241,7 +241,8 @@ Partial Public Class FrmMain
     ''' <summary>Attendance: opens the fingerprint system (BioTime) at the address kept in the settings' BioTime page.</summary>
     Private Sub BarBioTime_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarBioTime.ItemClick
         Dim url = If(ProgDr IsNot Nothing AndAlso ProgDr.Table.Columns.Contains("BioTimeUrl"), Convert.ToString(ProgDr("BioTimeUrl")).Trim(), "")
-        If url = "" Then
+        ' The refreshed settings row reads an unset address as "0", which counts as unset, the same as blank.
+        If url = "" OrElse url = "0" Then
             XtraMessageBox.Show(Me, "لم يُحدَّد عنوان نظام البصمة BioTime في الإعدادات.", "الحضور والانصراف", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If

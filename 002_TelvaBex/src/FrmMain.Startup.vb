@@ -190,6 +190,8 @@ Partial Public Class FrmMain
             End If
         End If
         Dim documentInfo = TryCast(item.Tag, VelratoWorkspaceDocumentCommandInfo)
+        ' No ribbon item carries its document in its Tag: a document command's type comes from its name.
+        If documentInfo Is Nothing AndAlso SilaWorkspaceDocumentCommandResolver.IsDocumentCommand(item.Name) Then documentInfo = New VelratoWorkspaceDocumentCommandInfo With {.DocumentType = SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(item.Name)}
 
         Dim svg = item.ImageOptions.SvgImage
         Dim raster = WorkspaceCatalogRasterImage(item)

@@ -815,7 +815,7 @@ Public Class FrmPrescription
         Else
             row("FatoraID") = FatNo
         End If
-        row("MedicationId") = medicationId
+        row("MedicationId") = If(medicationId = "", CObj(DBNull.Value), medicationId)
         row("MedicationName") = name
         row("Dose") = ""
         row("Route") = ""

@@ -132,12 +132,13 @@ Partial Public Class FrmPriceExam
     End Sub
 
     Private Sub btn_allow_edit_Click(sender As Object, e As EventArgs) Handles btn_allow_edit.Click
-        ' This toggles only between HideTextEditor and Standard. Any other style is left as it is.
-        If Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor Then
+        ' This toggles between the locked name (DisableTextEditor, as the form opens and as a saved list
+        ' leaves it) and Standard, where a new list's name is typed. Any other style is left as it is.
+        If Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor Then
             Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard
             Me.PriceExamName.Select()
         ElseIf Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
-            Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
+            Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         End If
     End Sub
 

@@ -341,6 +341,7 @@ Public Class FrmProject
             ReloadProjects(saved.ProjectID)
             Dim message As String = "حُفظ المشروع «" & projectNameTrim & "» بالكود " & saved.ProjectNo & "."
             If saved.EnabledProjects Then
+                VelratoReadOnlyDataLoader.ClearSessionCache()
                 message &= " فُعِّل إعداد المشاريع للشركة."
                 TelvaBexModule.SetUserHistory(0L, saved.ProjectID, "تفعيل المشاريع",
                     "تفعيل إعداد المشاريع للشركة مع حفظ أول مشروع عند الساعة: " & Now & " ")

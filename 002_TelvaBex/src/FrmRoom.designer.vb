@@ -584,6 +584,7 @@ Partial Class FrmRoom
         Me.ItemFullName.Location = New System.Drawing.Point(250, 10)
         Me.ItemFullName.Margin = New System.Windows.Forms.Padding(9, 8, 9, 8)
         Me.ItemFullName.Name = "ItemFullName"
+        Me.ItemFullName.Tag = "CLEAR"
         Me.ItemFullName.Size = New System.Drawing.Size(70, 13)
         Me.ItemFullName.TabIndex = 2
         Me.ItemFullName.Text = "ItemFullName"
@@ -743,6 +744,7 @@ Partial Class FrmRoom
         Me.ItemID.Location = New System.Drawing.Point(890, 30)
         Me.ItemID.Margin = New System.Windows.Forms.Padding(9, 8, 9, 8)
         Me.ItemID.Name = "ItemID"
+        Me.ItemID.Tag = "CLEAR"
         Me.ItemID.Properties.ReadOnly = True
         Me.ItemID.Size = New System.Drawing.Size(63, 22)
         Me.ItemID.TabIndex = 1
@@ -797,6 +799,7 @@ Partial Class FrmRoom
         Me.ItemAlwasf.Location = New System.Drawing.Point(36, 30)
         Me.ItemAlwasf.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemAlwasf.Name = "ItemAlwasf"
+        Me.ItemAlwasf.Tag = "CLEAR"
         Me.ItemAlwasf.Properties.Appearance.Options.UseTextOptions = True
         Me.ItemAlwasf.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
         Me.ItemAlwasf.Size = New System.Drawing.Size(274, 49)
@@ -817,6 +820,7 @@ Partial Class FrmRoom
         Me.ItemNo.Location = New System.Drawing.Point(783, 30)
         Me.ItemNo.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemNo.Name = "ItemNo"
+        Me.ItemNo.Tag = "CLEAR"
         Me.ItemNo.Properties.Appearance.Options.UseTextOptions = True
         Me.ItemNo.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.ItemNo.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -840,6 +844,7 @@ Partial Class FrmRoom
         Me.ItemSarJ.Location = New System.Drawing.Point(389, 84)
         Me.ItemSarJ.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemSarJ.Name = "ItemSarJ"
+        Me.ItemSarJ.Tag = "CLEAR"
         Me.ItemSarJ.Properties.Appearance.Options.UseTextOptions = True
         Me.ItemSarJ.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.ItemSarJ.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -861,6 +866,7 @@ Partial Class FrmRoom
         Me.ItemSar.Location = New System.Drawing.Point(585, 84)
         Me.ItemSar.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemSar.Name = "ItemSar"
+        Me.ItemSar.Tag = "CLEAR"
         Me.ItemSar.Properties.Appearance.Options.UseTextOptions = True
         Me.ItemSar.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.ItemSar.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -882,6 +888,7 @@ Partial Class FrmRoom
         Me.RoomFloor.Location = New System.Drawing.Point(783, 84)
         Me.RoomFloor.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.RoomFloor.Name = "RoomFloor"
+        Me.RoomFloor.Tag = "CLEAR"
         Me.RoomFloor.Properties.Appearance.Options.UseTextOptions = True
         Me.RoomFloor.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.RoomFloor.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -904,6 +911,7 @@ Partial Class FrmRoom
         Me.ItemAltasnef.Location = New System.Drawing.Point(585, 57)
         Me.ItemAltasnef.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemAltasnef.Name = "ItemAltasnef"
+        Me.ItemAltasnef.Tag = "CLEAR"
         Me.ItemAltasnef.Properties.Appearance.Options.UseTextOptions = True
         Me.ItemAltasnef.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.ItemAltasnef.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -926,6 +934,7 @@ Partial Class FrmRoom
         Me.ItemGroup.Location = New System.Drawing.Point(783, 57)
         Me.ItemGroup.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemGroup.Name = "ItemGroup"
+        Me.ItemGroup.Tag = "CLEAR"
         Me.ItemGroup.Properties.Appearance.Options.UseTextOptions = True
         Me.ItemGroup.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.ItemGroup.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
@@ -970,6 +979,7 @@ Partial Class FrmRoom
         Me.ItemNote.Location = New System.Drawing.Point(36, 84)
         Me.ItemNote.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
         Me.ItemNote.Name = "ItemNote"
+        Me.ItemNote.Tag = "CLEAR"
         Me.ItemNote.Properties.Appearance.Options.UseFont = True
         Me.ItemNote.Properties.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
         Me.ItemNote.Properties.EditFormat.FormatType = DevExpress.Utils.FormatType.DateTime

@@ -1476,6 +1476,7 @@ Partial Class FrmSetting
         txt_msg.EditValue = ""
         MaintenanceMessageGroup.Controls.Add(txt_msg)
         XtraTabPageMaintenance.Controls.Add(MaintenanceMessageGroup)
+        XtraTabPageMaintenance.Controls.Add(PerformanceLogGroup)
         XtraTabPageMaintenance.Controls.Add(MaintenanceCommandsGroup)
 
         '

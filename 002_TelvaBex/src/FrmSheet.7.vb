@@ -121,6 +121,8 @@ Partial Public Class FrmSheet
             If ERR <> "" Then
                 XtraMessageBox.Show("توجد مشكلة في إضافة دفاتر المجموعة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
+            ' The group's books are part of the user's cached rights: dropped, so the next write reads them again.
+            SilaPermissionEvaluator.Invalidate()
 
             ' "Saved" is reported only if the group link also succeeded. History and the form
             ' reset still run either way.

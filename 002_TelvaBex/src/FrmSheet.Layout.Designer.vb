@@ -1876,17 +1876,22 @@ Partial Class FrmSheet
         '
         'BasicsLayout
         '
-        Me.BasicsLayout.ColumnCount = 2
+        Me.BasicsLayout.ColumnCount = 6
         Me.BasicsLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 160.0!))
         Me.BasicsLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.BasicsLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 0.0!))
+        Me.BasicsLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 0.0!))
+        ' The branch label and box: ApplyBranchLayout widens these two when branches are on.
+        Me.BasicsLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 0.0!))
+        Me.BasicsLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 0.0!))
         Me.BasicsLayout.Controls.Add(Me.LabelControl14, 0, 0)
         Me.BasicsLayout.Controls.Add(Me.DocumentTypeName, 1, 0)
         Me.BasicsLayout.Controls.Add(Me.SheetID, 0, 1)
         Me.BasicsLayout.SetColumnSpan(Me.SheetID, 2)
         Me.BasicsLayout.Controls.Add(Me.LabelControl2, 0, 2)
         Me.BasicsLayout.Controls.Add(Me.SheetName, 1, 2)
-        Me.BasicsLayout.Controls.Add(Me.LabelBranch, 0, 3)
-        Me.BasicsLayout.Controls.Add(Me.BranchName, 1, 3)
+        Me.BasicsLayout.Controls.Add(Me.LabelBranch, 4, 2)
+        Me.BasicsLayout.Controls.Add(Me.BranchName, 5, 2)
         Me.BasicsLayout.Dock = System.Windows.Forms.DockStyle.Fill
         Me.BasicsLayout.Name = "BasicsLayout"
         Me.BasicsLayout.RowCount = 5

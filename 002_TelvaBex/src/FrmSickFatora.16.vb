@@ -15,28 +15,28 @@ Partial Public Class FrmSickFatora
                     GridView1.SetRowCellValue(e.RowHandle, colEiadaTypeNo, (code))
                     GridView1.SetRowCellValue(e.RowHandle, colEiadaTypeName, name)
                 End If
-                If IsDBNull(GridView1.GetRowCellValue(e.RowHandle, G_eiada_name2)) OrElse GridView1.GetRowCellValue(e.RowHandle, G_eiada_name2).ToString.Trim() = "" Then
+                If IsDBNull(GridView1.GetRowCellValue(e.RowHandle, colEiadaName)) OrElse GridView1.GetRowCellValue(e.RowHandle, colEiadaName).ToString.Trim() = "" Then
                     Dim code As Object = OBJ.ToDec(EiadaNo.Text)
                     Dim name As String = EiadaName.Text
                     GridView1.SetRowCellValue(e.RowHandle, colEiadaNo, code)
-                    GridView1.SetRowCellValue(e.RowHandle, G_eiada_name2, name)
+                    GridView1.SetRowCellValue(e.RowHandle, colEiadaName, name)
                 End If
-                If IsDBNull(GridView1.GetRowCellValue(e.RowHandle, G_doc_name2)) OrElse GridView1.GetRowCellValue(e.RowHandle, G_doc_name2).ToString.Trim() = "" Then
+                If IsDBNull(GridView1.GetRowCellValue(e.RowHandle, colDocName)) OrElse GridView1.GetRowCellValue(e.RowHandle, colDocName).ToString.Trim() = "" Then
                     Dim code As Object = OBJ.ToDec(DocNo.Text)
                     Dim name As String = DocName.Text
                     ' The placeholder name keeps a line with no doctor chosen from failing the
                     ' completeness check below.
                     If name = "" Then name = "بدون"
                     GridView1.SetRowCellValue(e.RowHandle, colDocNo, code)
-                    GridView1.SetRowCellValue(e.RowHandle, G_doc_name2, name)
+                    GridView1.SetRowCellValue(e.RowHandle, colDocName, name)
                 End If
             End If
 
             ' Display text is checked, so a cell counts as missing when it shows nothing.
             Dim G_eiada_no As String = GridView1.GetRowCellDisplayText(e.RowHandle, colEiadaNo)
-            Dim G_eiada_name As String = GridView1.GetRowCellDisplayText(e.RowHandle, G_eiada_name2)
+            Dim G_eiada_name As String = GridView1.GetRowCellDisplayText(e.RowHandle, colEiadaName)
             Dim G_doc_no As String = GridView1.GetRowCellDisplayText(e.RowHandle, colDocNo)
-            Dim G_doc_name As String = GridView1.GetRowCellDisplayText(e.RowHandle, G_doc_name2)
+            Dim G_doc_name As String = GridView1.GetRowCellDisplayText(e.RowHandle, colDocName)
             Dim G_exm_no As String = GridView1.GetRowCellDisplayText(e.RowHandle, G_exam_no)
             Dim G_item_name As String = GridView1.GetRowCellDisplayText(e.RowHandle, colItemName)
 

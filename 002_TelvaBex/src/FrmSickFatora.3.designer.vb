@@ -22,9 +22,7 @@ Partial Class FrmSickFatora
     Friend WithEvents G_i As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colEiadaTypeNo As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colEiadaTypeName As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents G_eiada_name2 As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colDocNo As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents G_doc_name2 As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents G_exam_no As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colItemName As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents G_kmia As DevExpress.XtraGrid.Columns.GridColumn

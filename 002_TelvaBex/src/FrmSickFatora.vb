@@ -111,7 +111,8 @@ Partial Public Class FrmSickFatora
     ''' </summary>
     Dim _serviceNumberGrid As IDisposable
 
-    Public FormType_Number As Int64
+    ''' <summary>The books' document type: 22, the service invoice's, unless a caller sets another.</summary>
+    Public FormType_Number As Int64 = 22
     Private SelectedSheetName As String
     Dim khedmaDt As DataTable
     ''' <summary>

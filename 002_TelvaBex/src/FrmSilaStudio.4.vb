@@ -20,7 +20,7 @@ Partial Public Class FrmSilaStudio
         If busy OrElse context Is Nothing Then Return
         Dim pkg As String
         Try
-            pkg = ComposeDefinition()
+            pkg = ComposeDefinition().ToString()
         Catch ex As ArgumentException
             Status(ex.Message)
             Return

@@ -20,16 +20,16 @@ Partial Public Class FrmTreeHaraka
             " WHERE e.EnterNo =" & enterNo & " AND e.Del<>1 " &
             "ORDER BY e.EnterNo DESC"
         ' 0 means no admission matched. Only the highest EnterNo row is taken.
-        Dim treeId = OBJ.ToDec(OBJ.GetValue(sql, "TreeID"), Nothing)
-        If treeId = 0 Then
+        Dim fileTreeId = OBJ.ToDec(OBJ.GetValue(sql, "TreeID"), Nothing)
+        If fileTreeId = 0 Then
             XtraMessageBox.Show("عـذراً... الـرجاء التـأكـد مـن رقـم مـلـف الـدخـول", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Else
-            TreeID.Text = treeId
-            TreeName.Text = OBJ.GetValue("SELECT (TreeNum + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & treeId, "TreeName")
+            TreeID.Text = fileTreeId
+            TreeName.Text = OBJ.GetValue("SELECT (TreeNum + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & fileTreeId, "TreeName")
             TreeMelsavel.Text = ""
             ' A leading 0 is dropped and ContCode is put in front, so ContCode "44" with mobile
             ' "0712" gives "44712".
-            Dim mobileSql = "SELECT ContCode + CASE WHEN LEFT(MobileNo, 1) = '0' THEN SUBSTRING(MobileNo, 2, LEN(MobileNo) - 1) ELSE MobileNo END AS MobileNo FROM TblTree WHERE TreeID=" & treeId
+            Dim mobileSql = "SELECT ContCode + CASE WHEN LEFT(MobileNo, 1) = '0' THEN SUBSTRING(MobileNo, 2, LEN(MobileNo) - 1) ELSE MobileNo END AS MobileNo FROM TblTree WHERE TreeID=" & fileTreeId
             MobileNo.Text = OBJ.GetValue(mobileSql, "MobileNo")
             BtnSearch_Click(Nothing, Nothing)
         End If

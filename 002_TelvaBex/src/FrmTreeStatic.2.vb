@@ -5,7 +5,7 @@ Imports DevExpress.XtraGrid.Views.Base
 Partial Public Class FrmTreeStatic
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Sub FrmTreeStatic_Load(sender As Object, e As EventArgs)
+    Private Sub FrmTreeStatic_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Delete and New stay enabled only when User converts to 0.
         If OBJ.ToDec(User, Nothing) <> 0 Then
             BtnDelete.Enabled = False : BtnNew.Enabled = False

@@ -148,7 +148,7 @@ Partial Public Class FrmSilaStudio
 #Region "المكتبة"
 
     Private Function FindSource(kind As String, key As String) As JObject
-        Return sources.FirstOrDefault(Function(item) item("kind")?.ToString() = kind AndAlso CStr(item("key")) = key)
+        Return sources.FirstOrDefault(Function(item) CStr(item("source_kind")) = kind AndAlso CStr(item("dataset_id")) = key)
     End Function
 
     ''' <summary>

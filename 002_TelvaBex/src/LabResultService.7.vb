@@ -74,7 +74,7 @@ Partial Public NotInheritable Class LabResultService
         Dim birthDate As Date? = If(patient.IsNull("BirthDate"), CType(Nothing, Date?), CDate(patient("BirthDate")))
         Dim ageYears As Integer? = AgeAt(birthDate, draft.TestDate)
         Dim ageDays As Integer? = AgeDaysAt(birthDate, draft.TestDate)
-        Dim sexCode As String = SexCode(S(patient, "Sex"))
+        Dim sexCode As String = LabResultService.SexCode(S(patient, "Sex"))
         ' Revisions step by one, e.g. current revision 3 gives 4. A first publish is revision 1.
         Dim revision As Integer = If(current Is Nothing, 1, Convert.ToInt32(current("RevisionNo"), Globalization.CultureInfo.InvariantCulture) + 1)
         Dim previousId As Object = If(current Is Nothing, DBNull.Value, CType(N(current, "IDNumber"), Object))

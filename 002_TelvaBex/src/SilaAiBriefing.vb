@@ -338,7 +338,7 @@ SELECT @id;", con, tx)
         Dim parsed As Date
         ' "7" becomes 07:00, and both "7:30" and "07:30" are accepted. Seconds and values such as
         ' "24:00" are rejected.
-        If Date.TryParseExact(text.Trim(), New String() {"H:mm", "HH:mm", "H"}, CultureInfo.InvariantCulture, DateTimeStyles.None, parsed) Then
+        If Date.TryParseExact(text.Trim(), New String() {"H:mm", "HH:mm", "%H"}, CultureInfo.InvariantCulture, DateTimeStyles.None, parsed) Then
             value = parsed.TimeOfDay
             Return True
         End If

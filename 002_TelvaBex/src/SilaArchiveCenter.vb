@@ -55,10 +55,12 @@ Public Class SilaArchivePrincipal
     Dim groups = VelratoArchiveSql.ArchiveTable(c, tx, "SELECT * FROM dbo.TblSecurity WHERE GroupNo=@group", "@group", GroupID)
     If groups.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("مجموعة الصلاحيات غير متاحة.")
     groupRow = groups.Rows(0)
-    ' A subject is built only for a user other than the current session user. Otherwise Nothing
-    ' goes to the evaluator.
+    ' A user other than the current session user is read afresh; the current user is the session's
+    ' own subject (the evaluator takes no subject as no evidence and refuses).
     If user <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
       subject = SilaPermissionSubject.ForUser(user, SilaPermissionDiagnostics.LoadLegacyRow(user, Nothing), SilaPermissionEvaluator.LoadSnapshot(user))
+    Else
+      subject = SilaPermissionSubject.Current()
     End If
   End Sub
 

@@ -66,7 +66,8 @@ Public NotInheritable Class SilaArchiveSourceRegistry
         list.Add(New SilaArchiveSourceDefinition With {.Key = "cost", .Caption = "مراكز التكلفة", .Permission = "BarTreeCost", .Table = "TblTreeCost", .IDColumn = "TreeCostID", .NameColumn = "TreeCostName", .FixedType = 88888888, .Ambiguous = True})
         list.Add(New SilaArchiveSourceDefinition With {.Key = "driver", .Caption = "السائقون", .Permission = "BarWelvezoDriver", .Table = "TblWelvezoDriver", .IDColumn = "WelvezoDriverID", .NameColumn = "WelvezoDriverName", .FixedType = 88888888, .Ambiguous = True})
         list.Add(New SilaArchiveSourceDefinition With {.Key = "project", .Caption = "المشاريع", .Permission = "BarProject", .Table = "TblProject", .IDColumn = "ProjectID", .NameColumn = "ProjectName", .FixedType = 66666666})
-        list.Add(New SilaArchiveSourceDefinition With {.Key = "party", .Caption = "بطاقات العملاء والموردين", .Permission = "BarParty", .Table = "TblParty", .IDColumn = "PartyID", .NameColumn = "PartyName", .FixedType = PartyDocumentType})
+        ' Party files are attached under "party" and read back through their source link, as item files are.
+        list.Add(New SilaArchiveSourceDefinition With {.Key = "party", .Caption = "بطاقات العملاء والموردين", .Permission = "BarParty", .Table = "TblParty", .IDColumn = "PartyID", .NameColumn = "PartyName", .FixedType = PartyDocumentType, .Ambiguous = True})
         list.Add(New SilaArchiveSourceDefinition With {.Key = "patient", .Caption = "ملفات المرضى", .Permission = "BarHospitalSick", .Table = "TblSick", .IDColumn = "SickNo", .NameColumn = "SickName", .FixedType = PatientDocumentType})
         Return list
     End Function

@@ -367,10 +367,11 @@ Public NotInheritable Class SilaItemJardValueCorrectionService
 
     ''' <summary>
     ''' Tries the invariant culture first, then the current culture. Null, DBNull and text that
-    ''' neither culture can parse all give 0.
+    ''' neither culture can parse all give 0; a bit column's Boolean gives 1 or 0.
     ''' </summary>
     Private Shared Function ToDecimal(value As Object) As Decimal
         If value Is Nothing OrElse value Is DBNull.Value Then Return 0D
+        If TypeOf value Is Boolean Then Return If(CBool(value), 1D, 0D)
         Dim result As Decimal
         If Decimal.TryParse(System.Convert.ToString(value, CultureInfo.InvariantCulture), NumberStyles.Any, CultureInfo.InvariantCulture, result) Then Return result
         If Decimal.TryParse(System.Convert.ToString(value, CultureInfo.CurrentCulture), NumberStyles.Any, CultureInfo.CurrentCulture, result) Then Return result

@@ -131,13 +131,14 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ' captured at save time.
         If header.Rows.Count <> 1 OrElse rows.Rows.Count <> saved.RowsWitness.Rows.Count Then Return False
         ' Computed and rowversion columns are changed by the server, so they are left out of the
-        ' comparison. So are the lifecycle columns that posting is expected to change.
+        ' comparison. So are the lifecycle columns that posting is expected to change (posting
+        ' also fills an empty LineDate from the header's date).
         Dim headerColumns = RevaluationGeneratedColumns(connection, transaction, "TblQaidNo")
         headerColumns.UnionWith(New String() {
             "Del", "DocumentWait", "EditUser", "EditDate", "EditTime",
             "DeleteUser", "DeleteDate", "DeleteTime"})
         Dim rowColumns = RevaluationGeneratedColumns(connection, transaction, "TblQaid")
-        rowColumns.UnionWith(New String() {"Del", "DocumentWait"})
+        rowColumns.UnionWith(New String() {"Del", "DocumentWait", "LineDate"})
         ' Every other column must match the saved copy. The header must show the posting actor as
         ' EditUser and be neither waiting nor deleted.
         If Not RevaluationLifecycleTable(saved.HeaderWitness, header, headerColumns, Nothing) OrElse

@@ -22,7 +22,7 @@ Friend NotInheritable Class SilaReportStudioRepository
             Call SilaReportStudioSchema.EnsureNative(context.Source, context.Actor, context.Generation, context.SourceBinding)
         End If
         ' Unknown actions are rejected before any connection is opened.
-        If New String() {"list", "get", "save", "share", "sharing", "restore",
+        If New String() {"list", "get", "read", "save", "share", "sharing", "restore",
                          "template_get", "template_save", "mutation_get", "favorite"}.Contains(action) = False Then
             Throw New ArgumentException("عملية مكتبة غير معروفة.")
         End If

@@ -28,7 +28,7 @@ Partial Public Class UcItemMasterManagement
             .StoreTreeID = ReadLong(TxtStoreTreeID.Text),
             .BranchID = If(_storeBranchShown, CType(ReadLong(TxtStoreBranchID.Text), Nullable(Of Long)), Nothing)
         }
-        ExecuteSave(Function() VelratoItemMasterDataService.SaveStore(store, ConnectionString, SaveUser), UcItemMasterSection.Store)
+        ExecuteSave(Function() VelratoItemMasterDataService.SaveStore(store, ConnectionString, StoreAccountRequired), UcItemMasterSection.Store)
     End Sub
 
     ''' <summary>

@@ -363,7 +363,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         colTopValue.OptionsColumn.ShowInCustomizationForm = colTopValue.Visible
         colMovementSecondaryAmount.OptionsColumn.ShowInCustomizationForm = colMovementSecondaryAmount.Visible
 
-        Dim trendBinding = If(snapshot.TrendBinding, New SilaWorkspaceChartBindingDefinition())
+        Dim trendBinding = If(CType(snapshot.TrendBinding, SilaWorkspaceChartBindingDefinition), New SilaWorkspaceChartBindingDefinition())
         ' Blank binding members fall back to the snapshot's values, then to TrendArgument,
         ' MetricValue and DocumentDate.
         If String.IsNullOrWhiteSpace(trendBinding.ArgumentMember) Then

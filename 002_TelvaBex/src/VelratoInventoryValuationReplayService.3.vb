@@ -81,10 +81,10 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             If columns.Contains(column) Then parts.Add("h.[" & column & "]")
         Next
         ' These four are added without a check, so the source from ReadSource must expose them.
-        parts.Add("h.[__VelratoEffective]")
-        parts.Add("h.[__VelratoEffectiveValue]")
-        parts.Add("h.[__VelratoEffectiveValueScale]")
-        parts.Add("h.[__VelratoEffectiveCostReceipt]")
+        parts.Add("h.[__SilaEffective]")
+        parts.Add("h.[__SilaEffectiveValue]")
+        parts.Add("h.[__SilaEffectiveValueScale]")
+        parts.Add("h.[__SilaEffectiveCostReceipt]")
         Return String.Join(",", parts)
     End Function
 
@@ -122,7 +122,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         ' null DocumentWait counts as pending. Rows come back in valuation order, which later
         ' positional checks rely on.
         Return "SELECT " & BuildLedgerColumnList(con, tx) & "," &
-            VelratoInventoryValuationOrder.BuildMovementKeySql(con, tx, "f", "h") & " AS __VelratoSourceOrderMovementID," &
+            VelratoInventoryValuationOrder.BuildMovementKeySql(con, tx, "f", "h") & " AS __SilaSourceOrderMovementID," &
             "f.DocumentType AS SheetID,f.DocumentWait AS HeaderDocumentWait,f.DocumentDate,f.FatoraPayShraID," &
             "f.FatoraDocumentType,f.QaidID,f.CurrSarf AS HeaderRate,f.CurrFatoraTotal AS HeaderCurrencyGross," &
             "f.FatoraTotal AS HeaderBaseGross,f.CurrFatoraAlkhasm AS HeaderCurrencyDiscount,f.FatoraAlkhasm AS HeaderBaseDiscount," &

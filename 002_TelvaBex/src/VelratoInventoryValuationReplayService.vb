@@ -208,8 +208,10 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
     Friend Shared Function PreviewDecisionWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, approved As Boolean, lastPurchase As Boolean) As VelratoInventoryValuationPreview
         Dim normal = PreviewWithin(con, tx, invoice, sheet, approved, lastPurchase)
         ' The effective-link check runs only for an approved, non-last-purchase preview that needs
-        ' no source review, and only if the link table exists.
-        If Not approved OrElse lastPurchase OrElse normal.NeedsSourceReview OrElse Not Exists(con, tx, "TblInventoryEffectiveMovementLink") Then Return normal
+        ' no source review, and only if the link table exists and holds accepted links of this
+        ' document (as Preview takes the effective path).
+        If Not approved OrElse lastPurchase OrElse normal.NeedsSourceReview OrElse Not Exists(con, tx, "TblInventoryEffectiveMovementLink") OrElse
+           Convert.ToInt64(Query(con, tx, "SELECT COUNT_BIG(*) FROM dbo.TblInventoryEffectiveMovementLink WITH(HOLDLOCK) WHERE OriginFatoraID=@id AND OriginDocumentType=@sheet AND Accepted=1", "@id", invoice, "@sheet", sheet).Rows(0).Item(0)) = 0 Then Return normal
 
         Dim effective = PreviewEffectiveWithin(con, tx, invoice, sheet, approved, lastPurchase, True)
         For Each issue In effective.ReviewIssues

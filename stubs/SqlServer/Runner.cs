@@ -159,6 +159,7 @@ namespace SqlServerStandIn
                 case RaiseErrorStatement re: RaiseError(re); break;
                 case PrintStatement p: _s.Info(_w, Text(Eval(p.Expression))); break;
                 case ExecuteStatement ex: Execute(ex.ExecuteSpecification); break;
+                case InsertStatement ins when ins.InsertSpecification.InsertSource is ExecuteInsertSource eis: InsertExec(ins.InsertSpecification, eis); break;
                 case UseStatement u: _s.UseDatabase(u.DatabaseName.Value, _w); break;
                 case CreateDatabaseStatement cd: NoTransaction("CREATE DATABASE"); _s.CreateDatabase(cd.DatabaseName.Value); break;
                 case DropDatabaseStatement dd:
@@ -265,11 +266,49 @@ namespace SqlServerStandIn
                 _rowCount = (int)Math.Max(0, r.Affected);
             }
             bool counted = rows || st is InsertStatement or UpdateStatement or DeleteStatement or MergeStatement;
+            if (_capture != null) return; // inside INSERT … EXEC: the rows go to its target, one DONE for the whole
             _w.Done(_done, (ushort)(Tds.DoneMore | (counted && !_s.NoCount ? Tds.DoneCount : 0)), (ushort)(rows && st is SelectStatement ? 0xC1 : 0xC3), counted ? _rowCount : 0);
         }
 
+        /// <summary>While an INSERT … EXEC runs its procedure: the rows the procedure returns (not sent to the client).</summary>
+        List<object[]> _capture;
+
+        /// <summary>INSERT target [(columns)] EXEC …: the procedure's rows, each inserted as a row of VALUES.</summary>
+        void InsertExec(InsertSpecification spec, ExecuteInsertSource source)
+        {
+            var rows = new List<object[]>();
+            var saved = _capture;
+            _capture = rows;
+            try
+            {
+                Execute(source.Execute);
+                string target = Tokens(spec.Target) + (spec.Columns.Count > 0 ? " (" + string.Join(", ", spec.Columns.Select(Tokens)) + ")" : "");
+                foreach (var row in rows)
+                {
+                    var names = row.Select((v, i) => "@__insert_exec_" + i).ToArray();
+                    for (int i = 0; i < row.Length; i++) _vars[names[i]] = new Var { Type = ValueType(row[i]), Value = row[i] is DBNull ? null : row[i] };
+                    try { Generic(Parse("INSERT INTO " + target + " VALUES (" + string.Join(", ", names) + ")")); }
+                    finally { foreach (var n in names) _vars.Remove(n); }
+                }
+            }
+            finally { _capture = saved; }
+            _rowCount = rows.Count;
+            if (_capture == null) _w.Done(_done, (ushort)(Tds.DoneMore | (_s.NoCount ? 0 : Tds.DoneCount)), 0xC3, rows.Count);
+        }
+
+        static string Tokens(TSqlFragment f) => string.Concat(Enumerable.Range(f.FirstTokenIndex, f.LastTokenIndex - f.FirstTokenIndex + 1).Select(i => f.ScriptTokenStream[i].Text));
+
+        /// <summary>A T-SQL type for a value read back from PostgreSQL.</summary>
+        static string ValueType(object v) => v switch
+        {
+            int => "int", long => "bigint", short => "smallint", byte => "tinyint", bool => "bit", decimal => "decimal(38,10)",
+            double => "float", float => "real", DateTime => "datetime2", DateTimeOffset => "datetimeoffset", TimeSpan => "time",
+            Guid => "uniqueidentifier", byte[] => "varbinary(max)", _ => "nvarchar(max)"
+        };
+
         void Send(PgResult r)
         {
+            if (_capture != null) { _capture.AddRange(r.Rows); return; }
             _w.ColMetadata(r.Columns);
             foreach (var row in r.Rows) _w.Row(r.Columns, row);
         }
@@ -420,6 +459,7 @@ namespace SqlServerStandIn
             string s => s,
             bool b => b ? "1" : "0",
             DateTime d => d.ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture),
+            DateOnly d => d.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture),
             IFormattable f => f.ToString(null, CultureInfo.InvariantCulture),
             _ => v.ToString()
         };
@@ -433,6 +473,9 @@ namespace SqlServerStandIn
         internal static object Coerce(string type, object v)
         {
             if (v == null || v is DBNull) return null;
+            // PostgreSQL's date and time come back as DateOnly and TimeOnly
+            if (v is DateOnly od) v = od.ToDateTime(TimeOnly.MinValue);
+            else if (v is TimeOnly ot) v = ot.ToTimeSpan();
             var m = Regex.Match(type ?? "", @"^(\w+)(?:\((max|\d+)(?:,\s*(\d+))?\))?");
             string name = m.Groups[1].Value;
             var inv = CultureInfo.InvariantCulture;

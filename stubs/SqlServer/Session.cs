@@ -530,11 +530,12 @@ namespace SqlServerStandIn
                         BeginTransaction(w, level switch { 1 => "READ UNCOMMITTED", 3 => "REPEATABLE READ", 4 => "SERIALIZABLE", 5 => "REPEATABLE READ", _ => "READ COMMITTED" });
                         break;
                     case 7: TranCount = Math.Min(TranCount, 1); Commit(w); break;
+                    // SqlClient sends a savepoint's name with its length in bytes, not characters.
                     case 8:
-                        string name = r.ReadByte() is var n && n > 0 ? r.Unicode(n) : null;
+                        string name = r.ReadByte() is var n && n > 0 ? r.Unicode(n / 2) : null;
                         if (name != null) Rollback(w, name); else { TranCount = Math.Min(TranCount, 1); Rollback(w); }
                         break;
-                    case 9: Save(r.BVarChar()); break;
+                    case 9: Save(r.Unicode(r.ReadByte() / 2)); break;
                     default: throw new SqlError(40000, $"Transaction manager request {request} is not supported here.");
                 }
                 w.Done(0xFD, Tds.DoneFinal, 0, 0);

@@ -353,7 +353,9 @@ namespace SqlServerStandIn
                         if (n == 0) return null;
                         if (n == 4) { int dd = ReadUInt16(), mm = ReadUInt16(); return new DateTime(1900, 1, 1).AddDays(dd).AddMinutes(mm); }
                         int days = ReadInt32(); uint ticks = ReadUInt32();
-                        return new DateTime(1900, 1, 1).AddDays(days).AddTicks((long)Math.Round(ticks * (TimeSpan.TicksPerSecond / 300.0)));
+                        // 1/300 s ticks to the millisecond, as SQL Server shows a datetime and as the column keeps it
+                        // (a value read back and sent again, e.g. a data adapter's original value, then compares equal).
+                        return new DateTime(1900, 1, 1).AddDays(days).AddMilliseconds(Math.Round(ticks / 0.3));
                     }
                 case 0x28: return ReadByte() == 0 ? null : DateTime.MinValue.AddDays(ReadDays());
                 case 0x29: case 0x2A: case 0x2B:

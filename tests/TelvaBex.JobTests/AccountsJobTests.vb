@@ -79,9 +79,44 @@ Public Class AccountsJobTests
                                                 box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
                                                 Continue For
                                             End If
-                                            seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
+                                            seen.Add(Said(box))
                                             box.DialogResult = If(box.AcceptButton IsNot Nothing, DialogResult.OK, DialogResult.Yes)
                                             box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            act()
+            Application.DoEvents()
+        End Using
+        Return String.Join(" | ", seen)
+    End Function
+
+    ''' <summary>What a box says: its text fields and its controls' texts.</summary>
+    Private Shared Function Said(box As Form) As String
+        Return String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text)))
+    End Function
+
+    ''' <summary>Runs act; the modal window of the named type it opens is handed to use (closed after if still open), every other box is answered as Boxes does (byDefault: by its default button); returns the boxes' texts.</summary>
+    Friend Shared Function Dialog(act As Action, name As String, use As Action(Of Form), Optional byDefault As Boolean = False) As String
+        Dim seen As New List(Of String), used = False
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            If box.GetType().Name <> name Then
+                                                seen.Add(Said(box))
+                                                If byDefault AndAlso box.AcceptButton IsNot Nothing Then box.AcceptButton.PerformClick() Else box.DialogResult = If(box.AcceptButton IsNot Nothing, DialogResult.OK, DialogResult.Yes)
+                                                box.Close()
+                                            ElseIf Not used Then
+                                                ' Run from the message loop, not this tick (a tick doesn't come again while one runs).
+                                                used = True
+                                                box.BeginInvoke(Sub()
+                                                                    Try
+                                                                        use(box)
+                                                                    Finally
+                                                                        If box.Visible Then box.Close()
+                                                                    End Try
+                                                                End Sub)
+                                            End If
                                         Next
                                     End Sub
             closer.Start()
@@ -101,7 +136,7 @@ Public Class AccountsJobTests
 
     ' Types one line on the journal's entry row: the amount on its side, then Enter on the account cell picks the account
     ' in the search, and the line saves itself.
-    Private Shared Function TypeLine(journal As FrmQaidMaly, account As String, side As String, amount As Decimal) As String
+    Friend Shared Function TypeLine(journal As FrmQaidMaly, account As String, side As String, amount As Decimal) As String
         Dim grid = CType(Prop(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
         Dim row = grid.RowCount - 1
         grid.FocusedRowHandle = row
@@ -168,6 +203,27 @@ Public Class AccountsJobTests
         Behind({"المحاسبة المالية", "الحسابات"}, Sub()
                                                      Using main As New FrmMain()
                                                          Noting(main, AddressOf main.Show)
+                                                         ' The bonuses account's period debit in the trial balance and its line in the profit and loss account
+                                                         ' (other tests post to it too; the stock refresh the final accounts ask about first is answered yes).
+                                                         Dim Figures = Function() As Decimal()
+                                                                           ClosingBoxes(AddressOf Ribbon(main, "BarMezanAlmoraja").PerformClick)
+                                                                           Dim balance = Application.OpenForms.OfType(Of FrmMezanAlmoraja)().Single(), debit = 0D
+                                                                           Try
+                                                                               Dim accounts = Shown(balance, "BtnSearch", "GridView1"), account = Rows(accounts, "TreeNum", "3112")
+                                                                               If account.Count > 0 Then debit = CDec(accounts.GetRowCellValue(account.Single(), "ma"))
+                                                                           Finally
+                                                                               Boxes(AddressOf balance.Close)
+                                                                           End Try
+                                                                           ClosingBoxes(AddressOf Ribbon(main, "BarFinalReport").PerformClick)
+                                                                           Dim final = Application.OpenForms.OfType(Of FrmFinalReport)().Single()
+                                                                           Try
+                                                                               Dim profitAndLoss = Shown(final, "BtnSearch", "GridView2"), line = Rows(profitAndLoss, "ArbahMaAlbayan", "مكافآت نقدية")
+                                                                               Return {debit, If(line.Count = 0, 0D, CDec(profitAndLoss.GetRowCellValue(line.Single(), "ArbahMa")))}
+                                                                           Finally
+                                                                               Boxes(AddressOf final.Close)
+                                                                           End Try
+                                                                       End Function
+                                                         Dim before = Figures()
                                                          ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
                                                          Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single(), number As String
                                                          Try
@@ -190,29 +246,12 @@ Public Class AccountsJobTests
                                                              Dim lines = Shown(statement, "BtnSearch", "GridView1")
                                                              Dim line = Rows(lines, "DocumentNo", number).Single()
                                                              Assert.Equal(250D, CDec(lines.GetRowCellValue(line, "ma")))
-                                                             Assert.Equal(250D, CDec(lines.GetRowCellValue(line, "Melsavel")))
+                                                             Assert.Equal(If(line = 0, 0D, CDec(lines.GetRowCellValue(line - 1, "Melsavel"))) + 250D, CDec(lines.GetRowCellValue(line, "Melsavel")))
                                                          Finally
                                                              Boxes(AddressOf statement.Close)
                                                          End Try
-                                                         ' The trial balance shows it in the period's debit of the account.
-                                                         ClosingBoxes(AddressOf Ribbon(main, "BarMezanAlmoraja").PerformClick)
-                                                         Dim balance = Application.OpenForms.OfType(Of FrmMezanAlmoraja)().Single()
-                                                         Try
-                                                             Dim accounts = Shown(balance, "BtnSearch", "GridView1")
-                                                             Dim account = Rows(accounts, "TreeNum", "3112").Single()
-                                                             Assert.Equal(250D, CDec(accounts.GetRowCellValue(account, "ma")))
-                                                         Finally
-                                                             Boxes(AddressOf balance.Close)
-                                                         End Try
-                                                         ' The final accounts show it in the profit and loss account (the stock refresh they ask about first is answered yes).
-                                                         ClosingBoxes(AddressOf Ribbon(main, "BarFinalReport").PerformClick)
-                                                         Dim final = Application.OpenForms.OfType(Of FrmFinalReport)().Single()
-                                                         Try
-                                                             Dim profitAndLoss = Shown(final, "BtnSearch", "GridView2")
-                                                             Assert.Equal(250D, CDec(profitAndLoss.GetRowCellValue(Rows(profitAndLoss, "ArbahMaAlbayan", "مكافآت نقدية").Single(), "ArbahMa")))
-                                                         Finally
-                                                             Boxes(AddressOf final.Close)
-                                                         End Try
+                                                         ' The trial balance shows it in the period's debit of the account, the final accounts in the profit and loss account.
+                                                         Assert.Equal({before(0) + 250D, before(1) + 250D}, Figures())
                                                      End Using
                                                  End Sub)
     End Sub
@@ -293,11 +332,13 @@ Public Class AccountsJobTests
                                                                            End Try
                                                                            ' This month's run: previewed at 200 (12,000 / 60), posted with its journal entry.
                                                                            ClosingBoxes(AddressOf Ribbon(main, "BarFixedAssetDepreciation").PerformClick)
-                                                                           Dim run = Application.OpenForms.OfType(Of FrmFixedAssetDepreciation)().Single(), qaid As String
+                                                                           Dim run = Application.OpenForms.OfType(Of FrmFixedAssetDepreciation)().Single(), qaid As String, total As Decimal
                                                                            Try
                                                                                Boxes(AddressOf CType(run.Controls.Find("BtnPreview", True).Single(), Button).PerformClick)
                                                                                Dim lines = CType(Prop(run, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                                                                                Assert.Equal(200D, CDec(lines.GetRowCellValue(Rows(lines, "AssetName", "Delivery van").Single(), "DepreciationAmount")))
+                                                                               ' Other tests' assets in the shared company are in the same run and its one entry.
+                                                                               total = Enumerable.Range(0, lines.DataRowCount).Sum(Function(i) CDec(lines.GetRowCellValue(i, "DepreciationAmount")))
                                                                                Assert.Contains("تم ترحيل الإهلاك بقيد رقم", Boxes(AddressOf CType(run.Controls.Find("BtnPost", True).Single(), Button).PerformClick))
                                                                                Dim runs = CType(Prop(run, "GridView2"), DevExpress.XtraGrid.Views.Grid.GridView)
                                                                                Dim posted = Rows(runs, "DepMonth", CStr(Today.Month)).Single()
@@ -306,13 +347,13 @@ Public Class AccountsJobTests
                                                                            Finally
                                                                                Boxes(AddressOf run.Close)
                                                                            End Try
-                                                                           ' The entry shows in the expense account's statement.
+                                                                           ' The entry, the van's 200 with the other assets' months, shows in the expense account's statement.
                                                                            ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
                                                                            Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
                                                                            Try
                                                                                Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "3114")
                                                                                Dim entries = Shown(statement, "BtnSearch", "GridView1")
-                                                                               Assert.Equal(200D, CDec(entries.GetRowCellValue(Rows(entries, "QaidID", qaid).Single(), "ma")))
+                                                                               Assert.Equal(total, CDec(entries.GetRowCellValue(Rows(entries, "QaidID", qaid).Single(), "ma")))
                                                                            Finally
                                                                                Boxes(AddressOf statement.Close)
                                                                            End Try
@@ -389,5 +430,518 @@ Public Class AccountsJobTests
                                         End Try
                                     End Using
                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub ChartOfAccountsAddsAnAccountThroughItsDialogAndShowsIt()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarTree").PerformClick)
+                                                         Dim chart = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmChartOfAccounts")
+                                                         Try
+                                                             Dim tree = CType(Member(chart, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                                                             tree.FocusedNode = tree.FindNodeByFieldValue("TreeNum", "311")
+                                                             ' (other tests may have added expense accounts under it)
+                                                             Dim last = tree.FocusedNode.Nodes.Select(Function(n) CLng(n.GetValue("TreeNum"))).DefaultIfEmpty(3110L).Max()
+                                                             ' A child of the administrative expenses: saved first with no name (the dialog's message), then named.
+                                                             Dim said = Dialog(AddressOf CType(Member(chart, "NewChild"), DevExpress.XtraBars.BarItem).PerformClick, "FrmChartAccountDialog",
+                                                                               Sub(dialog)
+                                                                                   Dim save = CType(Field(dialog, "SaveAccount"), Button)
+                                                                                   save.PerformClick()
+                                                                                   Field(dialog, "ChartAccountName").Text = "Office rent"
+                                                                                   Field(dialog, "TreeNote").Text = "Paid quarterly"
+                                                                                   save.PerformClick()
+                                                                               End Sub)
+                                                             Assert.Contains("أدخل اسم الحساب ونوعه.", said)
+                                                             ' The chart shows it under its parent, numbered after the parent's last child.
+                                                             Dim node = tree.FindNodeByFieldValue("TreeName", "Office rent")
+                                                             Assert.True(node IsNot Nothing, said)
+                                                             Assert.Equal(CStr(last + 1), CStr(node.GetValue("TreeNum")))
+                                                             Assert.Equal("311", CStr(node.ParentNode.GetValue("TreeNum")))
+                                                         Finally
+                                                             Boxes(AddressOf chart.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub CashBoxCardSavesACashBoxWithItsSettlementAccountAndLoadsItBack()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         Dim Card = Function() As Form
+                                                                        ClosingBoxes(AddressOf Ribbon(main, "BarKhazena").PerformClick)
+                                                                        Return Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
+                                                                    End Function
+                                                         Dim box = Card()
+                                                         Try
+                                                             ' No name: the card's message; then a named cash box whose shift shortages settle into the main cash box.
+                                                             Assert.Contains("أدخل اسم الحساب ونوعه.", Boxes(AddressOf CType(Field(box, "SaveAccount"), Button).PerformClick))
+                                                             Field(box, "TreeName").Text = "Branch cash box"
+                                                             Field(box, "MobileNo").Text = "0912345678"
+                                                             Boxes(Sub() Press(Field(box, "ShiftSettlementTreeName"), Keys.Down), "1111")
+                                                             Assert.Equal("", Boxes(AddressOf CType(Field(box, "SaveAccount"), Button).PerformClick))
+                                                         Finally
+                                                             Boxes(AddressOf box.Close)
+                                                         End Try
+                                                         ' Opened again, the card lists it among the cash boxes and loads its settlement account.
+                                                         box = Card()
+                                                         Try
+                                                             Dim list = CType(Member(box, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                                                             list.FocusedNode = list.FindNodeByFieldValue("TreeName", "Branch cash box")
+                                                             Assert.Equal("111", CStr(list.FocusedNode.ParentNode.GetValue("TreeNum")))
+                                                             Boxes(AddressOf CType(Member(box, "CardMenuOpen"), DevExpress.XtraBars.BarItem).PerformClick)
+                                                             Assert.Equal("13", Field(box, "ShiftSettlementTreeID").Text)
+                                                             Assert.Equal("0912345678", Field(box, "MobileNo").Text)
+                                                         Finally
+                                                             Boxes(AddressOf box.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub ChartSettingsSaveTheCardRootsAndReadThemBack()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         Dim Settings = Function() As FrmTreeStatic
+                                                                            ClosingBoxes(AddressOf Ribbon(main, "BarTreeStatic").PerformClick)
+                                                                            Return Application.OpenForms.OfType(Of FrmTreeStatic)().Single()
+                                                                        End Function
+                                                         ' Picks a root in the account search opened by the name box's button.
+                                                         Dim Pick = Sub(form As Form, root As String, account As String)
+                                                                        Dim name = CType(Field(form, "TreeName_" & root), DevExpress.XtraEditors.ButtonEdit)
+                                                                        Boxes(Sub() name.PerformClick(name.Properties.Buttons(0)), account)
+                                                                    End Sub
+                                                         Dim screen = Settings()
+                                                         Try
+                                                             ' It opens on the company's roots: the expense cards under the administrative expenses.
+                                                             Assert.Equal("27", Field(screen, "TreeID_Masrof").Text)
+                                                             Assert.Equal("مصروفات إدارية وعمومية", Field(screen, "TreeName_Masrof").Text)
+                                                             ' Expense cards under the marketing expenses, representatives under the other debtors.
+                                                             Pick(screen, "Masrof", "312")
+                                                             Pick(screen, "Mandob", "116")
+                                                             Assert.Equal("", Boxes(AddressOf CType(Field(screen, "BtnSave"), Button).PerformClick))
+                                                         Finally
+                                                             Boxes(AddressOf screen.Close)
+                                                         End Try
+                                                         screen = Settings()
+                                                         Try
+                                                             Assert.Equal("28", Field(screen, "TreeID_Masrof").Text)
+                                                             Assert.Equal("12", Field(screen, "TreeID_Mandob").Text)
+                                                             Assert.Equal(28D, CDec(SignedInCompany.Session("TreeDr")("TreeID_Masrof")))
+                                                             ' Put back for the other jobs.
+                                                             Pick(screen, "Masrof", "311")
+                                                             Pick(screen, "Mandob", "117")
+                                                             Assert.Equal("", Boxes(AddressOf CType(Field(screen, "BtnSave"), Button).PerformClick))
+                                                         Finally
+                                                             Boxes(AddressOf screen.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub CardSettlementPostsTheCountedAmountIntoTheBank()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      ' The admin has no card box of his own: the screen says so and the account is picked by hand.
+                                                                      Boxes(AddressOf Ribbon(main, "BarQaidTaswyaCard").PerformClick)
+                                                                      Dim screen = Application.OpenForms.OfType(Of FrmQaidMaly)().Single(), number As String
+                                                                      Dim T = Function(name As String) screen.Controls.Find(name, True).Single()
+                                                                      Try
+                                                                          ' The bank itself is where the card money goes: picking it is refused; the card account is taken.
+                                                                          Dim name = CType(T("TreeName"), DevExpress.XtraEditors.ButtonEdit)
+                                                                          Assert.Contains("لا يـمكن إختيار نفس الحسـاب", Boxes(Sub() name.PerformClick(name.Properties.Buttons(0)), "1122"))
+                                                                          Boxes(Sub() name.PerformClick(name.Properties.Buttons(0)), "1121")
+                                                                          ' 60 counted in card slips: posted into the bank, the surplus over the card account's book balance to the variance account.
+                                                                          T("Currda").Text = "60"
+                                                                          T("Note").Text = "Card slips of the day"
+                                                                          Assert.Equal("", Boxes(AddressOf CType(T("BtnAddQaidRow"), Button).PerformClick))
+                                                                          Assert.Equal("0", T("DocumentWait").Text)
+                                                                          number = T("DocumentNo").Text
+                                                                      Finally
+                                                                          Boxes(AddressOf screen.Close)
+                                                                      End Try
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                                                                      Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                      Try
+                                                                          Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "1122")
+                                                                          Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Assert.Equal(60D, CDec(lines.GetRowCellValue(Rows(lines, "DocumentNo", number).Single(), "ma")))
+                                                                      Finally
+                                                                          Boxes(AddressOf statement.Close)
+                                                                      End Try
+                                                                  End Using
+                                                              End Sub)
+    End Sub
+    ' Opens an account card from its ribbon item.
+    Private Shared Function Card(main As FrmMain, item As String) As Form
+        ClosingBoxes(AddressOf Ribbon(main, item).PerformClick)
+        Return Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
+    End Function
+
+    ' Saves a new account under the card's root; returns its number.
+    Private Shared Function NewAccount(main As FrmMain, item As String, name As String) As String
+        Dim box = Card(main, item)
+        Try
+            Field(box, "TreeName").Text = name
+            ' Where other tests have posted on the root itself (the fixed asset tests post on other debtors), the card first asks
+            ' to move those postings to the new account: yes.
+            Dim said = LedgerJobTests.Boxes(AddressOf CType(Field(box, "SaveAccount"), Button).PerformClick)
+            Assert.True(said = "" OrElse said.Contains("الحساب الرئيسي لديه حركة") AndAlso Not said.Contains(" | "), said)
+            Return Field(box, "TreeNum").Text
+        Finally
+            Boxes(AddressOf box.Close)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub RepresentativeAndBankCardsSaveUnderTheirRoots()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         Dim rep = "Rep " & Guid.NewGuid().ToString("N").Substring(0, 6), bank = "Bank " & Guid.NewGuid().ToString("N").Substring(0, 6)
+                                                         ' No name: the representative card's message; then a named representative and a bank.
+                                                         Dim box = Card(main, "BarMandob")
+                                                         Try
+                                                             Assert.Contains("أدخل اسم الحساب ونوعه.", Boxes(AddressOf CType(Field(box, "SaveAccount"), Button).PerformClick))
+                                                         Finally
+                                                             Boxes(AddressOf box.Close)
+                                                         End Try
+                                                         NewAccount(main, "BarMandob", rep)
+                                                         NewAccount(main, "BarBank", bank)
+                                                         ' The other debtors, other creditors and expense cards are the same card on their own roots: one each.
+                                                         Dim others = {({"BarOtherMaden", "Debtor ", "116"}), ({"BarOtherDaen", "Creditor ", "222"}), ({"BarMasrof", "Expense ", "311"})}.Select(Function(c) {c(0), c(1) & Guid.NewGuid().ToString("N").Substring(0, 6), c(2)}).ToArray()
+                                                         For Each other In others
+                                                             NewAccount(main, other(0), other(1))
+                                                         Next
+                                                         ' Opened again, each card lists its account under its root.
+                                                         For Each saved In {({"BarMandob", rep, "117"}), ({"BarBank", bank, "112"})}.Concat(others)
+                                                             box = Card(main, saved(0))
+                                                             Try
+                                                                 Dim list = CType(Member(box, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                                                                 Assert.Equal(saved(2), CStr(list.FindNodeByFieldValue("TreeName", saved(1)).ParentNode.GetValue("TreeNum")))
+                                                             Finally
+                                                                 Boxes(AddressOf box.Close)
+                                                             End Try
+                                                         Next
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub CashSettlementPostsTheCountedCashIntoTheMainCashBox()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      ' A cashier's till, made on the cash box card, is counted and settled.
+                                                                      Dim tillName = "Till " & Guid.NewGuid().ToString("N").Substring(0, 6), till = NewAccount(main, "BarKhazena", tillName)
+                                                                      Assert.StartsWith("111", till)
+                                                                      Boxes(AddressOf Ribbon(main, "BarQaidTaswya").PerformClick)
+                                                                      Dim screen = Application.OpenForms.OfType(Of FrmQaidMaly)().Single(), number As String
+                                                                      Dim T = Function(name As String) screen.Controls.Find(name, True).Single()
+                                                                      Try
+                                                                          ' The main cash box is where the cash goes: picking it is refused; the till is taken.
+                                                                          Dim name = CType(T("TreeName"), DevExpress.XtraEditors.ButtonEdit)
+                                                                          Assert.Contains("لا يـمكن إختيار نفس الحسـاب", Boxes(Sub() name.PerformClick(name.Properties.Buttons(0)), "1111"))
+                                                                          Boxes(Sub() name.PerformClick(name.Properties.Buttons(0)), till)
+                                                                          Assert.Equal(tillName, name.Text)
+                                                                          ' 40 counted in the till: posted into the main cash box.
+                                                                          T("Currda").Text = "40"
+                                                                          T("Note").Text = "Till counted at closing"
+                                                                          Assert.Equal("", Boxes(AddressOf CType(T("BtnAddQaidRow"), Button).PerformClick))
+                                                                          Assert.Equal("0", T("DocumentWait").Text)
+                                                                          number = T("DocumentNo").Text
+                                                                      Finally
+                                                                          Boxes(AddressOf screen.Close)
+                                                                      End Try
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                                                                      Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                      Try
+                                                                          Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "1111")
+                                                                          Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Assert.Equal(40D, CDec(lines.GetRowCellValue(Rows(lines, "DocumentNo", number).Single(), "ma")))
+                                                                      Finally
+                                                                          Boxes(AddressOf statement.Close)
+                                                                      End Try
+                                                                  End Using
+                                                              End Sub)
+    End Sub
+    <Fact>
+    Public Sub FinancialVoucherPaysTwoExpensesFromTheCashBox()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarFinancialTxn").PerformClick)
+                                                                      Dim screen = Application.OpenForms.OfType(Of FrmFinancialVoucher)().Single(), qaid As String
+                                                                      Dim M = Function(n As String) Member(screen, n)
+                                                                      Try
+                                                                          ' The template has no book of financial vouchers: the screen's own button makes one.
+                                                                          If M("BookEditor").Text = "" Then Boxes(Sub() M("BtnCreateBook").PerformClick())
+                                                                          Boxes(Sub() M("MainAccountEditor").PerformClick(M("MainAccountEditor").Properties.Buttons(0)), "1111")
+                                                                          ' Each line's account is picked with the account cell's button; a negative amount leaves the main cash box.
+                                                                          Dim lines = CType(M("LinesView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                                          Dim Line = Function(account As String) As Integer
+                                                                                         lines.FocusedRowHandle = Enumerable.Range(0, lines.RowCount).First(Function(r) Not CBool(lines.GetRowCellValue(r, "IsHeader")) AndAlso Convert.ToString(lines.GetRowCellValue(r, "TreeName")) = "")
+                                                                                         lines.FocusedColumn = lines.Columns("TreeName")
+                                                                                         Dim ellipsis As New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis))
+                                                                                         Boxes(Sub() screen.GetType().GetMethod("RepoAccountButton", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(screen, {M("RepoAccount"), ellipsis}), account)
+                                                                                         Return lines.FocusedRowHandle
+                                                                                     End Function
+                                                                          Dim advertising = Line("3122")
+                                                                          ' Saved with no amount on the line: the screen's message.
+                                                                          Assert.Contains("لا يُقبل صفر", Boxes(Sub() M("BtnVoucherPostingAction").PerformClick()))
+                                                                          lines.SetRowCellValue(advertising, "Amount", -80D)
+                                                                          lines.SetRowCellValue(Line("3121"), "Amount", -20D)
+                                                                          M("NoteEditor").Text = "Leaflets and sales commissions"
+                                                                          Assert.Equal("", Boxes(Sub() M("BtnVoucherPostingAction").PerformClick()))
+                                                                          Assert.Contains("حُفظ واعتُمد", M("StatusLabel").Text)
+                                                                          qaid = M("QaidNumberEditor").Text
+                                                                      Finally
+                                                                          Boxes(AddressOf screen.Close)
+                                                                      End Try
+                                                                      ' Its journal entry shows in the advertising account's statement.
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                                                                      Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                      Try
+                                                                          Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "3122")
+                                                                          Dim entries = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Assert.Equal(80D, CDec(entries.GetRowCellValue(Rows(entries, "QaidID", qaid).Single(), "ma")))
+                                                                      Finally
+                                                                          Boxes(AddressOf statement.Close)
+                                                                      End Try
+                                                                  End Using
+                                                              End Sub)
+    End Sub
+    <Fact>
+    Public Sub DailyJournalMovementListsAPostedEntryWithItsLines()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ' An entry of 45: fuel paid from the main cash box, posted.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
+                                                         Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single(), number As String
+                                                         Try
+                                                             journal.Controls.Find("QaidNote", True).Single().Text = "Fuel for the delivery van"
+                                                             TypeLine(journal, "3221", "Currma", 45D)
+                                                             TypeLine(journal, "1111", "Currda", 45D)
+                                                             number = journal.Controls.Find("DocumentNo", True).Single().Text
+                                                             Boxes(AddressOf CType(journal.Controls.Find("BtnQaidDon", True).Single(), Button).PerformClick)
+                                                         Finally
+                                                             Boxes(AddressOf journal.Close)
+                                                         End Try
+                                                         ' The day's journal movement lists both lines of it.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidHaraka").PerformClick)
+                                                         Dim movement = Application.OpenForms.OfType(Of FrmQaidHaraka)().Single()
+                                                         Try
+                                                             Dim lines = Shown(movement, "BtnSearch", "GridView1")
+                                                             Dim mine = Rows(lines, "DocumentNo", number)
+                                                             Assert.True(mine.Count = 2, number & ": " & String.Join(",", lines.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Select(Function(c) c.FieldName)) & " rows " & lines.RowCount)
+                                                             Assert.Equal({45D, 45D}, mine.Select(Function(r) CDec(lines.GetRowCellValue(r, "ma")) + CDec(lines.GetRowCellValue(r, "da"))))
+                                                         Finally
+                                                             Boxes(AddressOf movement.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub AccountBalancesShowAnAccountsPostedBalance()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ' Customs duties of 70 paid from the main cash box, posted.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
+                                                         Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single()
+                                                         Try
+                                                             journal.Controls.Find("QaidNote", True).Single().Text = "Customs duties paid"
+                                                             TypeLine(journal, "3224", "Currma", 70D)
+                                                             TypeLine(journal, "1111", "Currda", 70D)
+                                                             Boxes(AddressOf CType(journal.Controls.Find("BtnQaidDon", True).Single(), Button).PerformClick)
+                                                         Finally
+                                                             Boxes(AddressOf journal.Close)
+                                                         End Try
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarTreeMelsavel").PerformClick)
+                                                         Dim balances = Application.OpenForms.OfType(Of FrmTreeMelsavel)().Single()
+                                                         Try
+                                                             ' The customs account carries the posted 70.
+                                                             Dim accounts = Shown(balances, "BtnSearch", "GridView1")
+                                                             Assert.Equal(70D, CDec(accounts.GetRowCellValue(Rows(accounts, "TreeNum", "3224").Single(), "TreeMelsavel")))
+                                                         Finally
+                                                             Boxes(AddressOf balances.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
+    Public Sub InventoryItemTransferredIntoAFixedAssetPostsItsEntry()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة", "المخزون", "الفواتير"}, Sub()
+            Using main As New FrmMain()
+                Noting(main, AddressOf main.Show)
+                ' Two copiers bought in at 900 on an approved purchase invoice.
+                StoresJobTests.SaveItem(main, "Copier XR-20", "900", "6221000000614")
+                SalesJobTests.Approved(main, "BarFatoraShra", {"6221000000614", "2", "900"})
+                ClosingBoxes(AddressOf Ribbon(main, "BarFixedAssetInventoryTransfer").PerformClick)
+                Dim screen = Application.OpenForms.OfType(Of FrmFixedAssetInventoryTransfer)().Single(), qaid As String
+                Dim T = Function(name As String) screen.Controls.Find(name, True).Single()
+                Try
+                    ' The copier picked in the item search, the store in its list, the asset, stock and depreciation accounts in
+                    ' the account search (other debtors stands for the asset account, as the chart has no fixed assets account;
+                    ' provisions and bank charges for the depreciation ones, as in the depreciation test).
+                    SalesJobTests.Boxes(Sub() Press(T("ItemName"), Keys.Down), Function() T("ItemName").Text <> "", pick:=Function(box) StoresJobTests.Pick(box, "Copier XR-20"))
+                    Assert.Equal("Copier XR-20", T("ItemName").Text)
+                    LedgerJobTests.Boxes(Sub() Press(T("StoreName"), Keys.Down), "1")
+                    Boxes(Sub() Press(T("AssetTreeName"), Keys.Down), "116")
+                    Boxes(Sub() Press(T("InventoryTreeName"), Keys.Down), "1142")
+                    Boxes(Sub() Press(T("AccumDepTreeName"), Keys.Down), "214")
+                    Boxes(Sub() Press(T("DepExpenseTreeName"), Keys.Down), "3114")
+                    T("AssetName").Text = "Copier, front office"
+                    T("UnitCost").Text = "900"
+                    T("UsefulLifeMonths").Text = "60"
+                    ' Three of the two in stock: refused with the screen's message; then one, posted with its entry.
+                    T("Quantity").Text = "3"
+                    Assert.Contains("رصيد المخزن لا يكفي للتحويل إلى أصل", Boxes(AddressOf CType(T("BtnConvertToAsset"), Button).PerformClick))
+                    T("Quantity").Text = "1"
+                    Dim said = Boxes(AddressOf CType(T("BtnConvertToAsset"), Button).PerformClick)
+                    Assert.Contains("تم التحويل بقيد رقم", said)
+                    qaid = Text.RegularExpressions.Regex.Match(said, "تم التحويل بقيد رقم: (\d+)").Groups(1).Value
+                    ' The screen's list shows the transfer at its cost.
+                    Dim list = CType(Prop(screen, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim row = Enumerable.Range(0, list.RowCount).Single(Function(r) Convert.ToString(list.GetRowCellValue(r, "FixedAssetName")).EndsWith("-Copier, front office"))
+                    Assert.Equal({900D, 1D}, {CDec(list.GetRowCellValue(row, "CostAmount")), CDec(list.GetRowCellValue(row, "Quantity"))})
+                Finally
+                    Boxes(AddressOf screen.Close)
+                End Try
+                ' Its entry puts the 900 on the asset account's statement.
+                ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                Try
+                    Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "116")
+                    Dim entries = Shown(statement, "BtnSearch", "GridView1")
+                    Assert.Equal(900D, CDec(entries.GetRowCellValue(Rows(entries, "QaidID", qaid).Single(), "ma")))
+                Finally
+                    Boxes(AddressOf statement.Close)
+                End Try
+            End Using
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FixedAssetsDashboardCountsANewAssetAfterItsRefresh()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
+            LedgerJobTests.InModule("OpenWorkspaceFixedAssetsDashboard", Sub(workspace, board)
+                ' Its assets and their capitalized cost, after its own refresh button (until they show what is expected).
+                Dim Indicators = Function() {"pnlMetric1", "pnlMetric3"}.Select(Function(metric) Decimal.Parse(CType(Member(Member(board, metric), "lblValue"), Control).Text, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)).ToArray()
+                Dim Refreshed = Function(expected As Decimal()) As Decimal()
+                                    Dim giveUp = Now.AddSeconds(5)
+                                    LedgerJobTests.Boxes(Sub()
+                                                             CType(Member(Member(board, "workspaceFilterBar"), "btnRefresh"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                             Do
+                                                                 Application.DoEvents() : Threading.Thread.Sleep(20)
+                                                             Loop Until Now > giveUp OrElse expected IsNot Nothing AndAlso Indicators().SequenceEqual(expected)
+                                                         End Sub)
+                                    Return Indicators()
+                                End Function
+                Dim before = Refreshed(Nothing)
+                ' A generator of 7,500 over 60 months bought today, saved on the asset card with its depreciation accounts as
+                ' the depreciation test gives them: one asset more and 7,500 more cost.
+                Dim card = LedgerJobTests.Open(Of FrmFixedAssetCard)("BarFixedAssetCard")
+                Dim T = Function(name As String) card.Controls.Find(name, True).Single()
+                Try
+                    T("AssetName").Text = "Standby generator"
+                    T("OriginalCost").Text = "7500"
+                    T("UsefulLifeMonths").Text = "60"
+                    CType(T("AcquisitionDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today
+                    CType(T("InServiceDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today
+                    Boxes(Sub() Press(T("AccumDepTreeName"), Keys.Down), "214")
+                    Boxes(Sub() Press(T("DepExpenseTreeName"), Keys.Down), "3114")
+                    Assert.Equal("", Boxes(AddressOf CType(T("BtnSave"), Button).PerformClick))
+                Finally
+                    Boxes(AddressOf card.Close)
+                End Try
+                Assert.Equal({before(0) + 1D, before(1) + 7500D}, Refreshed({before(0) + 1D, before(1) + 7500D}))
+                ' Its purchase today is in the movement list with its cost.
+                Dim movements = CType(Member(board, "gvDetails"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal(7500D, CDec(movements.GetRowCellValue(Rows(movements, "الأصل", "Standby generator").Single(), "التكلفة")))
+            End Sub)
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReceiptsAndForeignCurrencyDashboardsShowApprovedVouchersAfterTheirRefresh()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"تعدد العملات", "المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            ' A Swiss franc at 3.9, saved on the exchange-rate screen.
+            Dim rates = LedgerJobTests.Open(Of FrmCurrencySarf)("BarCurrencySarf")
+            Try
+                rates.Controls.Find("CurrName", True).Single().Text = "Swiss franc"
+                rates.Controls.Find("CurrSarf", True).Single().Text = "3.9"
+                Assert.Equal("", LedgerJobTests.Click(rates, "BtnSave"))
+            Finally
+                LedgerJobTests.Boxes(AddressOf rates.Close)
+            End Try
+            ' The collections, payments and settlements modules, each opened from its home tile: a receipt of 263 for scrap into
+            ' the main cash box, a payment of 74 for advertising from it, a settlement of 58 drawn from the bank into it (the
+            ' voucher test's typing; approving before the amount is refused).
+            For Each kind In {({"Collections", "BarEsalQabd", "1111", "4211", "263", "Pallets sold"}), ({"Payments", "BarEsalSarf", "3122", "1111", "74", "Posters printed"}), ({"Settlements", "BarEsalTahweel", "1111", "1122", "58", "Change drawn from the bank"})}
+                LedgerJobTests.InModule("workspaceHome_ModuleDefinitionRequested", Sub(workspace, board)
+                    ' Its approved value and approved vouchers, after its own refresh button (until they show what is expected and its
+                    ' movement list, loaded after them, the voucher).
+                    Dim Indicators = Function() {"pnlMetric1", "pnlMetric2"}.Select(Function(metric) Decimal.Parse(CType(Member(Member(board, metric), "lblValue"), Control).Text, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)).ToArray()
+                    Dim movements = CType(Member(board, "gvMovement"), DevExpress.XtraGrid.Views.Grid.GridView), document = ""
+                    Dim Refreshed = Function(expected As Decimal()) As Decimal()
+                                        Dim giveUp = Now.AddSeconds(5)
+                                        LedgerJobTests.Boxes(Sub()
+                                                                 CType(Member(Member(board, "workspaceFilterBar"), "btnRefresh"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                 Do
+                                                                     Application.DoEvents() : Threading.Thread.Sleep(20)
+                                                                 Loop Until Now > giveUp OrElse expected IsNot Nothing AndAlso Indicators().SequenceEqual(expected) AndAlso Rows(movements, "DocumentNo", document).Count > 0
+                                                             End Sub)
+                                        Return Indicators()
+                                    End Function
+                    Dim before = Refreshed(Nothing), amount = CDec(kind(4))
+                    ' Approved: its amount more approved value and one voucher more, listed with its amount.
+                    document = Voucher(LedgerJobTests._main, kind(1), kind(2), kind(3), kind(4), kind(5))
+                    Assert.Equal({before(0) + amount, before(1) + 1D}, Refreshed({before(0) + amount, before(1) + 1D}))
+                    Assert.Equal(amount, CDec(movements.GetRowCellValue(Rows(movements, "DocumentNo", document).Single(), "Amount")))
+                End Sub, kind(0))
+            Next
+            ' 50 francs bought into the main cash box from the bank (the foreign-currency test's typing): the foreign-currency
+            ' module, refreshed, lists the purchase with its 50 francs and their 195.
+            Dim bought = LedgerJobTests.Open(Of FrmCurrencyEsal)("BarCurrencyEsalShra"), number = ""
+            Dim F = Function(name As String) bought.Controls.Find(name, True).Single()
+            Try
+                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(F("TreeName_ma"), Keys.Down), "1111")
+                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(F("TreeName_da"), Keys.Down), "1122")
+                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(F("CurrName_ma"), Keys.Enter), "Swiss franc")
+                LedgerJobTests.Type(F("CurrEsalAlQema_ma"), "50")
+                LedgerJobTests.Type(F("EsalNote"), "Francs bought")
+                Assert.Equal("", LedgerJobTests.Click(bought, "ReceiptPostingAction"))
+                number = F("DocumentNo").Text
+            Finally
+                LedgerJobTests.Boxes(AddressOf bought.Close)
+            End Try
+            LedgerJobTests.InModule("OpenWorkspaceForeignCurrencyDashboard", Sub(workspace, board)
+                Dim list = CType(Member(board, "gvDetails"), DevExpress.XtraGrid.Views.Grid.GridView), giveUp = Now.AddSeconds(5)
+                LedgerJobTests.Boxes(Sub()
+                                         CType(Member(Member(board, "workspaceFilterBar"), "btnRefresh"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                         Do
+                                             Application.DoEvents() : Threading.Thread.Sleep(20)
+                                         Loop Until Now > giveUp OrElse Rows(list, "الرقم", number).Count > 0
+                                     End Sub)
+                Dim mine = Rows(list, "الرقم", number).Single()
+                Assert.Equal({50D, 195D}, {CDec(list.GetRowCellValue(mine, "قيمة العملة")), CDec(list.GetRowCellValue(mine, "القيمة المقابلة"))})
+            End Sub)
+        End Sub)
     End Sub
 End Class

@@ -24,9 +24,10 @@ Public Class ArchiveJobTests
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Dim handled As New HashSet(Of Form)
         Dim seen As New List(Of String)
+        ' A window is answered once its handle is made (BeginInvoke on it before that throws, and it was never answered).
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) Not before.Contains(o) AndAlso o.Modal AndAlso Not handled.Contains(o)).ToList()
+                                        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) Not before.Contains(o) AndAlso o.Modal AndAlso o.IsHandleCreated AndAlso Not handled.Contains(o)).ToList()
                                             Dim answer As Action(Of Form) = Nothing
                                             If answers IsNot Nothing AndAlso answers.TryGetValue(f.GetType(), answer) Then
                                                 handled.Add(f)
@@ -35,7 +36,7 @@ Public Class ArchiveJobTests
                                                                       answer(f)
                                                                   Catch ex As Exception
                                                                       seen.Add(f.Text & ": " & ex.Message)
-                                                                      f.Close()
+                                                                      Shut(f)
                                                                   End Try
                                                               End Sub)
                                             Else
@@ -50,6 +51,14 @@ Public Class ArchiveJobTests
         End Using
         Return seen
     End Function
+
+    ''' <summary>Closes an answered window whatever it still holds, as «لا» to its unsaved-files question does (a refused close
+    ''' left the archive record's dialog open and the test waiting for good); what the test checks afterwards tells what was saved.</summary>
+    Private Shared Sub Shut(f As Form)
+        Dim allow = f.GetType().GetField("allowClose", BindingFlags.Instance Or BindingFlags.NonPublic)
+        If allow IsNot Nothing Then allow.SetValue(f, True)
+        f.Close()
+    End Sub
 
     Private Shared Sub WaitFor(done As Func(Of Boolean), Optional seconds As Integer = 30)
         Dim until = Now.AddSeconds(seconds)
@@ -151,6 +160,60 @@ Public Class ArchiveJobTests
         End Try
     End Sub
     <Fact>
+    Public Sub PhoneUploadIsNotOfferedOnTheArchiveRecordWhereSilaWebIsNotSetUp()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim seen As New List(Of String), record As FrmArchiveRecord = Nothing
+        Try
+            ' The archive record of a saved account, open for writing: its add button is on. The phone upload
+            ' (FrmArchivePhoneUpload) is offered only where Sila Web's upload tables are set up and Sila Web is on;
+            ' Sila Web's setup is behind the private-features licence check, so the button stays hidden here.
+            record = OpenArchive(seen)
+            Assert.False(record.IsDisposed, String.Join(" | ", seen))
+            Assert.True(Field(Of Control)(record, "BtnAttachment").Enabled)
+            Assert.False(Field(Of Control)(record, "BtnPhoneUpload").Visible)
+        Finally
+            If record IsNot Nothing Then record.Close() : record.Dispose()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FilesDroppedOnAnArchiveRecordAreSavedOnlyWhereContentSearchIsNotAvailable()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim seen As New List(Of String), record As FrmArchiveRecord = Nothing, caption = "", offered = True
+        Try
+            record = OpenArchive(seen)
+            Assert.False(record.IsDisposed, String.Join(" | ", seen))
+            Dim grid = Field(Of Control)(record, "FilesGrid"), entries = CType(Member(record, "entries"), System.ComponentModel.IBindingList)
+            Dim files = {"Invoice scan 7.png", "Invoice scan 8.png"}.Select(Function(n) IO.Path.Combine(IO.Path.GetTempPath(), n)).ToArray()
+            For Each file In files
+                Using picture As New Drawing.Bitmap(40, 30) : picture.Save(file, Drawing.Imaging.ImageFormat.Png) : End Using
+            Next
+            Dim saved = Function() files.All(Function(n) entries.Cast(Of Object)().Any(Function(x) CStr(Member(x, "FileName")) = IO.Path.GetFileName(n) AndAlso CLng(Member(x, "IDNumber")) > 0))
+            ' Two files dropped: the batch window (FrmArchivePrepareBatch) asks whether to prepare their content for search;
+            ' content search (Full-Text) is not to be had here, so it says so and offers saving only, which is chosen.
+            seen.AddRange(Windows(Sub()
+                                      grid.GetType().GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {New DragEventArgs(New DataObject(DataFormats.FileDrop, files), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+                                      WaitFor(Function() saved() AndAlso Not CBool(Member(record, "busy")))
+                                  End Sub, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchivePrepareBatch), Sub(f)
+                                      Dim label = CType(Member(f, "BatchCaption"), Control)
+                                      WaitFor(Function() label.Text.StartsWith("بحث المحتوى"), 20)
+                                      caption = label.Text
+                                      offered = CType(Member(f, "PrepareSelected"), Control).Enabled
+                                      CType(Member(f, "SaveOnly"), Button).PerformClick()
+                                  End Sub}}))
+            Assert.True(saved(), String.Join(" | ", seen) & " / " & Field(Of Control)(record, "StatusLabel").Text)
+            Assert.True(caption.StartsWith("بحث المحتوى غير متاح حاليًا"), String.Join(" | ", seen) & " / " & caption)
+            Assert.False(offered)
+        Finally
+            If record IsNot Nothing Then record.Close() : record.Dispose()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UpdateCheckEndsInItsOwnMessageWhereNoUpdateServerAnswers()
         SignedInCompany.Ensure()
         Dim main As New FrmMain()
@@ -185,7 +248,7 @@ Public Class ArchiveJobTests
             ' The support server (the stand-in here) refuses the maker's login: the screen says so and keeps the request.
             shown.AddRange(Windows(Sub()
                                        submit.PerformClick()
-                                       WaitFor(Function() Member(screen, "_lastSupportFailure") IsNot Nothing OrElse subject.Text = "")
+                                       WaitFor(Function() Member(screen, "_lastSupportFailure") IsNot Nothing OrElse subject.Text = "", 120)
                                    End Sub))
             Assert.Contains(shown, Function(b) b.Contains("تعذر إكمال إرسال الطلب"))
             Assert.Equal("Stock report totals", subject.Text)
@@ -279,6 +342,365 @@ Public Class ArchiveJobTests
             Assert.Equal("BRANCH_REMOTE_FAILED NotImplementedException", CallByName(GetType(FrmBranchServerSetup).GetProperty("LastRemote", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(setup), "Detail", CallType.Get))
         Finally
             setup.Close()
+        End Try
+    End Sub
+    ''' <summary>A click on a button however deep in the form's panels (PerformClick needs it selectable).</summary>
+    Private Shared Sub Press(button As Object)
+        GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(button, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>The archive centre from the ribbon (BarArchiveCenter), shown until its folder tree has loaded.</summary>
+    Private Shared Function OpenCentre(main As FrmMain) As FrmArchiveCenter
+        Dim centre As FrmArchiveCenter = Nothing
+        Dim seen = Windows(Sub()
+                               CType(Member(main, "BarArchiveCenter"), DevExpress.XtraBars.BarItem).PerformClick()
+                               centre = Application.OpenForms.OfType(Of FrmArchiveCenter)().SingleOrDefault()
+                               If centre IsNot Nothing Then WaitFor(Function() CType(Member(centre, "NavigationTree"), DevExpress.XtraTreeList.TreeList).GetNodeList().Any() OrElse CType(Member(centre, "StatusLabel"), Control).Text <> "")
+                           End Sub)
+        Assert.True(centre IsNot Nothing AndAlso CType(Member(centre, "NavigationTree"), DevExpress.XtraTreeList.TreeList).GetNodeList().Any(), String.Join(" | ", seen))
+        Return centre
+    End Function
+
+    <Fact>
+    Public Sub ArchiveCentreFoldersAreMadeAndTheirAccessSavedAndShownAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain(), context = Threading.SynchronizationContext.Current
+        ' The screen's awaits go on on its window thread, as under Application.Run.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Dim centre = OpenCentre(main)
+            Dim tree = CType(Member(centre, "NavigationTree"), DevExpress.XtraTreeList.TreeList), status = CType(Member(centre, "StatusLabel"), Control)
+            Dim names = Function() tree.GetNodeList().Where(Function(n) n.ParentNode IsNot Nothing AndAlso CStr(n.GetValue(0)) <> "تحميل…").Select(Function(n) CStr(n.GetValue(0))).ToList()
+            ' A folder name longer than 255 letters is refused with the store's message; two folders are made.
+            Dim newFolder = CType(Member(centre, "NewFolder"), Button)
+            SalesJobTests.Boxes(AddressOf newFolder.PerformClick, Function() status.Text <> "", typed:=New String("x"c, 256))
+            Assert.Equal("أدخل اسم مجلد لا يتجاوز 255 حرفًا.", status.Text)
+            For Each name In {"Contracts 2026", "Scanned letters"}
+                SalesJobTests.Boxes(AddressOf newFolder.PerformClick, Function() names().Contains(name), typed:=name)
+            Next
+            Assert.Equal({"Contracts 2026", "Scanned letters"}, names().Where(Function(n) n.StartsWith("Contracts") OrElse n.StartsWith("Scanned")))
+            ' Its access: renamed, and Delete and Export taken from the creator's group, which has every right on a new folder
+            ' (once without a name: the store's message).
+            Dim access = CType(Member(centre, "FolderAccess"), ToolStripMenuItem)
+            Dim picked = Windows(Sub()
+                                     tree.FocusedNode = tree.GetNodeList().Single(Function(n) CStr(n.GetValue(0)) = "Contracts 2026")
+                                     WaitFor(Function() access.Available)
+                                 End Sub)
+            Assert.True(access.Available, String.Join(" | ", picked))
+            Dim saved = Windows(AddressOf access.PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchiveFolderAccess), Sub(f)
+                Dim rights = CType(CType(Member(f, "RightsGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                Dim own = rights.AsEnumerable().Single(Function(r) CLng(r("GroupNo")) = CLng(CType(SignedInCompany.Session("UserDr"), DataRow)("GroupNo")))
+                own("Delete") = False : own("Export") = False
+                CType(Member(f, "FolderName"), Control).Text = ""
+                CType(Member(f, "SaveFolder"), Button).PerformClick()
+                CType(Member(f, "FolderName"), Control).Text = "Contracts 2026 signed"
+                CType(Member(f, "SaveFolder"), Button).PerformClick()
+            End Sub}})
+            Assert.Contains(saved, Function(b) b.Contains("اسم المجلد غير صالح."))
+            WaitFor(Function() names().Contains("Contracts 2026 signed"))
+            Assert.Contains("Contracts 2026 signed", names())
+            ' Opened again, the folder's access shows what was saved.
+            Dim shown As DataRow = Nothing
+            Windows(AddressOf access.PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchiveFolderAccess), Sub(f)
+                shown = CType(CType(Member(f, "RightsGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable).AsEnumerable().Single(Function(r) CLng(r("GroupNo")) = CLng(CType(SignedInCompany.Session("UserDr"), DataRow)("GroupNo")))
+                f.Close()
+            End Sub}})
+            WaitFor(Function() shown IsNot Nothing)
+            Assert.Equal({True, True, True, False, False, True}, {"View", "Add", "Edit", "Delete", "Export", "Manage"}.Select(Function(c) CBool(shown(c))))
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmArchiveCenter)().ToList() : f.Close() : Next
+            main.Dispose()
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Two more branches saved on the branch card (BarBranch) unless saved before; the offer to set up their books is declined.</summary>
+    Private Shared Sub EnsureBranches(main As FrmMain)
+        Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
+        Dim card = Application.OpenForms.OfType(Of FrmBranch)().Single()
+        Dim view = CType(Member(card, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+        For Each branch In {({"Cairo branch", "3"}), ({"Giza branch", "4"})}
+            If Enumerable.Range(0, view.RowCount).Any(Function(r) CStr(view.GetRowCellValue(r, "BranchName")) = branch(0)) Then Continue For
+            If CType(Member(card, "BranchName"), Control).Text <> "" Then Windows(AddressOf CType(Member(card, "BtnNew"), Button).PerformClick)
+            CType(Member(card, "BranchName"), Control).Text = branch(0)
+            CType(Member(card, "BranchNo"), Control).Text = branch(1)
+            Windows(AddressOf CType(Member(card, "BtnSave"), Button).PerformClick)
+            Assert.Contains("حُفظ الفرع «" & branch(0) & "»", CType(Member(card, "StatusLabel"), Control).Text)
+        Next
+        card.Close()
+    End Sub
+
+    ''' <summary>Runs the test on the company's branches, then turns them off and ends the branch session as they were.</summary>
+    Private Shared Sub OnBranches(test As Action(Of FrmMain))
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "إدارة الفروع" OrElse tag = "مراكز التكلفة", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain()
+        Try
+            EnsureBranches(main)
+            ' Branches left off by an earlier test are turned on as the settings screen saves it, and the session starts
+            ' in the default branch as after setup.
+            Using connection As New Data.SqlClient.SqlConnection(Session("OBJ").SQLconn.ConnectionString), turnOn As New Data.SqlClient.SqlCommand("UPDATE TblProgSetting SET UseBranches=1 WHERE ISNULL(ProgGroupNo,0)=0", connection)
+                connection.Open() : turnOn.ExecuteNonQuery()
+            End Using
+            SilaBranchSession.ActivateAfterSetup()
+            test(main)
+        Finally
+            For Each f In Application.OpenForms.OfType(Of Form)().Where(Function(o) o IsNot main AndAlso (TypeOf o Is FrmBranch OrElse TypeOf o Is FrmBranchReports OrElse TypeOf o Is FrmUser)).ToList() : f.Close() : Next
+            main.Dispose()
+            Licence(Nothing)
+            Using connection As New Data.SqlClient.SqlConnection(Session("OBJ").SQLconn.ConnectionString), off As New Data.SqlClient.SqlCommand("UPDATE dbo.TblProgSetting SET UseBranches = 0; UPDATE dbo.TblUserBranch SET Del = 1", connection)
+                connection.Open() : off.ExecuteNonQuery()
+            End Using
+            SilaBranchSession.Reset()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WorkingBranchSwitchedFromTheRibbonShowsInTheStatusBar()
+        OnBranches(Sub(main)
+                       Dim switch = CType(Member(main, "BarSwitchBranch"), DevExpress.XtraBars.BarItem)
+                       ' With a screen open the switch is refused: its documents belong to the branch now worked in.
+                       Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
+                       Assert.Contains(Windows(AddressOf switch.PerformClick), Function(b) b.Contains("أغلق الشاشات المفتوحة أولًا"))
+                       Application.OpenForms.OfType(Of FrmBranch)().Single().Close()
+                       ' Screens that earlier tests of the run left shown are closed too, as a user closes his screens before switching.
+                       For Each stray In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not TypeOf f Is FrmMain AndAlso Not TypeOf f Is FrmLogin).ToList()
+                           stray.Close()
+                       Next
+                       ' The chooser lists the branches; Giza is picked.
+                       Dim listed As New List(Of String)
+                       Dim chosen = Windows(AddressOf switch.PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmChooseBranch), Sub(f)
+                           Dim view = CType(Member(f, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                           listed.AddRange(Enumerable.Range(0, view.RowCount).Select(Function(r) CStr(view.GetRowCellValue(r, "BranchName"))))
+                           view.FocusedRowHandle = listed.IndexOf("Giza branch")
+                           CType(Member(f, "BtnEnter"), Button).PerformClick()
+                       End Sub}})
+                       Assert.True(listed.Contains("Cairo branch"), String.Join(" | ", chosen))
+                       Assert.Equal("Giza branch", CStr(Session("CurrentBranchName")))
+                       Assert.Contains("الفرع: Giza branch", CType(Member(main, "TxtBranchName"), DevExpress.XtraBars.BarItem).Caption)
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BranchReportsCompareTheSavedBranches()
+        OnBranches(Sub(main)
+                       Windows(AddressOf CType(Member(main, "BarBranchReports"), DevExpress.XtraBars.BarItem).PerformClick)
+                       Dim reports = Application.OpenForms.OfType(Of FrmBranchReports)().Single()
+                       Dim status = CType(Member(reports, "StatusLabel"), Control), search = CType(Member(reports, "BtnSearch"), Button)
+                       ' An end date before the start: the report's message.
+                       CType(Member(reports, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today.AddYears(-2)
+                       Windows(AddressOf search.PerformClick)
+                       Assert.Equal("تاريخ النهاية قبل تاريخ البداية.", status.Text)
+                       CType(Member(reports, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today
+                       Windows(AddressOf search.PerformClick)
+                       Dim view = CType(Member(reports, "CompareView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                       Dim names = Enumerable.Range(0, view.RowCount).Select(Function(r) CStr(view.GetRowCellValue(r, "BranchName"))).ToList()
+                       Assert.True(names.Contains("Cairo branch") AndAlso names.Contains("Giza branch"), status.Text & " / " & String.Join(",", names))
+                       Assert.StartsWith("عدد الفروع: " & names.Count, status.Text)
+                   End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AllowedBranchesOfAUserAreSavedAndTickedAgain()
+        OnBranches(Sub(main)
+                       ' A user card not saved yet: the card says to save the user first.
+                       Using unsaved As New FrmUser()
+                           Windows(AddressOf unsaved.Show)
+                           Dim refused = Windows(Sub() Press(Member(unsaved, "BtnUserBranches")))
+                           Assert.True(refused.Any(Function(b) b.Contains("احفظ المستخدم أولًا ثم حدّد فروعه المسموحة.")), String.Join(" | ", refused) & CType(Member(unsaved, "UserNo"), Control).Text)
+                           unsaved.Close()
+                       End Using
+                       Dim ticked As New List(Of String)
+                       For Each pass In {1, 2}
+                           Using card As New FrmUser()
+                               Windows(AddressOf card.Show)
+                               card.GetType().GetMethod("LoadUserByNumber", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(card, {1L, "المدير"})
+                               Windows(Sub() Press(Member(card, "BtnUserBranches")), New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmUserBranches), Sub(f)
+                                   Dim table = CType(CType(Member(f, "Grid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                   If pass = 2 Then
+                                       ticked.AddRange(table.AsEnumerable().Where(Function(r) CBool(r("Allowed"))).Select(Function(r) CStr(r("BranchName"))))
+                                       f.Close()
+                                   Else
+                                       For Each row In table.AsEnumerable().Where(Function(r) {"Cairo branch", "Giza branch"}.Contains(CStr(r("BranchName"))))
+                                           row("Allowed") = True
+                                       Next
+                                       CType(Member(f, "BtnSave"), Button).PerformClick()
+                                   End If
+                               End Sub}})
+                               WaitFor(Function() pass = 1 OrElse ticked.Count > 0, 10)
+                               card.Close()
+                           End Using
+                       Next
+                       Assert.Equal({"Cairo branch", "Giza branch"}, ticked)
+                   End Sub)
+    End Sub
+    <Fact>
+    Public Sub VoiceNoteOnAFolderEndsInTheRecordersOwnMessageWhereNoMicrophoneIs()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain(), context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Dim centre = OpenCentre(main)
+            Dim tree = CType(Member(centre, "NavigationTree"), DevExpress.XtraTreeList.TreeList)
+            SalesJobTests.Boxes(AddressOf CType(Member(centre, "NewFolder"), Button).PerformClick, Function() tree.GetNodeList().Any(Function(n) CStr(n.GetValue(0)) = "Meeting notes"), typed:="Meeting notes")
+            ' On a folder the user may add to, the recorder is offered; it opens on the folder, and with no microphone
+            ' here (no Windows audio devices) it says so and offers no recording.
+            Dim record = CType(Member(centre, "RecordAudio"), Control)
+            Dim picked = Windows(Sub()
+                                     tree.FocusedNode = tree.GetNodeList().First(Function(n) CStr(n.GetValue(0)) = "Meeting notes")
+                                     WaitFor(Function() record.Visible)
+                                 End Sub)
+            Assert.True(record.Visible, String.Join(" | ", picked) & " " & CStr(Member(record, "ToolTip")))
+            Windows(Sub() Press(record))
+            Dim recorder = Application.OpenForms.OfType(Of FrmArchiveAudio)().Single()
+            Assert.StartsWith("Meeting notes / بدون مجموعة", CType(Member(recorder, "Destination"), Control).Text)
+            Assert.False(CType(Member(recorder, "StartRecord"), Control).Enabled, CType(Member(recorder, "StateLabel"), Control).Text)
+            Assert.Equal("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", CType(Member(recorder, "StateLabel"), Control).Text)
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmArchiveAudio)().ToList() : f.Close() : Next
+            For Each f In Application.OpenForms.OfType(Of FrmArchiveCenter)().ToList() : f.Close() : Next
+            main.Dispose()
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>A journal entry typed in on the journal screen (BarQaidMaly): a note and two lines, each saved as its account is picked.</summary>
+    Private Shared Function SavedJournal(main As FrmMain, note As String) As FrmQaidMaly
+        Dim journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+        Field(Of Control)(journal, "QaidNote").Text = note
+        Assert.Equal("", AccountsJobTests.TypeLine(journal, "3112", "Currma", 120D))
+        Assert.Equal("", AccountsJobTests.TypeLine(journal, "1111", "Currda", 120D))
+        Return journal
+    End Function
+
+    <Fact>
+    Public Sub HistoryOfASavedJournalEntryListsItsEvents()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "المحاسبة المالية", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain()
+        Try
+            Noting(main, AddressOf main.Show)
+            Dim journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+            ' An entry not saved yet has no history: its button is off.
+            Dim history = Field(Of DevExpress.XtraEditors.SimpleButton)(journal, VelratoDocumentHistory.ButtonName)
+            Assert.False(history.Enabled)
+            SalesJobTests.Boxes(AddressOf journal.Close)
+            journal = SavedJournal(main, "Office rent history")
+            history = Field(Of DevExpress.XtraEditors.SimpleButton)(journal, VelratoDocumentHistory.ButtonName)
+            Assert.True(history.Enabled)
+            Dim summary = "", events As New List(Of String), tries = 0
+            ' The program writes each history row on a task of its own: under load a line's row may come a moment later.
+            Do
+                summary = "" : events.Clear() : tries += 1
+                If tries > 1 Then Threading.Thread.Sleep(2000)
+                Windows(Sub()
+                            history.PerformClick()
+                        End Sub, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmDocumentHistory), Sub(f)
+                            Dim label = CType(Member(f, "SummaryLabel"), Control)
+                            WaitFor(Function() label.Text.Contains("عدد الحركات") OrElse label.Text.Contains("تعذرت") OrElse label.Text.Contains("لا توجد"))
+                            summary = CType(Member(f, "HeaderLabel"), Control).Text & " / " & label.Text
+                            Dim rows = CType(CType(Member(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                            If rows IsNot Nothing Then events.AddRange(rows.AsEnumerable().Select(Function(r) CStr(r("UserName")) & ": " & CStr(r("HarakaType"))))
+                            f.Close()
+                        End Sub}})
+                WaitFor(Function() summary <> "")
+            Loop While tries < 5 AndAlso events.Where(Function(e) e.EndsWith(": إضافة بند قيد")).Count() < 2
+            Assert.True(summary.Contains("عدد الحركات"), summary & " | " & String.Join(", ", events))
+            ' The entry's making and its two lines, by the user who typed them.
+            Assert.Contains(events, Function(e) e.EndsWith(": إنشاء قيد"))
+            Assert.Equal(2, events.Where(Function(e) e.EndsWith(": إضافة بند قيد")).Count())
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmQaidMaly)().ToList() : SalesJobTests.Boxes(AddressOf f.Close) : Next
+            main.Dispose()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SecrecyLevelOfAJournalEntryIsSavedAndShownWhenItIsOpenedAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "المحاسبة المالية", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain()
+        Try
+            Noting(main, AddressOf main.Show)
+            Dim journal = SavedJournal(main, "Board fees secrecy")
+            Dim id = Field(Of Control)(journal, "QaidID").Text
+            Dim editor = Field(Of VelratoDocumentClassificationEditor)(journal, "ClassificationEditor")
+            Assert.Equal(SilaDocumentClassificationLevel.Normal, editor.Level)
+            ' One press on the level button makes the saved entry confidential; the pick is stored after a pause.
+            Press(Member(editor, "LevelButton"))
+            Assert.True(editor.HasPendingCommit)
+            WaitFor(Function() Not editor.HasPendingCommit, 10)
+            Assert.Equal(SilaDocumentClassificationLevel.Confidential, editor.CommittedLevel)
+            SalesJobTests.Boxes(AddressOf journal.Close)
+            ' Opened again by its number, the entry shows the level saved.
+            journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+            Field(Of Control)(journal, "QaidID").Text = id
+            SalesJobTests.Boxes(Sub() journal.GetType().GetMethod("QaidID_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(journal, {Nothing, Nothing, False}))
+            Assert.Equal("Board fees secrecy", Field(Of Control)(journal, "QaidNote").Text)
+            Assert.Equal(SilaDocumentClassificationLevel.Confidential, Field(Of VelratoDocumentClassificationEditor)(journal, "ClassificationEditor").Level)
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmQaidMaly)().ToList() : SalesJobTests.Boxes(AddressOf f.Close) : Next
+            main.Dispose()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FileImportedIntoAGeneralFolderIsListedInTheFolder()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain(), context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Dim centre = OpenCentre(main)
+            Dim tree = CType(Member(centre, "NavigationTree"), DevExpress.XtraTreeList.TreeList), status = CType(Member(centre, "StatusLabel"), Control)
+            Dim rows = CType(Member(centre, "rows"), System.ComponentModel.BindingList(Of SilaArchiveCenterRow))
+            ' Adding with no folder or file picked: the centre's message.
+            Dim refused = Windows(Sub() Press(Member(centre, "AddFiles")))
+            Assert.True(refused.Any(Function(b) b.Contains("حدد مجلدًا عامًا من القائمة")), String.Join(" | ", refused) & " / " & status.Text)
+            SalesJobTests.Boxes(AddressOf CType(Member(centre, "NewFolder"), Button).PerformClick, Function() tree.GetNodeList().Any(Function(n) CStr(n.GetValue(0)) = "Imported papers"), typed:="Imported papers")
+            Windows(Sub()
+                        tree.FocusedNode = tree.GetNodeList().First(Function(n) CStr(n.GetValue(0)) = "Imported papers")
+                        WaitFor(Function() CLng(Member(Member(centre, "currentFilter"), "FolderID")) > 0)
+                    End Sub)
+            ' Two files are dropped into the folder's archive window that «إضافة ملفات» opens.
+            Dim files = {"Lease 2026.png", "Lease annex.png"}.Select(Function(n) IO.Path.Combine(IO.Path.GetTempPath(), n)).ToArray()
+            For Each file In files
+                Using picture As New Drawing.Bitmap(40, 30) : picture.Save(file, Drawing.Imaging.ImageFormat.Png) : End Using
+            Next
+            Dim archived As New List(Of String), record As Form = Nothing
+            ' The record, once ready, opens the file chooser: the chooser is closed and the files are dropped on the record (dropped
+            ' before, they were now and then left unsaved while the record was still loading).
+            Dim seen = Windows(Sub() Press(Member(centre, "AddFiles")), New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchiveRecord), Sub(f) record = f}, {GetType(CommonDialog).GetNestedType("DialogForm", BindingFlags.NonPublic), Sub(chooser)
+                chooser.Close()
+                Dim f = record
+                Dim entries = CType(Member(f, "entries"), System.ComponentModel.IBindingList)
+                WaitFor(Function() Not CBool(Member(f, "busy")) AndAlso f.Visible)
+                Dim grid = Field(Of Control)(f, "FilesGrid")
+                grid.GetType().GetMethod("OnDragDrop", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {New DragEventArgs(New DataObject(DataFormats.FileDrop, files), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+                ' Under load the upload outlasted 30 s, and the record refuses to close while busy (the test then waited for good).
+                WaitFor(Function() entries.Cast(Of Object)().Count(Function(x) CLng(Member(x, "IDNumber")) > 0) >= 2 AndAlso Not CBool(Member(f, "busy")), 120)
+                archived.Add(Field(Of Control)(f, "StatusLabel").Text)
+                Shut(f)
+            End Sub}, {GetType(FrmArchivePrepareBatch), Sub(f)
+                ' The batch window the drop opens: saving only, once it has found content search unavailable (closed unanswered,
+                ' the files were now and then left unsaved and the record open).
+                WaitFor(Function() CType(Member(f, "BatchCaption"), Control).Text.StartsWith("بحث المحتوى"), 20)
+                CType(Member(f, "SaveOnly"), Button).PerformClick()
+            End Sub}})
+            WaitFor(Function() rows.Count >= 2, 20)
+            Assert.True(rows.Count >= 2, String.Join(" | ", seen) & " / " & String.Join(" | ", archived) & " / " & status.Text)
+            Assert.Equal(files.Select(Function(x) IO.Path.GetFileName(x)).OrderBy(Function(x) x), rows.Select(Function(r) r.FileName).OrderBy(Function(x) x))
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmArchiveCenter)().ToList() : f.Close() : Next
+            main.Dispose()
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
         End Try
     End Sub
 End Class

@@ -14,10 +14,11 @@ Public Class HeadlessJobTests
         Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
         Call New VelratoServiceConnectionConfig With {.ServerName = "127.0.0.1", .AccessPort = If(port, ""), .UserName = "sa", .Password = "Telva.Local1", .RegistryDatabase = "A_TelvaBex"}.Save()
         Dim host = GetType(FrmLogin).Assembly.GetType("TelvaBex.SilaHeadlessCompanyHost", True)
-        ' The host takes the service's connection into the program's settings; the port setting is put back after.
-        Dim settings = CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        ' The host takes the service's connection into the program's settings (its server without the port); they are put back after.
+        Dim settings = ConnectionSettings()
+        Dim saved = settings.PropertyValues.Cast(Of Configuration.SettingsPropertyValue)().ToDictionary(Function(p) p.Name, Function(p) p.PropertyValue)
         Dim modulePort = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort")
-        Dim ports = {settings("AccessPort"), modulePort.GetValue(Nothing)}
+        Dim ports = {modulePort.GetValue(Nothing)}
         Dim args As Object() = {New ReadOnlyCollection(Of String)({"--sila-service-company", database}), 0}
         Dim context = Threading.SynchronizationContext.Current
         Assert.True(CBool(host.GetMethod("TryHandle").Invoke(Nothing, args)))
@@ -35,7 +36,8 @@ Public Class HeadlessJobTests
         End Using
         ' The desktop's screens of the later tests in this process show their messages again.
         host.GetField("_isHeadless", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
-        settings("AccessPort") = ports(0) : modulePort.SetValue(Nothing, ports(1))
+        For Each value In saved : settings(value.Key) = value.Value : Next
+        settings.Save() : modulePort.SetValue(Nothing, ports(0))
         Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", Nothing)
         Assert.Contains("خدمات الجهاز الرئيسي تعمل لهذه الشركة", status)
         Assert.EndsWith("STATE متوقفة", IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(root, "logs"), "company-*").Single()).TrimEnd())
@@ -133,6 +135,34 @@ Public Class HeadlessJobTests
                 agent.Kill()
             End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub CashierAgent_InstallRunsItAtLogonAndStartsItUninstallRemovesBoth()
+        ' `TelvaBex.exe --cashier-agent-install` / `--cashier-agent-uninstall` for a user of their own (home folder, registry).
+        Dim home = IO.Path.Combine(IO.Path.GetTempPath(), "cashier-user-" & Guid.NewGuid().ToString("N"))
+        Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TelvaBex.exe")
+        Dim run = Function(flag As String)
+                      Dim start As New ProcessStartInfo("mono", """" & exe & """ " & flag) With {.UseShellExecute = False}
+                      start.EnvironmentVariables("HOME") = home : start.EnvironmentVariables("XDG_DATA_HOME") = IO.Path.Combine(home, "data")
+                      Using p = Process.Start(start) : p.WaitForExit() : Return p.ExitCode : End Using
+                  End Function
+        Dim runKey = IO.Path.Combine(home, ".mono", "registry", "CurrentUser", "software", "microsoft", "windows", "currentversion", "run", "values.xml")
+        Dim log = IO.Path.Combine(home, "data", "VelratoTechnology", "TelvaBex", "CashierAgent", "agent.log")
+        Assert.Equal(0, run("--cashier-agent-install"))
+        Assert.Contains("&quot;" & exe & "&quot; --cashier-agent<", IO.File.ReadAllText(runKey))
+        ' The agent it started writes its start line with its process number.
+        Dim until = Now.AddSeconds(90)
+        While Not (IO.File.Exists(log) AndAlso IO.File.ReadAllText(log).Contains("START pid=")) AndAlso Now < until : Threading.Thread.Sleep(200) : End While
+        Dim pid = CInt(Text.RegularExpressions.Regex.Match(IO.File.ReadAllText(log), "START pid=(\d+)").Groups(1).Value)
+        Try
+            Assert.Equal(0, run("--cashier-agent-uninstall"))
+            Assert.DoesNotContain("VelratoCashierAgent", IO.File.ReadAllText(runKey))
+            Assert.False(IO.File.Exists(log))
+        Finally
+            Using agent = Process.GetProcessById(pid) : agent.Kill() : agent.WaitForExit() : End Using
+            IO.Directory.Delete(home, True)
+        End Try
     End Sub
 
     <Fact>

@@ -7,16 +7,17 @@ Imports TelvaBex
 ' they open is what an activated licence gives.
 Public Class SalesJobTests
 
-    Private Shared Sub Licence(answer As Func(Of String, Boolean?))
+    Friend Shared Sub Licence(answer As Func(Of String, Boolean?))
         GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens (Yes/OK, or the answer given; an input box gets typed first) and returns their texts.</summary>
-    Private Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes, Optional typed As String = Nothing) As String
+    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens that pick doesn't take (Yes/OK, or the answer given; an input box gets typed first) and returns their texts.</summary>
+    Friend Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes, Optional typed As String = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing) As String
         Dim seen As New List(Of String)
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                            If pick IsNot Nothing AndAlso pick(box) Then Continue For
                                             Dim input = All(box).OfType(Of TextBox)().FirstOrDefault()
                                             If typed IsNot Nothing AndAlso input IsNot Nothing Then input.Text = typed
                                             seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text))))
@@ -36,7 +37,7 @@ Public Class SalesJobTests
         Return {c}.Concat(c.Controls.Cast(Of Control)().SelectMany(AddressOf All))
     End Function
 
-    Private Shared Function Open(Of T As Form)(main As FrmMain, bar As String) As T
+    Friend Shared Function Open(Of T As Form)(main As FrmMain, bar As String) As T
         Dim item = CType(GetType(FrmMain).GetProperty(bar, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
         Dim shown = Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of T)().Any())
         Dim form = Application.OpenForms.OfType(Of T)().FirstOrDefault()
@@ -44,7 +45,7 @@ Public Class SalesJobTests
         Return form
     End Function
 
-    Private Shared Function Click(form As Control, button As String, Optional done As Func(Of Boolean) = Nothing) As String
+    Friend Shared Function Click(form As Control, button As String, Optional done As Func(Of Boolean) = Nothing) As String
         Return Boxes(AddressOf CType(Field(form, button), Button).PerformClick, done)
     End Function
 
@@ -57,7 +58,7 @@ Public Class SalesJobTests
     Private Shared _itemsMade As Boolean
 
     ''' <summary>The two items the invoices sell and buy, made once on the item card: name, unit, sale price and barcode.</summary>
-    Private Shared Sub EnsureItems(main As FrmMain)
+    Friend Shared Sub EnsureItems(main As FrmMain)
         If _itemsMade Then Return
         Dim card = Open(Of FrmItem)(main, "BarItem")
         For Each item In {({"Rice bag 5kg", "كيس", "30", "6221000000066"}), ({"Olive oil 1L", "زجاجة", "45", "6221000000073"})}
@@ -115,7 +116,7 @@ Public Class SalesJobTests
                         Assert.DoesNotContain("تعذر", Click(invoice, "BtnSaveItem", Function() idle() AndAlso Field(invoice, "ItemID").Text = ""))
                     Next
                     ' Approving posts it (its journal in the same step) and leaves it no longer waiting.
-                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Posted(invoice)))
                     Assert.Equal("0", Field(invoice, "DocumentWait").Text)
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
@@ -141,7 +142,7 @@ Public Class SalesJobTests
     End Sub
 
     ''' <summary>Enters each line (barcode, quantity, price) on the invoice and saves it; returns the boxes each save showed.</summary>
-    Private Shared Function Lines(invoice As FrmFatora, ParamArray entered()() As String) As String()
+    Friend Shared Function Lines(invoice As FrmFatora, ParamArray entered()() As String) As String()
         Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
         Dim idle = Function() Not CBool(busy.GetValue(invoice))
         Boxes(Sub() Return, Function() idle() AndAlso Field(invoice, "StoreID").Text <> "")
@@ -153,12 +154,18 @@ Public Class SalesJobTests
                               End Function).ToArray()
     End Function
 
+    ''' <summary>Approved with its journal entry posted, so the invoice may be closed: closing releases the invoice's busy flag,
+    ''' which a posting still running then meets (on the stand-in it fails as a deadlock victim, 1205).</summary>
+    Private Shared Function Posted(invoice As Form) As Boolean
+        Return Field(invoice, "DocumentWait").Text = "0" AndAlso CDec("0" & Field(invoice, "QaidID").Text) <> 0
+    End Function
+
     ''' <summary>An invoice of one line typed in on the ribbon item's screen and approved; its number.</summary>
-    Private Shared Function Approved(main As FrmMain, bar As String, line As String()) As String
+    Friend Shared Function Approved(main As FrmMain, bar As String, line As String()) As String
         Dim invoice = Open(Of FrmFatora)(main, bar)
         Try
             Lines(invoice, line)
-            Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+            Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Posted(invoice)))
             Return Field(invoice, "FatoraID").Text
         Finally
             Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
@@ -194,7 +201,7 @@ Public Class SalesJobTests
                     Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said(0))
                     Assert.Equal({"", ""}, said.Skip(1))
                     ' Approving posts it: the total, and the journal entry numbered on the invoice.
-                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0"))
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Posted(invoice)))
                     Assert.Equal(340D, CDec(Field(invoice, "CurrFatoraTotal").Text))
                     Assert.NotEqual(0D, CDec("0" & Field(invoice, "QaidID").Text))
                 Finally
@@ -231,7 +238,7 @@ Public Class SalesJobTests
                     Assert.Equal({"زجاجة", "45"}, {Field(back, "UnitName").Text, CDec(Field(back, "CurrSar").Text).ToString("0.##")})
                     Field(back, "FatoraKmia").Text = "2"
                     Assert.Equal("", Click(back, "BtnSaveItem", Function() Field(back, "ItemID").Text = ""))
-                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Field(back, "DocumentWait").Text = "0"))
+                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Posted(back)))
                     Assert.Equal(90D, CDec(Field(back, "CurrFatoraTotal").Text))
                 Finally
                     Boxes(AddressOf back.Close, answer:=DialogResult.No)
@@ -323,7 +330,7 @@ Public Class SalesJobTests
                     Field(back, "FatoraKmia").Text = "3"
                     Assert.Equal("", Click(back, "BtnSaveItem", Function() Field(back, "ItemID").Text = ""))
                     ' Approving posts it: the total, and the journal entry numbered on the return.
-                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Field(back, "DocumentWait").Text = "0"))
+                    Assert.Equal("", Click(back, "BtnFatoraDon", Function() Posted(back)))
                     Assert.Equal(66D, CDec(Field(back, "CurrFatoraTotal").Text))
                     Assert.NotEqual(0D, CDec("0" & Field(back, "QaidID").Text))
                 Finally
@@ -336,10 +343,10 @@ Public Class SalesJobTests
             Licence(Nothing)
         End Try
     End Sub
-    ''' <summary>The customer card opened from the ribbon (the card router's FrmAccountCard, a Friend type).</summary>
-    Private Shared Function CustomerCard(main As FrmMain) As Form
+    ''' <summary>The customer or supplier card opened from the ribbon (the card router's FrmAccountCard, a Friend type).</summary>
+    Friend Shared Function AccountCard(main As FrmMain, Optional item As String = "BarCustomer") As Form
         Dim isCard = Function(f As Form) f.GetType().Name = "FrmAccountCard"
-        Dim bar = CType(Member(main, "BarCustomer"), DevExpress.XtraBars.BarItem)
+        Dim bar = CType(Member(main, item), DevExpress.XtraBars.BarItem)
         Dim shown = Boxes(AddressOf bar.PerformClick, Function() Application.OpenForms.Cast(Of Form)().Any(isCard))
         Dim card = Application.OpenForms.Cast(Of Form)().FirstOrDefault(isCard)
         Assert.True(card IsNot Nothing, shown)
@@ -352,7 +359,7 @@ Public Class SalesJobTests
         Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                Dim card = CustomerCard(main)
+                Dim card = AccountCard(main)
                 Try
                     ' Saved without a name, the card asks for one; with a name it saves under the customers' root.
                     Assert.Contains("أدخل اسم الحساب ونوعه.", Click(card, "SaveAccount"))
@@ -363,7 +370,7 @@ Public Class SalesJobTests
                     card.Close()
                 End Try
                 ' Opened again, the card's list of customers holds it, level 3 under the customers' root.
-                card = CustomerCard(main)
+                card = AccountCard(main)
                 Try
                     Dim list = CType(Member(card, "TreeList1"), DevExpress.XtraTreeList.TreeList)
                     Boxes(Sub() Return, Function() list.FindNodeByFieldValue("TreeName", "Nadia Salem Trading") IsNot Nothing)
@@ -402,5 +409,771 @@ Public Class SalesJobTests
         Finally
             Licence(Nothing)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub CustomerGroupRefusesANamelessGroupSavesOneWithTwoAccountsAndFindsItAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                Dim groups = Open(Of FrmCustomerGroups)(main, "BarCustomerGroup"), linked As New List(Of String)
+                Try
+                    Dim list = CType(Member(groups, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    ' Saved without a name, the screen asks for the data it needs.
+                    Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(groups, "BtnSave"))
+                    Field(groups, "CustomerGroupName").Text = "Wholesale customers"
+                    Field(groups, "CustomerMaxMelsavel").Text = "5000" : Field(groups, "CustomerEstehqaqDay").Text = "30"
+                    ' Saved, the group opens the account search again and again: two accounts numbered 11… are searched for and
+                    ' picked, then it is closed.
+                    Dim searched = Date.MinValue, giveUp = Now.AddSeconds(60)
+                    Dim shown = Boxes(Sub() CType(Field(groups, "BtnSave"), Button).PerformClick(), Function() list.RowCount = 2, pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmSearchTree Then Return False
+                            Dim accounts = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            Dim free = Enumerable.Range(0, accounts.RowCount).Where(Function(r) Not linked.Contains(CStr(accounts.GetRowCellValue(r, "TreeName")))).ToList()
+                            If linked.Count = 2 OrElse Now > giveUp Then
+                                box.Close()
+                            ElseIf Not free.Any() AndAlso Now > searched.AddSeconds(3) Then
+                                searched = Now
+                                Dim text = Field(box, "TxtSearch")
+                                text.Text = "11"
+                                GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(text, {New KeyEventArgs(Keys.Enter)})
+                            ElseIf free.Any() Then
+                                accounts.FocusedRowHandle = free(0)
+                                linked.Add(CStr(accounts.GetRowCellValue(free(0), "TreeName")))
+                                box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                            End If
+                            Return True
+                        End Function)
+                    Assert.True(list.RowCount = 2, shown & " | group " & Field(groups, "CustomerGroupID").Text)
+                Finally
+                    groups.Close()
+                End Try
+                ' Opened again, the saved group found by its name in the group search: its values and its two accounts come back.
+                groups = Open(Of FrmCustomerGroups)(main, "BarCustomerGroup")
+                Try
+                    Dim list = CType(Member(groups, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Assert.Equal(0, list.RowCount)
+                    Dim search = CType(Field(groups, "CustomerGroupName"), DevExpress.XtraEditors.ButtonEdit), giveUp = Now.AddSeconds(30)
+                    Boxes(Sub() search.PerformClick(search.Properties.Buttons(0)), Function() list.RowCount = 2, pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmSearch Then Return False
+                            Dim found = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            Dim r = Enumerable.Range(0, found.RowCount).Where(Function(i) CStr(found.GetRowCellValue(i, "name")) = "Wholesale customers").DefaultIfEmpty(-1).First()
+                            If r < 0 Then
+                                If Now > giveUp Then box.Close()
+                                Return True
+                            End If
+                            found.FocusedRowHandle = r
+                            box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                            Return True
+                        End Function)
+                    Assert.Equal({"Wholesale customers", "5000", "30"}, {Field(groups, "CustomerGroupName").Text, CDec(Field(groups, "CustomerMaxMelsavel").Text).ToString("0.##"), CDec(Field(groups, "CustomerEstehqaqDay").Text).ToString("0.##")})
+                    Assert.Equal(linked.OrderBy(Function(n) n), Enumerable.Range(0, list.RowCount).Select(Function(r) CStr(list.GetRowCellValue(r, "TreeNum")) & " - " & CStr(list.GetRowCellValue(r, "TreeName"))).OrderBy(Function(n) n))
+                Finally
+                    groups.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SupplierCardRefusesANamelessSupplierAndLoadsASavedOneBackUnderTheSuppliersRoot()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                Dim card = AccountCard(main, "BarSupplier")
+                Try
+                    Assert.EndsWith("بطاقة مورد", card.Text)
+                    Assert.Contains("أدخل اسم الحساب ونوعه.", Click(card, "SaveAccount"))
+                    Field(card, "TreeName").Text = "Delta Foods Supply"
+                    Field(card, "MobileNo").Text = "501234567" : Field(card, "TreeCity").Text = "Jeddah"
+                    Dim said = Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                    Assert.True(CDec("0" & Field(card, "TreeID").Text) <> 0, said)
+                Finally
+                    card.Close()
+                End Try
+                ' Opened again, the supplier is listed under the suppliers' root; Enter on it loads its phone and city.
+                card = AccountCard(main, "BarSupplier")
+                Try
+                    Dim list = CType(Member(card, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                    Boxes(Sub() Return, Function() list.FindNodeByFieldValue("TreeName", "Delta Foods Supply") IsNot Nothing)
+                    Dim node = list.FindNodeByFieldValue("TreeName", "Delta Foods Supply")
+                    Assert.True(node IsNot Nothing, String.Join(" | ", list.GetNodeList().Select(Function(n) n.GetValue("TreeName"))))
+                    Assert.Equal(CDec(CType(Session("TreeDr"), DataRow)("TreeID_Supplier")), CDec(node.GetValue("TreeParentID")))
+                    list.FocusedNode = node
+                    Boxes(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(list, {New KeyEventArgs(Keys.Enter)}), Function() Field(card, "MobileNo").Text <> "")
+                    Assert.Equal({"Delta Foods Supply", "501234567", "Jeddah"}, {Field(card, "TreeName").Text, Field(card, "MobileNo").Text, Field(card, "TreeCity").Text})
+                Finally
+                    card.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub InvoicePaymentTakesADiscountAndPartCashAndShowsThemWhenTheInvoiceIsReadBack()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay"), sold As String
+                Try
+                    Lines(invoice, {"6221000000066", "2", "30"}, {"6221000000073", "2", "45"})
+                    ' Approving with the payment screen asked for: a discount above the total is refused with its message;
+                    ' then 15 off the 150 and 100 paid in cash leave 35 to pay.
+                    CType(Field(invoice, "ChShowSadadForm"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                    Dim tries = 0
+                    Dim shown = Boxes(Sub() CType(Field(invoice, "BtnFatoraDon"), Button).PerformClick(), Function() Posted(invoice), pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmSadad OrElse tries = 2 Then Return False
+                            If Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal AndAlso f IsNot box) Then Return True
+                            tries += 1
+                            Field(box, "CurrFatoraAlkhasm").Text = If(tries = 1, "200", "15")
+                            If tries = 2 Then Field(box, "CurrFatoraAlmadfo").Text = "100"
+                            ' Pressed after the tick, so that the box it may show is answered by the next one.
+                            box.BeginInvoke(New Action(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick))
+                            Return True
+                        End Function)
+                    Assert.Contains("عذراً... قيمة الخصم أكبر من إجمالي الفاتورة", shown)
+                    ' Closed once its journal entry is posted (closing releases the invoice, which the posting still updates).
+                    Assert.Equal("0", Field(invoice, "DocumentWait").Text)
+                    sold = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' A new invoice screen's previous button reads it back with its discount, net, cash paid and what is left.
+                invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Dim prev = Field(invoice, "BtnPrev")
+                    Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() Field(invoice, "FatoraID").Text = sold)
+                    Assert.Equal({sold, "150", "15", "135", "100", "35"}, {Field(invoice, "FatoraID").Text}.Concat({"CurrFatoraTotal", "CurrFatoraAlkhasm", "CurrFatoraAlsafy", "CurrFatoraAlmadfo", "CurrFatoraAlbaqy"}.Select(Function(c) CDec("0" & Field(invoice, c).Text).ToString("0.##"))))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseInvoiceExpenseRefusesAnEmptyPaymentTakesFreightFromTheCashBoxAndListsIt()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra")
+                Try
+                    Assert.Equal({"", ""}, Lines(invoice, {"6221000000066", "5", "20"}, {"6221000000073", "2", "35"}))
+                    ' The invoice's expenses button opens its expense list; its add button opens a payment voucher tied to the
+                    ' invoice. Approved without an amount it is refused with its message; then freight 50 on expense account 3114,
+                    ' paid from the cash box the voucher comes with, is approved, and the list shows it with its total.
+                    Dim steps = 0, listed = ""
+                    Dim shown = Boxes(Sub() CType(Field(invoice, "BtnFatoraMasrof"), Button).PerformClick(), Function() steps = 9, pick:=
+                        Function(box)
+                            If TypeOf box Is FrmEsal AndAlso Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Modal AndAlso f IsNot box AndAlso Not TypeOf f Is FrmFatoraMasrof) Then Return True
+                            If TypeOf box Is FrmFatoraMasrof Then
+                                If steps = 0 Then steps = 1 : box.BeginInvoke(New Action(AddressOf CType(Field(box, "BtnAddFatoraMasrof"), Button).PerformClick))
+                                If steps = 5 Then
+                                    Dim list = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                    listed = String.Join(" ", Enumerable.Range(0, list.RowCount).Select(Function(r) CDec("0" & Convert.ToString(list.GetRowCellValue(r, "EsalAlQema"))).ToString("0.##"))) & " = " & CDec(Field(box, "TotalFatoraMasrof").Text).ToString("0.##")
+                                    steps = 9 : box.Close()
+                                End If
+                                Return True
+                            End If
+                            If TypeOf box Is FrmSearchTree Then
+                                Dim list = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                Dim found = Enumerable.Range(0, list.RowCount).Where(Function(r) list.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Any(Function(c) Convert.ToString(list.GetRowCellValue(r, c)) = "3114")).ToList()
+                                If found.Count = 0 Then Return True
+                                list.FocusedRowHandle = found(0)
+                                box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                                Return True
+                            End If
+                            If Not TypeOf box Is FrmEsal Then Return False
+                            Dim approve = CType(Field(box, "ReceiptPostingAction"), Button)
+                            Select Case steps
+                                Case 1 : steps = 2 : box.BeginInvoke(New Action(AddressOf approve.PerformClick))
+                                Case 2 : steps = 3
+                                    Dim account = Field(box, "TreeName_ma")
+                                    box.BeginInvoke(New Action(Sub() account.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(account, {New KeyEventArgs(Keys.Enter)})))
+                                Case 3
+                                    If Field(box, "TreeID_ma").Text = "" Then Return True
+                                    steps = 4 : Field(box, "CurrEsalAlQema").Text = "50" : Field(box, "EsalNote").Text = "Freight"
+                                    box.BeginInvoke(New Action(AddressOf approve.PerformClick))
+                                Case 4
+                                    If Field(box, "DocumentWait").Text = "0" Then steps = 5 : box.Close()
+                            End Select
+                            Return True
+                        End Function)
+                    Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", shown)
+                    Assert.Equal("50 = 50", listed)
+                    ' Approved afterwards with the expense on it.
+                    Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Posted(invoice)))
+                    Assert.Equal(170D, CDec(Field(invoice, "CurrFatoraTotal").Text))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReservationInvoiceWantsADeliveryDateNotBeforeItsDateAndIsListedAmongTheReservations()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                ' The customer the reservation is for, saved on the customer card.
+                Dim customer = "Site works " & Now.Ticks Mod 100000
+                Dim card = AccountCard(main)
+                Try
+                    Field(card, "TreeName").Text = customer
+                    Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                Finally
+                    card.Close()
+                End Try
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraAndHajez"), booked As String
+                Try
+                    Assert.DoesNotContain("تعذر", String.Join(" ", Lines(invoice, {"6221000000066", "6", "28"}, {"6221000000073", "3", "44"})))
+                    ' Marked as a reservation; approving it first asks for the customer (the account picker, searched by name),
+                    ' then for a delivery date not before the invoice's date (the screen's message).
+                    CType(Field(invoice, "FatoraType"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 2
+                    Dim delivery = CType(Field(invoice, "DocumentDateTaslem"), DevExpress.XtraEditors.DateEdit)
+                    delivery.EditValue = Date.Today.AddDays(-1)
+                    Dim searched = False, giveUp = Now.AddSeconds(30), seenRows = ""
+                    Dim picked = Boxes(Sub() CType(Field(invoice, "BtnFatoraDon"), Button).PerformClick(), Function() CDec("0" & Field(invoice, "TreeID").Text) <> 0, pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmSearchTree Then Return False
+                            Dim accounts = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            Dim r = Enumerable.Range(0, accounts.RowCount).Where(Function(i) CStr(accounts.GetRowCellValue(i, "TreeName")).EndsWith(" - " & customer)).DefaultIfEmpty(-1).First()
+                            seenRows = String.Join(",", Enumerable.Range(0, accounts.RowCount).Select(Function(i) CStr(accounts.GetRowCellValue(i, "TreeName"))))
+                            If r >= 0 Then
+                                accounts.FocusedRowHandle = r
+                                box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                            ElseIf Now > giveUp Then
+                                box.Close()
+                            ElseIf Not searched Then
+                                searched = True
+                                Dim text = Field(box, "TxtSearch")
+                                text.Text = customer
+                                GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(text, {New KeyEventArgs(Keys.Enter)})
+                            End If
+                            Return True
+                        End Function)
+                    Assert.True(CDec("0" & Field(invoice, "TreeID").Text) <> 0, picked & " rows " & seenRows)
+                    Assert.Contains("يجب أن يكون تاريخ الإستلام أكبر من أو يساوي تاريخ الفاتورة", Click(invoice, "BtnFatoraDon"))
+                    delivery.EditValue = Date.Today.AddDays(3)
+                    Dim shown = Click(invoice, "BtnFatoraDon", Function() Posted(invoice))
+                    Assert.True(Posted(invoice), shown & " | wait " & Field(invoice, "DocumentWait").Text & " qaid " & Field(invoice, "QaidID").Text)
+                    Assert.Equal({"فاتورة حجز", "300"}, {Field(invoice, "FatoraType").Text, CDec(Field(invoice, "CurrFatoraTotal").Text).ToString("0.##")})
+                    booked = Field(invoice, "FatoraID").Text
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' The invoice movement report, narrowed to reservations, lists it with its total.
+                Dim report = Open(Of FrmFatoraHaraka)(main, "BarFatoraHaraka")
+                Try
+                    Dim list = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim kinds = CType(Field(report, "DocumentTypeName"), DevExpress.XtraEditors.ComboBoxEdit)
+                    Boxes(Sub() Return, Function() kinds.Properties.Items.Count > 0)
+                    kinds.SelectedIndex = Enumerable.Range(0, kinds.Properties.Items.Count).First(Function(i) kinds.Properties.Items(i).ToString() = "فاتورة مبيعات")
+                    CType(Field(report, "ChHajezFatoraOnly"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+                    Dim shown = Click(report, "BtnSearch", Function() list.RowCount > 0)
+                    Dim rows = Enumerable.Range(0, list.RowCount).Select(Function(r) String.Join(" ", {"FatoraID", "FatoraType", "FatoraTotal"}.Select(Function(c) list.GetRowCellValue(r, c)))).ToList()
+                    Assert.True(rows.Any(Function(r) r.StartsWith(booked & " 2 300")), shown & " | " & String.Join(" | ", rows))
+                Finally
+                    report.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LineAdditionsFromADraftLinesItemNameAddTheExtrasPriceToTheLine()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                ' An additions item (type إضافات) made on the item card.
+                Dim card = Open(Of FrmItem)(main, "BarItem"), extra = "Extra wrap " & Now.Ticks Mod 100000
+                Try
+                    Click(card, "BtnNew") : Click(card, "BtnNew")
+                    Field(card, "ItemName").Text = extra : Field(card, "DefultUnitName").Text = "حبة"
+                    CType(Field(card, "ItemType"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 4
+                    Field(card, "ItemSar").Text = "2"
+                    Assert.Equal("", Click(card, "BtnSave"))
+                Finally
+                    card.Close()
+                End Try
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Assert.DoesNotContain("تعذر", Lines(invoice, {"6221000000066", "3", "30"})(0))
+                    Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim control = CType(Member(invoice, "GridControl1"), Control)
+                    Dim inner = control.Controls.OfType(Of DataGridView)().First()
+                    Dim column = inner.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.Tag Is Member(invoice, "colItemName"))
+                    grid.FocusedRowHandle = 0
+                    Dim cell = inner.GetCellDisplayRectangle(column.Index, 0, False)
+                    Dim steps = 0, giveUp = Now.AddSeconds(30)
+                    ' A middle click on the draft line's item name opens the additions; the extra is picked and saved with the
+                    ' save button beside the list (the keypad's own, BtnOk, is hidden with the keypad outside restaurants).
+                    ' Read back from the invoice's lines: the extra's name, and its price once per unit (3 × 30 + 3 × 2).
+                    Dim shown = Boxes(Sub() inner.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(inner, {New MouseEventArgs(MouseButtons.Middle, 1, cell.X + 4, cell.Y + 4, 0)}),
+                                      Function() steps = 2, pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmAledafat Then Return False
+                            Dim extras = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            Dim r = Enumerable.Range(0, extras.RowCount).Where(Function(i) CStr(extras.GetRowCellValue(i, "ItemName")) = extra).DefaultIfEmpty(-1).First()
+                            If steps = 0 AndAlso r < 0 AndAlso Now > giveUp Then box.Close()
+                            If r < 0 OrElse steps > 0 Then Return True
+                            steps = 1
+                            extras.FocusedRowHandle = r
+                            ' Picked twice by mistake: the list takes an extra once.
+                            For Each twice In {1, 2}
+                                box.GetType().GetMethod("GridView1_RowClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                            Next
+                            box.BeginInvoke(New Action(Sub()
+                                                           CType(Field(box, "SimpleButton1"), Button).PerformClick()
+                                                           steps = 2
+                                                       End Sub))
+                            Return True
+                        End Function)
+                    Assert.True(steps = 2, shown)
+                    Boxes(Sub() Return, Function() grid.RowCount = 1 AndAlso CStr(grid.GetRowCellValue(0, "ItemAledafat")).Contains(extra))
+                    Assert.Contains(extra, CStr(grid.GetRowCellValue(0, "ItemAledafat")))
+                    Assert.Equal(96D, CDec(grid.GetRowCellValue(0, "Sum")))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>One value from the company's tables; the arguments are @p0, @p1, ….</summary>
+    Friend Shared Function Scalar(sql As String, ParamArray values() As Object) As Object
+        Using c As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sql, c)
+            For i = 0 To values.Length - 1 : cmd.Parameters.AddWithValue("@p" & i, values(i)) : Next
+            c.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    Friend Shared ReadOnly StoreConnector As New Guid("5a1e0000-0000-4000-8000-000000000031")
+
+    ''' <summary>The online store set up (the product already the Velrato one); its repository.</summary>
+    Friend Shared Function StoreSetUp(main As FrmMain) As VelratoStoreRepository
+        ' The store's guest customer, saved on the customer card (once a run: the item card's store test sets the store up too).
+        If CInt(Scalar("SELECT COUNT(*) FROM dbo.TblTree WHERE TreeName=@p0 AND ISNULL(Del,0)=0", "Web store guests")) = 0 Then
+            Dim card = AccountCard(main)
+            Try
+                Field(card, "TreeName").Text = "Web store guests"
+                Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+            Finally
+                card.Close()
+            End Try
+        End If
+        ' The store set up as its setup sets it: installed, the main store, the quotation book for its preliminaries,
+        ' the sales book, the guest customer at the items' first price, linked to its connector, the items' state
+        ' confirmed, switched on.
+        Dim setup As New VelratoStoreRepository(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, 0)
+        setup.Install()
+        setup.SaveBooks(1, CLng(Scalar("SELECT MIN(SheetID) FROM dbo.TblSheet WHERE DocumentType=5 AND ISNULL(Del,0)=0")), CLng(Scalar("SELECT MIN(SheetID) FROM dbo.TblSheet WHERE DocumentType=1 AND ISNULL(Del,0)=0")),
+                        CLng(Scalar("SELECT MAX(TreeID) FROM dbo.TblTree WHERE TreeName=@p0 AND ISNULL(Del,0)=0", "Web store guests")), 1, 1)
+        setup.SaveConnection("shop.example", StoreConnector, False)
+        setup.SetBootstrap(True, 1)
+        setup.SetEnabled(True)
+        Return setup
+    End Function
+
+    <Fact>
+    Public Sub OnlineStoreOrderIsApprovedFromTheStoreOrdersScreenAsASalesInvoice()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        ' The online store is the Velrato product's: the product as the company screen sets it for such a company, only inside the test.
+        Dim product = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("SystemTypeName"), was = product.GetValue(Nothing)
+        product.SetValue(Nothing, SignedInCompany.Session("VelratoName"))
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                ' Stock for the order: 20 of each bought.
+                Dim buy = Open(Of FrmFatora)(main, "BarFatoraShra")
+                Try
+                    Lines(buy, {"6221000000066", "20", "20"}, {"6221000000073", "20", "35"})
+                    Assert.Equal("", Click(buy, "BtnFatoraDon", Function() Posted(buy)))
+                Finally
+                    Boxes(AddressOf buy.Close, answer:=DialogResult.No)
+                End Try
+                ' The store set up; both items published.
+                Dim setup = StoreSetUp(main), connector = StoreConnector
+                Dim item = Function(barcode As String) CLng(Scalar("SELECT ItemID FROM dbo.TblItem WHERE ItemBarcode=@p0", barcode))
+                Dim rice = item("6221000000066"), oil = item("6221000000073")
+                setup.SaveProducts({rice, oil}, True, Nothing, Nothing, 0D)
+                ' An order from the store as its connector submits it: rice 2 × 28 (the card says 30) and oil 1 × 45, 101 in all.
+                Dim unit = Function(id As Long) CLng(Scalar("SELECT UnitID FROM dbo.TblUnity WHERE ItemID=@p0 AND UnitDefult=1", id))
+                Dim currency = CLng(Scalar("SELECT ItemCurrID FROM dbo.TblItem WHERE ItemID=@p0", rice))
+                Dim order = "WEB-" & (Now.Ticks Mod 1000000).ToString()
+                Dim payload = New Newtonsoft.Json.Linq.JObject From {
+                    {"version", "1"}, {"order_id", order}, {"occurred_at", DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ssZ")},
+                    {"customer", New Newtonsoft.Json.Linq.JObject From {{"name", "Huda Salem"}, {"phone", "0912345678"}, {"address", "Gargaresh, Tripoli"}}},
+                    {"currency_id", currency}, {"discount", 0}, {"shipping", 0}, {"total", 101}, {"payment_reference", "COD"}, {"note", "Leave at the door"},
+                    {"lines", New Newtonsoft.Json.Linq.JArray(
+                        New Newtonsoft.Json.Linq.JObject From {{"line_id", "1"}, {"item_id", rice}, {"unit_id", unit(rice)}, {"quantity", 2}, {"price", 28}, {"currency_id", currency}},
+                        New Newtonsoft.Json.Linq.JObject From {{"line_id", "2"}, {"item_id", oil}, {"unit_id", unit(oil)}, {"quantity", 1}, {"price", 45}, {"currency_id", currency}})}}
+                Assert.Equal("pending", Scalar("CREATE TABLE #r(request_id nvarchar(36), order_id nvarchar(100), state nvarchar(20), status nvarchar(20)); INSERT #r EXEC velrato_store.v1_submit_order @p0, @p1, @p2, @p3; SELECT state FROM #r", Guid.NewGuid(), connector, order, payload.ToString()))
+                ' The store's worker takes it in as a preliminary quotation and notes it for those who review store orders;
+                ' sending to the store's server (which isn't here) then stops at the connector's key, which this machine lacks.
+                VelratoStoreWorker.Tick(company, Threading.CancellationToken.None).GetAwaiter().GetResult()
+                Assert.Equal("أدخل مفتاح الموصل على الجهاز الرئيسي", VelratoStoreWorker.LastState)
+                Assert.Equal("imported ", Scalar("SELECT State + ' ' + ISNULL(ErrorCode,'') FROM sila_store.Inbox WHERE OrderID=@p0", order))
+                Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbo.TblReminder WHERE SourceKind=N'StoreOrder' AND Title=@p0 AND TargetUserNo=@p1", "طلب جديد من المتجر: " & order, CLng(SignedInCompany.AdminUser))))
+                ' The sales invoice screen offers the store's orders; its button opens them.
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Dim ordersButton = Field(invoice, "BtnStoreOrders")
+                    Boxes(Sub() Return, Function() ordersButton.Visible)
+                    Assert.True(ordersButton.Visible)
+                    Dim screen As Form = Nothing, listed = "", details = "", refused = "", approved = "", billed = ""
+                    Dim shown = Boxes(AddressOf CType(ordersButton, IButtonControl).PerformClick, Function() screen IsNot Nothing AndAlso screen.IsDisposed, pick:=
+                        Function(box)
+                            If screen IsNot Nothing OrElse Not TypeOf box Is FrmStoreOrders Then Return screen IsNot Nothing
+                            screen = box
+                            Dim press = Function(name As String) CType(Field(box, name), IButtonControl)
+                            Dim view = CType(Member(box, "OrdersView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            Dim row = view.LocateByValue("OrderID", order)
+                            view.FocusedRowHandle = row
+                            Dim state = Function() String.Join(" ", {"State", "Status"}.Select(Function(c) view.GetRowCellDisplayText(view.LocateByValue("OrderID", order), c)))
+                            listed = state() & " " & (Convert.ToString(view.GetRowCellValue(row, "PreliminaryNo")) <> "")
+                            ' Its details: the customer, the lines with the order's and the current price.
+                            Boxes(AddressOf press("DetailsButton").PerformClick, Function() details <> "", pick:=
+                                Function(d)
+                                    If Not TypeOf d Is FrmStoreOrderDetails Then Return False
+                                    Dim lines = CType(Member(d, "LinesView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                    details = String.Join(" ", {"OrderValue", "CustomerValue", "PhoneValue", "TotalValue", "LinesCountValue"}.Select(Function(n) Field(d, n).Text)) & " | " &
+                                              String.Join(" | ", Enumerable.Range(0, lines.RowCount).Select(Function(r) String.Join(" ", {"ItemName", "Quantity", "OrderPrice", "CurrentPrice"}.Select(Function(c) Convert.ToString(lines.GetRowCellValue(r, c)))))) & " | " & Field(d, "StatusLabel").Text
+                                    d.Close()
+                                    Return True
+                                End Function)
+                            ' Approved as it stands: refused, its price differs from the current one.
+                            refused = Boxes(AddressOf press("ApproveButton").PerformClick)
+                            ' Approved at the order's price, the question answered Yes: a sales invoice.
+                            approved = Boxes(AddressOf press("ApprovePriceButton").PerformClick, Function() Field(box, "StatusLabel").Text.StartsWith("اعتُمد"), pick:=
+                                Function(question)
+                                    If question.Text <> "اعتماد السعر" Then Return False
+                                    question.DialogResult = DialogResult.Yes
+                                    question.Close()
+                                    Return True
+                                End Function) & Field(box, "StatusLabel").Text & " | " & state()
+                            Dim number = Convert.ToString(view.GetRowCellValue(view.LocateByValue("OrderID", order), "SalesNo"))
+                            ' Its invoice opened from the list.
+                            Boxes(AddressOf press("InvoiceButton").PerformClick, Function() billed <> "", pick:=
+                                Function(f)
+                                    If Not TypeOf f Is FrmFatora Then Return False
+                                    Dim grid = CType(Member(f, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                    Boxes(Sub() Return, Function() grid.RowCount = 2)
+                                    billed = String.Join(" ", {"LblTitel", "DocumentWait", "CurrFatoraTotal"}.Select(Function(n) Field(f, n).Text)) & " " & (Field(f, "DocumentNo").Text = number) & " " & (CDec("0" & Field(f, "QaidID").Text) <> 0) & " | " &
+                                             String.Join(" | ", Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(r, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(r, "CurrSar")).ToString("0.##")))
+                                    Boxes(AddressOf f.Close, answer:=DialogResult.No, pick:=Function(b) b Is f)
+                                    Return True
+                                End Function)
+                            box.Close()
+                            Return True
+                        End Function)
+                    ' Listed as a preliminary awaiting approval; its details show the customer, both lines, and the one whose
+                    ' price has changed since.
+                    Assert.True(listed = "مبدئية بانتظار المعالجة True", listed & " | " & shown)
+                    Assert.Equal(order & " Huda Salem 0912345678 101 2 | Rice bag 5kg 2 28 30.000 | Olive oil 1L 1 45 45.000 | " &
+                                 "يختلف السعر الحالي عن سعر الطلب في 1 صنف؛ راجع الفاتورة ثم استعمل «اعتماد السعر».", details)
+                    Assert.Contains("STORE_PRICE_CHANGED_REVIEW_REQUIRED", refused)
+                    Assert.Equal("اعتُمد الطلب " & order & " بسعر الفاتورة المراجع. | تم الاعتماد مؤكد", approved)
+                    ' The invoice: a sales invoice of the list's number, approved with its journal entry, both lines at the
+                    ' order's prices.
+                    Assert.Equal("فاتورة مبيعات 0 101.000 True True | Rice bag 5kg 2 28 | Olive oil 1L 1 45", billed)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            product.SetValue(Nothing, was)
+            Licence(Nothing)
+        End Try
+    End Sub
+End Class
+
+' The sales order, on a company of its own where the order workflow is switched on (OrderCompany).
+Public Class SalesOrderJobTests
+    Implements IClassFixture(Of OrderCompany)
+
+    Public Sub New(company As OrderCompany)
+    End Sub
+
+    ''' <summary>A quotation of the lines, approved, makes a sales order from its workflow strip; the order approved and confirmed.
+    ''' The quotation's and the order's screens, both left open.</summary>
+    Private Shared Function ConfirmedOrder(main As FrmMain, ParamArray lines()() As String) As FrmFatora()
+        Dim quote = SalesJobTests.Open(Of FrmFatora)(main, "BarFatoraTempPay")
+        SalesJobTests.Lines(quote, lines)
+        Assert.Equal("", SalesJobTests.Click(quote, "BtnFatoraDon", Function() Field(quote, "DocumentWait").Text = "0"))
+        Dim create = CType(Member(quote, "BtnOrderWfCreateOrder"), Control)
+        SalesJobTests.Boxes(Sub() Return, Function() create.Visible)
+        Assert.Equal("إنشاء أمر بيع", create.Text)
+        Dim said = SalesJobTests.Click(quote, "BtnOrderWfCreateOrder", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot quote))
+        Dim order = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) f IsNot quote)
+        Assert.True(order IsNot Nothing, said)
+        ' Before the order is approved, its confirm button is shown disabled, its tip saying why.
+        Dim confirm = CType(Member(order, "BtnOrderWfConfirm"), DevExpress.XtraEditors.SimpleButton)
+        SalesJobTests.Boxes(Sub() Return, Function() confirm.Visible)
+        Assert.Equal("False اعتمد الأمر أولًا ثم أكّده", confirm.Enabled & " " & confirm.ToolTip)
+        Assert.Equal("", SalesJobTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
+        SalesJobTests.Boxes(Sub() Return, Function() confirm.Enabled)
+        said = SalesJobTests.Click(order, "BtnOrderWfConfirm", Function() Not confirm.Visible)
+        Assert.Equal("الأمر: مؤكَّد", CType(Member(order, "OrderWfStateBadge"), Control).Text & If(confirm.Visible, said, ""))
+        Return {quote, order}
+    End Function
+
+    ''' <summary>The order's strip read again until it shows the button (what an approval brings is shown once the approval is
+    ''' in), at most 20 s; whether it shows it.</summary>
+    Private Shared Function Shown(order As FrmFatora, button As String) As Boolean
+        Dim target = CType(Member(order, button), Control)
+        SalesJobTests.Boxes(Sub() Return, Function()
+                                              If Not target.Visible AndAlso Not CBool(Member(order, "_orderWfRefreshQueued")) AndAlso Not CBool(Member(order, "_orderWfStripLoading")) Then
+                                                  GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing)
+                                              End If
+                                              Return target.Visible
+                                          End Function)
+        Return target.Visible
+    End Function
+
+    ''' <summary>The order's document behind its strip's list button (or, with none, the one its create button makes) opened,
+    ''' approved and closed.</summary>
+    Private Shared Sub ApprovedFromStrip(order As FrmFatora, list As String, Optional create As String = Nothing)
+        Dim before = Application.OpenForms.OfType(Of FrmFatora)().ToList()
+        Dim others = Function() Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) Not before.Contains(f))
+        Dim listed = Shown(order, list)
+        Dim said = SalesJobTests.Click(order, If(listed, list, create), Function() others() IsNot Nothing)
+        Dim opened = others()
+        Assert.True(opened IsNot Nothing, said & " | " & listed & " " & CType(Member(order, list), Control).Text)
+        Try
+            Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+            SalesJobTests.Boxes(Sub() Return, Function() Not CBool(busy.GetValue(opened)) AndAlso Field(opened, "FatoraID").Text <> "")
+            said = SalesJobTests.Click(opened, "BtnFatoraDon", Function() Field(opened, "DocumentWait").Text = "0")
+            Assert.True(Field(opened, "DocumentWait").Text = "0", Field(opened, "LblTitel").Text & " " & said)
+        Finally
+            SalesJobTests.Boxes(AddressOf opened.Close, answer:=DialogResult.No)
+        End Try
+    End Sub
+
+    ''' <summary>The confirmed order's delivery permit (the one confirming made, or one its delivery button makes) opened and
+    ''' approved, then the sales invoice its invoice button makes, left open.</summary>
+    Private Shared Function Invoiced(order As FrmFatora) As FrmFatora
+        ApprovedFromStrip(order, "BtnOrderWfFulfilList", "BtnOrderWfCreateFulfil")
+        Dim before = Application.OpenForms.OfType(Of FrmFatora)().ToList()
+        Shown(order, "BtnOrderWfCreateBill")
+        Dim said = SalesJobTests.Click(order, "BtnOrderWfCreateBill", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) Not before.Contains(f)))
+        Dim bill = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) Not before.Contains(f))
+        Assert.True(bill IsNot Nothing, said)
+        Return bill
+    End Function
+
+    <Fact>
+    Public Sub ApprovedQuotationBecomesAConfirmedSalesOrderWhoseInvoiceTakesItsLines()
+        SignedInCompany.Ensure()
+        SalesJobTests.Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                OrderWorkflowJobTests.EnsureItems(main)
+                Dim quote As FrmFatora = Nothing, order As FrmFatora = Nothing, bill As FrmFatora = Nothing
+                Try
+                    ' A quotation of two lines makes a sales order, approved and confirmed.
+                    Dim pair = ConfirmedOrder(main, {"6221000000509", "4", "65"}, {"6221000000516", "12", "27"})
+                    quote = pair(0) : order = pair(1)
+                    ' Delivered, its invoice button makes a sales invoice in the billing book (فواتير التسليم) with the order's lines.
+                    bill = Invoiced(order)
+                    Dim grid = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    SalesJobTests.Boxes(Sub() Return, Function() grid.RowCount = 2)
+                    Assert.Equal({"فواتير التسليم", "584"}, {Field(bill, "LblTitel").Text, CDec("0" & Field(bill, "CurrFatoraTotal").Text).ToString("0.##")})
+                    Assert.Equal({"Sugar sack 10kg 4 65", "Tea box 100 12 27"}, Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(r, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(r, "CurrSar")).ToString("0.##")))
+                Finally
+                    For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
+                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                    Next
+                End Try
+            End Using
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Runs body on the main screen with work orders under sales orders, an industrial company's (type 2), with
+    ''' production valued at the order's price: the company's type and those two settings (through the settings screen) for
+    ''' body only; body is given what saving the settings said.</summary>
+    Private Shared Sub Industrial(body As Action(Of FrmMain, String))
+        SignedInCompany.Ensure()
+        SalesJobTests.Licence(Function(tag) True)
+        Dim was = CStr(SalesJobTests.Scalar("SELECT CONVERT(nvarchar(20), ISNULL(SystemType,0)) + ',' + CONVERT(nvarchar(20), ISNULL(UseOrderWorkOrder,0)) + ',' + CONVERT(nvarchar(20), ISNULL(OrderProductionValuation,1)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0")).Split(","c)
+        SalesJobTests.Scalar("UPDATE dbo.TblProgSetting SET SystemType=2 WHERE ISNULL(ProgGroupNo,0)=0")
+        Try
+            Dim setting As New FrmSetting()
+            ClinicJobTests.Boxes(AddressOf setting.Show)
+            CType(Field(setting, "OrderWorkOrderToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+            CType(Field(setting, "OrderProductionValuationEditor"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
+            Dim saved = ClinicJobTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
+            setting.Close()
+            Using main As New FrmMain()
+                body(main, saved)
+            End Using
+        Finally
+            SalesJobTests.Scalar("UPDATE dbo.TblProgSetting SET SystemType=@p0, UseOrderWorkOrder=@p1, OrderProductionValuation=@p2 WHERE ISNULL(ProgGroupNo,0)=0", CLng(was(0)), CLng(was(1)), CLng(was(2)))
+            VelratoOrderWorkflowSettings.Invalidate()
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UnpricedProductOnASalesOrderIsPricedOnceProducedAndInvoicedAtThatPrice()
+        Industrial(
+            Sub(main, saved)
+                ' A made product (type 3) with no price, on a confirmed sales order at 0.
+                StoresJobTests.SaveItem(main, "Oak cabinet door", "0", "6221000000530", 3)
+                Try
+                    Dim order = ConfirmedOrder(main, {"6221000000530", "3", "0"})(1)
+                    ' Its production recorded from the order's strip: the order's 3 as a production receipt awaiting the storekeeper.
+                    Dim strip = Function(name As String) CType(Member(order, name), Control)
+                    SalesJobTests.Boxes(Sub() Return, Function() strip("BtnOrderWfProduce").Visible)
+                    Assert.True(strip("BtnOrderWfProduce").Visible, saved)
+                    Dim produce As Form = Nothing, produced = ""
+                    Dim said = SalesJobTests.Boxes(AddressOf CType(strip("BtnOrderWfProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
+                        Function(box)
+                            If produce IsNot Nothing OrElse Not TypeOf box Is FrmOrderProduce Then Return produce IsNot Nothing
+                            produce = box
+                            Dim view = CType(Member(box, "ProduceView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            SalesJobTests.Boxes(Sub() Return, Function() view.RowCount > 0)
+                            ' Made (the dialog's buttons run through their click handlers: unfocused on the dialog, a click through the
+                            ' base button is not taken here), it asks whether to open the receipt: No.
+                            Dim asked = False
+                            produced = SalesJobTests.Boxes(Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty}),
+                                                           Function() asked, answer:=DialogResult.No, pick:=
+                                Function(b)
+                                    asked = asked OrElse b IsNot box
+                                    Return b Is box
+                                End Function)
+                            box.Close()
+                            Return True
+                        End Function)
+                    ' The order now needs a price: its pricing button opens the pricing screen.
+                    SalesJobTests.Boxes(Sub() GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing), Function() strip("BtnOrderWfPrice").Visible)
+                    Assert.True(strip("BtnOrderWfPrice").Visible, produced & " | " & said)
+                    Assert.Contains("أُنشئ إذن استلام الإنتاج رقم", produced)
+                    Dim pricing As Form = Nothing, zero = "", priced = "", shown = ""
+                    said = SalesJobTests.Boxes(AddressOf CType(strip("BtnOrderWfPrice"), IButtonControl).PerformClick, Function() pricing IsNot Nothing AndAlso pricing.IsDisposed, pick:=
+                        Function(box)
+                            If pricing IsNot Nothing OrElse Not TypeOf box Is FrmOrderPricing Then Return pricing IsNot Nothing
+                            pricing = box
+                            Dim view = CType(Member(box, "PricingView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            SalesJobTests.Boxes(Sub() Return, Function() view.RowCount > 0)
+                            shown = String.Join(" ", {"ItemName", "DeliveredQty", "ProducedQty"}.Select(Function(c) Convert.ToString(view.GetRowCellValue(0, c)))) & " | " & Field(box, "StatusLabel").Text
+                            ' Saved with no price: the screen's message.
+                            Dim save = Sub() box.GetType().GetMethod("BtnSave_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnSave"), EventArgs.Empty})
+                            zero = SalesJobTests.Boxes(save, pick:=Function(b) b Is box)
+                            view.SetRowCellValue(0, "Price", 85D)
+                            priced = SalesJobTests.Boxes(save, Function() CBool(Member(box, "Priced")), pick:=Function(b) b Is box) & " " & CBool(Member(box, "Priced"))
+                            If Not box.IsDisposed Then box.Close()
+                            Return True
+                        End Function)
+                    ' The pricing screen lists the product with the 3 produced and none delivered; saved without a price it asks for
+                    ' one; with 85 it is saved, and the order's line takes 85 and needs no pricing any more.
+                    Assert.Equal("Oak cabinet door 0 3", shown.Split("|"c)(0).Trim())
+                    Assert.Contains("أدخل سعرًا أكبر من صفر للصنف «Oak cabinet door».", zero)
+                    Assert.True(priced.EndsWith("True"), priced & " | " & said)
+                    SalesJobTests.Boxes(Sub() GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing), Function() Not strip("BtnOrderWfPrice").Visible)
+                    Assert.False(strip("BtnOrderWfPrice").Visible)
+                    Assert.Equal(85D, CDec(SalesJobTests.Scalar("SELECT MAX(CurrSar) FROM dbo.TblFatoraHaraka WHERE DocumentType=@p0 AND FatoraID=@p1", CLng(Member(order, "OrderWfSheet")), CLng(Member(order, "OrderWfDocument")))))
+                    ' Its production receipt approved (the storekeeper's step) and the product delivered, the priced order's invoice
+                    ' button makes its sales invoice with the line at 85.
+                    ApprovedFromStrip(order, "BtnOrderWfProduceList")
+                    Dim bill = Invoiced(order)
+                    Dim grid = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    SalesJobTests.Boxes(Sub() Return, Function() grid.RowCount = 1)
+                    Assert.Equal("Oak cabinet door 3 85 255", CStr(grid.GetRowCellValue(0, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(0, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(0, "CurrSar")).ToString("0.##") & " " & CDec("0" & Field(bill, "CurrFatoraTotal").Text).ToString("0.##"))
+                Finally
+                    For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
+                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                    Next
+                End Try
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ProductionTrackingRecordsPartOfAnOrdersProductAndShowsItProduced()
+        Industrial(
+            Sub(main, saved)
+                ' A made product on a confirmed sales order of 5.
+                StoresJobTests.SaveItem(main, "Walnut table top", "0", "6221000000547", 3)
+                Dim number As String
+                Try
+                    Dim order = ConfirmedOrder(main, {"6221000000547", "5", "120"})(1)
+                    number = Field(order, "DocumentNo").Text
+                Finally
+                    For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
+                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                    Next
+                End Try
+                ' The production tracking lists the order's line, nothing produced yet.
+                Dim tracking = SalesJobTests.Open(Of FrmOrderProductionTracking)(main, "BarOrderProductionTracking")
+                Try
+                    Dim view = CType(Member(tracking, "TrackingView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim line = Function() Enumerable.Range(0, view.RowCount).Where(Function(r) CStr(view.GetRowCellValue(r, "OrderNo")) = number).DefaultIfEmpty(-1).First()
+                    Dim shown = Function() String.Join(" ", {"ItemName", "Ordered", "Produced", "Remaining"}.Select(Function(c) If(TypeOf view.GetRowCellValue(line(), c) Is Decimal, CDec(view.GetRowCellValue(line(), c)).ToString("0.##"), Convert.ToString(view.GetRowCellValue(line(), c)))))
+                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0)
+                    Assert.True(line() >= 0, saved & " | " & CType(Field(tracking, "StatusLabel"), Control).Text)
+                    Assert.Equal("Walnut table top 5 0 5", shown())
+                    ' Its production recorded from the tracking screen: none entered is refused with the dialog's message;
+                    ' 2 made as a production receipt (not opened).
+                    view.FocusedRowHandle = line()
+                    Dim produce As Form = Nothing, refused = "", produced = ""
+                    Dim said = SalesJobTests.Boxes(AddressOf CType(Field(tracking, "BtnProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
+                        Function(box)
+                            If produce IsNot Nothing OrElse Not TypeOf box Is FrmOrderProduce Then Return produce IsNot Nothing
+                            produce = box
+                            Dim lines = CType(Member(box, "ProduceView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            SalesJobTests.Boxes(Sub() Return, Function() lines.RowCount > 0 AndAlso CType(Field(box, "BtnCreate"), Control).Enabled)
+                            Dim create = Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty})
+                            lines.SetRowCellValue(0, "ThisQty", 0D)
+                            refused = SalesJobTests.Boxes(create, pick:=Function(b) b Is box)
+                            lines.SetRowCellValue(0, "ThisQty", 2D)
+                            Dim asked = False
+                            produced = SalesJobTests.Boxes(create, Function() asked, answer:=DialogResult.No, pick:=
+                                Function(b)
+                                    asked = asked OrElse b IsNot box
+                                    Return b Is box
+                                End Function)
+                            box.Close()
+                            Return True
+                        End Function)
+                    Assert.Contains("أدخل كمية لصنف واحد على الأقل في عمود «هذا الاستلام».", refused)
+                    Assert.True(produced.Contains("أُنشئ إذن استلام الإنتاج رقم"), produced & " | " & said)
+                    ' Reloaded, the tracking shows the 2 produced and 3 remaining.
+                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0 AndAlso shown() = "Walnut table top 5 2 3")
+                    Assert.Equal("Walnut table top 5 2 3", shown())
+                Finally
+                    tracking.Close()
+                End Try
+            End Sub)
     End Sub
 End Class

@@ -34,6 +34,8 @@ Friend Module SignedInCompany
         settings("server_name") = server : settings("name_sa") = "sa" : settings("pas_sa") = "Telva.Local1" : settings("Company_db") = "A_TelvaBex"
         settings("serverCn") = "Data Source=" & server & ";User ID=sa;Password=Telva.Local1"
         If database IsNot Nothing Then settings("Database") = database
+        ' Saved as the connection screen saves them: the program's own settings writes reload the saved file first.
+        settings.Save()
         Return settings
     End Function
 

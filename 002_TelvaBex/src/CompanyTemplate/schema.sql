@@ -42,7 +42,7 @@ GO
 CREATE TABLE [dbo].[TblAlamalyat] (
     [Almadfo] decimal(18,3) NULL DEFAULT 0,
     [Alqema] decimal(18,3) NULL DEFAULT 0,
-    [AmalyaNo] bigint NULL DEFAULT 0,
+    [AmalyaNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -70,9 +70,9 @@ CREATE TABLE [dbo].[TblAlamalyatHaraka] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AmalyaNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
-    [DocAlqema] nvarchar(250) NULL,
+    [DocAlqema] decimal(18,3) NULL DEFAULT 0,
     [DocNo] bigint NULL DEFAULT 0,
-    [DocType] bigint NULL DEFAULT 0
+    [DocType] nvarchar(250) NULL
 )
 GO
 
@@ -214,7 +214,7 @@ CREATE TABLE [dbo].[TblClinicalRecordRevision] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ActingDocNo] bigint NULL DEFAULT 0,
     [ActingUserNo] bigint NULL DEFAULT 0,
-    [ActionKind] bigint NULL DEFAULT 0,
+    [ActionKind] nvarchar(50) NULL,
     [CapturedSignedDate] datetime NULL,
     [CapturedSignedTime] datetime NULL,
     [CapturedSignedUser] nvarchar(250) NULL,
@@ -225,7 +225,7 @@ CREATE TABLE [dbo].[TblClinicalRecordRevision] (
     [OriginalAuthorDocNo] bigint NULL DEFAULT 0,
     [OriginalAuthorUserNo] bigint NULL DEFAULT 0,
     [RecordID] bigint NULL DEFAULT 0,
-    [RecordKind] bigint NULL DEFAULT 0,
+    [RecordKind] nvarchar(50) NULL,
     [RevisionNo] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -246,7 +246,11 @@ CREATE TABLE [dbo].[TblCompany] (
     [EditUser] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [TreeID] bigint NULL DEFAULT 0
+    [TreeID] bigint NULL DEFAULT 0,
+    [SaveTime] time(7) NULL,
+    [Mobile] nvarchar(250) NULL,
+    [MandobName] nvarchar(250) NULL,
+    [MandobMobile] nvarchar(250) NULL
 )
 GO
 
@@ -291,11 +295,16 @@ CREATE TABLE [dbo].[TblCustomerGroup] (
     [CustomerMaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [FatoraAddSarNisba] decimal(18,3) NULL DEFAULT 0,
-    [FatoraSarType] bigint NULL DEFAULT 0
+    [FatoraAddSarNisba] nvarchar(50) NULL,
+    [FatoraSarType] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0
 )
 GO
 
@@ -451,14 +460,14 @@ CREATE TABLE [dbo].[TblDoctorEncounterFieldValue] (
     [ValueDate] datetime NULL,
     [ValueNumber] decimal(18,3) NULL DEFAULT 0,
     [ValueText] nvarchar(max) NULL,
-    [ValueType] bigint NULL DEFAULT 0
+    [ValueType] nvarchar(50) NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblDocType] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
-    [DocType] bigint NULL DEFAULT 0
+    [DocType] nvarchar(250) NULL
 )
 GO
 
@@ -912,7 +921,7 @@ CREATE TABLE [dbo].[TblFinancialTxn] (
     [ReminderTime] datetime NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
-    [SaveToken] nvarchar(250) NULL,
+    [SaveToken] uniqueidentifier NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0
 )
@@ -930,14 +939,19 @@ GO
 
 CREATE TABLE [dbo].[TblGarmetraAmal] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AltahmelQema] decimal(18,3) NULL DEFAULT 0,
+    [AmarAmalWasf] nvarchar(max) NULL,
+    [AsasAltahmel] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [DocumentClassification] tinyint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [EntajLine] nvarchar(250) NULL,
     [FatoraID] bigint NULL DEFAULT 0,
@@ -945,9 +959,11 @@ CREATE TABLE [dbo].[TblGarmetraAmal] (
     [GarmetraAmalCost] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalDateClose] nvarchar(250) NULL,
     [GarmetraAmalDateFinish] datetime NULL,
+    [GarmetraAmalDateStart] datetime NULL,
     [GarmetraAmalID] bigint NULL DEFAULT 0,
     [GarmetraAmalName] nvarchar(250) NULL,
     [GarmetraAmalState] bigint NULL DEFAULT 0,
+    [GarmetraAmalTahmelValue] decimal(18,3) NULL DEFAULT 0,
     [GarmetraAmalTasnef] nvarchar(250) NULL,
     [GarmetraAmalType] bigint NULL DEFAULT 0,
     [ItemID] bigint NULL DEFAULT 0,
@@ -979,7 +995,7 @@ GO
 CREATE TABLE [dbo].[TblGeneralArchiveAcl] (
     [FolderID] bigint NULL DEFAULT 0,
     [GroupNo] bigint NULL DEFAULT 0,
-    [Rights] decimal(18,3) NULL DEFAULT 0
+    [Rights] int NULL DEFAULT 0
 )
 GO
 
@@ -990,17 +1006,28 @@ CREATE TABLE [dbo].[TblGeneralArchiveFile] (
     [DocumentType] bigint NULL DEFAULT 0,
     [FileGroup] nvarchar(250) NULL,
     [FileName] nvarchar(250) NULL,
-    [FileType] bigint NULL DEFAULT 0,
-    [SaveDate] date NULL
+    [FileType] nvarchar(50) NULL,
+    [SaveDate] date NULL,
+    [FileData] varbinary(max) NULL,
+    [DocumentImage] varbinary(max) NULL,
+    [QRCodeID] nvarchar(255) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SaveTime] time NULL,
+    [DelNote] nvarchar(max) NULL,
+    [DeleteUser] bigint NULL,
+    [DeleteDate] date NULL,
+    [DeleteTime] time NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblGeneralArchiveFolder] (
     [FolderID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [InheritPermissions] nvarchar(250) NULL,
+    [InheritPermissions] bit NULL DEFAULT 1,
     [Name] nvarchar(250) NULL,
     [ParentID] bigint NULL DEFAULT 0,
-    [SaveUser] bigint NULL DEFAULT 0
+    [SaveUser] bigint NULL DEFAULT 0,
+    [CreatedAt] datetime2 NOT NULL DEFAULT SYSUTCDATETIME(),
+    [Version] rowversion NOT NULL
 )
 GO
 
@@ -1048,6 +1075,7 @@ CREATE TABLE [dbo].[TblInfo] (
     [Adress_2] nvarchar(max) NULL,
     [ClientName] nvarchar(250) NULL,
     [ImagePath] nvarchar(250) NULL,
+    [LogoSetting] int NULL,
     [Note] nvarchar(max) NULL,
     [SubTitel] nvarchar(250) NULL,
     [SubTitel_2] nvarchar(250) NULL,
@@ -1388,15 +1416,15 @@ CREATE TABLE [dbo].[TblLabDeviceMessage] (
     [ErrorText] nvarchar(max) NULL,
     [HostMachine] nvarchar(250) NULL,
     [InstrumentID] bigint NULL DEFAULT 0,
-    [MessageControlID] bigint NULL DEFAULT 0,
-    [MessageType] bigint NULL DEFAULT 0,
+    [MessageControlID] nvarchar(100) NULL,
+    [MessageType] nvarchar(20) NULL,
     [ParsedAt] datetime NULL,
-    [ProcessingID] bigint NULL DEFAULT 0,
+    [ProcessingID] nvarchar(10) NULL,
     [RawHash] nvarchar(250) NULL,
     [RawText] nvarchar(max) NULL,
     [ReceivedAt] datetime2(7) NULL,
     [RemoteIp] nvarchar(250) NULL,
-    [SampleID] bigint NULL DEFAULT 0,
+    [SampleID] nvarchar(50) NULL,
     [Status] nvarchar(250) NULL,
     [TotalLength] decimal(18,3) NULL DEFAULT 0
 )
@@ -1406,7 +1434,7 @@ CREATE TABLE [dbo].[TblLabDeviceResult] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AnalyzedAt] datetime2(7) NULL,
     [AppliedReportID] bigint NULL DEFAULT 0,
-    [ConvertedValue] decimal(18,3) NULL DEFAULT 0,
+    [ConvertedValue] nvarchar(200) NULL,
     [DeviceCode] nvarchar(250) NULL,
     [DeviceName] nvarchar(250) NULL,
     [FieldKey] nvarchar(250) NULL,
@@ -1415,7 +1443,7 @@ CREATE TABLE [dbo].[TblLabDeviceResult] (
     [MedicalServiceID] uniqueidentifier NULL,
     [MessageID] bigint NULL DEFAULT 0,
     [RawUnit] nvarchar(250) NULL,
-    [RawValue] decimal(18,3) NULL DEFAULT 0,
+    [RawValue] nvarchar(200) NULL,
     [ReferenceText] nvarchar(max) NULL,
     [ResolvedAt] datetime NULL,
     [ResolvedBy] nvarchar(250) NULL,
@@ -1718,7 +1746,7 @@ CREATE TABLE [dbo].[TblLabResultValue] (
     [ReagentLotName] nvarchar(250) NULL,
     [ReferenceEditedAt] datetime NULL,
     [ReferenceEditedBy] nvarchar(250) NULL,
-    [ReferenceIsOverride] nvarchar(250) NULL,
+    [ReferenceIsOverride] bit NULL DEFAULT 0,
     [ReferenceOriginalText] nvarchar(max) NULL,
     [ReportID] bigint NULL DEFAULT 0,
     [ResultFlag] bigint NULL DEFAULT 0,
@@ -1888,7 +1916,7 @@ CREATE TABLE [dbo].[TblManufacturingBatch] (
     [DiscountPercent] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [RelativeValueAllocation] decimal(18,3) NULL DEFAULT 0,
+    [RelativeValueAllocation] bit NULL DEFAULT 0,
     [Version] nvarchar(250) NULL
 )
 GO
@@ -1899,19 +1927,36 @@ CREATE TABLE [dbo].[TblManufacturingBatchContribution] (
     [ActualCost] decimal(18,3) NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
+    [IsManual] bit NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
+    [PlannedBaseQuantity] decimal(18,3) NULL DEFAULT 0,
     [Quantity] decimal(18,3) NULL DEFAULT 0,
+    [RawItemID] bigint NULL DEFAULT 0,
     [RawLineID] bigint NULL DEFAULT 0,
-    [RecipeLineID] bigint NULL DEFAULT 0
+    [RawStoreID] bigint NULL DEFAULT 0,
+    [RawUnitFactor] decimal(18,3) NULL DEFAULT 0,
+    [RawUnitID] bigint NULL DEFAULT 0,
+    [RecipeLineID] bigint NULL DEFAULT 0,
+    [RecipeOutputBaseQuantity] decimal(18,3) NULL DEFAULT 0,
+    [RecipeRawQuantity] decimal(18,3) NULL DEFAULT 0,
+    [RowVersion] rowversion NOT NULL,
+    [SlahiaDate] date NULL
 )
 GO
 
 CREATE TABLE [dbo].[TblManufacturingBatchExpenseOrigin] (
+    [ExpenseOriginID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrID] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DocumentType] bigint NULL DEFAULT 0,
+    [ExpenseID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
+    [Note] nvarchar(max) NULL,
     [OutputLineID] bigint NULL DEFAULT 0,
-    [TemplateExpenseID] bigint NULL DEFAULT 0
+    [SourceProductID] bigint NULL DEFAULT 0,
+    [SourceProductName] nvarchar(max) NULL,
+    [TemplateExpenseID] bigint NULL DEFAULT 0,
+    [TreeID] bigint NULL DEFAULT 0
 )
 GO
 
@@ -1924,7 +1969,8 @@ CREATE TABLE [dbo].[TblManufacturingBatchOutput] (
     [ManualOverheadAmount] decimal(18,3) NULL DEFAULT 0,
     [OutputLineID] bigint NULL DEFAULT 0,
     [OverheadPercent] decimal(18,3) NULL DEFAULT 0,
-    [RecipeLoaded] bigint NULL DEFAULT 0,
+    [RecipeLoaded] bit NULL DEFAULT 0,
+    [RowVersion] rowversion NOT NULL,
     [SharedMaterialCost] decimal(18,3) NULL DEFAULT 0,
     [SortOrder] int NULL DEFAULT 0
 )
@@ -2072,7 +2118,7 @@ CREATE TABLE [dbo].[TblMarbleDailyWage] (
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
-    [SourceID] bigint NULL DEFAULT 0,
+    [SourceID] uniqueidentifier NULL,
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WorkDate] datetime NULL
@@ -2140,7 +2186,7 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [TechnicianName] nvarchar(250) NULL,
     [TechnicianTreeID] bigint NULL DEFAULT 0,
     [WageBase] decimal(18,3) NULL DEFAULT 0,
-    [WageCurrency] nvarchar(250) NULL,
+    [WageCurrency] decimal(18,3) NULL DEFAULT 0,
     [WageKind] bigint NULL DEFAULT 0,
     [WageQuantity] decimal(18,3) NULL DEFAULT 0,
     [WageRate] decimal(18,3) NULL DEFAULT 0,
@@ -2439,8 +2485,8 @@ CREATE TABLE [dbo].[TblOperationSchedule] (
     [Status] nvarchar(250) NULL,
     [SurgeonDocNo] bigint NULL DEFAULT 0,
     [TeamText] nvarchar(max) NULL,
-    [TimeFrom] nvarchar(250) NULL,
-    [TimeTo] nvarchar(250) NULL
+    [TimeFrom] time(7) NULL,
+    [TimeTo] time(7) NULL
 )
 GO
 
@@ -2564,7 +2610,7 @@ CREATE TABLE [dbo].[TblPatientClinicalFormValue] (
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
     [ValueText] nvarchar(max) NULL,
-    [ValueType] bigint NULL DEFAULT 0
+    [ValueType] nvarchar(50) NULL
 )
 GO
 
@@ -2657,9 +2703,12 @@ CREATE TABLE [dbo].[TblPrice] (
     [EditDate] date NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [PriceName] nvarchar(250) NULL,
-    [PriceNisba] decimal(18,3) NULL DEFAULT 0,
+    [PriceNisba] nvarchar(250) NULL,
     [SaveDate] date NULL,
-    [SaveUser] bigint NULL DEFAULT 0
+    [SaveUser] bigint NULL DEFAULT 0,
+    [SaveTime] time(7) NULL,
+    [EditTime] time(7) NULL,
+    [DeleteTime] time(7) NULL
 )
 GO
 
@@ -2687,12 +2736,15 @@ CREATE TABLE [dbo].[TblPriceExamNo] (
     [ComNo] bigint NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [PriceExamName] nvarchar(250) NULL,
-    [PriceExamNo] decimal(18,3) NULL DEFAULT 0,
+    [PriceExamNo] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0
 )
 GO
@@ -2767,9 +2819,9 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [HospitalPharmacySheetID] bigint NULL DEFAULT 0,
     [HospitalStructuredPrescription] bit NULL DEFAULT 0,
     [KeyDr] nvarchar(250) NULL,
-    [LabExternalBilling] int NULL DEFAULT 0,
-    [LabExternalPostJournal] int NULL DEFAULT 0,
-    [LabExternalPriceSource] int NULL DEFAULT 0,
+    [LabExternalBilling] bit NULL DEFAULT 0,
+    [LabExternalPostJournal] bit NULL DEFAULT 0,
+    [LabExternalPriceSource] tinyint NULL DEFAULT 0,
     [LabLabelPrinter] nvarchar(250) NULL,
     [LabLabelsAtReception] int NULL DEFAULT 0,
     [LegacyOrderLinkUi] int NULL DEFAULT 0,
@@ -2777,7 +2829,7 @@ CREATE TABLE [dbo].[TblProgSetting] (
     [MarbleCatalogVersion] decimal(18,3) NULL DEFAULT 0,
     [MarbleExpenseTreeID] bigint NULL DEFAULT 0,
     [MarbleJournalSheetID] bigint NULL DEFAULT 0,
-    [MarbleSchemaReady] bit NULL DEFAULT 0,
+    [MarbleSchemaReady] bit NULL DEFAULT 1,
     [MezanCode] int NULL DEFAULT 0,
     [NewAfterSave] bit NULL DEFAULT 0,
     [OrderApprovalLimit] decimal(18,3) NULL DEFAULT 0,
@@ -3454,7 +3506,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [BranchID] bigint NULL DEFAULT 0,
     [CardKhazenaID] bigint NULL DEFAULT 0,
     [ChEsalSarfDriver] bit NULL DEFAULT 0,
-    [ChFatoraBarcode] bit NULL DEFAULT 0,
+    [ChFatoraBarcode] decimal(18,3) NULL DEFAULT 0,
     [ChFatoraLiveEnter] bit NULL DEFAULT 0,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
@@ -3530,7 +3582,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [SheetName] nvarchar(max) NULL,
     [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
-    [ShowAlbaad] bit NULL DEFAULT 0,
+    [ShowAlbaad] decimal(18,3) NULL DEFAULT 0,
     [ShowMaxUnityKmia] bit NULL DEFAULT 0,
     [ShowSadadForm] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
@@ -3599,6 +3651,7 @@ CREATE TABLE [dbo].[TblSick] (
     [EmpID] bigint NULL DEFAULT 0,
     [KafilMobile] nvarchar(250) NULL,
     [KafilName] nvarchar(250) NULL,
+    [MaxMelsavel] decimal(18,3) NULL DEFAULT 0,
     [Mobile] nvarchar(250) NULL,
     [MotherName] nvarchar(250) NULL,
     [NatID] bigint NULL DEFAULT 0,
@@ -3610,7 +3663,7 @@ CREATE TABLE [dbo].[TblSick] (
     [SickBarcode] nvarchar(250) NULL,
     [SickComID] bigint NULL DEFAULT 0,
     [SickName] nvarchar(250) NULL,
-    [SickNo] bigint NULL DEFAULT 0,
+    [SickNo] bigint NOT NULL PRIMARY KEY,
     [SickPlace] nvarchar(250) NULL,
     [StopCard] bit NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
@@ -3684,9 +3737,9 @@ GO
 
 CREATE TABLE [dbo].[TblStoreOrderNotice] (
     [NoticeID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ConnectorID] bigint NULL DEFAULT 0,
+    [ConnectorID] uniqueidentifier NULL,
     [Del] int NULL DEFAULT 0,
-    [OrderID] bigint NULL DEFAULT 0,
+    [OrderID] nvarchar(100) NULL,
     [ReceivedAtUtc] datetime2(7) NULL,
     [RequestID] uniqueidentifier NULL,
     [SaveDate] date NULL,
@@ -3784,11 +3837,12 @@ CREATE TABLE [dbo].[TblTarkeba] (
 GO
 
 CREATE TABLE [dbo].[TblTarkebaExpense] (
+    [TemplateExpenseID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrID] bigint NULL DEFAULT 0,
     [MontajID] bigint NULL DEFAULT 0,
     [Note] nvarchar(max) NULL,
+    [RowVersion] rowversion NOT NULL,
     [SortOrder] int NULL DEFAULT 0,
-    [TemplateExpenseID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
 )
 GO
@@ -3866,7 +3920,7 @@ CREATE TABLE [dbo].[TblTelegramMessage] (
     [InputTokens] bigint NULL DEFAULT 0,
     [LatencyMs] bigint NULL DEFAULT 0,
     [OutputTokens] bigint NULL DEFAULT 0,
-    [RequestId] uniqueidentifier NULL,
+    [RequestId] nvarchar(64) NULL,
     [ResultClassification] nvarchar(250) NULL,
     [Role] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -4317,6 +4371,7 @@ GO
 
 CREATE TABLE [dbo].[TblWelvezoNaqlCity] (
     [WelvezoNaqlCityID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
     [WelvezoNaqlCityName] nvarchar(250) NULL
 )
 GO
@@ -4325,9 +4380,14 @@ CREATE TABLE [dbo].[TblWelvezoNaqlList] (
     [WelvezoNaqlListID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Del] int NULL DEFAULT 0,
     [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
+    [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
     [WelvezoHajezKmia] nvarchar(250) NULL,
     [WelvezoHajezType] bigint NULL DEFAULT 0,
     [WelvezoNaqlCityID] bigint NULL DEFAULT 0,

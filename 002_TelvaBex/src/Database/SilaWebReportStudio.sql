@@ -11,6 +11,8 @@ IF COL_LENGTH(N'sila_web.StudioReport',N'Title') IS NULL ALTER TABLE sila_web.St
 GO
 IF COL_LENGTH(N'sila_web.StudioReport',N'IsFavourite') IS NULL ALTER TABLE sila_web.StudioReport ADD IsFavourite bit NOT NULL CONSTRAINT DF_StudioReport_IsFavourite DEFAULT 0;
 GO
+IF COL_LENGTH(N'sila_web.StudioReport',N'SharedUsers') IS NULL ALTER TABLE sila_web.StudioReport ADD SharedUsers nvarchar(max) NULL,SharedGroups nvarchar(max) NULL;
+GO
 IF OBJECT_ID(N'sila_web.StudioRevision',N'U') IS NULL
 CREATE TABLE sila_web.StudioRevision(
     ReportID bigint NOT NULL CONSTRAINT FK_StudioRevision_Report REFERENCES sila_web.StudioReport(ReportID),
@@ -73,32 +75,29 @@ BEGIN
     WHERE RequestID=@RequestID AND LeaseToken=@LeaseToken AND State='processing';
 END
 GO
--- The saved-report library. Answers one JSON object: the user's reports for list, a report's
--- current definition for get/read, the new revision for save, the mark for favourite, and for sharing
--- the users and groups a report can be shared with.
+-- The saved-report library. Answers one JSON object: the user's reports for list; for get/read, save,
+-- share and restore the report as it now stands (current definition, identity and revisions; read adds the
+-- users and groups it can be shared with); the mark for favourite; for sharing the users and groups a report
+-- can be shared with, or with a report_id those it is shared with. A share keeps the chosen ids as their JSON
+-- arrays; a restore saves an older revision's definition as the next revision.
 CREATE OR ALTER PROCEDURE sila_web.report_studio_library
     @UserNo bigint,@CanAdmin bit,@Action varchar(32),@Payload nvarchar(max),@RequestID uniqueidentifier
 AS
 BEGIN
     SET NOCOUNT ON;
-    DECLARE @report bigint=TRY_CONVERT(bigint,JSON_VALUE(@Payload,'$.report_id')),@revision int,@definition nvarchar(max),@title nvarchar(200);
+    DECLARE @report bigint=NULLIF(TRY_CONVERT(bigint,JSON_VALUE(@Payload,'$.report_id')),0),@revision int,@definition nvarchar(max),@title nvarchar(200),@lookup nvarchar(max);
+    DECLARE @me nvarchar(30)=N'%"'+CONVERT(nvarchar(20),@UserNo)+N'"%',@myGroup nvarchar(30)=N'%"'+ISNULL((SELECT TOP(1) CONVERT(nvarchar(20),GroupNo) FROM dbo.TblUser WHERE UserNo=@UserNo),N'')+N'"%';
+    SET @lookup=N'"users":['+ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"id":"'+CONVERT(nvarchar(20),UserNo)+N'","name":"'+STRING_ESCAPE(ISNULL(UserName,N''),'json')+N'"}'),N',')
+                                     FROM dbo.TblUser),N'')
+              +N'],"groups":['+ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"id":"'+CONVERT(nvarchar(20),GroupNo)+N'","name":"'+STRING_ESCAPE(ISNULL(GroupName,N''),'json')+N'"}'),N',')
+                                     FROM dbo.TblSecurity),N'')+N']';
     IF @Action='list'
     BEGIN
         SELECT N'{"reports":['+ISNULL(STRING_AGG(CONVERT(nvarchar(max),N'{"report_id":'+CONVERT(nvarchar(20),ReportID)+N',"revision":'+CONVERT(nvarchar(20),CurrentRevision)
-                 +N',"title":"'+STRING_ESCAPE(ISNULL(Title,N''),'json')+N'","scope":"'+CASE WHEN OwnerUserNo=@UserNo THEN N'mine' ELSE N'company' END
+                 +N',"title":"'+STRING_ESCAPE(ISNULL(Title,N''),'json')+N'","scope":"'+CASE WHEN OwnerUserNo=@UserNo THEN N'mine' WHEN SharedUsers LIKE @me OR SharedGroups LIKE @myGroup THEN N'shared' ELSE N'company' END
                  +N'","library":"saved","is_favourite":'+CASE WHEN IsFavourite=1 THEN N'true' ELSE N'false' END+N'}'),N','),N'')+N']}'
         FROM sila_web.StudioReport
-        WHERE CurrentRevision>0 AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo);
-        RETURN;
-    END
-    IF @Action IN('get','read')
-    BEGIN
-        SELECT @revision=s.CurrentRevision,@definition=r.DefinitionJson,@title=s.Title
-        FROM sila_web.StudioReport s JOIN sila_web.StudioRevision r ON r.ReportID=s.ReportID AND r.Revision=s.CurrentRevision
-        WHERE s.ReportID=@report AND (@CanAdmin=1 OR ISNULL(s.OwnerUserNo,@UserNo)=@UserNo);
-        IF @definition IS NULL THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
-        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)
-              +N',"title":"'+STRING_ESCAPE(ISNULL(@title,N''),'json')+N'","definition":'+@definition+N'}';
+        WHERE CurrentRevision>0 AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo OR SharedUsers LIKE @me OR SharedGroups LIKE @myGroup);
         RETURN;
     END
     IF @Action='save'
@@ -118,7 +117,35 @@ BEGIN
             THROW 51454,'REPORT_STUDIO_REVISION_CHANGED',1;
         INSERT sila_web.StudioRevision(ReportID,Revision,DefinitionJson) VALUES(@report,@revision,@definition);
         UPDATE sila_web.StudioReport SET CurrentRevision=@revision,Title=ISNULL(@title,Title) WHERE ReportID=@report;
-        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N'}';
+    END
+    IF @Action='share'
+    BEGIN
+        UPDATE sila_web.StudioReport SET SharedUsers=ISNULL(JSON_QUERY(@Payload,'$.users'),N'[]'),SharedGroups=ISNULL(JSON_QUERY(@Payload,'$.groups'),N'[]')
+        WHERE ReportID=@report AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo);
+        IF @@ROWCOUNT<>1 THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
+    END
+    IF @Action='restore'
+    BEGIN
+        SELECT @revision=s.CurrentRevision+1,@definition=r.DefinitionJson
+        FROM sila_web.StudioReport s WITH(UPDLOCK) JOIN sila_web.StudioRevision r ON r.ReportID=s.ReportID AND r.Revision=TRY_CONVERT(int,JSON_VALUE(@Payload,'$.revision'))
+        WHERE s.ReportID=@report AND (@CanAdmin=1 OR ISNULL(s.OwnerUserNo,@UserNo)=@UserNo);
+        IF @definition IS NULL THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
+        IF JSON_VALUE(@Payload,'$.expected_revision') IS NOT NULL AND TRY_CONVERT(int,JSON_VALUE(@Payload,'$.expected_revision'))<>@revision-1
+            THROW 51454,'REPORT_STUDIO_REVISION_CHANGED',1;
+        INSERT sila_web.StudioRevision(ReportID,Revision,DefinitionJson) VALUES(@report,@revision,@definition);
+        UPDATE sila_web.StudioReport SET CurrentRevision=@revision WHERE ReportID=@report;
+    END
+    IF @Action IN('get','read','save','share','restore')
+    BEGIN
+        SELECT @revision=s.CurrentRevision,@definition=r.DefinitionJson,@title=s.Title
+        FROM sila_web.StudioReport s JOIN sila_web.StudioRevision r ON r.ReportID=s.ReportID AND r.Revision=s.CurrentRevision
+        WHERE s.ReportID=@report AND (@CanAdmin=1 OR ISNULL(s.OwnerUserNo,@UserNo)=@UserNo OR s.SharedUsers LIKE @me OR s.SharedGroups LIKE @myGroup);
+        IF @definition IS NULL THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
+        SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)
+              +N',"title":"'+STRING_ESCAPE(ISNULL(@title,N''),'json')+N'","definition":'+@definition
+              +N',"report":{"report_id":'+CONVERT(nvarchar(20),@report)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N'},"revisions":['
+              +ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"revision":'+CONVERT(nvarchar(20),Revision)+N'}'),N',') WITHIN GROUP (ORDER BY Revision DESC)
+                       FROM sila_web.StudioRevision WHERE ReportID=@report),N'')+N']'+CASE WHEN @Action='read' THEN N','+@lookup ELSE N'' END+N'}';
         RETURN;
     END
     IF @Action='favourite'
@@ -129,12 +156,14 @@ BEGIN
         SELECT N'{"report_id":'+CONVERT(nvarchar(20),@report)+N'}';
         RETURN;
     END;
+    IF @Action='sharing' AND @report IS NULL
+    BEGIN
+        SELECT N'{'+@lookup+N'}';
+        RETURN;
+    END;
     IF @Action='sharing'
     BEGIN
-        SELECT N'{"users":['+ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"id":"'+CONVERT(nvarchar(20),UserNo)+N'","name":"'+STRING_ESCAPE(ISNULL(UserName,N''),'json')+N'"}'),N',')
-                                     FROM dbo.TblUser),N'')
-              +N'],"groups":['+ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"id":"'+CONVERT(nvarchar(20),GroupNo)+N'","name":"'+STRING_ESCAPE(ISNULL(GroupName,N''),'json')+N'"}'),N',')
-                                     FROM dbo.TblSecurity),N'')+N']}';
+        SELECT N'{"users":'+ISNULL(SharedUsers,N'[]')+N',"groups":'+ISNULL(SharedGroups,N'[]')+N'}' FROM sila_web.StudioReport WHERE ReportID=@report;
         RETURN;
     END;
     THROW 51450,'REPORT_STUDIO_ACTION_UNAVAILABLE',1;

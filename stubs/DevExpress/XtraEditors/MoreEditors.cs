@@ -99,11 +99,12 @@ namespace DevExpress.XtraEditors.Repository
 
     public class CheckedListItemCollection : Collection<CheckedListBoxItem>
     {
-        public void Add(object value) => Add(new CheckedListBoxItem(value));
-        public void Add(object value, bool isChecked) => Add(new CheckedListBoxItem(value, isChecked));
-        public void Add(object value, string description) => Add(new CheckedListBoxItem(value, description));
-        public void Add(object value, string description, CheckState state, bool enabled) => Add(new CheckedListBoxItem(value, description, state, enabled));
-        public void AddRange(CheckedListBoxItem[] items) { foreach (var i in items) Add(i); }
+        // base.Add: an unqualified Add(item) picks Add(object) here, which called itself for ever.
+        public void Add(object value) => base.Add(value as CheckedListBoxItem ?? new CheckedListBoxItem(value));
+        public void Add(object value, bool isChecked) => base.Add(new CheckedListBoxItem(value, isChecked));
+        public void Add(object value, string description) => base.Add(new CheckedListBoxItem(value, description));
+        public void Add(object value, string description, CheckState state, bool enabled) => base.Add(new CheckedListBoxItem(value, description, state, enabled));
+        public void AddRange(CheckedListBoxItem[] items) { foreach (var i in items) base.Add(i); }
         public System.Collections.Generic.List<object> GetCheckedValues() => this.Where(i => i.Checked).Select(i => i.Value).ToList();
         public void BeginUpdate() { }
         public void EndUpdate() { }

@@ -49,6 +49,13 @@ namespace DevExpress.XtraEditors
 
         public override void ClosePopup() { if (IsPopupOpen) dropDown.Close(); }
 
+        /// <summary>The drop-down goes with its editor (an in-place editor closed while its list is open).</summary>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) { dropDown?.Dispose(); dropDown = null; }
+            base.Dispose(disposing);
+        }
+
         protected virtual void OnPopupClosed(PopupCloseMode mode)
         {
             Closed?.Invoke(this, new ClosedEventArgs(mode));

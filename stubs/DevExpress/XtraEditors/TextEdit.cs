@@ -108,9 +108,10 @@ namespace DevExpress.XtraEditors
 
         protected override void OnGotFocus(EventArgs e) { base.OnGotFocus(e); if (!box.Focused && box.CanFocus) box.Focus(); }
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); box.Enabled = Enabled; }
-        /// <summary>Colours belong to the text box (a TextBox keeps its own, not the parent's).</summary>
-        public override Color BackColor { get => box.BackColor; set => box.BackColor = value; }
-        public override Color ForeColor { get => box.ForeColor; set => box.ForeColor = value; }
+        /// <summary>Colours belong to the text box (a TextBox keeps its own, not the parent's); a cleared one is the box's
+        /// default, since an empty one would send the box to its parent, this editor, and back.</summary>
+        public override Color BackColor { get => box.BackColor; set => box.BackColor = value.IsEmpty ? SystemColors.Window : value; }
+        public override Color ForeColor { get => box.ForeColor; set => box.ForeColor = value.IsEmpty ? SystemColors.WindowText : value; }
         protected override void OnRightToLeftChanged(EventArgs e) { base.OnRightToLeftChanged(e); box.RightToLeft = RightToLeft; }
         protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
         {

@@ -156,7 +156,8 @@ namespace DevExpress.XtraGrid
                     else dc.FillWeight = Math.Max(1, c.Width);
                     dc.ReadOnly = !editable || !c.OptionsColumn.AllowEdit || c.OptionsColumn.ReadOnly || (c.UnboundType != DevExpress.Data.UnboundColumnType.Bound && !string.IsNullOrEmpty(c.UnboundExpression));
                     dc.HeaderCell.SortGlyphDirection = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? SortOrder.Ascending : c.SortOrder == DevExpress.Data.ColumnSortOrder.Descending ? SortOrder.Descending : SortOrder.None;
-                    dc.Frozen = c.Fixed == FixedStyle.Left;
+                    // The grid refuses frozen columns where they fill its width: a fixed column of an auto-width view stays in line.
+                    dc.Frozen = c.Fixed == FixedStyle.Left && (gv == null || !gv.OptionsView.ColumnAutoWidth);
                 }
                 grid.MultiSelect = cv.OptionsSelection.MultiSelect;
                 if (gv != null)

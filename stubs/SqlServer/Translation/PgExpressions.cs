@@ -23,7 +23,8 @@ namespace SqlServerStandIn.Translation
                 case DefaultLiteral: return "DEFAULT";
                 case BinaryLiteral b:
                     var hex = b.Value.StartsWith("0x", StringComparison.OrdinalIgnoreCase) ? b.Value.Substring(2) : b.Value;
-                    return "'\\x" + hex + "'::bytea";
+                    // An odd count of digits has a leading zero, as on SQL Server (0x0 is one byte, 0x00).
+                    return "'\\x" + (hex.Length % 2 == 1 ? "0" : "") + hex + "'::bytea";
                 case MaxLiteral: return "NULL";
                 case ParenthesisExpression p: return "(" + Expr(p.Expression, bare) + ")";
                 case UnaryExpression u:
@@ -69,6 +70,8 @@ namespace SqlServerStandIn.Translation
             var quote = typed || results.Any(IsParam);
             return results.Select(r => quote && IsNumberLiteral(r) ? Lit(NumberText(r)) : Expr(r, typed && IsParam(r))).ToList();
         }
+
+        static bool IsDateType(DataTypeReference t) => t?.Name?.BaseIdentifier?.Value?.ToLowerInvariant() is "datetime" or "smalldatetime" or "datetime2" or "date";
 
         static string NumberText(ScalarExpression e) => e switch
         {
@@ -275,6 +278,10 @@ namespace SqlServerStandIn.Translation
             string All() => string.Join(", ", args.Select(x => Expr(x)));
             if (f.CallTarget != null)
             {
+                // node.value('path', 'type') on a column of an xml .nodes() row: the text the path selects, as the type
+                if (f.CallTarget is MultiPartIdentifierCallTarget { MultiPartIdentifier.Identifiers.Count: 1 } xn && name.Equals("value", StringComparison.OrdinalIgnoreCase)
+                    && args.Count == 2 && args[1] is StringLiteral xt)
+                    return "CAST(CAST((xpath('string(' || " + A(0) + " || ')', " + Q(xn.MultiPartIdentifier.Identifiers[0].Value) + "))[1] AS text) AS " + TypeMap.FromText(xt.Value).PgCast + ")";
                 if (f.CallTarget is MultiPartIdentifierCallTarget mp)
                 {
                     var ids = mp.MultiPartIdentifier.Identifiers;
@@ -319,8 +326,18 @@ namespace SqlServerStandIn.Translation
                 // null handling
                 // a text literal first is never NULL: ISNULL(N'', '') is that text (PostgreSQL can't type two untyped literals)
                 case "ISNULL" when args[0] is StringLiteral: return "CAST(" + A(0) + " AS citext)";
+                // an empty text second of a column or a one-value query converts as SQL Server converts '': 0 for a number
+                // (ISNULL(bigint, N''), ISNULL((SELECT TOP 1 ItemType …), N''))
+                case "ISNULL" when args[1] is StringLiteral { Value: "" } && args[0] is ColumnReferenceExpression or ScalarSubquery: return "tsql.isnull_blank(" + A(0) + ")";
                 // a text literal second takes the first's type, as SQL Server converts it (ISNULL(datetime, '19000101'))
                 case "ISNULL" when args[1] is StringLiteral: return "COALESCE(" + A(0) + ", " + A(1) + ")";
+                // a whole number beside a conversion to a date/time is that many days after 1900-01-01 (ISNULL(TRY_CONVERT(datetime, t), 0))
+                case "ISNULL" when IsNumberLiteral(args[1]) && (args[0] as ScalarExpression) switch
+                    {
+                        ConvertCall c => IsDateType(c.DataType), CastCall c => IsDateType(c.DataType),
+                        TryConvertCall c => IsDateType(c.DataType), TryCastCall c => IsDateType(c.DataType), _ => false
+                    }:
+                    return "COALESCE(" + A(0) + ", TIMESTAMP '1900-01-01' + (" + NumberText(args[1]) + ") * INTERVAL '1 day')";
                 case "ISNULL": return "tsql.isnull(" + string.Join(", ", Results(args)) + ")";
 
                 // strings
@@ -338,6 +355,7 @@ namespace SqlServerStandIn.Translation
                 case "STUFF": return "tsql.stuff(" + A(0) + ", " + A(1) + ", " + A(2) + ", " + A(3) + ")";
                 case "REPLICATE": return "CAST(repeat(CAST(" + A(0) + " AS text), " + A(1) + ") AS citext)";
                 case "SPACE": return "CAST(repeat(' ', " + A(0) + ") AS citext)";
+                case "TRANSLATE": return "CAST(translate(CAST(" + A(0) + " AS text), CAST(" + A(1) + " AS text), CAST(" + A(2) + " AS text)) AS citext)";
                 case "REVERSE": return "CAST(reverse(CAST(" + A(0) + " AS text)) AS citext)";
                 case "CONCAT": return "CAST(concat(" + All() + ") AS citext)";
                 case "CONCAT_WS": return "CAST(concat_ws(" + All() + ") AS citext)";
@@ -387,7 +405,8 @@ namespace SqlServerStandIn.Translation
                 case "NEWID": case "NEWSEQUENTIALID": return "gen_random_uuid()";
 
                 // catalog and session
-                case "OBJECT_ID": return "tsql.object_id(" + A(0) + (args.Count > 1 ? ", " + A(1) : "") + ")";
+                // a sub-select, so that PostgreSQL looks the name up once and not for every catalog row it filters
+                case "OBJECT_ID": return "(SELECT tsql.object_id(" + A(0) + (args.Count > 1 ? ", " + A(1) : "") + "))";
                 case "OBJECT_NAME": return "tsql.object_name(" + A(0) + ")";
                 case "OBJECT_SCHEMA_NAME": return "tsql.object_schema_name(" + A(0) + ")";
                 case "OBJECTPROPERTY": return "tsql.objectproperty(" + A(0) + ", " + A(1) + ")";
@@ -395,7 +414,7 @@ namespace SqlServerStandIn.Translation
                 case "COL_NAME": return "tsql.col_name(" + A(0) + ", " + A(1) + ")";
                 case "COLUMNPROPERTY": return "tsql.columnproperty(" + A(0) + ", " + A(1) + ", " + A(2) + ")";
                 case "TYPE_NAME": return "tsql.type_name(" + A(0) + ")";
-                case "SCHEMA_ID": return "tsql.schema_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
+                case "SCHEMA_ID": return "(SELECT tsql.schema_id(" + (args.Count > 0 ? A(0) : "NULL") + "))";
                 case "SCHEMA_NAME": return "tsql.schema_name(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "DB_ID": return "tsql.db_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "DB_NAME": return "tsql.db_name(" + (args.Count > 0 ? A(0) : "NULL") + ")";
@@ -436,6 +455,10 @@ namespace SqlServerStandIn.Translation
                 case "JSON_VALUE":
                     return "CAST((SELECT CASE WHEN jsonb_typeof(j.v) IN ('object', 'array') THEN NULL ELSE j.v #>> '{}' END FROM (SELECT jsonb_path_query_first(CAST(" + A(0) +
                            " AS jsonb), CAST(regexp_replace(CAST(" + A(1) + " AS text), '^\\s*(lax|strict)\\s+', '') AS jsonpath)) AS v) j) AS citext)";
+                // JSON_QUERY: the object or array at the path (the whole text without one) as JSON text, NULL for a scalar.
+                case "JSON_QUERY":
+                    return "CAST((SELECT CASE WHEN jsonb_typeof(j.v) IN ('object', 'array') THEN CAST(j.v AS text) END FROM (SELECT jsonb_path_query_first(CAST(" + A(0) +
+                           " AS jsonb), CAST(" + (args.Count > 1 ? "regexp_replace(CAST(" + A(1) + " AS text), '^\\s*(lax|strict)\\s+', '')" : "'$'") + " AS jsonpath)) AS v) j) AS citext)";
             }
             throw new UnsupportedSqlException(195, name, "'" + name + "' is not a recognized built-in function name.");
         }

@@ -8,6 +8,8 @@ namespace SqlServerStandIn.Translation
         string Ctes(WithCtesAndXmlNamespaces w)
         {
             if (w == null || w.CommonTableExpressions.Count == 0) return "";
+            foreach (var c in w.CommonTableExpressions)
+                cteColumns[c.ExpressionName.Value] = ColumnsOf(c.Columns, c.QueryExpression);
             return "WITH RECURSIVE " + string.Join(", ", w.CommonTableExpressions.Select(c =>
                 Q(c.ExpressionName.Value) + (c.Columns.Count > 0 ? " (" + string.Join(", ", c.Columns.Select(i => Q(i.Value))) + ")" : "")
                 + " AS (" + Query(c.QueryExpression) + ")")) + " ";
@@ -49,6 +51,7 @@ namespace SqlServerStandIn.Translation
             {
                 case QuerySpecification s: body = Spec(s); break;
                 case BinaryQueryExpression b:
+                    NumberColumns(b);
                     var op = b.BinaryQueryExpressionType switch
                     {
                         BinaryQueryExpressionType.Union => " UNION ",
@@ -62,6 +65,34 @@ namespace SqlServerStandIn.Translation
             }
             if (q is QuerySpecification spec && spec.ForClause is XmlForClause) return body;
             return body + OrderAndLimit(q);
+        }
+
+        /// <summary>Columns of UNION branches that SQL Server converts to a number because another branch gives a number
+        /// there (data type precedence); PostgreSQL won't match text with a number, so they go through tsql.num.</summary>
+        readonly HashSet<SelectScalarExpression> toNumber = new();
+
+        void NumberColumns(BinaryQueryExpression b)
+        {
+            var specs = new List<QuerySpecification>();
+            void Walk(QueryExpression q)
+            {
+                if (q is BinaryQueryExpression x) { Walk(x.FirstQueryExpression); Walk(x.SecondQueryExpression); }
+                else if (q is QueryParenthesisExpression p) Walk(p.QueryExpression);
+                else if (q is QuerySpecification s) specs.Add(s);
+            }
+            Walk(b);
+            static bool IsNumber(DataTypeReference d)
+            {
+                try { var m = TypeMap.From(d); return m.Pg is "smallint" or "integer" or "bigint" or "real" or "double precision" || m.Pg.StartsWith("numeric"); }
+                catch (UnsupportedSqlException) { return false; }
+            }
+            static bool Numeric(SelectElement e) => e is SelectScalarExpression { Expression: var x }
+                && (x is IntegerLiteral || x is NumericLiteral || x is CastCall c && IsNumber(c.DataType) || x is ConvertCall v && IsNumber(v.DataType));
+            if (specs.Count == 0) return;
+            for (int i = 0; i < specs.Min(s => s.SelectElements.Count); i++)
+                if (specs.Any(s => Numeric(s.SelectElements[i])))
+                    foreach (var s in specs)
+                        if (s.SelectElements[i] is SelectScalarExpression { Expression: ColumnReferenceExpression } c) toNumber.Add(c);
         }
 
         /// <summary>A branch of UNION / EXCEPT / INTERSECT: in parentheses where it has its own TOP or ORDER BY.</summary>
@@ -156,6 +187,8 @@ namespace SqlServerStandIn.Translation
             {
                 case SelectScalarExpression s:
                     var x = Expr(s.Expression, bare);
+                    if (toNumber.Contains(s))
+                        x = "tsql.num(" + x + ")" + (s.ColumnName == null ? " AS " + Q(((ColumnReferenceExpression)s.Expression).MultiPartIdentifier.Identifiers.Last().Value) : "");
                     return s.ColumnName != null ? x + " AS " + Q(s.ColumnName.Value) : x;
                 case SelectStarExpression star when inOutput && star.Qualifier?.Identifiers.Count == 1
                         && (star.Qualifier.Identifiers[0].Value.Equals("inserted", StringComparison.OrdinalIgnoreCase) || star.Qualifier.Identifiers[0].Value.Equals("deleted", StringComparison.OrdinalIgnoreCase)):
@@ -164,9 +197,13 @@ namespace SqlServerStandIn.Translation
                     return star.Qualifier == null ? "*" : string.Join(".", star.Qualifier.Identifiers.Select(i => Q(i.Value))) + ".*";
                 case SelectSetVariable v when v.AssignmentKind == AssignmentKind.AddEquals && locals == null:
                 {
-                    // SELECT @s += x FROM …: adds every row's x (text is joined in row order)
+                    // SELECT @s += x FROM …: adds every row's x (text is joined in row order); an x that is itself an
+                    // aggregate (SELECT @n += COUNT(*) FROM …) gives one row, added as it is
                     Cmd.AssignVariables.Add(v.Variable.Name);
                     var isText = ctx.Variables.TryGetValue(v.Variable.Name, out var vt) && TypeMap.FromText(vt).IsString;
+                    var aggregate = new AggregateFinder();
+                    v.Expression.Accept(aggregate);
+                    if (aggregate.Found) return Param(v.Variable.Name, false) + " + " + Expr(v.Expression);
                     return Param(v.Variable.Name, false) + " + " + (isText ? "CAST(coalesce(string_agg(CAST(" + Expr(v.Expression) + " AS text), ''), '') AS citext)" : "coalesce(sum(" + Expr(v.Expression) + "), 0)");
                 }
                 case SelectSetVariable v:
@@ -177,17 +214,61 @@ namespace SqlServerStandIn.Translation
             throw Unsupported(e);
         }
 
+        /// <summary>Finds an aggregate call (not windowed) outside subqueries.</summary>
+        sealed class AggregateFinder : TSqlFragmentVisitor
+        {
+            static readonly HashSet<string> Names = new(StringComparer.OrdinalIgnoreCase) { "COUNT", "COUNT_BIG", "SUM", "MIN", "MAX", "AVG", "STRING_AGG" };
+            public bool Found;
+            public override void Visit(FunctionCall node) { if (node.OverClause == null && Names.Contains(node.FunctionName.Value)) Found = true; }
+            public override void ExplicitVisit(ScalarSubquery node) { }
+        }
+
         /// <summary>(SELECT x FROM … FOR XML PATH('')) as string concatenation.</summary>
         string XmlPath(QuerySpecification s, XmlForClause xml)
         {
+            if (xml.Options.FirstOrDefault(o => o.OptionKind == XmlForClauseOptions.Raw) is { } raw) return XmlRaw(s, xml, raw.Value?.Value ?? "row");
             var path = xml.Options.FirstOrDefault(o => o.OptionKind == XmlForClauseOptions.Path);
             if (path == null || path.Value != null && path.Value.Value != "" || s.SelectElements.Count != 1 || s.SelectElements[0] is not SelectScalarExpression el || el.ColumnName != null)
                 throw Unsupported(xml, "FOR XML");
             var order = s.OrderByClause != null ? " " + OrderBy(s.OrderByClause) : "";
-            var sql = "SELECT CAST(string_agg(CAST(" + Expr(el.Expression) + " AS text), ''" + order + ") AS citext)" + FromWhere(s.FromClause, s.WhereClause);
+            var distinct = s.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "";
+            var sql = "SELECT CAST(string_agg(" + distinct + "CAST(" + Expr(el.Expression) + " AS text), ''" + order + ") AS citext)" + FromWhere(s.FromClause, s.WhereClause);
             if (s.GroupByClause != null) throw Unsupported(s.GroupByClause, "FOR XML with GROUP BY");
             return sql;
         }
+
+        /// <summary>(SELECT … FOR XML RAW('row'), ELEMENTS [XSINIL]): the rows in their order, each one element of its columns
+        /// (child elements, or attributes without ELEMENTS; a NULL left out, or xsi:nil under XSINIL), as one text.</summary>
+        string XmlRaw(QuerySpecification s, XmlForClause xml, string name)
+        {
+            var kinds = xml.Options.Select(o => o.OptionKind).ToList();
+            if (kinds.Any(k => k is not (XmlForClauseOptions.Raw or XmlForClauseOptions.Elements or XmlForClauseOptions.ElementsXsiNil
+                or XmlForClauseOptions.ElementsAbsent or XmlForClauseOptions.BinaryBase64 or XmlForClauseOptions.Type)))
+                throw Unsupported(xml, "FOR XML RAW option");
+            var nil = kinds.Contains(XmlForClauseOptions.ElementsXsiNil);
+            var elements = nil || kinds.Contains(XmlForClauseOptions.Elements) || kinds.Contains(XmlForClauseOptions.ElementsAbsent);
+            var value = "replace(replace(replace(replace(\"__j\".value, '&', '&amp;'), '<', '&lt;'), '>', '&gt;'), '\"', '&quot;')";
+            var field = elements
+                ? "CASE WHEN \"__j\".value IS NULL THEN " + (nil ? "'<' || \"__j\".key || ' xsi:nil=\"true\" />'" : "''")
+                  + " ELSE '<' || \"__j\".key || '>' || " + value + " || '</' || \"__j\".key || '>' END"
+                : "CASE WHEN \"__j\".value IS NULL THEN '' ELSE ' ' || \"__j\".key || '=\"' || " + value + " || '\"' END";
+            var open = "<" + name + (nil ? " xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\"" : "");
+            var row = Lit(open + (elements ? ">" : "")) + " || (SELECT coalesce(string_agg(" + field + ", ''), '') FROM json_each_text(row_to_json(\"__x\")) AS \"__j\") || "
+                + Lit(elements ? "</" + name + ">" : "/>");
+            var forClause = s.ForClause;
+            s.ForClause = null;
+            try { return "SELECT CAST(string_agg(" + row + ", '') AS citext) FROM (" + Spec(s) + OrderAndLimit(s) + ") AS \"__x\""; }
+            finally { s.ForClause = forClause; }
+        }
+
+        /// <summary>A CTE's or derived table's column names: its column list, else its first SELECT's (null where a * leaves them to a table).</summary>
+        List<string> ColumnsOf(IList<Identifier> columns, QueryExpression q) =>
+            columns.Count > 0 ? columns.Select(i => i.Value).ToList() : First(q) is { } f ? NamesOf(f.SelectElements) : null;
+
+        /// <summary>Column lists of the statement's CTEs (null where a * leaves them to a table), for PIVOT.</summary>
+        readonly Dictionary<string, List<string>> cteColumns = new(StringComparer.OrdinalIgnoreCase);
+        /// <summary>Result columns a PIVOT gives, as written (a * over it answers with them).</summary>
+        readonly List<string> pivotNames = new();
 
         string Alias(TableReferenceWithAlias t) => t.Alias != null ? " AS " + Q(t.Alias.Value) : "";
         string AliasCols(TableReferenceWithAliasAndColumns t) =>
@@ -201,6 +282,10 @@ namespace SqlServerStandIn.Translation
                     if (n.TableSampleClause != null) throw Unsupported(n, "TABLESAMPLE");
                     return Obj(n.SchemaObject) + Alias(n);
                 case VariableTableReference v: return Q(v.Variable.Name) + Alias(v);
+                // @x.nodes('path') AS t(c): one row per node the path selects from the xml text
+                case VariableMethodCallTableReference vm when vm.MethodName.Value.Equals("nodes", StringComparison.OrdinalIgnoreCase) && vm.Parameters.Count == 1:
+                    return "(SELECT unnest(xpath(CAST(" + Expr(vm.Parameters[0]) + " AS text), CAST(CAST(" + Param(vm.Variable.Name, false) + " AS text) AS xml))) AS "
+                        + Q(vm.Columns.Count > 0 ? vm.Columns[0].Value : "node") + ") AS " + Q(vm.Alias?.Value ?? "nodes");
                 case QueryDerivedTable d: return "(" + Query(d.QueryExpression) + ")" + AliasCols(d);
                 case InlineDerivedTable i:
                     return "(VALUES " + string.Join(", ", i.RowValues.Select(r => "(" + string.Join(", ", r.ColumnValues.Select(x => Expr(x))) + ")")) + ")" + AliasCols(i);
@@ -229,6 +314,30 @@ namespace SqlServerStandIn.Translation
                     var v = Q(up.ValueColumn.Value);
                     return TableRef(up.TableReference) + " CROSS JOIN LATERAL (SELECT * FROM (VALUES " + rows + ") AS \"__u\" (" + a + ", " + v + ") WHERE " + v + " IS NOT NULL) AS "
                         + (up.Alias != null ? Q(up.Alias.Value) : "\"__unpivot\"");
+                }
+                case PivotedTableReference pv:
+                {
+                    // PIVOT (agg(v) FOR a IN ([x], [y])): grouped by the source's other columns, one agg(CASE WHEN a = 'x' THEN v END) a value
+                    var cols = pv.TableReference switch
+                    {
+                        QueryDerivedTable d => ColumnsOf(d.Columns, d.QueryExpression),
+                        NamedTableReference n when n.SchemaObject.SchemaIdentifier == null && cteColumns.TryGetValue(n.SchemaObject.BaseIdentifier.Value, out var c) => c,
+                        _ => null
+                    };
+                    if (cols == null || cols.Contains("") || pv.ValueColumns.Count != 1) throw Unsupported(pv, "PIVOT over a source without named columns");
+                    var a = pv.PivotColumn.MultiPartIdentifier.Identifiers.Last().Value;
+                    var v = pv.ValueColumns[0].MultiPartIdentifier.Identifiers.Last().Value;
+                    var keys = cols.Where(c => !c.Equals(a, StringComparison.OrdinalIgnoreCase) && !c.Equals(v, StringComparison.OrdinalIgnoreCase)).ToList();
+                    var values = pv.InColumns.Select(i => Expr(new FunctionCall
+                    {
+                        FunctionName = pv.AggregateFunctionIdentifier.Identifiers.Last(),
+                        Parameters = { new SearchedCaseExpression { WhenClauses = { new SearchedWhenClause {
+                            WhenExpression = new BooleanComparisonExpression { ComparisonType = BooleanComparisonType.Equals, FirstExpression = pv.PivotColumn, SecondExpression = new StringLiteral { Value = i.Value } },
+                            ThenExpression = pv.ValueColumns[0] } } } }
+                    }) + " AS " + Q(i.Value)).ToList();
+                    pivotNames.AddRange(keys.Concat(pv.InColumns.Select(i => i.Value)));
+                    return "(SELECT " + string.Join(", ", keys.Select(Q).Concat(values)) + " FROM " + TableRef(pv.TableReference)
+                        + (keys.Count > 0 ? " GROUP BY " + string.Join(", ", keys.Select(Q)) : "") + ")" + Alias(pv);
                 }
                 case SchemaObjectFunctionTableReference f:
                     return Obj(f.SchemaObject) + "(" + string.Join(", ", f.Parameters.Select(x => Expr(x))) + ")" + AliasCols(f);

@@ -97,11 +97,11 @@ BEGIN
       EXECUTE format('CREATE OPERATOR public.%s (LEFTARG = text, RIGHTARG = citext, FUNCTION = tsql.%s_text_citext)', o.op, o.n);
     END IF;
   END LOOP;
-  -- bit converts to every number type as SQL Server converts it (PostgreSQL has boolean -> integer only)
+  -- bit converts to every number type as SQL Server converts it (PostgreSQL has boolean -> integer only), stored into one too
   FOREACH t IN ARRAY ARRAY['bigint', 'smallint', 'numeric', 'double precision', 'real'] LOOP
     EXECUTE format('CREATE OR REPLACE FUNCTION tsql.bit_to_%s(boolean) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', replace(t, ' ', '_'), t, format('SELECT $1::integer::%s', t));
     IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = 'boolean'::regtype AND casttarget = t::regtype) THEN
-      EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean)', t, replace(t, ' ', '_'));
+      EXECUTE format('CREATE CAST (boolean AS %s) WITH FUNCTION tsql.bit_to_%s(boolean) AS ASSIGNMENT', t, replace(t, ' ', '_'));
     END IF;
   END LOOP;
   -- and a number of every type is stored into bit as SQL Server stores it (not 0 is 1)
@@ -118,6 +118,16 @@ CREATE OR REPLACE FUNCTION tsql.isnull(anycompatible, anycompatible) RETURNS any
 CREATE OR REPLACE FUNCTION tsql.isnull(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, $2 <> 0)';
 -- a time in place of a datetime converts as SQL Server converts it: on 1900-01-01
 CREATE OR REPLACE FUNCTION tsql.isnull(timestamp, time) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT COALESCE($1, DATE ''1900-01-01'' + $2)';
+-- ISNULL(x, ''): '' as x's type takes it, as SQL Server converts it (text '', number 0, date 1900-01-01)
+CREATE OR REPLACE FUNCTION tsql.isnull_blank(v anyelement) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $f$
+DECLARE r ALIAS FOR $0;
+BEGIN
+  IF v IS NOT NULL THEN RETURN v; END IF;
+  BEGIN r := ''; EXCEPTION WHEN others THEN
+    BEGIN r := '0'; EXCEPTION WHEN others THEN r := '1900-01-01'; END;
+  END;
+  RETURN r;
+END $f$;
 DROP FUNCTION IF EXISTS tsql.isnull(citext, anynonarray);
 CREATE OR REPLACE FUNCTION tsql.getdate() RETURNS timestamp(3) LANGUAGE sql STABLE AS 'SELECT statement_timestamp()::timestamp(3)';
 CREATE OR REPLACE FUNCTION tsql.to_bit(anyelement) RETURNS boolean LANGUAGE sql IMMUTABLE AS $f$
@@ -183,6 +193,9 @@ CREATE OR REPLACE FUNCTION tsql.round(double precision, integer, integer DEFAULT
   'SELECT (CASE WHEN $3 = 0 THEN round($1::numeric, $2) ELSE trunc($1::numeric, $2) END)::double precision';
 CREATE OR REPLACE FUNCTION tsql.isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE AS
   $f$SELECT CASE WHEN btrim($1) ~ '^[+-]?([0-9]+\.?[0-9]*|\.[0-9]+)([eE][+-]?[0-9]+)?$' THEN 1 ELSE 0 END$f$;
+-- a value of a UNION column that another branch gives as a number: text converts as above, a number stays as it is
+CREATE OR REPLACE FUNCTION tsql.num(anyelement) RETURNS anyelement LANGUAGE sql IMMUTABLE AS 'SELECT $1';
+CREATE OR REPLACE FUNCTION tsql.num(citext) RETURNS numeric LANGUAGE sql IMMUTABLE STRICT AS 'SELECT tsql.num(CAST($1 AS text))';
 CREATE OR REPLACE FUNCTION tsql.isdate(text) RETURNS integer LANGUAGE plpgsql IMMUTABLE AS $f$
 BEGIN IF $1 IS NULL OR btrim($1) = '' THEN RETURN 0; END IF; PERFORM $1::timestamp; RETURN 1; EXCEPTION WHEN others THEN RETURN 0; END $f$;
 CREATE OR REPLACE FUNCTION tsql.try_cast(text, anyelement) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $f$
@@ -205,6 +218,10 @@ CREATE OR REPLACE FUNCTION tsql.bytea_uuid(bytea) RETURNS uuid LANGUAGE sql IMMU
     FROM (SELECT $1 || '\x00000000000000000000000000000000'::bytea AS b) x $f$;
 DROP CAST IF EXISTS (bytea AS uuid);
 CREATE CAST (bytea AS uuid) WITH FUNCTION tsql.bytea_uuid(bytea);
+-- a time stored into a datetime column converts as SQL Server converts it: on 1900-01-01
+CREATE OR REPLACE FUNCTION tsql.time_timestamp(time) RETURNS timestamp LANGUAGE sql IMMUTABLE STRICT AS $f$SELECT DATE '1900-01-01' + $1$f$;
+DROP CAST IF EXISTS (time AS timestamp);
+CREATE CAST (time AS timestamp) WITH FUNCTION tsql.time_timestamp(time) AS ASSIGNMENT;
 CREATE OR REPLACE FUNCTION tsql.crypt_gen_random(integer) RETURNS bytea LANGUAGE sql VOLATILE AS
   $f$SELECT decode(string_agg(lpad(to_hex(floor(random() * 256)::int), 2, '0'), ''), 'hex') FROM generate_series(1, $1)$f$;
 -- (no sequence: SCOPE_IDENTITY() is PostgreSQL's lastval(), which a rowversion default must not move)
@@ -269,6 +286,13 @@ BEGIN
   END IF;
   RETURN s::timestamp;
 END $f$;
+-- A date held as text (an nvarchar column) in DATEDIFF is read as SQL Server converts it implicitly.
+CREATE OR REPLACE FUNCTION tsql.datediff(text, citext, timestamp) RETURNS integer LANGUAGE sql STABLE AS
+  'SELECT tsql.datediff($1, tsql.to_datetime($2::text, 0), $3)';
+CREATE OR REPLACE FUNCTION tsql.datediff(text, timestamp, citext) RETURNS integer LANGUAGE sql STABLE AS
+  'SELECT tsql.datediff($1, $2, tsql.to_datetime($3::text, 0))';
+CREATE OR REPLACE FUNCTION tsql.datediff(text, citext, citext) RETURNS integer LANGUAGE sql STABLE AS
+  'SELECT tsql.datediff($1, tsql.to_datetime($2::text, 0), tsql.to_datetime($3::text, 0))';
 -- anything -> text as CONVERT(nvarchar, x[, style]) gives it.
 CREATE OR REPLACE FUNCTION tsql.to_text(anynonarray, integer DEFAULT NULL) RETURNS citext LANGUAGE plpgsql STABLE AS $f$
 DECLARE t regtype := pg_typeof($1); d timestamp;
@@ -648,7 +672,7 @@ CREATE OR REPLACE VIEW sys.columns AS
          0 AS rule_object_id, 0::smallint AS generated_always_type
     FROM pg_attribute a
     JOIN pg_class c ON c.oid = a.attrelid AND c.relkind IN ('r', 'p', 'v', 'm')
-    CROSS JOIN LATERAL (SELECT tsql.column_type(a.attrelid, a.attnum) AS ty) ct
+    CROSS JOIN LATERAL (SELECT tsql.column_type(a.attrelid, a.attnum) AS ty OFFSET 0) ct -- OFFSET 0: worked out once a column, not once a type it is matched with
     LEFT JOIN sys.types t ON t.name = (CASE tsql.type_base(ct.ty) WHEN 'rowversion' THEN 'timestamp' ELSE tsql.type_base(ct.ty) END)
    WHERE a.attnum > 0 AND NOT a.attisdropped;
 CREATE OR REPLACE VIEW sys.all_columns AS SELECT * FROM sys.columns;

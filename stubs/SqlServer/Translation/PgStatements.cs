@@ -130,7 +130,7 @@ namespace SqlServerStandIn.Translation
                 var first = First(q);
                 if (first != null) Cmd.ColumnNames = NamesOf(first.SelectElements);
                 if (first != null && Cmd.ColumnNames == null)
-                    Cmd.StarAliases = first.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value).ToList();
+                    Cmd.StarAliases = first.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value).Concat(pivotNames).ToList();
             }
             return sql;
         }

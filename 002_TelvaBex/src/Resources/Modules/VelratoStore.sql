@@ -141,6 +141,9 @@ CREATE TABLE velrato_store.Log(
     UserNo bigint NOT NULL DEFAULT 0);
 IF NOT EXISTS(SELECT 1 FROM sila_store.Settings WHERE Id=1) INSERT sila_store.Settings(Id) VALUES(1);
 IF NOT EXISTS(SELECT 1 FROM sila_store.WorkerLease WHERE Id=1) INSERT sila_store.WorkerLease(Id) VALUES(1);
+-- Store order notices (SilaStoreOrderNotifications) cover the orders received from the store's install on.
+IF OBJECT_ID(N'dbo.TblStoreOrderNoticeEpoch', N'U') IS NOT NULL AND NOT EXISTS(SELECT 1 FROM dbo.TblStoreOrderNoticeEpoch)
+    INSERT dbo.TblStoreOrderNoticeEpoch(Del, StartedAtUtc) VALUES(0, SYSUTCDATETIME());
 GO
 CREATE OR ALTER VIEW velrato_store.Settings AS SELECT * FROM sila_store.Settings;
 GO

@@ -426,6 +426,7 @@ namespace DevExpress.XtraGrid.Views.Base
             if (i < 0) return;
             if (list[i] is DataRowView drv) drv.Row[fieldName] = value ?? DBNull.Value;
             else props.Find(fieldName, true)?.SetValue(list[i], value);
+            modifiedRow = list[i];
             GridControl?.SyncView();
         }
         /// <summary>True while the focused row has edits not yet committed by UpdateCurrentRow.</summary>
@@ -558,6 +559,8 @@ namespace DevExpress.XtraGrid.Views.Base
             int h = FocusedRowHandle;
             object row = GetRow(h);
             if (row == null) return true;
+            // As the grid does: a row without edits is neither validated nor reported updated.
+            if (!FocusedRowModified) return true;
             if (ValidateRow != null)
             {
                 var e = new ValidateRowEventArgs(h, row);

@@ -1,0 +1,401 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports TelvaBex
+
+' The doctor's clinic and the lab setup on the hospital company of ClinicJobTests
+' (HospitalCompany), through its own helpers (patient card, doctor-department link, list pickers).
+Public Class ClinicCardJobTests
+    Implements IClassFixture(Of HospitalCompany)
+
+    Private Shared Db As String
+    Public Sub New(company As HospitalCompany)
+        Db = "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";Initial Catalog=" & company.Database & ";User ID=sa;Password=Telva.Local1"
+    End Sub
+
+    Private Shared Function Click(form As Control, button As String) As String
+        Return ClinicJobTests.Boxes(AddressOf CType(Field(form, button), Button).PerformClick, Function(box) Busy.Contains(box))
+    End Function
+
+    ''' <summary>A patient's visit: he is registered, the doctor is carded with a price class and linked to a clinic, and the
+    ''' reception's service invoice for him there is saved; returns the clinic's type and name.</summary>
+    Private Shared Function Visited(main As FrmMain, doctor As String, names As String(), mobile As String, ByRef patient As String, ByRef visit As String) As String()
+        patient = ClinicJobTests.Registered(main, names, mobile)
+        ClinicJobTests.PricedDoctor(main, doctor, "Internal medicine", "Clinic visits", "5")
+        Dim unit = ClinicJobTests.Linked(main, doctor)
+        Dim bill = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+        Try
+            Field(bill, "SickNo").Text = patient
+            ClinicJobTests.Key(bill, "SickNo_KeyDown")
+            CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+            ClinicJobTests.Picking(bill, "EiadaTypeName_ButtonClick", unit(0))
+            ClinicJobTests.Picking(bill, "EiadaName_ButtonClick", unit(1))
+            ClinicJobTests.Picking(bill, "DocName_ButtonClick", doctor)
+            Dim quick = CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit)
+            quick.EditValue = CType(quick.Properties.DataSource, DataTable).Rows(0)("ItemID")
+            ClinicJobTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
+            Assert.Equal("", ClinicJobTests.Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
+                                                  Function(box) TypeOf box Is FrmSadad AndAlso ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
+            visit = Field(bill, "FatoraID").Text
+        Finally
+            bill.Close()
+        End Try
+        Return unit
+    End Function
+
+    ''' <summary>Closes the card; its question about unsaved changes (the prescription read back is not in its baseline)
+    ''' is answered «تجاهل».</summary>
+    Private Shared Sub Leave(card As Form)
+        ClinicJobTests.Boxes(AddressOf card.Close, Function(box)
+                                                      Dim discard = ClinicJobTests.All(box).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "تجاهل")
+                                                      If discard Is Nothing Then Return Busy.Contains(box)
+                                                      discard.PerformClick()
+                                                      Return True
+                                                  End Function)
+    End Sub
+
+    <Fact>
+    Public Sub DoctorsClinicOpensTheVisitByItsNumberAndSavesTheComplaint()
+        Dim main = ClinicJobTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Nadia Saeed"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Khaled", "Faraj", "Omar", "Misrati"}, "0926789012", patient, visit)
+            ' My clinic (BarHospitalDoctorCard): the visits list before a doctor is chosen is refused.
+            Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Try
+                ClinicJobTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                ' A visit number that isn't one first: the screen's message.
+                Field(clinicCard, "FatoraID").Text = "987654"
+                Assert.Contains("المقابلة غير موجودة", ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                Field(clinicCard, "FatoraID").Text = visit
+                Assert.Equal("", ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                Assert.Equal(CLng(patient), CType(Member(clinicCard, "CurrentVisit"), MedicalVisitContext).SickNo)
+                ' The complaint typed in and saved: the visit's encounter is stored.
+                Field(clinicCard, "MainComplain").Text = "Headache for three days"
+                Assert.Equal("", Click(clinicCard, "BtnSave"))
+                Assert.True(CLng(Member(clinicCard, "CurrentEncounterID")) > 0)
+            Finally
+                clinicCard.Close()
+            End Try
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub DoctorsClinicWritesTwoMedicinesOnTheVisitsPrescriptionThatTheCardShows()
+        Dim main = ClinicJobTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Hana Tarhouni"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Salma", "Ali", "Hadi", "Zawi"}, "0927890123", patient, visit)
+            Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Try
+                ClinicJobTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                Field(clinicCard, "FatoraID").Text = visit
+                Assert.Equal("", ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                ' The visit's prescription (الوصفة): each medicine is added to the names list and picked there (adding
+                ' with no name first: the list's line), then its dose, route, frequency and duration are typed in.
+                Dim seen As New List(Of String)
+                Dim medicines = {({"Amoxicillin 500 mg", "1 capsule", "Oral", "Every 8 hours", "7 days"}),
+                                 ({"Paracetamol 500 mg", "2 tablets", "Oral", "When needed", "3 days"})}
+                Assert.Equal("", Within(Of FrmPrescription)(AddressOf CType(Field(clinicCard, "btn_prescription"), Button).PerformClick,
+                    Sub(prescription)
+                        Dim lines = CType(Member(prescription, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                        For Each medicine In medicines
+                            Within(Of FrmSearchListEditor)(AddressOf CType(Field(prescription, "BtnAddMedicines"), Button).PerformClick,
+                                Sub(names)
+                                    If seen.Count = 0 Then
+                                        Click(names, "BtnAdd")
+                                        seen.Add(Field(names, "StatusLabel").Text)
+                                    End If
+                                    Field(names, "SearchText").Text = medicine(0)
+                                    Click(names, "BtnAdd")
+                                    Dim list = CType(Member(names, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                    list.FocusedRowHandle = list.LocateByValue("name", medicine(0))
+                                    Click(names, "BtnPick")
+                                End Sub)
+                            lines.CloseEditor()
+                            Dim row = lines.RowCount - 1
+                            For Each cell In {"Dose", "Route", "Frquency", "Duration"}.Select(Function(c, i) (c, medicine(i + 1)))
+                                lines.SetRowCellValue(row, cell.Item1, cell.Item2)
+                            Next
+                        Next
+                        seen.Add(Click(prescription, "BtnSave") & Field(prescription, "StatusLabel").Text)
+                    End Sub))
+                ' The card's prescription shows both lines, read back from the visit's saved prescription.
+                seen.Add(Field(clinicCard, "Prescription").Text)
+                Assert.Equal({"اكتب اسم دواء خارج المخزون الجديد في خانة البحث ثم «إضافة».", "حُفظت الوصفة.",
+                              "Rx:" & vbCrLf & String.Concat(medicines.Select(Function(m) String.Join("    ", m) & vbCrLf))}, seen)
+            Finally
+                Leave(clinicCard)
+            End Try
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DoctorsClinicLetsTheDoctorsOwnUserWriteADischargeSheetThatReadsBack()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim company = CStr(CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)("Database"))
+        Dim seen As New List(Of String)
+        Try
+            Dim doctor = "Dr. Faten Bakkar"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Mona", "Saleh", "Ali", "Gharyani"}, "0928901234", patient, visit)
+            ' The users screen: a user in the admin group, marked a doctor (first without his doctor: the screen's message),
+            ' then linked to him.
+            Dim userNo As String
+            Using card As New FrmUser()
+                ClinicJobTests.Boxes(AddressOf card.Show)
+                Field(card, "UserName").Text = "faten" & Guid.NewGuid().ToString("N").Substring(0, 4)
+                Field(card, "UserPassword").Text = "22"
+                ClinicJobTests.Picking(card, "GroupNo_ButtonClick", "1")
+                ' The doctor fields sit on the defaults page.
+                CType(Member(card, "UserCardTabs"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(card, "UserDefaultsPage"), DevExpress.XtraTab.XtraTabPage)
+                CType(Field(card, "IsDoctor"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+                seen.Add(Click(card, "BtnSave"))
+                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                seen.Add(Click(card, "BtnSave"))
+                userNo = Field(card, "UserNo").Text
+                card.Close()
+                Assert.True(Val(userNo) > 1, String.Join(" | ", seen))
+            End Using
+            ' Signed in as him: his clinic, the visit, the patient's file → clinical forms; a new discharge sheet filled and saved.
+            HospitalCompany.SignIn(company, userNo, "22")
+            main = ClinicJobTests.SignedInMain()
+            Dim values = {("Diagnosis", "Community-acquired pneumonia"), ("Treatment", "Amoxicillin for seven days")}
+            Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Try
+                ClinicJobTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                Field(clinicCard, "FatoraID").Text = visit
+                seen.Add(ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                CType(Member(clinicCard, "ViewHistoryButton"), DevExpress.XtraEditors.CheckButton).Checked = True
+                Dim file = Member(clinicCard, "PatientFile")
+                seen.Add(Within(Of FrmPatientClinicalForm)(AddressOf CType(Member(file, "BtnForms"), DevExpress.XtraEditors.SimpleButton).PerformClick,
+                    Sub(forms)
+                        Dim host = Member(forms, "FormsHost")
+                        Dim editors = CType(CType(Member(host, "editors"), System.Collections.IDictionary)(PatientClinicalFormKind.DischargeSheet), Dictionary(Of String, Control))
+                        seen.Add(CType(Member(host, "BtnNew"), Control).Enabled.ToString())
+                        seen.Add(ClinicJobTests.Boxes(AddressOf CType(Member(host, "BtnNew"), DevExpress.XtraEditors.SimpleButton).PerformClick, Function(box) Busy.Contains(box)))
+                        For Each v In values
+                            editors(v.Item1).Text = v.Item2
+                        Next
+                        seen.Add(ClinicJobTests.Boxes(AddressOf CType(Member(host, "BtnSave"), DevExpress.XtraEditors.SimpleButton).PerformClick, Function(box) Busy.Contains(box)))
+                        ' Read back: the save reloads the sheet from the store into the editors; the patient's list holds it.
+                        seen.Add(CType(Member(host, "InstancesView"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount.ToString())
+                        editors(values(0).Item1).Text = ""
+                        host.GetType().GetMethod("OpenSelectedInstance", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(host, Nothing)
+                        seen.AddRange(values.Select(Function(v) editors(v.Item1).Text))
+                    End Sub))
+            Finally
+                Leave(clinicCard)
+            End Try
+        Finally
+            HospitalCompany.SignIn(company)
+            SalesJobTests.Licence(Nothing)
+        End Try
+        ' Marked a doctor without his doctor: the users screen's message; as him, «جديد» is open to him, the sheet saved and read back.
+        Assert.True(seen.Count = 10 AndAlso seen(0).Contains("الـرجـاء الـتأكـد مـن إخـتـيـار اسم الـطبيـب"), String.Join(" ¦ ", seen))
+        Assert.Equal({"", "", "True", "", "", "1", "Community-acquired pneumonia", "Amoxicillin for seven days", ""}, seen.Skip(1))
+    End Sub
+
+    <Fact>
+    Public Sub DoctorsClinicShowsTheMedicalDatabaseReadinessInItsDiagnostics()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+        Try
+            ' The card's menu «تفاصيل جاهزية قاعدة البيانات» → FrmMedicalDiagnostics with the encounters' readiness.
+            Dim summary = ""
+            Assert.Equal("", Within(Of FrmMedicalDiagnostics)(AddressOf CType(Member(clinicCard, "MenuSchemaDetails"), DevExpress.XtraBars.BarItem).PerformClick,
+                Sub(details) summary = CType(Member(details, "SummaryLabel"), Control).Text))
+            Assert.Equal("قاعدة البيانات الطبية جاهزة.", summary)
+            Assert.False(CType(Member(clinicCard, "BtnSchemaDetails"), Control).Visible)
+        Finally
+            clinicCard.Close()
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SettingsMedicalSetupFindsTheHospitalCompanySetUpAlready()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim screen = SalesJobTests.Open(Of FrmSetting)(main, "BarSetting")
+        Try
+            ' «الدليل الطبي» on the shared settings of a hospital company: its check runs behind FrmHospitalBootstrapProgress and
+            ' finds the full catalogue the company was made with.
+            Dim button = CType(Member(screen, "BtnHospitalBootstrap"), DevExpress.XtraEditors.SimpleButton)
+            Assert.True(button.Visible AndAlso button.Enabled)
+            Dim shown = ClinicJobTests.Boxes(AddressOf button.PerformClick)
+            Assert.Contains("الإعداد المطلوب مطبق بالفعل.", shown)
+            Assert.Contains("إجمالي الدليل الكامل: 36 قسماً و1640 بنداً.", shown)
+        Finally
+            screen.Close()
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Lets the screen's background work run until done holds (at most 30 seconds).</summary>
+    Private Shared Sub Awaited(done As Func(Of Boolean))
+        Dim giveUp = Now.AddSeconds(30)
+        Do Until done() OrElse Now > giveUp
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub LabDevicesCentreAddsAnAnalyserToTheServicesLabThatItsDeviceListShows()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim device = "Mindray BC-30s " & Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim seen As New List(Of String)
+        Try
+            ' The lab setup (BarHospitalLabDevice) on a lab service, «أجهزة التحاليل» → FrmLabDeviceCenter on its lab.
+            seen.Add(Within(Of FrmLabTemplateMap)(AddressOf CType(GetType(FrmMain).GetProperty("BarHospitalLabDevice", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem).PerformClick,
+                Sub(map)
+                    Dim services = CType(Member(map, "ServiceSelector"), DevExpress.XtraEditors.SearchLookUpEdit)
+                    services.EditValue = CType(services.Properties.DataSource, DataTable).Rows(0)("ItemID")
+                    seen.Add(Within(Of FrmLabDeviceCenter)(AddressOf CType(Member(map, "MenuDevices"), ToolStripMenuItem).PerformClick,
+                        Sub(center)
+                            Dim status = Field(center, "StatusLabel")
+                            Dim add = CType(Member(center, "BtnAddInstrument"), DevExpress.XtraEditors.SimpleButton)
+                            Awaited(Function() add.Enabled)
+                            CType(Member(center, "BtnNewInstrument"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                            ' Added without a name first: the screen's line.
+                            add.PerformClick()
+                            Awaited(Function() add.Enabled)
+                            seen.Add(status.Text)
+                            Field(center, "NewDeviceName").Text = device
+                            Field(center, "NewDeviceModel").Text = "Mindray"
+                            add.PerformClick()
+                            Awaited(Function() add.Enabled AndAlso status.Text <> seen.Last())
+                            seen.Add(status.Text)
+                            Dim listed = CType(CType(Member(center, "InstrumentSelector"), DevExpress.XtraEditors.LookUpEdit).Properties.DataSource, DataTable)
+                            seen.Add(String.Join(" | ", listed.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("InstrumentName"))).Where(Function(n) n = device)))
+                        End Sub))
+                End Sub))
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+        ' Added without a name: the screen's line; added: its line, the device listed.
+        Assert.Equal({"تعذر إضافة الجهاز: اكتب اسم الجهاز.", device, "", ""}, {seen(0), seen(2), seen(3), seen(4)})
+        Assert.StartsWith("أُضيف الجهاز", seen(1))
+    End Sub
+
+    <Fact>
+    Public Sub LabDeviceInboxOfTheLabDepartmentHasNothingWaitingWithoutADevice()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+        Dim seen As New List(Of String)
+        Try
+            ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+                  Function(box)
+                      If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
+                      Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
+                      tree.FocusedNode = tree.Nodes(0).Nodes(0)
+                      Click(box, "BtnSelect")
+                      Return True
+                  End Function)
+            ' «وارد الجهاز»: the lab's messages from its analysers; none has come (no device here).
+            seen.Add(Within(Of FrmLabDeviceInbox)(AddressOf CType(Member(worklist, "BtnDevices"), DevExpress.XtraEditors.SimpleButton).PerformClick,
+                Sub(inbox)
+                    Dim status = Field(inbox, "StatusLabel")
+                    Awaited(Function() status.Text.StartsWith("لا شيء") OrElse status.Text.StartsWith("تعذر") OrElse status.Text.StartsWith("رسائل"))
+                    seen.Add(status.Text)
+                    seen.Add(CType(Member(inbox, "MessagesView"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount.ToString())
+                End Sub))
+        Finally
+            worklist.Close()
+            SalesJobTests.Licence(Nothing)
+        End Try
+        Assert.True(seen(0).StartsWith("لا شيء"), String.Join(" | ", seen))
+        Assert.Equal({"لا شيء ينتظرك من الأجهزة: كل الرسائل وصلت إلى مرضاها.", "0", ""}, seen)
+    End Sub
+
+    ''' <summary>Runs act; the modal window of type T it opens is handed to use once and closed after; other boxes are answered.</summary>
+    Private Shared ReadOnly Busy As New HashSet(Of Form)
+
+    ''' <summary>Runs act; the modal window of type T it opens is handed to use once and closed after; other boxes are answered
+    ''' (not the windows already in use further out).</summary>
+    Private Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
+        Dim used = False
+        Return ClinicJobTests.Boxes(act, Function(box)
+                                             If Busy.Contains(box) Then Return True
+                                             If Not TypeOf box Is T OrElse used Then Return False
+                                             used = True
+                                             Busy.Add(box)
+                                             Try
+                                                 use(CType(box, T))
+                                             Finally
+                                                 Busy.Remove(box)
+                                                 ClinicJobTests.Boxes(AddressOf box.Close, Function(other) Busy.Contains(other))
+                                             End Try
+                                             Return True
+                                         End Function)
+    End Function
+
+    Private Shared Function Listed(view As Object, column As String) As List(Of String)
+        Dim grid = CType(view, DevExpress.XtraGrid.Views.Grid.GridView)
+        Return Enumerable.Range(0, grid.RowCount).Select(Function(r) Convert.ToString(grid.GetRowCellValue(r, column))).ToList()
+    End Function
+
+    <Fact>
+    Public Sub LabSetupSavesTubeTypesReportGroupsAndATwoFieldTemplateThatTheDirectoryShows()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim seen As New List(Of String)
+        Try
+            Dim shown = Within(Of FrmLabTemplateMap)(AddressOf CType(GetType(FrmMain).GetProperty("BarHospitalLabDevice", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem).PerformClick,
+                Sub(map)
+                    ' Tube types (Advanced → tube types): a type without a name first, the screen's message.
+                    Assert.Equal("", Within(Of FrmLabTubeTypes)(AddressOf CType(Member(map, "MenuTubeTypes"), ToolStripMenuItem).PerformClick,
+                        Sub(tubes)
+                            Assert.Contains("أدخل اسم الأنبوب بحد أقصى 100 حرف.", Click(tubes, "BtnSave"))
+                            For Each tube In {({"EDTA " & tag, "Lavender"}), ({"Serum " & tag, "Red"})}
+                                Click(tubes, "BtnNew")
+                                Field(tubes, "NameEditor").Text = tube(0)
+                                Field(tubes, "ColorEditor").Text = tube(1)
+                                Assert.Equal("", Click(tubes, "BtnSave"))
+                            Next
+                            Assert.Equal({"EDTA " & tag, "Serum " & tag}, Listed(Member(tubes, "View"), "TubeName").Where(Function(n) n.EndsWith(tag)).OrderBy(Function(n) n))
+                        End Sub))
+                    Assert.Equal("", Within(Of FrmLabReportGroups)(AddressOf CType(Member(map, "MenuReportGroups"), ToolStripMenuItem).PerformClick,
+                        Sub(groups)
+                            For Each group In {"Haematology " & tag, "Chemistry " & tag}
+                                Click(groups, "BtnNew")
+                                Field(groups, "NameEditor").Text = group
+                                Assert.Equal("", Click(groups, "BtnSave"))
+                            Next
+                            Assert.Equal({"Chemistry " & tag, "Haematology " & tag}, Listed(Member(groups, "View"), "GroupName").Where(Function(n) n.EndsWith(tag)).OrderBy(Function(n) n))
+                        End Sub))
+                    ' A new template on a lab service, two numeric fields, the first tube type.
+                    Click(map, "BtnNew")
+                    Field(map, "NameEditor").Text = "Blood count " & tag
+                    Field(map, "TitleEditor").Text = "Complete blood count"
+                    Dim services = CType(CType(Member(map, "ServiceSelector"), DevExpress.XtraEditors.SearchLookUpEdit).Properties.DataSource, DataTable)
+                    Dim service = services.Rows(0)
+                    CType(Member(map, "ServiceSelector"), DevExpress.XtraEditors.SearchLookUpEdit).EditValue = service("ItemID")
+                    Click(map, "BtnQuickAdd")
+                    seen.Add(Field(map, "StatusLabel").Text)
+                    For Each part In {({"Hemoglobin", "g/dL"}), ({"White cells", "10^3/uL"})}
+                        Field(map, "QuickLabel").Text = part(0)
+                        Field(map, "QuickUnit").Text = part(1)
+                        Click(map, "BtnQuickAdd")
+                    Next
+                    Dim tubeTypes = CType(CType(Member(map, "TubeTypeSelector"), DevExpress.XtraEditors.LookUpEdit).Properties.DataSource, DataTable)
+                    CType(Member(map, "TubeTypeSelector"), DevExpress.XtraEditors.LookUpEdit).EditValue = tubeTypes.Select("TubeName='EDTA " & tag & "'").Single()("IDNumber")
+                    seen.Add(Click(map, "BtnSave") & Field(map, "StatusLabel").Text)
+                    Dim directory = CType(Member(map, "DirectoryView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim row = directory.LocateByValue("ItemID", service("ItemID"))
+                    seen.Add(directory.GetRowCellValue(row, "TemplateTitle") & " | " & directory.GetRowCellValue(row, "FieldNames") & " | " & directory.GetRowCellValue(row, "TubeName"))
+                End Sub)
+            ' A field without a name first: the screen's line; the template saved on the service; the directory shows it.
+            Assert.Equal({"اكتب اسم الحقل الجديد أولًا.", "حُفظ التحليل ورُبط بالخدمة. النتائج السابقة لم تتغير.", "Complete blood count | Hemoglobin White cells | EDTA " & tag}, seen)
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+End Class
