@@ -13,6 +13,27 @@ Imports TelvaBex
 ' own on that port, which Ensure then uses). It throws with the form's status or the windows shown when a step fails.
 ' The job tests share this company and one message loop under Xvfb, so they run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: UpdateScriptBesideTheHost>
+
+''' <summary>Before every job test (the new company wizard and the sign-in read the program's update script beside the
+''' running program, which under the test host is the host's own folder, shared by every checkout): this build's script
+''' is put there once per test host, replacing one that another build left.</summary>
+Friend NotInheritable Class UpdateScriptBesideTheHostAttribute
+    Inherits Xunit.Sdk.BeforeAfterTestAttribute
+    Private Shared _placed As Boolean
+
+    Public Overrides Sub Before(methodUnderTest As Reflection.MethodInfo)
+        If _placed Then Return
+        Dim script = IO.Path.Combine(Application.StartupPath, "AlterSQLTelvaBexTables.sql"), built = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlterSQLTelvaBexTables.sql")
+        If Not IO.File.Exists(script) OrElse IO.File.ReadAllText(script) <> IO.File.ReadAllText(built) Then
+            ' Renamed into place, so that a test host of another lane reading it meanwhile reads one whole script.
+            Dim copy = script & "." & Process.GetCurrentProcess().Id
+            IO.File.Copy(built, copy, True)
+            If IO.File.Exists(script) Then IO.File.Replace(copy, script, Nothing) Else IO.File.Move(copy, script)
+        End If
+        _placed = True
+    End Sub
+End Class
 
 Friend Module SignedInCompany
     Friend Const AdminUser = "1", AdminPassword = "00"
@@ -42,10 +63,6 @@ Friend Module SignedInCompany
     Friend Function Ensure() As String
         If _database IsNot Nothing Then Return _database
         Dim settings = ConnectionSettings()
-        ' The program reads its update script beside its executable; under the test host that is the host's folder, shared by
-        ' every checkout: this build's script replaces one another build left there.
-        Dim script = IO.Path.Combine(Application.StartupPath, "AlterSQLTelvaBexTables.sql"), built = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AlterSQLTelvaBexTables.sql")
-        If Not IO.File.Exists(script) OrElse IO.File.ReadAllText(script) <> IO.File.ReadAllText(built) Then IO.File.Copy(built, script, True)
         Dim database = "JobTest" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Using wizard As New FrmNewCompany()
             Noting(wizard, AddressOf wizard.Show)
