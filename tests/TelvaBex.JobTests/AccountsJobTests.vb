@@ -870,8 +870,10 @@ Public Class AccountsJobTests
                     Boxes(AddressOf card.Close)
                 End Try
                 Assert.Equal({before(0) + 1D, before(1) + 7500D}, Refreshed({before(0) + 1D, before(1) + 7500D}))
-                ' Its purchase today is in the movement list with its cost.
+                ' Its purchase today is in the movement list with its cost (the list may be filled after the indicators).
                 Dim movements = CType(Member(board, "gvDetails"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Dim listed = Now.AddSeconds(30)
+                Do While Not Rows(movements, "الأصل", "Standby generator").Any() AndAlso Now < listed : Application.DoEvents() : Threading.Thread.Sleep(50) : Loop
                 Assert.Equal(7500D, CDec(movements.GetRowCellValue(Rows(movements, "الأصل", "Standby generator").Single(), "التكلفة")))
             End Sub)
         End Sub)
