@@ -451,6 +451,7 @@ Partial Public Class FrmLogin
             XtraMessageBox.Show("توجد مشكلة في الاتصال بقاعدة البيانات, الرجاء الإتصال بمسـؤول النظـام", "Error in Connection", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
+        OBJ.FillDxList(UserName, "SELECT * FROM TblUser", "UserName", "UserNo")
 
         Dim ProgDt As DataTable = LoadLoginDataTable(
             "SELECT TOP(1) ProgLogOut, AllowLocalUpdate FROM TblProgSetting",

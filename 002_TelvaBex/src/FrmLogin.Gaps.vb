@@ -135,6 +135,11 @@ Partial Public Class FrmLogin
         target.SelectionStart = target.Text.Length
     End Sub
 
+    ''' <summary>The user chosen from the list is the one whose number signs in.</summary>
+    Private Sub UserName_SelectedIndexChanged(sender As Object, e As EventArgs) Handles UserName.SelectedIndexChanged
+        If UserName.SelectedIndex >= 0 Then UserNo.Text = UserName.SelectedItem.Value1
+    End Sub
+
     Private Sub EntryField_Enter(sender As Object, e As EventArgs) Handles UserNo.Enter, UserPass.Enter
         FormActiveControl = sender
     End Sub

@@ -13,9 +13,13 @@ Public Class SignInTests
         SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("AccessPort") = ""
         GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort").SetValue(Nothing, "")
         CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.Close()
+        Dim adminName As String
         Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
             Noting(login, AddressOf login.Show)
-            login.Controls.Find("UserNo", True).Single().Text = SignedInCompany.AdminUser
+            ' The admin is chosen by name from the login's user list, as a user chooses.
+            Dim users = CType(login.Controls.Find("UserName", True).Single(), DevExpress.XtraEditors.ComboBoxEdit)
+            adminName = CStr(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetValue("SELECT UserName FROM TblUser WHERE UserNo=" & SignedInCompany.AdminUser, "UserName"))
+            users.SelectedIndex = Enumerable.Range(0, users.Properties.Items.Count).First(Function(i) users.Properties.Items(i).ToString() = adminName)
             Dim pass = login.Controls.Find("UserPass", True).Single()
             Dim enter = CType(login.Controls.Find("BtnEnter", True).Single(), Button)
             pass.Text = "wrong"
@@ -26,6 +30,7 @@ Public Class SignInTests
             Assert.True(login.DialogResult = DialogResult.OK, String.Join(" | ", signIn))
         End Using
         Assert.True(Logged("تسجيل الدخول"))
+        Assert.Equal(adminName, CStr(SignedInCompany.Session("UserCaption")))
 
         Using main As New FrmMain()
             Noting(main, AddressOf main.Show)
