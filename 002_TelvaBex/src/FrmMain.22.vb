@@ -374,6 +374,9 @@ Partial Public Class FrmMain
         ' backup prompt.
         If My.Settings.IsMainServer Then AutoClose = AutoClose OrElse residentAutomaticExit
         If InterceptResidentClose(e, AutoClose) Then Exit Sub
+        ' No one is signed in (the licence was refused, or the user logged out): there is no
+        ' user's exit to ask about, so the close goes on and the program can end.
+        If Not AuthenticatedSessionInitialized Then Exit Sub
         Try
             If ALT_F4 = True Then
                 e.Cancel = True

@@ -37,4 +37,21 @@ Public Class MainWindowTests
             Assert.IsType(Of InvalidOperationException)(Assert.Throws(Of TargetInvocationException)(Sub() layout.Invoke(main, Nothing)).InnerException)
         End Using
     End Sub
+
+    ' The main window as a refused licence leaves it (hidden, no one signed in) closes without the exit questions,
+    ' so closing the company screen ends the program.
+    <Fact>
+    Public Sub AMainWindowNoOneIsSignedIntoClosesWithoutAsking()
+        Dim finalExit = VelratoStartupCoordinator.IsFinalExitRequested
+        Try
+            Using main As New FrmMain()
+                Dim windowWithoutLoad = main.Handle, cancelled = True
+                AddHandler main.FormClosing, Sub(sender, e) cancelled = e.Cancel
+                Assert.Empty(Noting(main, AddressOf main.Close))
+                Assert.False(cancelled)
+            End Using
+        Finally
+            VelratoStartupCoordinator.IsFinalExitRequested = finalExit
+        End Try
+    End Sub
 End Class
