@@ -107,6 +107,8 @@ namespace DevExpress.XtraEditors
         }
 
         protected override void OnGotFocus(EventArgs e) { base.OnGotFocus(e); if (!box.Focused && box.CanFocus) box.Focus(); }
+        /// <summary>Selecting the editor (code's Select, Tab) selects its text box, so the keys typed go there.</summary>
+        protected override void Select(bool directed, bool forward) { if (box.CanSelect) box.Select(); else base.Select(directed, forward); }
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); box.Enabled = Enabled; }
         /// <summary>Colours belong to the text box (a TextBox keeps its own, not the parent's); a cleared one is the box's
         /// default, since an empty one would send the box to its parent, this editor, and back.</summary>
