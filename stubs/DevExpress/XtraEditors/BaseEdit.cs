@@ -34,7 +34,7 @@ namespace DevExpress.XtraEditors
 
     public class BaseEdit : BaseControl
     {
-        private readonly RepositoryItem properties;
+        private RepositoryItem properties;
         private object editValue;
         private int suppressDisplay;
 
@@ -48,6 +48,17 @@ namespace DevExpress.XtraEditors
         }
 
         protected virtual RepositoryItem CreateRepositoryItem() => new RepositoryItem();
+        /// <summary>A grid's in-place editor takes its column's item itself (where it is of the editor's kind), so that the
+        /// item's settings show and its events (ButtonClick, KeyDown, ...) reach the handlers the program put on it.</summary>
+        internal void ShareProperties(RepositoryItem item)
+        {
+            if (item == null || item == properties || !properties.GetType().IsInstanceOfType(item)) return;
+            properties = item;
+            EventHandler changed = (s, e) => OnPropertiesChanged();
+            item.PropertiesChanged += changed;
+            Disposed += (s, e) => item.PropertiesChanged -= changed;
+            OnPropertiesChanged();
+        }
         /// <summary>The WinForms part that shows the appearance (the hosted box where there is one).</summary>
         protected virtual Control AppearanceTarget => this;
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]

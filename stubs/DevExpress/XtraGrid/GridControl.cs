@@ -549,6 +549,7 @@ namespace DevExpress.XtraGrid
             grid.DoubleClick += (s, e) => { var de = ToControl(e, 2); mainView?.RaiseDoubleClick(de); OnDoubleClick(de); };
             grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
             grid.KeyDown += OnGridKeyDown;
+            grid.PreviewKeyDown += EnterIsInput;
             grid.KeyUp += (s, e) => { mainView?.RaiseKeyUp(e); if (!e.Handled) OnKeyUp(e); };
             grid.KeyPress += (s, e) =>
             {
@@ -561,6 +562,9 @@ namespace DevExpress.XtraGrid
             grid.GotFocus += (s, e) => mainView?.RaiseGotFocus();
             grid.LostFocus += (s, e) => mainView?.RaiseLostFocus();
         }
+
+        /// <summary>Enter in the grid or its editor comes to KeyDown (the view's and the program's handlers) instead of being taken as a dialog key.</summary>
+        static void EnterIsInput(object sender, PreviewKeyDownEventArgs e) { if (e.KeyCode == Keys.Enter) e.IsInputKey = true; }
 
         void OnGridKeyDown(object sender, KeyEventArgs e)
         {
@@ -611,6 +615,7 @@ namespace DevExpress.XtraGrid
             var item = c.ColumnEdit;
             if (cv is GridView gv) item = gv.RaiseCustomRowCellEditForEditing(row, c, item);
             var editor = item != null ? item.CreateEditor() : new DevExpress.XtraEditors.TextEdit();
+            editor.ShareProperties(item);
             int colIndex = shownColumns.IndexOf(c);
             if (colIndex < 0) return false;
             MakeRowVisible(row);
@@ -622,6 +627,7 @@ namespace DevExpress.XtraGrid
             inplace = editor; editRow = row; editCol = c;
             grid.Controls.Add(editor);
             editor.KeyDown += OnInplaceKeyDown;
+            editor.PreviewKeyDown += EnterIsInput;
             editor.EditValueChanged += (s, e) => { if (inplace == editor) cv.RaiseCellValueChanging(editRow, editCol, editor.EditValue); };
             editor.Leave += (s, e) => CloseInplaceEditor(true);
             editor.Focus();
