@@ -91,7 +91,7 @@ namespace DevExpress.XtraEditors
         {
             base.ApplyProperties();
             box.Text = Properties.Caption;
-            box.Enabled = !Properties.ReadOnly && Enabled;
+            box.Enabled = !Properties.ReadOnly;
             var h = Properties.GlyphAlignment;
             box.CheckAlign = h == HorzAlignment.Far ? ContentAlignment.MiddleRight : h == HorzAlignment.Center ? ContentAlignment.MiddleCenter : ContentAlignment.MiddleLeft;
         }

@@ -16,7 +16,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 {
     public class GridView : ColumnView
     {
-        public GridView() { GroupSummary = new GridGroupSummaryItemCollection(this); OptionsView = CreateOptionsView(); Appearance = CreateAppearances(); }
+        public GridView() { GroupSummary = new GridGroupSummaryItemCollection(this); OptionsView = CreateOptionsView(); OptionsView.View = this; Appearance = CreateAppearances(); }
         internal virtual GridOptionsView CreateOptionsView() => new GridOptionsView();
         internal virtual GridViewAppearances CreateAppearances() => new GridViewAppearances();
         public GridView(GridControl grid) : this() { GridControl = grid; }
@@ -304,7 +304,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public DevExpress.Utils.DefaultBoolean ShowHorizontalLines { get; set; } = DevExpress.Utils.DefaultBoolean.Default;
         public bool ShowDetailButtons { get; set; } = true;
         public int BestFitMaxRowCount { get; set; } = -1;
-        public NewItemRowPosition NewItemRowPosition { get; set; }
+        internal GridView View;
+        private NewItemRowPosition newItemRowPosition;
+        /// <summary>Setting it shows or takes away the new-item row (and its cells) at once.</summary>
+        public NewItemRowPosition NewItemRowPosition { get => newItemRowPosition; set { newItemRowPosition = value; View?.GridControl?.ScheduleSync(); } }
         public GroupFooterShowMode GroupFooterShowMode { get; set; }
         public DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode ShowFilterPanelMode { get; set; }
         public GroupDrawMode GroupDrawMode { get; set; }
