@@ -979,6 +979,8 @@ Partial Class FrmFatora
         Me.GarmetraAmalID.Size = New System.Drawing.Size(60, 22)
         Me.GarmetraAmalID.Visible = False
         Me.LabelControl37.Location = New System.Drawing.Point(530, 123)
+        Me.LabelControl37.Text = "اسم أمر العمل"
+        Me.LabelControl37.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl37.Name = "LabelControl37"
         Me.GarmetraAmalName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.GarmetraAmalName.Location = New System.Drawing.Point(10, 120)
@@ -1292,12 +1294,16 @@ Partial Class FrmFatora
         'XtraTabPageShipping
         '
         Me.LabelControl47.Location = New System.Drawing.Point(550, 9)
+        Me.LabelControl47.Text = "العدد"
+        Me.LabelControl47.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl47.Name = "LabelControl47"
         Me.ShippingKmia.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ShippingKmia.Location = New System.Drawing.Point(10, 6)
         Me.ShippingKmia.Name = "ShippingKmia"
         Me.ShippingKmia.Size = New System.Drawing.Size(530, 24)
         Me.LabelControl50.Location = New System.Drawing.Point(550, 39)
+        Me.LabelControl50.Text = "تفاصيل الشخنة"
+        Me.LabelControl50.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl50.Name = "LabelControl50"
         Me.ShippingItemDetails.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ShippingItemDetails.Location = New System.Drawing.Point(10, 36)
@@ -1346,6 +1352,8 @@ Partial Class FrmFatora
         Me.EndGeamTime.Name = "EndGeamTime"
         Me.EndGeamTime.Size = New System.Drawing.Size(1070, 24)
         Me.LabelControl60.Location = New System.Drawing.Point(1090, 153)
+        Me.LabelControl60.Text = "شركة الشخن"
+        Me.LabelControl60.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl60.Name = "LabelControl60"
         Me.ShippingComName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ShippingComName.Location = New System.Drawing.Point(10, 150)
@@ -1384,6 +1392,8 @@ Partial Class FrmFatora
         Me.DocumentDate.Name = "DocumentDate"
         Me.DocumentDate.Size = New System.Drawing.Size(1070, 24)
         Me.LabelControl7.Location = New System.Drawing.Point(1090, 303)
+        Me.LabelControl7.Text = "الرصيد"
+        Me.LabelControl7.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl7.Name = "LabelControl7"
         Me.TreeMelsavel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.TreeMelsavel.Location = New System.Drawing.Point(10, 300)
@@ -1472,12 +1482,16 @@ Partial Class FrmFatora
         Me.UserName.Name = "UserName"
         Me.UserName.Size = New System.Drawing.Size(1070, 24)
         Me.LabelControl12.Location = New System.Drawing.Point(1090, 819)
+        Me.LabelControl12.Text = "ملاحظات"
+        Me.LabelControl12.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl12.Name = "LabelControl12"
         Me.FatoraNote.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraNote.Location = New System.Drawing.Point(10, 816)
         Me.FatoraNote.Name = "FatoraNote"
         Me.FatoraNote.Size = New System.Drawing.Size(1070, 24)
         Me.LabelProject.Location = New System.Drawing.Point(1090, 849)
+        Me.LabelProject.Text = "المشروع"
+        Me.LabelProject.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelProject.Name = "LabelProject"
         Me.ProjectName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ProjectName.Location = New System.Drawing.Point(10, 846)
@@ -1508,6 +1522,8 @@ Partial Class FrmFatora
         Me.ShippingRajaa.Name = "ShippingRajaa"
         Me.ShippingRajaa.Size = New System.Drawing.Size(1070, 24)
         Me.LabelControl55.Location = New System.Drawing.Point(1090, 969)
+        Me.LabelControl55.Text = "العنوان"
+        Me.LabelControl55.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl55.Name = "LabelControl55"
         Me.ShippingAdress.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ShippingAdress.Location = New System.Drawing.Point(10, 966)
@@ -1543,6 +1559,7 @@ Partial Class FrmFatora
         Me.BtnEsal.Name = "BtnEsal"
         Me.BtnEsal.Size = New System.Drawing.Size(104, 28)
         Me.BtnNewFatore.Location = New System.Drawing.Point(780, 1056)
+        Me.BtnNewFatore.Text = "إنشاء"
         Me.BtnNewFatore.Name = "BtnNewFatore"
         Me.BtnNewFatore.Size = New System.Drawing.Size(104, 28)
         Me.BtnOpenChashDrawer.Location = New System.Drawing.Point(890, 1056)
@@ -1744,11 +1761,13 @@ Partial Class FrmFatora
         Me.EntryTipPanel.Location = New System.Drawing.Point(10, 1592)
         Me.EntryTipPanel.Name = "EntryTipPanel"
         Me.EntryTipPanel.Size = New System.Drawing.Size(1260, 96)
+        Me.SidePanelTop.Controls.Add(Me.InvoiceServiceCommands)
         Me.SidePanelTop.Controls.Add(Me.PanelTop)
         Me.SidePanelTop.Controls.Add(Me.SidePaneHeader)
         Me.SidePanelTop.Controls.Add(Me.OrderWorkflowStrip)
         Me.SidePanelTop.Controls.Add(Me.EntryTipPanel)
         Me.SidePanelTop.Dock = System.Windows.Forms.DockStyle.Top
+        Me.SidePanelTop.AutoScroll = True
         Me.SidePanelTop.Name = "SidePanelTop"
         Me.SidePanelTop.Size = New System.Drawing.Size(1280, 260)
         '
@@ -1795,6 +1814,8 @@ Partial Class FrmFatora
         Me.CurrID.Size = New System.Drawing.Size(60, 22)
         Me.CurrID.Visible = False
         Me.LabelControl28.Location = New System.Drawing.Point(230, 189)
+        Me.LabelControl28.Text = "العملة"
+        Me.LabelControl28.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl28.Name = "LabelControl28"
         Me.CurrName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CurrName.Location = New System.Drawing.Point(10, 186)
@@ -1833,6 +1854,8 @@ Partial Class FrmFatora
         Me.CurrSar.Name = "CurrSar"
         Me.CurrSar.Size = New System.Drawing.Size(190, 24)
         Me.LabelControl3.Location = New System.Drawing.Point(210, 63)
+        Me.LabelControl3.Text = "المجموع"
+        Me.LabelControl3.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl3.Name = "LabelControl3"
         Me.Sum.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Sum.Location = New System.Drawing.Point(10, 60)
@@ -1919,6 +1942,8 @@ Partial Class FrmFatora
         Me.GroupControl4.Name = "GroupControl4"
         Me.GroupControl4.Size = New System.Drawing.Size(340, 106)
         Me.LabelControl33.Location = New System.Drawing.Point(190, 33)
+        Me.LabelControl33.Text = "السعر الأول"
+        Me.LabelControl33.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl33.Name = "LabelControl33"
         Me.ItemSar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSar.Location = New System.Drawing.Point(10, 30)
@@ -1947,6 +1972,8 @@ Partial Class FrmFatora
         Me.SlahiaDate.Name = "SlahiaDate"
         Me.SlahiaDate.Size = New System.Drawing.Size(170, 24)
         Me.LabelControl14.Location = New System.Drawing.Point(190, 63)
+        Me.LabelControl14.Text = "المخزن"
+        Me.LabelControl14.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl14.Name = "LabelControl14"
         Me.StoreName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.StoreName.Location = New System.Drawing.Point(10, 60)
@@ -2147,6 +2174,8 @@ Partial Class FrmFatora
         Me.EstehqaqDay.Name = "EstehqaqDay"
         Me.EstehqaqDay.Size = New System.Drawing.Size(170, 24)
         Me.LabelControl30.Location = New System.Drawing.Point(190, 63)
+        Me.LabelControl30.Text = "تاريخ الاستحقاق"
+        Me.LabelControl30.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl30.Name = "LabelControl30"
         Me.EstehqaqDate.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.EstehqaqDate.Location = New System.Drawing.Point(10, 60)
@@ -2165,6 +2194,8 @@ Partial Class FrmFatora
         Me.ReminderNote.Name = "ReminderNote"
         Me.ReminderNote.Size = New System.Drawing.Size(170, 24)
         Me.LabelBranch.Location = New System.Drawing.Point(190, 183)
+        Me.LabelBranch.Text = "الفرع"
+        Me.LabelBranch.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelBranch.Name = "LabelBranch"
         Me.BranchName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.BranchName.Location = New System.Drawing.Point(10, 180)
@@ -2182,7 +2213,7 @@ Partial Class FrmFatora
         Me.FatoraItemCount.Size = New System.Drawing.Size(170, 24)
         Me.LabelReminderNote.Location = New System.Drawing.Point(10, 243)
         Me.LabelReminderNote.Name = "LabelReminderNote"
-        Me.BtnSaveAsFinalFatora.Location = New System.Drawing.Point(1000, 138)
+        Me.BtnSaveAsFinalFatora.Location = New System.Drawing.Point(1000, 4)
         Me.BtnSaveAsFinalFatora.Name = "BtnSaveAsFinalFatora"
         Me.BtnSaveAsFinalFatora.Size = New System.Drawing.Size(104, 28)
         Me.BtnCopyFatora.Location = New System.Drawing.Point(120, 264)
@@ -2191,10 +2222,10 @@ Partial Class FrmFatora
         Me.DonDocumentLable.Location = New System.Drawing.Point(230, 264)
         Me.DonDocumentLable.Name = "DonDocumentLable"
         Me.DonDocumentLable.Size = New System.Drawing.Size(104, 28)
-        Me.BtnConvertedLink.Location = New System.Drawing.Point(1000, 104)
+        Me.BtnConvertedLink.Location = New System.Drawing.Point(1110, 38)
         Me.BtnConvertedLink.Name = "BtnConvertedLink"
         Me.BtnConvertedLink.Size = New System.Drawing.Size(104, 28)
-        Me.BtnUndoConversion.Location = New System.Drawing.Point(1110, 138)
+        Me.BtnUndoConversion.Location = New System.Drawing.Point(1110, 4)
         Me.BtnUndoConversion.Name = "BtnUndoConversion"
         Me.BtnUndoConversion.Size = New System.Drawing.Size(104, 28)
         Me.GroupItemCost.Controls.Add(Me.LabelControl13)
@@ -2332,6 +2363,7 @@ Partial Class FrmFatora
         Me.SidePanelRight.Controls.Add(Me.GroupControlSide)
         Me.SidePanelRight.Controls.Add(Me.PanelSidePanelRail)
         Me.SidePanelRight.Dock = System.Windows.Forms.DockStyle.Right
+        Me.SidePanelRight.AutoScroll = True
         Me.SidePanelRight.Name = "SidePanelRight"
         Me.SidePanelRight.Size = New System.Drawing.Size(380, 700)
         '
@@ -2358,6 +2390,8 @@ Partial Class FrmFatora
         Me.FatoraPCs.Name = "FatoraPCs"
         Me.FatoraPCs.Size = New System.Drawing.Size(1090, 24)
         Me.LabelControl22.Location = New System.Drawing.Point(1110, 153)
+        Me.LabelControl22.Text = "رقم الصنف"
+        Me.LabelControl22.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl22.Name = "LabelControl22"
         Me.ItemID.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemID.Location = New System.Drawing.Point(10, 150)
@@ -2448,46 +2482,47 @@ Partial Class FrmFatora
         Me.BtnSearchSlahiaDate.Name = "BtnSearchSlahiaDate"
         Me.BtnSearchSlahiaDate.Size = New System.Drawing.Size(104, 28)
         Me.BtnStoreOrders.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.BtnStoreOrders.Location = New System.Drawing.Point(10, 30)
+        Me.BtnStoreOrders.Location = New System.Drawing.Point(10, 38)
         Me.BtnStoreOrders.Name = "BtnStoreOrders"
         Me.BtnStoreOrders.Size = New System.Drawing.Size(1070, 24)
         Me.CurrAlkhasmNisba.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CurrAlkhasmNisba.Location = New System.Drawing.Point(10, 60)
+        Me.CurrAlkhasmNisba.Location = New System.Drawing.Point(10, 68)
         Me.CurrAlkhasmNisba.Name = "CurrAlkhasmNisba"
         Me.CurrAlkhasmNisba.Size = New System.Drawing.Size(1070, 24)
-        Me.QaidID.Location = New System.Drawing.Point(10, 90)
+        Me.QaidID.Location = New System.Drawing.Point(10, 98)
         Me.QaidID.Name = "QaidID"
         Me.QaidID.Size = New System.Drawing.Size(60, 22)
         Me.QaidID.Visible = False
-        Me.CurrFatoraAlbaqy.Location = New System.Drawing.Point(10, 93)
+        Me.CurrFatoraAlbaqy.Location = New System.Drawing.Point(10, 101)
         Me.CurrFatoraAlbaqy.Name = "CurrFatoraAlbaqy"
-        Me.CurrFatoraAlmadfo.Location = New System.Drawing.Point(10, 117)
+        Me.CurrFatoraAlmadfo.Location = New System.Drawing.Point(10, 125)
         Me.CurrFatoraAlmadfo.Name = "CurrFatoraAlmadfo"
-        Me.BtnInvoiceLock.Location = New System.Drawing.Point(10, 138)
+        Me.BtnInvoiceLock.Location = New System.Drawing.Point(10, 4)
         Me.BtnInvoiceLock.Name = "BtnInvoiceLock"
         Me.BtnInvoiceLock.Size = New System.Drawing.Size(104, 28)
-        Me.BtnInvoiceMore.Location = New System.Drawing.Point(120, 138)
+        Me.BtnInvoiceMore.Location = New System.Drawing.Point(120, 4)
         Me.BtnInvoiceMore.Name = "BtnInvoiceMore"
         Me.BtnInvoiceMore.Size = New System.Drawing.Size(104, 28)
-        Me.BtnPrintMenu.Location = New System.Drawing.Point(230, 138)
+        Me.BtnPrintMenu.Location = New System.Drawing.Point(230, 4)
         Me.BtnPrintMenu.Name = "BtnPrintMenu"
         Me.BtnPrintMenu.Size = New System.Drawing.Size(104, 28)
-        Me.BtnInvoiceTopMore.Location = New System.Drawing.Point(340, 138)
+        Me.BtnInvoiceTopMore.Location = New System.Drawing.Point(340, 4)
         Me.BtnInvoiceTopMore.Name = "BtnInvoiceTopMore"
         Me.BtnInvoiceTopMore.Size = New System.Drawing.Size(104, 28)
-        Me.BtnFatoraDon.Location = New System.Drawing.Point(450, 138)
+        Me.BtnFatoraDon.Location = New System.Drawing.Point(450, 4)
+        Me.BtnFatoraDon.Text = "اعتماد المستند"
         Me.BtnFatoraDon.Name = "BtnFatoraDon"
         Me.BtnFatoraDon.Size = New System.Drawing.Size(104, 28)
-        Me.BtnDocumentWait.Location = New System.Drawing.Point(560, 138)
+        Me.BtnDocumentWait.Location = New System.Drawing.Point(560, 4)
         Me.BtnDocumentWait.Name = "BtnDocumentWait"
         Me.BtnDocumentWait.Size = New System.Drawing.Size(104, 28)
-        Me.BtnShorCut.Location = New System.Drawing.Point(670, 138)
+        Me.BtnShorCut.Location = New System.Drawing.Point(670, 4)
         Me.BtnShorCut.Name = "BtnShorCut"
         Me.BtnShorCut.Size = New System.Drawing.Size(104, 28)
-        Me.BtnClearItemDetails.Location = New System.Drawing.Point(780, 138)
+        Me.BtnClearItemDetails.Location = New System.Drawing.Point(780, 4)
         Me.BtnClearItemDetails.Name = "BtnClearItemDetails"
         Me.BtnClearItemDetails.Size = New System.Drawing.Size(104, 28)
-        Me.BtnWaithigFatoraMesg.Location = New System.Drawing.Point(890, 138)
+        Me.BtnWaithigFatoraMesg.Location = New System.Drawing.Point(890, 4)
         Me.BtnWaithigFatoraMesg.Name = "BtnWaithigFatoraMesg"
         Me.BtnWaithigFatoraMesg.Size = New System.Drawing.Size(104, 28)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnStoreOrders)
@@ -2507,21 +2542,22 @@ Partial Class FrmFatora
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnSaveAsFinalFatora)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnConvertedLink)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnUndoConversion)
-        Me.InvoiceServiceCommands.Location = New System.Drawing.Point(10, 96)
+        Me.InvoiceServiceCommands.Location = New System.Drawing.Point(10, 145)
         Me.InvoiceServiceCommands.Name = "InvoiceServiceCommands"
         Me.InvoiceServiceCommands.Size = New System.Drawing.Size(1240, 180)
         Me.GroupButton.Controls.Add(Me.LabelControl34)
         Me.GroupButton.Controls.Add(Me.DocumentDateTaslem)
         Me.GroupButton.Controls.Add(Me.BtnPrintQRCode)
         Me.GroupButton.Controls.Add(Me.BtnSearchSlahiaDate)
-        Me.GroupButton.Controls.Add(Me.InvoiceServiceCommands)
         Me.GroupButton.Location = New System.Drawing.Point(10, 648)
         Me.GroupButton.Name = "GroupButton"
         Me.GroupButton.Size = New System.Drawing.Size(1260, 288)
         Me.BtnPrint.Location = New System.Drawing.Point(10, 30)
+        Me.BtnPrint.Text = "طباعة"
         Me.BtnPrint.Name = "BtnPrint"
         Me.BtnPrint.Size = New System.Drawing.Size(104, 28)
         Me.BtnDelete.Location = New System.Drawing.Point(120, 30)
+        Me.BtnDelete.Text = "حذف"
         Me.BtnDelete.Name = "BtnDelete"
         Me.BtnDelete.Size = New System.Drawing.Size(104, 28)
         Me.SaveTime.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2558,6 +2594,7 @@ Partial Class FrmFatora
         Me.SidePanelBottom.Controls.Add(Me.GroupButton)
         Me.SidePanelBottom.Controls.Add(Me.PanelControl1)
         Me.SidePanelBottom.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.SidePanelBottom.AutoScroll = True
         Me.SidePanelBottom.Name = "SidePanelBottom"
         Me.SidePanelBottom.Size = New System.Drawing.Size(1280, 260)
         '
@@ -2591,6 +2628,7 @@ Partial Class FrmFatora
         Me.SidePanelLeft.Controls.Add(Me.XtraTabControl1)
         Me.SidePanelLeft.Controls.Add(Me.SidePanelShortcut)
         Me.SidePanelLeft.Dock = System.Windows.Forms.DockStyle.Left
+        Me.SidePanelLeft.AutoScroll = True
         Me.SidePanelLeft.Name = "SidePanelLeft"
         Me.SidePanelLeft.Size = New System.Drawing.Size(420, 700)
         '

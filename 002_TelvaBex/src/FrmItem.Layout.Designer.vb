@@ -1326,6 +1326,8 @@ Partial Class FrmItem
         Me.UnitID.Size = New System.Drawing.Size(60, 22)
         Me.UnitID.Visible = False
         Me.LabelControl18.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl18.Text = "الوحدة"
+        Me.LabelControl18.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl18.Name = "LabelControl18"
         Me.UnitName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.UnitName.Location = New System.Drawing.Point(10, 30)
@@ -1383,6 +1385,8 @@ Partial Class FrmItem
         Me.BarcodeUnitID.Size = New System.Drawing.Size(60, 22)
         Me.BarcodeUnitID.Visible = False
         Me.LabelControl32.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl32.Text = "الباركود"
+        Me.LabelControl32.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl32.Name = "LabelControl32"
         Me.ItemBarcode.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemBarcode.Location = New System.Drawing.Point(10, 30)
@@ -1425,6 +1429,8 @@ Partial Class FrmItem
         Me.GroupBarcode.Name = "GroupBarcode"
         Me.GroupBarcode.Size = New System.Drawing.Size(720, 162)
         Me.LabelControl60.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl60.Text = "الحزمة"
+        Me.LabelControl60.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl60.Name = "LabelControl60"
         Me.Alhozma.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Alhozma.Location = New System.Drawing.Point(10, 30)
@@ -1637,6 +1643,8 @@ Partial Class FrmItem
         Me.StoreID.Size = New System.Drawing.Size(60, 22)
         Me.StoreID.Visible = False
         Me.LabelControl9.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl9.Text = "المخزن"
+        Me.LabelControl9.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl9.Name = "LabelControl9"
         Me.StoreName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.StoreName.Location = New System.Drawing.Point(10, 30)
@@ -1647,6 +1655,8 @@ Partial Class FrmItem
         Me.StoreTreeID.Size = New System.Drawing.Size(60, 22)
         Me.StoreTreeID.Visible = False
         Me.LabelControl34.Location = New System.Drawing.Point(570, 63)
+        Me.LabelControl34.Text = "حساب المخزن"
+        Me.LabelControl34.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl34.Name = "LabelControl34"
         Me.StoreTreeName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.StoreTreeName.Location = New System.Drawing.Point(10, 60)
@@ -1697,36 +1707,48 @@ Partial Class FrmItem
         'XtraTabPageMoreInfo
         '
         Me.LabelControl37.Location = New System.Drawing.Point(590, 9)
+        Me.LabelControl37.Text = "مكان التخزين"
+        Me.LabelControl37.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl37.Name = "LabelControl37"
         Me.ItemStoreName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemStoreName.Location = New System.Drawing.Point(10, 6)
         Me.ItemStoreName.Name = "ItemStoreName"
         Me.ItemStoreName.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl38.Location = New System.Drawing.Point(590, 39)
+        Me.LabelControl38.Text = "الاسم التجاري"
+        Me.LabelControl38.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl38.Name = "LabelControl38"
         Me.ItemSecondName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSecondName.Location = New System.Drawing.Point(10, 36)
         Me.ItemSecondName.Name = "ItemSecondName"
         Me.ItemSecondName.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl42.Location = New System.Drawing.Point(590, 69)
+        Me.LabelControl42.Text = "الموديل"
+        Me.LabelControl42.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl42.Name = "LabelControl42"
         Me.ItemModel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemModel.Location = New System.Drawing.Point(10, 66)
         Me.ItemModel.Name = "ItemModel"
         Me.ItemModel.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl43.Location = New System.Drawing.Point(590, 99)
+        Me.LabelControl43.Text = "رقم القطعة"
+        Me.LabelControl43.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl43.Name = "LabelControl43"
         Me.ItemPartNumber.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemPartNumber.Location = New System.Drawing.Point(10, 96)
         Me.ItemPartNumber.Name = "ItemPartNumber"
         Me.ItemPartNumber.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl40.Location = New System.Drawing.Point(590, 129)
+        Me.LabelControl40.Text = "بيانات إضافية"
+        Me.LabelControl40.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl40.Name = "LabelControl40"
         Me.ItemNote.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemNote.Location = New System.Drawing.Point(10, 126)
         Me.ItemNote.Name = "ItemNote"
         Me.ItemNote.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl39.Location = New System.Drawing.Point(590, 159)
+        Me.LabelControl39.Text = "سنة الصنع"
+        Me.LabelControl39.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl39.Name = "LabelControl39"
         Me.ItemMadeYear.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemMadeYear.Location = New System.Drawing.Point(10, 156)
@@ -1749,36 +1771,48 @@ Partial Class FrmItem
         'XtraTabPageMoreInfo_Gartefen
         '
         Me.LabelControl8.Location = New System.Drawing.Point(590, 9)
+        Me.LabelControl8.Text = "الرقم التجاري"
+        Me.LabelControl8.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl8.Name = "LabelControl8"
         Me.ItemAlraqmAltejary.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAlraqmAltejary.Location = New System.Drawing.Point(10, 6)
         Me.ItemAlraqmAltejary.Name = "ItemAlraqmAltejary"
         Me.ItemAlraqmAltejary.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl12.Location = New System.Drawing.Point(590, 39)
+        Me.LabelControl12.Text = "اسم السيارة"
+        Me.LabelControl12.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl12.Name = "LabelControl12"
         Me.ItemCarName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemCarName.Location = New System.Drawing.Point(10, 36)
         Me.ItemCarName.Name = "ItemCarName"
         Me.ItemCarName.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl13.Location = New System.Drawing.Point(590, 69)
+        Me.LabelControl13.Text = "موديل السيارة"
+        Me.LabelControl13.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl13.Name = "LabelControl13"
         Me.ItemCarModel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemCarModel.Location = New System.Drawing.Point(10, 66)
         Me.ItemCarModel.Name = "ItemCarModel"
         Me.ItemCarModel.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl14.Location = New System.Drawing.Point(590, 99)
+        Me.LabelControl14.Text = "نوع الزجاج"
+        Me.LabelControl14.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl14.Name = "LabelControl14"
         Me.ItemGlassType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemGlassType.Location = New System.Drawing.Point(10, 96)
         Me.ItemGlassType.Name = "ItemGlassType"
         Me.ItemGlassType.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl16.Location = New System.Drawing.Point(590, 129)
+        Me.LabelControl16.Text = "لون الزجاج"
+        Me.LabelControl16.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl16.Name = "LabelControl16"
         Me.ItemGlassColor.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemGlassColor.Location = New System.Drawing.Point(10, 126)
         Me.ItemGlassColor.Name = "ItemGlassColor"
         Me.ItemGlassColor.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl17.Location = New System.Drawing.Point(590, 159)
+        Me.LabelControl17.Text = "المقاس"
+        Me.LabelControl17.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl17.Name = "LabelControl17"
         Me.ItemAlmaqas.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAlmaqas.Location = New System.Drawing.Point(10, 156)
@@ -1801,36 +1835,48 @@ Partial Class FrmItem
         'XtraTabPageMoreInfo_Car
         '
         Me.LabelControl24.Location = New System.Drawing.Point(590, 9)
+        Me.LabelControl24.Text = "رقم الهيكل"
+        Me.LabelControl24.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl24.Name = "LabelControl24"
         Me.CarIDNo.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarIDNo.Location = New System.Drawing.Point(10, 6)
         Me.CarIDNo.Name = "CarIDNo"
         Me.CarIDNo.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl25.Location = New System.Drawing.Point(590, 39)
+        Me.LabelControl25.Text = "بيانات إضافية"
+        Me.LabelControl25.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl25.Name = "LabelControl25"
         Me.CarMoreInfo.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarMoreInfo.Location = New System.Drawing.Point(10, 36)
         Me.CarMoreInfo.Name = "CarMoreInfo"
         Me.CarMoreInfo.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl26.Location = New System.Drawing.Point(590, 69)
+        Me.LabelControl26.Text = "سنة الصنع"
+        Me.LabelControl26.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl26.Name = "LabelControl26"
         Me.CarYearMade.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarYearMade.Location = New System.Drawing.Point(10, 66)
         Me.CarYearMade.Name = "CarYearMade"
         Me.CarYearMade.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl27.Location = New System.Drawing.Point(590, 99)
+        Me.LabelControl27.Text = "بلد الصنع"
+        Me.LabelControl27.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl27.Name = "LabelControl27"
         Me.CarCountry.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarCountry.Location = New System.Drawing.Point(10, 96)
         Me.CarCountry.Name = "CarCountry"
         Me.CarCountry.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl28.Location = New System.Drawing.Point(590, 129)
+        Me.LabelControl28.Text = "لون السيارة"
+        Me.LabelControl28.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl28.Name = "LabelControl28"
         Me.CarColor.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarColor.Location = New System.Drawing.Point(10, 126)
         Me.CarColor.Name = "CarColor"
         Me.CarColor.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl29.Location = New System.Drawing.Point(590, 159)
+        Me.LabelControl29.Text = "قراءة العداد"
+        Me.LabelControl29.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl29.Name = "LabelControl29"
         Me.CarMeter.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarMeter.Location = New System.Drawing.Point(10, 156)
@@ -1843,6 +1889,8 @@ Partial Class FrmItem
         Me.CarMasrofNote.Name = "CarMasrofNote"
         Me.CarMasrofNote.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl31.Location = New System.Drawing.Point(590, 219)
+        Me.LabelControl31.Text = "بيانات المحرك"
+        Me.LabelControl31.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl31.Name = "LabelControl31"
         Me.CarEngine.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CarEngine.Location = New System.Drawing.Point(10, 216)
@@ -2107,6 +2155,8 @@ Partial Class FrmItem
         'XtraTabPageSolteNixMontajInfo
         '
         Me.LabelControl41.Location = New System.Drawing.Point(590, 9)
+        Me.LabelControl41.Text = "اسم الحساب"
+        Me.LabelControl41.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl41.Name = "LabelControl41"
         Me.ItemTreeName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemTreeName.Location = New System.Drawing.Point(10, 6)
@@ -2125,30 +2175,40 @@ Partial Class FrmItem
         Me.ItemName_2.Name = "ItemName_2"
         Me.ItemName_2.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl45.Location = New System.Drawing.Point(590, 99)
+        Me.LabelControl45.Text = "التظليع"
+        Me.LabelControl45.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl45.Name = "LabelControl45"
         Me.ItemTadlee.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemTadlee.Location = New System.Drawing.Point(10, 96)
         Me.ItemTadlee.Name = "ItemTadlee"
         Me.ItemTadlee.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl46.Location = New System.Drawing.Point(590, 129)
+        Me.LabelControl46.Text = "صنف المنتج"
+        Me.LabelControl46.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl46.Name = "LabelControl46"
         Me.ItemSenf.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSenf.Location = New System.Drawing.Point(10, 126)
         Me.ItemSenf.Name = "ItemSenf"
         Me.ItemSenf.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl47.Location = New System.Drawing.Point(590, 159)
+        Me.LabelControl47.Text = "الفورمة"
+        Me.LabelControl47.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl47.Name = "LabelControl47"
         Me.ItemForma.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemForma.Location = New System.Drawing.Point(10, 156)
         Me.ItemForma.Name = "ItemForma"
         Me.ItemForma.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl54.Location = New System.Drawing.Point(590, 189)
+        Me.LabelControl54.Text = "العدد في الفورمة"
+        Me.LabelControl54.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl54.Name = "LabelControl54"
         Me.ItemAdadInForma.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAdadInForma.Location = New System.Drawing.Point(10, 186)
         Me.ItemAdadInForma.Name = "ItemAdadInForma"
         Me.ItemAdadInForma.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl56.Location = New System.Drawing.Point(590, 219)
+        Me.LabelControl56.Text = "المساحة"
+        Me.LabelControl56.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl56.Name = "LabelControl56"
         Me.ItemMasaha.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemMasaha.Location = New System.Drawing.Point(10, 216)
@@ -2175,6 +2235,8 @@ Partial Class FrmItem
         Me.GroupControl8.Name = "GroupControl8"
         Me.GroupControl8.Size = New System.Drawing.Size(720, 66)
         Me.LabelControl44.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl44.Text = "خام الزقزاق"
+        Me.LabelControl44.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl44.Name = "LabelControl44"
         Me.ItemKham3.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemKham3.Location = New System.Drawing.Point(10, 30)
@@ -2261,24 +2323,32 @@ Partial Class FrmItem
         Me.GroupControl10.Name = "GroupControl10"
         Me.GroupControl10.Size = New System.Drawing.Size(720, 204)
         Me.LabelControl66.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl66.Text = "عدد ألوان الطباعة"
+        Me.LabelControl66.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl66.Name = "LabelControl66"
         Me.ItemClolorCount.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemClolorCount.Location = New System.Drawing.Point(10, 30)
         Me.ItemClolorCount.Name = "ItemClolorCount"
         Me.ItemClolorCount.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl67.Location = New System.Drawing.Point(570, 63)
+        Me.LabelControl67.Text = "الكلاشية"
+        Me.LabelControl67.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl67.Name = "LabelControl67"
         Me.ItemKlasheh.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemKlasheh.Location = New System.Drawing.Point(10, 60)
         Me.ItemKlasheh.Name = "ItemKlasheh"
         Me.ItemKlasheh.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl68.Location = New System.Drawing.Point(570, 93)
+        Me.LabelControl68.Text = "بيانات التغليف"
+        Me.LabelControl68.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl68.Name = "LabelControl68"
         Me.ItemTaglef.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemTaglef.Location = New System.Drawing.Point(10, 90)
         Me.ItemTaglef.Name = "ItemTaglef"
         Me.ItemTaglef.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl69.Location = New System.Drawing.Point(570, 123)
+        Me.LabelControl69.Text = "بيانات النقل"
+        Me.LabelControl69.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl69.Name = "LabelControl69"
         Me.ItemTransfer.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemTransfer.Location = New System.Drawing.Point(10, 120)
@@ -2380,6 +2450,8 @@ Partial Class FrmItem
         'XtraTabPageMain
         '
         Me.LabelControl1.Location = New System.Drawing.Point(590, 33)
+        Me.LabelControl1.Text = "رقم الصنف"
+        Me.LabelControl1.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl1.Name = "LabelControl1"
         Me.ItemID.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemID.Location = New System.Drawing.Point(10, 30)
@@ -2387,6 +2459,8 @@ Partial Class FrmItem
         Me.ItemID.Tag = "CLEAR"
         Me.ItemID.Size = New System.Drawing.Size(570, 24)
         Me.LabelItemCode.Location = New System.Drawing.Point(590, 63)
+        Me.LabelItemCode.Text = "كود الصنف"
+        Me.LabelItemCode.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemCode.Name = "LabelItemCode"
         Me.ItemCode.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemCode.Location = New System.Drawing.Point(10, 60)
@@ -2440,6 +2514,8 @@ Partial Class FrmItem
         Me.ItemFilterClassificationID.Size = New System.Drawing.Size(60, 22)
         Me.ItemFilterClassificationID.Visible = False
         Me.LabelControl5.Location = New System.Drawing.Point(590, 213)
+        Me.LabelControl5.Text = "نوع الصنف"
+        Me.LabelControl5.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl5.Name = "LabelControl5"
         Me.ItemType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemType.Location = New System.Drawing.Point(10, 210)
@@ -2448,6 +2524,8 @@ Partial Class FrmItem
         Me.ItemType.Properties.Items.AddRange(New Object() {"صنف", "خدمة", "مواد خام", "منتج", "إضافات"})
         Me.ItemType.Size = New System.Drawing.Size(570, 24)
         Me.LabelControl2.Location = New System.Drawing.Point(590, 243)
+        Me.LabelControl2.Text = "الوحدة"
+        Me.LabelControl2.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl2.Name = "LabelControl2"
         Me.DefultUnitName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.DefultUnitName.Location = New System.Drawing.Point(10, 240)
@@ -2488,6 +2566,8 @@ Partial Class FrmItem
         Me.GroupControl18.Name = "GroupControl18"
         Me.GroupControl18.Size = New System.Drawing.Size(720, 102)
         Me.LabelItemCost.Location = New System.Drawing.Point(570, 33)
+        Me.LabelItemCost.Text = "سعر التكلفة"
+        Me.LabelItemCost.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemCost.Name = "LabelItemCost"
         Me.ItemCost.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemCost.Location = New System.Drawing.Point(10, 30)
@@ -2495,6 +2575,8 @@ Partial Class FrmItem
         Me.ItemCost.Tag = "CLEAR"
         Me.ItemCost.Size = New System.Drawing.Size(550, 24)
         Me.LabelItemSar.Location = New System.Drawing.Point(570, 63)
+        Me.LabelItemSar.Text = "السعر الأول"
+        Me.LabelItemSar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemSar.Name = "LabelItemSar"
         Me.ItemSar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSar.Location = New System.Drawing.Point(10, 60)
@@ -2502,6 +2584,8 @@ Partial Class FrmItem
         Me.ItemSar.Tag = "CLEAR"
         Me.ItemSar.Size = New System.Drawing.Size(550, 24)
         Me.LabelItemSarJ.Location = New System.Drawing.Point(570, 93)
+        Me.LabelItemSarJ.Text = "السعر الثاني"
+        Me.LabelItemSarJ.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemSarJ.Name = "LabelItemSarJ"
         Me.ItemSarJ.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSarJ.Location = New System.Drawing.Point(10, 90)
@@ -2509,6 +2593,8 @@ Partial Class FrmItem
         Me.ItemSarJ.Tag = "CLEAR"
         Me.ItemSarJ.Size = New System.Drawing.Size(550, 24)
         Me.LabelItemSarJJ.Location = New System.Drawing.Point(570, 123)
+        Me.LabelItemSarJJ.Text = "السعر الثالث"
+        Me.LabelItemSarJJ.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemSarJJ.Name = "LabelItemSarJJ"
         Me.ItemSarJJ.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSarJJ.Location = New System.Drawing.Point(10, 120)
@@ -2516,6 +2602,8 @@ Partial Class FrmItem
         Me.ItemSarJJ.Tag = "CLEAR"
         Me.ItemSarJJ.Size = New System.Drawing.Size(550, 24)
         Me.LabelItemLastSarShra.Location = New System.Drawing.Point(570, 153)
+        Me.LabelItemLastSarShra.Text = "أخر سعر شراء"
+        Me.LabelItemLastSarShra.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemLastSarShra.Name = "LabelItemLastSarShra"
         Me.ItemLastSarShra.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemLastSarShra.Location = New System.Drawing.Point(10, 150)
@@ -2540,6 +2628,8 @@ Partial Class FrmItem
         Me.GroupControl2.Name = "GroupControl2"
         Me.GroupControl2.Size = New System.Drawing.Size(720, 222)
         Me.LabelControl11.Location = New System.Drawing.Point(570, 33)
+        Me.LabelControl11.Text = "الرصيد"
+        Me.LabelControl11.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl11.Name = "LabelControl11"
         Me.ItemMelsavel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemMelsavel.Location = New System.Drawing.Point(10, 30)
@@ -2554,6 +2644,8 @@ Partial Class FrmItem
         Me.ItemMelsavelLow.Tag = "CLEAR"
         Me.ItemMelsavelLow.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl4.Location = New System.Drawing.Point(570, 93)
+        Me.LabelControl4.Text = "الوصف"
+        Me.LabelControl4.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl4.Name = "LabelControl4"
         Me.ItemAlwasf.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAlwasf.Location = New System.Drawing.Point(10, 90)
@@ -2636,8 +2728,9 @@ Partial Class FrmItem
         Me.GroupItem.Controls.Add(Me.GroupControl4)
         Me.GroupItem.Controls.Add(Me.GroupControlBarcode)
         Me.GroupItem.Dock = System.Windows.Forms.DockStyle.Top
+        Me.GroupItem.AutoScroll = True
         Me.GroupItem.Name = "GroupItem"
-        Me.GroupItem.Size = New System.Drawing.Size(760, 1116)
+        Me.GroupItem.Size = New System.Drawing.Size(760, 380)
         Me.XtraTabControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.XtraTabControl1.Name = "XtraTabControl1"
         Me.XtraTabControl1.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.XtraTabPageUnity, Me.XtraTabPageBarcode, Me.XtraTabPageSetting, Me.XtraTabPageSlahiaDate, Me.XtraTabPageStore, Me.XtraTabPageSerialNumber, Me.XtraTabPageMoreInfo, Me.XtraTabPageMoreInfo_Gartefen, Me.XtraTabPageMoreInfo_Car, Me.XtraTabPageMoreInfo_Resturant, Me.XtraTabPageGift, Me.XtraTabPageItemNisba, Me.XtraTabPageDamg, Me.XtraTabPageImage, Me.XtraTabPageStoreOnline})
@@ -2717,6 +2810,7 @@ Partial Class FrmItem
         '
         Me.BtnNew.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnNew.Name = "BtnNew"
+        Me.BtnNew.Text = "إنشاء"
         Me.BtnNew.Size = New System.Drawing.Size(110, 41)
         '
         'BtnPrint
