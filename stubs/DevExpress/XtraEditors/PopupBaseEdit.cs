@@ -4,6 +4,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
+using System.Linq;
 using System.Windows.Forms;
 using DevExpress.XtraEditors.Controls;
 using DevExpress.XtraEditors.Repository;
@@ -219,6 +220,22 @@ namespace DevExpress.XtraEditors
             if (button == null || Properties.ReadOnly) return;
             if (button.Kind == ButtonPredefines.SpinUp || button.Kind == ButtonPredefines.Up) Value = Value + Properties.Increment;
             else if (button.Kind == ButtonPredefines.SpinDown || button.Kind == ButtonPredefines.Down) Value = Value - Properties.Increment;
+        }
+
+        /// <summary>The spin pair is one narrow column, up over down, as DevExpress draws it; a Combo button (a spin
+        /// editor's one button as the designer writes it) stands for that pair and is not shown again.</summary>
+        protected override void ApplyProperties()
+        {
+            base.ApplyProperties();
+            var column = Controls.OfType<FlowLayoutPanel>().FirstOrDefault();
+            if (column == null) return;
+            column.FlowDirection = FlowDirection.TopDown;
+            var shown = Properties.Buttons.Where(b => b.Visible).ToList();
+            for (var i = Math.Min(shown.Count, column.Controls.Count) - 1; i >= 0; i--)
+            {
+                if (shown[i].Kind == ButtonPredefines.Combo) column.Controls[i].Dispose();
+                else if (shown[i].Kind == ButtonPredefines.SpinUp || shown[i].Kind == ButtonPredefines.SpinDown) column.Controls[i].Size = new Size(16, Math.Max(Height, 20) / 2);
+            }
         }
 
         protected override void OnKeyDown(KeyEventArgs e)
