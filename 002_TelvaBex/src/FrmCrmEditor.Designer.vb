@@ -498,7 +498,9 @@ Partial Class FrmCrmEditor
         buttons.Padding = New Padding(4)
         buttons.FlowDirection = FlowDirection.RightToLeft
         buttons.RightToLeft = RightToLeft.No
-        buttons.WrapContents = False
+        buttons.WrapContents = True
+        buttons.AutoSize = True
+        buttons.AutoSizeMode = AutoSizeMode.GrowAndShrink
         ' 
         ' BtnSave
         ' 
