@@ -43,6 +43,8 @@ Public Class MainWindowTests
     <Fact>
     Public Sub AMainWindowNoOneIsSignedIntoClosesWithoutAsking()
         Dim finalExit = VelratoStartupCoordinator.IsFinalExitRequested
+        ' (a window another test left open would count as asked)
+        For Each left In Application.OpenForms.Cast(Of Form)().ToList() : left.Close() : Next
         Try
             Using main As New FrmMain()
                 Dim windowWithoutLoad = main.Handle, cancelled = True
