@@ -52,7 +52,7 @@ Partial Public Class FrmSilaStudio
         Dim requestId As Guid = Me.favoriteRequest
         Dim failure As Exception = Nothing
         Try
-            Await Task.Run(Function() SilaReportStudioRepository.Execute(studioContext, "favourite", request, requestId), Me.lifetime.Token)
+            Await Task.Run(Function() SilaReportStudioRepository.Execute(studioContext, "favorite", request, requestId), Me.lifetime.Token)
             ' The id is cleared only on success, so a failed call retried unchanged keeps its
             ' id.
             Me.favoriteRequest = Guid.Empty

@@ -355,6 +355,16 @@ Public Class AdminJobTests
                         press("RestoreButton")
                         Assert.True(CLng(Member(studio, "revision")) = 3, status() & " " & CStr(Member(studio, "lastFailure")))
                         Assert.Equal("year_to_date", CStr(CType(Member(studio, "currentDefinition"), Newtonsoft.Json.Linq.JObject)("source")("period")("preset")))
+                        ' Marked a favourite in the library: with «المفضلة فقط» ticked, the library still lists it.
+                        Dim saved = CLng(Member(studio, "reportId")), rows = Function() CType(Member(studio, "libraryRows"), DataTable)
+                        CType(Member(studio, "Tabs"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(studio, "LibraryPage"), DevExpress.XtraTab.XtraTabPage)
+                        press("LibraryRefreshButton")
+                        Dim library = CType(Member(studio, "LibraryView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                        library.FocusedRowHandle = library.GetRowHandle(rows().Rows.IndexOf(rows().Select("report_id = " & saved).Single()))
+                        press("FavouriteButton")
+                        Assert.True(status() = "حُفظ اختيار المفضلة.", status() & " " & CStr(Member(studio, "lastFailure")))
+                        CType(Member(studio, "LibraryFavouritesOnly"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                        Assert.Single(rows().Select("report_id = " & saved & " AND favourite = true"))
                     End Sub)
     End Sub
 

@@ -148,7 +148,7 @@ BEGIN
                        FROM sila_web.StudioRevision WHERE ReportID=@report),N'')+N']'+CASE WHEN @Action='read' THEN N','+@lookup ELSE N'' END+N'}';
         RETURN;
     END
-    IF @Action='favourite'
+    IF @Action='favorite'
     BEGIN
         UPDATE sila_web.StudioReport SET IsFavourite=CASE WHEN JSON_VALUE(@Payload,'$.is_favourite')='true' THEN 1 ELSE 0 END
         WHERE ReportID=@report AND (@CanAdmin=1 OR ISNULL(OwnerUserNo,@UserNo)=@UserNo);
