@@ -389,6 +389,7 @@ Partial Class FrmDoctor
         Me.mobile1.Properties.MaxLength = 11
         Me.mobile1.Size = New System.Drawing.Size(144, 20)
         Me.mobile1.TabIndex = 9
+        Me.mobile1.Tag = "CLEAR"
         '
         'lbl_mobile
         '
@@ -449,6 +450,7 @@ Partial Class FrmDoctor
         Me.PriceExamNo.Properties.ReadOnly = True
         Me.PriceExamNo.Size = New System.Drawing.Size(46, 20)
         Me.PriceExamNo.TabIndex = 19
+        Me.PriceExamNo.Tag = "CLEAR"
         Me.PriceExamNo.TabStop = False
         Me.PriceExamNo.Visible = False
         '
@@ -471,6 +473,7 @@ Partial Class FrmDoctor
         Me.PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
         Me.PriceExamName.Size = New System.Drawing.Size(191, 20)
         Me.PriceExamName.TabIndex = 20
+        Me.PriceExamName.Tag = "CLEAR"
         '
         'btn_nisba
         '
@@ -496,6 +499,7 @@ Partial Class FrmDoctor
         Me.call_nisba.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.call_nisba.Size = New System.Drawing.Size(94, 20)
         Me.call_nisba.TabIndex = 28
+        Me.call_nisba.Tag = "CLEAR"
         '
         'LabelControl10
         '
@@ -517,6 +521,7 @@ Partial Class FrmDoctor
         Me.doc_call_nisba.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.doc_call_nisba.Size = New System.Drawing.Size(94, 20)
         Me.doc_call_nisba.TabIndex = 26
+        Me.doc_call_nisba.Tag = "CLEAR"
         '
         'LabelControl9
         '
@@ -539,6 +544,7 @@ Partial Class FrmDoctor
         Me.PriceNo.Properties.ReadOnly = True
         Me.PriceNo.Size = New System.Drawing.Size(46, 20)
         Me.PriceNo.TabIndex = 15
+        Me.PriceNo.Tag = "CLEAR"
         Me.PriceNo.TabStop = False
         Me.PriceNo.Visible = False
         '
@@ -555,6 +561,7 @@ Partial Class FrmDoctor
         Me.TreeID.Properties.ReadOnly = True
         Me.TreeID.Size = New System.Drawing.Size(64, 20)
         Me.TreeID.TabIndex = 3
+        Me.TreeID.Tag = "CLEAR"
         Me.TreeID.TabStop = False
         '
         'LabelControl8
@@ -604,6 +611,7 @@ Partial Class FrmDoctor
         Me.moraja_day.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.moraja_day.Size = New System.Drawing.Size(94, 20)
         Me.moraja_day.TabIndex = 12
+        Me.moraja_day.Tag = "CLEAR"
         '
         'LabelControl11
         '
@@ -633,6 +641,7 @@ Partial Class FrmDoctor
         Me.doc_nisba.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         Me.doc_nisba.Size = New System.Drawing.Size(94, 20)
         Me.doc_nisba.TabIndex = 23
+        Me.doc_nisba.Tag = "CLEAR"
         '
         'LabelControl4
         '
@@ -658,6 +667,7 @@ Partial Class FrmDoctor
         Me.takhasos.Properties.MaxLength = 50
         Me.takhasos.Size = New System.Drawing.Size(210, 20)
         Me.takhasos.TabIndex = 7
+        Me.takhasos.Tag = "CLEAR"
         '
         'PriceName
         '
@@ -676,6 +686,7 @@ Partial Class FrmDoctor
         Me.PriceName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
         Me.PriceName.Size = New System.Drawing.Size(191, 20)
         Me.PriceName.TabIndex = 16
+        Me.PriceName.Tag = "CLEAR"
         '
         'LabelControl6
         '
@@ -699,7 +710,7 @@ Partial Class FrmDoctor
         Me.DocNo.Size = New System.Drawing.Size(69, 20)
         Me.DocNo.TabIndex = 1
         Me.DocNo.TabStop = False
-        Me.DocNo.Tag = ""
+        Me.DocNo.Tag = "CLEAR"
         '
         'LabelControl5
         '
@@ -726,6 +737,7 @@ Partial Class FrmDoctor
         Me.DocName.Properties.MaxLength = 50
         Me.DocName.Size = New System.Drawing.Size(210, 20)
         Me.DocName.TabIndex = 5
+        Me.DocName.Tag = "CLEAR"
         '
         'SideBottom
         '

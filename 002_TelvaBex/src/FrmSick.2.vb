@@ -83,6 +83,8 @@ Partial Class FrmSick
         editor.Properties.AutoHeight = False
         ' Each name part is limited to 50 characters.
         editor.Properties.MaxLength = 50
+        ' The parts are cleared on «جديد», which empties the name they make up too.
+        editor.Tag = "CLEAR"
         editor.Properties.NullValuePrompt = prompt
         editor.Properties.Appearance.TextOptions.HAlignment = HorzAlignment.Center
         editor.Properties.Appearance.TextOptions.VAlignment = VertAlignment.Center

@@ -180,6 +180,7 @@ Partial Class FrmSick
         'SickNo
         '
         Me.ConfigureEditor(Me.SickNo, "SickNo", 30)
+        Me.SickNo.Tag = "CLEAR"
         Me.SickNo.Properties.ReadOnly = True
         Me.SickNo.TabStop = False
         Me.SickNo.ToolTip = "نقرتان: البحث عن مريض آخر"
@@ -202,6 +203,7 @@ Partial Class FrmSick
         'SickBarcode
         '
         Me.ConfigureEditor(Me.SickBarcode, "SickBarcode", 0)
+        Me.SickBarcode.Tag = "CLEAR"
         Me.SickBarcode.EditValue = ""
         Me.SickBarcode.Properties.ReadOnly = True
         Me.SickBarcode.TabStop = False
@@ -267,6 +269,7 @@ Partial Class FrmSick
         'SickName
         '
         Me.ConfigureEditor(Me.SickName, "SickName", 2)
+        Me.SickName.Tag = "CLEAR"
         Me.SickName.Properties.MaxLength = 50
         Me.SickName.TabStop = False
         Me.SickName.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 9.5!, System.Drawing.FontStyle.Bold)
@@ -311,6 +314,7 @@ Partial Class FrmSick
         'Sex
         '
         Me.ConfigureEditor(Me.Sex, "Sex", 5)
+        Me.Sex.Tag = "CLEAR"
         Me.Sex.EditValue = "ذكـر"
         Me.Sex.Properties.Buttons.Clear()
         Me.Sex.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo))
@@ -324,6 +328,7 @@ Partial Class FrmSick
         'BloodGroup
         '
         Me.ConfigureEditor(Me.BloodGroup, "BloodGroup", 14)
+        Me.BloodGroup.Tag = "CLEAR"
         Me.BloodGroup.Properties.Buttons.Clear()
         Me.BloodGroup.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo))
         Me.BloodGroup.Properties.Items.AddRange(New Object() {"A+", "A-", "B+", "B-", "AB+", "AB-", "O+", "O-"})
@@ -339,6 +344,7 @@ Partial Class FrmSick
         'Mobile
         '
         Me.ConfigureEditor(Me.Mobile, "Mobile", 7)
+        Me.Mobile.Tag = "CLEAR"
         Me.ConfigureMobile(Me.Mobile)
         Me.Mobile.ToolTip = "هاتف المريض (091 إلى 095)"
         '
@@ -349,6 +355,7 @@ Partial Class FrmSick
         'MotherName
         '
         Me.ConfigureEditor(Me.MotherName, "MotherName", 8)
+        Me.MotherName.Tag = "CLEAR"
         Me.MotherName.Properties.MaxLength = 50
         '
         'NatIDLabel
@@ -358,6 +365,7 @@ Partial Class FrmSick
         'NatID
         '
         Me.ConfigureEditor(Me.NatID, "NatID", 9)
+        Me.NatID.Tag = "CLEAR"
         Me.NatID.Properties.MaxLength = 12
         Me.NatID.Properties.NullValuePrompt = "اختياري"
         Me.NatID.ToolTip = "اختياري؛ يُطبع في نموذج الدخول"
@@ -369,6 +377,7 @@ Partial Class FrmSick
         'SickPlace
         '
         Me.ConfigureEditor(Me.SickPlace, "SickPlace", 10)
+        Me.SickPlace.Tag = "CLEAR"
         Me.SickPlace.Properties.Buttons.Clear()
         Me.SickPlace.Properties.Buttons.Add(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo))
         Me.SickPlace.Properties.MaxLength = 50
@@ -381,6 +390,7 @@ Partial Class FrmSick
         'KafilName
         '
         Me.ConfigureEditor(Me.KafilName, "KafilName", 11)
+        Me.KafilName.Tag = "CLEAR"
         Me.KafilName.Properties.MaxLength = 50
         '
         'KafilMobileLabel
@@ -390,6 +400,7 @@ Partial Class FrmSick
         'KafilMobile
         '
         Me.ConfigureEditor(Me.KafilMobile, "KafilMobile", 12)
+        Me.KafilMobile.Tag = "CLEAR"
         Me.ConfigureMobile(Me.KafilMobile)
         '
         'DealLabel
@@ -440,6 +451,7 @@ Partial Class FrmSick
         'EmpID
         '
         Me.ConfigureEditor(Me.EmpID, "EmpID", 32)
+        Me.EmpID.Tag = "CLEAR"
         Me.EmpID.Properties.ReadOnly = True
         Me.EmpID.TabStop = False
         Me.EmpID.ToolTip = "الرقم الوظيفي لدى الشركة (من بطاقة التأمين)؛ نقرتان للبحث به"

@@ -177,6 +177,7 @@ Partial Class FrmUser
         'UserPassword
         '
         ConfigureEditor(Me.UserPassword, "UserPassword")
+        Me.UserPassword.Tag = "CLEAR"
         Me.UserPassword.Margin = New System.Windows.Forms.Padding(0)
         Me.UserPassword.EditValue = ""
         Me.UserPassword.EnterMoveNextControl = True
@@ -197,7 +198,7 @@ Partial Class FrmUser
         '
         ConfigurePicker(Me.GroupName, "GroupName", "المجموعة التي تحدد صلاحيات المستخدم الأساسية؛ الأدوار الإضافية والاستثناءات من زر «الأدوار والاستثناءات»")
         Me.GroupName.Properties.AutoComplete = False
-        Me.GroupName.Tag = ""
+        Me.GroupName.Tag = "CLEAR"
         '
         'UserRolesLabel
         '
@@ -276,7 +277,7 @@ Partial Class FrmUser
         'StoreName
         '
         ConfigurePicker(Me.StoreName, "StoreName", "المخزن الذي يُقترح في مستندات المستخدم")
-        Me.StoreName.Tag = "SkipDirtyEvent"
+        Me.StoreName.Tag = "CLEAR"
         '
         'KhazenaNameLabel
         '
@@ -286,7 +287,7 @@ Partial Class FrmUser
         '
         ConfigurePicker(Me.KhazenaName, "KhazenaName", "الخزينة التي يعمل عليها المستخدم")
         Me.KhazenaName.Properties.AutoComplete = False
-        Me.KhazenaName.Tag = ""
+        Me.KhazenaName.Tag = "CLEAR"
         '
         'CardKhazenaNameLabel
         '
@@ -296,7 +297,7 @@ Partial Class FrmUser
         '
         ConfigurePicker(Me.CardKhazenaName, "CardKhazenaName", "حساب البطاقة (الشبكة) الذي يُقترح للمستخدم")
         Me.CardKhazenaName.Properties.AutoComplete = False
-        Me.CardKhazenaName.Tag = ""
+        Me.CardKhazenaName.Tag = "CLEAR"
         '
         'TreeCostNameLabel
         '
@@ -305,7 +306,7 @@ Partial Class FrmUser
         'TreeCostName
         '
         ConfigurePicker(Me.TreeCostName, "TreeCostName", "مركز التكلفة الذي يُقترح في مستندات المستخدم")
-        Me.TreeCostName.Tag = "*"
+        Me.TreeCostName.Tag = "CLEAR"
         '
         'LabelBranch
         '
@@ -322,7 +323,7 @@ Partial Class FrmUser
         ConfigurePicker(Me.BranchName, "BranchName", "فرع المستخدم الذي تُقترح عليه مستنداته؛ فارغ = الفرع الرئيسي")
         Me.BranchName.Margin = New System.Windows.Forms.Padding(0)
         Me.BranchName.Properties.NullValuePrompt = "الفرع الرئيسي"
-        Me.BranchName.Tag = ""
+        Me.BranchName.Tag = "CLEAR"
         Me.BranchName.Visible = False
         '
         'BtnUserBranches
@@ -385,7 +386,7 @@ Partial Class FrmUser
         'StoreID
         '
         ConfigureHiddenId(Me.StoreID, "StoreID")
-        Me.StoreID.Tag = "SkipDirtyEvent"
+        Me.StoreID.Tag = "CLEAR"
         '
         'KhazenaID
         '
@@ -437,6 +438,7 @@ Partial Class FrmUser
         'UserSingPath
         '
         ConfigureEditor(Me.UserSingPath, "UserSingPath")
+        Me.UserSingPath.Tag = "CLEAR"
         Me.UserSingPath.Margin = New System.Windows.Forms.Padding(0)
         Me.UserSingPath.EnterMoveNextControl = True
         Me.UserSingPath.Properties.ReadOnly = True

@@ -165,6 +165,8 @@ Public Class FrmUser
         ' Read-only by default. The designer turns it off again for UserNo, GroupNo, KhazenaID and
         ' CardKhazenaID.
         editor.Properties.ReadOnly = True
+        ' Every id is one the save writes, so «جديد» clears it.
+        editor.Tag = "CLEAR"
     End Sub
 
     Private Shared Sub ConfigureToggle(ByVal toggle As DevExpress.XtraEditors.ToggleSwitch, ByVal name As String, ByVal caption As String)
@@ -460,6 +462,8 @@ Public Class FrmUser
             DocNo.Text = 0
             DocName.Text = ""
             DocName.Enabled = False
+            ' The name is tagged SKIP (the load sets it from the list), so it is cleared here.
+            UserName.Text = ""
             UserName.Select()
         End Using
 

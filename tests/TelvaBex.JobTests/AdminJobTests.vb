@@ -664,6 +664,9 @@ Public Class AdminJobTests
             Click(card, "BtnPermissionV2Roles")
             Click(card, "BtnPermissionV2Roles")
         End Using
+        ' «جديد» starts a blank user: no number, name, password or group of the last one.
+        Click(card, "BtnNew")
+        Assert.Equal("|||", String.Join("|", {"UserNo", "UserName", "UserPassword", "GroupName"}.Select(Function(n) Find(Of Control)(card, n).Text)))
         card.Close()
         security.Close()
         Assert.Equal({CStr(group), "1," & group}, seen)

@@ -228,6 +228,8 @@ Public Class ClinicJobTests
             Dim number = Field(card, "SickNo").Text
             Assert.NotEqual(0D, CDec(number))
             Click(card, "BtnNew")
+            ' «جديد» starts a blank patient: no number or name of the last one.
+            Assert.Equal("||", Field(card, "SickNo").Text & "|" & Field(card, "SickName").Text & "|" & Field(card, "name_1").Text)
             Field(card, "SickNo").Text = number
             Key(card, "SickNo_KeyDown")
             Assert.Equal("Ahmed Salem Omar Fitouri", Field(card, "SickName").Text)
@@ -248,6 +250,9 @@ Public Class ClinicJobTests
             Field(card, "takhasos").Text = "Pathology"
             Dim saved = Click(card, "BtnSave")
             Assert.Contains("تم حفظ الحسابات  بنجاح", saved)
+            ' «جديد» starts a blank doctor: no number, name or speciality of the last one.
+            Click(card, "BtnNew")
+            Assert.Equal("||", Field(card, "DocNo").Text & "|" & Field(card, "DocName").Text & "|" & Field(card, "takhasos").Text)
             ' The list shows him; a double-click loads him back, which it does only with his account (the load joins TblTree).
             Dim list = CType(card.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(card), DevExpress.XtraGrid.Views.Grid.GridView)
             list.FocusedRowHandle = Enumerable.Range(0, list.RowCount).Single(Function(r) CStr(list.GetRowCellValue(r, "DocName")) = "Dr. Huda Mansour")
