@@ -324,7 +324,7 @@ Partial Public Class FrmFatora
                                 End Try
 
                             ElseIf CountTable = 1 Then
-                                DocumentType = OBJ.ToDec(Dt.Rows(0)("DocumentType"))
+                                DocumentType = OBJ.ToDec(Dt.Rows(0)("SheetID"))
                             End If
                         End If
                     Else

@@ -219,9 +219,22 @@ Public Class SalesJobTests
     Public Sub SalesReturnFindsTheSavedInvoiceByNumberAndTakesPartOfALineBack()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
+        ' A second sales book made on the books screen, the company's first set aside meanwhile: the invoice is saved in the
+        ' second, and the return, with one sales book to look in, finds it there.
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
+        Dim first = CLng(company.GetValue("SELECT MIN(SheetID) AS s FROM TblSheet WHERE DocumentType = 1 AND Del <> 1", "s"))
+        company.SqlCommand("UPDATE TblSheet SET Del = 1 WHERE SheetID = " & first, False)
+        VelratoReadOnlyDataLoader.ClearSessionCache()
         Try
             Using main As New FrmMain()
                 EnsureItems(main)
+                Dim books = Open(Of FrmSheet)(main, "BarSheet")
+                Field(books, "DocumentType").Text = "1"
+                Field(books, "DocumentTypeName").Text = company.GetValue("SELECT DocumentTypeName FROM TblDocumentType WHERE DocumentType = 1", "DocumentTypeName")
+                books.ApplyDocumentTypePages()
+                Field(books, "SheetName").Text = "Second sales book"
+                Click(books, "BtnSave")
+                books.Close()
                 Dim sold = Approved(main, "BarFatoraPay", {"6221000000073", "5", "45"})
                 Dim back = Open(Of FrmFatora)(main, "BarFatoraReturnPay")
                 Try
@@ -247,6 +260,8 @@ Public Class SalesJobTests
                 Assert.Contains("فاتورة مردودات مبيعات 2.000 0.000", Moves(main, "6221000000073"))
             End Using
         Finally
+            company.SqlCommand("UPDATE TblSheet SET Del = 0 WHERE SheetID = " & first, False)
+            AdminJobTests.TakenOff(company.SQLconn.ConnectionString, "Second sales book")
             Licence(Nothing)
         End Try
     End Sub
