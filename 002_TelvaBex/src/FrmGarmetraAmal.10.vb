@@ -209,6 +209,7 @@ Partial Public Class FrmGarmetraAmal
             Exit Sub
         End If
 
+        If TempFrmSearchTree Is Nothing OrElse TempFrmSearchTree.IsDisposed Then TempFrmSearchTree = New FrmSearchTree
         ' Only leaf accounts are offered, meaning accounts that are no one's parent.
         TempFrmSearchTree.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
         TempFrmSearchTree.ChildOnly = False

@@ -69,6 +69,7 @@ Partial Class FrmGarmetraAmal
         Me.IDNumber.Location = New System.Drawing.Point(975, 42)
         Me.IDNumber.Margin = New System.Windows.Forms.Padding(9, 8, 9, 8)
         Me.IDNumber.Name = "IDNumber"
+        Me.IDNumber.Tag = "CLEAR"
         Me.IDNumber.Properties.ReadOnly = True
         Me.IDNumber.Size = New System.Drawing.Size(12, 22)
         Me.IDNumber.TabIndex = 6

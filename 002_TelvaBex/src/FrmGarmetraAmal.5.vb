@@ -237,7 +237,7 @@ Partial Public Class FrmGarmetraAmal
         ' be chosen.
         F.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
         F.ChildOnly = False
-        TempFrmSearchTree.SelectedTreeCostID = OBJ.ToDec(TreeCostID.Text)
+        F.SelectedTreeCostID = OBJ.ToDec(TreeCostID.Text)
         If ProgDr("TreeType") = 1 Then
             F.GridView1.Columns.ColumnByName("colTreeType").GroupIndex = 0
         End If

@@ -327,6 +327,13 @@ Public Class StoresJobTests
                 page()
                 Click(order, "BtnPrev", done:=Function() Field(order, "GarmetraAmalID").Text <> "")
                 Assert.Equal({"Vanity tops, hotel 3", "Vanity top 120cm", "4", ""}, {"GarmetraAmalName", "ItemName", "FatoraKmia", "StoreName"}.Select(Function(f) Field(order, f).Text.Replace(".000", "")))
+                ' A cost account picked in its search box (the add button opens it while none is chosen), then added: the
+                ' order's cost list shows it.
+                CType(Field(order, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Field(order, "XtraTabPageAmalCost"), DevExpress.XtraTab.XtraTabPage)
+                Dim costs = CType(Member(order, "GridView2"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Dim searched = Click(order, "BtnAddAmalCost", pick:=Function(box) TypeOf box Is FrmSearchTree AndAlso TradeJobTests.Chosen(CType(box, FrmSearchTree), "الخزينة الرئيسية"), done:=Function() Field(order, "AmalTreeID").Text <> "")
+                Dim added = Click(order, "BtnAddAmalCost", done:=Function() costs.RowCount = 1)
+                Assert.True(costs.RowCount = 1, searched & " / " & added)
                 page()
                 Assert.Contains("الرجاء التأكد من إختيار مخزن الإنتاج التام أولا", Click(order, "BtnGarmetraAmalClose"))
                 Dim store = Field(order, "StoreName")
