@@ -259,8 +259,8 @@ Partial Public Class EvnolorLibalary
     ''' <summary>
     ''' Returns 0 for Nothing, DBNull, NaN, infinity or anything Val reads as zero. Without a
     ''' format the result is a Decimal, or a Double if CDec fails. With a format it is the
-    ''' formatted String, e.g. ToDec(1234.5, "n3") gives "1,234.500" where comma grouping is
-    ''' used.
+    ''' formatted String, zero too, e.g. ToDec(1234.5, "n3") gives "1,234.500" where comma
+    ''' grouping is used, and ToDec(0, "n3") gives "0.000".
     ''' </summary>
     Public Function ToDec(ByVal MyValue As Object, Optional ByVal MyFormat As String = Nothing) As Object
 
@@ -270,7 +270,7 @@ Partial Public Class EvnolorLibalary
             If MyFormat = "" Then
                 Return 0
             Else
-                Return CDec(Format(0, MyFormat))
+                Return Format(0, MyFormat)
             End If
         Else
             ' Val reads only a leading numeric prefix, so "12abc" gives 12. CDec then fails
@@ -280,7 +280,7 @@ Partial Public Class EvnolorLibalary
                 If MyFormat = "" Then
                     Return 0
                 Else
-                    Return CDec(Format(0, MyFormat))
+                    Return Format(0, MyFormat)
                 End If
             Else
                 Try

@@ -139,7 +139,7 @@ Public Class LedgerJobTests
             ' 100 euros bought at 4.2 into the main cash box, paid from the bank (approving before the amount is refused), and
             ' 40 sold from it at 4.5 into the bank: the amounts typed, the local values follow from the screen's own typing events.
             Dim numbers As New List(Of String)
-            For Each voucher In {({"BarCurrencyEsalShra", "ma", "1111", "1122", "100", "", "Euros bought", "420"}), ({"BarCurrencyEsalPay", "da", "1122", "1111", "40", "4.5", "Euros sold", "180"})}
+            For Each voucher In {({"BarCurrencyEsalShra", "ma", "1111", "1122", "100", "", "شراء: 100.000", "420"}), ({"BarCurrencyEsalPay", "da", "1122", "1111", "40", "4.5", "بيع: 40.000", "180"})}
                 Dim screen = Open(Of FrmCurrencyEsal)(voucher(0))
                 Dim T = Function(name As String) screen.Controls.Find(name & If(name.EndsWith("_"), voucher(1), ""), True).Single()
                 Try
@@ -149,10 +149,12 @@ Public Class LedgerJobTests
                     If numbers.Count = 0 Then Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(screen, "ReceiptPostingAction"))
                     Type(T("CurrEsalAlQema_"), voucher(4))
                     If voucher(5) <> "" Then Type(T("CurrSarf_"), voucher(5))
-                    Type(T("EsalNote"), voucher(6))
+                    Type(T("EsalNote"), "")
                     Assert.Equal(CDec(voucher(7)), CDec(T("EsalAlQema_").Text))
+                    ' Saved with no note: the screen writes its own from the amount.
                     Assert.Equal("", Click(screen, "ReceiptPostingAction"))
                     Assert.Equal("0", T("DocumentWait").Text)
+                    Assert.StartsWith(voucher(6), T("EsalNote").Text)
                     numbers.Add(T("DocumentNo").Text)
                 Finally
                     Boxes(AddressOf screen.Close)
@@ -170,6 +172,20 @@ Public Class LedgerJobTests
                 Assert.Equal({40D, 60D}, {CDec(lines.GetRowCellValue(sold, "da")), CDec(lines.GetRowCellValue(sold, "Melsavel"))})
             Finally
                 Boxes(AddressOf statement.Close)
+            End Try
+            ' A purchase typed by its local value alone (42, no euro amount) and with no note: its note is written from the zero.
+            Dim bought = Open(Of FrmCurrencyEsal)("BarCurrencyEsalShra")
+            Dim B = Function(name As String) bought.Controls.Find(name, True).Single()
+            Try
+                Boxes(Sub() Press(B("TreeName_ma"), Keys.Down), "1111")
+                Boxes(Sub() Press(B("TreeName_da"), Keys.Down), "1122")
+                Boxes(Sub() Press(B("CurrName_ma"), Keys.Enter), "Euro")
+                Type(B("EsalAlQema_ma"), "42")
+                Type(B("EsalNote"), "")
+                Assert.Equal("", Click(bought, "ReceiptPostingAction"))
+                Assert.StartsWith("شراء: 0.000", B("EsalNote").Text)
+            Finally
+                Boxes(AddressOf bought.Close)
             End Try
         End Sub)
     End Sub
