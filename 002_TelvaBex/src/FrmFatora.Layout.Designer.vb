@@ -2059,17 +2059,17 @@ Partial Class FrmFatora
         Me.GroupStore.Location = New System.Drawing.Point(10, 760)
         Me.GroupStore.Name = "GroupStore"
         Me.GroupStore.Size = New System.Drawing.Size(340, 340)
-        Me.LabelControl4.Location = New System.Drawing.Point(10, 33)
+        Me.LabelControl4.Location = New System.Drawing.Point(20, 1139)
         Me.LabelControl4.Name = "LabelControl4"
-        Me.BtnAddNewItemBarocde.Location = New System.Drawing.Point(10, 54)
+        Me.BtnAddNewItemBarocde.Location = New System.Drawing.Point(20, 1160)
         Me.BtnAddNewItemBarocde.Name = "BtnAddNewItemBarocde"
         Me.BtnAddNewItemBarocde.Size = New System.Drawing.Size(104, 28)
-        Me.BtnFinalTableFatora.Location = New System.Drawing.Point(120, 54)
+        Me.BtnFinalTableFatora.Location = New System.Drawing.Point(130, 1160)
         Me.BtnFinalTableFatora.Name = "BtnFinalTableFatora"
         Me.BtnFinalTableFatora.Size = New System.Drawing.Size(104, 28)
-        Me.GroupPrice.Controls.Add(Me.LabelControl4)
-        Me.GroupPrice.Controls.Add(Me.BtnAddNewItemBarocde)
-        Me.GroupPrice.Controls.Add(Me.BtnFinalTableFatora)
+        Me.GroupControlSide.Controls.Add(Me.LabelControl4)
+        Me.GroupControlSide.Controls.Add(Me.BtnAddNewItemBarocde)
+        Me.GroupControlSide.Controls.Add(Me.BtnFinalTableFatora)
         Me.GroupPrice.Location = New System.Drawing.Point(10, 1106)
         Me.GroupPrice.Name = "GroupPrice"
         Me.GroupPrice.Size = New System.Drawing.Size(340, 96)
@@ -2308,9 +2308,9 @@ Partial Class FrmFatora
         Me.PanelItemBoxHost.Size = New System.Drawing.Size(340, 36)
         Me.GroupControlSide.Controls.Add(Me.UnitID)
         Me.GroupControlSide.Controls.Add(Me.LabelItemBarcode)
-        Me.GroupControlSide.Controls.Add(Me.CurrSar)
+        Me.GroupPrice.Controls.Add(Me.CurrSar)
         Me.GroupControlSide.Controls.Add(Me.LabelControl3)
-        Me.GroupControlSide.Controls.Add(Me.Sum)
+        Me.GroupPrice.Controls.Add(Me.Sum)
         Me.GroupControlSide.Controls.Add(Me.LabelControl36)
         Me.GroupControlSide.Controls.Add(Me.LabelSar)
         Me.GroupControlSide.Controls.Add(Me.LabelControl8)
@@ -2321,7 +2321,7 @@ Partial Class FrmFatora
         Me.GroupControlSide.Controls.Add(Me.GroupSar)
         Me.GroupControlSide.Controls.Add(Me.GroupSlahiaDate)
         Me.GroupControlSide.Controls.Add(Me.GroupStore)
-        Me.GroupControlSide.Controls.Add(Me.GroupPrice)
+        Me.EntryRowHost.Controls.Add(Me.GroupPrice)
         Me.GroupControlSide.Controls.Add(Me.GroupPrices)
         Me.GroupControlSide.Controls.Add(Me.GroupBarcode)
         Me.GroupControlSide.Controls.Add(Me.GroupCysarex)
@@ -2405,9 +2405,10 @@ Partial Class FrmFatora
         Me.Kmia.Size = New System.Drawing.Size(1090, 24)
         Me.DocumentType.Location = New System.Drawing.Point(10, 213)
         Me.DocumentType.Name = "DocumentType"
-        Me.BtnSaveItem.Location = New System.Drawing.Point(10, 234)
+        Me.BtnEnter.Location = New System.Drawing.Point(10, 234)
+        Me.BtnEnter.Name = "BtnEnter"
+        Me.BtnEnter.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveItem.Name = "BtnSaveItem"
-        Me.BtnSaveItem.Size = New System.Drawing.Size(104, 28)
         Me.GroupTotal.Controls.Add(Me.CurrFatoraAlsafy)
         Me.GroupTotal.Controls.Add(Me.lbl_alkhasm)
         Me.GroupTotal.Controls.Add(Me.CurrFatoraTotal)
@@ -2419,7 +2420,7 @@ Partial Class FrmFatora
         Me.GroupTotal.Controls.Add(Me.LabelAddSarNisba)
         Me.GroupTotal.Controls.Add(Me.Kmia)
         Me.GroupTotal.Controls.Add(Me.DocumentType)
-        Me.GroupTotal.Controls.Add(Me.BtnSaveItem)
+        Me.GroupTotal.Controls.Add(Me.BtnEnter)
         Me.GroupTotal.Location = New System.Drawing.Point(10, 6)
         Me.GroupTotal.Name = "GroupTotal"
         Me.GroupTotal.Size = New System.Drawing.Size(1260, 276)
@@ -2637,37 +2638,34 @@ Partial Class FrmFatora
         Me.GridControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.GridControl1.Name = "GridControl1"
         Me.SidePanel1.Controls.Add(Me.GridControl1)
-        Me.EntryRowHost.Dock = System.Windows.Forms.DockStyle.Top
         Me.EntryRowHost.Name = "EntryRowHost"
         Me.EntryRowHost.Size = New System.Drawing.Size(860, 40)
-        Me.SidePanel1.Controls.Add(Me.EntryRowHost)
         Me.EntryBar.Dock = System.Windows.Forms.DockStyle.Fill
         Me.EntryBar.Name = "EntryBar"
         Me.EntryRowHost.Controls.Add(Me.EntryBar)
-        Me.EntryBar.Controls.Add(Me.CellItem)
+        Me.EntryRowHost.Controls.Add(Me.CellItem)
         Me.CellItem.Name = "CellItem"
         Me.CellItem.Size = New System.Drawing.Size(260, 34)
         Me.ItemBarcode.Dock = System.Windows.Forms.DockStyle.Fill
         Me.ItemBarcode.Name = "ItemBarcode"
         Me.CellItem.Controls.Add(Me.ItemBarcode)
-        Me.EntryBar.Controls.Add(Me.CellUnit)
+        Me.EntryRowHost.Controls.Add(Me.CellUnit)
         Me.CellUnit.Name = "CellUnit"
         Me.CellUnit.Size = New System.Drawing.Size(140, 34)
         Me.UnitName.Dock = System.Windows.Forms.DockStyle.Fill
         Me.UnitName.Name = "UnitName"
         Me.CellUnit.Controls.Add(Me.UnitName)
-        Me.EntryBar.Controls.Add(Me.CellQty)
+        Me.EntryRowHost.Controls.Add(Me.CellQty)
         Me.CellQty.Name = "CellQty"
         Me.CellQty.Size = New System.Drawing.Size(140, 34)
         Me.FatoraKmia.Dock = System.Windows.Forms.DockStyle.Fill
         Me.FatoraKmia.Name = "FatoraKmia"
         Me.CellQty.Controls.Add(Me.FatoraKmia)
-        Me.EntryBar.Controls.Add(Me.CellAdd)
+        Me.EntryRowHost.Controls.Add(Me.CellAdd)
         Me.CellAdd.Name = "CellAdd"
         Me.CellAdd.Size = New System.Drawing.Size(140, 34)
-        Me.BtnEnter.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.BtnEnter.Name = "BtnEnter"
-        Me.CellAdd.Controls.Add(Me.BtnEnter)
+        Me.BtnSaveItem.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.CellAdd.Controls.Add(Me.BtnSaveItem)
         Me.EntryBar.Controls.Add(Me.LblDimHeight)
         Me.LblDimHeight.Name = "LblDimHeight"
         Me.EntryBar.Controls.Add(Me.LblDimWidth)
@@ -3998,6 +3996,7 @@ Partial Class FrmFatora
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1280, 760)
+        Me.Controls.Add(Me.EntryRowHost)
         Me.Controls.Add(Me.SidePanel1)
         Me.Controls.Add(Me.SidePanelLeft)
         Me.Controls.Add(Me.SidePanelRight)
