@@ -706,11 +706,11 @@ Partial Class FrmFatora
         Me.XtraTabControlDetails.Location = New System.Drawing.Point(10, 60)
         Me.XtraTabControlDetails.Name = "XtraTabControlDetails"
         Me.XtraTabControlDetails.Size = New System.Drawing.Size(510, 24)
+        Me.GroupFatoraDetails.Size = New System.Drawing.Size(680, 96)
         Me.GroupFatoraDetails.Controls.Add(Me.XtraTabControlDetails)
         Me.GroupFatoraDetails.Controls.Add(Me.XtraTabControlDetails)
         Me.GroupFatoraDetails.Location = New System.Drawing.Point(10, 6)
         Me.GroupFatoraDetails.Name = "GroupFatoraDetails"
-        Me.GroupFatoraDetails.Size = New System.Drawing.Size(680, 96)
         Me.XtraTabPageFatoraDetails.Controls.Add(Me.GroupFatoraDetails)
         Me.XtraTabPageFatoraDetails.Name = "XtraTabPageFatoraDetails"
         '
@@ -803,6 +803,7 @@ Partial Class FrmFatora
         Me.BtnRoomName.Location = New System.Drawing.Point(120, 264)
         Me.BtnRoomName.Name = "BtnRoomName"
         Me.BtnRoomName.Size = New System.Drawing.Size(104, 28)
+        Me.GroupHotel.Size = New System.Drawing.Size(680, 306)
         Me.GroupHotel.Controls.Add(Me.CheckInDate)
         Me.GroupHotel.Controls.Add(Me.LabelControl61)
         Me.GroupHotel.Controls.Add(Me.CheckOutDate)
@@ -823,7 +824,6 @@ Partial Class FrmFatora
         Me.GroupHotel.Controls.Add(Me.BtnRoomName)
         Me.GroupHotel.Location = New System.Drawing.Point(10, 186)
         Me.GroupHotel.Name = "GroupHotel"
-        Me.GroupHotel.Size = New System.Drawing.Size(680, 306)
         Me.BtnPrintFatoraCode.Location = New System.Drawing.Point(10, 30)
         Me.BtnPrintFatoraCode.Name = "BtnPrintFatoraCode"
         Me.BtnPrintFatoraCode.Size = New System.Drawing.Size(104, 28)
@@ -836,13 +836,13 @@ Partial Class FrmFatora
         Me.BtnSmartDeviceON.Location = New System.Drawing.Point(340, 30)
         Me.BtnSmartDeviceON.Name = "BtnSmartDeviceON"
         Me.BtnSmartDeviceON.Size = New System.Drawing.Size(104, 28)
+        Me.GroupHotelDetails.Size = New System.Drawing.Size(680, 72)
         Me.GroupHotelDetails.Controls.Add(Me.BtnPrintFatoraCode)
         Me.GroupHotelDetails.Controls.Add(Me.BtnReadFatoraCode)
         Me.GroupHotelDetails.Controls.Add(Me.BtnNewHajez)
         Me.GroupHotelDetails.Controls.Add(Me.BtnSmartDeviceON)
         Me.GroupHotelDetails.Location = New System.Drawing.Point(10, 498)
         Me.GroupHotelDetails.Name = "GroupHotelDetails"
-        Me.GroupHotelDetails.Size = New System.Drawing.Size(680, 72)
         Me.XtraTabPageFatoraDetails2.Controls.Add(Me.OrderPathCombo)
         Me.XtraTabPageFatoraDetails2.Controls.Add(Me.LabelOrderPath)
         Me.XtraTabPageFatoraDetails2.Controls.Add(Me.TypeFatora)
@@ -936,6 +936,7 @@ Partial Class FrmFatora
         Me.BtnEntajClearItemDetails_2.Location = New System.Drawing.Point(120, 480)
         Me.BtnEntajClearItemDetails_2.Name = "BtnEntajClearItemDetails_2"
         Me.BtnEntajClearItemDetails_2.Size = New System.Drawing.Size(104, 28)
+        Me.GroupEntaj.Size = New System.Drawing.Size(680, 522)
         Me.GroupEntaj.Controls.Add(Me.AltahmelQema)
         Me.GroupEntaj.Controls.Add(Me.LabelControl48)
         Me.GroupEntaj.Controls.Add(Me.FatoraTotalMasrof)
@@ -961,7 +962,6 @@ Partial Class FrmFatora
         Me.GroupEntaj.Controls.Add(Me.BtnEntajClearItemDetails_2)
         Me.GroupEntaj.Location = New System.Drawing.Point(10, 6)
         Me.GroupEntaj.Name = "GroupEntaj"
-        Me.GroupEntaj.Size = New System.Drawing.Size(680, 522)
         Me.EstelamType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.EstelamType.Location = New System.Drawing.Point(10, 30)
         Me.EstelamType.Name = "EstelamType"
@@ -1002,6 +1002,7 @@ Partial Class FrmFatora
         Me.FatoraGarmetraPayShraType.Location = New System.Drawing.Point(10, 180)
         Me.FatoraGarmetraPayShraType.Name = "FatoraGarmetraPayShraType"
         Me.FatoraGarmetraPayShraType.Size = New System.Drawing.Size(510, 24)
+        Me.GroupControl12.Size = New System.Drawing.Size(680, 216)
         Me.GroupControl12.Controls.Add(Me.EstelamType)
         Me.GroupControl12.Controls.Add(Me.GarmetraAmalHarakaType)
         Me.GroupControl12.Controls.Add(Me.GarmetraAmalState)
@@ -1014,7 +1015,6 @@ Partial Class FrmFatora
         Me.GroupControl12.Controls.Add(Me.FatoraGarmetraPayShraType)
         Me.GroupControl12.Location = New System.Drawing.Point(10, 534)
         Me.GroupControl12.Name = "GroupControl12"
-        Me.GroupControl12.Size = New System.Drawing.Size(680, 216)
         Me.XtraTabPageFatoraDetails3.Controls.Add(Me.GroupEntaj)
         Me.XtraTabPageFatoraDetails3.Controls.Add(Me.GroupControl12)
         Me.XtraTabPageFatoraDetails3.Name = "XtraTabPageFatoraDetails3"
@@ -1023,10 +1023,10 @@ Partial Class FrmFatora
         '
         Me.LabelControl5.Location = New System.Drawing.Point(10, 33)
         Me.LabelControl5.Name = "LabelControl5"
+        Me.GroupControl13.Size = New System.Drawing.Size(680, 60)
         Me.GroupControl13.Controls.Add(Me.LabelControl5)
         Me.GroupControl13.Location = New System.Drawing.Point(10, 6)
         Me.GroupControl13.Name = "GroupControl13"
-        Me.GroupControl13.Size = New System.Drawing.Size(680, 60)
         Me.GroupControl14.Location = New System.Drawing.Point(10, 72)
         Me.GroupControl14.Name = "GroupControl14"
         Me.GroupControl14.Size = New System.Drawing.Size(680, 36)
@@ -1050,6 +1050,7 @@ Partial Class FrmFatora
         Me.BtnShowEsalList.Location = New System.Drawing.Point(120, 90)
         Me.BtnShowEsalList.Name = "BtnShowEsalList"
         Me.BtnShowEsalList.Size = New System.Drawing.Size(104, 28)
+        Me.GroupTree2.Size = New System.Drawing.Size(680, 132)
         Me.GroupTree2.Controls.Add(Me.TreeID_2)
         Me.GroupTree2.Controls.Add(Me.LblTreeName_2)
         Me.GroupTree2.Controls.Add(Me.TreeName_2)
@@ -1058,7 +1059,6 @@ Partial Class FrmFatora
         Me.GroupTree2.Controls.Add(Me.BtnShowEsalList)
         Me.GroupTree2.Location = New System.Drawing.Point(10, 114)
         Me.GroupTree2.Name = "GroupTree2"
-        Me.GroupTree2.Size = New System.Drawing.Size(680, 132)
         Me.XtraTabPageFatoraDetails4.Controls.Add(Me.GroupControl13)
         Me.XtraTabPageFatoraDetails4.Controls.Add(Me.GroupControl14)
         Me.XtraTabPageFatoraDetails4.Controls.Add(Me.GroupTree2)
@@ -1092,10 +1092,10 @@ Partial Class FrmFatora
         Me.GridControl2.Location = New System.Drawing.Point(10, 30)
         Me.GridControl2.Name = "GridControl2"
         Me.GridControl2.Size = New System.Drawing.Size(660, 220)
+        Me.GroupUnity.Size = New System.Drawing.Size(680, 262)
         Me.GroupUnity.Controls.Add(Me.GridControl2)
         Me.GroupUnity.Location = New System.Drawing.Point(10, 6)
         Me.GroupUnity.Name = "GroupUnity"
-        Me.GroupUnity.Size = New System.Drawing.Size(680, 262)
         Me.XtraTabPageUnity.Controls.Add(Me.GroupUnity)
         Me.XtraTabPageUnity.Name = "XtraTabPageUnity"
         '
@@ -1105,10 +1105,10 @@ Partial Class FrmFatora
         Me.GridControl5.Location = New System.Drawing.Point(10, 30)
         Me.GridControl5.Name = "GridControl5"
         Me.GridControl5.Size = New System.Drawing.Size(660, 220)
+        Me.GroupItemStore.Size = New System.Drawing.Size(680, 262)
         Me.GroupItemStore.Controls.Add(Me.GridControl5)
         Me.GroupItemStore.Location = New System.Drawing.Point(10, 6)
         Me.GroupItemStore.Name = "GroupItemStore"
-        Me.GroupItemStore.Size = New System.Drawing.Size(680, 262)
         Me.XtraTabPageStore.Controls.Add(Me.GroupItemStore)
         Me.XtraTabPageStore.Name = "XtraTabPageStore"
         '
@@ -1118,10 +1118,10 @@ Partial Class FrmFatora
         Me.GridControl4.Location = New System.Drawing.Point(10, 30)
         Me.GridControl4.Name = "GridControl4"
         Me.GridControl4.Size = New System.Drawing.Size(660, 220)
+        Me.GroupSlahia.Size = New System.Drawing.Size(680, 262)
         Me.GroupSlahia.Controls.Add(Me.GridControl4)
         Me.GroupSlahia.Location = New System.Drawing.Point(10, 6)
         Me.GroupSlahia.Name = "GroupSlahia"
-        Me.GroupSlahia.Size = New System.Drawing.Size(680, 262)
         Me.XtraTabPageSlahiaDate.Controls.Add(Me.GroupSlahia)
         Me.XtraTabPageSlahiaDate.Name = "XtraTabPageSlahiaDate"
         '
@@ -1174,6 +1174,7 @@ Partial Class FrmFatora
         Me.GridControlEwaa.Location = New System.Drawing.Point(10, 180)
         Me.GridControlEwaa.Name = "GridControlEwaa"
         Me.GridControlEwaa.Size = New System.Drawing.Size(660, 220)
+        Me.PanelControlEwaa.Size = New System.Drawing.Size(680, 412)
         Me.PanelControlEwaa.Controls.Add(Me.LabelControlEwaaEnterNo)
         Me.PanelControlEwaa.Controls.Add(Me.EwaaEnterNo)
         Me.PanelControlEwaa.Controls.Add(Me.InvoiceAdmissionNo)
@@ -1187,7 +1188,6 @@ Partial Class FrmFatora
         Me.PanelControlEwaa.Controls.Add(Me.GridControlEwaa)
         Me.PanelControlEwaa.Location = New System.Drawing.Point(10, 6)
         Me.PanelControlEwaa.Name = "PanelControlEwaa"
-        Me.PanelControlEwaa.Size = New System.Drawing.Size(680, 412)
         Me.XtraTabPageEwaaAdwiya.Controls.Add(Me.PanelControlEwaa)
         Me.XtraTabPageEwaaAdwiya.Name = "XtraTabPageEwaaAdwiya"
         '
@@ -1266,6 +1266,7 @@ Partial Class FrmFatora
         Me.GridControl6.Location = New System.Drawing.Point(10, 336)
         Me.GridControl6.Name = "GridControl6"
         Me.GridControl6.Size = New System.Drawing.Size(660, 220)
+        Me.GroupControl6.Size = New System.Drawing.Size(680, 568)
         Me.GroupControl6.Controls.Add(Me.SerialNumber)
         Me.GroupControl6.Controls.Add(Me.SerialID)
         Me.GroupControl6.Controls.Add(Me.ItemIDNumber)
@@ -1287,7 +1288,6 @@ Partial Class FrmFatora
         Me.GroupControl6.Controls.Add(Me.GridControl6)
         Me.GroupControl6.Location = New System.Drawing.Point(10, 6)
         Me.GroupControl6.Name = "GroupControl6"
-        Me.GroupControl6.Size = New System.Drawing.Size(680, 568)
         Me.XtraTabPageSerialNumber.Controls.Add(Me.GroupControl6)
         Me.XtraTabPageSerialNumber.Name = "XtraTabPageSerialNumber"
         '
@@ -1577,6 +1577,7 @@ Partial Class FrmFatora
         Me.BtnSetSarPay.Location = New System.Drawing.Point(120, 1090)
         Me.BtnSetSarPay.Name = "BtnSetSarPay"
         Me.BtnSetSarPay.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControl1.Size = New System.Drawing.Size(1240, 1132)
         Me.GroupControl1.Controls.Add(Me.DocumentNo)
         Me.GroupControl1.Controls.Add(Me.ExternalRef)
         Me.GroupControl1.Controls.Add(Me.SmartOpenGeam)
@@ -1649,30 +1650,29 @@ Partial Class FrmFatora
         Me.GroupControl1.Controls.Add(Me.BtnSetSarPay)
         Me.GroupControl1.Location = New System.Drawing.Point(10, 30)
         Me.GroupControl1.Name = "GroupControl1"
-        Me.GroupControl1.Size = New System.Drawing.Size(1240, 1132)
         Me.GroupControl2.Location = New System.Drawing.Point(10, 1168)
         Me.GroupControl2.Name = "GroupControl2"
         Me.GroupControl2.Size = New System.Drawing.Size(1240, 36)
         Me.GroupControl11.Location = New System.Drawing.Point(10, 1210)
         Me.GroupControl11.Name = "GroupControl11"
         Me.GroupControl11.Size = New System.Drawing.Size(1240, 36)
+        Me.PanelTop.Size = New System.Drawing.Size(1260, 1258)
         Me.PanelTop.Controls.Add(Me.GroupControl1)
         Me.PanelTop.Controls.Add(Me.GroupControl2)
         Me.PanelTop.Controls.Add(Me.GroupControl11)
         Me.PanelTop.Location = New System.Drawing.Point(10, 6)
         Me.PanelTop.Name = "PanelTop"
-        Me.PanelTop.Size = New System.Drawing.Size(1260, 1258)
         Me.FatoraDetailsNote.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraDetailsNote.Location = New System.Drawing.Point(10, 30)
         Me.FatoraDetailsNote.Name = "FatoraDetailsNote"
         Me.FatoraDetailsNote.Size = New System.Drawing.Size(1090, 24)
         Me.LabelControl9.Location = New System.Drawing.Point(10, 63)
         Me.LabelControl9.Name = "LabelControl9"
+        Me.SidePaneHeader.Size = New System.Drawing.Size(1260, 90)
         Me.SidePaneHeader.Controls.Add(Me.FatoraDetailsNote)
         Me.SidePaneHeader.Controls.Add(Me.LabelControl9)
         Me.SidePaneHeader.Location = New System.Drawing.Point(10, 1270)
         Me.SidePaneHeader.Name = "SidePaneHeader"
-        Me.SidePaneHeader.Size = New System.Drawing.Size(1260, 90)
         Me.OrderWfBillBadge.Location = New System.Drawing.Point(10, 33)
         Me.OrderWfBillBadge.Name = "OrderWfBillBadge"
         Me.OrderWfStateBadge.Location = New System.Drawing.Point(10, 57)
@@ -1756,11 +1756,12 @@ Partial Class FrmFatora
         Me.BtnEntryTipClose.Location = New System.Drawing.Point(10, 54)
         Me.BtnEntryTipClose.Name = "BtnEntryTipClose"
         Me.BtnEntryTipClose.Size = New System.Drawing.Size(104, 28)
+        Me.EntryTipPanel.Size = New System.Drawing.Size(1260, 96)
         Me.EntryTipPanel.Controls.Add(Me.EntryTipLabel)
         Me.EntryTipPanel.Controls.Add(Me.BtnEntryTipClose)
         Me.EntryTipPanel.Location = New System.Drawing.Point(10, 1592)
         Me.EntryTipPanel.Name = "EntryTipPanel"
-        Me.EntryTipPanel.Size = New System.Drawing.Size(1260, 96)
+        Me.SidePanelTop.Size = New System.Drawing.Size(1280, 260)
         Me.SidePanelTop.Controls.Add(Me.InvoiceServiceCommands)
         Me.SidePanelTop.Controls.Add(Me.PanelTop)
         Me.SidePanelTop.Controls.Add(Me.SidePaneHeader)
@@ -1769,7 +1770,6 @@ Partial Class FrmFatora
         Me.SidePanelTop.Dock = System.Windows.Forms.DockStyle.Top
         Me.SidePanelTop.AutoScroll = True
         Me.SidePanelTop.Name = "SidePanelTop"
-        Me.SidePanelTop.Size = New System.Drawing.Size(1280, 260)
         '
         'SidePanelRight
         '
@@ -1907,6 +1907,7 @@ Partial Class FrmFatora
         Me.Btn1.Location = New System.Drawing.Point(230, 132)
         Me.Btn1.Name = "Btn1"
         Me.Btn1.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControl3.Size = New System.Drawing.Size(340, 174)
         Me.GroupControl3.Controls.Add(Me.Btn2)
         Me.GroupControl3.Controls.Add(Me.Btn3)
         Me.GroupControl3.Controls.Add(Me.Btn4)
@@ -1921,7 +1922,6 @@ Partial Class FrmFatora
         Me.GroupControl3.Controls.Add(Me.Btn1)
         Me.GroupControl3.Location = New System.Drawing.Point(10, 210)
         Me.GroupControl3.Name = "GroupControl3"
-        Me.GroupControl3.Size = New System.Drawing.Size(340, 174)
         Me.BtnDeleteItem.Location = New System.Drawing.Point(10, 30)
         Me.BtnDeleteItem.Name = "BtnDeleteItem"
         Me.BtnDeleteItem.Size = New System.Drawing.Size(104, 28)
@@ -1934,13 +1934,13 @@ Partial Class FrmFatora
         Me.BtnAddFatoraKmia.Location = New System.Drawing.Point(10, 64)
         Me.BtnAddFatoraKmia.Name = "BtnAddFatoraKmia"
         Me.BtnAddFatoraKmia.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControl4.Size = New System.Drawing.Size(340, 106)
         Me.GroupControl4.Controls.Add(Me.BtnDeleteItem)
         Me.GroupControl4.Controls.Add(Me.BtnSearchItem)
         Me.GroupControl4.Controls.Add(Me.BtnMinusFatoraKmia)
         Me.GroupControl4.Controls.Add(Me.BtnAddFatoraKmia)
         Me.GroupControl4.Location = New System.Drawing.Point(10, 390)
         Me.GroupControl4.Name = "GroupControl4"
-        Me.GroupControl4.Size = New System.Drawing.Size(340, 106)
         Me.LabelControl33.Location = New System.Drawing.Point(190, 33)
         Me.LabelControl33.Text = "السعر الأول"
         Me.LabelControl33.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -1959,6 +1959,7 @@ Partial Class FrmFatora
         Me.ItemSarJJ.Size = New System.Drawing.Size(170, 24)
         Me.LabelControl15.Location = New System.Drawing.Point(10, 123)
         Me.LabelControl15.Name = "LabelControl15"
+        Me.GroupSar.Size = New System.Drawing.Size(340, 150)
         Me.GroupSar.Controls.Add(Me.LabelControl33)
         Me.GroupSar.Controls.Add(Me.ItemSar)
         Me.GroupSar.Controls.Add(Me.ItemSarJ)
@@ -1966,7 +1967,6 @@ Partial Class FrmFatora
         Me.GroupSar.Controls.Add(Me.LabelControl15)
         Me.GroupSar.Location = New System.Drawing.Point(10, 502)
         Me.GroupSar.Name = "GroupSar"
-        Me.GroupSar.Size = New System.Drawing.Size(340, 150)
         Me.SlahiaDate.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.SlahiaDate.Location = New System.Drawing.Point(10, 30)
         Me.SlahiaDate.Name = "SlahiaDate"
@@ -1983,13 +1983,13 @@ Partial Class FrmFatora
         Me.StoreID.Name = "StoreID"
         Me.StoreID.Size = New System.Drawing.Size(60, 22)
         Me.StoreID.Visible = False
+        Me.GroupSlahiaDate.Size = New System.Drawing.Size(340, 96)
         Me.GroupSlahiaDate.Controls.Add(Me.SlahiaDate)
         Me.GroupSlahiaDate.Controls.Add(Me.LabelControl14)
         Me.GroupSlahiaDate.Controls.Add(Me.StoreName)
         Me.GroupSlahiaDate.Controls.Add(Me.StoreID)
         Me.GroupSlahiaDate.Location = New System.Drawing.Point(10, 658)
         Me.GroupSlahiaDate.Name = "GroupSlahiaDate"
-        Me.GroupSlahiaDate.Size = New System.Drawing.Size(340, 96)
         Me.ToStoreID.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ToStoreID.Location = New System.Drawing.Point(10, 30)
         Me.ToStoreID.Name = "ToStoreID"
@@ -2040,6 +2040,7 @@ Partial Class FrmFatora
         Me.BtnPrintTaslem.Location = New System.Drawing.Point(120, 298)
         Me.BtnPrintTaslem.Name = "BtnPrintTaslem"
         Me.BtnPrintTaslem.Size = New System.Drawing.Size(104, 28)
+        Me.GroupStore.Size = New System.Drawing.Size(340, 340)
         Me.GroupStore.Controls.Add(Me.ToStoreID)
         Me.GroupStore.Controls.Add(Me.LabelControl17)
         Me.GroupStore.Controls.Add(Me.ToStoreName)
@@ -2058,7 +2059,6 @@ Partial Class FrmFatora
         Me.GroupStore.Controls.Add(Me.BtnPrintTaslem)
         Me.GroupStore.Location = New System.Drawing.Point(10, 760)
         Me.GroupStore.Name = "GroupStore"
-        Me.GroupStore.Size = New System.Drawing.Size(340, 340)
         Me.LabelControl4.Location = New System.Drawing.Point(20, 1139)
         Me.LabelControl4.Name = "LabelControl4"
         Me.BtnAddNewItemBarocde.Location = New System.Drawing.Point(20, 1160)
@@ -2067,6 +2067,7 @@ Partial Class FrmFatora
         Me.BtnFinalTableFatora.Location = New System.Drawing.Point(130, 1160)
         Me.BtnFinalTableFatora.Name = "BtnFinalTableFatora"
         Me.BtnFinalTableFatora.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControlSide.Size = New System.Drawing.Size(360, 2618)
         Me.GroupControlSide.Controls.Add(Me.LabelControl4)
         Me.GroupControlSide.Controls.Add(Me.BtnAddNewItemBarocde)
         Me.GroupControlSide.Controls.Add(Me.BtnFinalTableFatora)
@@ -2081,10 +2082,10 @@ Partial Class FrmFatora
         Me.GroupBarcode.Size = New System.Drawing.Size(340, 36)
         Me.LabelControl35.Location = New System.Drawing.Point(10, 33)
         Me.LabelControl35.Name = "LabelControl35"
+        Me.GroupControl7.Size = New System.Drawing.Size(320, 60)
         Me.GroupControl7.Controls.Add(Me.LabelControl35)
         Me.GroupControl7.Location = New System.Drawing.Point(10, 30)
         Me.GroupControl7.Name = "GroupControl7"
-        Me.GroupControl7.Size = New System.Drawing.Size(320, 60)
         Me.GroupControl8.Location = New System.Drawing.Point(10, 96)
         Me.GroupControl8.Name = "GroupControl8"
         Me.GroupControl8.Size = New System.Drawing.Size(320, 36)
@@ -2094,13 +2095,13 @@ Partial Class FrmFatora
         Me.GroupControl10.Location = New System.Drawing.Point(10, 180)
         Me.GroupControl10.Name = "GroupControl10"
         Me.GroupControl10.Size = New System.Drawing.Size(320, 36)
+        Me.GroupCysarex.Size = New System.Drawing.Size(340, 228)
         Me.GroupCysarex.Controls.Add(Me.GroupControl7)
         Me.GroupCysarex.Controls.Add(Me.GroupControl8)
         Me.GroupCysarex.Controls.Add(Me.GroupControl9)
         Me.GroupCysarex.Controls.Add(Me.GroupControl10)
         Me.GroupCysarex.Location = New System.Drawing.Point(10, 1292)
         Me.GroupCysarex.Name = "GroupCysarex"
-        Me.GroupCysarex.Size = New System.Drawing.Size(340, 228)
         Me.LblMaxUnity.Location = New System.Drawing.Point(190, 33)
         Me.LblMaxUnity.Name = "LblMaxUnity"
         Me.MaxUnitKmia.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2148,6 +2149,7 @@ Partial Class FrmFatora
         Me.BtnFatoraNisba.Location = New System.Drawing.Point(120, 340)
         Me.BtnFatoraNisba.Name = "BtnFatoraNisba"
         Me.BtnFatoraNisba.Size = New System.Drawing.Size(104, 28)
+        Me.GroupMaxUnity.Size = New System.Drawing.Size(340, 382)
         Me.GroupMaxUnity.Controls.Add(Me.LblMaxUnity)
         Me.GroupMaxUnity.Controls.Add(Me.MaxUnitKmia)
         Me.GroupMaxUnity.Controls.Add(Me.CustomerMaxMelsavel)
@@ -2166,7 +2168,6 @@ Partial Class FrmFatora
         Me.GroupMaxUnity.Controls.Add(Me.BtnFatoraNisba)
         Me.GroupMaxUnity.Location = New System.Drawing.Point(10, 1526)
         Me.GroupMaxUnity.Name = "GroupMaxUnity"
-        Me.GroupMaxUnity.Size = New System.Drawing.Size(340, 382)
         Me.LabelControl13.Location = New System.Drawing.Point(190, 33)
         Me.LabelControl13.Name = "LabelControl13"
         Me.EstehqaqDay.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2228,6 +2229,7 @@ Partial Class FrmFatora
         Me.BtnUndoConversion.Location = New System.Drawing.Point(1110, 4)
         Me.BtnUndoConversion.Name = "BtnUndoConversion"
         Me.BtnUndoConversion.Size = New System.Drawing.Size(104, 28)
+        Me.GroupItemCost.Size = New System.Drawing.Size(340, 340)
         Me.GroupItemCost.Controls.Add(Me.LabelControl13)
         Me.GroupItemCost.Controls.Add(Me.EstehqaqDay)
         Me.GroupItemCost.Controls.Add(Me.LabelControl30)
@@ -2245,14 +2247,13 @@ Partial Class FrmFatora
         Me.GroupItemCost.Controls.Add(Me.DonDocumentLable)
         Me.GroupItemCost.Location = New System.Drawing.Point(10, 1914)
         Me.GroupItemCost.Name = "GroupItemCost"
-        Me.GroupItemCost.Size = New System.Drawing.Size(340, 340)
         Me.BtnClearItemDetails_2.Location = New System.Drawing.Point(10, 30)
         Me.BtnClearItemDetails_2.Name = "BtnClearItemDetails_2"
         Me.BtnClearItemDetails_2.Size = New System.Drawing.Size(104, 28)
+        Me.GroupShortCutButon.Size = New System.Drawing.Size(340, 72)
         Me.GroupShortCutButon.Controls.Add(Me.BtnClearItemDetails_2)
         Me.GroupShortCutButon.Location = New System.Drawing.Point(10, 2260)
         Me.GroupShortCutButon.Name = "GroupShortCutButon"
-        Me.GroupShortCutButon.Size = New System.Drawing.Size(340, 72)
         Me.CysarexBarcode.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CysarexBarcode.Location = New System.Drawing.Point(10, 30)
         Me.CysarexBarcode.Name = "CysarexBarcode"
@@ -2289,6 +2290,7 @@ Partial Class FrmFatora
         Me.BtnMardodPayShra.Location = New System.Drawing.Point(10, 184)
         Me.BtnMardodPayShra.Name = "BtnMardodPayShra"
         Me.BtnMardodPayShra.Size = New System.Drawing.Size(104, 28)
+        Me.GroupSmartDevice.Size = New System.Drawing.Size(340, 226)
         Me.GroupSmartDevice.Controls.Add(Me.CysarexBarcode)
         Me.GroupSmartDevice.Controls.Add(Me.Alhozma)
         Me.GroupSmartDevice.Controls.Add(Me.CysarexBarcodeID)
@@ -2302,7 +2304,6 @@ Partial Class FrmFatora
         Me.GroupSmartDevice.Controls.Add(Me.BtnMardodPayShra)
         Me.GroupSmartDevice.Location = New System.Drawing.Point(10, 2338)
         Me.GroupSmartDevice.Name = "GroupSmartDevice"
-        Me.GroupSmartDevice.Size = New System.Drawing.Size(340, 226)
         Me.PanelItemBoxHost.Location = New System.Drawing.Point(10, 2570)
         Me.PanelItemBoxHost.Name = "PanelItemBoxHost"
         Me.PanelItemBoxHost.Size = New System.Drawing.Size(340, 36)
@@ -2321,6 +2322,7 @@ Partial Class FrmFatora
         Me.GroupControlSide.Controls.Add(Me.GroupSar)
         Me.GroupControlSide.Controls.Add(Me.GroupSlahiaDate)
         Me.GroupControlSide.Controls.Add(Me.GroupStore)
+        Me.EntryRowHost.Size = New System.Drawing.Size(860, 40)
         Me.EntryRowHost.Controls.Add(Me.GroupPrice)
         Me.GroupControlSide.Controls.Add(Me.GroupPrices)
         Me.GroupControlSide.Controls.Add(Me.GroupBarcode)
@@ -2332,14 +2334,14 @@ Partial Class FrmFatora
         Me.GroupControlSide.Controls.Add(Me.PanelItemBoxHost)
         Me.GroupControlSide.Location = New System.Drawing.Point(10, 316)
         Me.GroupControlSide.Name = "GroupControlSide"
-        Me.GroupControlSide.Size = New System.Drawing.Size(360, 2618)
         Me.BtnSidePanelRail.Location = New System.Drawing.Point(10, 30)
         Me.BtnSidePanelRail.Name = "BtnSidePanelRail"
         Me.BtnSidePanelRail.Size = New System.Drawing.Size(104, 28)
+        Me.PanelSidePanelRail.Size = New System.Drawing.Size(360, 72)
         Me.PanelSidePanelRail.Controls.Add(Me.BtnSidePanelRail)
         Me.PanelSidePanelRail.Location = New System.Drawing.Point(10, 2940)
         Me.PanelSidePanelRail.Name = "PanelSidePanelRail"
-        Me.PanelSidePanelRail.Size = New System.Drawing.Size(360, 72)
+        Me.SidePanelRight.Size = New System.Drawing.Size(380, 700)
         Me.SidePanelRight.Controls.Add(Me.LabelControl18)
         Me.SidePanelRight.Controls.Add(Me.FatoraType)
         Me.SidePanelRight.Controls.Add(Me.TreeCostID)
@@ -2365,7 +2367,6 @@ Partial Class FrmFatora
         Me.SidePanelRight.Dock = System.Windows.Forms.DockStyle.Right
         Me.SidePanelRight.AutoScroll = True
         Me.SidePanelRight.Name = "SidePanelRight"
-        Me.SidePanelRight.Size = New System.Drawing.Size(380, 700)
         '
         'SidePanelBottom
         '
@@ -2409,6 +2410,7 @@ Partial Class FrmFatora
         Me.BtnEnter.Name = "BtnEnter"
         Me.BtnEnter.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveItem.Name = "BtnSaveItem"
+        Me.GroupTotal.Size = New System.Drawing.Size(1260, 276)
         Me.GroupTotal.Controls.Add(Me.CurrFatoraAlsafy)
         Me.GroupTotal.Controls.Add(Me.lbl_alkhasm)
         Me.GroupTotal.Controls.Add(Me.CurrFatoraTotal)
@@ -2423,7 +2425,6 @@ Partial Class FrmFatora
         Me.GroupTotal.Controls.Add(Me.BtnEnter)
         Me.GroupTotal.Location = New System.Drawing.Point(10, 6)
         Me.GroupTotal.Name = "GroupTotal"
-        Me.GroupTotal.Size = New System.Drawing.Size(1260, 276)
         Me.FatoraAlsafy.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraAlsafy.Location = New System.Drawing.Point(10, 30)
         Me.FatoraAlsafy.Name = "FatoraAlsafy"
@@ -2455,6 +2456,7 @@ Partial Class FrmFatora
         Me.BtnFatoraMasrof.Location = New System.Drawing.Point(10, 312)
         Me.BtnFatoraMasrof.Name = "BtnFatoraMasrof"
         Me.BtnFatoraMasrof.Size = New System.Drawing.Size(104, 28)
+        Me.GroupDefultCurrQema.Size = New System.Drawing.Size(1260, 354)
         Me.GroupDefultCurrQema.Controls.Add(Me.FatoraAlsafy)
         Me.GroupDefultCurrQema.Controls.Add(Me.FatoraAlkhasm)
         Me.GroupDefultCurrQema.Controls.Add(Me.FatoraTotal)
@@ -2469,7 +2471,6 @@ Partial Class FrmFatora
         Me.GroupDefultCurrQema.Controls.Add(Me.BtnFatoraMasrof)
         Me.GroupDefultCurrQema.Location = New System.Drawing.Point(10, 288)
         Me.GroupDefultCurrQema.Name = "GroupDefultCurrQema"
-        Me.GroupDefultCurrQema.Size = New System.Drawing.Size(1260, 354)
         Me.LabelControl34.Location = New System.Drawing.Point(1110, 33)
         Me.LabelControl34.Name = "LabelControl34"
         Me.DocumentDateTaslem.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2526,6 +2527,7 @@ Partial Class FrmFatora
         Me.BtnWaithigFatoraMesg.Location = New System.Drawing.Point(890, 4)
         Me.BtnWaithigFatoraMesg.Name = "BtnWaithigFatoraMesg"
         Me.BtnWaithigFatoraMesg.Size = New System.Drawing.Size(104, 28)
+        Me.InvoiceServiceCommands.Size = New System.Drawing.Size(1240, 180)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnStoreOrders)
         Me.InvoiceServiceCommands.Controls.Add(Me.CurrAlkhasmNisba)
         Me.InvoiceServiceCommands.Controls.Add(Me.QaidID)
@@ -2545,14 +2547,13 @@ Partial Class FrmFatora
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnUndoConversion)
         Me.InvoiceServiceCommands.Location = New System.Drawing.Point(10, 145)
         Me.InvoiceServiceCommands.Name = "InvoiceServiceCommands"
-        Me.InvoiceServiceCommands.Size = New System.Drawing.Size(1240, 180)
+        Me.GroupButton.Size = New System.Drawing.Size(1260, 288)
         Me.GroupButton.Controls.Add(Me.LabelControl34)
         Me.GroupButton.Controls.Add(Me.DocumentDateTaslem)
         Me.GroupButton.Controls.Add(Me.BtnPrintQRCode)
         Me.GroupButton.Controls.Add(Me.BtnSearchSlahiaDate)
         Me.GroupButton.Location = New System.Drawing.Point(10, 648)
         Me.GroupButton.Name = "GroupButton"
-        Me.GroupButton.Size = New System.Drawing.Size(1260, 288)
         Me.BtnPrint.Location = New System.Drawing.Point(10, 30)
         Me.BtnPrint.Text = "طباعة"
         Me.BtnPrint.Name = "BtnPrint"
@@ -2575,6 +2576,7 @@ Partial Class FrmFatora
         Me.SaveUser.Name = "SaveUser"
         Me.SaveDate.Location = New System.Drawing.Point(10, 159)
         Me.SaveDate.Name = "SaveDate"
+        Me.GroupInVisibleField.Size = New System.Drawing.Size(1240, 186)
         Me.GroupInVisibleField.Controls.Add(Me.SaveTime)
         Me.GroupInVisibleField.Controls.Add(Me.MobileNo)
         Me.GroupInVisibleField.Controls.Add(Me.Del)
@@ -2583,13 +2585,13 @@ Partial Class FrmFatora
         Me.GroupInVisibleField.Controls.Add(Me.SaveDate)
         Me.GroupInVisibleField.Location = New System.Drawing.Point(10, 66)
         Me.GroupInVisibleField.Name = "GroupInVisibleField"
-        Me.GroupInVisibleField.Size = New System.Drawing.Size(1240, 186)
+        Me.PanelControl1.Size = New System.Drawing.Size(1260, 264)
         Me.PanelControl1.Controls.Add(Me.BtnPrint)
         Me.PanelControl1.Controls.Add(Me.BtnDelete)
         Me.PanelControl1.Controls.Add(Me.GroupInVisibleField)
         Me.PanelControl1.Location = New System.Drawing.Point(10, 942)
         Me.PanelControl1.Name = "PanelControl1"
-        Me.PanelControl1.Size = New System.Drawing.Size(1260, 264)
+        Me.SidePanelBottom.Size = New System.Drawing.Size(1280, 260)
         Me.SidePanelBottom.Controls.Add(Me.GroupTotal)
         Me.SidePanelBottom.Controls.Add(Me.GroupDefultCurrQema)
         Me.SidePanelBottom.Controls.Add(Me.GroupButton)
@@ -2597,7 +2599,6 @@ Partial Class FrmFatora
         Me.SidePanelBottom.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.SidePanelBottom.AutoScroll = True
         Me.SidePanelBottom.Name = "SidePanelBottom"
-        Me.SidePanelBottom.Size = New System.Drawing.Size(1280, 260)
         '
         'SidePanelLeft
         '
@@ -2619,19 +2620,19 @@ Partial Class FrmFatora
         Me.ShortcutDockPanel.Location = New System.Drawing.Point(10, 102)
         Me.ShortcutDockPanel.Name = "ShortcutDockPanel"
         Me.ShortcutDockPanel.Size = New System.Drawing.Size(380, 36)
+        Me.SidePanelShortcut.Size = New System.Drawing.Size(400, 150)
         Me.SidePanelShortcut.Controls.Add(Me.HasMarbleDetails)
         Me.SidePanelShortcut.Controls.Add(Me.ShortcutSplitter)
         Me.SidePanelShortcut.Controls.Add(Me.ItemShortcutPanel)
         Me.SidePanelShortcut.Controls.Add(Me.ShortcutDockPanel)
         Me.SidePanelShortcut.Location = New System.Drawing.Point(10, 36)
         Me.SidePanelShortcut.Name = "SidePanelShortcut"
-        Me.SidePanelShortcut.Size = New System.Drawing.Size(400, 150)
+        Me.SidePanelLeft.Size = New System.Drawing.Size(420, 700)
         Me.SidePanelLeft.Controls.Add(Me.XtraTabControl1)
         Me.SidePanelLeft.Controls.Add(Me.SidePanelShortcut)
         Me.SidePanelLeft.Dock = System.Windows.Forms.DockStyle.Left
         Me.SidePanelLeft.AutoScroll = True
         Me.SidePanelLeft.Name = "SidePanelLeft"
-        Me.SidePanelLeft.Size = New System.Drawing.Size(420, 700)
         '
         'SidePanel1
         '
@@ -2639,7 +2640,6 @@ Partial Class FrmFatora
         Me.GridControl1.Name = "GridControl1"
         Me.SidePanel1.Controls.Add(Me.GridControl1)
         Me.EntryRowHost.Name = "EntryRowHost"
-        Me.EntryRowHost.Size = New System.Drawing.Size(860, 40)
         Me.EntryBar.Dock = System.Windows.Forms.DockStyle.Fill
         Me.EntryBar.Name = "EntryBar"
         Me.EntryRowHost.Controls.Add(Me.EntryBar)

@@ -1353,6 +1353,7 @@ Partial Class FrmItem
         Me.BtnDeleteUnity.Location = New System.Drawing.Point(120, 144)
         Me.BtnDeleteUnity.Name = "BtnDeleteUnity"
         Me.BtnDeleteUnity.Size = New System.Drawing.Size(104, 28)
+        Me.GroupUnity.Size = New System.Drawing.Size(720, 186)
         Me.GroupUnity.Controls.Add(Me.UnitID)
         Me.GroupUnity.Controls.Add(Me.LabelControl18)
         Me.GroupUnity.Controls.Add(Me.UnitName)
@@ -1365,7 +1366,6 @@ Partial Class FrmItem
         Me.GroupUnity.Controls.Add(Me.BtnDeleteUnity)
         Me.GroupUnity.Location = New System.Drawing.Point(10, 6)
         Me.GroupUnity.Name = "GroupUnity"
-        Me.GroupUnity.Size = New System.Drawing.Size(720, 186)
         Me.GridControl2.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.GridControl2.Location = New System.Drawing.Point(10, 198)
         Me.GridControl2.Name = "GridControl2"
@@ -1414,6 +1414,7 @@ Partial Class FrmItem
         Me.BtnBarcodeCreator.Location = New System.Drawing.Point(340, 120)
         Me.BtnBarcodeCreator.Name = "BtnBarcodeCreator"
         Me.BtnBarcodeCreator.Size = New System.Drawing.Size(104, 28)
+        Me.GroupBarcode.Size = New System.Drawing.Size(720, 162)
         Me.GroupBarcode.Controls.Add(Me.BarcodeID)
         Me.GroupBarcode.Controls.Add(Me.BarcodeUnitID)
         Me.GroupBarcode.Controls.Add(Me.LabelControl32)
@@ -1427,7 +1428,6 @@ Partial Class FrmItem
         Me.GroupBarcode.Controls.Add(Me.BtnBarcodeCreator)
         Me.GroupBarcode.Location = New System.Drawing.Point(10, 6)
         Me.GroupBarcode.Name = "GroupBarcode"
-        Me.GroupBarcode.Size = New System.Drawing.Size(720, 162)
         Me.LabelControl60.Location = New System.Drawing.Point(570, 33)
         Me.LabelControl60.Text = "الحزمة"
         Me.LabelControl60.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -1442,26 +1442,27 @@ Partial Class FrmItem
         Me.Alertefa.Location = New System.Drawing.Point(10, 30)
         Me.Alertefa.Name = "Alertefa"
         Me.Alertefa.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl20.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl20.Controls.Add(Me.Alertefa)
         Me.GroupControl20.Location = New System.Drawing.Point(10, 84)
         Me.GroupControl20.Name = "GroupControl20"
-        Me.GroupControl20.Size = New System.Drawing.Size(700, 66)
         Me.Alard.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Alard.Location = New System.Drawing.Point(10, 30)
         Me.Alard.Name = "Alard"
         Me.Alard.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl21.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl21.Controls.Add(Me.Alard)
         Me.GroupControl21.Location = New System.Drawing.Point(10, 156)
         Me.GroupControl21.Name = "GroupControl21"
-        Me.GroupControl21.Size = New System.Drawing.Size(700, 66)
         Me.Altol.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Altol.Location = New System.Drawing.Point(10, 30)
         Me.Altol.Name = "Altol"
         Me.Altol.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl22.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl22.Controls.Add(Me.Altol)
         Me.GroupControl22.Location = New System.Drawing.Point(10, 228)
         Me.GroupControl22.Name = "GroupControl22"
-        Me.GroupControl22.Size = New System.Drawing.Size(700, 66)
+        Me.GroupControlCysarex.Size = New System.Drawing.Size(720, 306)
         Me.GroupControlCysarex.Controls.Add(Me.LabelControl60)
         Me.GroupControlCysarex.Controls.Add(Me.Alhozma)
         Me.GroupControlCysarex.Controls.Add(Me.LabelControl61)
@@ -1470,7 +1471,6 @@ Partial Class FrmItem
         Me.GroupControlCysarex.Controls.Add(Me.GroupControl22)
         Me.GroupControlCysarex.Location = New System.Drawing.Point(10, 174)
         Me.GroupControlCysarex.Name = "GroupControlCysarex"
-        Me.GroupControlCysarex.Size = New System.Drawing.Size(720, 306)
         Me.Aladad.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Aladad.Location = New System.Drawing.Point(10, 30)
         Me.Aladad.Name = "Aladad"
@@ -1484,13 +1484,13 @@ Partial Class FrmItem
         Me.BtnPrintHozmaCode.Location = New System.Drawing.Point(230, 60)
         Me.BtnPrintHozmaCode.Name = "BtnPrintHozmaCode"
         Me.BtnPrintHozmaCode.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControl3.Size = New System.Drawing.Size(720, 102)
         Me.GroupControl3.Controls.Add(Me.Aladad)
         Me.GroupControl3.Controls.Add(Me.BtnSaveAlbaadBarcode)
         Me.GroupControl3.Controls.Add(Me.BtnClearAlhozmaNo)
         Me.GroupControl3.Controls.Add(Me.BtnPrintHozmaCode)
         Me.GroupControl3.Location = New System.Drawing.Point(10, 486)
         Me.GroupControl3.Name = "GroupControl3"
-        Me.GroupControl3.Size = New System.Drawing.Size(720, 102)
         Me.GridControl3.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.GridControl3.Location = New System.Drawing.Point(10, 594)
         Me.GridControl3.Name = "GridControl3"
@@ -1592,6 +1592,7 @@ Partial Class FrmItem
         Me.BtnSmartDeviceOFF.Location = New System.Drawing.Point(120, 60)
         Me.BtnSmartDeviceOFF.Name = "BtnSmartDeviceOFF"
         Me.BtnSmartDeviceOFF.Size = New System.Drawing.Size(104, 28)
+        Me.GroupSmartDevice.Size = New System.Drawing.Size(720, 102)
         Me.GroupSmartDevice.Controls.Add(Me.SmartDeviceID)
         Me.GroupSmartDevice.Controls.Add(Me.LabelControl51)
         Me.GroupSmartDevice.Controls.Add(Me.SmartDeviceName)
@@ -1599,7 +1600,6 @@ Partial Class FrmItem
         Me.GroupSmartDevice.Controls.Add(Me.BtnSmartDeviceOFF)
         Me.GroupSmartDevice.Location = New System.Drawing.Point(10, 314)
         Me.GroupSmartDevice.Name = "GroupSmartDevice"
-        Me.GroupSmartDevice.Size = New System.Drawing.Size(720, 102)
         Me.XtraTabPageSetting.Controls.Add(Me.LabelControl100)
         Me.XtraTabPageSetting.Controls.Add(Me.ChangeNisba)
         Me.XtraTabPageSetting.Controls.Add(Me.ChangeType)
@@ -1671,6 +1671,7 @@ Partial Class FrmItem
         Me.BtnDeleteStore.Location = New System.Drawing.Point(230, 90)
         Me.BtnDeleteStore.Name = "BtnDeleteStore"
         Me.BtnDeleteStore.Size = New System.Drawing.Size(104, 28)
+        Me.GroupStore.Size = New System.Drawing.Size(720, 132)
         Me.GroupStore.Controls.Add(Me.StoreID)
         Me.GroupStore.Controls.Add(Me.LabelControl9)
         Me.GroupStore.Controls.Add(Me.StoreName)
@@ -1682,7 +1683,6 @@ Partial Class FrmItem
         Me.GroupStore.Controls.Add(Me.BtnDeleteStore)
         Me.GroupStore.Location = New System.Drawing.Point(10, 6)
         Me.GroupStore.Name = "GroupStore"
-        Me.GroupStore.Size = New System.Drawing.Size(720, 132)
         Me.GridControl5.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.GridControl5.Location = New System.Drawing.Point(10, 144)
         Me.GridControl5.Name = "GridControl5"
@@ -1935,6 +1935,7 @@ Partial Class FrmItem
         Me.CarSale.Location = New System.Drawing.Point(10, 240)
         Me.CarSale.Name = "CarSale"
         Me.CarSale.Size = New System.Drawing.Size(700, 24)
+        Me.GroupControl6.Size = New System.Drawing.Size(720, 276)
         Me.GroupControl6.Controls.Add(Me.CarStoreName)
         Me.GroupControl6.Controls.Add(Me.CarStoreDate)
         Me.GroupControl6.Controls.Add(Me.CarHajezName)
@@ -1945,7 +1946,6 @@ Partial Class FrmItem
         Me.GroupControl6.Controls.Add(Me.CarSale)
         Me.GroupControl6.Location = New System.Drawing.Point(10, 306)
         Me.GroupControl6.Name = "GroupControl6"
-        Me.GroupControl6.Size = New System.Drawing.Size(720, 276)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.LabelControl24)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.CarIDNo)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.LabelControl25)
@@ -2039,6 +2039,7 @@ Partial Class FrmItem
         Me.BtnDeleteGift.Location = New System.Drawing.Point(340, 120)
         Me.BtnDeleteGift.Name = "BtnDeleteGift"
         Me.BtnDeleteGift.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControl17.Size = New System.Drawing.Size(720, 162)
         Me.GroupControl17.Controls.Add(Me.ItemIDGift)
         Me.GroupControl17.Controls.Add(Me.IDNumberGift)
         Me.GroupControl17.Controls.Add(Me.LabelControl10)
@@ -2053,7 +2054,6 @@ Partial Class FrmItem
         Me.GroupControl17.Controls.Add(Me.BtnDeleteGift)
         Me.GroupControl17.Location = New System.Drawing.Point(10, 6)
         Me.GroupControl17.Name = "GroupControl17"
-        Me.GroupControl17.Size = New System.Drawing.Size(720, 162)
         Me.GridControl7.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.GridControl7.Location = New System.Drawing.Point(10, 174)
         Me.GridControl7.Name = "GridControl7"
@@ -2138,10 +2138,10 @@ Partial Class FrmItem
         Me.ItemImage.Location = New System.Drawing.Point(10, 30)
         Me.ItemImage.Name = "ItemImage"
         Me.ItemImage.Size = New System.Drawing.Size(550, 60)
+        Me.GroupControl5.Size = New System.Drawing.Size(720, 102)
         Me.GroupControl5.Controls.Add(Me.ItemImage)
         Me.GroupControl5.Location = New System.Drawing.Point(10, 42)
         Me.GroupControl5.Name = "GroupControl5"
-        Me.GroupControl5.Size = New System.Drawing.Size(720, 102)
         Me.XtraTabPageImage.Controls.Add(Me.BtnItemFolder)
         Me.XtraTabPageImage.Controls.Add(Me.BtnSaveImage)
         Me.XtraTabPageImage.Controls.Add(Me.BtnDeleteImage)
@@ -2222,18 +2222,18 @@ Partial Class FrmItem
         Me.ItemKham1.Location = New System.Drawing.Point(10, 30)
         Me.ItemKham1.Name = "ItemKham1"
         Me.ItemKham1.Size = New System.Drawing.Size(550, 24)
+        Me.GroupControl7.Size = New System.Drawing.Size(720, 66)
         Me.GroupControl7.Controls.Add(Me.ItemKham1)
         Me.GroupControl7.Location = New System.Drawing.Point(10, 294)
         Me.GroupControl7.Name = "GroupControl7"
-        Me.GroupControl7.Size = New System.Drawing.Size(720, 66)
         Me.ItemKham2.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemKham2.Location = New System.Drawing.Point(10, 30)
         Me.ItemKham2.Name = "ItemKham2"
         Me.ItemKham2.Size = New System.Drawing.Size(550, 24)
+        Me.GroupControl8.Size = New System.Drawing.Size(720, 66)
         Me.GroupControl8.Controls.Add(Me.ItemKham2)
         Me.GroupControl8.Location = New System.Drawing.Point(10, 366)
         Me.GroupControl8.Name = "GroupControl8"
-        Me.GroupControl8.Size = New System.Drawing.Size(720, 66)
         Me.LabelControl44.Location = New System.Drawing.Point(570, 33)
         Me.LabelControl44.Text = "خام الزقزاق"
         Me.LabelControl44.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2242,11 +2242,11 @@ Partial Class FrmItem
         Me.ItemKham3.Location = New System.Drawing.Point(10, 30)
         Me.ItemKham3.Name = "ItemKham3"
         Me.ItemKham3.Size = New System.Drawing.Size(550, 24)
+        Me.GroupControl9.Size = New System.Drawing.Size(720, 66)
         Me.GroupControl9.Controls.Add(Me.LabelControl44)
         Me.GroupControl9.Controls.Add(Me.ItemKham3)
         Me.GroupControl9.Location = New System.Drawing.Point(10, 438)
         Me.GroupControl9.Name = "GroupControl9"
-        Me.GroupControl9.Size = New System.Drawing.Size(720, 66)
         Me.ItemKham1Wazn.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemKham1Wazn.Location = New System.Drawing.Point(10, 30)
         Me.ItemKham1Wazn.Name = "ItemKham1Wazn"
@@ -2259,69 +2259,69 @@ Partial Class FrmItem
         Me.ItemKham3Wazn.Location = New System.Drawing.Point(10, 90)
         Me.ItemKham3Wazn.Name = "ItemKham3Wazn"
         Me.ItemKham3Wazn.Size = New System.Drawing.Size(550, 24)
+        Me.GroupControl14.Size = New System.Drawing.Size(720, 126)
         Me.GroupControl14.Controls.Add(Me.ItemKham1Wazn)
         Me.GroupControl14.Controls.Add(Me.ItemKham2Wazn)
         Me.GroupControl14.Controls.Add(Me.ItemKham3Wazn)
         Me.GroupControl14.Location = New System.Drawing.Point(10, 510)
         Me.GroupControl14.Name = "GroupControl14"
-        Me.GroupControl14.Size = New System.Drawing.Size(720, 126)
         Me.LabelControl48.Location = New System.Drawing.Point(10, 33)
         Me.LabelControl48.Name = "LabelControl48"
         Me.ItemAlertefa.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAlertefa.Location = New System.Drawing.Point(10, 30)
         Me.ItemAlertefa.Name = "ItemAlertefa"
         Me.ItemAlertefa.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl11.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl11.Controls.Add(Me.ItemAlertefa)
         Me.GroupControl11.Location = New System.Drawing.Point(10, 54)
         Me.GroupControl11.Name = "GroupControl11"
-        Me.GroupControl11.Size = New System.Drawing.Size(700, 66)
         Me.ItemAlard.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAlard.Location = New System.Drawing.Point(10, 30)
         Me.ItemAlard.Name = "ItemAlard"
         Me.ItemAlard.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl12.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl12.Controls.Add(Me.ItemAlard)
         Me.GroupControl12.Location = New System.Drawing.Point(10, 126)
         Me.GroupControl12.Name = "GroupControl12"
-        Me.GroupControl12.Size = New System.Drawing.Size(700, 66)
         Me.ItemAltol.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemAltol.Location = New System.Drawing.Point(10, 30)
         Me.ItemAltol.Name = "ItemAltol"
         Me.ItemAltol.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl13.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl13.Controls.Add(Me.ItemAltol)
         Me.GroupControl13.Location = New System.Drawing.Point(10, 198)
         Me.GroupControl13.Name = "GroupControl13"
-        Me.GroupControl13.Size = New System.Drawing.Size(700, 66)
+        Me.GroupCysarex.Size = New System.Drawing.Size(720, 276)
         Me.GroupCysarex.Controls.Add(Me.LabelControl48)
         Me.GroupCysarex.Controls.Add(Me.GroupControl11)
         Me.GroupCysarex.Controls.Add(Me.GroupControl12)
         Me.GroupCysarex.Controls.Add(Me.GroupControl13)
         Me.GroupCysarex.Location = New System.Drawing.Point(10, 642)
         Me.GroupCysarex.Name = "GroupCysarex"
-        Me.GroupCysarex.Size = New System.Drawing.Size(720, 276)
         Me.LabelControl49.Location = New System.Drawing.Point(10, 33)
         Me.LabelControl49.Name = "LabelControl49"
         Me.ItemSharehaAlard.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSharehaAlard.Location = New System.Drawing.Point(10, 30)
         Me.ItemSharehaAlard.Name = "ItemSharehaAlard"
         Me.ItemSharehaAlard.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl15.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl15.Controls.Add(Me.ItemSharehaAlard)
         Me.GroupControl15.Location = New System.Drawing.Point(10, 54)
         Me.GroupControl15.Name = "GroupControl15"
-        Me.GroupControl15.Size = New System.Drawing.Size(700, 66)
         Me.ItemSharehaAltol.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemSharehaAltol.Location = New System.Drawing.Point(10, 30)
         Me.ItemSharehaAltol.Name = "ItemSharehaAltol"
         Me.ItemSharehaAltol.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl16.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl16.Controls.Add(Me.ItemSharehaAltol)
         Me.GroupControl16.Location = New System.Drawing.Point(10, 126)
         Me.GroupControl16.Name = "GroupControl16"
-        Me.GroupControl16.Size = New System.Drawing.Size(700, 66)
+        Me.GroupControl10.Size = New System.Drawing.Size(720, 204)
         Me.GroupControl10.Controls.Add(Me.LabelControl49)
         Me.GroupControl10.Controls.Add(Me.GroupControl15)
         Me.GroupControl10.Controls.Add(Me.GroupControl16)
         Me.GroupControl10.Location = New System.Drawing.Point(10, 924)
         Me.GroupControl10.Name = "GroupControl10"
-        Me.GroupControl10.Size = New System.Drawing.Size(720, 204)
         Me.LabelControl66.Location = New System.Drawing.Point(570, 33)
         Me.LabelControl66.Text = "عدد ألوان الطباعة"
         Me.LabelControl66.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2360,48 +2360,49 @@ Partial Class FrmItem
         Me.MontajColor1.Location = New System.Drawing.Point(10, 30)
         Me.MontajColor1.Name = "MontajColor1"
         Me.MontajColor1.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl32.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl32.Controls.Add(Me.MontajColor1)
         Me.GroupControl32.Location = New System.Drawing.Point(10, 174)
         Me.GroupControl32.Name = "GroupControl32"
-        Me.GroupControl32.Size = New System.Drawing.Size(700, 66)
         Me.MontajColor2.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.MontajColor2.Location = New System.Drawing.Point(10, 30)
         Me.MontajColor2.Name = "MontajColor2"
         Me.MontajColor2.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl33.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl33.Controls.Add(Me.MontajColor2)
         Me.GroupControl33.Location = New System.Drawing.Point(10, 246)
         Me.GroupControl33.Name = "GroupControl33"
-        Me.GroupControl33.Size = New System.Drawing.Size(700, 66)
         Me.MontajColor3.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.MontajColor3.Location = New System.Drawing.Point(10, 30)
         Me.MontajColor3.Name = "MontajColor3"
         Me.MontajColor3.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl34.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl34.Controls.Add(Me.MontajColor3)
         Me.GroupControl34.Location = New System.Drawing.Point(10, 318)
         Me.GroupControl34.Name = "GroupControl34"
-        Me.GroupControl34.Size = New System.Drawing.Size(700, 66)
         Me.MontajColor4.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.MontajColor4.Location = New System.Drawing.Point(10, 30)
         Me.MontajColor4.Name = "MontajColor4"
         Me.MontajColor4.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl35.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl35.Controls.Add(Me.MontajColor4)
         Me.GroupControl35.Location = New System.Drawing.Point(10, 390)
         Me.GroupControl35.Name = "GroupControl35"
-        Me.GroupControl35.Size = New System.Drawing.Size(700, 66)
         Me.MontajColor5.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.MontajColor5.Location = New System.Drawing.Point(10, 30)
         Me.MontajColor5.Name = "MontajColor5"
         Me.MontajColor5.Size = New System.Drawing.Size(530, 24)
+        Me.GroupControl36.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl36.Controls.Add(Me.MontajColor5)
         Me.GroupControl36.Location = New System.Drawing.Point(10, 462)
         Me.GroupControl36.Name = "GroupControl36"
-        Me.GroupControl36.Size = New System.Drawing.Size(700, 66)
         Me.GroupControl37.Location = New System.Drawing.Point(10, 534)
         Me.GroupControl37.Name = "GroupControl37"
         Me.GroupControl37.Size = New System.Drawing.Size(700, 36)
         Me.GroupControl38.Location = New System.Drawing.Point(10, 576)
         Me.GroupControl38.Name = "GroupControl38"
         Me.GroupControl38.Size = New System.Drawing.Size(700, 36)
+        Me.GroupControlMontagPrint.Size = New System.Drawing.Size(720, 624)
         Me.GroupControlMontagPrint.Controls.Add(Me.LabelControl66)
         Me.GroupControlMontagPrint.Controls.Add(Me.ItemClolorCount)
         Me.GroupControlMontagPrint.Controls.Add(Me.LabelControl67)
@@ -2420,7 +2421,6 @@ Partial Class FrmItem
         Me.GroupControlMontagPrint.Controls.Add(Me.GroupControl38)
         Me.GroupControlMontagPrint.Location = New System.Drawing.Point(10, 1134)
         Me.GroupControlMontagPrint.Name = "GroupControlMontagPrint"
-        Me.GroupControlMontagPrint.Size = New System.Drawing.Size(720, 624)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.LabelControl41)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.ItemTreeName)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.ItemTreeID)
@@ -2561,10 +2561,10 @@ Partial Class FrmItem
         Me.ItemName.Name = "ItemName"
         Me.ItemName.Tag = "CLEAR"
         Me.ItemName.Size = New System.Drawing.Size(550, 60)
+        Me.GroupControl18.Size = New System.Drawing.Size(720, 102)
         Me.GroupControl18.Controls.Add(Me.ItemName)
         Me.GroupControl18.Location = New System.Drawing.Point(10, 384)
         Me.GroupControl18.Name = "GroupControl18"
-        Me.GroupControl18.Size = New System.Drawing.Size(720, 102)
         Me.LabelItemCost.Location = New System.Drawing.Point(570, 33)
         Me.LabelItemCost.Text = "سعر التكلفة"
         Me.LabelItemCost.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2613,6 +2613,7 @@ Partial Class FrmItem
         Me.BtnSetItemSar.Location = New System.Drawing.Point(10, 180)
         Me.BtnSetItemSar.Name = "BtnSetItemSar"
         Me.BtnSetItemSar.Size = New System.Drawing.Size(104, 28)
+        Me.GroupControl2.Size = New System.Drawing.Size(720, 222)
         Me.GroupControl2.Controls.Add(Me.LabelItemCost)
         Me.GroupControl2.Controls.Add(Me.ItemCost)
         Me.GroupControl2.Controls.Add(Me.LabelItemSar)
@@ -2626,7 +2627,6 @@ Partial Class FrmItem
         Me.GroupControl2.Controls.Add(Me.BtnSetItemSar)
         Me.GroupControl2.Location = New System.Drawing.Point(10, 492)
         Me.GroupControl2.Name = "GroupControl2"
-        Me.GroupControl2.Size = New System.Drawing.Size(720, 222)
         Me.LabelControl11.Location = New System.Drawing.Point(570, 33)
         Me.LabelControl11.Text = "الرصيد"
         Me.LabelControl11.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2672,6 +2672,7 @@ Partial Class FrmItem
         Me.HideItem.Name = "HideItem"
         Me.HideItem.Tag = "CLEAR"
         Me.HideItem.Size = New System.Drawing.Size(700, 24)
+        Me.GroupControl4.Size = New System.Drawing.Size(720, 312)
         Me.GroupControl4.Controls.Add(Me.LabelControl11)
         Me.GroupControl4.Controls.Add(Me.ItemMelsavel)
         Me.GroupControl4.Controls.Add(Me.LabelItemMelsavelLow)
@@ -2685,18 +2686,18 @@ Partial Class FrmItem
         Me.GroupControl4.Controls.Add(Me.HideItem)
         Me.GroupControl4.Location = New System.Drawing.Point(10, 720)
         Me.GroupControl4.Name = "GroupControl4"
-        Me.GroupControl4.Size = New System.Drawing.Size(720, 312)
         Me.LabelControl3.Location = New System.Drawing.Point(570, 33)
         Me.LabelControl3.Name = "LabelControl3"
         Me.TxtItemBarcode.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.TxtItemBarcode.Location = New System.Drawing.Point(10, 30)
         Me.TxtItemBarcode.Name = "TxtItemBarcode"
         Me.TxtItemBarcode.Size = New System.Drawing.Size(550, 24)
+        Me.GroupControlBarcode.Size = New System.Drawing.Size(720, 66)
         Me.GroupControlBarcode.Controls.Add(Me.LabelControl3)
         Me.GroupControlBarcode.Controls.Add(Me.TxtItemBarcode)
         Me.GroupControlBarcode.Location = New System.Drawing.Point(10, 1038)
         Me.GroupControlBarcode.Name = "GroupControlBarcode"
-        Me.GroupControlBarcode.Size = New System.Drawing.Size(720, 66)
+        Me.GroupItem.Size = New System.Drawing.Size(760, 380)
         Me.GroupItem.Controls.Add(Me.LabelControl1)
         Me.GroupItem.Controls.Add(Me.ItemID)
         Me.GroupItem.Controls.Add(Me.LabelItemCode)
@@ -2730,7 +2731,6 @@ Partial Class FrmItem
         Me.GroupItem.Dock = System.Windows.Forms.DockStyle.Top
         Me.GroupItem.AutoScroll = True
         Me.GroupItem.Name = "GroupItem"
-        Me.GroupItem.Size = New System.Drawing.Size(760, 380)
         Me.XtraTabControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.XtraTabControl1.Name = "XtraTabControl1"
         Me.XtraTabControl1.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.XtraTabPageUnity, Me.XtraTabPageBarcode, Me.XtraTabPageSetting, Me.XtraTabPageSlahiaDate, Me.XtraTabPageStore, Me.XtraTabPageSerialNumber, Me.XtraTabPageMoreInfo, Me.XtraTabPageMoreInfo_Gartefen, Me.XtraTabPageMoreInfo_Car, Me.XtraTabPageMoreInfo_Resturant, Me.XtraTabPageGift, Me.XtraTabPageItemNisba, Me.XtraTabPageDamg, Me.XtraTabPageImage, Me.XtraTabPageStoreOnline})
@@ -2761,19 +2761,19 @@ Partial Class FrmItem
         '
         'SidePaneItem
         '
+        Me.SidePaneItem.Size = New System.Drawing.Size(360, 640)
         Me.SidePaneItem.Controls.Add(Me.GroupControl1)
         Me.SidePaneItem.Controls.Add(Me.SidePanelRight)
         Me.SidePaneItem.Dock = System.Windows.Forms.DockStyle.Left
         Me.SidePaneItem.Name = "SidePaneItem"
-        Me.SidePaneItem.Size = New System.Drawing.Size(360, 640)
         '
         'SidePanelRight
         '
+        Me.SidePanelRight.Size = New System.Drawing.Size(360, 36)
         Me.SidePanelRight.Controls.Add(Me.BtnNext)
         Me.SidePanelRight.Controls.Add(Me.BtnPrev)
         Me.SidePanelRight.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.SidePanelRight.Name = "SidePanelRight"
-        Me.SidePanelRight.Size = New System.Drawing.Size(360, 36)
         Me.BtnPrev.Dock = System.Windows.Forms.DockStyle.Left
         Me.BtnPrev.Name = "BtnPrev"
         Me.BtnPrev.Size = New System.Drawing.Size(90, 36)
@@ -2783,6 +2783,7 @@ Partial Class FrmItem
         '
         'PanelControl1
         '
+        Me.PanelControl1.Size = New System.Drawing.Size(1120, 45)
         Me.PanelControl1.Controls.Add(Me.BtnPrint)
         Me.PanelControl1.Controls.Add(Me.BtnNew)
         Me.PanelControl1.Controls.Add(Me.BtnDelete)
@@ -2790,7 +2791,6 @@ Partial Class FrmItem
         Me.PanelControl1.Controls.Add(Me.GroupInVisibleField)
         Me.PanelControl1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.PanelControl1.Name = "PanelControl1"
-        Me.PanelControl1.Size = New System.Drawing.Size(1120, 45)
         '
         'BtnSave
         '
