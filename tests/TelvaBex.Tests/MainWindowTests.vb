@@ -44,7 +44,7 @@ Public Class MainWindowTests
     Public Sub AMainWindowNoOneIsSignedIntoClosesWithoutAsking()
         Dim finalExit = VelratoStartupCoordinator.IsFinalExitRequested
         ' (a window another test left open would count as asked)
-        For Each left In Application.OpenForms.Cast(Of Form)().ToList() : left.Close() : Next
+        For Each open In Application.OpenForms.Cast(Of Form)().ToList() : open.Close() : Next
         Try
             Using main As New FrmMain()
                 Dim windowWithoutLoad = main.Handle, cancelled = True
