@@ -321,6 +321,11 @@ namespace SqlServerStandIn
             if (cmd.StarAliases != null && r?.Columns != null)
                 foreach (var col in r.Columns)
                     col.Name = cmd.StarAliases.FirstOrDefault(a => a.ToLowerInvariant() == col.Name) ?? col.Name;
+            // ISNULL takes its first argument's type: ISNULL(a tinyint column, 0) answers as tinyint (PostgreSQL keeps it as smallint).
+            if (cmd.IsNullColumns != null && r?.Columns != null)
+                for (int i = 0; i < r.Columns.Count && i < cmd.IsNullColumns.Count; i++)
+                    if (cmd.IsNullColumns[i].Table != null && r.Columns[i] is { Type: 0x26, Size: 2 } col
+                        && "tinyint".Equals(_s.DeclaredType(cmd.IsNullColumns[i].Table, cmd.IsNullColumns[i].Column), StringComparison.OrdinalIgnoreCase)) col.Size = 1;
             return r;
         }
 

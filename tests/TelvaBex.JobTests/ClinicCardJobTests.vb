@@ -315,6 +315,35 @@ Public Class ClinicCardJobTests
         Assert.Equal({"لا شيء ينتظرك من الأجهزة: كل الرسائل وصلت إلى مرضاها.", "0", ""}, seen)
     End Sub
 
+    <Fact>
+    Public Sub LabToLabSettingsSavedFromTheLabSetupReadBackWhenOpenedAgain()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim seen As New List(Of String)
+        Try
+            ' Lab setup (BarHospitalLabDevice) → Advanced → «إعدادات Lab to Lab»: billing on the second price saved (no journal,
+            ' so no lab case posts one), then opened again and read back.
+            seen.Add(Within(Of FrmLabTemplateMap)(AddressOf CType(GetType(FrmMain).GetProperty("BarHospitalLabDevice", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem).PerformClick,
+                Sub(map)
+                    For Each save In {True, False}
+                        seen.Add(Within(Of FrmLabExternalSettings)(AddressOf CType(Member(map, "MenuExternalSettings"), ToolStripMenuItem).PerformClick,
+                            Sub(settings)
+                                Dim price = CType(Member(settings, "PriceEditor"), DevExpress.XtraEditors.ImageComboBoxEdit)
+                                If save Then
+                                    CType(Member(settings, "BillingEditor"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                                    price.SelectedIndex = 2
+                                    seen.Add(Click(settings, "BtnSave"))
+                                Else
+                                    seen.Add(CType(Member(settings, "BillingEditor"), DevExpress.XtraEditors.CheckEdit).Checked & " " & price.SelectedIndex & " " & Field(settings, "HintLabel").Text)
+                                End If
+                            End Sub))
+                    Next
+                End Sub))
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+        Assert.Equal({"", "", "True 2 لا يُرحَّل أي قيد لحالات Lab to Lab (الوضع الافتراضي).", "", ""}, seen)
+    End Sub
+
     ''' <summary>Runs act; the modal window of type T it opens is handed to use once and closed after; other boxes are answered.</summary>
     Private Shared ReadOnly Busy As New HashSet(Of Form)
 

@@ -32,6 +32,9 @@ namespace SqlServerStandIn.Translation
         public List<string> ColumnNames { get; set; }
         /// <summary>Aliases written beside a * in the select list (ColumnNames null): their result columns answer as written.</summary>
         public List<string> StarAliases { get; set; }
+        /// <summary>Per result column, the table and column of an ISNULL(column, …) over the one table of the FROM (else null):
+        /// the result answers in the column's declared type.</summary>
+        public List<(string Table, string Column)> IsNullColumns { get; set; }
     }
 
     /// <summary>A construct the stand-in does not translate: answered with SQL Server's error number for it.</summary>

@@ -129,6 +129,9 @@ namespace SqlServerStandIn.Translation
                 Cmd.ReturnsRows = true;
                 var first = First(q);
                 if (first != null) Cmd.ColumnNames = NamesOf(first.SelectElements);
+                if (first?.FromClause?.TableReferences is { Count: 1 } from && from[0] is NamedTableReference table)
+                    Cmd.IsNullColumns = first.SelectElements.Select(e => e is SelectScalarExpression { Expression: FunctionCall { Parameters: [ColumnReferenceExpression c, _] } f } && f.FunctionName.Value.Equals("ISNULL", StringComparison.OrdinalIgnoreCase)
+                        ? (Obj(table.SchemaObject), c.MultiPartIdentifier.Identifiers.Last().Value) : default).ToList();
                 if (first != null && Cmd.ColumnNames == null)
                     Cmd.StarAliases = first.SelectElements.OfType<SelectScalarExpression>().Where(e => e.ColumnName != null).Select(e => e.ColumnName.Value).Concat(pivotNames).ToList();
             }
