@@ -2627,7 +2627,7 @@ Partial Class FrmFatora
         Me.SidePanelShortcut.Controls.Add(Me.ShortcutDockPanel)
         Me.SidePanelShortcut.Location = New System.Drawing.Point(10, 36)
         Me.SidePanelShortcut.Name = "SidePanelShortcut"
-        Me.SidePanelLeft.Size = New System.Drawing.Size(420, 700)
+        Me.SidePanelLeft.Size = New System.Drawing.Size(100, 700)
         Me.SidePanelLeft.Controls.Add(Me.XtraTabControl1)
         Me.SidePanelLeft.Controls.Add(Me.SidePanelShortcut)
         Me.SidePanelLeft.Dock = System.Windows.Forms.DockStyle.Left

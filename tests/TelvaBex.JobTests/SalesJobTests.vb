@@ -55,6 +55,23 @@ Public Class SalesJobTests
         Return Boxes(Sub() c.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(Keys.Enter)}), done)
     End Function
 
+    ''' <summary>A box or button of the form shown and lying inside its window.</summary>
+    Private Shared Function InView(form As Form, name As String) As Control
+        Dim c = Field(form, name)
+        Assert.True(c.Visible AndAlso form.ClientRectangle.Contains(form.RectangleToClient(c.RectangleToScreen(c.ClientRectangle))), name & " out of view")
+        Return c
+    End Function
+
+    ''' <summary>Text typed into a box in view, key by key as the user types it over the box's selected text, then Enter if asked.</summary>
+    Private Shared Function Typed(form As Form, box As String, text As String, Optional enter As Boolean = False, Optional done As Func(Of Boolean) = Nothing) As String
+        Dim c = CType(InView(form, box), DevExpress.XtraEditors.TextEdit)
+        Return Boxes(Sub()
+                         c.Focus() : c.SelectAll()
+                         For Each key In text : c.SelectedText = key : Next
+                         If enter Then c.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(Keys.Enter)})
+                     End Sub, done)
+    End Function
+
     Private Shared _itemsMade As Boolean
 
     ''' <summary>The two items the invoices sell and buy, made once on the item card: name, unit, sale price and barcode.</summary>
@@ -106,13 +123,14 @@ Public Class SalesJobTests
                     Field(invoice, "ItemBarcode").Text = "6221000009999"
                     Assert.Contains("هذا الصنف غير موجود, الرجاء التأكد من رقم الباركود", Enter(invoice, "ItemBarcode", idle))
                     Assert.Equal("", Field(invoice, "ItemID").Text)
-                    ' Each barcode brings its item with the card's unit and price; quantity and price are typed, the line saved
-                    ' (the stock warning, none being in store, is answered Yes).
+                    ' Each barcode, typed into the entry row's box, brings its item with the card's unit and price; quantity is
+                    ' typed, the price set, the line added with the row's button (the stock warning, none being in store, is answered Yes).
                     For Each line In {({"6221000000066", "كيس", "30", "3", "29.5"}), ({"6221000000073", "زجاجة", "45", "2", "44"})}
-                        Field(invoice, "ItemBarcode").Text = line(0)
-                        Enter(invoice, "ItemBarcode", Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
-                        Assert.Equal({line(1), line(2)}, {Field(invoice, "UnitName").Text, CDec(Field(invoice, "CurrSar").Text).ToString("0.##")})
-                        Field(invoice, "FatoraKmia").Text = line(3) : Field(invoice, "CurrSar").Text = line(4)
+                        Typed(invoice, "ItemBarcode", line(0), True, Function() idle() AndAlso Field(invoice, "ItemID").Text <> "")
+                        Assert.Equal({line(1), line(2)}, {Field(invoice, "UnitName").Text, CDec("0" & Field(invoice, "CurrSar").Text).ToString("0.##")})
+                        Typed(invoice, "FatoraKmia", line(3)) : Field(invoice, "CurrSar").Text = line(4)
+                        Assert.Equal(line(3), Field(invoice, "FatoraKmia").Text)
+                        InView(invoice, "BtnSaveItem")
                         Assert.DoesNotContain("تعذر", Click(invoice, "BtnSaveItem", Function() idle() AndAlso Field(invoice, "ItemID").Text = ""))
                     Next
                     ' Approving posts it (its journal in the same step) and leaves it no longer waiting.
