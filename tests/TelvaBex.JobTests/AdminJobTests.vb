@@ -369,6 +369,39 @@ Public Class AdminJobTests
     End Sub
 
     <Fact>
+    Public Sub PrintTemplateSavedFromTheStudiosDesignerIsReadBackWhenTheTemplatesOpenAgain()
+        SignedInCompany.Ensure()
+        InTheStudio(Sub(studio)
+                        ' «قوالب الدفاتر» as the studio opens it (modal): the first book's template opened in the designer, which
+                        ' saves it on closing; the window opened again lists it at revision 1, over the designer's default (0).
+                        Dim seen As New List(Of String), opens = 0, designed = False
+                        Using driver As New Timer With {.Interval = 200}
+                            AddHandler driver.Tick, Sub()
+                                                        Dim designer = Application.OpenForms.OfType(Of FrmReportsDesigner)().FirstOrDefault()
+                                                        If designer IsNot Nothing AndAlso Not designed Then designed = True : designer.Close() : Return
+                                                        ' Still open after its close: the save failed; its message is noted and the designer let go.
+                                                        If designer IsNot Nothing Then seen.AddRange(Application.OpenForms.Cast(Of Form)().Select(Function(f) f.Text & ": " & String.Join(";", Texts(f)))) : designer.Dispose() : Return
+                                                        Dim form = Application.OpenForms.OfType(Of FrmSilaStudioTemplates)().FirstOrDefault()
+                                                        If form Is Nothing OrElse CBool(Member(form, "busy")) Then Return
+                                                        Dim items = CType(Member(form, "templateItems"), List(Of Newtonsoft.Json.Linq.JObject))
+                                                        Dim revisions = CType(Member(form, "RevisionBox"), DevExpress.XtraEditors.ComboBoxEdit).Properties.Items
+                                                        seen.Add(CType(Member(form, "StatusLabel"), Control).Text & " " & items.Count & ": " & If(items.Count = 0, "", CStr(items(0)("revision")) & " [" & String.Join(",", revisions.Cast(Of Object)()) & "]"))
+                                                        If opens = 1 AndAlso Not designed AndAlso items.Count > 0 Then
+                                                            CType(Member(form, "DesignButton"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                        Else
+                                                            form.Close()
+                                                        End If
+                                                    End Sub
+                            driver.Start()
+                            For opens = 1 To 2
+                                CType(Member(studio, "TemplatesButton"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                            Next
+                        End Using
+                        Assert.True(designed AndAlso seen.Last().EndsWith(": 1 [1,0]"), String.Join(" | ", seen) & " " & CType(Member(studio, "StatusLabel"), Control).Text)
+                    End Sub)
+    End Sub
+
+    <Fact>
     Public Sub TrialBalanceRunInTheStudioShowsThePostedEntry()
         SignedInCompany.Ensure()
         InTheStudio(Sub(studio)

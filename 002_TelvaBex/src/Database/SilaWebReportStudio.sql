@@ -38,6 +38,16 @@ CREATE TABLE sila_web.StudioRequest(
     ReceivedUtc datetime2(3) NOT NULL CONSTRAINT DF_SilaWebStudioRequest_Received DEFAULT SYSUTCDATETIME(),
     DoneUtc datetime2(3) NULL);
 GO
+IF OBJECT_ID(N'sila_web.StudioTemplate',N'U') IS NULL
+CREATE TABLE sila_web.StudioTemplate(
+    ReportName nvarchar(100) NOT NULL,
+    SheetID bigint NOT NULL,
+    Revision int NOT NULL,
+    LayoutXml nvarchar(max) NOT NULL,
+    LayoutHash varchar(64) NOT NULL,
+    RequestID uniqueidentifier NULL,
+    CONSTRAINT PK_StudioTemplate PRIMARY KEY(ReportName,SheetID,Revision));
+GO
 CREATE OR ALTER PROCEDURE sila_web.report_studio_claim
     @WorkerID uniqueidentifier,@LeaseSeconds int
 AS
@@ -79,7 +89,11 @@ GO
 -- share and restore the report as it now stands (current definition, identity and revisions; read adds the
 -- users and groups it can be shared with); the mark for favourite; for sharing the users and groups a report
 -- can be shared with, or with a report_id those it is shared with. A share keeps the chosen ids as their JSON
--- arrays; a restore saves an older revision's definition as the next revision.
+-- arrays; a restore saves an older revision's definition as the next revision. A book's print template
+-- (report_name, sheet_id) keeps every saved layout (base64) as a revision: template_get answers the current one, or
+-- the revision asked for, with the book's revisions (none saved: revision 0 and an empty layout); template_save
+-- stores the next revision over the expected revision and hash (the first save keeps the designer's default as
+-- revision 0); mutation_get tells whether the request already saved this book's template.
 CREATE OR ALTER PROCEDURE sila_web.report_studio_library
     @UserNo bigint,@CanAdmin bit,@Action varchar(32),@Payload nvarchar(max),@RequestID uniqueidentifier
 AS
@@ -164,6 +178,38 @@ BEGIN
     IF @Action='sharing'
     BEGIN
         SELECT N'{"users":'+ISNULL(SharedUsers,N'[]')+N',"groups":'+ISNULL(SharedGroups,N'[]')+N'}' FROM sila_web.StudioReport WHERE ReportID=@report;
+        RETURN;
+    END;
+    DECLARE @name nvarchar(100)=JSON_VALUE(@Payload,'$.report_name'),@sheet bigint=TRY_CONVERT(bigint,JSON_VALUE(@Payload,'$.sheet_id')),
+            @wanted int=TRY_CONVERT(int,JSON_VALUE(@Payload,'$.revision')),@layout nvarchar(max),@original nvarchar(max),@hash varchar(64);
+    IF @Action='mutation_get'
+    BEGIN
+        SELECT N'{"found":'+CASE WHEN EXISTS(SELECT 1 FROM sila_web.StudioTemplate WHERE RequestID=@RequestID AND ReportName=@name AND SheetID=@sheet) THEN N'true' ELSE N'false' END+N'}';
+        RETURN;
+    END;
+    IF @Action='template_save'
+    BEGIN
+        SELECT @layout=layout_xml,@original=original_layout_xml FROM OPENJSON(@Payload) WITH(layout_xml nvarchar(max),original_layout_xml nvarchar(max));
+        IF @layout IS NULL THROW 51453,'REPORT_STUDIO_DEFINITION_MISSING',1;
+        SELECT TOP(1) @revision=Revision,@hash=LayoutHash FROM sila_web.StudioTemplate WITH(UPDLOCK) WHERE ReportName=@name AND SheetID=@sheet ORDER BY Revision DESC;
+        IF ISNULL(@revision,0)<>ISNULL(@wanted,-1) OR ISNULL(@hash,'')<>ISNULL(JSON_VALUE(@Payload,'$.expected_layout_hash'),'')
+            THROW 51454,'REPORT_STUDIO_REVISION_CHANGED',1;
+        IF @revision IS NULL AND @original IS NOT NULL
+            INSERT sila_web.StudioTemplate(ReportName,SheetID,Revision,LayoutXml,LayoutHash) VALUES(@name,@sheet,0,@original,CONVERT(varchar(64),HASHBYTES('SHA2_256',@original),2));
+        SET @revision=ISNULL(@revision,0)+1;
+        INSERT sila_web.StudioTemplate(ReportName,SheetID,Revision,LayoutXml,LayoutHash,RequestID) VALUES(@name,@sheet,@revision,@layout,CONVERT(varchar(64),HASHBYTES('SHA2_256',@layout),2),@RequestID);
+        SELECT N'{"report_name":"'+STRING_ESCAPE(@name,'json')+N'","sheet_id":'+CONVERT(nvarchar(20),@sheet)+N',"revision":'+CONVERT(nvarchar(20),@revision)+N'}';
+        RETURN;
+    END;
+    IF @Action='template_get'
+    BEGIN
+        SELECT TOP(1) @revision=Revision,@layout=LayoutXml,@hash=LayoutHash FROM sila_web.StudioTemplate
+        WHERE ReportName=@name AND SheetID=@sheet AND (@wanted IS NULL OR Revision=@wanted) ORDER BY Revision DESC;
+        IF @wanted IS NOT NULL AND @layout IS NULL THROW 51452,'REPORT_STUDIO_NOT_FOUND',1;
+        SELECT N'{"template":{"report_name":"'+STRING_ESCAPE(@name,'json')+N'","sheet_id":'+CONVERT(nvarchar(20),@sheet)+N',"revision":'+CONVERT(nvarchar(20),ISNULL(@revision,0))
+              +N',"layout_hash":"'+ISNULL(@hash,'')+N'","layout_xml":"'+ISNULL(@layout,N'')+N'"},"revisions":['
+              +ISNULL((SELECT STRING_AGG(CONVERT(nvarchar(max),N'{"revision":'+CONVERT(nvarchar(20),Revision)+N'}'),N',') WITHIN GROUP (ORDER BY Revision DESC)
+                       FROM sila_web.StudioTemplate WHERE ReportName=@name AND SheetID=@sheet),N'')+N']}';
         RETURN;
     END;
     THROW 51450,'REPORT_STUDIO_ACTION_UNAVAILABLE',1;

@@ -341,6 +341,14 @@ namespace SqlServerStandIn.Translation
                 }
                 case SchemaObjectFunctionTableReference f:
                     return Obj(f.SchemaObject) + "(" + string.Join(", ", f.Parameters.Select(x => Expr(x))) + ")" + AliasCols(f);
+                // OPENJSON(@json) WITH (col type ['path'], …): one row of the columns read at their paths (default '$.col').
+                case OpenJsonTableReference oj when oj.SchemaDeclarationItems.Count > 0:
+                    return "(SELECT " + string.Join(", ", oj.SchemaDeclarationItems.Select(i =>
+                    {
+                        var t = TypeMap.From(i.ColumnDefinition.DataType);
+                        var path = i.Mapping != null ? Expr(i.Mapping) : "'$.\"" + i.ColumnDefinition.ColumnIdentifier.Value + "\"'";
+                        return "CAST(jsonb_path_query_first(j.v, CAST(" + path + " AS jsonpath)) #>> '{}' AS " + (t.IsString ? "citext" : t.PgCast) + ") AS " + Q(i.ColumnDefinition.ColumnIdentifier.Value);
+                    })) + " FROM (SELECT CAST(" + Expr(oj.Variable) + " AS jsonb) AS v) j)" + (oj.Alias != null ? Alias(oj) : " AS \"openjson\"");
                 case GlobalFunctionTableReference gf:
                     var fn = gf.Name.Value.ToUpperInvariant();
                     if (fn == "STRING_SPLIT") return "tsql.string_split(" + string.Join(", ", gf.Parameters.Select(x => Expr(x))) + ")" + Alias(gf);

@@ -315,6 +315,8 @@ BEGIN
       ELSE to_char(d, 'Mon FMDD YYYY FMHH12:MIAM') END;
   END IF;
   IF t = 'time without time zone'::regtype THEN RETURN $1::text; END IF;
+  -- CONVERT(varchar, binary, 1|2): hex digits (with 0x for style 1)
+  IF t = 'bytea'::regtype AND $2 IN (1, 2) THEN RETURN CASE $2 WHEN 1 THEN '0x' ELSE '' END || upper(encode($1::text::bytea, 'hex')); END IF;
   IF t = 'bytea'::regtype THEN RETURN convert_from($1::text::bytea, 'UTF8'); END IF;
   RETURN $1::text;
 END $f$;
