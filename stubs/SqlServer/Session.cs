@@ -397,9 +397,10 @@ namespace SqlServerStandIn
             }
         }
 
-        /// <summary>A table column's T-SQL type as it was declared (kept in its comment); null where there is none.</summary>
+        /// <summary>A table column's T-SQL type (tsql.column_type: as it was declared, else read from its PostgreSQL type); null
+        /// where the table has no such column.</summary>
         public string DeclaredType(string table, string column) =>
-            Execute(Connection(), "SELECT split_part(col_description(a.attrelid, a.attnum), E'\\t', 2) FROM pg_attribute a WHERE a.attrelid = to_regclass($1) AND a.attname = lower($2)",
+            Execute(Connection(), "SELECT tsql.column_type(a.attrelid, a.attnum) FROM pg_attribute a WHERE a.attrelid = to_regclass($1) AND a.attname = lower($2)",
                 new object[] { table, column }).Rows.FirstOrDefault()?[0] as string;
 
         /// <summary>Table columns of a SELECT * answer with the names the table declared them with (kept in their comments).</summary>
