@@ -842,7 +842,7 @@ IF OBJECT_ID(N'dbo.TblEiada', N'U') IS NULL CREATE TABLE [dbo].[TblEiada] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaName] nvarchar(250) NULL,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
-    [MostatmerNisba] decimal(18,3) NULL DEFAULT 0,
+    [MostatmerNisba] nvarchar(250) NULL,
     [MostatmerNum] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -858,7 +858,7 @@ IF COL_LENGTH(N'dbo.TblEiada', N'EditTime') IS NULL ALTER TABLE [dbo].[TblEiada]
 IF COL_LENGTH(N'dbo.TblEiada', N'EditUser') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEiada', N'EiadaName') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [EiadaName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEiada', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEiada', N'MostatmerNisba') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [MostatmerNisba] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEiada', N'MostatmerNisba') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [MostatmerNisba] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblEiada', N'MostatmerNum') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [MostatmerNum] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEiada', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblEiada', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblEiada] ADD [SaveTime] time(7) NULL

@@ -203,31 +203,31 @@ Public Class FrmExam
 
     ''' <summary>
     ''' Resets the editor. With a service number shown, it reloads the department's grid; otherwise
-    ''' it empties the grid. The tags set in each branch decide which fields ClearControls below
-    ''' receives as "CLEAR".
+    ''' it empties the grid. ClearControls below empties the boxes tagged "CLEAR": a chosen type
+    ''' (and after a save its department) stays; the service's own boxes are emptied after it.
     ''' </summary>
     Private Sub BtnNew_Click(sender As Object, e As EventArgs) Handles BtnNew.Click
         Try
             If OBJ.ToDec(ExamNo.Text) <> 0 Then
                 Dim SelectCmd As String = "SELECT FORMAT(a.ItemSar, 'n3') AS ItemSar, FORMAT(a.ItemSarJ, 'n3') AS ItemSarJ, a.*, b.*, p.FullPath AS ItemCategory, l.LegacyGroupName AS ItemGroup, l.LegacyClassificationName AS ItemAltasnef FROM TblItem a JOIN TblEiada b ON a.EiadaNo=b.EiadaNo LEFT JOIN ViewItemCategoryPath p ON p.CategoryID=a.ItemCategoryID LEFT JOIN TblItemLegacyTaxonomy l ON l.ItemID=a.ItemID WHERE a.EiadaNo =" & OBJ.ToDec(EiadaNo.Text) & " ORDER BY ExamNo"
                 OBJ.FillDataGrid(GridControl1, SelectCmd, False)
-                EiadaTypeNo.Tag = "CLEAR" : EiadaTypeName.Tag = "CLEAR"
-                EiadaNo.Tag = "CLEAR" : EiadaName.Tag = "CLEAR"
+                EiadaTypeNo.Tag = "" : EiadaTypeName.Tag = ""
+                EiadaNo.Tag = "" : EiadaName.Tag = ""
                 ItemGroup.Text = ""
                 ItemAltasnef.Text = ""
                 ItemName.Select()
             Else
                 GridControl1.DataSource = Nothing
                 If OBJ.ToDec(EiadaTypeNo.Text) <> 0 Then
-                    EiadaTypeNo.Tag = "CLEAR" : EiadaTypeName.Tag = "CLEAR"
-                Else
                     EiadaTypeNo.Tag = "" : EiadaTypeName.Tag = ""
+                Else
+                    EiadaTypeNo.Tag = "CLEAR" : EiadaTypeName.Tag = "CLEAR"
                 End If
-                EiadaNo.Tag = "" : EiadaName.Tag = ""
+                EiadaNo.Tag = "CLEAR" : EiadaName.Tag = "CLEAR"
                 EiadaTypeName.Select()
             End If
             OBJ.ClearControls(Me, "CLEAR")
-            ItemID.Text = "" : ItemSecondName.Text = ""
+            ItemID.Text = "" : ExamNo.Text = "" : ItemName.Text = "" : ItemSecondName.Text = "" : ItemSar.Text = "" : ItemSarJ.Text = ""
             reportGroupId = 0 : ReportGroupName.Text = ""
             ItemCurrID.Text = ""
             ' Prices always end up shown with three decimals; empty or non-numeric text becomes

@@ -452,7 +452,7 @@ Partial Class FrmNisba
         Me.EiadaTypeNo.Size = New System.Drawing.Size(47, 20)
         Me.EiadaTypeNo.TabIndex = 3
         Me.EiadaTypeNo.TabStop = False
-        Me.EiadaTypeNo.Tag = "CLEAR"
+        Me.EiadaTypeNo.Tag = ""
         Me.EiadaTypeNo.Visible = False
         '
         'LabelControl37
@@ -477,7 +477,7 @@ Partial Class FrmNisba
         Me.DocNo.Size = New System.Drawing.Size(46, 20)
         Me.DocNo.TabIndex = 9
         Me.DocNo.TabStop = False
-        Me.DocNo.Tag = "CLEAR"
+        Me.DocNo.Tag = ""
         Me.DocNo.Visible = False
         '
         'EiadaTypeName
@@ -499,7 +499,7 @@ Partial Class FrmNisba
         Me.EiadaTypeName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.EiadaTypeName.Size = New System.Drawing.Size(124, 20)
         Me.EiadaTypeName.TabIndex = 4
-        Me.EiadaTypeName.Tag = "CLEAR"
+        Me.EiadaTypeName.Tag = ""
         '
         'LabelControl1
         '
@@ -531,7 +531,7 @@ Partial Class FrmNisba
         Me.EiadaNo.Size = New System.Drawing.Size(45, 20)
         Me.EiadaNo.TabIndex = 6
         Me.EiadaNo.TabStop = False
-        Me.EiadaNo.Tag = ""
+        Me.EiadaNo.Tag = "CLEAR"
         Me.EiadaNo.Visible = False
         '
         'EiadaName
@@ -551,7 +551,7 @@ Partial Class FrmNisba
         Me.EiadaName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.EiadaName.Size = New System.Drawing.Size(235, 20)
         Me.EiadaName.TabIndex = 7
-        Me.EiadaName.Tag = ""
+        Me.EiadaName.Tag = "CLEAR"
         '
         'DocName
         '
@@ -569,7 +569,7 @@ Partial Class FrmNisba
         Me.DocName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.DocName.Size = New System.Drawing.Size(235, 20)
         Me.DocName.TabIndex = 10
-        Me.DocName.Tag = "CLEAR"
+        Me.DocName.Tag = ""
         '
         'SideBottom
         '

@@ -510,7 +510,7 @@ CREATE TABLE [dbo].[TblEiada] (
     [EditUser] bigint NULL DEFAULT 0,
     [EiadaName] nvarchar(250) NULL,
     [EiadaTypeNo] bigint NULL DEFAULT 0,
-    [MostatmerNisba] decimal(18,3) NULL DEFAULT 0,
+    [MostatmerNisba] nvarchar(250) NULL,
     [MostatmerNum] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
