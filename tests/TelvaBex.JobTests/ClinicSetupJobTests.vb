@@ -119,4 +119,97 @@ Public Class ClinicSetupJobTests
             SalesJobTests.Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub VisitReceiptTakesTheDoctorsConsultationAsItsOneLineAndIsSaved()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim doctor = "Dr. Laila Visit " & tag
+        Try
+            Dim patient = ClinicJobTests.Registered(main, {"Nour", "Adel", "Sami", "Warfalli"}, "0921112233")
+            ClinicJobTests.PricedDoctor(main, doctor, "Pediatrics", "Visits " & tag, "45")
+            ' The link takes the department's consultation (its service marked «كشف»).
+            Dim unit = ClinicJobTests.Linked(main, doctor)
+            ' The visit receipt (BarHospitalEsalSick): the service invoice with its service and item search shut.
+            Dim receipt = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalEsalSick")
+            Try
+                Assert.False(Field(receipt, "btn_search_khedma").Enabled)
+                Field(receipt, "SickNo").Text = patient
+                ClinicJobTests.Key(receipt, "SickNo_KeyDown")
+                CType(Field(receipt, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+                ClinicJobTests.Picking(receipt, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicJobTests.Picking(receipt, "EiadaName_ButtonClick", unit(1))
+                ' «كشف» before the doctor is chosen finds no consultation: the screen's message.
+                Assert.Contains("تحتوي المجموعة المختارة على خدمة غير صالحة", Click(receipt, "btn_kashf"))
+                ClinicJobTests.Picking(receipt, "DocName_ButtonClick", doctor)
+                Assert.Equal("", Click(receipt, "btn_kashf"))
+                Dim lines = CType(Member(receipt, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal(1, lines.RowCount)
+                Assert.StartsWith("كشف", Convert.ToString(lines.GetRowCellValue(0, "ItemName")).Trim())
+                Assert.Equal("", ClinicJobTests.Boxes(AddressOf CType(Field(receipt, "BtnSave"), Button).PerformClick,
+                                                      Function(box) TypeOf box Is FrmSadad AndAlso ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
+                Assert.NotEqual(0D, CDec("0" & Field(receipt, "FatoraID").Text))
+            Finally
+                receipt.Close()
+            End Try
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    ''' <summary>Runs act, which opens a window of type T as a dialog, and hands it to use before it is closed.</summary>
+    Private Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
+        Dim busy As Form = Nothing
+        Return ClinicJobTests.Boxes(act, Function(box)
+                                             If box Is busy Then Return True
+                                             If Not TypeOf box Is T OrElse busy IsNot Nothing Then Return False
+                                             busy = box
+                                             Try
+                                                 use(CType(box, T))
+                                             Finally
+                                                 ClinicJobTests.Boxes(AddressOf box.Close, Function(other) other Is box)
+                                             End Try
+                                             Return True
+                                         End Function)
+    End Function
+
+    <Fact>
+    Public Sub DoctorsClinicOpensItsDepartmentsWorkspaceAndSavesTheDepartmentsSpecialtyForms()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim doctor = "Dr. Rami Module " & Guid.NewGuid().ToString("N").Substring(0, 4)
+        Try
+            ClinicJobTests.PricedDoctor(main, doctor, "Pediatrics", "Children " & doctor.Substring(doctor.Length - 4), "55")
+            Dim unit = ClinicJobTests.Linked(main, doctor)
+            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Try
+                ' The specialty forms before a department is chosen: the card's message.
+                Assert.Contains("اختر القسم أولاً.", ClinicJobTests.Boxes(AddressOf CType(Member(card, "MenuMedicalModules"), DevExpress.XtraBars.BarItem).PerformClick))
+                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                ' The department's workspace opens on the card's department with its service inbox.
+                Dim seen As New List(Of String)
+                Within(Of FrmMedicalDepartmentWorkspace)(AddressOf CType(Member(card, "BtnDepartmentWorkspace"), Button).PerformClick,
+                    Sub(workspace) seen.Add(CType(Member(workspace, "DepartmentSelector"), Control).Text & "|" & CType(Member(workspace, "StatusLabel"), Control).Text & "|" & CType(Member(workspace, "ServiceInbox"), Control).Visible))
+                ' Its specialty forms (the settings menu's «ربط القسم بالنماذج الطبية»): the children's form ticked and saved, then read back in the window opened again.
+                For Each pass In {True, False}
+                    Within(Of FrmMedicalSpecialtySettings)(AddressOf CType(Member(card, "MenuMedicalModules"), DevExpress.XtraBars.BarItem).PerformClick,
+                        Sub(settings)
+                            Dim modules = CType(Member(settings, "ModuleList"), DevExpress.XtraEditors.CheckedListBoxControl)
+                            Dim children = Enumerable.Range(0, modules.Items.Count).First(Function(i) CStr(CType(modules.Items(i), DevExpress.XtraEditors.Controls.ListBoxItem).Value) = "Pediatrics")
+                            If pass Then
+                                modules.SetItemChecked(children, True)
+                                ClinicJobTests.Boxes(AddressOf CType(Member(settings, "BtnSave"), Button).PerformClick)
+                            End If
+                            seen.Add(modules.GetItemChecked(children) & "|" & CType(Member(settings, "ClinicLabel"), Control).Text)
+                        End Sub)
+                Next
+                Assert.Equal({unit(1) & "||True", "True|القسم: " & unit(1) & "   |   رقمه: ", "True|القسم: " & unit(1) & "   |   رقمه: "},
+                             seen.Select(Function(s) If(s.Contains("رقمه: "), s.Substring(0, s.IndexOf("رقمه: ") + 6), s)))
+            Finally
+                card.Close()
+            End Try
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
 End Class
