@@ -340,7 +340,7 @@ Public Class CrmHrJobTests
         Return closedShiftId
     End Function
 
-    <Fact(Skip:="Passes on its own; opening the shift archive makes Mono's X11 driver handle window events for minutes before it answers (ten and more under load), more than a full run can spend.")>
+    <Fact>
     Public Sub ShiftArchiveListsTheClosedShiftAndItsAnalysisShowsTheCount()
         Dim shift = ClosedShift()
         Dim told As New List(Of String), shown As New List(Of String)
@@ -1054,7 +1054,7 @@ Public Class CrmHrJobTests
         Assert.Equal({32.8872D, 13.1913D}, {CDec(kept("Lat")), CDec(kept("Lng"))})
     End Sub
 
-    <Fact(Skip:="Passes on its own; opening the shift archive makes Mono's X11 driver handle window events for minutes before it answers (ten and more under load), more than a full run can spend.")>
+    <Fact>
     Public Sub ShiftPrintOfAllDetailsPreviewsTheChosenParts()
         Dim shift = ClosedShift()
         Dim told As New List(Of String), mistakes As New List(Of String), chosen As New List(Of String), title = "", data As DataSet = Nothing

@@ -174,7 +174,6 @@ namespace DevExpress.XtraGrid
                 }
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
                 filterRow.Visible = gv != null && gv.OptionsView.ShowAutoFilterRow;
-                if (filterRow.Visible) LayoutFilterRow();
                 bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows != DefaultBoolean.False;
                 hasNewItemRow = allowAdd;
                 // A grid without columns holds no rows (Mono's grid throws on a row count then, e.g. while the view's columns are cleared).
@@ -191,6 +190,10 @@ namespace DevExpress.XtraGrid
                 grid.Invalidate();
             }
             finally { syncing--; }
+            // The filter boxes are laid out once the columns and rows are in: while each column is added the grid fills its
+            // width again and tells of every column's new width, and a layout of all the boxes at each (thousands of window
+            // moves for one column shown) kept Mono's X11 driver busy for minutes.
+            if (filterRow.Visible) LayoutFilterRow();
             SyncFocus();
         }
 
@@ -519,7 +522,7 @@ namespace DevExpress.XtraGrid
                 OnMouseDown(de);
                 if (!de.Handled && e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
             };
-            grid.ColumnWidthChanged += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
+            grid.ColumnWidthChanged += (s, e) => { if (filterRow.Visible && syncing == 0) LayoutFilterRow(); };
             grid.Scroll += (s, e) => { if (filterRow.Visible && e.ScrollOrientation == ScrollOrientation.HorizontalScroll) LayoutFilterRow(); };
             grid.Resize += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
             grid.MouseWheel += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseWheel(de); OnMouseWheel(de); };
