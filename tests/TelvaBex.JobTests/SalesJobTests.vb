@@ -55,10 +55,14 @@ Public Class SalesJobTests
         Return Boxes(Sub() c.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(Keys.Enter)}), done)
     End Function
 
-    ''' <summary>A box or button of the form shown and lying inside its window.</summary>
+    ''' <summary>A box or button of the form shown and lying inside its window and inside each panel around it (a panel cuts
+    ''' off what lies beyond its edge or is reached only by scrolling it).</summary>
     Private Shared Function InView(form As Form, name As String) As Control
-        Dim c = Field(form, name)
-        Assert.True(c.Visible AndAlso form.ClientRectangle.Contains(form.RectangleToClient(c.RectangleToScreen(c.ClientRectangle))), name & " out of view")
+        Dim c = Field(form, name), r = c.RectangleToScreen(c.ClientRectangle), around = c.Parent
+        Do While around IsNot form AndAlso around.ClientRectangle.Contains(around.RectangleToClient(r))
+            around = around.Parent
+        Loop
+        Assert.True(c.Visible AndAlso around Is form AndAlso form.ClientRectangle.Contains(form.RectangleToClient(r)), name & " out of view")
         Return c
     End Function
 
@@ -119,6 +123,8 @@ Public Class SalesJobTests
                 Try
                     Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
                     Dim idle = Function() Not CBool(busy.GetValue(invoice))
+                    ' The invoice's date, customer, new and search in view at the screen's size, with no scrolling.
+                    Array.ForEach({"DocumentDate", "TreeName", "BtnNewFatore", "BtnSearchFatora"}, Sub(n) InView(invoice, n))
                     ' A barcode no item has is refused with the screen's own message.
                     Field(invoice, "ItemBarcode").Text = "6221000009999"
                     Assert.Contains("هذا الصنف غير موجود, الرجاء التأكد من رقم الباركود", Enter(invoice, "ItemBarcode", idle))
