@@ -922,7 +922,7 @@ Public Class LedgerJobTests
         End Sub)
     End Sub
 
-    <Fact(Skip:="Passes on its own; in the full run Mono's DataGridView under the grid stand-in loops on its scroll bars while the module closes, and the run hangs.")>
+    <Fact>
     Public Sub WorkspaceDashboardsListTheDocumentsPostedToday()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات", "المخزون", "الفواتير", "أوامر العمل"}, Sub()
