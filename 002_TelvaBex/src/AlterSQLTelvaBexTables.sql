@@ -1407,7 +1407,7 @@ IF OBJECT_ID(N'dbo.TblFatoraHaraka', N'U') IS NULL CREATE TABLE [dbo].[TblFatora
     [LabResult] nvarchar(250) NULL,
     [LineIndex] bigint NULL DEFAULT 0,
     [ManualExpenseAllocation] nvarchar(250) NULL,
-    [MarbleGroupID] bigint NULL DEFAULT 0,
+    [MarbleGroupID] uniqueidentifier NULL,
     [MarbleUnitName] nvarchar(250) NULL,
     [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0,
     [MedicalServiceID] uniqueidentifier NULL,
@@ -1483,7 +1483,7 @@ IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LabMahlolNo') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LabResult') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LabResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'LineIndex') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [LineIndex] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'ManualExpenseAllocation') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [ManualExpenseAllocation] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleGroupID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleGroupID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleGroupID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleGroupID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MarbleUnitName') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MarbleUnitName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MaxUnitKmia') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraHaraka', N'MedicalServiceID') IS NULL ALTER TABLE [dbo].[TblFatoraHaraka] ADD [MedicalServiceID] uniqueidentifier NULL
@@ -1531,6 +1531,26 @@ IF COL_LENGTH(N'dbo.TblFatoraNisba', N'NisbaNote') IS NULL ALTER TABLE [dbo].[Tb
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'NisbaQema') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [NisbaQema] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'OldID') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [OldID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'TreeID') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [TreeID] bigint NULL DEFAULT 0
+
+--[TblFatoraOrderPath]
+IF OBJECT_ID(N'dbo.TblFatoraOrderPath', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraOrderPath] (
+    [OrderPathID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrentStatus] tinyint NULL,
+    [LastChangedAt] datetime2(7) NULL,
+    [LastChangedByUserNo] bigint NULL,
+    [LastChangedByUserName] nvarchar(250) NULL
+)
+
+--[TblFatoraOrderPathHistory]
+IF OBJECT_ID(N'dbo.TblFatoraOrderPathHistory', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraOrderPathHistory] (
+    [HistoryID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderPathID] bigint NOT NULL,
+    [PreviousStatus] tinyint NULL,
+    [NewStatus] tinyint NOT NULL,
+    [ChangedAt] datetime2(7) NOT NULL DEFAULT SYSDATETIME(),
+    [ChangedByUserNo] bigint NOT NULL,
+    [ChangedByUserName] nvarchar(250) NOT NULL
+)
 
 --[TblFinancialTxn]
 IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinancialTxn] (
@@ -3552,7 +3572,7 @@ IF OBJECT_ID(N'dbo.TblMarbleCutWage', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [GroupID] bigint NULL DEFAULT 0,
+    [GroupID] uniqueidentifier NULL,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
@@ -3575,7 +3595,7 @@ IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditDate') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [GroupID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [MaterialLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleCutWage', N'NetMaterialCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleCutWage] ADD [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0
@@ -3642,7 +3662,7 @@ IF OBJECT_ID(N'dbo.TblMarbleGroup', N'U') IS NULL CREATE TABLE [dbo].[TblMarbleG
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [GroupID] bigint NULL DEFAULT 0,
+    [GroupID] uniqueidentifier NULL,
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
@@ -3664,7 +3684,7 @@ IF COL_LENGTH(N'dbo.TblMarbleGroup', N'EditDate') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleGroup', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [GroupID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleGroup', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [GroupID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'LengthCm') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [LengthCm] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'MaterialLineID') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [MaterialLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleGroup', N'ParcelReference') IS NULL ALTER TABLE [dbo].[TblMarbleGroup] ADD [ParcelReference] nvarchar(250) NULL
@@ -3693,7 +3713,7 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [EditUser] bigint NULL DEFAULT 0,
     [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [GroupID] bigint NULL DEFAULT 0,
+    [GroupID] uniqueidentifier NULL,
     [InvoiceLineID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -3701,7 +3721,7 @@ IF OBJECT_ID(N'dbo.TblMarbleOperation', N'U') IS NULL CREATE TABLE [dbo].[TblMar
     [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
     [NewOperation] nvarchar(250) NULL,
     [OldOperation] nvarchar(250) NULL,
-    [OperationID] bigint NULL DEFAULT 0,
+    [OperationID] uniqueidentifier NULL,
     [SalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [SalesUnit] nvarchar(250) NULL,
     [SaveDate] date NULL,
@@ -3731,7 +3751,7 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditTime') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [EditUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraHarakaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraHarakaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'FatoraID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [FatoraID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [GroupID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'GroupID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [GroupID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'InvoiceLineID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [InvoiceLineID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualSalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0
@@ -3739,7 +3759,7 @@ IF COL_LENGTH(N'dbo.TblMarbleOperation', N'ManualWageQuantity') IS NULL ALTER TA
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NetServiceCurrency') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'NewOperation') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [NewOperation] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OldOperation') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OldOperation] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OperationID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OperationID] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMarbleOperation', N'OperationID') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [OperationID] uniqueidentifier NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'SalesQuantity') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [SalesQuantity] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'SalesUnit') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [SalesUnit] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleOperation', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleOperation] ADD [SaveDate] date NULL

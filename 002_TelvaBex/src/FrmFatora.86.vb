@@ -18,7 +18,7 @@ Partial Public Class FrmFatora
 
     Private Async Function BuildNewMarbleDraftAsync(ByVal service As SilaMarbleFactoryService, ByVal invoice As Long, ByVal sheet As Long, ByVal row As DataRow, ByVal guard As Action, ByVal version As Long) As Task(Of VelratoMarbleGroupDraft)
         Dim dr As VelratoMarbleGroupDraft = New VelratoMarbleGroupDraft With {.FatoraID = invoice, .SheetID = sheet, .PieceCount = 1D}
-        dr.MaterialLineID = OBJ.ToDec(row("IDNumber"))
+        dr.MaterialLineID = CLng(OBJ.ToDec(row("IDNumber")))
         dr.ParcelReference = If(row.IsNull("Alhozma"), String.Empty, Convert.ToString(row("Alhozma")))
         dr.SourceBarcodeID = OBJ.ToDec(row("CysarexBarcodeID"))
         ' Tables without an Aladad column count as zero pieces.

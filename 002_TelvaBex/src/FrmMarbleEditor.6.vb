@@ -238,9 +238,9 @@ Partial Public Class FrmMarbleEditor
         ' While dimensions are invalid, the manual quantity is used, or 0 if there is none, so
         ' refreshes still succeed.
         If Not ValidateDraftDimensions(draft) Then Return If(manual, 0D)
-        ' Piece and square-metre units with no manual quantity need both length and width above
-        ' zero; otherwise the quantity is 0.
-        If manual Is Nothing AndAlso (unit = SilaMarbleUnit.Piece OrElse unit = SilaMarbleUnit.SquareMeter) AndAlso (draft.LengthCm <= 0D OrElse draft.WidthCm <= 0D) Then Return 0D
+        ' Piece, square-metre and linear-metre units with no manual quantity need both length and
+        ' width above zero; otherwise the quantity is 0.
+        If manual Is Nothing AndAlso (unit = SilaMarbleUnit.Piece OrElse unit = SilaMarbleUnit.SquareMeter OrElse unit = SilaMarbleUnit.LinearMeter) AndAlso (draft.LengthCm <= 0D OrElse draft.WidthCm <= 0D) Then Return 0D
         Return VelratoMarbleMath.Quantity(unit, draft, edges, manual)
     End Function
 

@@ -734,4 +734,76 @@ Public Class MarbleJobTests
             SalesJobTests.Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub MarbleDimensionsOfAnInvoiceLineKeepTheirSizeAndASketchNote()
+        SalesJobTests.Licence(Function(tag) True)
+        ' The editor opens after the invoice's awaits, which go on on its window thread, as under Application.Run.
+        Dim context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Using main As New FrmMain()
+                StoresJobTests.SaveItem(main, "Galala slab 2cm", "40", "6221000000981", price:="90")
+                Dim invoice = SalesJobTests.Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    ' A draft line of the slab; the line's marble dimensions (its menu item) open the editor, given to use.
+                    SalesJobTests.Lines(invoice, {"6221000000981", "1", "90"})
+                    Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim dimensions = CType(Member(invoice, "BarMarbleDimensions"), DevExpress.XtraBars.BarItem)
+                    Dim editor = Function(use As Action(Of FrmMarbleEditor)) As String
+                                     Dim used = False
+                                     grid.FocusedRowHandle = 0
+                                     Return SalesJobTests.Boxes(AddressOf dimensions.PerformClick, Function() used AndAlso Not Application.OpenForms.OfType(Of FrmMarbleEditor)().Any(), pick:=Function(box)
+                                         If TypeOf box Is FrmMarbleSketchNotes Then Return True ' (answered below)
+                                         If Not TypeOf box Is FrmMarbleEditor OrElse Not box.Visible Then Return False
+                                         If used Then Return True
+                                         used = True
+                                         use(CType(box, FrmMarbleEditor))
+                                         Return True
+                                     End Function)
+                                 End Function
+                    Dim before = "", after = "", noted = ""
+                    Dim said = editor(Sub(box)
+                        Dim sketch = CType(Field(box, "BtnSketchNotes"), DevExpress.XtraEditors.SimpleButton)
+                        ' No size yet: the sketch notes wait for the length and width, as the button says.
+                        before = sketch.Enabled & " " & sketch.ToolTip
+                        Dim lines = CType(Member(box, "GridViewLines"), DevExpress.XtraGrid.Views.Grid.GridView)
+                        lines.SetRowCellValue(0, "LengthCm", 120D) : lines.SetRowCellValue(0, "WidthCm", 60D)
+                        after = sketch.Enabled.ToString()
+                        ' A text note written on the piece in the sketch notes, saved there, then the editor confirmed.
+                        noted = SalesJobTests.Boxes(AddressOf sketch.PerformClick, Function() Not Application.OpenForms.OfType(Of FrmMarbleSketchNotes)().Any(), pick:=Function(b)
+                            If b Is box Then Return True
+                            If Not TypeOf b Is FrmMarbleSketchNotes Then Return False
+                            Dim canvas = CType(Member(b, "SketchCanvas"), VelratoMarbleSketchCanvas)
+                            canvas.Tool = SilaMarbleSketchTool.Text
+                            canvas.ClickCm(60, 30)
+                            Field(b, "TextNote").Text = "Drill 35mm hole"
+                            b.GetType().GetMethod("SaveClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(b, {Nothing, EventArgs.Empty})
+                            Return True
+                        End Function)
+                        SalesJobTests.Boxes(Sub() box.GetType().GetMethod("ConfirmDraft", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, EventArgs.Empty}), Function() box.IsDisposed OrElse Not box.Visible, pick:=Function(b) b Is box)
+                    End Sub)
+                    Assert.True(before = "False اكتب الطول والعرض أولًا", before & " | " & said & " | " & dimensions.Enabled & " " & dimensions.Visibility.ToString())
+                    Assert.Equal("True", after)
+                    ' Saved with the invoice (it now has marble details); opened again, the line reads back its size and the note.
+                    SalesJobTests.Boxes(Sub() Return, Function() Field(invoice, "HasMarbleDetails").Text = "1")
+                    Assert.True(Field(invoice, "HasMarbleDetails").Text = "1", said & " | " & noted)
+                    Dim size = "", markup = ""
+                    editor(Sub(box)
+                               Dim lines = CType(Member(box, "GridViewLines"), DevExpress.XtraGrid.Views.Grid.GridView)
+                               size = CDec(lines.GetRowCellValue(0, "LengthCm")).ToString("0.##") & " × " & CDec(lines.GetRowCellValue(0, "WidthCm")).ToString("0.##")
+                               markup = CStr(box.GetType().GetMethod("CurrentSketchMarkup", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, Nothing))
+                               box.Close()
+                           End Sub)
+                    Assert.Equal("120 × 60", size)
+                    Assert.Contains("Drill 35mm hole", markup)
+                Finally
+                    SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
 End Class

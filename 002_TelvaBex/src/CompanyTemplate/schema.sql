@@ -845,7 +845,7 @@ CREATE TABLE [dbo].[TblFatoraHaraka] (
     [LabResult] nvarchar(250) NULL,
     [LineIndex] bigint NULL DEFAULT 0,
     [ManualExpenseAllocation] nvarchar(250) NULL,
-    [MarbleGroupID] bigint NULL DEFAULT 0,
+    [MarbleGroupID] uniqueidentifier NULL,
     [MarbleUnitName] nvarchar(250) NULL,
     [MaxUnitKmia] decimal(18,3) NULL DEFAULT 0,
     [MedicalServiceID] uniqueidentifier NULL,
@@ -885,6 +885,26 @@ CREATE TABLE [dbo].[TblFatoraNisba] (
     [NisbaQema] decimal(18,3) NULL DEFAULT 0,
     [OldID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraOrderPath] (
+    [OrderPathID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CurrentStatus] tinyint NULL,
+    [LastChangedAt] datetime2(7) NULL,
+    [LastChangedByUserNo] bigint NULL,
+    [LastChangedByUserName] nvarchar(250) NULL
+)
+GO
+
+CREATE TABLE [dbo].[TblFatoraOrderPathHistory] (
+    [HistoryID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderPathID] bigint NOT NULL,
+    [PreviousStatus] tinyint NULL,
+    [NewStatus] tinyint NOT NULL,
+    [ChangedAt] datetime2(7) NOT NULL DEFAULT SYSDATETIME(),
+    [ChangedByUserNo] bigint NOT NULL,
+    [ChangedByUserName] nvarchar(250) NOT NULL
 )
 GO
 
@@ -2085,7 +2105,7 @@ CREATE TABLE [dbo].[TblMarbleCutWage] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [GroupID] bigint NULL DEFAULT 0,
+    [GroupID] uniqueidentifier NULL,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [NetMaterialCurrency] decimal(18,3) NULL DEFAULT 0,
@@ -2135,7 +2155,7 @@ CREATE TABLE [dbo].[TblMarbleGroup] (
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [GroupID] bigint NULL DEFAULT 0,
+    [GroupID] uniqueidentifier NULL,
     [LengthCm] decimal(18,3) NULL DEFAULT 0,
     [MaterialLineID] bigint NULL DEFAULT 0,
     [ParcelReference] nvarchar(250) NULL,
@@ -2165,7 +2185,7 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [EditUser] bigint NULL DEFAULT 0,
     [FatoraHarakaID] bigint NULL DEFAULT 0,
     [FatoraID] bigint NULL DEFAULT 0,
-    [GroupID] bigint NULL DEFAULT 0,
+    [GroupID] uniqueidentifier NULL,
     [InvoiceLineID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [ManualSalesQuantity] decimal(18,3) NULL DEFAULT 0,
@@ -2173,7 +2193,7 @@ CREATE TABLE [dbo].[TblMarbleOperation] (
     [NetServiceCurrency] decimal(18,3) NULL DEFAULT 0,
     [NewOperation] nvarchar(250) NULL,
     [OldOperation] nvarchar(250) NULL,
-    [OperationID] bigint NULL DEFAULT 0,
+    [OperationID] uniqueidentifier NULL,
     [SalesQuantity] decimal(18,3) NULL DEFAULT 0,
     [SalesUnit] nvarchar(250) NULL,
     [SaveDate] date NULL,
