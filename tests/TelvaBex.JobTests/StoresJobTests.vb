@@ -936,6 +936,147 @@ Public Class StoresJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SmartImportMappingTiesAFilesOwnHeadersToTheItemFieldsAndTheCardFindsTheItems()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True) ' (the import asks the licence by its own tag)
+        Dim context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        ' A supplier's list whose headers the import doesn't know: the mapping dialog opens.
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "supplier-" & Guid.NewGuid().ToString("N") & ".csv")
+        IO.File.WriteAllText(file, "Article,EAN,Pack,Buy,Sell" & vbLf & "Tile spacer 3mm,6221000000611,كيس,2,3.5" & vbLf & "Grout float,6221000000628,قطعة,11,18" & vbLf, New Text.UTF8Encoding(True))
+        Try
+            Dim card = Open(Of FrmItem)(main, "BarItem")
+            Try
+                Dim twice = "", mapped = "", saved = "", done = False
+                PageOf(card, "BtnExcel")
+                Dim shown = Click(card, "BtnExcel", done:=Function() done, pick:=Function(box)
+                    If TypeOf box Is FrmSmartImportMapping Then Return True ' (answered below)
+                    If Not TypeOf box Is FrmSmartImport Then Return False
+                    If done OrElse Not box.Visible Then Return True
+                    done = True
+                    Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+                    Dim dialog As Form = Nothing
+                    mapped = Boxes(Sub() GetType(FrmSmartImport).GetMethod("OpenFile", flags).Invoke(box, {file}), pick:=Function(b)
+                        If b Is box OrElse b Is dialog Then Return True
+                        If Not TypeOf b Is FrmSmartImportMapping Then Return False
+                        dialog = b
+                        ' Two columns tied to the item name: the dialog's message; then each column to its field, and OK.
+                        Dim rows = CType(Member(b, "_rows"), DataTable)
+                        Dim ok = Sub() b.GetType().GetMethod("BtnOk_Click", flags).Invoke(b, {Field(b, "BtnOk"), EventArgs.Empty})
+                        rows.Rows(0)("Target") = "ItemName" : rows.Rows(1)("Target") = "ItemName"
+                        twice = Boxes(ok, pick:=Function(x) x Is b OrElse x Is box)
+                        For Each target In {"ItemName", "ItemBarcode", "UnitName", "ItemCost", "ItemSar"}.Select(Function(t, i) New With {t, i})
+                            rows.Rows(target.i)("Target") = target.t
+                        Next
+                        ' (not remembered: a remembered mapping is applied without the dialog next time)
+                        CType(Field(b, "ChkRemember"), DevExpress.XtraEditors.CheckEdit).Checked = False
+                        Boxes(ok, pick:=Function(x) x Is b OrElse x Is box)
+                        Return True
+                    End Function)
+                    CType(Field(box, "ChkBackupBefore"), DevExpress.XtraEditors.CheckEdit).Checked = False
+                    Dim progress = Field(box, "LblProgress")
+                    Dim busy = Function() CBool(Member(box, "_busy"))
+                    Dim validated = Function() CBool(Member(Member(box, "_engine"), "IsValidated"))
+                    For n = 1 To 3
+                        Boxes(Sub() Return, pick:=Function(b) b Is box, done:=Function() Not busy())
+                        If validated() Then Exit For
+                        Boxes(AddressOf CType(Field(box, "BtnValidate"), Button).PerformClick, pick:=Function(b) b Is box, done:=Function() Not busy() AndAlso validated())
+                    Next
+                    saved = Boxes(AddressOf CType(Field(box, "BtnSave"), Button).PerformClick, pick:=Function(b) b Is box,
+                                  done:=Function() Not busy() AndAlso progress.Text <> "" AndAlso Not progress.Text.StartsWith("جاري"))
+                    saved &= " | " & progress.Text
+                    Boxes(AddressOf box.Close, pick:=Function(b) b Is box)
+                    Return True
+                End Function)
+                Assert.True(twice.Contains("لا يمكن ربط عمودين بنفس الحقل: «Article» و «EAN»."), shown & " | " & twice & " | " & mapped)
+                Assert.True(saved.Contains("سيتم حفظ 2 سطر"), mapped & " | " & saved)
+                ' The card finds each item by its barcode, with its unit, cost and price from the mapped columns.
+                For Each item In {({"6221000000611", "Tile spacer 3mm", "كيس", "2", "3.5"}), ({"6221000000628", "Grout float", "قطعة", "11", "18"})}
+                    Click(card, "BtnNew") : Click(card, "BtnNew")
+                    Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), item(0))
+                    Assert.Equal({item(1), item(2), item(3), item(4)}, {Field(card, "ItemName").Text, Field(card, "DefultUnitName").Text, CDec(Field(card, "ItemCost").Text).ToString("0.##"), CDec(Field(card, "ItemSar").Text).ToString("0.##")})
+                Next
+            Finally
+                card.Close()
+            End Try
+        Finally
+            IO.File.Delete(file)
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemShortcutManagerFromTheItemCardPutsTheItemOnANewPageAndFocusesItWhenOpenedAgain()
+        Dim main = SignedInMain()
+        Dim context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        SaveItem(main, "Espresso cup 90ml", "6", "6221000000635", price:="9")
+        Try
+            Dim card = Open(Of FrmItem)(main, "BarItem")
+            Try
+                Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), "6221000000635")
+                PageOf(card, "BtnShorCut")
+                ' The card's shortcut button opens the manager as its dialog, on the shown item; use is given it once loaded.
+                Dim manager = Function(use As Action(Of Form)) As String
+                                  Dim used = False
+                                  Return Click(card, "BtnShorCut", done:=Function() used, pick:=Function(box)
+                                      If Not TypeOf box Is FrmItemShortcutManager Then Return False
+                                      If used Then Return True
+                                      used = True
+                                      Boxes(Sub() Return, done:=Function() Member(box, "_loadedSet") IsNot Nothing AndAlso Not CBool(Member(box, "_selectionChanging")), pick:=Function(b) b Is box)
+                                      use(box)
+                                      box.Close()
+                                      Return True
+                                  End Function)
+                              End Function
+                Dim blank = "", paged = "", added = "", before = False, buttons As String() = Nothing, focused = ""
+                Dim shown = manager(Sub(box)
+                    Dim status = Field(box, "StatusLabel")
+                    Dim busy = Function() CBool(Member(box, "_busy"))
+                    Dim pages = CType(Member(box, "_pagesTable"), DataTable)
+                    ' No page yet: items can't be added; a blank page name adds no page.
+                    before = Field(box, "BtnAddItems").Enabled OrElse pages.Rows.Count > 0
+                    Click(box, "BtnNewPage", "  ", pick:=Function(b) b Is box)
+                    blank = pages.Rows.Count & " " & status.Text
+                    Click(box, "BtnNewPage", "Coffee bar", done:=Function() Not busy() AndAlso status.Text = "أُضيفت صفحة جديدة.", pick:=Function(b) b Is box)
+                    paged = String.Join(",", pages.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("PageName")))) & " " & status.Text
+                    ' The item picked in the item search (it opens again until closed with none).
+                    Dim searches As New List(Of Form)
+                    Click(box, "BtnAddItems", done:=Function() Not busy() AndAlso status.Text = "أُضيفت الأصناف إلى الصفحة.", pick:=Function(b)
+                        If b Is box Then Return True
+                        If Not TypeOf b Is FrmSearchItem Then Return False
+                        If Not searches.Contains(b) Then searches.Add(b)
+                        If searches(0) Is b Then Return Pick(b, "Espresso cup 90ml")
+                        b.Close()
+                        Return True
+                    End Function)
+                    added = status.Text
+                End Sub)
+                ' Opened again from the card: the item's page and its button are focused.
+                manager(Sub(box)
+                            Dim view = CType(Field(box, "ButtonsGrid"), DevExpress.XtraGrid.GridControl).MainView
+                            Dim rows = CType(Member(box, "_buttonsTable"), DataTable)
+                            buttons = rows.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("ItemName"))).ToArray()
+                            focused = CStr(CType(Member(box, "PagesView"), DevExpress.XtraGrid.Views.Grid.GridView).GetFocusedDataRow()("PageName")) & " | " &
+                                      CStr(CType(Member(box, "ButtonsView"), DevExpress.XtraGrid.Views.Grid.GridView).GetFocusedDataRow()("ItemName"))
+                        End Sub)
+                Assert.False(before, shown)
+                Assert.StartsWith("0 ", blank)
+                Assert.Equal("Coffee bar أُضيفت صفحة جديدة.", paged)
+                Assert.Equal("أُضيفت الأصناف إلى الصفحة.", added)
+                Assert.Equal({"Espresso cup 90ml"}, buttons)
+                Assert.Equal("Coffee bar | Espresso cup 90ml", focused)
+            Finally
+                card.Close()
+            End Try
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Brings the item card's tab page that holds the named field to the front.</summary>
     Private Shared Sub PageOf(card As FrmItem, name As String)
         Dim c = Field(card, name)
@@ -1198,5 +1339,66 @@ Public Class StoresJobTests
         Finally
             SalesJobTests.Licence(Nothing)
         End Try
+    End Sub
+End Class
+
+' The production queue on the order company's fixture (SalesJobTests.vb holds the class's other jobs and its helpers).
+Partial Public Class SalesOrderJobTests
+
+    <Fact>
+    Public Sub ProductionQueueListsAConfirmedOrdersProductAndRecordsPartOfIt()
+        Industrial(
+            Sub(main, saved)
+                ' A made product on a confirmed sales order of 4.
+                StoresJobTests.SaveItem(main, "Pine shelf 80cm", "0", "6221000000642", 3)
+                Dim number As String
+                Try
+                    number = Field(ConfirmedOrder(main, {"6221000000642", "4", "70"})(1), "DocumentNo").Text
+                Finally
+                    For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
+                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                    Next
+                End Try
+                ' The production queue (بانتظار التصنيع) lists the order's line, none of it made yet.
+                Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueProduce")
+                Try
+                    Dim view = CType(Member(queue, "QueueView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim line = Function() Enumerable.Range(0, view.RowCount).Where(Function(r) Convert.ToString(view.GetRowCellValue(r, "DocumentNo")) = number).DefaultIfEmpty(-1).First()
+                    Dim shown = Function() String.Join(" ", {"ItemName", "OrderedQty", "RemainingQty"}.Select(Function(c) If(TypeOf view.GetRowCellValue(line(), c) Is Decimal, CDec(view.GetRowCellValue(line(), c)).ToString("0.##"), Convert.ToString(view.GetRowCellValue(line(), c)))))
+                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0)
+                    Assert.True(line() >= 0, saved & " | " & Field(queue, "StatusLabel").Text)
+                    Assert.Equal("Pine shelf 80cm 4 4", shown())
+                    ' Its production recorded from the queue: none entered is refused with the dialog's message; 1 made as a
+                    ' production receipt (not opened).
+                    view.FocusedRowHandle = line()
+                    Dim produce As Form = Nothing, refused = "", produced = ""
+                    Dim said = SalesJobTests.Boxes(AddressOf CType(Field(queue, "BtnProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
+                        Function(box)
+                            If produce IsNot Nothing OrElse Not TypeOf box Is FrmOrderProduce Then Return produce IsNot Nothing
+                            produce = box
+                            Dim lines = CType(Member(box, "ProduceView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            SalesJobTests.Boxes(Sub() Return, Function() lines.RowCount > 0 AndAlso CType(Field(box, "BtnCreate"), Control).Enabled)
+                            Dim create = Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty})
+                            lines.SetRowCellValue(0, "ThisQty", 0D)
+                            refused = SalesJobTests.Boxes(create, pick:=Function(b) b Is box)
+                            lines.SetRowCellValue(0, "ThisQty", 1D)
+                            Dim asked = False
+                            produced = SalesJobTests.Boxes(create, Function() asked, answer:=DialogResult.No, pick:=
+                                Function(b)
+                                    asked = asked OrElse b IsNot box
+                                    Return b Is box
+                                End Function)
+                            box.Close()
+                            Return True
+                        End Function)
+                    Assert.Contains("أدخل كمية لصنف واحد على الأقل في عمود «هذا الاستلام».", refused)
+                    Assert.True(produced.Contains("أُنشئ إذن استلام الإنتاج رقم"), produced & " | " & said)
+                    ' The queue, reloaded after the dialog, shows 3 still to make.
+                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0 AndAlso shown() = "Pine shelf 80cm 4 3")
+                    Assert.Equal("Pine shelf 80cm 4 3", shown())
+                Finally
+                    queue.Close()
+                End Try
+            End Sub)
     End Sub
 End Class
