@@ -126,7 +126,8 @@ namespace SqlServerStandIn
         /// <summary>Runs a body in a scope of its own (variables, DONEINPROC), binding arguments by name or position.</summary>
         int RunScope(string procName, Action body, IList<ProcedureParameter> decls, List<Arg> args)
         {
-            var saved = (_vars, _done, _procName);
+            // SET NOCOUNT inside a procedure or a dynamic batch (sp_executesql, EXEC) ends with it, as SQL Server restores it.
+            var saved = (_vars, _done, _procName, _s.NoCount);
             var vars = new Dictionary<string, Var>(StringComparer.OrdinalIgnoreCase);
             for (int i = 0; decls != null && i < decls.Count; i++)
             {
@@ -156,7 +157,7 @@ namespace SqlServerStandIn
                         arg.Type = vars[decls[i].VariableName.Value].Type;
                     }
                 }
-                (_vars, _done, _procName) = saved;
+                (_vars, _done, _procName, _s.NoCount) = saved;
                 _nest--;
             }
             return status;

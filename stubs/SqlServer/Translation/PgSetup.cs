@@ -196,6 +196,8 @@ CREATE OR REPLACE FUNCTION tsql.isnumeric(text) RETURNS integer LANGUAGE sql IMM
 -- a value of a UNION column that another branch gives as a number: text converts as above, a number stays as it is
 CREATE OR REPLACE FUNCTION tsql.num(anyelement) RETURNS anyelement LANGUAGE sql IMMUTABLE AS 'SELECT $1';
 CREATE OR REPLACE FUNCTION tsql.num(citext) RETURNS numeric LANGUAGE sql IMMUTABLE STRICT AS 'SELECT tsql.num(CAST($1 AS text))';
+-- a bit converts to int there (int is above bit in precedence)
+CREATE OR REPLACE FUNCTION tsql.num(boolean) RETURNS integer LANGUAGE sql IMMUTABLE STRICT AS 'SELECT CAST($1 AS integer)';
 CREATE OR REPLACE FUNCTION tsql.isdate(text) RETURNS integer LANGUAGE plpgsql IMMUTABLE AS $f$
 BEGIN IF $1 IS NULL OR btrim($1) = '' THEN RETURN 0; END IF; PERFORM $1::timestamp; RETURN 1; EXCEPTION WHEN others THEN RETURN 0; END $f$;
 CREATE OR REPLACE FUNCTION tsql.try_cast(text, anyelement) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $f$
