@@ -278,10 +278,15 @@ namespace SqlServerStandIn.Translation
             string All() => string.Join(", ", args.Select(x => Expr(x)));
             if (f.CallTarget != null)
             {
-                // node.value('path', 'type') on a column of an xml .nodes() row: the text the path selects, as the type
-                if (f.CallTarget is MultiPartIdentifierCallTarget { MultiPartIdentifier.Identifiers.Count: 1 } xn && name.Equals("value", StringComparison.OrdinalIgnoreCase)
+                // node.value('path', 'type') on a column of an xml .nodes() row (t.node where qualified by its alias): the text the path selects, as the type
+                if (f.CallTarget is MultiPartIdentifierCallTarget { MultiPartIdentifier.Identifiers.Count: 1 or 2 } xn && name.Equals("value", StringComparison.OrdinalIgnoreCase)
                     && args.Count == 2 && args[1] is StringLiteral xt)
-                    return "CAST(CAST((xpath('string(' || " + A(0) + " || ')', " + Q(xn.MultiPartIdentifier.Identifiers[0].Value) + "))[1] AS text) AS " + TypeMap.FromText(xt.Value).PgCast + ")";
+                {
+                    // PostgreSQL's xpath starts at the document, SQL Server's value() at the row's node: a relative path is taken from the root element
+                    string path = args[0] is StringLiteral xp ? "'string(" + (xp.Value == "." ? "/*" : xp.Value.StartsWith("/") || xp.Value.StartsWith("(/") ? xp.Value
+                        : xp.Value.StartsWith("(") ? "(/*/" + xp.Value.Substring(1) : "/*/" + xp.Value).Replace("'", "''") + ")'" : "'string(' || " + A(0) + " || ')'";
+                    return "CAST(CAST((xpath(" + path + ", " + string.Join(".", xn.MultiPartIdentifier.Identifiers.Select(i => Q(i.Value))) + "))[1] AS text) AS " + TypeMap.FromText(xt.Value).PgCast + ")";
+                }
                 if (f.CallTarget is MultiPartIdentifierCallTarget mp)
                 {
                     var ids = mp.MultiPartIdentifier.Identifiers;
