@@ -96,12 +96,12 @@ Public Class AccountsJobTests
         Return String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text)))
     End Function
 
-    ''' <summary>Runs act; the modal window of the named type it opens is handed to use (closed after if still open), every other box is answered as Boxes does (byDefault: by its default button); returns the boxes' texts.</summary>
-    Friend Shared Function Dialog(act As Action, name As String, use As Action(Of Form), Optional byDefault As Boolean = False) As String
+    ''' <summary>Runs act; the modal window of the named type it opens is handed to use (closed after if still open), every other box but one of the type named leave is answered as Boxes does (byDefault: by its default button); returns the boxes' texts.</summary>
+    Friend Shared Function Dialog(act As Action, name As String, use As Action(Of Form), Optional byDefault As Boolean = False, Optional leave As String = "") As String
         Dim seen As New List(Of String), used = False
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.GetType().Name <> leave).ToList()
                                             If box.GetType().Name <> name Then
                                                 seen.Add(Said(box))
                                                 If byDefault AndAlso box.AcceptButton IsNot Nothing Then box.AcceptButton.PerformClick() Else box.DialogResult = If(box.AcceptButton IsNot Nothing, DialogResult.OK, DialogResult.Yes)
@@ -944,6 +944,310 @@ Public Class AccountsJobTests
                 Dim mine = Rows(list, "الرقم", number).Single()
                 Assert.Equal({50D, 195D}, {CDec(list.GetRowCellValue(mine, "قيمة العملة")), CDec(list.GetRowCellValue(mine, "القيمة المقابلة"))})
             End Sub)
+        End Sub)
+    End Sub
+
+    ''' <summary>Clicks the screen's button whose dialog of the named type opens after its work (async); use is given the dialog.</summary>
+    Private Shared Function Read(screen As Form, button As String, name As String, use As Action(Of Form)) As String
+        Dim done = False
+        Return Dialog(Sub()
+                          CType(screen.Controls.Find(button, True).Single(), Button).PerformClick()
+                          Dim giveUp = Now.AddSeconds(30)
+                          Do Until done OrElse Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                      End Sub, name, Sub(box)
+                                         use(box)
+                                         done = True
+                                     End Sub)
+    End Function
+
+    <Fact>
+    Public Sub TrialBalanceAccountDetailsListAPostedEntrysLine()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            ' Window cleaning of 45 paid from the main cash box, typed in and posted, shows in the account's details by its number.
+            Dim number = LedgerJobTests.Posted("Shop windows cleaned", "3122", "1111", 45D)
+            Dim balance = LedgerJobTests.Open(Of FrmMezanAlmoraja)("BarMezanAlmoraja")
+            Try
+                Dim accounts = LedgerJobTests.Shown(balance, "BtnSearch", "GridView1")
+                For Each reconciled In {"الحركة مطابقة لنتيجة الحساب المحمّلة", "تغيرت البيانات؛ يجب تحديث الميزان"}
+                    accounts.FocusedRowHandle = LedgerJobTests.Rows(accounts, "TreeNum", "3122").Single()
+                    Dim said = "", debit = 0D
+                    Read(balance, "BtnDetails", "FrmTrialBalanceAccountDetails", Sub(box)
+                                                                                     said = box.Controls.Find("LblReconciliation", True).Single().Text
+                                                                                     Dim lines = CType(Prop(box, "ViewDetails"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                                                     debit = CDec(lines.GetRowCellValue(Rows(lines, "DocumentNo", number).Single(), "ma"))
+                                                                                 End Sub)
+                    Assert.Equal(reconciled, said)
+                    Assert.Equal(45D, debit)
+                    ' Another entry posted while the balance is open: the details then say it is out of date (the screen's own check).
+                    If reconciled.StartsWith("الحركة") Then LedgerJobTests.Posted("Shop windows cleaned again", "3122", "1111", 15D)
+                Next
+            Finally
+                LedgerJobTests.Boxes(AddressOf balance.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub JournalSearchFindsAPostedEntryAndItsLineOptionsShowItReadOnly()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim number = LedgerJobTests.Posted("Courier for the bank papers", "3122", "1111", 35D)
+            Dim journal = LedgerJobTests.Open(Of FrmQaidMaly)("BarQaidMaly")
+            Dim T = Function(name As String) journal.Controls.Find(name, True).Single()
+            Try
+                ' An entry number that is not in the book: the screen's message.
+                T("QaidMalyID").Text = "987654"
+                Assert.Contains("تعذر العثور على القيد المطلوب", LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(T("QaidMalyID"), Keys.Enter)))
+                ' The search lists today's entries; the posted one picked by its number loads with its note and lines.
+                Dialog(AddressOf CType(T("BtnSearchQaid"), Button).PerformClick, "FrmSearchQaid", Sub(box)
+                    Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), giveUp = Now.AddSeconds(30)
+                    Do While Rows(list, "DocumentNo", number).Count = 0 AndAlso Now < giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                    list.FocusedRowHandle = Rows(list, "DocumentNo", number).Single()
+                    box.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, Nothing})
+                End Sub)
+                Assert.Equal({number, "Courier for the bank papers", "0"}, {T("DocumentNo").Text, T("QaidNote").Text, T("DocumentWait").Text})
+                Dim lines = CType(Prop(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal(35D, CDec(lines.GetRowCellValue(0, "Currma")))
+                ' A click on the first line's options cell: the options of a posted entry are shown for reading only.
+                Dim status = ""
+                Dialog(Sub()
+                           Dim click = New DevExpress.XtraGrid.Views.Grid.RowCellClickEventArgs(New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0), 0, CType(Member(journal, "colLineOptions"), DevExpress.XtraGrid.Columns.GridColumn), Nothing, Nothing)
+                           lines.GetType().GetMethod("RaiseRowCellClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lines, {click})
+                           Dim giveUp = Now.AddSeconds(10)
+                           Do Until status <> "" OrElse Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                       End Sub, "FrmQaidLineOptions", Sub(box) status = box.Controls.Find("StatusLabel", True).Single().Text)
+                Assert.Equal("القيد غير قابل للتعديل؛ الخيارات للعرض فقط.", status)
+            Finally
+                LedgerJobTests.Boxes(AddressOf journal.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FinancialStatementsIssueIsPreparedOnceTheNotesAreFilled()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+            Dim F = Function(form As Form, name As String) form.Controls.Find(name, True).Single()
+            Dim S = Function(form As Form, name As String) CType(Member(form, name), Control)
+            ' The setup (its button) on its notes page: the text of each note the draft names incomplete written and marked complete, or
+            ' the first note emptied back.
+            Dim incomplete As New List(Of String)
+            Dim Notes = Function(fill As Boolean) Dialog(AddressOf CType(F(screen, "BtnSetup"), Button).PerformClick, "FrmFinancialStatementSetup", Sub(setup)
+                CType(Member(setup, "TabSetup"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(setup, "PageNotes"), DevExpress.XtraTab.XtraTabPage)
+                Dim list = CType(Member(setup, "ViewNoteSetup"), DevExpress.XtraGrid.Views.Grid.GridView)
+                If fill Then
+                    ' A note marked not applicable without a reason: the screen's message.
+                    list.FocusedRowHandle = 0
+                    CType(S(setup, "NoteNotApplicable"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                    CType(S(setup, "BtnSaveNote"), Button).PerformClick()
+                End If
+                For row = 0 To If(fill, list.RowCount, 1) - 1
+                    If fill AndAlso Not incomplete.Contains(CStr(list.GetRowCellValue(row, "NoteCode"))) Then Continue For
+                    list.FocusedRowHandle = row
+                    S(setup, "NoteText").Text = If(fill, "Prepared on the accrual basis; see the accounting policies of " & S(setup, "NoteTitleText").Text, "")
+                    CType(S(setup, "NoteNotApplicable"), DevExpress.XtraEditors.CheckEdit).Checked = False
+                    CType(S(setup, "NoteCompleted"), DevExpress.XtraEditors.CheckEdit).Checked = fill
+                    CType(S(setup, "BtnSaveNote"), Button).PerformClick()
+                Next
+            End Sub)
+            Dim issue = CType(F(screen, "IssueLookup"), DevExpress.XtraEditors.LookUpEdit)
+            Try
+                ' The draft shown: its remarks name the notes not yet complete.
+                SalesJobTests.Click(screen, "BtnShow", Function() CType(Prop(screen, "ViewPosition"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount > 0)
+                Dim remarks = CType(Prop(screen, "ViewDiagnostics"), DevExpress.XtraGrid.Views.Grid.GridView)
+                incomplete.AddRange(Rows(remarks, "DiagnosticCode", "NOTES_INCOMPLETE").Select(Function(r) Text.RegularExpressions.Regex.Match(CStr(remarks.GetRowCellValue(r, "Message")), "\d+").Value))
+                Assert.NotEmpty(incomplete)
+                Assert.Contains("أدخل سبب عدم انطباق الإيضاح.", Notes(True))
+                ' With every note filled (the periods reloaded after the setup), the issue saves with no note left incomplete and the screen
+                ' shows it as the selected version.
+                SalesJobTests.Boxes(Sub() Application.DoEvents(), Function() CType(F(screen, "BtnPrepare"), Button).Enabled)
+                Dim said = LedgerJobTests.Boxes(Sub()
+                                                    CType(F(screen, "BtnPrepare"), Button).PerformClick()
+                                                    Dim giveUp = Now.AddSeconds(30)
+                                                    Do Until issue.EditValue IsNot Nothing AndAlso CType(F(screen, "BtnPrepare"), Button).Enabled OrElse Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                                                End Sub)
+                Assert.True(said.Contains("تم إعداد الإصدار رقم"), said)
+                Assert.StartsWith("نسخة ", issue.Text)
+                Assert.Empty(Rows(remarks, "DiagnosticCode", "NOTES_INCOMPLETE"))
+            Finally
+                ' The first note is put back empty, as the company had it.
+                Notes(False)
+                LedgerJobTests.Boxes(AddressOf screen.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    ''' <summary>The item of the shortcut menu on show, as the user clicks it.</summary>
+    Private Shared Function MenuItem(text As String) As ToolStripItem
+        Dim strips = CType(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), IEnumerable(Of WeakReference))
+        Return strips.Select(Function(w) TryCast(w.Target, ContextMenuStrip)).Where(Function(m) m IsNot Nothing AndAlso m.Visible).SelectMany(Function(m) m.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = text)
+    End Function
+
+    <Fact>
+    Public Sub AccountTransactionCategoryIsSavedAndPicksALinesAccount()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            Dim screen = LedgerJobTests.Open(Of FrmFinancialVoucher)("BarAccountTransactions")
+            Dim M = Function(form As Form, n As String) Member(form, n)
+            Dim Pressed = Sub(form As Form, kind As DevExpress.XtraEditors.Controls.ButtonPredefines) form.GetType().GetMethod("RepoAccountButton", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {M(form, "RepoAccount"), New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(New DevExpress.XtraEditors.Controls.EditorButton(kind))})
+            Try
+                If M(screen, "BookEditor").Text = "" Then Boxes(Sub() M(screen, "BtnCreateBook").PerformClick())
+                Boxes(Sub() M(screen, "MainAccountEditor").PerformClick(M(screen, "MainAccountEditor").Properties.Buttons(0)), "1111")
+                Dim lines = CType(M(screen, "LinesView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                lines.FocusedRowHandle = Enumerable.Range(0, lines.RowCount).First(Function(r) Not CBool(lines.GetRowCellValue(r, "IsHeader")) AndAlso Convert.ToString(lines.GetRowCellValue(r, "TreeName")) = "")
+                lines.FocusedColumn = lines.Columns("TreeName")
+                ' The account cell's category button opens its menu; its last item opens the definitions, where a category named
+                ' without its account is refused with the screen's message, then saved with the fuel account picked in the search.
+                Dim status = "", account = ""
+                Dialog(Sub()
+                           Pressed(screen, DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph)
+                           MenuItem("تعريف التصنيفات...").PerformClick()
+                       End Sub, "FrmAccountTxnCategories", Sub(box)
+                                                                Dim list = CType(M(box, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                                M(box, "BtnNew").PerformClick()
+                                                                list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van fuel")
+                                                                M(box, "BtnSave").PerformClick()
+                                                                status = M(box, "StatusLabel").Text
+                                                                LedgerJobTests.Boxes(Sub() Pressed(box, DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis), "3221")
+                                                                M(box, "BtnSave").PerformClick()
+                                                                status &= " | " & M(box, "StatusLabel").Text
+                                                                account = Convert.ToString(list.GetRowCellValue(Rows(list, "CategoryName", "Van fuel").Single(), "TreeName"))
+                                                            End Sub, leave:="FrmSearchTree")
+                Assert.Equal("اختر الحساب المقابل للتصنيف «Van fuel». | حُفظ 1 تصنيف.", status)
+                ' The category picked from the menu puts its account on the line, which is paid from the main cash box and approved.
+                Pressed(screen, DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph)
+                MenuItem("Van fuel").PerformClick()
+                Dim line = lines.FocusedRowHandle
+                Assert.Equal(account, Convert.ToString(lines.GetRowCellValue(line, "TreeName")))
+                lines.SetRowCellValue(line, "Amount", -30D)
+                M(screen, "NoteEditor").Text = "Van filled up"
+                Assert.Equal("", Boxes(Sub() M(screen, "BtnVoucherPostingAction").PerformClick()))
+                Assert.Contains("حُفظ واعتُمد", M(screen, "StatusLabel").Text)
+            Finally
+                Boxes(AddressOf screen.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SubLedgerTypeNewAddsAPartyTypeToTheSetup()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim setup = LedgerJobTests.Open(Of FrmSubLedgerSetup)("BarSubLedgerSetup")
+            Try
+                ' The new type's dialog (its button) refuses a type without a name with its message, then saves one named.
+                Dim status = ""
+                Dialog(AddressOf CType(Member(setup, "BtnNewType"), Button).PerformClick, "FrmSubLedgerTypeNew", Sub(box)
+                                                                                                               CType(Member(box, "BtnSave"), Button).PerformClick()
+                                                                                                               status = CType(Member(box, "StatusLabel"), Control).Text
+                                                                                                               CType(Member(box, "NameEditor"), Control).Text = "Franchisees"
+                                                                                                               CType(Member(box, "BtnSave"), Button).PerformClick()
+                                                                                                           End Sub)
+                Assert.Equal("اكتب اسم النوع.", status)
+                ' The setup tells of it and offers it among the account types.
+                Assert.Equal("أُضيف النوع «Franchisees». اختره في «نوع الحسابات» ثم احفظ الإعداد.", CType(Member(setup, "StatusLabel"), Control).Text)
+                Assert.Contains("Franchisees", CType(Member(setup, "PartyTypeRepository"), DevExpress.XtraEditors.Repository.RepositoryItemComboBox).Items.Cast(Of Object)().Select(Function(i) CStr(i)))
+            Finally
+                LedgerJobTests.Boxes(AddressOf setup.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    ''' <summary>The sub-ledger setup (BarSubLedgerSetup) with act done on it, saved (the work of its save runs on after the click).</summary>
+    Private Shared Sub SubLedgerSetup(act As Action(Of FrmSubLedgerSetup))
+        Dim setup = LedgerJobTests.Open(Of FrmSubLedgerSetup)("BarSubLedgerSetup")
+        Try
+            act(setup)
+            LedgerJobTests.Boxes(Sub()
+                                     CType(Member(setup, "BtnSave"), Button).PerformClick()
+                                     Dim giveUp = Now.AddSeconds(2)
+                                     Do Until Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                                 End Sub)
+        Finally
+            LedgerJobTests.Boxes(AddressOf setup.Close)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PartyCardAddsItsAccountUnderAControlAccountPickedFromTheList()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            ' The sub-ledger switched on with the control accounts its setup suggests (the chart settings' customers and suppliers).
+            SubLedgerSetup(Sub(setup)
+                               CType(Member(setup, "UseSubLedgerToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+                               LedgerJobTests.Click(setup, "BtnSuggest")
+                           End Sub)
+            Try
+                Dim card = LedgerJobTests.Open(Of FrmParty)("BarParty")
+                Dim C = Function(name As String) CType(Member(card, name), Control)
+                Try
+                    LedgerJobTests.Type(C("PartyName"), "Nour Catering")
+                    ' Its account added before the card is saved: the screen's message.
+                    LedgerJobTests.Boxes(AddressOf CType(C("BtnAddAccount"), Button).PerformClick)
+                    Assert.Equal("خزّن بطاقة الأستاذ المساعد أولًا ثم أضف حسابها التحليلي.", C("StatusLabel").Text)
+                    Dim saved = LedgerJobTests.Click(card, "BtnSave")
+                    Assert.True(saved = "", saved)
+                    ' Saved, the picker lists the control accounts; the first is picked, and the card's accounts show one under it.
+                    Dim control = 0L
+                    Dialog(AddressOf CType(C("BtnAddAccount"), Button).PerformClick, "FrmPartyControlPick", Sub(pick)
+                                                                                                              Dim list = CType(Member(pick, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                                                                              list.FocusedRowHandle = 0
+                                                                                                              control = CLng(list.GetRowCellValue(0, "Key"))
+                                                                                                              CType(Member(pick, "BtnPick"), Button).PerformClick()
+                                                                                                          End Sub)
+                    Assert.Equal("أُضيف الحساب التحليلي إلى حسابات البطاقة.", C("StatusLabel").Text)
+                    Dim accounts = CType(Member(card, "AccountsView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Assert.Equal({control}, Enumerable.Range(0, accounts.RowCount).Select(Function(r) CLng(accounts.GetRowCellValue(r, "TreeParentID"))).ToArray())
+                Finally
+                    LedgerJobTests.Boxes(AddressOf card.Close)
+                End Try
+            Finally
+                ' Put back: the sub-ledger off, no control accounts.
+                SubLedgerSetup(Sub(setup)
+                                   CType(Member(setup, "UseSubLedgerToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn = False
+                                   Dim controls = CType(Member(setup, "ControlsView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                   For Each row In Enumerable.Range(0, controls.RowCount).Reverse()
+                                       controls.FocusedRowHandle = row
+                                       LedgerJobTests.Click(setup, "BtnRemove")
+                                   Next
+                               End Sub)
+            End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChartRenumberPreviewListsTheChildrensNewNumbers()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            LedgerJobTests.Boxes(AddressOf CType(Member(LedgerJobTests._main, "BarTree"), DevExpress.XtraBars.BarItem).PerformClick)
+            Dim chart = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmChartOfAccounts")
+            Try
+                ' The administrative expenses focused, its children's renumbering previewed (its menu item): a first number
+                ' outside the parent's is refused with the screen's message; from 31101 each child gets its new number in
+                ' order. The preview is closed, not confirmed: the other tests type these accounts by their numbers.
+                Dim tree = CType(Member(chart, "TreeList1"), DevExpress.XtraTreeList.TreeList)
+                tree.FocusedNode = tree.FindNodeByFieldValue("TreeNum", "311")
+                Dim children = tree.FocusedNode.Nodes.Select(Function(n) CStr(n.GetValue("TreeNum"))).OrderBy(Function(n) n).ToList()
+                Dim count = "", numbers As New List(Of String())
+                Dim said = Dialog(AddressOf CType(Member(chart, "RenumberItem"), DevExpress.XtraBars.BarItem).PerformClick, "FrmTreeRenumberPreview", Sub(preview)
+                    Dim number = CType(Member(preview, "NumberEdit"), Control), show = CType(Member(preview, "PreviewButton"), Button)
+                    number.Text = "4101"
+                    show.PerformClick()
+                    number.Text = "31101"
+                    show.PerformClick()
+                    count = CType(Member(preview, "CountLabel"), Control).Text
+                    Dim changes = CType(Member(preview, "ChangesView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    numbers = Enumerable.Range(0, changes.RowCount).Select(Function(r) {CStr(changes.GetRowCellValue(r, "OldNumber")), CStr(changes.GetRowCellValue(r, "NewNumber"))}).ToList()
+                End Sub)
+                Assert.Contains("لا يبدأ رقم الحساب الفرعي برقم أبيه", said)
+                Assert.Equal("عدد الحسابات التي ستتغير: " & children.Count.ToString("n0"), count)
+                Assert.Equal(children.Select(Function(n, i) {n, "311" & (i + 1).ToString("00")}), numbers.OrderBy(Function(n) n(0)))
+                Assert.Equal("311", CStr(tree.FindNodeByFieldValue("TreeNum", "3111").ParentNode.GetValue("TreeNum")))
+            Finally
+                LedgerJobTests.Boxes(AddressOf chart.Close)
+            End Try
         End Sub)
     End Sub
 End Class
