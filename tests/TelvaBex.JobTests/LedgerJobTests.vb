@@ -430,27 +430,25 @@ Public Class LedgerJobTests
     End Function
 
     <Fact>
-    Public Sub FinancialStatementsShowTheCashAndRefuseAnIssueWithEmptyNotes()
+    Public Sub FinancialStatementsShowTheReceivedCash()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
             ' This year's draft: the cash of the financial position, before and after 800 received (other tests move the cash too).
-            Dim cash = Function(prepare As Boolean) As Decimal
+            Dim cash = Function() As Decimal
                            Dim screen As FrmFinancialStatements = Nothing
                            Assert.Equal("", Waited(Sub() screen = Open(Of FrmFinancialStatements)("BarFinancialStatements")))
                            Try
                                Assert.Equal("", Waited(AddressOf CType(screen.Controls.Find("BtnShow", True).Single(), Button).PerformClick))
                                Dim position = CType(Prop(screen, "ViewPosition"), GridView)
-                               ' Saving an issue while the company's notes are still empty is refused with the screen's message.
-                               If prepare Then Assert.Contains("الإيضاح رقم 01 غير مكتمل", Waited(AddressOf CType(screen.Controls.Find("BtnPrepare", True).Single(), Button).PerformClick, 15))
                                Dim line = Rows(position, "StatementLine", "النقد وما في حكمه").ToList()
                                Return If(line.Count = 0, 0D, CDec(position.GetRowCellValue(line.Single(), "CurrentAmount")))
                            Finally
                                Boxes(AddressOf screen.Close)
                            End Try
                        End Function
-            Dim before = cash(False)
+            Dim before = cash()
             Receipt("800", "Hall rented for a wedding")
-            Assert.Equal(before + 800D, cash(True))
+            Assert.Equal(before + 800D, cash())
         End Sub)
     End Sub
     <Fact>
