@@ -2896,7 +2896,7 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblL
     [Del] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
-    [EditUser] bigint NULL DEFAULT 0,
+    [EditUser] bigint NULL,
     [IsActive] bit NULL DEFAULT 0,
     [PrintNote] nvarchar(max) NULL,
     [SaveDate] date NULL,
@@ -2909,7 +2909,7 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'Del') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [EditTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [EditUser] bigint NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'IsActive') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [IsActive] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'PrintNote') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [PrintNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplate', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplate] ADD [SaveDate] date NULL
@@ -2928,7 +2928,7 @@ IF OBJECT_ID(N'dbo.TblLabResultTemplateField', N'U') IS NULL CREATE TABLE [dbo].
     [DisplayOrder] int NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
-    [EditUser] bigint NULL DEFAULT 0,
+    [EditUser] bigint NULL,
     [EiadaName] nvarchar(250) NULL,
     [ExamNo] bigint NULL DEFAULT 0,
     [FieldKey] nvarchar(250) NULL,
@@ -2948,7 +2948,7 @@ IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'Del') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'DisplayOrder') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [DisplayOrder] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditDate') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditTime') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditTime] time(7) NULL
-IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EditUser') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EditUser] bigint NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'EiadaName') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [EiadaName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'ExamNo') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [ExamNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultTemplateField', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblLabResultTemplateField] ADD [FieldKey] nvarchar(250) NULL
@@ -2987,7 +2987,7 @@ IF OBJECT_ID(N'dbo.TblLabResultValue', N'U') IS NULL CREATE TABLE [dbo].[TblLabR
     [ReferenceIsOverride] bit NULL DEFAULT 0,
     [ReferenceOriginalText] nvarchar(max) NULL,
     [ReportID] bigint NULL DEFAULT 0,
-    [ResultFlag] bigint NULL DEFAULT 0,
+    [ResultFlag] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -3014,7 +3014,7 @@ IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceEditedBy') IS NULL ALTER TABL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceIsOverride') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceIsOverride] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReferenceOriginalText') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReferenceOriginalText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'ReportID') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ReportID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblLabResultValue', N'ResultFlag') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ResultFlag] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblLabResultValue', N'ResultFlag') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [ResultFlag] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblLabResultValue', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblLabResultValue] ADD [SaveUser] bigint NULL DEFAULT 0

@@ -427,4 +427,254 @@ Public Class ClinicCardJobTests
             SalesJobTests.Licence(Nothing)
         End Try
     End Sub
+
+    ''' <summary>Opens the lab setup (BarHospitalLabDevice → FrmLabTemplateMap) and hands it to use.</summary>
+    Private Shared Function LabSetup(main As FrmMain, use As Action(Of FrmLabTemplateMap)) As String
+        Return Within(Of FrmLabTemplateMap)(AddressOf CType(GetType(FrmMain).GetProperty("BarHospitalLabDevice", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem).PerformClick, use)
+    End Function
+
+    ''' <summary>The company's answer to one value.</summary>
+    Private Shared Function Stored(sql As String, ParamArray values As Object()) As String
+        Using connection As New SqlClient.SqlConnection(Db), command As New SqlClient.SqlCommand(sql, connection)
+            For i = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            connection.Open()
+            Return Convert.ToString(command.ExecuteScalar())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub LabWorklistTubesARequestAndAsksBeforeSavingABloodCountOutsideItsRange()
+        Dim main = ClinicJobTests.SignedInMain()
+        ' The catalogue's complete blood count, whose adult white-cell range (3.4-9.6) the company is made with, in its lab.
+        Dim item = Stored("SELECT TOP(1) m.ItemID FROM dbo.TblHospitalTemplateMap h JOIN dbo.TblLabServiceTemplateMap m ON m.TemplateID=h.TargetID AND ISNULL(m.Del,0)=0 WHERE h.EntityType=N'LabTemplate' AND h.SourceKey=@p0", "lab-r0009-v0-lab")
+        Dim lab = CLng(Stored("SELECT EiadaNo FROM dbo.TblItem WHERE ItemID=@p0", CLng(item)))
+        ' An adult patient: the ranges are for 18 and over.
+        Dim patient As String
+        Dim card = SalesJobTests.Open(Of FrmSick)(main, "BarHospitalSick")
+        Try
+            For Each name In {"name_1", "name_2", "name_3", "name_4"}.Zip({"Yusuf", "Adel", "Omar", "Tajouri"}, Function(n, v) (n, v))
+                Field(card, name.Item1).Text = name.Item2
+            Next
+            CType(Field(card, "Sex"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
+            CType(Field(card, "ChPrivate"), DevExpress.XtraEditors.CheckEdit).Checked = True
+            CType(Field(card, "BirthDate"), DevExpress.XtraEditors.BaseEdit).EditValue = New Date(1980, 3, 14)
+            Field(card, "Mobile").Text = "0929012345"
+            Assert.Equal("", Click(card, "BtnSave"))
+            patient = Field(card, "SickNo").Text
+        Finally
+            card.Close()
+        End Try
+        Dim seen As New List(Of String)
+        Dim worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+        Try
+            ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+                  Function(box)
+                      If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
+                      Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
+                      tree.FocusedNode = tree.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode)().SelectMany(Function(n) n.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode)()).First(Function(n) CLng(CType(n.Tag, DataRow)("EiadaNo")) = lab)
+                      Click(box, "BtnSelect")
+                      Return True
+                  End Function)
+            ' The lab's new request: a service invoice of the blood count, paid and saved.
+            Click(worklist, "BtnNewRequest")
+            Dim bill = Application.OpenForms.OfType(Of FrmSickFatora)().Single()
+            Dim number As String
+            Try
+                Field(bill, "SickNo").Text = patient
+                ClinicJobTests.Key(bill, "SickNo_KeyDown")
+                CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+                CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit).EditValue = CLng(item)
+                ClinicJobTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
+                Assert.Equal("", ClinicJobTests.Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
+                                                      Function(box) TypeOf box Is FrmSadad AndAlso ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
+                number = Field(bill, "FatoraID").Text
+            Finally
+                bill.Close()
+            End Try
+            Click(worklist, "BtnRefresh")
+            Dim view = CType(Member(worklist, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim focus = Sub() view.FocusedRowHandle = Enumerable.Range(0, view.RowCount).Single(Function(r) CStr(view.GetRowCellValue(r, "FatoraID")) = number)
+            focus()
+            ' «أنابيب الطلب» → FrmLabSpecimenTubes: the blood count ticked, a new tube for it (its label's preview is closed).
+            seen.Add(Within(Of FrmLabSpecimenTubes)(AddressOf CType(Field(worklist, "BtnTubes"), Button).PerformClick,
+                Sub(tubes)
+                    For Each row As DataRow In CType(CType(Member(tubes, "TestsGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable).Rows
+                        row("Selected") = True
+                    Next
+                    tubes.GetType().GetMethod("UpdateCommands", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tubes, Nothing)
+                    Click(tubes, "BtnNewTube")
+                    seen.Add(Field(tubes, "StatusLabel").Text)
+                    seen.Add(Listed(Member(tubes, "TubesView"), "SpecimenStatus").Count.ToString())
+                End Sub))
+            focus()
+            seen.Add(view.GetRowCellDisplayText(view.FocusedRowHandle, "SpecimenStatus"))
+            ' The results (BtnResult → FrmLabRequestEditor): white cells 25 asks first (answered No: not saved), then is saved.
+            Dim asked = 0
+            seen.Add(ClinicJobTests.Boxes(AddressOf CType(Field(worklist, "BtnResult"), Button).PerformClick,
+                Function(box)
+                    If Not TypeOf box Is FrmLabRequestEditor OrElse Busy.Contains(box) Then Return Busy.Contains(box)
+                    Busy.Add(box)
+                    Dim lines = CType(CType(Member(box, "GroupedView"), DevExpress.XtraGrid.Views.Grid.GridView).DataSource, DataTable)
+                    lines.Select("FieldKey='WBC'").Single()("ValueText") = "25"
+                    For Each answer In {"No", "Yes"}
+                        seen.Add(ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnSave"), Button).PerformClick,
+                            Function(question)
+                                If Busy.Contains(question) Then Return True
+                                Dim reply = ClinicJobTests.All(question).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = answer)
+                                If reply Is Nothing OrElse asked > 1 Then Return False
+                                asked += 1
+                                seen.Add(String.Join(" ", question.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) CStr(f.GetValue(question))).Concat(ClinicJobTests.All(question).Select(Function(c) c.Text)).Where(Function(t) t <> "")))
+                                reply.PerformClick()
+                                Return True
+                            End Function) & " " & Field(box, "StatusLabel").Text)
+                    Next
+                    Dim wbc = CType(CType(Member(box, "GroupedView"), DevExpress.XtraGrid.Views.Grid.GridView).DataSource, DataTable).Select("FieldKey='WBC'").Single()
+                    seen.Add(wbc("ValueText") & " (" & wbc("ExpectedText") & ")")
+                    Busy.Remove(box)
+                    ClinicJobTests.Boxes(AddressOf box.Close)
+                    Return True
+                End Function))
+            focus()
+            seen.Add(view.GetRowCellDisplayText(view.FocusedRowHandle, "Status") & " ¦ " & Field(worklist, "StatusLabel").Text)
+        Finally
+            worklist.Close()
+            SalesJobTests.Licence(Nothing)
+        End Try
+        ' The tube registered and shown on the worklist; 25 asked about twice (No: not saved; Yes: saved), read back with
+        ' its range; the request's results complete, waiting for approval.
+        Dim asks = "القيم التالية خارج المدى المرجعي:" & Environment.NewLine & "• " & Stored("SELECT ItemName FROM dbo.TblItem WHERE ItemID=@p0", CLng(item)) & " — WBC: 25 10^3/uL   (المدى: 4.5-11.0)   مرتفع"
+        Assert.True(seen.Count = 11 AndAlso seen(0).StartsWith("الأنبوب ") AndAlso seen(4).Contains(asks) AndAlso seen(6).Contains(asks), String.Join(" | ", seen))
+        Assert.Equal({"1", "", "مسجلة", " لم يُحفظ الطلب؛ راجع القيم الخارجة عن المدى ثم احفظ.", " حُفظت نتائج 1 تحليل في الطلب؛ صادق عليها للطباعة.", "25 (4.5-11.0)", "",
+                      "تحت الإجراء ¦ اكتملت نتائج الطلب؛ افتح الطلب وصادق عليها (أو «إجراءات أخرى» ← «مصادقة الطلب») ثم اطبع."},
+                     {seen(1), seen(2), seen(3), seen(5), seen(7), seen(8), seen(9), seen(10)})
+    End Sub
+
+    <Fact>
+    Public Sub LabToLabRegistersACaseFromTheSendingLabThatItsCasesList()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim source = "Al Shifa Lab " & tag, patient = "Huda Karim " & tag
+        Dim seen As New List(Of String)
+        ' The sending lab: a supplier account saved on the supplier card.
+        Dim card = SalesJobTests.AccountCard(main, "BarSupplier")
+        Try
+            Field(card, "TreeName").Text = source
+            SalesJobTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+        Finally
+            card.Close()
+        End Try
+        Dim worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+        Try
+            ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+                  Function(box)
+                      If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
+                      Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
+                      tree.FocusedNode = tree.Nodes(0).Nodes(0)
+                      Click(box, "BtnSelect")
+                      Return True
+                  End Function)
+            ' «Lab to Lab» → FrmLabExternalRequest: saved without its source first (the screen's line); the source picked in
+            ' the account search, the case named, one analysis added; saved, then listed under «الحالات المسجلة».
+            seen.Add(Within(Of FrmLabExternalRequest)(AddressOf CType(Member(worklist, "BtnLabToLab"), DevExpress.XtraEditors.SimpleButton).PerformClick,
+                Sub(external)
+                    Dim status = Field(external, "StatusLabel")
+                    seen.Add(Click(external, "BtnSaveNew") & status.Text)
+                    GetType(ClinicJobTests).GetMethod("Picked", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {CType(Sub() external.GetType().GetMethod("PickSupplier", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(external, Nothing), Action), source})
+                    Field(external, "CaseEditor").Text = patient
+                    Dim quick = CType(Member(external, "QuickLookup"), DevExpress.XtraEditors.LookUpEdit)
+                    quick.EditValue = CType(quick.Properties.DataSource, DataTable).Rows(0)("ItemID")
+                    external.GetType().GetMethod("AddTestFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(external, Nothing)
+                    seen.Add(Field(external, "SupplierEditor").Text)
+                    seen.Add(Click(external, "BtnSaveNew") & status.Text)
+                    CType(Member(external, "ViewCasesButton"), DevExpress.XtraEditors.CheckButton).Checked = True
+                    Dim cases = CType(CType(Member(external, "CasesGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                    seen.Add(String.Join(" | ", cases.Rows.Cast(Of DataRow)().Where(Function(r) cases.Columns.Cast(Of DataColumn)().Any(Function(c) Convert.ToString(r(c)) = patient)).Select(Function(r) String.Join(" ; ", r.ItemArray.Select(Function(v) Convert.ToString(v))))))
+                End Sub))
+        Finally
+            worklist.Close()
+            SalesJobTests.Licence(Nothing)
+        End Try
+        IO.File.WriteAllLines("/tmp/clinlab-l2l.txt", seen)
+        Assert.Equal("", String.Join(" ¦ ", seen))
+    End Sub
+
+    <Fact>
+    Public Sub LabLabelSettingsSavedFromTheLabSetupReadBackWhenOpenedAgain()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim printer = "Zebra GK420t Lab " & Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim seen As New List(Of String)
+        Try
+            ' Lab setup → Advanced → «إعدادات الملصقات»: a printer name too long first (the screen's message), then a
+            ' printer not installed here with labels at reception saved; opened again it reads back, then is put back.
+            seen.Add(LabSetup(main,
+                Sub(map)
+                    For Each pass In {"long", "save", "read", "restore"}
+                        seen.Add(Within(Of FrmLabLabelSettings)(AddressOf CType(Member(map, "MenuLabelSettings"), ToolStripMenuItem).PerformClick,
+                            Sub(settings)
+                                Dim name = Field(settings, "PrinterEditor"), reception = CType(Member(settings, "ReceptionEditor"), DevExpress.XtraEditors.CheckEdit)
+                                Select Case pass
+                                    Case "long"
+                                        name.Text = New String("P"c, 101)
+                                        seen.Add(Click(settings, "BtnSave") & " ¦ " & Field(settings, "HintLabel").Text)
+                                    Case "save"
+                                        name.Text = printer
+                                        reception.Checked = True
+                                        seen.Add(Field(settings, "HintLabel").Text)
+                                        seen.Add(Click(settings, "BtnSave"))
+                                    Case "read"
+                                        seen.Add(name.Text & " " & reception.Checked)
+                                    Case Else
+                                        name.Text = ""
+                                        reception.Checked = False
+                                        seen.Add(Click(settings, "BtnSave"))
+                                End Select
+                            End Sub))
+                    Next
+                End Sub))
+            seen.Add(Stored("SELECT ISNULL(LabLabelPrinter,N'-') + N' ' + CONVERT(nvarchar(5), ISNULL(LabLabelsAtReception,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0"))
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+        Assert.True(seen.Count = 11 AndAlso seen(0).Contains("اسم الطابعة أطول من 100 حرف."), String.Join(" | ", seen))
+        Assert.Equal({"", "الطابعة غير مثبتة على هذا الجهاز: تُعرض الملصقات في معاينة هنا.", "", "", printer & " True", "", "", "", "", "- 0"}, seen.Skip(1))
+    End Sub
+
+    <Fact>
+    Public Sub LabReferenceReviewShowsTheCalciumRangeTheCompanyIsMadeWithAndKeepsIt()
+        Dim main = ClinicJobTests.SignedInMain()
+        ' Calcium, total: a catalogue analysis whose reviewed ranges (mg/dL and mmol/L) the company is made with.
+        Dim item = Stored("SELECT TOP(1) m.ItemID FROM dbo.TblHospitalTemplateMap h JOIN dbo.TblLabServiceTemplateMap m ON m.TemplateID=h.TargetID AND ISNULL(m.Del,0)=0 WHERE h.EntityType=N'LabTemplate' AND h.SourceKey=@p0", "lab-r0031-v0-lab")
+        Dim seen As New List(Of String)
+        Try
+            seen.Add(LabSetup(main,
+                Sub(map)
+                    CType(Member(map, "ServiceSelector"), DevExpress.XtraEditors.SearchLookUpEdit).EditValue = CLng(item)
+                    ' Advanced → «مقترحات» → FrmLabReferenceReview: approving with nothing ticked, then the field that holds its range (the screen's messages).
+                    seen.Add(Within(Of FrmLabReferenceReview)(AddressOf CType(Member(map, "MenuSuggestions"), ToolStripMenuItem).PerformClick,
+                        Sub(review)
+                            Dim rows = CType(CType(Member(review, "Grid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                            seen.Add(Field(review, "StatusLabel").Text)
+                            seen.Add(Click(review, "BtnApprove"))
+                            For Each row As DataRow In rows.Rows
+                                row("Selected") = True
+                            Next
+                            seen.Add(Click(review, "BtnApprove"))
+                            seen.Add(String.Join(", ", rows.Rows.Cast(Of DataRow)().Select(Function(r) r("FieldLabel") & ": " & r("Status"))))
+                        End Sub))
+                    ' Read back: Advanced → the field's reference lists the ranges it holds.
+                    seen.Add(ClinicJobTests.Boxes(AddressOf CType(Member(map, "MenuReference"), ToolStripMenuItem).PerformClick, Function(box) Busy.Contains(box)))
+                End Sub))
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+        ' None ready for review (the range is there); approving nothing, then the field with its range, refused with the
+        ' screen's messages; the field lists both ranges.
+        Assert.True(seen.Count = 7 AndAlso seen(0).StartsWith("مقترحات قابلة للمراجعة: 0/1.") AndAlso
+                    seen(5).Contains("8.8-10.3 (العمر من: 18 سنة، الوحدة: mg/dL)" & Environment.NewLine & "2.20-2.58 (العمر من: 18 سنة، الوحدة: mmol/L)"), String.Join(" | ", seen))
+        Assert.Equal({"حدد الحقول التي راجعت وحداتها ومجالاتها أولاً. المقترحات OK", "بعض الحقول المحددة تحتاج إعداداً يدوياً أو لها مرجع موجود؛ أزل تحديدها. المقترحات OK",
+                      "Calcium, total: مجال موجود؛ لا يُستبدل", "", ""}, {seen(1), seen(2), seen(3), seen(4), seen(6)})
+    End Sub
+
 End Class
