@@ -557,16 +557,18 @@ Public Class ClinicCardJobTests
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim source = "Al Shifa Lab " & tag, patient = "Huda Karim " & tag
         Dim seen As New List(Of String)
-        ' The sending lab: a supplier account saved on the supplier card.
-        Dim card = SalesJobTests.AccountCard(main, "BarSupplier")
+        ' The sending lab: a supplier account saved on the supplier card (behind the «الحسابات» licence too).
+        SalesJobTests.Licence(Function(licence) If(licence = "إدارة المستشفيات" OrElse licence = "الحسابات", True, CType(Nothing, Boolean?)))
+        Dim worklist As FrmLabWorklist = Nothing
         Try
-            Field(card, "TreeName").Text = source
-            SalesJobTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
-        Finally
-            card.Close()
-        End Try
-        Dim worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
-        Try
+            Dim card = SalesJobTests.AccountCard(main, "BarSupplier")
+            Try
+                Field(card, "TreeName").Text = source
+                SalesJobTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+            Finally
+                card.Close()
+            End Try
+            worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
             ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
                   Function(box)
                       If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
@@ -587,17 +589,22 @@ Public Class ClinicCardJobTests
                     quick.EditValue = CType(quick.Properties.DataSource, DataTable).Rows(0)("ItemID")
                     external.GetType().GetMethod("AddTestFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(external, Nothing)
                     seen.Add(Field(external, "SupplierEditor").Text)
+                    ' (The account search's closing is let finish before the save.)
+                    Application.DoEvents()
                     seen.Add(Click(external, "BtnSaveNew") & status.Text)
                     CType(Member(external, "ViewCasesButton"), DevExpress.XtraEditors.CheckButton).Checked = True
                     Dim cases = CType(CType(Member(external, "CasesGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
                     seen.Add(String.Join(" | ", cases.Rows.Cast(Of DataRow)().Where(Function(r) cases.Columns.Cast(Of DataColumn)().Any(Function(c) Convert.ToString(r(c)) = patient)).Select(Function(r) String.Join(" ; ", r.ItemArray.Select(Function(v) Convert.ToString(v))))))
                 End Sub))
         Finally
-            worklist.Close()
+            worklist?.Close()
             SalesJobTests.Licence(Nothing)
         End Try
-        IO.File.WriteAllLines("/tmp/clinlab-l2l.txt", seen)
-        Assert.Equal("", String.Join(" ¦ ", seen))
+        ' No source: the screen's line; the case saved with its number and listed with its source and «0 من 1» analyses done.
+        Assert.True(seen.Count = 5 AndAlso seen(1).EndsWith(" - " & source) AndAlso
+                    Text.RegularExpressions.Regex.IsMatch(seen(2), "^سُجّلت الحالة رقم \d+ لـ «" & patient & "». اكتب الحالة التالية من المصدر نفسه.$") AndAlso
+                    seen(3).Contains(" ; " & source & " ; ") AndAlso seen(3).Contains(" ; 0 من 1 ; "), String.Join(" ¦ ", seen))
+        Assert.Equal({"اختر المصدر أولًا: المختبر أو المستشفى المرسل.", ""}, {seen(0), seen(4)})
     End Sub
 
     <Fact>
