@@ -85,17 +85,29 @@ Public Class AdminJobTests
     <Fact>
     Public Sub FreeQueryChangesAndShowsTheCompanysRows()
         SignedInCompany.Ensure()
-        Dim query As New FrmQuery()
-        Boxes(AddressOf query.Show)
-        Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.StartsWith("Query"))
-        Find(Of Control)(query, "QueryText").Text = "UPDATE TblProgSetting SET AdminNote = N'from the query screen'"
-        Dim ran = Boxes(Sub() Click(query, "btn_ok"))
-        Find(Of Control)(query, "QueryText").Text = "SELECT AdminNote FROM TblProgSetting"
-        ran.AddRange(Boxes(Sub() Click(query, "btn_ok")))
-        Dim view = CType(query.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(query), DevExpress.XtraGrid.Views.Grid.GridView)
-        Assert.True(view.RowCount > 0, String.Join(" | ", ran))
-        Assert.Equal("from the query screen", CStr(view.GetRowCellValue(0, "AdminNote")))
-        query.Close()
+        ' The ribbon's query item opens the screen for the maintenance session only (user 0): the session is that one meanwhile.
+        Dim user = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetProperty("User"), was = user.GetValue(Nothing)
+        user.SetValue(Nothing, "0")
+        Try
+            Using main As New FrmMain()
+                Dim query = SalesJobTests.Open(Of FrmQuery)(main, "BarQuery")
+                Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.StartsWith("Query"))
+                Find(Of Control)(query, "QueryText").Text = "UPDATE TblProgSetting SET AdminNote = N'from the query screen'"
+                Dim ran = Boxes(Sub() Click(query, "btn_ok"))
+                ' A statement naming no such column: the screen's message, and no rows shown.
+                Find(Of Control)(query, "QueryText").Text = "SELECT NoSuchColumn FROM TblProgSetting"
+                Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.Contains("تعذر تأكيد نتيجة العملية"))
+                Dim view = CType(query.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(query), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal(0, view.RowCount)
+                Find(Of Control)(query, "QueryText").Text = "SELECT AdminNote FROM TblProgSetting"
+                ran.AddRange(Boxes(Sub() Click(query, "btn_ok")))
+                Assert.True(view.RowCount > 0, String.Join(" | ", ran))
+                Assert.Equal("from the query screen", CStr(view.GetRowCellValue(0, "AdminNote")))
+                query.Close()
+            End Using
+        Finally
+            user.SetValue(Nothing, was)
+        End Try
     End Sub
     ''' <summary>Signs a user in through FrmLogin as the startup coordinator opens it.</summary>
     Private Shared Function SignIn(user As String, password As String) As List(Of String)
@@ -172,16 +184,16 @@ Public Class AdminJobTests
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "backup-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)
         Dim file = IO.Path.Combine(folder, "company.bak")
-        ' The backup screen on the signed-in company: its backup button, then the copy restored as another company.
-        Dim backup As New FrmBackup()
-        Boxes(AddressOf backup.Show)
+        ' The backup screen opened from the ribbon on the signed-in company: its backup button, then the copy restored as another company.
+        Dim main As New FrmMain()
+        Dim backup = SalesJobTests.Open(Of FrmBackup)(main, "BarBackups")
         ' The server's folder is asked for (the stand-in names no machine): the path is typed and OK pressed; other boxes are noted and closed.
         Dim shown As New List(Of String)
         Using filler As New Timer With {.Interval = 100}
             AddHandler filler.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
                                             Dim edit = Descendants(box).OfType(Of TextBox)().FirstOrDefault()
-                                            shown.Add(box.Text & ": " & String.Join(";", Texts(box)))
+                                            shown.Add(box.Text & ": " & String.Join(";", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(box))).Concat(Texts(box))))
                                             If edit IsNot Nothing Then
                                                 edit.Text = file
                                                 box.DialogResult = DialogResult.OK
@@ -194,10 +206,28 @@ Public Class AdminJobTests
             Find(Of Button)(backup, "btn_Backup").PerformClick()
             Application.DoEvents()
         End Using
-        backup.Close()
-        ' The screen's backup service writes the copy under a name of its own in the folder given.
+        ' The screen's backup service writes the copy under a name of its own in the folder given, which its message names.
         Dim written = IO.Directory.GetFiles(folder, "*.bak")
         Assert.True(written.Length = 1, String.Join(" | ", shown) & CStr(SignedInCompany.Session("ERR")))
+        Assert.Contains(shown, Function(b) b.Contains(IO.Path.GetFileName(written(0))))
+        ' The screen's restore replaces the open company itself (it offers no other name): here only opened, and choosing
+        ' a copy without the password is refused with its message.
+        Dim refused As String = Nothing
+        Using restorer As New Timer With {.Interval = 100}
+            AddHandler restorer.Tick, Sub()
+                                          For Each f In Application.OpenForms.OfType(Of FrmPortableRestore)().Where(Function(x) x.Visible).ToList()
+                                              restorer.Stop()
+                                              CType(Member(f, "choose"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                              refused = CType(Member(f, "status"), Control).Text
+                                              f.Close()
+                                          Next
+                                      End Sub
+            restorer.Start()
+            shown = Boxes(Sub() Click(backup, "btn_Restore"), GetType(FrmPortableRestore))
+        End Using
+        Assert.True(refused = "اكتب كلمة المرور أولًا.", refused & " " & String.Join(" | ", shown))
+        backup.Close()
+        main.Dispose()
         Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
         Dim company = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
         Dim copy = database & "B"
@@ -957,5 +987,110 @@ Public Class AdminJobTests
             setting.Close()
             user.SetValue(Nothing, was)
         End Try
+    End Sub
+    <Fact>
+    Public Sub BooksChosenForAGroupsFunctionAreSavedWithTheGroup()
+        SignedInCompany.Ensure()
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        ' The books of the first function that has books, opened with its books button; the first book ticked alone.
+        Dim entryOf = Function(security As FrmSecurity) CType(Member(security, "PermissionFunctions"), DevExpress.XtraGrid.GridControl).DataSource
+        Dim openBooks = Function(security As FrmSecurity, caption As String, tick As Boolean) As List(Of String)
+                            Dim entries = CType(entryOf(security), IList).Cast(Of Object)().ToList()
+                            Dim entry = entries.First(Function(x) If(caption Is Nothing, CStr(Member(x, "BookSummary")).StartsWith("الدفاتر ("), CStr(Member(x, "Caption")) = caption))
+                            Dim view = CType(Member(security, "PermissionFunctionsView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            view.FocusedRowHandle = view.GetRowHandle(entries.IndexOf(entry))
+                            Dim seen As New List(Of String) From {CStr(Member(entry, "Caption")), CStr(Member(entry, "BookSummary"))}
+                            Using books As New Timer With {.Interval = 100}
+                                AddHandler books.Tick, Sub()
+                                                           For Each f In Application.OpenForms.OfType(Of FrmPermissionBooks)().ToList()
+                                                               books.Stop()
+                                                               If tick Then
+                                                                   CType(Member(f, "BtnClear"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                   f.Selection.Rows(0)("Assigned") = True
+                                                               End If
+                                                               seen.Add(String.Join(",", f.Selection.Rows.Cast(Of DataRow)().Where(Function(r) CBool(r("Assigned"))).Select(Function(r) CStr(r("SheetName")))))
+                                                               If tick Then CType(Member(f, "BtnApply"), DevExpress.XtraEditors.SimpleButton).PerformClick() Else f.Close()
+                                                           Next
+                                                       End Sub
+                                books.Start()
+                                seen.AddRange(Boxes(Sub() GetType(FrmSecurity).GetMethod("PermissionBooksEditor_ButtonClick", flags).Invoke(security, {Nothing, Nothing}), GetType(FrmPermissionBooks)))
+                            End Using
+                            Return seen
+                        End Function
+        Using main As New FrmMain()
+            Dim security = SalesJobTests.Open(Of FrmSecurity)(main, "BarSecurity")
+            ' No group name yet: the screen's message, and no books window.
+            Dim refused = openBooks(security, Nothing, False)
+            Assert.True(refused.Count = 3 AndAlso refused(2).Contains("الرجاء اختيار مجموعة أو كتابة اسم مجموعة جديدة أولاً"), String.Join(" | ", refused))
+            Find(Of Control)(security, "GroupName").Text = "Book keepers"
+            Dim chosen = openBooks(security, refused(0), True)
+            Assert.True(chosen.Count = 3 AndAlso chosen(2) <> "" AndAlso Not chosen(2).Contains(","), String.Join(" | ", chosen))
+            Dim saved = Boxes(Sub() Click(security, "BtnSave"))
+            Dim group = CLng(Val(Find(Of Control)(security, "GroupNo").Text))
+            security.Close()
+            Assert.True(group > 0, String.Join(" | ", saved))
+            ' The group loaded again (as its search returns it): the function shows one book, the one ticked.
+            security = SalesJobTests.Open(Of FrmSecurity)(main, "BarSecurity")
+            Boxes(Sub() GetType(FrmSecurity).GetMethod("LoadSecurityGroup", flags).Invoke(security, {CDec(group)}))
+            Dim again = openBooks(security, refused(0), False)
+            security.Close()
+            Assert.True(again(1).StartsWith("الدفاتر (1 / ") AndAlso again(2) = chosen(2), String.Join(" | ", again))
+        End Using
+    End Sub
+    <Fact>
+    Public Sub PrayerTimesCityChosenForThisDeviceIsKeptAndTheLibraryListsItsTexts()
+        SignedInCompany.Ensure()
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Using main As New FrmMain()
+            ' The religious runtime as the main window starts it (this company's device state is new: no city chosen yet).
+            Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
+            Dim runtime As New VelratoReligiousRuntimeService(Application.ProductName, CStr(GetType(SilaBranchFallback).GetProperty("DeviceSettingsServerName", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)), data.SQLconn.Database, data.SQLconn.ConnectionString, Application.StartupPath, CInt(Val(SignedInCompany.Session("User"))))
+            Try
+                Dim started = runtime.InitializeAsync()
+                While Not started.IsCompleted : Application.DoEvents() : End While
+                started.GetAwaiter().GetResult()
+                Assert.True(runtime.Cities.Count > 0, "no cities: " & runtime.PackageHealth.IsLoaded)
+                ' The city prompt: no city chosen gives its message; then the second city is saved for this device.
+                Dim seen As New List(Of String), code As String = Nothing
+                Using prompt As New Timer With {.Interval = 100}
+                    AddHandler prompt.Tick, Sub()
+                                                For Each f In Application.OpenForms.OfType(Of FrmSilaReligiousCitySetup)().Where(Function(x) x.Visible).ToList()
+                                                    prompt.Stop()
+                                                    Dim city = CType(Member(f, "cmbCity"), DevExpress.XtraEditors.ComboBoxEdit)
+                                                    city.SelectedIndex = -1
+                                                    seen.AddRange(Boxes(Sub() CType(Member(f, "btnSave"), DevExpress.XtraEditors.SimpleButton).PerformClick(), GetType(FrmSilaReligiousCitySetup)))
+                                                    city.SelectedIndex = 1
+                                                    code = SilaReligiousCitySelection.SelectedCode(CType(Member(f, "_items"), List(Of SilaReligiousCitySelectionItem)), 1)
+                                                    CType(Member(f, "btnSave"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                Next
+                                            End Sub
+                    prompt.Start()
+                    seen.AddRange(Boxes(Sub() GetType(FrmMain).GetMethod("PromptForReligiousDeviceCity", flags).Invoke(main, {runtime}), GetType(FrmSilaReligiousCitySetup)))
+                End Using
+                Assert.True(seen.Count = 1 AndAlso seen(0).Contains("اختر مدينة هذا الجهاز."), String.Join(" | ", seen))
+                Assert.False(String.IsNullOrEmpty(code))
+                Assert.Equal(code, runtime.DeviceState.CityOverrideCode)
+                ' The library as the panel's library button opens it: its texts listed, the first shown with its reference;
+                ' its settings page shows the device's city.
+                Dim shown As String = Nothing
+                Using library As New Timer With {.Interval = 100}
+                    AddHandler library.Tick, Sub()
+                                                 For Each f In Application.OpenForms.OfType(Of FrmVelratoReligiousLibrary)().Where(Function(x) x.Visible).ToList()
+                                                     library.Stop()
+                                                     shown = CType(Member(f, "lstContent"), DevExpress.XtraEditors.ListBoxControl).ItemCount & " " & CType(Member(f, "lblReference"), Control).Text & " | " &
+                                                         SilaReligiousCitySelection.SelectedCode(CType(Member(f, "_deviceCityItems"), List(Of SilaReligiousCitySelectionItem)), CType(Member(f, "cmbDeviceCity"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex)
+                                                     f.Close()
+                                                 Next
+                                             End Sub
+                    library.Start()
+                    Using panel As New FrmVelratoReligiousLibrary(runtime, True, False, False)
+                        Boxes(Sub() panel.ShowDialog(main), GetType(FrmVelratoReligiousLibrary))
+                    End Using
+                End Using
+                Assert.True(shown IsNot Nothing AndAlso Not shown.StartsWith("0 ") AndAlso Not shown.Contains("المرجع: —") AndAlso shown.EndsWith("| " & code), shown)
+            Finally
+                runtime.Dispose()
+            End Try
+        End Using
     End Sub
 End Class
