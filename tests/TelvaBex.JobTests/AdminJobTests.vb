@@ -497,18 +497,19 @@ Public Class AdminJobTests
         Return CType(Member(Member(main, "workspaceHome"), "_personalShortcuts"), List(Of SilaWorkspaceShortcutDefinition)).Select(Function(s) s.Caption).ToList()
     End Function
 
-    <Fact(Skip:="Fails here, alone as in the full run: after the star's click it still offers «إضافة إلى اختصاراتي» and no message is shown; the cause was not found.")>
+    <Fact>
     Public Sub WorkspaceShortcutPinnedFromTheRibbonIsListed()
         SignedInCompany.Ensure()
         InTheWorkspace(Sub(main)
-                           ' The company info command run from the settings module of the home page (behind the licence).
+                           ' The company info command run from the settings module of the home page (behind the licence); its screen
+                           ' stays open, as the star pins the screen open in the workspace.
                            Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
                            Dim modules = CType(GetType(FrmMain).GetMethod("GetAuthorizedWorkspaceModulesSnapshot", flags).Invoke(main, Nothing), List(Of VelratoWorkspaceModuleDefinition))
                            Dim command = modules.SelectMany(Function(m) m.Groups).SelectMany(Function(g) g.Commands).First(Function(c) c.SourceItem IsNot Nothing AndAlso c.SourceItem.Name = "BarInfo")
                            Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
                            answer.SetValue(Nothing, New Func(Of String, Boolean?)(Function(tag) True))
                            Try
-                               Boxes(Sub() GetType(FrmMain).GetMethod("ExecuteWorkspaceHomeCommandDirect", flags).Invoke(main, {command}))
+                               Boxes(Sub() GetType(FrmMain).GetMethod("ExecuteWorkspaceHomeCommandDirect", flags).Invoke(main, {command}), GetType(FrmInfo))
                            Finally
                                answer.SetValue(Nothing, Nothing)
                            End Try
@@ -530,6 +531,7 @@ Public Class AdminJobTests
                                      While star.Caption <> "إضافة إلى اختصاراتي" AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
                                  End Sub)
                            Assert.DoesNotContain(command.Caption, MyShortcuts(main))
+                           For Each info In Application.OpenForms.OfType(Of FrmInfo)().ToList() : Boxes(AddressOf info.Close) : Next
                        End Sub)
     End Sub
 
