@@ -398,7 +398,7 @@ Public Class AdminJobTests
                     End Sub)
     End Sub
 
-    <Fact(Skip:="After the designer closes (the template saved, the window showing revision 1), the driving timer ticks no more and the run waits; cause not found yet.")>
+    <Fact>
     Public Sub PrintTemplateSavedFromTheStudiosDesignerIsReadBackWhenTheTemplatesOpenAgain()
         SignedInCompany.Ensure()
         InTheStudio(Sub(studio)
@@ -408,7 +408,7 @@ Public Class AdminJobTests
                         Using driver As New Timer With {.Interval = 200}
                             AddHandler driver.Tick, Sub()
                                                         Dim designer = Application.OpenForms.OfType(Of FrmReportsDesigner)().FirstOrDefault()
-                                                        If designer IsNot Nothing AndAlso Not designed Then designed = True : designer.Close() : Return
+                                                        If designer IsNot Nothing AndAlso Not designed Then designed = True : designer.BeginInvoke(New MethodInvoker(AddressOf designer.Close)) : Return
                                                         ' Still open after its close: the save failed; its message is noted and the designer let go.
                                                         If designer IsNot Nothing Then seen.AddRange(Application.OpenForms.Cast(Of Form)().Select(Function(f) f.Text & ": " & String.Join(";", Texts(f)))) : designer.Dispose() : Return
                                                         Dim form = Application.OpenForms.OfType(Of FrmSilaStudioTemplates)().FirstOrDefault()
@@ -417,8 +417,11 @@ Public Class AdminJobTests
                                                         Dim revisions = CType(Member(form, "RevisionBox"), DevExpress.XtraEditors.ComboBoxEdit).Properties.Items
                                                         seen.Add(CType(Member(form, "StatusLabel"), Control).Text & " " & items.Count & ": " & If(items.Count = 0, "", CStr(items(0)("revision")) & " [" & String.Join(",", revisions.Cast(Of Object)()) & "]"))
                                                         If opens = 1 AndAlso Not designed AndAlso items.Count > 0 Then
-                                                            CType(Member(form, "DesignButton"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                            form.BeginInvoke(New MethodInvoker(AddressOf CType(Member(form, "DesignButton"), DevExpress.XtraEditors.SimpleButton).PerformClick))
                                                         Else
+                                                            ' Its answer is set first: after the designer (a dialog over it) closes, the window stays disabled
+                                                            ' here, and Close alone does not end it.
+                                                            form.DialogResult = DialogResult.Cancel
                                                             form.Close()
                                                         End If
                                                     End Sub
@@ -1038,5 +1041,68 @@ Public Class AdminJobTests
             security.Close()
             Assert.True(again(1).StartsWith("الدفاتر (1 / ") AndAlso again(2) = chosen(2), String.Join(" | ", again))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub OrderWorkflowSetUpInItsWizardIsSwitchedOnWithItsBooks()
+        ' On a company of its own (switching the workflow on changes the books the shared company's tests use).
+        Dim database = "JobWizard" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        HospitalCompany.MadeInWizard("Order wizard job test", database)
+        Try
+            HospitalCompany.SignIn(database)
+            Dim setting As New FrmSetting()
+            Boxes(AddressOf setting.Show)
+            ' The settings' wizard button; in the wizard, «تنفيذ التهيئة» with no scope chosen is refused with its message;
+            ' with purchases and sales chosen, the plan runs (its question answered Yes) and the wizard closes.
+            Dim finished = False, failure As Exception = Nothing
+            Dim button = CType(Member(setting, "OrderWorkflowSetupButton"), DevExpress.XtraEditors.SimpleButton), page As Control = button
+            While page IsNot Nothing
+                If TypeOf page Is DevExpress.XtraTab.XtraTabPage Then CType(page.Parent, DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(page, DevExpress.XtraTab.XtraTabPage)
+                page = page.Parent
+            End While
+            Using driver As New Timer With {.Interval = 100}
+                AddHandler driver.Tick, Sub()
+                                            For Each w In Application.OpenForms.OfType(Of FrmOrderWorkflowSetupWizard)().Where(Function(x) x.Visible).ToList()
+                                                driver.Stop()
+                                                w.BeginInvoke(New MethodInvoker(Sub()
+                                                                                    Try
+                                                                                        Dim scope = CType(Member(w, "ScopeRadio"), DevExpress.XtraEditors.RadioGroup)
+                                                                                        Dim steps = CType(Member(w, "Steps"), DevExpress.XtraTab.XtraTabControl)
+                                                                                        While steps.SelectedTabPageIndex < steps.TabPages.Count - 1 : CType(Member(w, "BtnNext"), DevExpress.XtraEditors.SimpleButton).PerformClick() : End While
+                                                                                        scope.SelectedIndex = -1
+                                                                                        CType(Member(w, "BtnExecute"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                                        scope.SelectedIndex = 0
+                                                                                        CType(Member(w, "BtnExecute"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                                        If w.DialogResult <> DialogResult.OK Then failure = New InvalidOperationException(CType(Member(w, "StatusLine"), Control).Text) : w.Close()
+                                                                                    Catch ex As Exception
+                                                                                        failure = ex
+                                                                                        w.Close()
+                                                                                    End Try
+                                                                                    finished = True
+                                                                                End Sub))
+                                            Next
+                                        End Sub
+                driver.Start()
+                Dim yes = Function(f As Form) As Boolean
+                              ' The wizard's own question is answered Yes.
+                              If Not f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Any(Function(x) x.FieldType Is GetType(String) AndAlso CStr(x.GetValue(f)) = "تنفيذ التهيئة الآن؟") Then Return False
+                              f.DialogResult = DialogResult.Yes
+                              Return True
+                          End Function
+                Dim said = SalesJobTests.Boxes(AddressOf button.PerformClick, Function() finished, pick:=Function(f) TypeOf f Is FrmOrderWorkflowSetupWizard OrElse yes(f))
+                Assert.True(failure Is Nothing AndAlso said.Contains("اختر نطاق الدورة.") AndAlso said.Contains("تم تشغيل دورة الأوامر."), said & " " & CStr(failure?.ToString()))
+                Assert.False(Application.OpenForms.OfType(Of FrmOrderWorkflowSetupWizard)().Any(), said)
+            End Using
+            setting.Close()
+            ' The settings screen opened again shows the workflow on; the company's books are in the workflow.
+            setting = New FrmSetting()
+            Boxes(AddressOf setting.Show)
+            Assert.True(CType(Member(setting, "OrderWorkflowToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn)
+            setting.Close()
+            Assert.True(CInt(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetValue("SELECT COUNT(*) AS n FROM TblSheet WHERE OrderWorkflow = 1 AND ISNULL(Del,0) <> 1", "n")) > 0)
+        Finally
+            HospitalCompany.SignIn(SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("Database"))
+            HospitalCompany.Dropped(database)
+        End Try
     End Sub
 End Class
