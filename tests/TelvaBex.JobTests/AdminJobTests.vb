@@ -85,17 +85,29 @@ Public Class AdminJobTests
     <Fact>
     Public Sub FreeQueryChangesAndShowsTheCompanysRows()
         SignedInCompany.Ensure()
-        Dim query As New FrmQuery()
-        Boxes(AddressOf query.Show)
-        Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.StartsWith("Query"))
-        Find(Of Control)(query, "QueryText").Text = "UPDATE TblProgSetting SET AdminNote = N'from the query screen'"
-        Dim ran = Boxes(Sub() Click(query, "btn_ok"))
-        Find(Of Control)(query, "QueryText").Text = "SELECT AdminNote FROM TblProgSetting"
-        ran.AddRange(Boxes(Sub() Click(query, "btn_ok")))
-        Dim view = CType(query.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(query), DevExpress.XtraGrid.Views.Grid.GridView)
-        Assert.True(view.RowCount > 0, String.Join(" | ", ran))
-        Assert.Equal("from the query screen", CStr(view.GetRowCellValue(0, "AdminNote")))
-        query.Close()
+        ' The ribbon's query item opens the screen for the maintenance session only (user 0): the session is that one meanwhile.
+        Dim user = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetProperty("User"), was = user.GetValue(Nothing)
+        user.SetValue(Nothing, "0")
+        Try
+            Using main As New FrmMain()
+                Dim query = SalesJobTests.Open(Of FrmQuery)(main, "BarQuery")
+                Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.StartsWith("Query"))
+                Find(Of Control)(query, "QueryText").Text = "UPDATE TblProgSetting SET AdminNote = N'from the query screen'"
+                Dim ran = Boxes(Sub() Click(query, "btn_ok"))
+                ' A statement naming no such column: the screen's message, and no rows shown.
+                Find(Of Control)(query, "QueryText").Text = "SELECT NoSuchColumn FROM TblProgSetting"
+                Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.Contains("تعذر تأكيد نتيجة العملية"))
+                Dim view = CType(query.GetType().GetProperty("GridView1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(query), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal(0, view.RowCount)
+                Find(Of Control)(query, "QueryText").Text = "SELECT AdminNote FROM TblProgSetting"
+                ran.AddRange(Boxes(Sub() Click(query, "btn_ok")))
+                Assert.True(view.RowCount > 0, String.Join(" | ", ran))
+                Assert.Equal("from the query screen", CStr(view.GetRowCellValue(0, "AdminNote")))
+                query.Close()
+            End Using
+        Finally
+            user.SetValue(Nothing, was)
+        End Try
     End Sub
     ''' <summary>Signs a user in through FrmLogin as the startup coordinator opens it.</summary>
     Private Shared Function SignIn(user As String, password As String) As List(Of String)
@@ -172,16 +184,16 @@ Public Class AdminJobTests
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "backup-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)
         Dim file = IO.Path.Combine(folder, "company.bak")
-        ' The backup screen on the signed-in company: its backup button, then the copy restored as another company.
-        Dim backup As New FrmBackup()
-        Boxes(AddressOf backup.Show)
+        ' The backup screen opened from the ribbon on the signed-in company: its backup button, then the copy restored as another company.
+        Dim main As New FrmMain()
+        Dim backup = SalesJobTests.Open(Of FrmBackup)(main, "BarBackups")
         ' The server's folder is asked for (the stand-in names no machine): the path is typed and OK pressed; other boxes are noted and closed.
         Dim shown As New List(Of String)
         Using filler As New Timer With {.Interval = 100}
             AddHandler filler.Tick, Sub()
                                         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
                                             Dim edit = Descendants(box).OfType(Of TextBox)().FirstOrDefault()
-                                            shown.Add(box.Text & ": " & String.Join(";", Texts(box)))
+                                            shown.Add(box.Text & ": " & String.Join(";", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(box))).Concat(Texts(box))))
                                             If edit IsNot Nothing Then
                                                 edit.Text = file
                                                 box.DialogResult = DialogResult.OK
@@ -194,10 +206,28 @@ Public Class AdminJobTests
             Find(Of Button)(backup, "btn_Backup").PerformClick()
             Application.DoEvents()
         End Using
-        backup.Close()
-        ' The screen's backup service writes the copy under a name of its own in the folder given.
+        ' The screen's backup service writes the copy under a name of its own in the folder given, which its message names.
         Dim written = IO.Directory.GetFiles(folder, "*.bak")
         Assert.True(written.Length = 1, String.Join(" | ", shown) & CStr(SignedInCompany.Session("ERR")))
+        Assert.Contains(shown, Function(b) b.Contains(IO.Path.GetFileName(written(0))))
+        ' The screen's restore replaces the open company itself (it offers no other name): here only opened, and choosing
+        ' a copy without the password is refused with its message.
+        Dim refused As String = Nothing
+        Using restorer As New Timer With {.Interval = 100}
+            AddHandler restorer.Tick, Sub()
+                                          For Each f In Application.OpenForms.OfType(Of FrmPortableRestore)().Where(Function(x) x.Visible).ToList()
+                                              restorer.Stop()
+                                              CType(Member(f, "choose"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                              refused = CType(Member(f, "status"), Control).Text
+                                              f.Close()
+                                          Next
+                                      End Sub
+            restorer.Start()
+            shown = Boxes(Sub() Click(backup, "btn_Restore"), GetType(FrmPortableRestore))
+        End Using
+        Assert.True(refused = "اكتب كلمة المرور أولًا.", refused & " " & String.Join(" | ", shown))
+        backup.Close()
+        main.Dispose()
         Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
         Dim company = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
         Dim copy = database & "B"
@@ -368,7 +398,7 @@ Public Class AdminJobTests
                     End Sub)
     End Sub
 
-    <Fact(Skip:="After the designer closes (the template saved, the window showing revision 1), the driving timer ticks no more and the run waits; cause not found yet.")>
+    <Fact>
     Public Sub PrintTemplateSavedFromTheStudiosDesignerIsReadBackWhenTheTemplatesOpenAgain()
         SignedInCompany.Ensure()
         InTheStudio(Sub(studio)
@@ -378,7 +408,7 @@ Public Class AdminJobTests
                         Using driver As New Timer With {.Interval = 200}
                             AddHandler driver.Tick, Sub()
                                                         Dim designer = Application.OpenForms.OfType(Of FrmReportsDesigner)().FirstOrDefault()
-                                                        If designer IsNot Nothing AndAlso Not designed Then designed = True : designer.Close() : Return
+                                                        If designer IsNot Nothing AndAlso Not designed Then designed = True : designer.BeginInvoke(New MethodInvoker(AddressOf designer.Close)) : Return
                                                         ' Still open after its close: the save failed; its message is noted and the designer let go.
                                                         If designer IsNot Nothing Then seen.AddRange(Application.OpenForms.Cast(Of Form)().Select(Function(f) f.Text & ": " & String.Join(";", Texts(f)))) : designer.Dispose() : Return
                                                         Dim form = Application.OpenForms.OfType(Of FrmSilaStudioTemplates)().FirstOrDefault()
@@ -387,8 +417,11 @@ Public Class AdminJobTests
                                                         Dim revisions = CType(Member(form, "RevisionBox"), DevExpress.XtraEditors.ComboBoxEdit).Properties.Items
                                                         seen.Add(CType(Member(form, "StatusLabel"), Control).Text & " " & items.Count & ": " & If(items.Count = 0, "", CStr(items(0)("revision")) & " [" & String.Join(",", revisions.Cast(Of Object)()) & "]"))
                                                         If opens = 1 AndAlso Not designed AndAlso items.Count > 0 Then
-                                                            CType(Member(form, "DesignButton"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                            form.BeginInvoke(New MethodInvoker(AddressOf CType(Member(form, "DesignButton"), DevExpress.XtraEditors.SimpleButton).PerformClick))
                                                         Else
+                                                            ' Its answer is set first: after the designer (a dialog over it) closes, the window stays disabled
+                                                            ' here, and Close alone does not end it.
+                                                            form.DialogResult = DialogResult.Cancel
                                                             form.Close()
                                                         End If
                                                     End Sub
@@ -467,18 +500,19 @@ Public Class AdminJobTests
         Return CType(Member(Member(main, "workspaceHome"), "_personalShortcuts"), List(Of SilaWorkspaceShortcutDefinition)).Select(Function(s) s.Caption).ToList()
     End Function
 
-    <Fact(Skip:="Fails here, alone as in the full run: after the star's click it still offers «إضافة إلى اختصاراتي» and no message is shown; the cause was not found.")>
+    <Fact>
     Public Sub WorkspaceShortcutPinnedFromTheRibbonIsListed()
         SignedInCompany.Ensure()
         InTheWorkspace(Sub(main)
-                           ' The company info command run from the settings module of the home page (behind the licence).
+                           ' The company info command run from the settings module of the home page (behind the licence); its screen
+                           ' stays open, as the star pins the screen open in the workspace.
                            Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
                            Dim modules = CType(GetType(FrmMain).GetMethod("GetAuthorizedWorkspaceModulesSnapshot", flags).Invoke(main, Nothing), List(Of VelratoWorkspaceModuleDefinition))
                            Dim command = modules.SelectMany(Function(m) m.Groups).SelectMany(Function(g) g.Commands).First(Function(c) c.SourceItem IsNot Nothing AndAlso c.SourceItem.Name = "BarInfo")
                            Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
                            answer.SetValue(Nothing, New Func(Of String, Boolean?)(Function(tag) True))
                            Try
-                               Boxes(Sub() GetType(FrmMain).GetMethod("ExecuteWorkspaceHomeCommandDirect", flags).Invoke(main, {command}))
+                               Boxes(Sub() GetType(FrmMain).GetMethod("ExecuteWorkspaceHomeCommandDirect", flags).Invoke(main, {command}), GetType(FrmInfo))
                            Finally
                                answer.SetValue(Nothing, Nothing)
                            End Try
@@ -500,6 +534,7 @@ Public Class AdminJobTests
                                      While star.Caption <> "إضافة إلى اختصاراتي" AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
                                  End Sub)
                            Assert.DoesNotContain(command.Caption, MyShortcuts(main))
+                           For Each info In Application.OpenForms.OfType(Of FrmInfo)().ToList() : Boxes(AddressOf info.Close) : Next
                        End Sub)
     End Sub
 
@@ -956,6 +991,118 @@ Public Class AdminJobTests
             VelratoWorkspacePerformanceOptions.StopRecording()
             setting.Close()
             user.SetValue(Nothing, was)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub BooksChosenForAGroupsFunctionAreSavedWithTheGroup()
+        SignedInCompany.Ensure()
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        ' The books of the first function that has books, opened with its books button; the first book ticked alone.
+        Dim entryOf = Function(security As FrmSecurity) CType(Member(security, "PermissionFunctions"), DevExpress.XtraGrid.GridControl).DataSource
+        Dim openBooks = Function(security As FrmSecurity, caption As String, tick As Boolean) As List(Of String)
+                            Dim entries = CType(entryOf(security), IList).Cast(Of Object)().ToList()
+                            Dim entry = entries.First(Function(x) If(caption Is Nothing, CStr(Member(x, "BookSummary")).StartsWith("الدفاتر ("), CStr(Member(x, "Caption")) = caption))
+                            Dim view = CType(Member(security, "PermissionFunctionsView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            view.FocusedRowHandle = view.GetRowHandle(entries.IndexOf(entry))
+                            Dim seen As New List(Of String) From {CStr(Member(entry, "Caption")), CStr(Member(entry, "BookSummary"))}
+                            Using books As New Timer With {.Interval = 100}
+                                AddHandler books.Tick, Sub()
+                                                           For Each f In Application.OpenForms.OfType(Of FrmPermissionBooks)().ToList()
+                                                               books.Stop()
+                                                               If tick Then
+                                                                   CType(Member(f, "BtnClear"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                   f.Selection.Rows(0)("Assigned") = True
+                                                               End If
+                                                               seen.Add(String.Join(",", f.Selection.Rows.Cast(Of DataRow)().Where(Function(r) CBool(r("Assigned"))).Select(Function(r) CStr(r("SheetName")))))
+                                                               If tick Then CType(Member(f, "BtnApply"), DevExpress.XtraEditors.SimpleButton).PerformClick() Else f.Close()
+                                                           Next
+                                                       End Sub
+                                books.Start()
+                                seen.AddRange(Boxes(Sub() GetType(FrmSecurity).GetMethod("PermissionBooksEditor_ButtonClick", flags).Invoke(security, {Nothing, Nothing}), GetType(FrmPermissionBooks)))
+                            End Using
+                            Return seen
+                        End Function
+        Using main As New FrmMain()
+            Dim security = SalesJobTests.Open(Of FrmSecurity)(main, "BarSecurity")
+            ' No group name yet: the screen's message, and no books window.
+            Dim refused = openBooks(security, Nothing, False)
+            Assert.True(refused.Count = 3 AndAlso refused(2).Contains("الرجاء اختيار مجموعة أو كتابة اسم مجموعة جديدة أولاً"), String.Join(" | ", refused))
+            Find(Of Control)(security, "GroupName").Text = "Book keepers"
+            Dim chosen = openBooks(security, refused(0), True)
+            Assert.True(chosen.Count = 3 AndAlso chosen(2) <> "" AndAlso Not chosen(2).Contains(","), String.Join(" | ", chosen))
+            Dim saved = Boxes(Sub() Click(security, "BtnSave"))
+            Dim group = CLng(Val(Find(Of Control)(security, "GroupNo").Text))
+            security.Close()
+            Assert.True(group > 0, String.Join(" | ", saved))
+            ' The group loaded again (as its search returns it): the function shows one book, the one ticked.
+            security = SalesJobTests.Open(Of FrmSecurity)(main, "BarSecurity")
+            Boxes(Sub() GetType(FrmSecurity).GetMethod("LoadSecurityGroup", flags).Invoke(security, {CDec(group)}))
+            Dim again = openBooks(security, refused(0), False)
+            security.Close()
+            Assert.True(again(1).StartsWith("الدفاتر (1 / ") AndAlso again(2) = chosen(2), String.Join(" | ", again))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OrderWorkflowSetUpInItsWizardIsSwitchedOnWithItsBooks()
+        ' On a company of its own (switching the workflow on changes the books the shared company's tests use).
+        Dim database = "JobWizard" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        HospitalCompany.MadeInWizard("Order wizard job test", database)
+        Try
+            HospitalCompany.SignIn(database)
+            Dim setting As New FrmSetting()
+            Boxes(AddressOf setting.Show)
+            ' The settings' wizard button; in the wizard, «تنفيذ التهيئة» with no scope chosen is refused with its message;
+            ' with purchases and sales chosen, the plan runs (its question answered Yes) and the wizard closes.
+            Dim finished = False, failure As Exception = Nothing
+            Dim button = CType(Member(setting, "OrderWorkflowSetupButton"), DevExpress.XtraEditors.SimpleButton), page As Control = button
+            While page IsNot Nothing
+                If TypeOf page Is DevExpress.XtraTab.XtraTabPage Then CType(page.Parent, DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(page, DevExpress.XtraTab.XtraTabPage)
+                page = page.Parent
+            End While
+            Using driver As New Timer With {.Interval = 100}
+                AddHandler driver.Tick, Sub()
+                                            For Each w In Application.OpenForms.OfType(Of FrmOrderWorkflowSetupWizard)().Where(Function(x) x.Visible).ToList()
+                                                driver.Stop()
+                                                w.BeginInvoke(New MethodInvoker(Sub()
+                                                                                    Try
+                                                                                        Dim scope = CType(Member(w, "ScopeRadio"), DevExpress.XtraEditors.RadioGroup)
+                                                                                        Dim steps = CType(Member(w, "Steps"), DevExpress.XtraTab.XtraTabControl)
+                                                                                        While steps.SelectedTabPageIndex < steps.TabPages.Count - 1 : CType(Member(w, "BtnNext"), DevExpress.XtraEditors.SimpleButton).PerformClick() : End While
+                                                                                        scope.SelectedIndex = -1
+                                                                                        CType(Member(w, "BtnExecute"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                                        scope.SelectedIndex = 0
+                                                                                        CType(Member(w, "BtnExecute"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                                                                                        If w.DialogResult <> DialogResult.OK Then failure = New InvalidOperationException(CType(Member(w, "StatusLine"), Control).Text) : w.Close()
+                                                                                    Catch ex As Exception
+                                                                                        failure = ex
+                                                                                        w.Close()
+                                                                                    End Try
+                                                                                    finished = True
+                                                                                End Sub))
+                                            Next
+                                        End Sub
+                driver.Start()
+                Dim yes = Function(f As Form) As Boolean
+                              ' The wizard's own question is answered Yes.
+                              If Not f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Any(Function(x) x.FieldType Is GetType(String) AndAlso CStr(x.GetValue(f)) = "تنفيذ التهيئة الآن؟") Then Return False
+                              f.DialogResult = DialogResult.Yes
+                              Return True
+                          End Function
+                Dim said = SalesJobTests.Boxes(AddressOf button.PerformClick, Function() finished, pick:=Function(f) TypeOf f Is FrmOrderWorkflowSetupWizard OrElse yes(f))
+                Assert.True(failure Is Nothing AndAlso said.Contains("اختر نطاق الدورة.") AndAlso said.Contains("تم تشغيل دورة الأوامر."), said & " " & CStr(failure?.ToString()))
+                Assert.False(Application.OpenForms.OfType(Of FrmOrderWorkflowSetupWizard)().Any(), said)
+            End Using
+            setting.Close()
+            ' The settings screen opened again shows the workflow on; the company's books are in the workflow.
+            setting = New FrmSetting()
+            Boxes(AddressOf setting.Show)
+            Assert.True(CType(Member(setting, "OrderWorkflowToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn)
+            setting.Close()
+            Assert.True(CInt(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetValue("SELECT COUNT(*) AS n FROM TblSheet WHERE OrderWorkflow = 1 AND ISNULL(Del,0) <> 1", "n")) > 0)
+        Finally
+            HospitalCompany.SignIn(SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("Database"))
+            HospitalCompany.Dropped(database)
         End Try
     End Sub
 End Class
