@@ -484,6 +484,61 @@ Public Class ArchiveJobTests
     End Sub
 
     <Fact>
+    Public Sub BranchSetUpThroughItsWizardIsListedAndChosenInTheSwitchChooser()
+        OnBranches(Sub(main)
+                       Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
+                       Dim card = Application.OpenForms.OfType(Of FrmBranch)().Single()
+                       If CType(Member(card, "BranchName"), Control).Text <> "" Then Windows(AddressOf CType(Member(card, "BtnNew"), Button).PerformClick)
+                       CType(Member(card, "BranchName"), Control).Text = "Suez branch"
+                       CType(Member(card, "BranchNo"), Control).Text = "5"
+                       ' Saved, the card offers to set the branch up now: yes. The wizard's steps are walked; its first book's
+                       ' name is blanked (refused with the wizard's message), then typed again and the setup run, the company's
+                       ' own books left shared.
+                       Dim told As New List(Of String), walked As New List(Of String), summary = ""
+                       Dim answer = Sub(box As Form)
+                                        Dim text = String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) x.GetValue(box)).Concat(All(box).Select(Function(c) c.Text)))
+                                        told.Add(text)
+                                        box.DialogResult = If(text.Contains("هل تهيّئ الفرع الآن") OrElse text.Contains("تنفيذ تهيئة الفرع"), DialogResult.Yes, If(text.Contains("دفاتر الشركة الأصلية"), DialogResult.Cancel, DialogResult.OK))
+                                    End Sub
+                       Dim seen = Windows(AddressOf CType(Member(card, "BtnSave"), Button).PerformClick, New Dictionary(Of Type, Action(Of Form)) From {
+                           {GetType(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic), answer}, {GetType(DevExpress.XtraEditors.XtraMessageBoxForm), answer},
+                           {GetType(FrmBranchSetupWizard), Sub(w)
+                                                               Dim status = CType(Member(w, "StatusLine"), Control), nextStep = CType(Member(w, "BtnNext"), Control)
+                                                               Dim books = CType(Member(w, "ViewBooks"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                               Dim name = CStr(books.GetRowCellValue(0, "Name"))
+                                                               walked.Add(status.Text)
+                                                               While nextStep.Visible
+                                                                   Press(nextStep) : walked.Add(status.Text)
+                                                               End While
+                                                               books.SetRowCellValue(0, "Name", "")
+                                                               Press(Member(w, "BtnExecute"))
+                                                               books.SetRowCellValue(0, "Name", name)
+                                                               Press(Member(w, "BtnExecute"))
+                                                               summary = CType(Member(w, "SummaryMemo"), Control).Text
+                                                               Press(Member(w, "BtnOpenBranch"))
+                                                           End Sub}})
+                       Assert.True(walked.Count = 4, String.Join(" | ", seen.Concat(told).Concat(walked)) & " / " & CType(Member(card, "StatusLabel"), Control).Text)
+                       Assert.Equal({"الخطوة 1 من 4", "الخطوة 2 من 4", "الخطوة 3 من 4", "الخطوة 4 من 4"}, walked.Select(Function(t) Left(t, 13)))
+                       Assert.Contains(told, Function(t) t.Contains("اكتب اسمًا لدفتر «"))
+                       Assert.True(summary.StartsWith("تمت تهيئة الفرع «Suez branch»."), String.Join(" | ", seen.Concat(told)) & " / " & summary)
+                       Assert.Contains("اكتملت تهيئة الفرع", CType(Member(card, "StatusLabel"), Control).Text)
+                       Dim view = CType(Member(card, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                       Assert.Contains("Suez branch", Enumerable.Range(0, view.RowCount).Select(Function(r) CStr(view.GetRowCellValue(r, "BranchName"))))
+                       card.Close()
+                       ' The switch-branch chooser offers it; picked, the session works in it.
+                       For Each stray In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not TypeOf f Is FrmMain AndAlso Not TypeOf f Is FrmLogin).ToList()
+                           stray.Close()
+                       Next
+                       Windows(AddressOf CType(Member(main, "BarSwitchBranch"), DevExpress.XtraBars.BarItem).PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmChooseBranch), Sub(f)
+                           Dim branches = CType(Member(f, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                           branches.FocusedRowHandle = Enumerable.Range(0, branches.RowCount).First(Function(r) CStr(branches.GetRowCellValue(r, "BranchName")) = "Suez branch")
+                           CType(Member(f, "BtnEnter"), Button).PerformClick()
+                       End Sub}})
+                       Assert.Equal("Suez branch", CStr(Session("CurrentBranchName")))
+                   End Sub)
+    End Sub
+
+    <Fact>
     Public Sub BranchReportsCompareTheSavedBranches()
         OnBranches(Sub(main)
                        Windows(AddressOf CType(Member(main, "BarBranchReports"), DevExpress.XtraBars.BarItem).PerformClick)
