@@ -304,10 +304,14 @@ IF COL_LENGTH(N'dbo.TblBranch', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblBranc
 
 --[TblBranchMigrationRow]
 IF OBJECT_ID(N'dbo.TblBranchMigrationRow', N'U') IS NULL CREATE TABLE [dbo].[TblBranchMigrationRow] (
-    [RunID] uniqueidentifier NULL,
-    [TableCode] nvarchar(250) NULL)
-IF COL_LENGTH(N'dbo.TblBranchMigrationRow', N'RunID') IS NULL ALTER TABLE [dbo].[TblBranchMigrationRow] ADD [RunID] uniqueidentifier NULL
-IF COL_LENGTH(N'dbo.TblBranchMigrationRow', N'TableCode') IS NULL ALTER TABLE [dbo].[TblBranchMigrationRow] ADD [TableCode] nvarchar(250) NULL
+    [RunID] bigint NULL,
+    [TableCode] int NULL,
+    [RowKey] bigint NULL,
+    [BranchID] bigint NULL)
+IF COL_LENGTH(N'dbo.TblBranchMigrationRow', N'RunID') IS NULL ALTER TABLE [dbo].[TblBranchMigrationRow] ADD [RunID] bigint NULL
+IF COL_LENGTH(N'dbo.TblBranchMigrationRow', N'TableCode') IS NULL ALTER TABLE [dbo].[TblBranchMigrationRow] ADD [TableCode] int NULL
+IF COL_LENGTH(N'dbo.TblBranchMigrationRow', N'RowKey') IS NULL ALTER TABLE [dbo].[TblBranchMigrationRow] ADD [RowKey] bigint NULL
+IF COL_LENGTH(N'dbo.TblBranchMigrationRow', N'BranchID') IS NULL ALTER TABLE [dbo].[TblBranchMigrationRow] ADD [BranchID] bigint NULL
 
 --[TblBranchMigrationRun]
 IF OBJECT_ID(N'dbo.TblBranchMigrationRun', N'U') IS NULL CREATE TABLE [dbo].[TblBranchMigrationRun] (

@@ -539,6 +539,67 @@ Public Class ArchiveJobTests
     End Sub
 
     <Fact>
+    Public Sub CostCentresJournalEntriesAreCopiedToTheBranchesTheyAreMappedTo()
+        SignedInCompany.Ensure()
+        ' Two cost centres (BarTreeCost) and, before the company works in branches, a journal entry whose expense line
+        ' carries each.
+        Dim mark = Guid.NewGuid().ToString("N").Substring(0, 6), centres = {"Workshop " & mark, "Showroom " & mark}
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "مراكز التكلفة"}, Sub()
+            For Each centre In centres
+                Dim costCard = LedgerJobTests.Open(Of FrmTreeCost)("BarTreeCost")
+                LedgerJobTests.Type(costCard.Controls.Find("TreeCostName", True).Single(), centre)
+                Assert.Equal("", LedgerJobTests.Boxes(AddressOf CType(costCard.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick))
+                LedgerJobTests.Boxes(AddressOf costCard.Close)
+                Dim journal = LedgerJobTests.Open(Of FrmQaidMaly)("BarQaidMaly")
+                journal.Controls.Find("QaidNote", True).Single().Text = "Supplies for " & centre
+                AccountsJobTests.TypeLine(journal, "3112", "Currma", 90D)
+                Dim lines = CType(Member(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                lines.FocusedRowHandle = 0
+                lines.FocusedColumn = lines.Columns("TreeCostName")
+                Assert.Equal("", LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(CType(Member(journal, "GridControl1"), Control), Keys.Down), centre))
+                AccountsJobTests.TypeLine(journal, "1111", "Currda", 90D)
+                LedgerJobTests.Click(journal, "BtnQaidDon")
+                LedgerJobTests.Boxes(AddressOf journal.Close)
+            Next
+        End Sub)
+        OnBranches(Sub(main)
+                       Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
+                       Dim card = Application.OpenForms.OfType(Of FrmBranch)().Single()
+                       ' «نسخ الفروع من مراكز التكلفة»: a preview with no cost centre mapped is refused with the screen's message;
+                       ' the workshop mapped to Cairo and the showroom to Giza, previewed and copied (its question answered yes).
+                       Dim refused = "", previewed = "", copied = "", byBranch As New List(Of String), lastRun = ""
+                       Dim migrate = Sub(f As Form)
+                                         Dim map = CType(Member(f, "MappingView"), DevExpress.XtraGrid.Views.Grid.GridView), label = CType(Member(f, "StatusLabel"), Control)
+                                         Dim branches = CType(CType(Member(f, "BranchLookup"), DevExpress.XtraEditors.Repository.RepositoryItemLookUpEdit).DataSource, DataTable)
+                                         If lastRun = "" AndAlso copied <> "" Then lastRun = label.Text : f.Close() : Return
+                                         For r = 0 To map.RowCount - 1 : map.SetRowCellValue(r, "BranchID", DBNull.Value) : Next
+                                         Press(Member(f, "BtnPreview"))
+                                         refused = label.Text
+                                         For Each pair In {({centres(0), "Cairo branch"}), ({centres(1), "Giza branch"})}
+                                             Dim row = Enumerable.Range(0, map.RowCount).Single(Function(r) CStr(map.GetRowCellValue(r, "TreeCostName")) = pair(0))
+                                             map.SetRowCellValue(row, "BranchID", branches.AsEnumerable().Single(Function(b) CStr(b("BranchName")) = pair(1))("BranchID"))
+                                         Next
+                                         Press(Member(f, "BtnPreview"))
+                                         previewed = label.Text
+                                         Dim shown = CType(Member(f, "PreviewView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                         byBranch.AddRange(Enumerable.Range(0, shown.RowCount).Select(Function(r) CStr(shown.GetRowCellValue(r, "BranchName")) & ": " & CStr(shown.GetRowCellValue(r, "Journals"))))
+                                         Press(Member(f, "BtnExecute"))
+                                         copied = label.Text
+                                         f.Close()
+                                     End Sub
+                       Dim answers As New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmBranchMigrate), migrate}, {GetType(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic), Sub(box) box.DialogResult = DialogResult.Yes}}
+                       Dim seen = Windows(AddressOf CType(Member(card, "BtnMigrate"), Button).PerformClick, answers)
+                       Assert.Equal("اختر فرعًا لمركز تكلفة واحد على الأقل.", refused)
+                       Assert.True(previewed.StartsWith("المعاينة: "), String.Join(" | ", seen) & " / " & previewed)
+                       Assert.Equal({"Cairo branch: 1", "Giza branch: 1"}, byBranch)
+                       Assert.True(copied.StartsWith("تم: كُتب الفرع على "), String.Join(" | ", seen) & " / " & copied)
+                       ' Opened again, the screen names the copy just run.
+                       Windows(AddressOf CType(Member(card, "BtnMigrate"), Button).PerformClick, answers)
+                       Assert.StartsWith("آخر عملية نسخ: رقم " & Text.RegularExpressions.Regex.Match(copied, "العملية (\d+)").Groups(1).Value & " ", lastRun)
+                   End Sub)
+    End Sub
+
+    <Fact>
     Public Sub BranchReportsCompareTheSavedBranches()
         OnBranches(Sub(main)
                        Windows(AddressOf CType(Member(main, "BarBranchReports"), DevExpress.XtraBars.BarItem).PerformClick)

@@ -186,8 +186,10 @@ CREATE TABLE [dbo].[TblBranch] (
 GO
 
 CREATE TABLE [dbo].[TblBranchMigrationRow] (
-    [RunID] uniqueidentifier NULL,
-    [TableCode] nvarchar(250) NULL
+    [RunID] bigint NULL,
+    [TableCode] int NULL,
+    [RowKey] bigint NULL,
+    [BranchID] bigint NULL
 )
 GO
 

@@ -418,7 +418,8 @@ namespace SqlServerStandIn.Translation
                 case "SCHEMA_NAME": return "tsql.schema_name(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "DB_ID": return "tsql.db_id(" + (args.Count > 0 ? A(0) : "NULL") + ")";
                 case "DB_NAME": return "tsql.db_name(" + (args.Count > 0 ? A(0) : "NULL") + ")";
-                case "SERVERPROPERTY": return "tsql.serverproperty(" + A(0) + ")";
+                // The instance's default backup folder (where BACKUP DATABASE … TO DISK writes through pg_dump) is this machine's temporary folder.
+                case "SERVERPROPERTY": return "coalesce(tsql.serverproperty(" + A(0) + "), CASE WHEN lower(" + A(0) + "::text) = 'instancedefaultbackuppath' THEN '" + System.IO.Path.GetTempPath().Replace("'", "''") + "' END)";
                 case "DATABASEPROPERTYEX": return "tsql.databasepropertyex(" + A(0) + ", " + A(1) + ")";
                 case "IS_SRVROLEMEMBER": return "tsql.is_srvrolemember(" + All() + ")";
                 case "IS_MEMBER": return "tsql.is_member(" + A(0) + ")";
