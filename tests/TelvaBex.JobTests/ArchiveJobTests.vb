@@ -492,8 +492,9 @@ Public Class ArchiveJobTests
                        CType(Member(card, "BranchName"), Control).Text = "Suez branch"
                        CType(Member(card, "BranchNo"), Control).Text = "5"
                        ' Saved, the card offers to set the branch up now: yes. The wizard's steps are walked; its first book's
-                       ' name is blanked (refused with the wizard's message), then typed again and the setup run, the company's
-                       ' own books left shared.
+                       ' name is blanked (refused with the wizard's message), then typed again; the books are left out (books of
+                       ' a branch would change what the journal and invoice screens of later tests open), and the setup makes
+                       ' the branch's cost centre and store.
                        Dim told As New List(Of String), walked As New List(Of String), summary = ""
                        Dim answer = Sub(box As Form)
                                         Dim text = String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) x.GetValue(box)).Concat(All(box).Select(Function(c) c.Text)))
@@ -513,6 +514,7 @@ Public Class ArchiveJobTests
                                                                books.SetRowCellValue(0, "Name", "")
                                                                Press(Member(w, "BtnExecute"))
                                                                books.SetRowCellValue(0, "Name", name)
+                                                               For r = 0 To books.RowCount - 1 : books.SetRowCellValue(r, "Include", False) : Next
                                                                Press(Member(w, "BtnExecute"))
                                                                summary = CType(Member(w, "SummaryMemo"), Control).Text
                                                                Press(Member(w, "BtnOpenBranch"))
@@ -521,6 +523,8 @@ Public Class ArchiveJobTests
                        Assert.Equal({"الخطوة 1 من 4", "الخطوة 2 من 4", "الخطوة 3 من 4", "الخطوة 4 من 4"}, walked.Select(Function(t) Left(t, 13)))
                        Assert.Contains(told, Function(t) t.Contains("اكتب اسمًا لدفتر «"))
                        Assert.True(summary.StartsWith("تمت تهيئة الفرع «Suez branch»."), String.Join(" | ", seen.Concat(told)) & " / " & summary)
+                       Assert.Contains("مركز التكلفة: أُنشئ", summary)
+                       Assert.Contains("المخزن: أُنشئ", summary)
                        Assert.Contains("اكتملت تهيئة الفرع", CType(Member(card, "StatusLabel"), Control).Text)
                        Dim view = CType(Member(card, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
                        Assert.Contains("Suez branch", Enumerable.Range(0, view.RowCount).Select(Function(r) CStr(view.GetRowCellValue(r, "BranchName"))))
