@@ -597,6 +597,8 @@ Public Class ArchiveJobTests
                        Assert.True(previewed.StartsWith("المعاينة: "), String.Join(" | ", seen) & " / " & previewed)
                        Assert.Equal({"Cairo branch: 1", "Giza branch: 1"}, byBranch)
                        Assert.True(copied.StartsWith("تم: كُتب الفرع على "), String.Join(" | ", seen) & " / " & copied)
+                       ' The copy's backup of the company, which the status names, is not kept.
+                       IO.File.Delete(copied.Substring(copied.IndexOf("النسخة الاحتياطية: ") + "النسخة الاحتياطية: ".Length))
                        ' Opened again, the screen names the copy just run.
                        Windows(AddressOf CType(Member(card, "BtnMigrate"), Button).PerformClick, answers)
                        Assert.StartsWith("آخر عملية نسخ: رقم " & Text.RegularExpressions.Regex.Match(copied, "العملية (\d+)").Groups(1).Value & " ", lastRun)

@@ -980,8 +980,8 @@ Public Class YearEndCompany
     Public Sub Dispose() Implements IDisposable.Dispose
         HospitalCompany.SignIn(SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("Database"))
         HospitalCompany.Dropped(Database)
-        ' The closing's backups, where the program puts them when the server names no backup folder.
-        Dim backups = IO.Path.Combine(Application.StartupPath, "DATA")
+        ' The closing's backups, in the backup folder the server names (the stand-in's: this machine's temporary folder).
+        Dim backups = IO.Path.GetTempPath()
         If IO.Directory.Exists(backups) Then Array.ForEach(IO.Directory.GetFiles(backups, "Fiscal*_" & Database & "_*.bak"), AddressOf IO.File.Delete)
     End Sub
 End Class
