@@ -367,7 +367,7 @@ namespace SqlServerStandIn
                     result = new PgResult { Columns = new List<Column>() };
                     for (int i = 0; i < rd.FieldCount; i++)
                         result.Columns.Add(new Column { Name = names != null && i < names.Count ? names[i] : rd.GetName(i) == "?column?" ? "" : rd.GetName(i) });
-                    sources = names == null ? rd.GetColumnSchema().Select(d => ((long)d.TableOID, (int)(d.ColumnAttributeNumber ?? 0))).ToList() : null;
+                    sources = rd.GetColumnSchema().Select(d => ((long)d.TableOID, (int)(d.ColumnAttributeNumber ?? 0))).ToList();
                     while (rd.Read())
                     {
                         var row = new object[rd.FieldCount];
@@ -385,7 +385,7 @@ namespace SqlServerStandIn
                 } while (rd.NextResult());
                 result.Affected = rd.RecordsAffected >= 0 ? rd.RecordsAffected : result.Rows.Count;
                 rd.Close();
-                if (sources != null && sources.Any(x => x.Table != 0)) DeclaredNames(c, result, sources);
+                if (sources != null && sources.Any(x => x.Table != 0) && (names == null || result.Columns.Any(x => x is { Type: 0x26, Size: 2 }))) DeclaredNames(c, result, sources, names == null);
                 return result;
             }
             catch (PostgresException e) when (!e.SqlState.StartsWith("57P")) { throw Errors.From(e, sql); }
@@ -403,15 +403,19 @@ namespace SqlServerStandIn
             Execute(Connection(), "SELECT tsql.column_type(a.attrelid, a.attnum) FROM pg_attribute a WHERE a.attrelid = to_regclass($1) AND a.attname = lower($2)",
                 new object[] { table, column }).Rows.FirstOrDefault()?[0] as string;
 
-        /// <summary>Table columns of a SELECT * answer with the names the table declared them with (kept in their comments).</summary>
-        static void DeclaredNames(NpgsqlConnection c, PgResult result, List<(long Table, int Attribute)> sources)
+        /// <summary>Table columns of a SELECT * answer with the names the table declared them with (kept in their comments), and
+        /// a table column declared tinyint answers as tinyint (PostgreSQL keeps it as smallint), plain, aliased or through joins.</summary>
+        static void DeclaredNames(NpgsqlConnection c, PgResult result, List<(long Table, int Attribute)> sources, bool rename)
         {
-            using var cmd = new NpgsqlCommand("SELECT split_part(col_description(x.t::oid, x.a), E'\\t', 1) FROM unnest($1::bigint[], $2::int[]) WITH ORDINALITY AS x(t, a, n) ORDER BY x.n", c);
+            using var cmd = new NpgsqlCommand("SELECT split_part(col_description(x.t::oid, x.a), E'\\t', 1), x.a > 0 AND tsql.column_type(x.t::oid, x.a::smallint) = 'tinyint' FROM unnest($1::bigint[], $2::int[]) WITH ORDINALITY AS x(t, a, n) ORDER BY x.n", c);
             cmd.Parameters.Add(new NpgsqlParameter { Value = sources.Select(x => x.Table).ToArray() });
             cmd.Parameters.Add(new NpgsqlParameter { Value = sources.Select(x => x.Attribute).ToArray() });
             using var rd = cmd.ExecuteReader();
             for (int i = 0; rd.Read() && i < result.Columns.Count; i++)
-                if (!rd.IsDBNull(0) && rd.GetString(0).Equals(result.Columns[i].Name, StringComparison.OrdinalIgnoreCase)) result.Columns[i].Name = rd.GetString(0);
+            {
+                if (rename && !rd.IsDBNull(0) && rd.GetString(0).Equals(result.Columns[i].Name, StringComparison.OrdinalIgnoreCase)) result.Columns[i].Name = rd.GetString(0);
+                if (!rd.IsDBNull(1) && rd.GetBoolean(1) && result.Columns[i] is { Type: 0x26, Size: 2 } col) col.Size = 1;
+            }
         }
 
         static object ReadValue(NpgsqlDataReader rd, int i)
