@@ -912,7 +912,7 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -978,7 +978,7 @@ IF COL_LENGTH(N'dbo.TblEsal', N'Del') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [D
 IF COL_LENGTH(N'dbo.TblEsal', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1119,7 +1119,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentDateSadad] datetime NULL,
     [DocumentDateTaslem] datetime NULL,
@@ -1217,7 +1217,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'Del') IS NULL ALTER TABLE [dbo].[TblFatora] AD
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateTaslem] datetime NULL
@@ -1562,7 +1562,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -1596,7 +1596,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'Del') IS NULL ALTER TABLE [dbo].[TblFina
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1646,7 +1646,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -1682,7 +1682,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'Del') IS NULL ALTER TABLE [dbo].[TblGarm
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -5249,7 +5249,7 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentID] bigint NULL DEFAULT 0,
     [DocumentNo] nvarchar(200) NULL,
@@ -5282,7 +5282,7 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'Del') IS NULL ALTER TABLE [dbo].[TblQaidNo] AD
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentNo] nvarchar(200) NULL
@@ -6353,7 +6353,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -6427,7 +6427,7 @@ IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DisplayName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditTime] time NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditUser] bigint NULL DEFAULT 0
