@@ -916,7 +916,7 @@ IF OBJECT_ID(N'dbo.TblEsal', N'U') IS NULL CREATE TABLE [dbo].[TblEsal] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -982,7 +982,7 @@ IF COL_LENGTH(N'dbo.TblEsal', N'Del') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [D
 IF COL_LENGTH(N'dbo.TblEsal', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblEsal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblEsal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblEsal', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblEsal', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblEsal] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1123,7 +1123,7 @@ IF OBJECT_ID(N'dbo.TblFatora', N'U') IS NULL CREATE TABLE [dbo].[TblFatora] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentDateSadad] datetime NULL,
     [DocumentDateTaslem] datetime NULL,
@@ -1221,7 +1221,7 @@ IF COL_LENGTH(N'dbo.TblFatora', N'Del') IS NULL ALTER TABLE [dbo].[TblFatora] AD
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatora', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateSadad') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateSadad] datetime NULL
 IF COL_LENGTH(N'dbo.TblFatora', N'DocumentDateTaslem') IS NULL ALTER TABLE [dbo].[TblFatora] ADD [DocumentDateTaslem] datetime NULL
@@ -1566,7 +1566,7 @@ IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NULL CREATE TABLE [dbo].[TblFinanc
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -1600,7 +1600,7 @@ IF COL_LENGTH(N'dbo.TblFinancialTxn', N'Del') IS NULL ALTER TABLE [dbo].[TblFina
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblFinancialTxn', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFinancialTxn] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1650,7 +1650,7 @@ IF OBJECT_ID(N'dbo.TblGarmetraAmal', N'U') IS NULL CREATE TABLE [dbo].[TblGarmet
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentNo] nvarchar(200) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
@@ -1686,7 +1686,7 @@ IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'Del') IS NULL ALTER TABLE [dbo].[TblGarm
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentNo] nvarchar(200) NULL
 IF COL_LENGTH(N'dbo.TblGarmetraAmal', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblGarmetraAmal] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -5253,7 +5253,7 @@ IF OBJECT_ID(N'dbo.TblQaidNo', N'U') IS NULL CREATE TABLE [dbo].[TblQaidNo] (
     [DeleteDate] date NULL,
     [DeleteTime] time(7) NULL,
     [DeleteUser] bigint NULL DEFAULT 0,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [DocumentDate] datetime NULL,
     [DocumentID] bigint NULL DEFAULT 0,
     [DocumentNo] nvarchar(200) NULL,
@@ -5286,7 +5286,7 @@ IF COL_LENGTH(N'dbo.TblQaidNo', N'Del') IS NULL ALTER TABLE [dbo].[TblQaidNo] AD
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DeleteDate] date NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DeleteTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DeleteUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentDate') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentID') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblQaidNo', N'DocumentNo') IS NULL ALTER TABLE [dbo].[TblQaidNo] ADD [DocumentNo] nvarchar(200) NULL
@@ -6357,7 +6357,7 @@ IF OBJECT_ID(N'dbo.TblTree', N'U') IS NULL CREATE TABLE [dbo].[TblTree] (
     [ContCode] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
     [DisplayName] nvarchar(250) NULL,
-    [DocumentClassification] tinyint NULL DEFAULT 0,
+    [DocumentClassification] smallint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time NULL,
     [EditUser] bigint NULL DEFAULT 0,
@@ -6431,7 +6431,7 @@ IF COL_LENGTH(N'dbo.TblTree', N'ChShowInAllTreeCost') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblTree', N'ContCode') IS NULL ALTER TABLE [dbo].[TblTree] ADD [ContCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblTree', N'Del') IS NULL ALTER TABLE [dbo].[TblTree] ADD [Del] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'DisplayName') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DisplayName] nvarchar(250) NULL
-IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] tinyint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblTree', N'DocumentClassification') IS NULL ALTER TABLE [dbo].[TblTree] ADD [DocumentClassification] smallint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblTree', N'EditDate') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditTime') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditTime] time NULL
 IF COL_LENGTH(N'dbo.TblTree', N'EditUser') IS NULL ALTER TABLE [dbo].[TblTree] ADD [EditUser] bigint NULL DEFAULT 0
