@@ -2014,6 +2014,7 @@ Public Module TelvaBexAlertCenterService
     Private Function SafeObjectDecimal(value As Object) As Decimal
         Try
             If value Is Nothing OrElse value Is DBNull.Value Then Return 0D
+            If TypeOf value Is Boolean Then Return If(CBool(value), 1D, 0D)
             Dim result As Decimal
             If Decimal.TryParse(Convert.ToString(value, CultureInfo.InvariantCulture), NumberStyles.Any, CultureInfo.InvariantCulture, result) Then Return result
             If Decimal.TryParse(Convert.ToString(value, CultureInfo.CurrentCulture), NumberStyles.Any, CultureInfo.CurrentCulture, result) Then Return result

@@ -814,6 +814,45 @@ Public Class AdminJobTests
                             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub WarningsButtonShowsAPendingJournalInTheAlertsCentre()
+        SignedInCompany.Ensure()
+        ' A journal saved as pending (waiting) by the admin, taken out again at the end.
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Dim journal As New SqlClient.SqlCommand("DECLARE @s bigint = (SELECT TOP (1) SheetID FROM dbo.TblSheet WHERE DocumentType = 11 AND Del <> 1 ORDER BY SheetID); " &
+            "INSERT dbo.TblQaidNo (DocumentType, DocumentID, DocumentNo, DocumentDate, SaveUser, Del, DocumentWait) VALUES (@s, 0, N'PJ-77', @day, 1, 0, 1); SELECT SCOPE_IDENTITY()", New SqlClient.SqlConnection(company))
+        journal.Parameters.AddWithValue("@day", Date.Today)
+        journal.Connection.Open()
+        Dim qaid = CLng(journal.ExecuteScalar())
+        Dim main As New FrmMain()
+        ' Behind the licence (the journal's module), only inside the test.
+        SalesJobTests.Licence(Function(tag) True)
+        Try
+            ' The badge's refresh, as the main window runs it, gives the warnings button its count (the window is not shown here).
+            Dim button = CType(Member(main, "BtnWarning"), DevExpress.XtraEditors.SimpleButton)
+            GetType(FrmMain).GetMethod("RefreshSystemAlertsBadgeAsync", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(main, Nothing)
+            Dim until = Now.AddSeconds(60)
+            While Not button.ToolTip.Contains("(") AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
+            Assert.StartsWith("تنبيهات النظام (", button.ToolTip)
+            Dim shown = Boxes(Sub() GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(button, {EventArgs.Empty}), GetType(FrmSystemAlertsCenter))
+            Dim centre = Application.OpenForms.OfType(Of FrmSystemAlertsCenter)().SingleOrDefault()
+            Assert.True(centre IsNot Nothing, String.Join(" | ", shown))
+            Dim view = CType(Member(centre, "GridViewDataQuality"), DevExpress.XtraGrid.Views.Grid.GridView)
+            until = Now.AddSeconds(60)
+            While view.DataRowCount = 0 AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
+            Dim rows = Enumerable.Range(0, view.DataRowCount).Select(Function(r) view.GetDataRow(r)).ToList()
+            Assert.Contains(rows, Function(r) CLng(r("DocumentID")) = qaid AndAlso CStr(r("AlertText")).Contains("معلق رقم PJ-77"))
+        Finally
+            SalesJobTests.Licence(Nothing)
+            For Each f In Application.OpenForms.OfType(Of FrmSystemAlertsCenter)().ToList() : f.Close() : Next
+            main.Dispose()
+            journal.CommandText = "DELETE dbo.TblQaidNo WHERE QaidID = @q"
+            journal.Parameters.AddWithValue("@q", qaid)
+            journal.ExecuteNonQuery()
+            journal.Connection.Dispose()
+        End Try
+    End Sub
+
     Private Shared Function Descendants(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
     End Function
