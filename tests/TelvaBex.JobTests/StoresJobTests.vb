@@ -944,7 +944,7 @@ Public Class StoresJobTests
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         ' A supplier's list whose headers the import doesn't know: the mapping dialog opens.
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "supplier-" & Guid.NewGuid().ToString("N") & ".csv")
-        IO.File.WriteAllText(file, "Article,EAN,Pack,Buy,Sell" & vbLf & "Tile spacer 3mm,6221000000611,كيس,2,3.5" & vbLf & "Grout float,6221000000628,قطعة,11,18" & vbLf, New Text.UTF8Encoding(True))
+        IO.File.WriteAllText(file, "Article,EAN,Pack,Buy,Sell" & vbLf & "Tile spacer 3mm,6221000000611,كيس,2,3.5" & vbLf & "Rubber grout float,6221000000628,قطعة,11,18" & vbLf, New Text.UTF8Encoding(True))
         Try
             Dim card = Open(Of FrmItem)(main, "BarItem")
             Try
@@ -992,7 +992,7 @@ Public Class StoresJobTests
                 Assert.True(twice.Contains("لا يمكن ربط عمودين بنفس الحقل: «Article» و «EAN»."), shown & " | " & twice & " | " & mapped)
                 Assert.True(saved.Contains("سيتم حفظ 2 سطر"), mapped & " | " & saved)
                 ' The card finds each item by its barcode, with its unit, cost and price from the mapped columns.
-                For Each item In {({"6221000000611", "Tile spacer 3mm", "كيس", "2", "3.5"}), ({"6221000000628", "Grout float", "قطعة", "11", "18"})}
+                For Each item In {({"6221000000611", "Tile spacer 3mm", "كيس", "2", "3.5"}), ({"6221000000628", "Rubber grout float", "قطعة", "11", "18"})}
                     Click(card, "BtnNew") : Click(card, "BtnNew")
                     Boxes(Sub() Field(card, "TxtItemBarcode").GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Field(card, "TxtItemBarcode"), {EventArgs.Empty}), item(0))
                     Assert.Equal({item(1), item(2), item(3), item(4)}, {Field(card, "ItemName").Text, Field(card, "DefultUnitName").Text, CDec(Field(card, "ItemCost").Text).ToString("0.##"), CDec(Field(card, "ItemSar").Text).ToString("0.##")})
