@@ -3541,7 +3541,7 @@ IF OBJECT_ID(N'dbo.TblMarbleAccrual', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [Fingerprint] nvarchar(250) NULL,
     [JournalDocumentID] bigint NULL DEFAULT 0,
     [JournalSheetID] bigint NULL DEFAULT 0,
-    [Posted] nvarchar(250) NULL,
+    [Posted] bit NULL,
     [QaidID] bigint NULL DEFAULT 0,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3557,7 +3557,7 @@ IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'FatoraID') IS NULL ALTER TABLE [dbo].[T
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'Fingerprint') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [Fingerprint] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'JournalDocumentID') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [JournalDocumentID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'JournalSheetID') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [JournalSheetID] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'Posted') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [Posted] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'Posted') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [Posted] bit NULL
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'QaidID') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [QaidID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleAccrual', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleAccrual] ADD [SaveTime] time(7) NULL
@@ -3792,7 +3792,7 @@ IF OBJECT_ID(N'dbo.TblMarbleService', N'U') IS NULL CREATE TABLE [dbo].[TblMarbl
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [Enabled] nvarchar(250) NULL,
+    [Enabled] bit NULL,
     [SalesUnit] nvarchar(250) NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
@@ -3806,7 +3806,7 @@ IF COL_LENGTH(N'dbo.TblMarbleService', N'DeleteUser') IS NULL ALTER TABLE [dbo].
 IF COL_LENGTH(N'dbo.TblMarbleService', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleService', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleService', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleService', N'Enabled') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [Enabled] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleService', N'Enabled') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [Enabled] bit NULL
 IF COL_LENGTH(N'dbo.TblMarbleService', N'SalesUnit') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [SalesUnit] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMarbleService', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleService', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleService] ADD [SaveTime] time(7) NULL
@@ -3822,7 +3822,7 @@ IF OBJECT_ID(N'dbo.TblMarbleTechnicianRate', N'U') IS NULL CREATE TABLE [dbo].[T
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
-    [Enabled] nvarchar(250) NULL,
+    [Enabled] bit NULL,
     [SaveDate] date NULL,
     [SaveTime] time(7) NULL,
     [SaveUser] bigint NULL DEFAULT 0,
@@ -3838,7 +3838,7 @@ IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'DeleteUser') IS NULL ALTER TABLE
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [EditUser] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'Enabled') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [Enabled] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'Enabled') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [Enabled] bit NULL
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [SaveDate] date NULL
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [SaveTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMarbleTechnicianRate', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMarbleTechnicianRate] ADD [SaveUser] bigint NULL DEFAULT 0

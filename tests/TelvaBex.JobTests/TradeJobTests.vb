@@ -786,16 +786,18 @@ Public Class MarbleJobTests
                     Assert.True(before = "False اكتب الطول والعرض أولًا", before & " | " & said & " | " & dimensions.Enabled & " " & dimensions.Visibility.ToString())
                     Assert.Equal("True", after)
                     ' Saved with the invoice (it now has marble details); opened again, the line reads back its size and the note.
-                    SalesJobTests.Boxes(Sub() Return, Function() Field(invoice, "HasMarbleDetails").Text = "1")
+                    ' (the invoice's save after the editor ends its entry session first: till then a click on the item does nothing)
+                    Dim pending = invoice.GetType().GetMethod("HasPendingItemEntry", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    SalesJobTests.Boxes(Sub() Return, Function() Field(invoice, "HasMarbleDetails").Text = "1" AndAlso Not CBool(pending.Invoke(invoice, Nothing)))
                     Assert.True(Field(invoice, "HasMarbleDetails").Text = "1", said & " | " & noted)
                     Dim size = "", markup = ""
-                    editor(Sub(box)
+                    Dim reopened = editor(Sub(box)
                                Dim lines = CType(Member(box, "GridViewLines"), DevExpress.XtraGrid.Views.Grid.GridView)
                                size = CDec(lines.GetRowCellValue(0, "LengthCm")).ToString("0.##") & " × " & CDec(lines.GetRowCellValue(0, "WidthCm")).ToString("0.##")
                                markup = CStr(box.GetType().GetMethod("CurrentSketchMarkup", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, Nothing))
                                box.Close()
                            End Sub)
-                    Assert.Equal("120 × 60", size)
+                    Assert.True(size = "120 × 60", size & " | " & reopened)
                     Assert.Contains("Drill 35mm hole", markup)
                 Finally
                     SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
