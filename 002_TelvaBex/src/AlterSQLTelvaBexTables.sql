@@ -1523,7 +1523,7 @@ IF OBJECT_ID(N'dbo.TblFatoraNisba', N'U') IS NULL CREATE TABLE [dbo].[TblFatoraN
     [ItemID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [NisbaNote] nvarchar(max) NULL,
-    [NisbaQema] decimal(18,3) NULL DEFAULT 0,
+    [NisbaQema] nvarchar(250) NULL,
     [OldID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0)
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [DocumentType] bigint NULL DEFAULT 0
@@ -1532,7 +1532,7 @@ IF COL_LENGTH(N'dbo.TblFatoraNisba', N'FatoraID') IS NULL ALTER TABLE [dbo].[Tbl
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'ItemID') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [ItemID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'ItemNisbaID') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [ItemNisbaID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'NisbaNote') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [NisbaNote] nvarchar(max) NULL
-IF COL_LENGTH(N'dbo.TblFatoraNisba', N'NisbaQema') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [NisbaQema] decimal(18,3) NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblFatoraNisba', N'NisbaQema') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [NisbaQema] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'OldID') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [OldID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblFatoraNisba', N'TreeID') IS NULL ALTER TABLE [dbo].[TblFatoraNisba] ADD [TreeID] bigint NULL DEFAULT 0
 
@@ -5650,7 +5650,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShowAlbaad] decimal(18,3) NULL DEFAULT 0,
-    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowMaxUnityKmia] decimal(18,3) NULL DEFAULT 0,
     [ShowSadadForm] bit NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
     [SkipSetItemOrHesabMelsavel] bigint NULL DEFAULT 0,
@@ -5767,7 +5767,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'SheetName') IS NULL ALTER TABLE [dbo].[TblSheet
 IF COL_LENGTH(N'dbo.TblSheet', N'SheetOrderWorkflow') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SheetOrderWorkflow] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShiftID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShiftID] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowAlbaad') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowAlbaad] decimal(18,3) NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowMaxUnityKmia] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'ShowMaxUnityKmia') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowMaxUnityKmia] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowSadadForm') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowSadadForm] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'ShowUserShortCutButton') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [ShowUserShortCutButton] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'SkipCheackItemMelsavel') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [SkipCheackItemMelsavel] bit NULL DEFAULT 0

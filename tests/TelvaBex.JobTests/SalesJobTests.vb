@@ -805,6 +805,74 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    ''' <summary>A sales book of its own saved on the books screen with the named switch on; a sales invoice opened on it
+    ''' (the book picked as the invoice asks for its book).</summary>
+    Private Shared Function OnBook(main As FrmMain, book As String, switch As String) As FrmFatora
+        Dim books = Open(Of FrmSheet)(main, "BarSheet")
+        Field(books, "DocumentType").Text = "1"
+        Field(books, "DocumentTypeName").Text = CStr(Scalar("SELECT DocumentTypeName FROM TblDocumentType WHERE DocumentType=1"))
+        books.ApplyDocumentTypePages()
+        Field(books, "SheetName").Text = book
+        CType(Field(books, switch), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+        Click(books, "BtnSave")
+        books.Close()
+        Dim item = CType(Member(main, "BarFatoraPay"), DevExpress.XtraBars.BarItem)
+        Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso TradeJobTests.Listed(box, "name", book, "GridView1_KeyDown"))
+        Return Application.OpenForms.OfType(Of FrmFatora)().Single()
+    End Function
+
+    <Fact>
+    Public Sub CommissionOnALargerUnitBooksDraftInvoiceTakesARepsPercentOfItsNet()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Dim book = "Larger unit book " & Now.Ticks Mod 100000
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                ' The sales rep, saved on the representatives' card.
+                Dim rep = "Rep " & Now.Ticks Mod 100000, card = AccountCard(main, "BarMandob")
+                Try
+                    Field(card, "TreeName").Text = rep
+                    Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                Finally
+                    card.Close()
+                End Try
+                Dim invoice = OnBook(main, book, "ShowMaxUnityKmia")
+                Try
+                    ' The commissions button sits in the larger-unit group of the side panel (unfolded from its rail), shown on this
+                    ' book; a draft line of 2 × 30.
+                    Click(invoice, "BtnSidePanelRail")
+                    Assert.True(Field(invoice, "BtnFatoraNisba").Visible, "commissions hidden")
+                    Assert.DoesNotContain("تعذر", Lines(invoice, {"6221000000066", "2", "30"})(0))
+                    ' 5 % for a sales rep: adding with no account opens the reps' search, the rep picked, added again; the
+                    ' commissions list the line and total 3 (5 % of 60).
+                    Dim total = "", stage = 0, limit = Now.AddSeconds(15)
+                    Dim shown = Boxes(AddressOf CType(Field(invoice, "BtnFatoraNisba"), Button).PerformClick, Function() total <> "", pick:=
+                        Function(box)
+                            If Now > limit Then Return False
+                            If TypeOf box Is FrmSearchTree Then Return TradeJobTests.Chosen(CType(box, FrmSearchTree), rep)
+                            If Not TypeOf box Is FrmFatoraNisba Then Return False
+                            Dim add = New MethodInvoker(AddressOf CType(Field(box, "BtnAddNisba"), Button).PerformClick)
+                            If stage = 0 Then
+                                Field(box, "NisbaQema").Text = "5 %" : stage = 1 : box.BeginInvoke(add)
+                            ElseIf stage = 1 AndAlso Field(box, "TreeID").Text <> "" Then
+                                stage = 2 : box.BeginInvoke(add)
+                            ElseIf stage = 2 AndAlso CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount = 1 Then
+                                total = Field(box, "TotalQema").Text : box.Close()
+                            End If
+                            Return True
+                        End Function)
+                    Assert.True(total = "3.000", shown & " | stage " & stage & " rep " & rep & " total " & total)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>One value from the company's tables; the arguments are @p0, @p1, ….</summary>
     Friend Shared Function Scalar(sql As String, ParamArray values() As Object) As Object
         Using c As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sql, c)

@@ -884,7 +884,7 @@ CREATE TABLE [dbo].[TblFatoraNisba] (
     [ItemID] bigint NULL DEFAULT 0,
     [ItemNisbaID] bigint NULL DEFAULT 0,
     [NisbaNote] nvarchar(max) NULL,
-    [NisbaQema] decimal(18,3) NULL DEFAULT 0,
+    [NisbaQema] nvarchar(250) NULL,
     [OldID] bigint NULL DEFAULT 0,
     [TreeID] bigint NULL DEFAULT 0
 )
@@ -3605,7 +3605,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [SheetOrderWorkflow] bit NULL DEFAULT 0,
     [ShiftID] bigint NULL DEFAULT 0,
     [ShowAlbaad] decimal(18,3) NULL DEFAULT 0,
-    [ShowMaxUnityKmia] bit NULL DEFAULT 0,
+    [ShowMaxUnityKmia] decimal(18,3) NULL DEFAULT 0,
     [ShowSadadForm] bit NULL DEFAULT 0,
     [ShowUserShortCutButton] bit NULL DEFAULT 0,
     [SkipCheackItemMelsavel] bit NULL DEFAULT 0,
