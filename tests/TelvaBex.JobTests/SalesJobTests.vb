@@ -873,6 +873,57 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub FinalTableOnARestaurantBookListsTheCustomersApprovedInvoiceLines()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Dim book = "Restaurant book " & Now.Ticks Mod 100000
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim customer = "Table guest " & Now.Ticks Mod 100000, card = AccountCard(main)
+                Try
+                    Field(card, "TreeName").Text = customer
+                    Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                Finally
+                    card.Close()
+                End Try
+                Dim invoice = OnBook(main, book, "Fatora_Resturant")
+                Dim limit = Now.AddSeconds(40)
+                Dim pickCustomer = Function(box As Form) Now < limit AndAlso TypeOf box Is FrmSearchTree AndAlso TradeJobTests.Chosen(CType(box, FrmSearchTree), customer)
+                Try
+                    ' The customer's invoice of 3 × 30 (the customer picked in the account search), approved.
+                    Dim account = CType(Field(invoice, "TreeName"), DevExpress.XtraEditors.ButtonEdit)
+                    Boxes(Sub() account.PerformClick(New DevExpress.XtraEditors.Controls.EditorButton()), Function() Field(invoice, "TreeName").Text.EndsWith(customer), pick:=pickCustomer)
+                    Assert.DoesNotContain("تعذر", Lines(invoice, {"6221000000066", "3", "30"})(0))
+                    Dim said = Click(invoice, "BtnFatoraDon", Function() Posted(invoice))
+                    Assert.True(Posted(invoice), said)
+                    ' The final table (its button on the side panel, unfolded from its rail) asks for the customer and lists
+                    ' the lines of the customer's invoices on the book since the account last stood at zero.
+                    Click(invoice, "BtnSidePanelRail")
+                    Dim rows = "", title = ""
+                    Dim shown = Boxes(AddressOf CType(Field(invoice, "BtnFinalTableFatora"), Button).PerformClick, Function() title <> "", pick:=
+                        Function(box)
+                            If pickCustomer(box) Then Return True
+                            If Not TypeOf box Is FrmFinalTableFatora OrElse Now > limit Then Return False
+                            Dim lines = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            If lines.RowCount = 0 AndAlso Now < limit.AddSeconds(-30) Then Return True
+                            rows = String.Join(" | ", Enumerable.Range(0, lines.RowCount).Select(Function(r) CStr(lines.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(lines.GetRowCellValue(r, "FatoraKmia")).ToString("0.##")))
+                            title = box.Text : box.Close()
+                            Return True
+                        End Function)
+                    Assert.True(title.Contains(customer), shown & " | " & title)
+                    Assert.Equal("Rice bag 5kg 3", rows)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>One value from the company's tables; the arguments are @p0, @p1, ….</summary>
     Friend Shared Function Scalar(sql As String, ParamArray values() As Object) As Object
         Using c As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sql, c)
