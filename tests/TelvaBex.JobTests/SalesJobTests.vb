@@ -924,6 +924,44 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub LegacyOrderLinksOpenFromTheSettingsAndFindNoDocumentWaitingOnANewCompany()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        ' The links' preview goes on after its await on the window thread, as under Application.Run.
+        Dim context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Using main As New FrmMain()
+                Dim setting = Open(Of FrmSetting)(main, "BarSetting")
+                Try
+                    ' The settings' legacy order links button (its tab brought forward) opens the links, whose preview of
+                    ' the company's old documents finds none waiting.
+                    Dim button = CType(Member(setting, "OrderLegacyLinkButton"), Button), page As Control = button
+                    While page IsNot Nothing
+                        If TypeOf page Is DevExpress.XtraTab.XtraTabPage Then CType(page.Parent, DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(page, DevExpress.XtraTab.XtraTabPage)
+                        page = page.Parent
+                    End While
+                    Dim status = "", limit = Now.AddSeconds(15)
+                    Dim said = Boxes(AddressOf button.PerformClick, Function() status <> "", pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmOrderLegacyLink Then Return False
+                            status = Field(box, "StatusLabel").Text
+                            If status.StartsWith("جاري") AndAlso Now < limit Then status = "" : Return True
+                            box.Close()
+                            Return True
+                        End Function)
+                    Assert.True(status = "لا توجد مستندات قديمة بانتظار الربط.", said & " | " & status)
+                Finally
+                    setting.Close()
+                End Try
+            End Using
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>One value from the company's tables; the arguments are @p0, @p1, ….</summary>
     Friend Shared Function Scalar(sql As String, ParamArray values() As Object) As Object
         Using c As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sql, c)
