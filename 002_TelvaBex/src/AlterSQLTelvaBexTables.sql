@@ -7013,6 +7013,8 @@ IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'Kind') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastResult') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastResult] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'LastRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [LastRunUtc] datetime NULL
 IF COL_LENGTH(N'dbo.TblVelratoServiceJobKind', N'NextRunUtc') IS NULL ALTER TABLE [dbo].[TblVelratoServiceJobKind] ADD [NextRunUtc] datetime2(7) NULL
+-- The service's job kinds, each on and run on request only (no interval) until the main device's jobs screen sets it.
+INSERT [dbo].[TblVelratoServiceJobKind] ([Kind], [Caption], [Enabled], [IntervalMinutes], [AllowedHourFrom], [AllowedHourTo], [Del]) SELECT k.Kind, k.Kind, N'1', NULL, NULL, NULL, 0 FROM (VALUES (N'stock.rebuild.all'), (N'stock.rebuild.item'), (N'item.cost.refresh'), (N'stock.cost.backdated'), (N'reminders.sync'), (N'ai.daily_briefing'), (N'ai.schedules'), (N'webserver.update')) AS k(Kind) WHERE NOT EXISTS (SELECT 1 FROM [dbo].[TblVelratoServiceJobKind] x WHERE x.[Kind] = k.Kind)
 
 --[TblVelratoServiceJobWorker]
 IF OBJECT_ID(N'dbo.TblVelratoServiceJobWorker', N'U') IS NULL CREATE TABLE [dbo].[TblVelratoServiceJobWorker] (

@@ -435,6 +435,45 @@ Public Class AdminJobTests
     End Sub
 
     <Fact>
+    Public Sub FieldChosenInTheDesignersGuideIsInsertedIntoTheReceiptsDesign()
+        SignedInCompany.Ensure()
+        Using main As New FrmMain()
+            Dim shown As List(Of String) = Nothing
+            Dim esal = FromRibbon(Of FrmEsal)(main, "BarEsalQabd", shown)
+            ' The design button asks for the account's password: a wrong one first (the screen's message), then the admin's.
+            Dim design = Find(Of DevExpress.XtraEditors.SimpleButton)(esal, "BtnReportDesigner")
+            Assert.Contains("كلمة المرور غير صحيحة", SalesJobTests.Boxes(AddressOf design.PerformClick, typed:="wrong"))
+            Dim said = SalesJobTests.Boxes(AddressOf design.PerformClick, Function() Application.OpenForms.OfType(Of FrmReportsDesigner)().Any(), typed:=SignedInCompany.AdminPassword)
+            Dim designer = Application.OpenForms.OfType(Of FrmReportsDesigner)().SingleOrDefault()
+            Assert.True(designer IsNot Nothing, said)
+            ' The designer's guide lists the receipt's print columns; a column found by its name is inserted, bound with
+            ' nothing chosen in the design first (the guide's message).
+            Dim guide = CType(Member(designer, "FieldGuide"), UcReportFieldGuide)
+            Dim status = CType(Member(guide, "StatusLabel"), Control)
+            Assert.True(guide.VisibleEntryCount > 0, status.Text)
+            CType(Member(guide, "SearchBox"), DevExpress.XtraEditors.TextEdit).Text = "EsalNote"
+            Dim field = guide.SelectedEntry
+            Assert.True(field IsNot Nothing, status.Text)
+            CType(Member(guide, "BtnBind"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+            Assert.StartsWith("حدّد عنصر نص", status.Text)
+            CType(Member(guide, "BtnInsert"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+            Assert.StartsWith("أُدرج «" & field.Caption & "»", status.Text)
+            ' The report in the designer holds a new label bound to the field.
+            Dim labels = CType(Member(designer, "Rpt"), DevExpress.XtraReports.UI.XtraReport).AllControls(Of DevExpress.XtraReports.UI.XRLabel)()
+            Assert.Contains(labels, Function(l) l.ExpressionBindings.Cast(Of DevExpress.XtraReports.UI.ExpressionBinding)().Any(Function(b) b.Expression = field.Expression))
+            ' The guide's own screen opens on the receipt.
+            CType(Member(designer, "BarFieldGuideScreen"), DevExpress.XtraBars.BarItem).PerformClick()
+            Dim screen = Application.OpenForms.OfType(Of FrmReportFieldGuide)().Single()
+            Assert.Equal("RptEsal", screen.GuideControl.ReportId)
+            screen.Close()
+            ' Closed through the design's delete (its question answered Yes): nothing is kept, other jobs print the receipt as it was.
+            said = SalesJobTests.Boxes(AddressOf CType(Member(designer, "BarDeleteReport"), DevExpress.XtraBars.BarItem).PerformClick)
+            Assert.True(designer.IsDisposed OrElse Not designer.Visible, said)
+            Boxes(AddressOf esal.Close)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TrialBalanceRunInTheStudioShowsThePostedEntry()
         SignedInCompany.Ensure()
         InTheStudio(Sub(studio)
@@ -1032,6 +1071,135 @@ Public Class AdminJobTests
             user.SetValue(Nothing, was)
         End Try
     End Sub
+    <Fact>
+    Public Sub MainDeviceServicesSaveTheJobsSettingsAndQueueACompanyWideJob()
+        SignedInCompany.Ensure()
+        ' Changing the services is the maintenance session's (user 0): the session is that one meanwhile.
+        Dim user = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetProperty("User"), was = user.GetValue(Nothing)
+        user.SetValue(Nothing, "0")
+        Dim setting As New FrmSetting(), company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Dim services As FrmMainDeviceServices = Nothing, before As Object() = Nothing
+        Try
+            Boxes(AddressOf setting.Show)
+            ' The settings' main-device button stays behind the private-features activation check, which refuses here.
+            Assert.Empty(Boxes(Sub() Click(setting, "BtnMainDevice")))
+            ' The screen as the button opens it behind the check; its first reading fills the jobs.
+            services = New FrmMainDeviceServices()
+            Boxes(AddressOf services.Show, GetType(FrmMainDeviceServices))
+            Dim status = CType(Member(services, "StatusLabel"), Control), view = CType(Member(services, "JobsView"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim settle = Sub()
+                             Dim until = Now.AddSeconds(30)
+                             Do : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop While (CBool(Member(services, "_busy")) OrElse view.RowCount = 0) AndAlso Now < until
+                         End Sub
+            settle()
+            Assert.NotEqual("", CType(Member(services, "MainDeviceValue"), Control).Text)
+            Dim at = Enumerable.Range(0, view.RowCount).First(Function(r) CStr(Member(view.GetRow(r), "Kind")) = "reminders.sync")
+            CType(Member(services, "Pages"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(services, "JobsTab"), DevExpress.XtraTab.XtraTabPage)
+            before = {CType(Member(services, "ServiceJobsCheck"), DevExpress.XtraEditors.CheckEdit).Checked, CType(Member(services, "DeskSlimmingCheck"), DevExpress.XtraEditors.CheckEdit).Checked, view.GetRowCellValue(at, "Enabled"), view.GetRowCellValue(at, "IntervalText")}
+            ' The switch turned on and the reminders' interval typed as 0: the screen's message, nothing saved.
+            CType(Member(services, "ServiceJobsCheck"), DevExpress.XtraEditors.CheckEdit).Checked = True
+            view.SetRowCellValue(at, "Enabled", True)
+            view.SetRowCellValue(at, "IntervalText", "0")
+            Dim save = Sub()
+                           CType(Member(services, "SaveJobsButton"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                           Dim until = Now.AddSeconds(30)
+                           Do : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop While status.Text = "يُحفظ إعداد المعالجة…" AndAlso Now < until
+                           settle()
+                       End Sub
+            Assert.Contains(Boxes(save), Function(b) b.Contains("يجب أن يكون عدد دقائق بين 1 و1440"))
+            view.SetRowCellValue(at, "IntervalText", "45")
+            Dim saved = Boxes(save)
+            ' Read back as saved (the screen reads the company again after its save), and run now: the reminders' job waits
+            ' in the main device's queue.
+            Assert.True(CType(Member(services, "ServiceJobsCheck"), DevExpress.XtraEditors.CheckEdit).Checked, status.Text & " " & String.Join(" | ", saved))
+            Assert.Equal("45", CStr(view.GetRowCellValue(at, "IntervalText")))
+            view.FocusedRowHandle = at
+            CType(Member(services, "RunJobNowButton"), DevExpress.XtraEditors.SimpleButton).PerformClick()
+            Dim until2 = Now.AddSeconds(30)
+            Do : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop While CInt(view.GetRowCellValue(at, "Pending")) = 0 AndAlso Now < until2
+            Assert.True(CInt(view.GetRowCellValue(at, "Pending")) = 1, status.Text)
+        Finally
+            ' The switch and the interval put back, the queued job taken off.
+            If before IsNot Nothing Then
+                VelratoServiceJobRepository.SaveSwitches(company, CBool(before(0)), CBool(before(1)), 0)
+                VelratoServiceJobRepository.SaveKind(company, "reminders.sync", CBool(before(2)), If(CStr(before(3)) = "", New Integer?(), CInt(before(3))), 0)
+                Using off As New SqlClient.SqlCommand("DELETE dbo.TblVelratoServiceJob WHERE Kind = @kind AND State = 'pending'", New SqlClient.SqlConnection(company))
+                    off.Parameters.AddWithValue("@kind", "reminders.sync")
+                    off.Connection.Open()
+                    off.ExecuteNonQuery()
+                    off.Connection.Dispose()
+                End Using
+            End If
+            services?.Close()
+            setting.Close()
+            user.SetValue(Nothing, was)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LegacyOrderInvoiceIsLinkedToItsSalesOrderFromTheSettingsScreen()
+        SignedInCompany.Ensure()
+        ' A sales order and an invoice made from it as older versions saved them (the invoice names the order; no link kept).
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Dim seed As New SqlClient.SqlCommand("DECLARE @o bigint = ISNULL((SELECT MAX(FatoraID) FROM dbo.TblFatora), 0) + 1; " &
+            "INSERT dbo.TblFatora (FatoraID, DocumentType, DocumentNo, DocumentDate, Del, DocumentWait) VALUES (@o, 17, @o, CONVERT(date, GETDATE()), 0, 0), (@o + 1, 1, @o + 1, CONVERT(date, GETDATE()), 0, 0); " &
+            "UPDATE dbo.TblFatora SET FatoraGarmetraDocumentType = 17, FatoraGarmetraPayShraID = @o WHERE FatoraID = @o + 1; " &
+            "INSERT dbo.TblFatoraHaraka (DocumentType, FatoraID, ItemID, ItemName, Kmia) VALUES (17, @o, 1, @name, 5), (1, @o + 1, 1, @name, 3); SELECT @o", New SqlClient.SqlConnection(company))
+        seed.Parameters.AddWithValue("@name", "Legacy bolt")
+        seed.Connection.Open()
+        Dim order = CLng(seed.ExecuteScalar())
+        Dim setting As New FrmSetting()
+        Try
+            Boxes(AddressOf setting.Show)
+            ' On the page that holds the button.
+            Dim page = Find(Of Control)(setting, "OrderLegacyLinkButton").Parent
+            Do Until page Is Nothing
+                If TypeOf page Is DevExpress.XtraTab.XtraTabPage Then CType(page.Parent, DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(page, DevExpress.XtraTab.XtraTabPage)
+                page = page.Parent
+            Loop
+            ' Opened from the settings' button twice: the preview lists the invoice's line and is applied (its question answered
+            ' Yes), then lists nothing more.
+            Dim seen As New List(Of String), applied = False, appliedAt = Date.MinValue
+            Dim drive = Function(f As Form) As Boolean
+                            Dim links = TryCast(f, FrmOrderLegacyLink)
+                            If links Is Nothing Then
+                                ' The apply's question is answered Yes.
+                                If Not f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(Texts(f)).Any(Function(t) t IsNot Nothing AndAlso t.Contains("الآن؟")) Then Return False
+                                f.DialogResult = DialogResult.Yes
+                                Return True
+                            End If
+                            Dim status = CType(Member(links, "StatusLabel"), Control).Text
+                            ' An apply that has not closed the window in ten seconds failed: its window is closed (its message is noted).
+                            If applied AndAlso Now > appliedAt.AddSeconds(10) Then links.Close()
+                            If applied OrElse status.StartsWith("جاري") Then Return True
+                            seen.Add(status)
+                            If status.StartsWith("سطور ستُربط") Then
+                                applied = True
+                                appliedAt = Now
+                                links.BeginInvoke(New MethodInvoker(AddressOf CType(Member(links, "BtnApply"), Button).PerformClick))
+                            Else
+                                links.Close()
+                            End If
+                            Return True
+                        End Function
+            Dim open = Function() SalesJobTests.Boxes(AddressOf Find(Of Button)(setting, "OrderLegacyLinkButton").PerformClick, Function() Not Application.OpenForms.OfType(Of FrmOrderLegacyLink)().Any(), pick:=drive)
+            Dim said = open()
+            applied = False
+            said &= open()
+            Assert.True(seen.Count = 2 AndAlso seen(0).StartsWith("سطور ستُربط: 1") AndAlso seen(1) = "لا توجد مستندات قديمة بانتظار الربط.", String.Join(" | ", seen) & " / " & said)
+            Assert.Contains("رُبط 1 سطرًا", said)
+            seed.CommandText = "SELECT COUNT(*) FROM dbo.TblDocumentLink WHERE SourceFatoraID = @o AND TargetFatoraID = @o + 1"
+            seed.Parameters.AddWithValue("@o", order)
+            Assert.Equal(1, CInt(seed.ExecuteScalar()))
+        Finally
+            setting.Close()
+            seed.CommandText = "DELETE dbo.TblDocumentLink WHERE TargetFatoraID = @f + 1; DELETE dbo.TblFatoraHaraka WHERE FatoraID IN (@f, @f + 1); DELETE dbo.TblFatora WHERE FatoraID IN (@f, @f + 1)"
+            seed.Parameters.AddWithValue("@f", order)
+            seed.ExecuteNonQuery()
+            seed.Connection.Dispose()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub BooksChosenForAGroupsFunctionAreSavedWithTheGroup()
         SignedInCompany.Ensure()
