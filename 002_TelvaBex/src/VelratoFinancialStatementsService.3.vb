@@ -125,18 +125,20 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
         Dim statementLines = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Dim statementRowKinds = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Dim statementOrder = New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
-        ' The current build is read first, so its label, row kind and sort order win. Lines found
-        ' only in the comparative build still appear.
+        Dim statementKeys = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        ' The current build is read first, so its label, row kind, sort order and line key (the
+        ' details are found by it) win. Lines found only in the comparative build still appear.
         For Each table In {cash.Lines, comparativeCash.Lines}
             For Each row As DataRow In table.Rows
                 Dim lineCode = SafeText(row("LineCode"))
                 If Not statementLines.ContainsKey(lineCode) Then statementLines(lineCode) = SafeText(row("StatementLine"))
                 If Not statementRowKinds.ContainsKey(lineCode) Then statementRowKinds(lineCode) = SafeText(row("RowKind"))
                 If Not statementOrder.ContainsKey(lineCode) Then statementOrder(lineCode) = SafeInteger(row("SortOrder"))
+                If Not statementKeys.ContainsKey(lineCode) Then statementKeys(lineCode) = SafeText(row("LineKey"))
             Next
         Next
         For Each lineCode In statementLines.Keys.OrderBy(Function(code) statementOrder(code))
-            result.CashFlows.Rows.Add(If(statementRowKinds.ContainsKey(lineCode), statementRowKinds(lineCode), "Detail"), lineCode, statementLines(lineCode), "", Scale(If(currentByLine.ContainsKey(lineCode), currentByLine(lineCode), Decimal.Zero), request.DisplayScale), Scale(If(comparativeByLine.ContainsKey(lineCode), comparativeByLine(lineCode), Decimal.Zero), request.DisplayScale), If(statementOrder.ContainsKey(lineCode), statementOrder(lineCode), 9999), lineCode, 0)
+            result.CashFlows.Rows.Add(If(statementRowKinds.ContainsKey(lineCode), statementRowKinds(lineCode), "Detail"), lineCode, statementLines(lineCode), "", Scale(If(currentByLine.ContainsKey(lineCode), currentByLine(lineCode), Decimal.Zero), request.DisplayScale), Scale(If(comparativeByLine.ContainsKey(lineCode), comparativeByLine(lineCode), Decimal.Zero), request.DisplayScale), If(statementOrder.ContainsKey(lineCode), statementOrder(lineCode), 9999), If(statementKeys(lineCode) <> "", statementKeys(lineCode), lineCode), 0)
         Next
         If Not cash.CanPrint Then AddDiagnostic(result, "Error", "CASH_FLOW", "CASHFLOW", If(String.IsNullOrWhiteSpace(cash.Message), "قائمة التدفقات النقدية غير مكتملة أو غير مطابقة.", cash.Message), 0L, "", Decimal.Zero, 0L, 0L)
         If request.ComparativeToDate.HasValue AndAlso Not comparativeCash.CanPrint Then AddDiagnostic(result, "Error", "COMPARATIVE_CASH_FLOW", "CASHFLOW", If(String.IsNullOrWhiteSpace(comparativeCash.Message), "قائمة التدفقات النقدية المقارنة غير مكتملة أو غير مطابقة.", comparativeCash.Message), 0L, "", Decimal.Zero, 0L, 0L)

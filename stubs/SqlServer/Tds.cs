@@ -11,6 +11,9 @@ namespace SqlServerStandIn
         public const ushort DoneFinal = 0, DoneMore = 1, DoneError = 2, DoneCount = 0x10, DoneAttn = 0x20;
         // Arabic_CI_AS: LCID 0x0401, ignore case, kana and width.
         public static readonly byte[] Collation = { 0x01, 0x04, 0xD0, 0x00, 0x00 };
+        /// <summary>The collation's code page (1256), in which SqlClient sends varchar and text values.</summary>
+        public static readonly Encoding CodePage = ArabicCodePage();
+        static Encoding ArabicCodePage() { Encoding.RegisterProvider(CodePagesEncodingProvider.Instance); return Encoding.GetEncoding(1256); }
     }
 
     /// <summary>Reads and writes whole TDS messages on one connection.</summary>
@@ -374,7 +377,7 @@ namespace SqlServerStandIn
                 case 0xE7: case 0xEF: case 0xA7: case 0xAF:
                     {
                         var b = ti.Max == 0xFFFF ? Plp() : Short();
-                        return b == null ? null : (t is 0xE7 or 0xEF ? Encoding.Unicode : Encoding.Latin1).GetString(b);
+                        return b == null ? null : (t is 0xE7 or 0xEF ? Encoding.Unicode : Tds.CodePage).GetString(b);
                     }
                 case 0xA5: case 0xAD: return ti.Max == 0xFFFF ? Plp() : Short();
                 case 0x63: case 0x23: case 0x22:
@@ -383,7 +386,7 @@ namespace SqlServerStandIn
                         int n = ReadInt32();
                         if (n == -1) return null;
                         var b = ReadBytes(n);
-                        return t == 0x22 ? b : t == 0x63 ? Encoding.Unicode.GetString(b) : Encoding.Latin1.GetString(b);
+                        return t == 0x22 ? b : t == 0x63 ? Encoding.Unicode.GetString(b) : Tds.CodePage.GetString(b);
                     }
                 case 0xF1: { var b = Plp(); return b == null ? null : Encoding.Unicode.GetString(b); }
                 default: throw new NotSupportedException($"TDS type 0x{t:X2}");

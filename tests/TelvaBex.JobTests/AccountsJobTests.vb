@@ -1079,6 +1079,136 @@ Public Class AccountsJobTests
         End Sub)
     End Sub
 
+    ''' <summary>A double-click on a row of a shown grid as the user makes it: the pointer over the row, then the grid's double-click.</summary>
+    Private Shared Sub DoubleClickRow(view As DevExpress.XtraGrid.Views.Grid.GridView, row As Integer)
+        Dim grid = CType(Member(view.GridControl, "grid"), DataGridView)
+        view.FocusedRowHandle = row
+        Application.DoEvents()
+        Dim r = grid.GetRowDisplayRectangle(row, True)
+        Cursor.Position = grid.PointToScreen(New Drawing.Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2))
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub FinancialStatementAndCashFlowLinesListTheirEntriesOnADoubleClick()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            Dim number = LedgerJobTests.Receipt("310", "Stall let at the fair")
+            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+            ' A line of a statement double-clicked: the details window it opens, its lines (the columns named joined) and the sum of its amounts.
+            Dim Details = Function(view As DevExpress.XtraGrid.Views.Grid.GridView, line As Integer, name As String, columns As String(), amount As Func(Of DevExpress.XtraGrid.Views.Grid.GridView, Integer, Decimal))
+                              Dim lines As New List(Of String), total = 0D
+                              Dialog(Sub() DoubleClickRow(view, line), name, Sub(box)
+                                  Dim list = CType(All(box).OfType(Of DevExpress.XtraGrid.GridControl)().Single().MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+                                  For r = 0 To list.DataRowCount - 1
+                                      lines.Add(String.Join(" ", columns.Select(Function(c) Convert.ToString(list.GetRowCellValue(r, c)))))
+                                      total += amount(list, r)
+                                  Next
+                              End Sub)
+                              Return Tuple.Create(lines, total)
+                          End Function
+            Try
+                ' The cash line of the financial position: its details list the receipt's cash line, and add up to the line's amount.
+                Dim position = LedgerJobTests.Shown(screen, "BtnShow", "ViewPosition")
+                Dim cash = LedgerJobTests.Rows(position, "StatementLine", "النقد وما في حكمه").Single()
+                Dim shown = Details(position, cash, "FrmFinancialStatementDetails", {"DocumentNo", "ma", "da"}, Function(list, r) CDec(list.GetRowCellValue(r, "ma")) - CDec(list.GetRowCellValue(r, "da")))
+                Assert.Contains(number & " 310.000 0.000", shown.Item1)
+                Assert.Equal(CDec(position.GetRowCellValue(cash, "CurrentAmount")), shown.Item2)
+                ' The cash flow's line of other operating flows (the receipt's other income) lists the receipt the same way.
+                CType(Member(screen, "TabStatements"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(screen, "PageCash"), DevExpress.XtraTab.XtraTabPage)
+                Dim flows = CType(Member(screen, "ViewCash"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Dim other = LedgerJobTests.Rows(flows, "StatementLine", "تدفقات تشغيلية أخرى").Single()
+                shown = Details(flows, other, "FrmCashFlowDetails", {"DocumentNo", "NetAmount"}, Function(list, r) CDec(list.GetRowCellValue(r, "NetAmount")))
+                Assert.Contains(number & " 310.000", shown.Item1)
+                Assert.Equal(CDec(flows.GetRowCellValue(other, "CurrentAmount")), shown.Item2)
+            Finally
+                LedgerJobTests.Boxes(AddressOf screen.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CashFlowSetupPutsAnAccountsFlowsOnALineOfTheirOwn()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            LedgerJobTests.Receipt("120", "Deposit on a hired stand")
+            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+            Dim flows = LedgerJobTests.Shown(screen, "BtnShow", "ViewCash")
+            ' The cash-flow setup (its button), with the account of the number given focused in its tree.
+            ' The statement is shown again after each setup (its buttons off meanwhile).
+            Dim Opened = Function(account As String, use As Action(Of Form))
+                             Dim giveUp = Now.AddSeconds(30)
+                             Do Until CType(Member(screen, "PanelActions"), Control).Enabled OrElse Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                             Return Dialog(AddressOf CType(screen.Controls.Find("BtnCashFlowSetup", True).Single(), Button).PerformClick, "FrmCashFlowSetup", Sub(box)
+                                 Dim tree = CType(Member(box, "TreeListAccounts"), DevExpress.XtraTreeList.TreeList)
+                                 tree.FocusedNode = tree.FindNodeByFieldValue("TreeNum", account)
+                                 use(box)
+                             End Sub)
+                         End Function
+            Dim Saved = Sub(box As Form, activity As String, caption As String)
+                            CType(Member(box, "ActivityName"), DevExpress.XtraEditors.ComboBoxEdit).EditValue = activity
+                            CType(Member(box, "LineCaption"), Control).Text = caption
+                            CType(Member(box, "BtnSave"), Button).PerformClick()
+                        End Sub
+            Try
+                ' The main cash box as an investing flow: the screen's message; other income (the receipt's) as an investing flow
+                ' on a line of its own.
+                Dim effective = ""
+                Assert.Contains("هذا الحساب نقد في قائمة المركز المالي", Opened("1111", Sub(box) Saved(box, "أنشطة استثمارية", "")))
+                Assert.Equal("", Opened("4211", Sub(box)
+                                                    Saved(box, "أنشطة استثمارية", "Stands and halls let")
+                                                    effective = CType(Member(box, "EffectiveActivity"), Control).Text
+                                                End Sub))
+                Assert.StartsWith("التصنيف الفعلي: أنشطة استثمارية", effective)
+                ' The statement shown again on closing the setup: the receipt's flow on that line among the investing ones.
+                Dim giveUp = Now.AddSeconds(20)
+                Do While LedgerJobTests.Rows(flows, "StatementLine", "Stands and halls let").Count = 0 AndAlso Now < giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                Dim line = LedgerJobTests.Rows(flows, "StatementLine", "Stands and halls let").Single()
+                Assert.StartsWith("3|", CStr(flows.GetRowCellValue(line, "LineKey")))
+                Assert.True(CDec(flows.GetRowCellValue(line, "CurrentAmount")) >= 120D)
+            Finally
+                ' Other income's own classification cleared (asked first), as the company had it.
+                Opened("4211", Sub(box) CType(Member(box, "BtnClear"), Button).PerformClick())
+                LedgerJobTests.Boxes(AddressOf screen.Close)
+            End Try
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FinancialStatementsIssueWithAccountingRemarksIsApprovedWithAReason()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+            Dim F = Function(name As String) CType(screen.Controls.Find(name, True).Single(), Button)
+            Dim issue = CType(screen.Controls.Find("IssueLookup", True).Single(), DevExpress.XtraEditors.LookUpEdit)
+            ' Clicks a button whose work runs on after the click, until the buttons are back on with another version shown.
+            Dim Clicked = Sub(button As String)
+                              Dim before = issue.Text, giveUp = Now.AddSeconds(30)
+                              F(button).PerformClick()
+                              Do : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop Until CType(Member(screen, "PanelActions"), Control).Enabled AndAlso issue.Text <> before OrElse Now > giveUp
+                          End Sub
+            Try
+                ' The draft, with notes not yet complete (accounting remarks), is prepared as it is.
+                LedgerJobTests.Shown(screen, "BtnShow", "ViewPosition")
+                Assert.Contains("تم إعداد الإصدار رقم", LedgerJobTests.Boxes(Sub() Clicked("BtnPrepare")))
+                ' Approving it asks the accountant's decision: confirming waits for the acknowledgement and a reason.
+                Dim offered As Boolean() = Nothing
+                Dim said = Dialog(Sub() Clicked("BtnApprove"), "FrmFinancialValidationOverride", Sub(box)
+                    Dim confirm = CType(Member(box, "BtnConfirm"), Button)
+                    offered = {confirm.Enabled, CType(Member(box, "ViewDiagnostics"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount > 0}
+                    CType(Member(box, "MemoReason"), Control).Text = "Notes are written after the audit"
+                    CType(Member(box, "CheckAcknowledgement"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                    confirm.PerformClick()
+                End Sub, byDefault:=True)
+                Assert.Equal({False, True}, offered)
+                Assert.Contains("تم اعتماد القوائم المالية بتجاوز محاسبي مسجل.", said)
+                Assert.EndsWith("معتمد بتجاوز محاسبي", issue.Text)
+            Finally
+                LedgerJobTests.Boxes(AddressOf screen.Close)
+            End Try
+        End Sub)
+    End Sub
+
     ''' <summary>The item of the shortcut menu on show, as the user clicks it.</summary>
     Private Shared Function MenuItem(text As String) As ToolStripItem
         Dim strips = CType(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), IEnumerable(Of WeakReference))

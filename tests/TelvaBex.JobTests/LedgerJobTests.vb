@@ -191,7 +191,7 @@ Public Class LedgerJobTests
     End Sub
 
     ''' <summary>A receipt into the main cash box from other income, approved; its number.</summary>
-    Private Shared Function Receipt(amount As String, note As String) As String
+    Friend Shared Function Receipt(amount As String, note As String) As String
         Dim esal = Open(Of FrmEsal)("BarEsalQabd")
         Dim T = Function(name As String) esal.Controls.Find(name, True).Single()
         Try
