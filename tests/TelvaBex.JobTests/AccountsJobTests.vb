@@ -1209,6 +1209,35 @@ Public Class AccountsJobTests
         End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ComparativeImportSavesLastYearFromACompanysDatabase()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+            Try
+                ' The import (its button) refuses to start without a database; the company's own database, listed among the
+                ' companies' databases, gives last year (its dates by default) as this year's comparative.
+                Dim listed = False, status = "", start = CType(screen.Controls.Find("BtnImport", True).Single(), Button), giveUp = Now.AddSeconds(30)
+                Do Until start.Enabled OrElse Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                Dim said = Dialog(AddressOf start.PerformClick, "FrmFinancialComparativeImport", Sub(box)
+                    Dim source = CType(Member(box, "SourceDatabase"), DevExpress.XtraEditors.ComboBoxEdit), import = CType(Member(box, "BtnImport"), Button)
+                    import.PerformClick()
+                    listed = source.Properties.Items.Contains(SignedInCompany.Ensure())
+                    source.Text = SignedInCompany.Ensure()
+                    import.PerformClick()
+                    Dim importing = Now.AddSeconds(60)
+                    Do While box.Visible AndAlso Now < importing : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                    status = CType(Member(box, "ImportStatus"), Control).Text
+                End Sub, byDefault:=True)
+                Assert.Contains("أكمل اسم قاعدة البيانات ونطاق المقارنة.", said)
+                Assert.True(listed)
+                Assert.Equal("تم استيراد فترة المقارنة وحفظ لقطة قراءة فقط.", status)
+            Finally
+                LedgerJobTests.Boxes(AddressOf screen.Close)
+            End Try
+        End Sub)
+    End Sub
+
     ''' <summary>The item of the shortcut menu on show, as the user clicks it.</summary>
     Private Shared Function MenuItem(text As String) As ToolStripItem
         Dim strips = CType(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), IEnumerable(Of WeakReference))
