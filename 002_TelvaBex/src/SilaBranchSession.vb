@@ -25,6 +25,8 @@ Public NotInheritable Class SilaBranchSession
     Private Shared _cardTreeCostCaptured As Boolean = False
     Private Shared _cardTreeCostID As Long = 0
     Private Shared _branchDefaultCosts As HashSet(Of Long)
+    ''' <summary>The card's cost centre and store as the user row held them before branch defaults replaced them.</summary>
+    Private Shared _cardValues As Object()
 
     ''' <summary>
     ''' Read and cleared by ChooseAfterLogin.
@@ -36,10 +38,15 @@ Public NotInheritable Class SilaBranchSession
     End Sub
 
     ''' <summary>
-    ''' Clearing the capture flag makes the next Apply recapture the card cost centre from the user
-    ''' row as it is then.
+    ''' The user row gets the card's cost centre and store back (a branch's defaults replaced them),
+    ''' and clearing the capture flag makes the next Apply recapture them from it.
     ''' </summary>
     Public Shared Sub Reset()
+        If _cardValues IsNot Nothing AndAlso TelvaBexModule.UserDr IsNot Nothing Then
+            TelvaBexModule.UserDr("TreeCostID") = _cardValues(0)
+            If _cardValues(1) IsNot Nothing Then TelvaBexModule.UserDr("StoreID") = _cardValues(1)
+        End If
+        _cardValues = Nothing
         TelvaBexModule.CurrentBranchID = 0
         TelvaBexModule.CurrentBranchName = ""
         _workBranchCount = 0
@@ -246,6 +253,7 @@ Public NotInheritable Class SilaBranchSession
 
             If Not _cardTreeCostCaptured AndAlso userTable.Columns.Contains("TreeCostID") Then
                 _cardTreeCostID = CLng(CDec(TelvaBexModule.OBJ.ToDec(TelvaBexModule.UserDr("TreeCostID"), Nothing)))
+                _cardValues = {TelvaBexModule.UserDr("TreeCostID"), If(userTable.Columns.Contains("StoreID"), TelvaBexModule.UserDr("StoreID"), Nothing)}
 
                 Dim branchDefaults As New HashSet(Of Long)
                 If row.Table.Columns.Contains("DefaultTreeCostID") Then

@@ -400,6 +400,8 @@ Public Class ArchiveJobTests
             Assert.Contains(saved, Function(b) b.Contains("اسم المجلد غير صالح."))
             WaitFor(Function() names().Contains("Contracts 2026 signed"))
             Assert.Contains("Contracts 2026 signed", names())
+            ' The link diagnostics are the system manager's (user 0) only: not offered to the company's admin.
+            Assert.False(CType(Member(centre, "Diagnostics"), ToolStripMenuItem).Available)
             ' Opened again, the folder's access shows what was saved.
             Dim shown As DataRow = Nothing
             Windows(AddressOf access.PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchiveFolderAccess), Sub(f)
@@ -483,7 +485,7 @@ Public Class ArchiveJobTests
                    End Sub)
     End Sub
 
-    <Fact(Skip:="Passes alone and in its class; but after it, in the same test host, the report studio's trial balance (AdminJobTests, same CI lane) is refused «مصدر التقرير غير متاح بصلاحيات الجلسة الحالية». Putting back the cost centres setting the setup turns on and deleting its store did not cure it; cause not found.")>
+    <Fact>
     Public Sub BranchSetUpThroughItsWizardIsListedAndChosenInTheSwitchChooser()
         OnBranches(Sub(main)
                        Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
@@ -540,6 +542,10 @@ Public Class ArchiveJobTests
                        End Sub}})
                        Assert.Equal("Suez branch", CStr(Session("CurrentBranchName")))
                    End Sub)
+        ' Out of the branches, the session's user row holds the card's own cost centre again, not the branch's (kept, the
+        ' report studio refused a trial balance run later in the session).
+        Dim user = CType(SignedInCompany.Session("UserDr"), DataRow)
+        Assert.Equal(CDec(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetValue("SELECT ISNULL(TreeCostID,0) AS c FROM TblUser WHERE UserNo=" & CStr(user("UserNo")), "c")), CDec(If(IsDBNull(user("TreeCostID")), 0, user("TreeCostID"))))
     End Sub
 
     <Fact>
@@ -818,6 +824,20 @@ Public Class ArchiveJobTests
             WaitFor(Function() rows.Count >= 2, 20)
             Assert.True(rows.Count >= 2, String.Join(" | ", seen) & " / " & String.Join(" | ", archived) & " / " & status.Text)
             Assert.Equal(files.Select(Function(x) IO.Path.GetFileName(x)).OrderBy(Function(x) x), rows.Select(Function(r) r.FileName).OrderBy(Function(x) x))
+            ' Prepared for content search (an index job), the first is refused with the store's message where Full-Text is not
+            ' installed (the stand-in has none); the index jobs window («طلبات التجهيز للبحث») then lists no job.
+            CType(CType(Member(centre, "FileGrid"), DevExpress.XtraGrid.GridControl).MainView, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowHandle = 0
+            Dim prepared = Windows(Sub()
+                                       Press(Member(centre, "PrepareSearch"))
+                                       WaitFor(Function() status.Text.StartsWith("بحث المحتوى غير متاح"))
+                                   End Sub, New Dictionary(Of Type, Action(Of Form)) From {{GetType(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic), Sub(box) box.DialogResult = DialogResult.Yes}})
+            Assert.True(status.Text.StartsWith("بحث المحتوى غير متاح؛ يلزم تجهيز مكوّن Full-Text"), String.Join(" | ", prepared) & " / " & status.Text)
+            Dim listed = -1
+            Windows(AddressOf CType(Member(centre, "Jobs"), ToolStripMenuItem).PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(FrmArchiveIndexJobs), Sub(f)
+                listed = CType(CType(Member(f, "JobsGrid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable).Rows.Count
+                f.Close()
+            End Sub}})
+            Assert.Equal(0, listed)
         Finally
             For Each f In Application.OpenForms.OfType(Of FrmArchiveCenter)().ToList() : f.Close() : Next
             main.Dispose()
