@@ -83,6 +83,82 @@ Public Class ClinicCardJobTests
         End Try
     End Sub
     <Fact>
+    Public Sub DepartmentsServiceInboxOpensTheVisitsServiceWhichIsDocumentedAndCompleted()
+        Dim main = ClinicJobTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Yusuf Inbox"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Mona", "Fathi", "Saad", "Obeidi"}, "0923456780", patient, visit)
+            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim seen As New List(Of String)
+            Try
+                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                ' The department's workspace: its service inbox lists the visit's service, which «فتح» opens to be carried out.
+                Within(Of FrmMedicalDepartmentWorkspace)(AddressOf CType(Member(card, "BtnDepartmentWorkspace"), Button).PerformClick,
+                    Sub(workspace)
+                        Dim inbox = Member(workspace, "ServiceInbox")
+                        Dim orders = Member(inbox, "InboxView")
+                        CType(orders, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = Listed(orders, "FatoraID").IndexOf(visit)
+                        Within(Of FrmMedicalServiceExecution)(AddressOf CType(Member(inbox, "BtnOpen"), Button).PerformClick,
+                            Sub(execution)
+                                seen.Add(Field(execution, "DescriptionLabel").Text.Contains("الطلب: " & visit).ToString())
+                                Field(execution, "DocumentationEditor").Text = "Examined; blood pressure normal"
+                                Click(execution, "BtnComplete")
+                                seen.Add(Field(execution, "StatusLabel").Text & "|" & Field(execution, "DocumentationEditor").Text)
+                            End Sub)
+                        ' Completed, it leaves the pending inbox.
+                        seen.Add(Listed(orders, "FatoraID").Contains(visit).ToString())
+                    End Sub)
+            Finally
+                Leave(card)
+            End Try
+            Assert.Equal({"True", "Completed|Examined; blood pressure normal", "False"}, seen)
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PatientPickerAndTheOpenAdmissionsListFindTheAdmittedPatient()
+        Dim main = ClinicJobTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Tarek Ward"
+            Dim unit As String() = Nothing
+            Dim file = ClinicJobTests.Admitted(main, "Ward room " & Guid.NewGuid().ToString("N").Substring(0, 4), "150", {"Rami", "Adel", "Salem", "Jadi"}, "0924567801", doctor, unit)
+            Dim patient = Field(file, "SickNo").Text, admission = Field(file, "EnterNo").Text
+            file.Close()
+            Dim seen As New List(Of String)
+            ' My clinic's patient search (FrmPatientPicker) lists the patients registered last; he is picked there.
+            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Try
+                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(card, "BtnSearchSick_Click", "Rami Adel Salem Jadi")
+                seen.Add(Field(card, "SickNo").Text)
+            Finally
+                Leave(card)
+            End Try
+            ' The operation screen's patient search (BarHospitalAmalya → FrmMedicalAdmissions) lists the open admissions; his,
+            ' opened there, loads his file on the screen.
+            Dim op = SalesJobTests.Open(Of FrmAlamalyat)(main, "BarHospitalAmalya")
+            Try
+                seen.Add(Within(Of FrmMedicalAdmissions)(AddressOf CType(Field(op, "BtnSearchSick"), Button).PerformClick,
+                    Sub(list)
+                        Dim rows = Member(list, "AdmissionsView")
+                        CType(rows, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = Listed(rows, "EnterNo").IndexOf(admission)
+                        CType(Member(list, "BtnOpen"), Button).PerformClick()
+                    End Sub))
+                seen.Add(Field(op, "EnterNo").Text & "/" & Field(op, "SickNo").Text & "/" & Field(op, "SickName").Text)
+            Finally
+                op.Close()
+            End Try
+            Assert.Equal({patient, "", admission & "/" & patient & "/Rami Adel Salem Jadi"}, seen)
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DoctorsClinicWritesTwoMedicinesOnTheVisitsPrescriptionThatTheCardShows()
         Dim main = ClinicJobTests.SignedInMain()
         Try

@@ -299,7 +299,7 @@ Public Class ClinicJobTests
     ''' <summary>Admits a patient registered on FrmSick with a doctor saved on his card and linked to a department, to a bed
     ''' of a double room made on FrmRoom at its price, all picked on FrmSickEwa (BarHospitalFileEnter; no bed first: the
     ''' screen's message). Returns the saved file, still open, with the type and department names.</summary>
-    Private Shared Function Admitted(main As FrmMain, room As String, price As String, names As String(), mobile As String, doctor As String, ByRef unit As String()) As FrmSickEwa
+    Friend Shared Function Admitted(main As FrmMain, room As String, price As String, names As String(), mobile As String, doctor As String, ByRef unit As String()) As FrmSickEwa
         Dim rooms = Open(Of FrmRoom)(main, "BarHospitalRooms")
         Try
             Field(rooms, "ItemName").Text = room
