@@ -185,8 +185,8 @@ Partial Public Class FrmSickFatora
 
                     Dim str_mostatmer_nisba As String = GetHospitalValue(str_thisEiada, "MostatmerNisba").ToString.Split("%")(0)
 
-                    Dim total_almstmer_nisba As Object = OBJ.ToDec(0, "n3")
-                    Dim total_edf As String = VelratoNumberDisplayHooks.LegacyCellText(GridView1, index, G_sum)
+                    Dim total_almstmer_nisba As Object = OBJ.ToDec(0)
+                    Dim total_edf As Object = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, index, G_sum))
                     If mostatmer_num <> 0 Then
                         ' The investor share is taken only from what is left after the doctor
                         ' share. For example, with a line sum of 200, a doctor share of 70 and an

@@ -98,10 +98,10 @@ Partial Public Class FrmSickFatora
             Dim Sel_Mostatmer_Nisba As Object = "SELECT MostatmerNisba FROM TblEiada WHERE EiadaNo=" & Eiada_Number
             Dim Alkhasm_mostatmer As String = GetHospitalValue(Sel_Mostatmer_Nisba, "MostatmerNisba").ToString.Split("%")(0)
 
-            Dim all_ksm_mostatmer_sar As Object = OBJ.ToDec(0, "n3")
+            Dim all_ksm_mostatmer_sar As Object = OBJ.ToDec(0)
 
 
-            Dim SelRowTotal As String = VelratoNumberDisplayHooks.LegacyCellText(GridView1, curRowHandle, G_sum)
+            Dim SelRowTotal As Object = OBJ.ToDec(VelratoNumberDisplayHooks.LegacyCellText(GridView1, curRowHandle, G_sum))
             ' The investor share comes out of what is left after the doctor share. For example, a
             ' row of 200 with doctor 15% and investor 10% gives doctor 30, investor (200 - 30) *
             ' 10% = 17, clinic 153.

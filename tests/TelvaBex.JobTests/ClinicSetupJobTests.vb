@@ -121,6 +121,60 @@ Public Class ClinicSetupJobTests
     End Sub
 
     <Fact>
+    Public Sub ServiceInvoiceTakesTheDoctorsShareFromHisPercentageOnTheServiceElseFromHisCard()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim doctor = "Dr. Walid Share " & tag
+        Try
+            Dim patient = ClinicJobTests.Registered(main, {"Sara", "Omar", "Ali", "Kikli"}, "0925551234")
+            ClinicJobTests.PricedDoctor(main, doctor, "Orthopedics", "Shares " & tag, "65", "20")
+            Dim unit = ClinicJobTests.Linked(main, doctor)
+            ' His percentage on the department's first service (BarHospitalDoctorItemNisba): 15 %; his card carries 20 %.
+            Dim service As String
+            Dim shares = SalesJobTests.Open(Of FrmNisba)(main, "BarHospitalDoctorItemNisba")
+            Try
+                ClinicJobTests.Picking(shares, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicJobTests.Picking(shares, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(shares, "DocName_ButtonClick", doctor)
+                ClinicJobTests.Picking(shares, "ItemName_ButtonClick", Nothing)
+                ClinicJobTests.Picking(shares, "PriceName_ButtonClick", "Shares " & tag)
+                service = Field(shares, "ItemName").Text.Trim()
+                Field(shares, "alnisba").Text = "15"
+                Assert.Equal("", Click(shares, "BtnSave"))
+            Finally
+                shares.Close()
+            End Try
+            ' The service invoice (BarHospitalKhedma): that service at 200 and another at 100 from the department's quick list.
+            Dim bill = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+            Try
+                Field(bill, "SickNo").Text = patient
+                ClinicJobTests.Key(bill, "SickNo_KeyDown")
+                CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+                ClinicJobTests.Picking(bill, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicJobTests.Picking(bill, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(bill, "DocName_ButtonClick", doctor)
+                Dim quick = CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit)
+                Dim items = CType(quick.Properties.DataSource, DataTable).Rows.Cast(Of DataRow)()
+                For Each item In {items.First(Function(r) Convert.ToString(r("ItemName")).Trim() = service), items.First(Function(r) Convert.ToString(r("ItemName")).Trim() <> service)}
+                    quick.EditValue = item("ItemID")
+                    ClinicJobTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
+                Next
+                Dim lines = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                lines.SetRowCellValue(0, "ItemSar", 200D)
+                lines.SetRowCellValue(1, "ItemSar", 100D)
+                ' His share: 15 % of 200 and his card's 20 % of 100.
+                Assert.Equal(service, Convert.ToString(lines.GetRowCellValue(0, "ItemName")).Trim())
+                ' The department keeps the rest (250) and no investor shares in it.
+                Assert.Equal({"50.000", "250.000", "0.000"}, {"all_doc_sar", "all_eiada_sar", "all_mostatmer_sar"}.Select(Function(n) Field(bill, n).Text))
+            Finally
+                bill.Close()
+            End Try
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub VisitReceiptTakesTheDoctorsConsultationAsItsOneLineAndIsSaved()
         Dim main = ClinicJobTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
