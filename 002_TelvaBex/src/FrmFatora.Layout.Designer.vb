@@ -1546,6 +1546,7 @@ Partial Class FrmFatora
         Me.BtnFatoraMasrof2.Size = New System.Drawing.Size(104, 28)
         Me.BtnSearchFatora.Location = New System.Drawing.Point(120, 58)
         Me.BtnSearchFatora.Name = "BtnSearchFatora"
+        Me.BtnSearchFatora.Text = "بحث"
         Me.BtnSearchFatora.Size = New System.Drawing.Size(104, 28)
         Me.BtnPrintDeviceData.Location = New System.Drawing.Point(340, 1056)
         Me.BtnPrintDeviceData.Name = "BtnPrintDeviceData"
@@ -2505,12 +2506,15 @@ Partial Class FrmFatora
         Me.BtnInvoiceLock.Size = New System.Drawing.Size(104, 28)
         Me.BtnInvoiceMore.Location = New System.Drawing.Point(120, 4)
         Me.BtnInvoiceMore.Name = "BtnInvoiceMore"
+        Me.BtnInvoiceMore.Text = "المزيد"
         Me.BtnInvoiceMore.Size = New System.Drawing.Size(104, 28)
         Me.BtnPrintMenu.Location = New System.Drawing.Point(230, 4)
         Me.BtnPrintMenu.Name = "BtnPrintMenu"
+        Me.BtnPrintMenu.Text = "طباعة"
         Me.BtnPrintMenu.Size = New System.Drawing.Size(104, 28)
         Me.BtnInvoiceTopMore.Location = New System.Drawing.Point(340, 4)
         Me.BtnInvoiceTopMore.Name = "BtnInvoiceTopMore"
+        Me.BtnInvoiceTopMore.Text = "المزيد"
         Me.BtnInvoiceTopMore.Size = New System.Drawing.Size(104, 28)
         Me.BtnFatoraDon.Location = New System.Drawing.Point(450, 4)
         Me.BtnFatoraDon.Text = "اعتماد المستند"
@@ -2518,6 +2522,7 @@ Partial Class FrmFatora
         Me.BtnFatoraDon.Size = New System.Drawing.Size(104, 28)
         Me.BtnDocumentWait.Location = New System.Drawing.Point(560, 4)
         Me.BtnDocumentWait.Name = "BtnDocumentWait"
+        Me.BtnDocumentWait.Text = "تعليق"
         Me.BtnDocumentWait.Size = New System.Drawing.Size(104, 28)
         Me.BtnShorCut.Location = New System.Drawing.Point(670, 4)
         Me.BtnShorCut.Name = "BtnShorCut"

@@ -957,7 +957,7 @@ Partial Class FrmItem
         '
         'colUnitKmia
         '
-        Me.colUnitKmia.Caption = "UnitKmia"
+        Me.colUnitKmia.Caption = "العدد"
         Me.colUnitKmia.FieldName = "UnitKmia"
         Me.colUnitKmia.Name = "colUnitKmia"
         Me.colUnitKmia.Visible = True
@@ -965,6 +965,7 @@ Partial Class FrmItem
         '
         'colUnitSar
         '
+        Me.colUnitSar.Caption = "السعر"
         Me.colUnitSar.FieldName = "UnitSar"
         Me.colUnitSar.Name = "colUnitSar"
         Me.colUnitSar.Visible = True
@@ -1334,12 +1335,16 @@ Partial Class FrmItem
         Me.UnitName.Name = "UnitName"
         Me.UnitName.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl35.Location = New System.Drawing.Point(570, 63)
+        Me.LabelControl35.Text = "العدد"
+        Me.LabelControl35.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl35.Name = "LabelControl35"
         Me.UnitKmia.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.UnitKmia.Location = New System.Drawing.Point(10, 60)
         Me.UnitKmia.Name = "UnitKmia"
         Me.UnitKmia.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl19.Location = New System.Drawing.Point(570, 93)
+        Me.LabelControl19.Text = "السعر"
+        Me.LabelControl19.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl19.Name = "LabelControl19"
         Me.UnitSar.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.UnitSar.Location = New System.Drawing.Point(10, 90)
@@ -1349,9 +1354,11 @@ Partial Class FrmItem
         Me.UnitDefult.Name = "UnitDefult"
         Me.BtnSaveUnity.Location = New System.Drawing.Point(10, 144)
         Me.BtnSaveUnity.Name = "BtnSaveUnity"
+        Me.BtnSaveUnity.Text = "حفظ"
         Me.BtnSaveUnity.Size = New System.Drawing.Size(104, 28)
         Me.BtnDeleteUnity.Location = New System.Drawing.Point(120, 144)
         Me.BtnDeleteUnity.Name = "BtnDeleteUnity"
+        Me.BtnDeleteUnity.Text = "حذف"
         Me.BtnDeleteUnity.Size = New System.Drawing.Size(104, 28)
         Me.GroupUnity.Size = New System.Drawing.Size(720, 186)
         Me.GroupUnity.Controls.Add(Me.UnitID)
@@ -1373,6 +1380,7 @@ Partial Class FrmItem
         Me.XtraTabPageUnity.Controls.Add(Me.GroupUnity)
         Me.XtraTabPageUnity.Controls.Add(Me.GridControl2)
         Me.XtraTabPageUnity.Name = "XtraTabPageUnity"
+        Me.XtraTabPageUnity.Text = "الوحدات"
         '
         'XtraTabPageBarcode
         '
@@ -1393,6 +1401,8 @@ Partial Class FrmItem
         Me.ItemBarcode.Name = "ItemBarcode"
         Me.ItemBarcode.Size = New System.Drawing.Size(550, 24)
         Me.LabelControl36.Location = New System.Drawing.Point(570, 63)
+        Me.LabelControl36.Text = "الوحدة"
+        Me.LabelControl36.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl36.Name = "LabelControl36"
         Me.BarcodeUnitName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.BarcodeUnitName.Location = New System.Drawing.Point(10, 60)
@@ -1404,15 +1414,19 @@ Partial Class FrmItem
         Me.BarcodeSale.Size = New System.Drawing.Size(550, 24)
         Me.BtnNew_Barcode.Location = New System.Drawing.Point(10, 120)
         Me.BtnNew_Barcode.Name = "BtnNew_Barcode"
+        Me.BtnNew_Barcode.Text = "إنشاء"
         Me.BtnNew_Barcode.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveBarcode.Location = New System.Drawing.Point(120, 120)
         Me.BtnSaveBarcode.Name = "BtnSaveBarcode"
+        Me.BtnSaveBarcode.Text = "حفظ"
         Me.BtnSaveBarcode.Size = New System.Drawing.Size(104, 28)
         Me.BtnDeleteBarcode.Location = New System.Drawing.Point(230, 120)
         Me.BtnDeleteBarcode.Name = "BtnDeleteBarcode"
+        Me.BtnDeleteBarcode.Text = "حذف"
         Me.BtnDeleteBarcode.Size = New System.Drawing.Size(104, 28)
         Me.BtnBarcodeCreator.Location = New System.Drawing.Point(340, 120)
         Me.BtnBarcodeCreator.Name = "BtnBarcodeCreator"
+        Me.BtnBarcodeCreator.Text = "صانع ملصقات الباركود"
         Me.BtnBarcodeCreator.Size = New System.Drawing.Size(104, 28)
         Me.GroupBarcode.Size = New System.Drawing.Size(720, 162)
         Me.GroupBarcode.Controls.Add(Me.BarcodeID)
@@ -1477,12 +1491,14 @@ Partial Class FrmItem
         Me.Aladad.Size = New System.Drawing.Size(550, 24)
         Me.BtnSaveAlbaadBarcode.Location = New System.Drawing.Point(10, 60)
         Me.BtnSaveAlbaadBarcode.Name = "BtnSaveAlbaadBarcode"
+        Me.BtnSaveAlbaadBarcode.Text = "حفظ"
         Me.BtnSaveAlbaadBarcode.Size = New System.Drawing.Size(104, 28)
         Me.BtnClearAlhozmaNo.Location = New System.Drawing.Point(120, 60)
         Me.BtnClearAlhozmaNo.Name = "BtnClearAlhozmaNo"
         Me.BtnClearAlhozmaNo.Size = New System.Drawing.Size(104, 28)
         Me.BtnPrintHozmaCode.Location = New System.Drawing.Point(230, 60)
         Me.BtnPrintHozmaCode.Name = "BtnPrintHozmaCode"
+        Me.BtnPrintHozmaCode.Text = "طباعة الحزمة"
         Me.BtnPrintHozmaCode.Size = New System.Drawing.Size(104, 28)
         Me.GroupControl3.Size = New System.Drawing.Size(720, 102)
         Me.GroupControl3.Controls.Add(Me.Aladad)
@@ -1500,6 +1516,7 @@ Partial Class FrmItem
         Me.XtraTabPageBarcode.Controls.Add(Me.GroupControl3)
         Me.XtraTabPageBarcode.Controls.Add(Me.GridControl3)
         Me.XtraTabPageBarcode.Name = "XtraTabPageBarcode"
+        Me.XtraTabPageBarcode.Text = "الباركود"
         '
         'XtraTabPageSetting
         '
@@ -1626,6 +1643,7 @@ Partial Class FrmItem
         Me.XtraTabPageSetting.Controls.Add(Me.BtnMarbleCatalog)
         Me.XtraTabPageSetting.Controls.Add(Me.GroupSmartDevice)
         Me.XtraTabPageSetting.Name = "XtraTabPageSetting"
+        Me.XtraTabPageSetting.Text = "الإعدادات"
         '
         'XtraTabPageSlahiaDate
         '
@@ -1635,6 +1653,7 @@ Partial Class FrmItem
         Me.GridControl4.Size = New System.Drawing.Size(720, 220)
         Me.XtraTabPageSlahiaDate.Controls.Add(Me.GridControl4)
         Me.XtraTabPageSlahiaDate.Name = "XtraTabPageSlahiaDate"
+        Me.XtraTabPageSlahiaDate.Text = "تواريخ الصلاحية"
         '
         'XtraTabPageStore
         '
@@ -1664,12 +1683,15 @@ Partial Class FrmItem
         Me.StoreTreeName.Size = New System.Drawing.Size(550, 24)
         Me.BtnStoreNew.Location = New System.Drawing.Point(10, 90)
         Me.BtnStoreNew.Name = "BtnStoreNew"
+        Me.BtnStoreNew.Text = "إنشاء"
         Me.BtnStoreNew.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveStore.Location = New System.Drawing.Point(120, 90)
         Me.BtnSaveStore.Name = "BtnSaveStore"
+        Me.BtnSaveStore.Text = "حفظ"
         Me.BtnSaveStore.Size = New System.Drawing.Size(104, 28)
         Me.BtnDeleteStore.Location = New System.Drawing.Point(230, 90)
         Me.BtnDeleteStore.Name = "BtnDeleteStore"
+        Me.BtnDeleteStore.Text = "حذف"
         Me.BtnDeleteStore.Size = New System.Drawing.Size(104, 28)
         Me.GroupStore.Size = New System.Drawing.Size(720, 132)
         Me.GroupStore.Controls.Add(Me.StoreID)
@@ -1690,6 +1712,7 @@ Partial Class FrmItem
         Me.XtraTabPageStore.Controls.Add(Me.GroupStore)
         Me.XtraTabPageStore.Controls.Add(Me.GridControl5)
         Me.XtraTabPageStore.Name = "XtraTabPageStore"
+        Me.XtraTabPageStore.Text = "المخازن"
         '
         'XtraTabPageSerialNumber
         '
@@ -1703,6 +1726,7 @@ Partial Class FrmItem
         Me.XtraTabPageSerialNumber.Controls.Add(Me.BtnPrintSerialNumber)
         Me.XtraTabPageSerialNumber.Controls.Add(Me.GridControl6)
         Me.XtraTabPageSerialNumber.Name = "XtraTabPageSerialNumber"
+        Me.XtraTabPageSerialNumber.Text = "الأرقام التسلسلية"
         '
         'XtraTabPageMoreInfo
         '
@@ -1767,6 +1791,7 @@ Partial Class FrmItem
         Me.XtraTabPageMoreInfo.Controls.Add(Me.LabelControl39)
         Me.XtraTabPageMoreInfo.Controls.Add(Me.ItemMadeYear)
         Me.XtraTabPageMoreInfo.Name = "XtraTabPageMoreInfo"
+        Me.XtraTabPageMoreInfo.Text = "بيانات إضافية"
         '
         'XtraTabPageMoreInfo_Gartefen
         '
@@ -1831,6 +1856,7 @@ Partial Class FrmItem
         Me.XtraTabPageMoreInfo_Gartefen.Controls.Add(Me.LabelControl17)
         Me.XtraTabPageMoreInfo_Gartefen.Controls.Add(Me.ItemAlmaqas)
         Me.XtraTabPageMoreInfo_Gartefen.Name = "XtraTabPageMoreInfo_Gartefen"
+        Me.XtraTabPageMoreInfo_Gartefen.Text = "الزجاج"
         '
         'XtraTabPageMoreInfo_Car
         '
@@ -1967,6 +1993,7 @@ Partial Class FrmItem
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.CarStore)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.GroupControl6)
         Me.XtraTabPageMoreInfo_Car.Name = "XtraTabPageMoreInfo_Car"
+        Me.XtraTabPageMoreInfo_Car.Text = "السيارة"
         '
         'XtraTabPageMoreInfo_Resturant
         '
@@ -1998,6 +2025,7 @@ Partial Class FrmItem
         Me.XtraTabPageMoreInfo_Resturant.Controls.Add(Me.ItemWarning)
         Me.XtraTabPageMoreInfo_Resturant.Controls.Add(Me.LabelItemPrinterHint)
         Me.XtraTabPageMoreInfo_Resturant.Name = "XtraTabPageMoreInfo_Resturant"
+        Me.XtraTabPageMoreInfo_Resturant.Text = "الطابعات"
         '
         'XtraTabPageGift
         '
@@ -2032,12 +2060,15 @@ Partial Class FrmItem
         Me.BtnSearchItemGift.Size = New System.Drawing.Size(104, 28)
         Me.BtnGiftNew.Location = New System.Drawing.Point(120, 120)
         Me.BtnGiftNew.Name = "BtnGiftNew"
+        Me.BtnGiftNew.Text = "إنشاء"
         Me.BtnGiftNew.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveGift.Location = New System.Drawing.Point(230, 120)
         Me.BtnSaveGift.Name = "BtnSaveGift"
+        Me.BtnSaveGift.Text = "حفظ"
         Me.BtnSaveGift.Size = New System.Drawing.Size(104, 28)
         Me.BtnDeleteGift.Location = New System.Drawing.Point(340, 120)
         Me.BtnDeleteGift.Name = "BtnDeleteGift"
+        Me.BtnDeleteGift.Text = "حذف"
         Me.BtnDeleteGift.Size = New System.Drawing.Size(104, 28)
         Me.GroupControl17.Size = New System.Drawing.Size(720, 162)
         Me.GroupControl17.Controls.Add(Me.ItemIDGift)
@@ -2061,6 +2092,7 @@ Partial Class FrmItem
         Me.XtraTabPageGift.Controls.Add(Me.GroupControl17)
         Me.XtraTabPageGift.Controls.Add(Me.GridControl7)
         Me.XtraTabPageGift.Name = "XtraTabPageGift"
+        Me.XtraTabPageGift.Text = "الهدايا"
         '
         'XtraTabPageItemNisba
         '
@@ -2070,6 +2102,7 @@ Partial Class FrmItem
         Me.GridControlItemNisba.Size = New System.Drawing.Size(720, 220)
         Me.XtraTabPageItemNisba.Controls.Add(Me.GridControlItemNisba)
         Me.XtraTabPageItemNisba.Name = "XtraTabPageItemNisba"
+        Me.XtraTabPageItemNisba.Text = "نسبة الصنف"
         '
         'XtraTabPageDamg
         '
@@ -2122,6 +2155,7 @@ Partial Class FrmItem
         Me.XtraTabPageDamg.Controls.Add(Me.BtnNew_Dameg)
         Me.XtraTabPageDamg.Controls.Add(Me.BtnSave_Dameg)
         Me.XtraTabPageDamg.Name = "XtraTabPageDamg"
+        Me.XtraTabPageDamg.Text = "دمج الصنفين"
         '
         'XtraTabPageImage
         '
@@ -2130,9 +2164,11 @@ Partial Class FrmItem
         Me.BtnItemFolder.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveImage.Location = New System.Drawing.Point(120, 6)
         Me.BtnSaveImage.Name = "BtnSaveImage"
+        Me.BtnSaveImage.Text = "حفظ"
         Me.BtnSaveImage.Size = New System.Drawing.Size(104, 28)
         Me.BtnDeleteImage.Location = New System.Drawing.Point(230, 6)
         Me.BtnDeleteImage.Name = "BtnDeleteImage"
+        Me.BtnDeleteImage.Text = "حذف"
         Me.BtnDeleteImage.Size = New System.Drawing.Size(104, 28)
         Me.ItemImage.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemImage.Location = New System.Drawing.Point(10, 30)
@@ -2147,10 +2183,12 @@ Partial Class FrmItem
         Me.XtraTabPageImage.Controls.Add(Me.BtnDeleteImage)
         Me.XtraTabPageImage.Controls.Add(Me.GroupControl5)
         Me.XtraTabPageImage.Name = "XtraTabPageImage"
+        Me.XtraTabPageImage.Text = "صورة الصنف"
         '
         'XtraTabPageStoreOnline
         '
         Me.XtraTabPageStoreOnline.Name = "XtraTabPageStoreOnline"
+        Me.XtraTabPageStoreOnline.Text = "المتجر"
         '
         'XtraTabPageSolteNixMontajInfo
         '
@@ -2446,6 +2484,7 @@ Partial Class FrmItem
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.GroupControl10)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.GroupControlMontagPrint)
         Me.XtraTabPageSolteNixMontajInfo.Name = "XtraTabPageSolteNixMontajInfo"
+        Me.XtraTabPageSolteNixMontajInfo.Text = "منتج"
         '
         'XtraTabPageMain
         '
@@ -2468,7 +2507,9 @@ Partial Class FrmItem
         Me.ItemCode.Tag = "CLEAR"
         Me.ItemCode.Size = New System.Drawing.Size(570, 24)
         Me.LabelItemCodeSeries.Location = New System.Drawing.Point(590, 93)
+        Me.LabelItemCodeSeries.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemCodeSeries.Name = "LabelItemCodeSeries"
+        Me.LabelItemCodeSeries.Text = "تسلسل الأرقام"
         Me.ItemCodeSeriesName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemCodeSeriesName.Location = New System.Drawing.Point(10, 90)
         Me.ItemCodeSeriesName.Name = "ItemCodeSeriesName"
@@ -2480,7 +2521,9 @@ Partial Class FrmItem
         Me.ItemCodeSeriesID.Size = New System.Drawing.Size(60, 22)
         Me.ItemCodeSeriesID.Visible = False
         Me.LabelItemCategory.Location = New System.Drawing.Point(590, 123)
+        Me.LabelItemCategory.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelItemCategory.Name = "LabelItemCategory"
+        Me.LabelItemCategory.Text = "الفئة"
         Me.ItemCategoryName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemCategoryName.Location = New System.Drawing.Point(10, 120)
         Me.ItemCategoryName.Name = "ItemCategoryName"
@@ -2492,7 +2535,9 @@ Partial Class FrmItem
         Me.ItemCategoryID.Size = New System.Drawing.Size(60, 22)
         Me.ItemCategoryID.Visible = False
         Me.LabelControl7.Location = New System.Drawing.Point(590, 153)
+        Me.LabelControl7.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.LabelControl7.Name = "LabelControl7"
+        Me.LabelControl7.Text = "المجموعة"
         Me.ItemFilterGroupName.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ItemFilterGroupName.Location = New System.Drawing.Point(10, 150)
         Me.ItemFilterGroupName.Name = "ItemFilterGroupName"
@@ -2565,6 +2610,7 @@ Partial Class FrmItem
         Me.GroupControl18.Controls.Add(Me.ItemName)
         Me.GroupControl18.Location = New System.Drawing.Point(10, 384)
         Me.GroupControl18.Name = "GroupControl18"
+        Me.GroupControl18.Text = "اسم الصنف"
         Me.LabelItemCost.Location = New System.Drawing.Point(570, 33)
         Me.LabelItemCost.Text = "سعر التكلفة"
         Me.LabelItemCost.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2627,6 +2673,7 @@ Partial Class FrmItem
         Me.GroupControl2.Controls.Add(Me.BtnSetItemSar)
         Me.GroupControl2.Location = New System.Drawing.Point(10, 492)
         Me.GroupControl2.Name = "GroupControl2"
+        Me.GroupControl2.Text = "الأسعار"
         Me.LabelControl11.Location = New System.Drawing.Point(570, 33)
         Me.LabelControl11.Text = "الرصيد"
         Me.LabelControl11.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -2737,6 +2784,7 @@ Partial Class FrmItem
         Me.XtraTabPageMain.Controls.Add(Me.XtraTabControl1)
         Me.XtraTabPageMain.Controls.Add(Me.GroupItem)
         Me.XtraTabPageMain.Name = "XtraTabPageMain"
+        Me.XtraTabPageMain.Text = "بطاقة الصنف"
         '
         'XtraTabPageItemMaster
         '
@@ -2744,6 +2792,7 @@ Partial Class FrmItem
         Me.UcItemMasterManagement1.Name = "UcItemMasterManagement1"
         Me.XtraTabPageItemMaster.Controls.Add(Me.UcItemMasterManagement1)
         Me.XtraTabPageItemMaster.Name = "XtraTabPageItemMaster"
+        Me.XtraTabPageItemMaster.Text = "تعريفات الأصناف"
         '
         'XtraTabControlItem
         '
@@ -2776,9 +2825,11 @@ Partial Class FrmItem
         Me.SidePanelRight.Name = "SidePanelRight"
         Me.BtnPrev.Dock = System.Windows.Forms.DockStyle.Left
         Me.BtnPrev.Name = "BtnPrev"
+        Me.BtnPrev.Text = "السابق"
         Me.BtnPrev.Size = New System.Drawing.Size(90, 36)
         Me.BtnNext.Dock = System.Windows.Forms.DockStyle.Left
         Me.BtnNext.Name = "BtnNext"
+        Me.BtnNext.Text = "التالي"
         Me.BtnNext.Size = New System.Drawing.Size(90, 36)
         '
         'PanelControl1
