@@ -1617,6 +1617,7 @@ Partial Class FrmItem
         Me.GroupSmartDevice.Controls.Add(Me.BtnSmartDeviceOFF)
         Me.GroupSmartDevice.Location = New System.Drawing.Point(10, 314)
         Me.GroupSmartDevice.Name = "GroupSmartDevice"
+        Me.XtraTabPageSetting.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageSetting.Controls.Add(Me.LabelControl100)
         Me.XtraTabPageSetting.Controls.Add(Me.ChangeNisba)
         Me.XtraTabPageSetting.Controls.Add(Me.ChangeType)
@@ -1723,6 +1724,7 @@ Partial Class FrmItem
         Me.GridControl6.Location = New System.Drawing.Point(10, 42)
         Me.GridControl6.Name = "GridControl6"
         Me.GridControl6.Size = New System.Drawing.Size(720, 220)
+        Me.XtraTabPageSerialNumber.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageSerialNumber.Controls.Add(Me.BtnPrintSerialNumber)
         Me.XtraTabPageSerialNumber.Controls.Add(Me.GridControl6)
         Me.XtraTabPageSerialNumber.Name = "XtraTabPageSerialNumber"
@@ -1778,6 +1780,7 @@ Partial Class FrmItem
         Me.ItemMadeYear.Location = New System.Drawing.Point(10, 156)
         Me.ItemMadeYear.Name = "ItemMadeYear"
         Me.ItemMadeYear.Size = New System.Drawing.Size(570, 24)
+        Me.XtraTabPageMoreInfo.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageMoreInfo.Controls.Add(Me.LabelControl37)
         Me.XtraTabPageMoreInfo.Controls.Add(Me.ItemStoreName)
         Me.XtraTabPageMoreInfo.Controls.Add(Me.LabelControl38)
@@ -1843,6 +1846,7 @@ Partial Class FrmItem
         Me.ItemAlmaqas.Location = New System.Drawing.Point(10, 156)
         Me.ItemAlmaqas.Name = "ItemAlmaqas"
         Me.ItemAlmaqas.Size = New System.Drawing.Size(570, 24)
+        Me.XtraTabPageMoreInfo_Gartefen.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageMoreInfo_Gartefen.Controls.Add(Me.LabelControl8)
         Me.XtraTabPageMoreInfo_Gartefen.Controls.Add(Me.ItemAlraqmAltejary)
         Me.XtraTabPageMoreInfo_Gartefen.Controls.Add(Me.LabelControl12)
@@ -1972,6 +1976,7 @@ Partial Class FrmItem
         Me.GroupControl6.Controls.Add(Me.CarSale)
         Me.GroupControl6.Location = New System.Drawing.Point(10, 306)
         Me.GroupControl6.Name = "GroupControl6"
+        Me.XtraTabPageMoreInfo_Car.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.LabelControl24)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.CarIDNo)
         Me.XtraTabPageMoreInfo_Car.Controls.Add(Me.LabelControl25)
@@ -2017,6 +2022,7 @@ Partial Class FrmItem
         Me.ItemWarning.Size = New System.Drawing.Size(570, 60)
         Me.LabelItemPrinterHint.Location = New System.Drawing.Point(10, 135)
         Me.LabelItemPrinterHint.Name = "LabelItemPrinterHint"
+        Me.XtraTabPageMoreInfo_Resturant.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageMoreInfo_Resturant.Controls.Add(Me.LabelControl22)
         Me.XtraTabPageMoreInfo_Resturant.Controls.Add(Me.ItemBarPrinter)
         Me.XtraTabPageMoreInfo_Resturant.Controls.Add(Me.LabelControl21)
@@ -2142,6 +2148,7 @@ Partial Class FrmItem
         Me.BtnSave_Dameg.Location = New System.Drawing.Point(340, 126)
         Me.BtnSave_Dameg.Name = "BtnSave_Dameg"
         Me.BtnSave_Dameg.Size = New System.Drawing.Size(104, 28)
+        Me.XtraTabPageDamg.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageDamg.Controls.Add(Me.LabelControl52)
         Me.XtraTabPageDamg.Controls.Add(Me.ItemID_Ori)
         Me.XtraTabPageDamg.Controls.Add(Me.LabelControl53)
@@ -2178,6 +2185,7 @@ Partial Class FrmItem
         Me.GroupControl5.Controls.Add(Me.ItemImage)
         Me.GroupControl5.Location = New System.Drawing.Point(10, 42)
         Me.GroupControl5.Name = "GroupControl5"
+        Me.XtraTabPageImage.Size = New System.Drawing.Size(740, 240)
         Me.XtraTabPageImage.Controls.Add(Me.BtnItemFolder)
         Me.XtraTabPageImage.Controls.Add(Me.BtnSaveImage)
         Me.XtraTabPageImage.Controls.Add(Me.BtnDeleteImage)
@@ -2459,6 +2467,7 @@ Partial Class FrmItem
         Me.GroupControlMontagPrint.Controls.Add(Me.GroupControl38)
         Me.GroupControlMontagPrint.Location = New System.Drawing.Point(10, 1134)
         Me.GroupControlMontagPrint.Name = "GroupControlMontagPrint"
+        Me.XtraTabPageSolteNixMontajInfo.Size = New System.Drawing.Size(740, 680)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.LabelControl41)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.ItemTreeName)
         Me.XtraTabPageSolteNixMontajInfo.Controls.Add(Me.ItemTreeID)
