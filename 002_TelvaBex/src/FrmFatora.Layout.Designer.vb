@@ -1777,6 +1777,7 @@ Partial Class FrmFatora
         '
         Me.LabelControl18.Location = New System.Drawing.Point(230, 9)
         Me.LabelControl18.Name = "LabelControl18"
+        Me.LabelControl18.Text = "طريقة الدفع"
         Me.FatoraType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraType.Location = New System.Drawing.Point(10, 6)
         Me.FatoraType.Name = "FatoraType"
@@ -1832,9 +1833,11 @@ Partial Class FrmFatora
         Me.BtnInfo.Size = New System.Drawing.Size(104, 28)
         Me.BtnArsheef.Location = New System.Drawing.Point(120, 246)
         Me.BtnArsheef.Name = "BtnArsheef"
+        Me.BtnArsheef.Text = "الأرشيف"
         Me.BtnArsheef.Size = New System.Drawing.Size(104, 28)
         Me.BtnKashfHesab.Location = New System.Drawing.Point(230, 246)
         Me.BtnKashfHesab.Name = "BtnKashfHesab"
+        Me.BtnKashfHesab.Text = "كشف حساب"
         Me.BtnKashfHesab.Size = New System.Drawing.Size(104, 28)
         Me.BtnExcel.Location = New System.Drawing.Point(10, 280)
         Me.BtnExcel.Name = "BtnExcel"
@@ -2412,6 +2415,7 @@ Partial Class FrmFatora
         Me.BtnEnter.Name = "BtnEnter"
         Me.BtnEnter.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveItem.Name = "BtnSaveItem"
+        Me.BtnSaveItem.Text = "حفظ"
         Me.GroupTotal.Size = New System.Drawing.Size(1260, 276)
         Me.GroupTotal.Controls.Add(Me.CurrFatoraAlsafy)
         Me.GroupTotal.Controls.Add(Me.lbl_alkhasm)
@@ -2526,6 +2530,7 @@ Partial Class FrmFatora
         Me.BtnDocumentWait.Size = New System.Drawing.Size(104, 28)
         Me.BtnShorCut.Location = New System.Drawing.Point(670, 4)
         Me.BtnShorCut.Name = "BtnShorCut"
+        Me.BtnShorCut.Text = "الإختصارات"
         Me.BtnShorCut.Size = New System.Drawing.Size(104, 28)
         Me.BtnClearItemDetails.Location = New System.Drawing.Point(780, 4)
         Me.BtnClearItemDetails.Name = "BtnClearItemDetails"
