@@ -101,7 +101,9 @@ namespace DevExpress.XtraTab
         private XtraTabPage lastSelected;
         private int syncing;
         private DefaultBoolean showTabHeader;
-        public XtraTabControl() { TabPages = new XtraTabPageCollection(this); }
+        public XtraTabControl() { TabPages = new XtraTabPageCollection(this); ItemSize = HeaderSize; }
+        /// <summary>Mono sizes every header by the caption of the first page added, so a first page without one left all headers a few pixels high.</summary>
+        private Size HeaderSize => new Size(0, Font.Height + 6);
         public new XtraTabPageCollection TabPages { get; }
         public PageAppearance AppearancePage { get; } = new PageAppearance();
         public new AppearanceObject Appearance { get; } = new AppearanceObject();
@@ -127,7 +129,7 @@ namespace DevExpress.XtraTab
             {
                 showTabHeader = value;
                 if (value == DefaultBoolean.False) { Appearance_ = TabAppearance.FlatButtons; ItemSize = new Size(0, 1); SizeMode = TabSizeMode.Fixed; }
-                else { Appearance_ = TabAppearance.Normal; SizeMode = TabSizeMode.Normal; }
+                else { Appearance_ = TabAppearance.Normal; SizeMode = TabSizeMode.Normal; ItemSize = HeaderSize; }
             }
         }
         private TabAppearance Appearance_ { get => base.Appearance; set => base.Appearance = value; }
