@@ -1546,6 +1546,7 @@ Partial Class FrmFatora
         Me.BtnFatoraMasrof2.Size = New System.Drawing.Size(104, 28)
         Me.BtnSearchFatora.Location = New System.Drawing.Point(120, 58)
         Me.BtnSearchFatora.Name = "BtnSearchFatora"
+        Me.BtnSearchFatora.Text = "بحث"
         Me.BtnSearchFatora.Size = New System.Drawing.Size(104, 28)
         Me.BtnPrintDeviceData.Location = New System.Drawing.Point(340, 1056)
         Me.BtnPrintDeviceData.Name = "BtnPrintDeviceData"
@@ -1776,6 +1777,7 @@ Partial Class FrmFatora
         '
         Me.LabelControl18.Location = New System.Drawing.Point(230, 9)
         Me.LabelControl18.Name = "LabelControl18"
+        Me.LabelControl18.Text = "طريقة الدفع"
         Me.FatoraType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraType.Location = New System.Drawing.Point(10, 6)
         Me.FatoraType.Name = "FatoraType"
@@ -1831,9 +1833,11 @@ Partial Class FrmFatora
         Me.BtnInfo.Size = New System.Drawing.Size(104, 28)
         Me.BtnArsheef.Location = New System.Drawing.Point(120, 246)
         Me.BtnArsheef.Name = "BtnArsheef"
+        Me.BtnArsheef.Text = "الأرشيف"
         Me.BtnArsheef.Size = New System.Drawing.Size(104, 28)
         Me.BtnKashfHesab.Location = New System.Drawing.Point(230, 246)
         Me.BtnKashfHesab.Name = "BtnKashfHesab"
+        Me.BtnKashfHesab.Text = "كشف حساب"
         Me.BtnKashfHesab.Size = New System.Drawing.Size(104, 28)
         Me.BtnExcel.Location = New System.Drawing.Point(10, 280)
         Me.BtnExcel.Name = "BtnExcel"
@@ -2411,6 +2415,7 @@ Partial Class FrmFatora
         Me.BtnEnter.Name = "BtnEnter"
         Me.BtnEnter.Size = New System.Drawing.Size(104, 28)
         Me.BtnSaveItem.Name = "BtnSaveItem"
+        Me.BtnSaveItem.Text = "حفظ"
         Me.GroupTotal.Size = New System.Drawing.Size(1260, 276)
         Me.GroupTotal.Controls.Add(Me.CurrFatoraAlsafy)
         Me.GroupTotal.Controls.Add(Me.lbl_alkhasm)
@@ -2505,12 +2510,15 @@ Partial Class FrmFatora
         Me.BtnInvoiceLock.Size = New System.Drawing.Size(104, 28)
         Me.BtnInvoiceMore.Location = New System.Drawing.Point(120, 4)
         Me.BtnInvoiceMore.Name = "BtnInvoiceMore"
+        Me.BtnInvoiceMore.Text = "المزيد"
         Me.BtnInvoiceMore.Size = New System.Drawing.Size(104, 28)
         Me.BtnPrintMenu.Location = New System.Drawing.Point(230, 4)
         Me.BtnPrintMenu.Name = "BtnPrintMenu"
+        Me.BtnPrintMenu.Text = "طباعة"
         Me.BtnPrintMenu.Size = New System.Drawing.Size(104, 28)
         Me.BtnInvoiceTopMore.Location = New System.Drawing.Point(340, 4)
         Me.BtnInvoiceTopMore.Name = "BtnInvoiceTopMore"
+        Me.BtnInvoiceTopMore.Text = "المزيد"
         Me.BtnInvoiceTopMore.Size = New System.Drawing.Size(104, 28)
         Me.BtnFatoraDon.Location = New System.Drawing.Point(450, 4)
         Me.BtnFatoraDon.Text = "اعتماد المستند"
@@ -2518,9 +2526,11 @@ Partial Class FrmFatora
         Me.BtnFatoraDon.Size = New System.Drawing.Size(104, 28)
         Me.BtnDocumentWait.Location = New System.Drawing.Point(560, 4)
         Me.BtnDocumentWait.Name = "BtnDocumentWait"
+        Me.BtnDocumentWait.Text = "تعليق"
         Me.BtnDocumentWait.Size = New System.Drawing.Size(104, 28)
         Me.BtnShorCut.Location = New System.Drawing.Point(670, 4)
         Me.BtnShorCut.Name = "BtnShorCut"
+        Me.BtnShorCut.Text = "الإختصارات"
         Me.BtnShorCut.Size = New System.Drawing.Size(104, 28)
         Me.BtnClearItemDetails.Location = New System.Drawing.Point(780, 4)
         Me.BtnClearItemDetails.Name = "BtnClearItemDetails"
