@@ -2127,6 +2127,7 @@ Partial Class FrmFatora
         Me.ReportFatoraType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ReportFatoraType.Location = New System.Drawing.Point(10, 150)
         Me.ReportFatoraType.Name = "ReportFatoraType"
+        Me.ReportFatoraType.Properties.Items.AddRange(New Object() {"الإفتراضي", "A5", "80*80"})
         Me.ReportFatoraType.Size = New System.Drawing.Size(170, 24)
         Me.ChShowSadadForm.Location = New System.Drawing.Point(10, 180)
         Me.ChShowSadadForm.Name = "ChShowSadadForm"
@@ -3579,8 +3580,8 @@ Partial Class FrmFatora
         Me.BarManager1.DockControls.Add(Me.barDockControlLeft)
         Me.BarManager1.DockControls.Add(Me.barDockControlRight)
         Me.BarManager1.Form = Me
-        Me.BarManager1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.BarShowItemArsheef, Me.BaUpdateItemName, Me.BarCreateHozma, Me.BarGridEdit, Me.BarMakhzonHaraka, Me.BarItemHaraka, Me.BarInvoiceOrderDown, Me.BarInvoiceOrderSave, Me.BarDeleteInvoiceLine, Me.BarItem, Me.BarAddToFatoraTempShra, Me.BarShowItemFolder, Me.BarShowItemPrice, Me.BarShowItemUnity, Me.BarShowMelsavel, Me.BarBarcodeCreator, Me.BarEnterTarkeba, Me.BarInvoiceOrderUp})
-        Me.BarManager1.MaxItemId = 18
+        Me.BarManager1.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.BarShowItemArsheef, Me.BaUpdateItemName, Me.BarCreateHozma, Me.BarGridEdit, Me.BarMakhzonHaraka, Me.BarItemHaraka, Me.BarInvoiceOrderDown, Me.BarInvoiceOrderSave, Me.BarDeleteInvoiceLine, Me.BarItem, Me.BarAddToFatoraTempShra, Me.BarShowItemFolder, Me.BarShowItemPrice, Me.BarShowItemUnity, Me.BarShowMelsavel, Me.BarBarcodeCreator, Me.BarEnterTarkeba, Me.BarInvoiceOrderUp, Me.CommandBtnExcel, Me.CommandBtnArsheef, Me.CommandBtnEsal, Me.CommandBtnBarQaidTaswya, Me.CommandBtnInfo, Me.CommandBtnConvertToFatoraPay, Me.CommandBtnMardodPayShra, Me.CommandBtnCopyFatora, Me.CommandBtnPrintTaslem_Gartefen, Me.CommandBtnFinalTableFatora, Me.CommandBtnOpenChashDrawer, Me.CommandBtnPrintTaslem, Me.CommandBtnPrintAsGroup, Me.CommandBtnPrint_Recipt, Me.CommandBtnGarmetraAmal, Me.CommandBtnInvoiceLock, Me.CommandBtnSaveAsFinalFatora, Me.CommandBtnCostumPrint, Me.CommandBtnSetSarPay, Me.CommandBtnFatoraMasrof, Me.CommandBtnSetFatoraItemCost, Me.CommandBtnReportDesigner, Me.CommandBtnSetFatoraNote})
+        Me.BarManager1.MaxItemId = 41
         '
         'BarShowItemArsheef
         '
@@ -3714,7 +3715,7 @@ Partial Class FrmFatora
         Me.BarManager2.DockControls.Add(Me.BarDockControl4)
         Me.BarManager2.DockControls.Add(Me.BarDockControl5)
         Me.BarManager2.Form = Me
-        Me.BarManager2.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.BarMarbleDimensions, Me.BarMarblePrint, Me.BarMarblePrintCustomer, Me.BarMarblePrintSketch, Me.BarMarblePrintInternal, Me.BarMarbleWagesInternal, Me.BarMarbleHeaderCustomer, Me.BarMarbleHeaderWorkers, Me.BarMarbleHeaderManagement, Me.BarEntryNewBarcodeItem, Me.CommandBtnExcel, Me.CommandBtnArsheef, Me.CommandBtnEsal, Me.CommandBtnBarQaidTaswya, Me.CommandBtnInfo, Me.CommandBtnConvertToFatoraPay, Me.CommandBtnMardodPayShra, Me.CommandBtnCopyFatora, Me.CommandBtnPrintTaslem_Gartefen, Me.CommandBtnFinalTableFatora, Me.CommandBtnOpenChashDrawer, Me.CommandBtnPrintTaslem, Me.CommandBtnPrintAsGroup, Me.CommandBtnPrint_Recipt, Me.CommandBtnGarmetraAmal, Me.CommandBtnInvoiceLock, Me.CommandBtnSaveAsFinalFatora, Me.CommandBtnCostumPrint, Me.CommandBtnSetSarPay, Me.CommandBtnFatoraMasrof, Me.CommandBtnSetFatoraItemCost, Me.CommandBtnReportDesigner, Me.CommandBtnSetFatoraNote, Me.BarEntryRepeatItem})
+        Me.BarManager2.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.BarMarbleDimensions, Me.BarMarblePrint, Me.BarMarblePrintCustomer, Me.BarMarblePrintSketch, Me.BarMarblePrintInternal, Me.BarMarbleWagesInternal, Me.BarMarbleHeaderCustomer, Me.BarMarbleHeaderWorkers, Me.BarMarbleHeaderManagement, Me.BarEntryNewBarcodeItem, Me.BarEntryRepeatItem})
         Me.BarManager2.MaxItemId = 34
         '
         'BarMarbleDimensions
@@ -3769,118 +3770,164 @@ Partial Class FrmFatora
         '
         'CommandBtnExcel
         '
-        Me.CommandBtnExcel.Id = 10
+        Me.CommandBtnExcel.Id = 18
         Me.CommandBtnExcel.Name = "CommandBtnExcel"
+        Me.CommandBtnExcel.Caption = "الاستيراد الذكي"
+        Me.CommandBtnExcel.Tag = Me.BtnExcel
         '
         'CommandBtnArsheef
         '
-        Me.CommandBtnArsheef.Id = 11
+        Me.CommandBtnArsheef.Id = 19
         Me.CommandBtnArsheef.Name = "CommandBtnArsheef"
+        Me.CommandBtnArsheef.Caption = "الأرشيف"
+        Me.CommandBtnArsheef.Tag = Me.BtnArsheef
         '
         'CommandBtnEsal
         '
-        Me.CommandBtnEsal.Id = 12
+        Me.CommandBtnEsal.Id = 20
         Me.CommandBtnEsal.Name = "CommandBtnEsal"
+        Me.CommandBtnEsal.Caption = "إيصال المستند"
+        Me.CommandBtnEsal.Tag = Me.BtnEsal
         '
         'CommandBtnBarQaidTaswya
         '
-        Me.CommandBtnBarQaidTaswya.Id = 13
+        Me.CommandBtnBarQaidTaswya.Id = 21
         Me.CommandBtnBarQaidTaswya.Name = "CommandBtnBarQaidTaswya"
+        Me.CommandBtnBarQaidTaswya.Caption = "قيد التسوية"
+        Me.CommandBtnBarQaidTaswya.Tag = Me.BtnBarQaidTaswya
         '
         'CommandBtnInfo
         '
-        Me.CommandBtnInfo.Id = 14
+        Me.CommandBtnInfo.Id = 22
         Me.CommandBtnInfo.Name = "CommandBtnInfo"
+        Me.CommandBtnInfo.Caption = "معلومات"
+        Me.CommandBtnInfo.Tag = Me.BtnInfo
         '
         'CommandBtnConvertToFatoraPay
         '
-        Me.CommandBtnConvertToFatoraPay.Id = 15
+        Me.CommandBtnConvertToFatoraPay.Id = 23
         Me.CommandBtnConvertToFatoraPay.Name = "CommandBtnConvertToFatoraPay"
+        Me.CommandBtnConvertToFatoraPay.Caption = "تحويل إلى فاتورة مبيعات"
+        Me.CommandBtnConvertToFatoraPay.Tag = Me.BtnConvertToFatoraPay
         '
         'CommandBtnMardodPayShra
         '
-        Me.CommandBtnMardodPayShra.Id = 16
+        Me.CommandBtnMardodPayShra.Id = 24
         Me.CommandBtnMardodPayShra.Name = "CommandBtnMardodPayShra"
+        Me.CommandBtnMardodPayShra.Caption = "فاتورة مردودات"
+        Me.CommandBtnMardodPayShra.Tag = Me.BtnMardodPayShra
         '
         'CommandBtnCopyFatora
         '
-        Me.CommandBtnCopyFatora.Id = 17
+        Me.CommandBtnCopyFatora.Id = 25
         Me.CommandBtnCopyFatora.Name = "CommandBtnCopyFatora"
+        Me.CommandBtnCopyFatora.Caption = "فاتورة مماثلة"
+        Me.CommandBtnCopyFatora.Tag = Me.BtnCopyFatora
         '
         'CommandBtnPrintTaslem_Gartefen
         '
-        Me.CommandBtnPrintTaslem_Gartefen.Id = 18
+        Me.CommandBtnPrintTaslem_Gartefen.Id = 26
         Me.CommandBtnPrintTaslem_Gartefen.Name = "CommandBtnPrintTaslem_Gartefen"
+        Me.CommandBtnPrintTaslem_Gartefen.Caption = "طباعة الإذن دون أسعار"
+        Me.CommandBtnPrintTaslem_Gartefen.Tag = Me.BtnPrintTaslem_Gartefen
         '
         'CommandBtnFinalTableFatora
         '
-        Me.CommandBtnFinalTableFatora.Id = 19
+        Me.CommandBtnFinalTableFatora.Id = 27
         Me.CommandBtnFinalTableFatora.Name = "CommandBtnFinalTableFatora"
+        Me.CommandBtnFinalTableFatora.Caption = "الجدول النهائي"
+        Me.CommandBtnFinalTableFatora.Tag = Me.BtnFinalTableFatora
         '
         'CommandBtnOpenChashDrawer
         '
-        Me.CommandBtnOpenChashDrawer.Id = 20
+        Me.CommandBtnOpenChashDrawer.Id = 28
         Me.CommandBtnOpenChashDrawer.Name = "CommandBtnOpenChashDrawer"
+        Me.CommandBtnOpenChashDrawer.Caption = "فتح درج النقدية"
+        Me.CommandBtnOpenChashDrawer.Tag = Me.BtnOpenChashDrawer
         '
         'CommandBtnPrintTaslem
         '
-        Me.CommandBtnPrintTaslem.Id = 21
+        Me.CommandBtnPrintTaslem.Id = 29
         Me.CommandBtnPrintTaslem.Name = "CommandBtnPrintTaslem"
+        Me.CommandBtnPrintTaslem.Caption = "طباعة إذن التسليم"
+        Me.CommandBtnPrintTaslem.Tag = Me.BtnPrintTaslem
         '
         'CommandBtnPrintAsGroup
         '
-        Me.CommandBtnPrintAsGroup.Id = 22
+        Me.CommandBtnPrintAsGroup.Id = 30
         Me.CommandBtnPrintAsGroup.Name = "CommandBtnPrintAsGroup"
+        Me.CommandBtnPrintAsGroup.Caption = "طباعة مجمعة"
+        Me.CommandBtnPrintAsGroup.Tag = Me.BtnPrintAsGroup
         '
         'CommandBtnPrint_Recipt
         '
-        Me.CommandBtnPrint_Recipt.Id = 23
+        Me.CommandBtnPrint_Recipt.Id = 31
         Me.CommandBtnPrint_Recipt.Name = "CommandBtnPrint_Recipt"
+        Me.CommandBtnPrint_Recipt.Caption = "طباعة إيصال"
+        Me.CommandBtnPrint_Recipt.Tag = Me.BtnPrint_Recipt
         '
         'CommandBtnGarmetraAmal
         '
-        Me.CommandBtnGarmetraAmal.Id = 24
+        Me.CommandBtnGarmetraAmal.Id = 32
         Me.CommandBtnGarmetraAmal.Name = "CommandBtnGarmetraAmal"
+        Me.CommandBtnGarmetraAmal.Caption = "أمر عمل"
+        Me.CommandBtnGarmetraAmal.Tag = Me.BtnGarmetraAmal
         '
         'CommandBtnInvoiceLock
         '
-        Me.CommandBtnInvoiceLock.Id = 25
+        Me.CommandBtnInvoiceLock.Id = 33
         Me.CommandBtnInvoiceLock.Name = "CommandBtnInvoiceLock"
+        Me.CommandBtnInvoiceLock.Caption = "قفل المستند"
+        Me.CommandBtnInvoiceLock.Tag = Me.BtnInvoiceLock
         '
         'CommandBtnSaveAsFinalFatora
         '
-        Me.CommandBtnSaveAsFinalFatora.Id = 26
+        Me.CommandBtnSaveAsFinalFatora.Id = 34
         Me.CommandBtnSaveAsFinalFatora.Name = "CommandBtnSaveAsFinalFatora"
+        Me.CommandBtnSaveAsFinalFatora.Caption = "إعتماد كفاتورة نهائية"
+        Me.CommandBtnSaveAsFinalFatora.Tag = Me.BtnSaveAsFinalFatora
         '
         'CommandBtnCostumPrint
         '
-        Me.CommandBtnCostumPrint.Id = 27
+        Me.CommandBtnCostumPrint.Id = 35
         Me.CommandBtnCostumPrint.Name = "CommandBtnCostumPrint"
+        Me.CommandBtnCostumPrint.Caption = "طباعة مصروفات الفاتورة"
+        Me.CommandBtnCostumPrint.Tag = Me.BtnCostumPrint
         '
         'CommandBtnSetSarPay
         '
-        Me.CommandBtnSetSarPay.Id = 28
+        Me.CommandBtnSetSarPay.Id = 36
         Me.CommandBtnSetSarPay.Name = "CommandBtnSetSarPay"
+        Me.CommandBtnSetSarPay.Caption = "تعديل الأسعار"
+        Me.CommandBtnSetSarPay.Tag = Me.BtnSetSarPay
         '
         'CommandBtnFatoraMasrof
         '
-        Me.CommandBtnFatoraMasrof.Id = 29
+        Me.CommandBtnFatoraMasrof.Id = 37
         Me.CommandBtnFatoraMasrof.Name = "CommandBtnFatoraMasrof"
+        Me.CommandBtnFatoraMasrof.Caption = "مصروفات الفاتورة"
+        Me.CommandBtnFatoraMasrof.Tag = Me.BtnFatoraMasrof
         '
         'CommandBtnSetFatoraItemCost
         '
-        Me.CommandBtnSetFatoraItemCost.Id = 30
+        Me.CommandBtnSetFatoraItemCost.Id = 38
         Me.CommandBtnSetFatoraItemCost.Name = "CommandBtnSetFatoraItemCost"
+        Me.CommandBtnSetFatoraItemCost.Caption = "إعادة ترصيد أسعار تكلفة الأصناف"
+        Me.CommandBtnSetFatoraItemCost.Tag = Me.BtnSetFatoraItemCost
         '
         'CommandBtnReportDesigner
         '
-        Me.CommandBtnReportDesigner.Id = 31
+        Me.CommandBtnReportDesigner.Id = 39
         Me.CommandBtnReportDesigner.Name = "CommandBtnReportDesigner"
+        Me.CommandBtnReportDesigner.Caption = "تصميم التقرير"
+        Me.CommandBtnReportDesigner.Tag = Me.BtnReportDesigner
         '
         'CommandBtnSetFatoraNote
         '
-        Me.CommandBtnSetFatoraNote.Id = 32
+        Me.CommandBtnSetFatoraNote.Id = 40
         Me.CommandBtnSetFatoraNote.Name = "CommandBtnSetFatoraNote"
+        Me.CommandBtnSetFatoraNote.Caption = "ملاحظة الفاتورة"
+        Me.CommandBtnSetFatoraNote.Tag = Me.BtnSetFatoraNote
         '
         'BarEntryRepeatItem
         '
@@ -3961,7 +4008,7 @@ Partial Class FrmFatora
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnSetFatoraItemCost)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnReportDesigner)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnSetFatoraNote)
-        Me.PopupInvoiceMore.Manager = Me.BarManager2
+        Me.PopupInvoiceMore.Manager = Me.BarManager1
         Me.PopupInvoiceMore.Name = "PopupInvoiceMore"
         '
         'PopupPrintOptions
@@ -3971,12 +4018,12 @@ Partial Class FrmFatora
         Me.PopupPrintOptions.ItemLinks.Add(Me.CommandBtnPrintAsGroup)
         Me.PopupPrintOptions.ItemLinks.Add(Me.CommandBtnPrint_Recipt)
         Me.PopupPrintOptions.ItemLinks.Add(Me.CommandBtnCostumPrint)
-        Me.PopupPrintOptions.Manager = Me.BarManager2
+        Me.PopupPrintOptions.Manager = Me.BarManager1
         Me.PopupPrintOptions.Name = "PopupPrintOptions"
         '
         'PopupInvoiceTopMore
         '
-        Me.PopupInvoiceTopMore.Manager = Me.BarManager2
+        Me.PopupInvoiceTopMore.Manager = Me.BarManager1
         Me.PopupInvoiceTopMore.Name = "PopupInvoiceTopMore"
         '
         'PopupMarblePrint

@@ -142,6 +142,12 @@ Public Class SalesJobTests
                     ' Approving posts it (its journal in the same step) and leaves it no longer waiting.
                     Assert.Equal("", Click(invoice, "BtnFatoraDon", Function() Posted(invoice)))
                     Assert.Equal("0", Field(invoice, "DocumentWait").Text)
+                    ' «المزيد» → «قفل المستند» (the menu item, as a user clicks it) asks first, then locks its journal entry.
+                    Dim qaid = CLng(Field(invoice, "QaidID").Text)
+                    Dim lock = CType(Member(invoice, "PopupInvoiceMore"), DevExpress.XtraBars.PopupMenu).ItemLinks.Cast(Of DevExpress.XtraBars.BarItemLink)().Single(Function(l) l.Item.Caption = "قفل المستند").Item
+                    Dim asked = Boxes(AddressOf lock.PerformClick, Function() CInt(Scalar("SELECT ISNULL(QaidDon,0) FROM dbo.TblQaidNo WHERE QaidID=@p0", qaid)) = 1)
+                    Assert.Contains("مـراجـعـة وقفل الحركة", asked)
+                    Assert.Equal(1, CInt(Scalar("SELECT ISNULL(QaidDon,0) FROM dbo.TblQaidNo WHERE QaidID=@p0", qaid)))
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
@@ -805,15 +811,17 @@ Public Class SalesJobTests
         End Try
     End Sub
 
-    ''' <summary>A sales book of its own saved on the books screen with the named switch on; a sales invoice opened on it
+    ''' <summary>A sales book of its own saved on the books screen with the named switches on; a sales invoice opened on it
     ''' (the book picked as the invoice asks for its book).</summary>
-    Private Shared Function OnBook(main As FrmMain, book As String, switch As String) As FrmFatora
+    Private Shared Function OnBook(main As FrmMain, book As String, ParamArray switches() As String) As FrmFatora
         Dim books = Open(Of FrmSheet)(main, "BarSheet")
         Field(books, "DocumentType").Text = "1"
         Field(books, "DocumentTypeName").Text = CStr(Scalar("SELECT DocumentTypeName FROM TblDocumentType WHERE DocumentType=1"))
         books.ApplyDocumentTypePages()
         Field(books, "SheetName").Text = book
-        CType(Field(books, switch), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+        For Each switch In switches
+            CType(Field(books, switch), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+        Next
         Click(books, "BtnSave")
         books.Close()
         Dim item = CType(Member(main, "BarFatoraPay"), DevExpress.XtraBars.BarItem)
