@@ -5636,7 +5636,7 @@ IF OBJECT_ID(N'dbo.TblSheet', N'U') IS NULL CREATE TABLE [dbo].[TblSheet] (
     [PaperType] nvarchar(250) NULL,
     [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
-    [PrintFatoraDirect] bit NULL DEFAULT 0,
+    [PrintFatoraDirect] decimal(18,3) NULL DEFAULT 0,
     [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
     [QaidBottomNote] nvarchar(max) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
@@ -5753,7 +5753,7 @@ IF COL_LENGTH(N'dbo.TblSheet', N'Padding') IS NULL ALTER TABLE [dbo].[TblSheet] 
 IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PaperType] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidBottomNote') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidBottomNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidCurrID] bigint NULL DEFAULT 0

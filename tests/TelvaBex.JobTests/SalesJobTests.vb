@@ -932,6 +932,43 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ReceiptPaperOnARestaurantBookWithNoPrinterRaisesTheApprovalAlert()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Dim book = "Receipt book " & Now.Ticks Mod 100000
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = OnBook(main, book, "Fatora_Resturant", "PrintFatoraDirect")
+                Try
+                    Assert.DoesNotContain("تعذر", Lines(invoice, {"6221000000066", "2", "30"})(0))
+                    Dim said = Click(invoice, "BtnFatoraDon", Function() Posted(invoice))
+                    Assert.True(Posted(invoice), said)
+                    ' The receipt paper (80*80) picked in the paper box, then the print button: with no printer on this
+                    ' machine the cashier receipt fails and the approval alert lists the invoice as not printed.
+                    Dim paper = CType(Field(invoice, "ReportFatoraType"), DevExpress.XtraEditors.ComboBoxEdit)
+                    paper.SelectedIndex = 2
+                    Assert.Equal("80*80", paper.Text)
+                    Dim id = CLng(Field(invoice, "FatoraID").Text), print = Field(invoice, "BtnPrint")
+                    Dim alert = Function() Application.OpenForms.OfType(Of FrmApprovalAlert)().FirstOrDefault()
+                    Dim shown = Boxes(Sub() print.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(print, {New MouseEventArgs(MouseButtons.Left, 1, 2, 2, 0)}),
+                                      Function() alert() IsNot Nothing)
+                    Assert.True(alert() IsNot Nothing, shown)
+                    Dim rows = CType(Member(alert(), "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim row = Enumerable.Range(0, rows.RowCount).Single(Function(r) CLng(rows.GetRowCellValue(r, "FatoraID")) = id)
+                    Assert.Equal("تعذرت الطباعة", CStr(rows.GetRowCellValue(row, "AlertKind")))
+                    alert().Close()
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>One value from the company's tables; the arguments are @p0, @p1, ….</summary>
     Friend Shared Function Scalar(sql As String, ParamArray values() As Object) As Object
         Using c As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sql, c)

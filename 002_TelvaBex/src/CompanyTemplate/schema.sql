@@ -3591,7 +3591,7 @@ CREATE TABLE [dbo].[TblSheet] (
     [PaperType] nvarchar(250) NULL,
     [Prefix] nvarchar(250) NULL,
     [PrintAfterSave] bit NULL DEFAULT 0,
-    [PrintFatoraDirect] bit NULL DEFAULT 0,
+    [PrintFatoraDirect] decimal(18,3) NULL DEFAULT 0,
     [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0,
     [QaidBottomNote] nvarchar(max) NULL,
     [QaidCurrID] bigint NULL DEFAULT 0,
