@@ -23,7 +23,7 @@ Partial Public Class FrmMain
     ''' one, so tokens handed out earlier stay live until the old source is cancelled. The same
     ''' holds for the session poll source.
     ''' </summary>
-    Private _connectionHealthCancellation As System.Threading.CancellationTokenSource
+    Private _connectionHealthCancellation As New System.Threading.CancellationTokenSource
     ''' <summary>
     ''' Queue(Of T) is not thread-safe, so add and remove samples from one thread at a time.
     ''' ReadOnly fixes only the reference: the queue is assigned in the constructor and can then be
