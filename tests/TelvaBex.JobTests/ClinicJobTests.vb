@@ -75,12 +75,13 @@ Public Class ClinicJobTests
         GetType(FrmMain).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act; answers each box it shows (Yes where it asks, else OK; not the bootstrap's progress window) and returns their texts.</summary>
+    ''' <summary>Runs act; answers each box it shows (Yes where it asks, else OK; not the bootstrap's progress window) and returns their texts.
+    ''' A window open before act (the dialog a caller works in) is not its to answer: a tick that came once a slow act was done closed it.</summary>
     Friend Shared Function Boxes(act As Action, Optional pick As Func(Of Form, Boolean) = Nothing) As String
-        Dim seen As New List(Of String)
+        Dim seen As New List(Of String), before = Application.OpenForms.Cast(Of Form)().ToList()
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.GetType().Name <> "FrmHospitalBootstrapProgress").ToList()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not before.Contains(f) AndAlso f.GetType().Name <> "FrmHospitalBootstrapProgress").ToList()
                                             If pick IsNot Nothing AndAlso pick(box) Then Continue For
                                             seen.Add(String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)).Concat(All(box).Select(Function(c) c.Text)).Where(Function(t) t <> "")))
                                             Dim answer = All(box).OfType(Of Button)().Where(Function(b) b.Text = "Yes" OrElse b.Text = "OK").OrderBy(Function(b) b.Text).LastOrDefault()
