@@ -159,6 +159,77 @@ Public Class ClinicCardJobTests
     End Sub
 
     <Fact>
+    Public Sub DoctorsClinicOpenAdmissionsTabOpensTheAdmittedPatientsFile()
+        Dim main = ClinicJobTests.SignedInMain()
+        Try
+            Dim unit As String() = Nothing
+            Dim file = ClinicJobTests.Admitted(main, "Tab room " & Guid.NewGuid().ToString("N").Substring(0, 4), "140", {"Huda", "Ali", "Omar", "Zawi"}, "0925678013", "Dr. Salwa Ward", unit)
+            Dim patient = Field(file, "SickNo").Text, admission = Field(file, "EnterNo").Text
+            file.Close()
+            Dim seen As New List(Of String)
+            ' My clinic's worklist, its open-admissions tab in the department: his admission is listed, «فتح المريض» opens his file.
+            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Try
+                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                CType(Member(card, "WorklistTabs"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(card, "TabOpenAdmissions"), DevExpress.XtraTab.XtraTabPage)
+                Dim rows = Member(card, "AdmissionView")
+                CType(rows, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = Listed(rows, "EnterNo").IndexOf(admission)
+                seen.Add(Click(card, "BtnWorklistOpen"))
+                Dim visit = CType(Member(card, "CurrentVisit"), MedicalVisitContext)
+                seen.Add(visit.SickNo & "/" & visit.EnterNo & "/" & Field(card, "SickNo").Text)
+            Finally
+                Leave(card)
+            End Try
+            Assert.Equal({"", patient & "/" & admission & "/" & patient}, seen)
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ServiceExecutionCancelsTheVisitsServiceOnlyWithATypedReason()
+        Dim main = ClinicJobTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Hana Cancel"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Laila", "Saleh", "Musa", "Fituri"}, "0923456781", patient, visit)
+            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim seen As New List(Of String)
+            Try
+                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                Within(Of FrmMedicalDepartmentWorkspace)(AddressOf CType(Member(card, "BtnDepartmentWorkspace"), Button).PerformClick,
+                    Sub(workspace)
+                        Dim inbox = Member(workspace, "ServiceInbox")
+                        Dim orders = Member(inbox, "InboxView")
+                        CType(orders, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = Listed(orders, "FatoraID").IndexOf(visit)
+                        Within(Of FrmMedicalServiceExecution)(AddressOf CType(Member(inbox, "BtnOpen"), Button).PerformClick,
+                            Sub(execution)
+                                ' «إلغاء» asks for the reason: left blank, nothing is cancelled; typed, the service is cancelled.
+                                seen.Add(Click(execution, "BtnCancel").Contains("CancelReason") & "|" & Field(execution, "StatusLabel").Text)
+                                ClinicJobTests.Boxes(AddressOf CType(Field(execution, "BtnCancel"), Button).PerformClick,
+                                    Function(box)
+                                        If Busy.Contains(box) Then Return True
+                                        For Each reason In ClinicJobTests.All(box).OfType(Of TextBox)()
+                                            reason.Text = "Patient left before the service"
+                                        Next
+                                        Return False
+                                    End Function)
+                                seen.Add(Field(execution, "StatusLabel").Text)
+                            End Sub)
+                        seen.Add(Listed(orders, "FatoraID").Contains(visit).ToString())
+                    End Sub)
+            Finally
+                Leave(card)
+            End Try
+            ' The box asks for the reason; blank, the service stays pending; with a reason it is cancelled and leaves the inbox.
+            Assert.Equal({"True|Pending", "Cancelled", "False"}, seen)
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DoctorsClinicWritesTwoMedicinesOnTheVisitsPrescriptionThatTheCardShows()
         Dim main = ClinicJobTests.SignedInMain()
         Try
