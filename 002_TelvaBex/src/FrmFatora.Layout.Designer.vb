@@ -719,6 +719,7 @@ Partial Class FrmFatora
         Me.OrderPathCombo.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.OrderPathCombo.Location = New System.Drawing.Point(10, 6)
         Me.OrderPathCombo.Name = "OrderPathCombo"
+        Me.OrderPathCombo.Tag = "SkipDirtyEvent"
         Me.OrderPathCombo.Size = New System.Drawing.Size(530, 24)
         Me.OrderPathCombo.Properties.Items.AddRange(New Object() {"تم استلام الطلب", "قيد المراجعة", "تم التأكيد", "تم التوصيل"})
         Me.LabelOrderPath.Location = New System.Drawing.Point(550, 39)

@@ -707,7 +707,7 @@ Partial Public Class FrmFatora
     Private _orderPathRefreshVersion As Integer
     Private _orderPathHeaderWritePending As Boolean
     Private _orderPathHeaderKnownMissing As Boolean
-    Private _orderPathKind As Integer
+    Private _orderPathKind As Integer = -1
     Private _convertedTargetSheet As Long
     Private _convertedTargetFatora As Long
     Private _convertedTargetBook As Integer
