@@ -961,6 +961,66 @@ Public Class SalesJobTests
     End Function
 
     <Fact>
+    Public Sub SavedDraftSalesInvoiceTakesAnOrderPathStageAndShowsItWithItsHistoryWhenLoadedAgain()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                ' The path, on the invoice's second details page as the user opens it.
+                Dim page = Function(f As FrmFatora)
+                               CType(Field(f, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(f, "XtraTabPageFatoraDetails2"), DevExpress.XtraTab.XtraTabPage)
+                               Return CType(Field(f, "OrderPathCombo"), DevExpress.XtraEditors.ComboBoxEdit)
+                           End Function
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Dim path = page(invoice)
+                    Assert.True(path.Visible AndAlso Not path.Enabled)
+                    ' Saved as a draft by its line, it takes the first stage, the question answered Yes.
+                    Lines(invoice, {"6221000000066", "1", "30"})
+                    Boxes(Sub() Return, Function() path.Enabled)
+                    Dim asked = False
+                    Dim shown = Boxes(Sub() path.SelectedIndex = 0, Function() Field(invoice, "BtnOrderPathHistory").Enabled, pick:=
+                        Function(question)
+                            If question.Text <> "تغيير مسار الطلب" Then Return False
+                            asked = True
+                            question.DialogResult = DialogResult.Yes
+                            question.Close()
+                            Return True
+                        End Function)
+                    Assert.True(asked AndAlso Field(invoice, "BtnOrderPathHistory").Enabled AndAlso path.Text = "تم استلام الطلب", shown)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' A new screen's "previous" shows the draft at that stage with its history, and, unchanged, closes without asking.
+                invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Dim closed = "not closed"
+                Try
+                    Dim path = page(invoice), history = Field(invoice, "BtnOrderPathHistory"), prev = Field(invoice, "BtnPrev")
+                    Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() history.Enabled)
+                    Assert.Equal("تم استلام الطلب", path.Text)
+                    Dim listed = ""
+                    Boxes(AddressOf CType(history, IButtonControl).PerformClick, Function() listed <> "", pick:=
+                        Function(box)
+                            If Not TypeOf box Is FrmFatoraOrderPathHistory Then Return False
+                            Dim rows = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                            listed = String.Join(" | ", Enumerable.Range(0, rows.RowCount).Select(Function(r) rows.GetRowCellValue(r, "PreviousStatusCaption") & " > " & rows.GetRowCellValue(r, "NewStatusCaption")))
+                            box.Close()
+                            Return True
+                        End Function)
+                    Assert.Equal("بلا حالة > تم استلام الطلب", listed)
+                    closed = Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                Finally
+                    If Not invoice.IsDisposed Then Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                Assert.Equal("", closed)
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OnlineStoreOrderIsApprovedFromTheStoreOrdersScreenAsASalesInvoice()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
