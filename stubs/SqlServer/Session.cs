@@ -367,7 +367,9 @@ namespace SqlServerStandIn
                     result = new PgResult { Columns = new List<Column>() };
                     for (int i = 0; i < rd.FieldCount; i++)
                         result.Columns.Add(new Column { Name = names != null && i < names.Count ? names[i] : rd.GetName(i) == "?column?" ? "" : rd.GetName(i) });
-                    sources = rd.GetColumnSchema().Select(d => ((long)d.TableOID, (int)(d.ColumnAttributeNumber ?? 0))).ToList();
+                    // (read only where it is used below: a SELECT * answer, or a smallint column that may be a declared tinyint)
+                    sources = names == null || Enumerable.Range(0, rd.FieldCount).Any(i => rd.GetFieldType(i) == typeof(short))
+                        ? rd.GetColumnSchema().Select(d => ((long)d.TableOID, (int)(d.ColumnAttributeNumber ?? 0))).ToList() : null;
                     while (rd.Read())
                     {
                         var row = new object[rd.FieldCount];
