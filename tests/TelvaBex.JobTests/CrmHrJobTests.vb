@@ -372,6 +372,24 @@ Public Class CrmHrJobTests
     End Sub
 
     <Fact>
+    Public Sub ShiftAnalysisFromTheRibbonShowsTheLastShiftWhereNoneIsOpen()
+        Dim shift = ClosedShift()
+        Dim told As New List(Of String), shown As New List(Of String)
+        Behind({VelratoModuleAccessService.LicenseAccounting}, Sub()
+            OnMain(Sub(main)
+                       told.AddRange(Answering(Sub() CType(Member(main, "BarShiftAnalysis"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) TypeOf f Is FrmShiftAnalysis))
+                       Dim analysis = Application.OpenForms.OfType(Of FrmShiftAnalysis)().Single()
+                       For Each name In {"ShiftID", "TxtUser", "TxtDifferenceBeforeSettlement"}
+                           shown.Add(CType(Member(analysis, name), Control).Text.Replace(",", ""))
+                       Next
+                       analysis.Close()
+                   End Sub)
+        End Sub)
+        Assert.Empty(told)
+        Assert.Equal({CStr(shift), "المدير", "-10.000"}, shown)
+    End Sub
+
+    <Fact>
     Public Sub PayrollDraftPaysTheSalaryOfAnEmployeeMadeOnTheEmployeeCardWithItsComponents()
         SignedInCompany.Ensure()
         Dim told As New List(Of String)
