@@ -226,6 +226,34 @@ Public Class ArchiveJobTests
             main.Dispose()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub LicenceInfoOfAnUnactivatedDeviceSaysSoAndItsRefreshEndsInItsOwnMessage()
+        Dim database = SignedInCompany.Ensure()
+        Dim main As New FrmMain(), status = "", told As New List(Of String), context = Threading.SynchronizationContext.Current
+        ' The refresh's worker ends on the screen's window thread, as under Application.Run.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        ' What the company screen's open sets before the sign-in (the licence's company on the registry), cleared after.
+        SilaActivationRuntime.SelectLicenseCompany("Data Source=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";Initial Catalog=A_TelvaBex;User ID=sa;Password=Telva.Local1", database)
+        Try
+            ' The licence screen (home «License» → BarActiveInfo) of a device never activated; its refresh reads the device's activation first.
+            Dim shown = Windows(AddressOf CType(Member(main, "BarActiveInfo"), DevExpress.XtraBars.BarItem).PerformClick, New Dictionary(Of Type, Action(Of Form)) From {{GetType(frmActivationInfo), Sub(f)
+                                                                                                                                                                                                    status = CType(Member(f, "LBLACTIVATIONSTATUS"), Control).Text
+                                                                                                                                                                                                    Dim refresh = CType(Member(f, "SimpleButton1"), Button)
+                                                                                                                                                                                                    told.AddRange(Windows(Sub()
+                                                                                                                                                                                                                              Press(refresh)
+                                                                                                                                                                                                                              WaitFor(Function() refresh.Enabled, 60)
+                                                                                                                                                                                                                          End Sub))
+                                                                                                                                                                                                    f.Close()
+                                                                                                                                                                                                End Sub}})
+            Assert.Equal("غير مفعّل", status)
+            Assert.Contains(shown.Concat(told), Function(b) b.StartsWith("تحديث الاشتراك: تعذر قراءة بيانات التفعيل على هذا الجهاز"))
+        Finally
+            main.Dispose()
+            SilaActivationRuntime.ClearLicenseCompany()
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+        End Try
+    End Sub
     <Fact>
     Public Sub SupportTicketTypedInEndsInTheSupportScreensOwnMessageWhereNoSupportServerAnswers()
         SignedInCompany.Ensure()
