@@ -82,6 +82,51 @@ Public Class SignInTests
         Assert.True(Logged("تسجيل الخروج"))
     End Sub
 
+    ' The admin signed in again from another device takes over his session: this main window's next session round says
+    ' where, writes the automatic logout into his history and goes back to the login (the refused licence: the company screen).
+    <Fact>
+    Public Sub SignInOfTheSameUserElsewhereLogsThisSessionOutAtItsNextRound()
+        SignedInCompany.Ensure()
+        Assert.True(SilaUserSingleSession.IsWatching(1))
+        Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
+        ' What the other device's sign-in writes: its own session in the user's one row.
+        Using cn As New SqlClient.SqlConnection(data.SQLconn.ConnectionString), claim As New SqlClient.SqlCommand("UPDATE dbo.TblUserActiveSession SET SessionID=NEWID(), Source=N'Desktop', ComputerName=N'ACCOUNTS-PC' WHERE UserNo=1", cn)
+            cn.Open()
+            Assert.Equal(1, claim.ExecuteNonQuery())
+        End Using
+        Dim told As New List(Of String), companyScreen = False
+        Dim busy = GetType(FrmMain).Assembly.GetType("TelvaBex.VelratoStartupCoordinator", True).GetField("_isBusy", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim context = Threading.SynchronizationContext.Current, finalExit = VelratoStartupCoordinator.IsFinalExitRequested
+        Using main As New FrmMain(), answering As New Timer With {.Interval = 100}
+            Noting(main, AddressOf main.Show)
+            AddHandler answering.Tick, Sub()
+                                           For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot main).ToList()
+                                               companyScreen = companyScreen OrElse TypeOf f Is FrmChoseCombany
+                                               If f.Modal AndAlso TypeOf f IsNot FrmLogin Then told.Add(f.Text & ": " & String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(AdminJobTests.Texts(f))))
+                                               f.Close()
+                                           Next
+                                       End Sub
+            answering.Start()
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+            Try
+                ' One round of the main window's session timer.
+                GetType(FrmMain).GetMethod("LogoutTimer_Tick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(main, {Nothing, EventArgs.Empty})
+                Dim until = Now.AddSeconds(60)
+                While (Not companyScreen OrElse CBool(busy.GetValue(Nothing))) AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+                For i = 1 To 10 : Application.DoEvents() : Threading.Thread.Sleep(50) : Next
+            Finally
+                Threading.SynchronizationContext.SetSynchronizationContext(context)
+                VelratoStartupCoordinator.IsFinalExitRequested = finalExit
+            End Try
+        End Using
+        Assert.Contains(told, Function(t) t.StartsWith("الأمـان: ") AndAlso t.Contains("ACCOUNTS-PC"))
+        Assert.True(companyScreen)
+        Dim logged = Function() data.CheckRecordExsist("SELECT TOP(1) UserNo FROM TblUserHitory WHERE UserNo=1 AND HarakaWasf LIKE N'خروج تلقائي%ACCOUNTS-PC%'")
+        Dim wait = Now.AddSeconds(10)
+        While Not logged() AndAlso Now < wait : Threading.Thread.Sleep(200) : End While
+        Assert.True(logged())
+    End Sub
+
     ''' <summary>Whether the admin's user history has a row of the kind (written in the background: waited for up to 10 s).</summary>
     Private Shared Function Logged(kind As String) As Boolean
         Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
