@@ -55,12 +55,13 @@ Public Class AccountsJobTests
                                          End Using
                                      End Sub)
     End Sub
-    ''' <summary>Runs act; answers each box it opens (Yes/OK), picks the account in an account search, and returns the boxes' texts.</summary>
+    ''' <summary>Runs act; answers each box it opens (Yes/OK), picks the account in an account search, and returns the boxes' texts.
+    ''' A window open before act (the dialog a caller works in) is not its to answer: a tick that came once a slow act was done closed it.</summary>
     Private Shared Function Boxes(act As Action, Optional account As String = "") As String
-        Dim seen As New List(Of String), picked = False, searched = Date.MinValue, giveUp = Now.AddSeconds(60)
+        Dim seen As New List(Of String), picked = False, searched = Date.MinValue, giveUp = Now.AddSeconds(60), before = Application.OpenForms.Cast(Of Form)().ToList()
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not before.Contains(f)).ToList()
                                             If TypeOf box Is FrmSearchTree AndAlso (picked OrElse Now > giveUp) Then
                                                 seen.Add("account search: " & account) : box.Close() : Continue For
                                             ElseIf TypeOf box Is FrmSearchTree Then
@@ -464,6 +465,41 @@ Public Class AccountsJobTests
                                                          End Try
                                                      End Using
                                                  End Sub)
+    End Sub
+    <Fact>
+    Public Sub LegacyChartIsOfferedOnTheChartToTheMaintenanceSessionOnlyAndListsTheAccounts()
+        SignedInCompany.Ensure()
+        Dim user = GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetProperty("User"), was = user.GetValue(Nothing)
+        Dim offered As New List(Of Boolean), listed As Boolean
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarTree").PerformClick)
+                                                         Dim chart = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmChartOfAccounts")
+                                                         Dim legacy = CType(Member(chart, "LegacyItem"), DevExpress.XtraBars.BarItem), tools = CType(Member(chart, "MoreActions"), Button)
+                                                         Try
+                                                             ' «أدوات» as the admin, then as the maintenance session (user 0): «الدليل السابق» only for the latter, which opens the legacy chart.
+                                                             For Each number In {CStr(was), "0"}
+                                                                 user.SetValue(Nothing, number)
+                                                                 tools.PerformClick()
+                                                                 offered.Add(legacy.Visibility = DevExpress.XtraBars.BarItemVisibility.Always)
+                                                             Next
+                                                             Dialog(AddressOf legacy.PerformClick, "FrmTree",
+                                                                    Sub(tree)
+                                                                        Dim accounts = CType(Member(tree, "TreeList1"), DevExpress.XtraTreeList.TreeList), giveUp = Now.AddSeconds(30)
+                                                                        Do
+                                                                            Application.DoEvents() : Threading.Thread.Sleep(20)
+                                                                        Loop Until accounts.FindNodeByFieldValue("TreeNum", "311") IsNot Nothing OrElse Now > giveUp
+                                                                        listed = accounts.FindNodeByFieldValue("TreeNum", "311") IsNot Nothing
+                                                                    End Sub)
+                                                         Finally
+                                                             user.SetValue(Nothing, was)
+                                                             Boxes(AddressOf chart.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+        Assert.Equal({False, True}, offered)
+        Assert.True(listed)
     End Sub
     <Fact>
     Public Sub CashBoxCardSavesACashBoxWithItsSettlementAccountAndLoadsItBack()

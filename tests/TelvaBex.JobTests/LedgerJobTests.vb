@@ -29,12 +29,13 @@ Public Class LedgerJobTests
     End Function
 
     ''' <summary>Runs act; in an account search (FrmSearchTree), a list search (FrmSearch) or the cost-centre picker picks the row showing pick,
-    ''' answers every other box (Yes/OK), and returns the boxes' texts.</summary>
+    ''' answers every other box (Yes/OK), and returns the boxes' texts.
+    ''' A window open before act (the dialog a caller works in) is not its to answer: a tick that came once a slow act was done closed it.</summary>
     Friend Shared Function Boxes(act As Action, Optional pick As String = "") As String
-        Dim seen As New List(Of String), giveUp = Now.AddSeconds(60)
+        Dim seen As New List(Of String), giveUp = Now.AddSeconds(60), before = Application.OpenForms.Cast(Of Form)().ToList()
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not before.Contains(f)).ToList()
                                             If TypeOf box Is FrmProject Then
                                                 ' The project picker: the project named pick is returned.
                                                 Dim projects = CType(Prop(box, "View"), GridView), mine = Rows(projects, "ProjectName", pick)
