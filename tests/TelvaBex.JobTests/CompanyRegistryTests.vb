@@ -67,6 +67,24 @@ Public Class CompanyRegistryTests
         Assert.Equal(0, left.Rows.Count)
     End Sub
 
+    ' The company screen's refresh lists a company registered since the screen opened, says so, and shows its logo again
+    ' in place of the tools (opened for its buttons).
+    <Fact>
+    Public Sub CompanyScreenRefreshListsACompanyRegisteredSinceItOpenedAndShowsTheLogoAgain()
+        Dim context = Threading.SynchronizationContext.Current
+        ' The refresh's await goes on on its window thread, as under Application.Run.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Dim shown = InNewRegistry(Function(registry) ShowCompanies(registry, "BtnRefreshCompanies", Sub(box) box.Close(),
+                Sub() VelratoCompanyBusinessRegistry.RegisterNewBusiness(New SqlConnectionStringBuilder(Master) With {.InitialCatalog = registry}.ConnectionString, "SecondCompany_db", "الشركة الثانية")))
+            Assert.Equal({"SecondCompany_db", "TestCompany_db"}, shown.Grid.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("databasename"))).OrderBy(Function(n) n))
+            Assert.Equal("تم تحديث قائمة الشركات.", shown.Status)
+            Assert.True(shown.Logo)
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+        End Try
+    End Sub
+
     ' The new company wizard stays on its first step, with its own message, while the company's name is empty.
     <Fact>
     Public Sub NewCompanyWizardAsksForTheNameBeforeItsNextStep()
@@ -105,8 +123,9 @@ Public Class CompanyRegistryTests
     End Sub
 
     ''' <summary>The company screen's list and status with the connection settings pointing at the registry (put back after).
-    ''' With a button: the screen shown, the button pressed on the focused company, each box it opens given to answer.</summary>
-    Private Shared Function ShowCompanies(registry As String, Optional button As String = Nothing, Optional answer As Action(Of Form) = Nothing) As (Grid As DataTable, Status As String)
+    ''' With a button: the screen shown (meanwhile run once it is), the button pressed on the focused company and its work
+    ''' waited for (the button enabled again), each box it opens given to answer.</summary>
+    Private Shared Function ShowCompanies(registry As String, Optional button As String = Nothing, Optional answer As Action(Of Form) = Nothing, Optional meanwhile As Action = Nothing) As (Grid As DataTable, Status As String, Logo As Boolean)
         Dim settings = CType(GetType(FrmChoseCombany).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
         ' Every setting is kept, as a saved connection screen reloads them all from the file (one read loads them first).
         settings("server_name").ToString()
@@ -126,11 +145,14 @@ Public Class CompanyRegistryTests
                                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList() : answer(box) : Next
                                                    End Sub
                         answering.Start()
-                        CType(form.Controls.Find(button, True).Single(), Button).PerformClick()
+                        If meanwhile IsNot Nothing Then meanwhile()
+                        Dim pressed = CType(form.Controls.Find(button, True).Single(), Button), until = Now.AddSeconds(20)
+                        pressed.PerformClick()
+                        While Not pressed.Enabled AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(20) : End While
                     End Using
                 End If
                 Dim grid = CType(form.Controls.Find("GridControl1", True).Single(), DevExpress.XtraGrid.GridControl)
-                Return (CType(grid.DataSource, DataTable), form.Controls.Find("ResidentStartupStatus", True).Single().Text)
+                Return (CType(grid.DataSource, DataTable), form.Controls.Find("ResidentStartupStatus", True).Single().Text, form.Controls.Find("PictureEditLogo", True).Single().Visible AndAlso Not form.Controls.Find("SidebarTools", True).Single().Visible)
             End Using
         Finally
             For Each value In saved : settings(value.Key) = value.Value : Next

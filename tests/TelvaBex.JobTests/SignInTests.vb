@@ -45,6 +45,32 @@ Public Class SignInTests
         End Using
     End Sub
 
+    ' The login's change of password wants the user's current password first; then the new one typed in its box is the
+    ' user's, and the user signs in with it (the admin's own is put back after).
+    <Fact>
+    Public Sub ChangePasswordWantsTheCurrentOneThenTheNewOneSignsIn()
+        SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("AccessPort") = ""
+        GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort").SetValue(Nothing, "")
+        CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.Close()
+        Try
+            Using login As New FrmLogin() With {.UseAtomicStartup = True, .ReturnToCompanySelectionOnCancel = True}
+                Noting(login, AddressOf login.Show)
+                Dim pass = login.Controls.Find("UserPass", True).Single(), change = CType(login.Controls.Find("BtnChangePass", True).Single(), Button)
+                login.Controls.Find("UserNo", True).Single().Text = SignedInCompany.AdminUser
+                pass.Text = "wrong"
+                Assert.Contains("أدخل رقم المستخدم وكلمة المرور الحالية أولًا", SalesJobTests.Boxes(AddressOf change.PerformClick, typed:="51"))
+                Assert.Equal("wrong", pass.Text)
+                pass.Text = SignedInCompany.AdminPassword
+                SalesJobTests.Boxes(AddressOf change.PerformClick, typed:="51")
+                Assert.Equal("51", pass.Text)
+                Dim signIn = Noting(login, AddressOf CType(login.Controls.Find("BtnEnter", True).Single(), Button).PerformClick)
+                Assert.True(login.DialogResult = DialogResult.OK, String.Join(" | ", signIn))
+            End Using
+        Finally
+            SalesJobTests.Scalar("UPDATE dbo.TblUser SET UserPassword=@p0 WHERE UserNo=@p1", SignedInCompany.AdminPassword, CLng(SignedInCompany.AdminUser))
+        End Try
+    End Sub
+
     ' Logout asks first, writes the user history, hides the main window and opens the login again; the licence check
     ' (which refuses here) closes that login and takes the user back to the company screen.
     <Fact>
