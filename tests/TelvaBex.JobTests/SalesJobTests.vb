@@ -11,12 +11,12 @@ Public Class SalesJobTests
         GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
 
-    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens that pick doesn't take (Yes/OK, or the answer given; an input box gets typed first) and returns their texts.</summary>
+    ''' <summary>Runs act, then lets the screen work until done() holds (half a second at least, 20 s at most); answers each box it opens that pick doesn't take (Yes/OK, or the answer given; an input box gets typed first) and returns their texts. A window open before act (the dialog its caller works in) is not its to answer.</summary>
     Friend Shared Function Boxes(act As Action, Optional done As Func(Of Boolean) = Nothing, Optional answer As DialogResult = DialogResult.Yes, Optional typed As String = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing) As String
-        Dim seen As New List(Of String)
+        Dim seen As New List(Of String), before = Application.OpenForms.Cast(Of Form)().ToList()
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not before.Contains(f)).ToList()
                                             If pick IsNot Nothing AndAlso pick(box) Then Continue For
                                             Dim input = All(box).OfType(Of TextBox)().FirstOrDefault()
                                             If typed IsNot Nothing AndAlso input IsNot Nothing Then input.Text = typed
@@ -1276,6 +1276,40 @@ Public Class SalesOrderJobTests
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
                         SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
+                End Try
+            End Using
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeliveredSalesOrderWaitsInTheSalesBillingQueueWithItsValue()
+        SignedInCompany.Ensure()
+        SalesJobTests.Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                OrderWorkflowJobTests.EnsureItems(main)
+                Dim number As String
+                Try
+                    ' A confirmed sales order of 3 at 66, delivered (its delivery permit approved from its strip).
+                    Dim order = ConfirmedOrder(main, {"6221000000509", "3", "66"})(1)
+                    number = Field(order, "DocumentNo").Text
+                    ApprovedFromStrip(order, "BtnOrderWfFulfilList", "BtnOrderWfCreateFulfil")
+                Finally
+                    For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
+                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                    Next
+                End Try
+                ' The sales billing queue (BarOrderQueueBillPay) lists it with its value, waiting for its invoice.
+                Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillPay")
+                Try
+                    Dim view = CType(Member(queue, "QueueView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim listed = Function() Enumerable.Range(0, view.RowCount).Select(Function(r) view.GetRowCellValue(r, "DocumentNo") & " " & view.GetRowCellValue(r, "OrderedValue")).ToArray()
+                    SalesJobTests.Boxes(Sub() Return, Function() listed().Any(Function(row) row.StartsWith(number & " ")))
+                    Assert.Contains(number & " 198.000", listed())
+                Finally
+                    queue.Close()
                 End Try
             End Using
         Finally

@@ -18,12 +18,12 @@ Public Class StoresJobTests
     End Sub
 
     ''' <summary>Runs act and waits until done (a screen's search runs on); answers each box it opens (Yes/OK; an input box
-    ''' gets typed first) and returns their texts.</summary>
+    ''' gets typed first) and returns their texts. A window open before act (the dialog its caller works in) is not its to answer.</summary>
     Private Shared Function Boxes(act As Action, Optional typed As String = "", Optional done As Func(Of Boolean) = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing) As String
-        Dim seen As New List(Of String)
+        Dim seen As New List(Of String), before = Application.OpenForms.Cast(Of Form)().ToList()
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso Not before.Contains(f)).ToList()
                                             If pick IsNot Nothing AndAlso pick(box) Then Continue For
                                             Dim input = All(box).OfType(Of TextBox)().FirstOrDefault()
                                             If input IsNot Nothing Then input.Text = typed
