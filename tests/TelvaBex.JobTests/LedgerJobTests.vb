@@ -944,6 +944,16 @@ Public Class LedgerJobTests
                                                             Assert.Equal({"0/10", "25/0"}, Shown(list, "ItemName", "Copper wire 2mm", "IncomingQuantity", "OutgoingQuantity"))
                                                             issued = Convert.ToString(list.GetRowCellValue(Rows(list, "ItemName", "Copper wire 2mm").Single(Function(r) CDec(list.GetRowCellValue(r, "OutgoingQuantity")) = 10D), "RecordID"))
                                                         End Sub)
+            ' The stock documents module (stock memos and opening stock) lists an opening stock of two lines by its count of lines.
+            StoresJobTests.Document(_main, "BarFatoraFirst", {"6221000000318", "4"}, {"6221000000066", "3"})
+            Dim opening = Convert.ToString(SalesJobTests.Scalar("SELECT MAX(f.FatoraID) FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE s.DocumentType=6"))
+            InModule("OpenWorkspaceStockDocumentsDashboard", Sub(workspace, board)
+                ' Its opening stock page chosen on its ribbon (it opens on the stock memos).
+                Dim pages = CType(Member(workspace, "_pageDocumentTypes"), IDictionary)
+                Waited(Sub() CType(Member(workspace, "ribbonSalesCommands"), DevExpress.XtraBars.Ribbon.RibbonControl).SelectedPage = pages.Keys.Cast(Of DevExpress.XtraBars.Ribbon.RibbonPage)().Single(Function(p) CInt(pages(p)) = 6), 2)
+                Dim list = Refreshed(board)
+                Assert.Equal({"2"}, Rows(list, "RecordID", opening).Select(Function(r) CDec(list.GetRowCellValue(r, "LineCount")).ToString("0.##")))
+            End Sub)
             ' The manufacturing module is a manufacturing company's (the settings' system type, trading and manufacturing
             ' here, as the session holds it), and the company's own type is put back.
             Dim settings = CType(SignedInCompany.Session("ProgDr"), DataRow), was = settings("SystemType")
