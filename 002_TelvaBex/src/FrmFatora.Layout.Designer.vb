@@ -1367,6 +1367,7 @@ Partial Class FrmFatora
         Me.ShippingComID.Visible = False
         Me.LabelControl32.Location = New System.Drawing.Point(1090, 183)
         Me.LabelControl32.Name = "LabelControl32"
+        Me.LabelControl32.Text = "أمر بيع/ شراء"
         Me.FatoraPayShraType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraPayShraType.Location = New System.Drawing.Point(10, 180)
         Me.FatoraPayShraType.Name = "FatoraPayShraType"
@@ -1519,6 +1520,7 @@ Partial Class FrmFatora
         Me.ShippingCustomerName.Size = New System.Drawing.Size(1070, 24)
         Me.LabelControl54.Location = New System.Drawing.Point(1090, 939)
         Me.LabelControl54.Name = "LabelControl54"
+        Me.LabelControl54.Text = "الراجع"
         Me.ShippingRajaa.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ShippingRajaa.Location = New System.Drawing.Point(10, 936)
         Me.ShippingRajaa.Name = "ShippingRajaa"
@@ -1544,6 +1546,7 @@ Partial Class FrmFatora
         Me.BtnSmartDeviceOFF.Size = New System.Drawing.Size(104, 28)
         Me.BtnFatoraMasrof2.Location = New System.Drawing.Point(120, 1056)
         Me.BtnFatoraMasrof2.Name = "BtnFatoraMasrof2"
+        Me.BtnFatoraMasrof2.Text = "مصروفات الفاتورة"
         Me.BtnFatoraMasrof2.Size = New System.Drawing.Size(104, 28)
         Me.BtnSearchFatora.Location = New System.Drawing.Point(120, 58)
         Me.BtnSearchFatora.Name = "BtnSearchFatora"
@@ -1558,27 +1561,34 @@ Partial Class FrmFatora
         Me.BtnAddTreeName.Location = New System.Drawing.Point(560, 1056)
         Me.BtnAddTreeName.Name = "BtnAddTreeName"
         Me.BtnAddTreeName.Size = New System.Drawing.Size(104, 28)
-        Me.BtnEsal.Location = New System.Drawing.Point(670, 1056)
+        Me.BtnEsal.Location = New System.Drawing.Point(340, 98)
         Me.BtnEsal.Name = "BtnEsal"
+        Me.BtnEsal.Text = "إيصال المستند"
         Me.BtnEsal.Size = New System.Drawing.Size(104, 28)
         Me.BtnNewFatore.Location = New System.Drawing.Point(10, 58)
         Me.BtnNewFatore.Text = "إنشاء"
         Me.BtnNewFatore.Name = "BtnNewFatore"
         Me.BtnNewFatore.Size = New System.Drawing.Size(104, 28)
-        Me.BtnOpenChashDrawer.Location = New System.Drawing.Point(890, 1056)
+        Me.BtnOpenChashDrawer.Location = New System.Drawing.Point(120, 132)
+        Me.BtnOpenChashDrawer.Visible = False
         Me.BtnOpenChashDrawer.Name = "BtnOpenChashDrawer"
+        Me.BtnOpenChashDrawer.Text = "فتح درج النقدية"
         Me.BtnOpenChashDrawer.Size = New System.Drawing.Size(104, 28)
-        Me.BtnBarQaidTaswya.Location = New System.Drawing.Point(1000, 1056)
+        Me.BtnBarQaidTaswya.Location = New System.Drawing.Point(450, 98)
         Me.BtnBarQaidTaswya.Name = "BtnBarQaidTaswya"
+        Me.BtnBarQaidTaswya.Text = "قيد التسوية"
         Me.BtnBarQaidTaswya.Size = New System.Drawing.Size(104, 28)
-        Me.BtnConvertToFatoraPay.Location = New System.Drawing.Point(1110, 1056)
+        Me.BtnConvertToFatoraPay.Location = New System.Drawing.Point(1110, 98)
+        Me.BtnConvertToFatoraPay.Visible = False
         Me.BtnConvertToFatoraPay.Name = "BtnConvertToFatoraPay"
+        Me.BtnConvertToFatoraPay.Text = "تحويل إلى فاتورة مبيعات"
         Me.BtnConvertToFatoraPay.Size = New System.Drawing.Size(104, 28)
         Me.BtnClearGridRows.Location = New System.Drawing.Point(10, 1090)
         Me.BtnClearGridRows.Name = "BtnClearGridRows"
         Me.BtnClearGridRows.Size = New System.Drawing.Size(104, 28)
-        Me.BtnSetSarPay.Location = New System.Drawing.Point(120, 1090)
+        Me.BtnSetSarPay.Location = New System.Drawing.Point(560, 98)
         Me.BtnSetSarPay.Name = "BtnSetSarPay"
+        Me.BtnSetSarPay.Text = "تعديل الأسعار"
         Me.BtnSetSarPay.Size = New System.Drawing.Size(104, 28)
         Me.GroupControl1.Size = New System.Drawing.Size(1240, 1132)
         Me.GroupControl1.Controls.Add(Me.DocumentNo)
@@ -1644,13 +1654,8 @@ Partial Class FrmFatora
         Me.GroupControl1.Controls.Add(Me.BtnPrintDeviceData)
         Me.GroupControl1.Controls.Add(Me.BtnSaveDeviceData)
         Me.GroupControl1.Controls.Add(Me.BtnAddTreeName)
-        Me.GroupControl1.Controls.Add(Me.BtnEsal)
         Me.GroupControl1.Controls.Add(Me.BtnNewFatore)
-        Me.GroupControl1.Controls.Add(Me.BtnOpenChashDrawer)
-        Me.GroupControl1.Controls.Add(Me.BtnBarQaidTaswya)
-        Me.GroupControl1.Controls.Add(Me.BtnConvertToFatoraPay)
         Me.GroupControl1.Controls.Add(Me.BtnClearGridRows)
-        Me.GroupControl1.Controls.Add(Me.BtnSetSarPay)
         Me.GroupControl1.Location = New System.Drawing.Point(10, 30)
         Me.GroupControl1.Name = "GroupControl1"
         Me.GroupControl2.Location = New System.Drawing.Point(10, 1168)
@@ -1665,6 +1670,7 @@ Partial Class FrmFatora
         Me.PanelTop.Controls.Add(Me.GroupControl11)
         Me.PanelTop.Location = New System.Drawing.Point(10, 6)
         Me.PanelTop.Name = "PanelTop"
+        Me.PanelTop.AutoScroll = True
         Me.FatoraDetailsNote.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraDetailsNote.Location = New System.Drawing.Point(10, 30)
         Me.FatoraDetailsNote.Name = "FatoraDetailsNote"
@@ -1795,6 +1801,7 @@ Partial Class FrmFatora
         Me.TreeCostName.Size = New System.Drawing.Size(210, 24)
         Me.LabelControl27.Location = New System.Drawing.Point(230, 69)
         Me.LabelControl27.Name = "LabelControl27"
+        Me.LabelControl27.Text = "مركز تكلفة الإدخال"
         Me.ToTreeCostID.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.ToTreeCostID.Location = New System.Drawing.Point(10, 66)
         Me.ToTreeCostID.Name = "ToTreeCostID"
@@ -1805,6 +1812,7 @@ Partial Class FrmFatora
         Me.ToTreeCostName.Size = New System.Drawing.Size(210, 24)
         Me.LabelControl29.Location = New System.Drawing.Point(230, 129)
         Me.LabelControl29.Name = "LabelControl29"
+        Me.LabelControl29.Text = "مركز تكلفة الإخراج"
         Me.FromTreeCostID.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FromTreeCostID.Location = New System.Drawing.Point(10, 126)
         Me.FromTreeCostID.Name = "FromTreeCostID"
@@ -1831,6 +1839,7 @@ Partial Class FrmFatora
         Me.CurrSarf.Size = New System.Drawing.Size(210, 24)
         Me.BtnInfo.Location = New System.Drawing.Point(10, 246)
         Me.BtnInfo.Name = "BtnInfo"
+        Me.BtnInfo.Text = "معلومات"
         Me.BtnInfo.Size = New System.Drawing.Size(104, 28)
         Me.BtnArsheef.Location = New System.Drawing.Point(120, 246)
         Me.BtnArsheef.Name = "BtnArsheef"
@@ -1842,9 +1851,11 @@ Partial Class FrmFatora
         Me.BtnKashfHesab.Size = New System.Drawing.Size(104, 28)
         Me.BtnExcel.Location = New System.Drawing.Point(10, 280)
         Me.BtnExcel.Name = "BtnExcel"
+        Me.BtnExcel.Text = "الاستيراد الذكي"
         Me.BtnExcel.Size = New System.Drawing.Size(104, 28)
         Me.BtnExportSila.Location = New System.Drawing.Point(120, 280)
         Me.BtnExportSila.Name = "BtnExportSila"
+        Me.BtnExportSila.Text = "تصدير إلى سيلا"
         Me.BtnExportSila.Size = New System.Drawing.Size(104, 28)
         Me.BtnCostumPrint.Location = New System.Drawing.Point(230, 280)
         Me.BtnCostumPrint.Name = "BtnCostumPrint"
@@ -2070,13 +2081,14 @@ Partial Class FrmFatora
         Me.BtnAddNewItemBarocde.Location = New System.Drawing.Point(20, 1160)
         Me.BtnAddNewItemBarocde.Name = "BtnAddNewItemBarocde"
         Me.BtnAddNewItemBarocde.Size = New System.Drawing.Size(104, 28)
-        Me.BtnFinalTableFatora.Location = New System.Drawing.Point(130, 1160)
+        Me.BtnFinalTableFatora.Location = New System.Drawing.Point(230, 132)
+        Me.BtnFinalTableFatora.Visible = False
         Me.BtnFinalTableFatora.Name = "BtnFinalTableFatora"
+        Me.BtnFinalTableFatora.Text = "الجدول النهائي"
         Me.BtnFinalTableFatora.Size = New System.Drawing.Size(104, 28)
         Me.GroupControlSide.Size = New System.Drawing.Size(360, 2618)
         Me.GroupControlSide.Controls.Add(Me.LabelControl4)
         Me.GroupControlSide.Controls.Add(Me.BtnAddNewItemBarocde)
-        Me.GroupControlSide.Controls.Add(Me.BtnFinalTableFatora)
         Me.GroupPrice.Location = New System.Drawing.Point(10, 1106)
         Me.GroupPrice.Name = "GroupPrice"
         Me.GroupPrice.Size = New System.Drawing.Size(340, 96)
@@ -2141,14 +2153,18 @@ Partial Class FrmFatora
         Me.TreeID_Card.Name = "TreeID_Card"
         Me.LabelControl26.Location = New System.Drawing.Point(10, 285)
         Me.LabelControl26.Name = "LabelControl26"
-        Me.BtnSetFatoraNote.Location = New System.Drawing.Point(10, 306)
+        Me.BtnSetFatoraNote.Location = New System.Drawing.Point(780, 98)
         Me.BtnSetFatoraNote.Name = "BtnSetFatoraNote"
+        Me.BtnSetFatoraNote.Text = "ملاحظة الفاتورة"
         Me.BtnSetFatoraNote.Size = New System.Drawing.Size(104, 28)
-        Me.BtnSetFatoraItemCost.Location = New System.Drawing.Point(120, 306)
+        Me.BtnSetFatoraItemCost.Location = New System.Drawing.Point(890, 98)
         Me.BtnSetFatoraItemCost.Name = "BtnSetFatoraItemCost"
+        Me.BtnSetFatoraItemCost.Text = "إعادة ترصيد أسعار تكلفة الأصناف"
         Me.BtnSetFatoraItemCost.Size = New System.Drawing.Size(104, 28)
-        Me.BtnGarmetraAmal.Location = New System.Drawing.Point(230, 306)
+        Me.BtnGarmetraAmal.Location = New System.Drawing.Point(340, 132)
+        Me.BtnGarmetraAmal.Visible = False
         Me.BtnGarmetraAmal.Name = "BtnGarmetraAmal"
+        Me.BtnGarmetraAmal.Text = "أمر عمل"
         Me.BtnGarmetraAmal.Size = New System.Drawing.Size(104, 28)
         Me.BtnKhazena.Location = New System.Drawing.Point(10, 340)
         Me.BtnKhazena.Name = "BtnKhazena"
@@ -2168,9 +2184,6 @@ Partial Class FrmFatora
         Me.GroupMaxUnity.Controls.Add(Me.FatoraAlmadfoCard)
         Me.GroupMaxUnity.Controls.Add(Me.TreeID_Card)
         Me.GroupMaxUnity.Controls.Add(Me.LabelControl26)
-        Me.GroupMaxUnity.Controls.Add(Me.BtnSetFatoraNote)
-        Me.GroupMaxUnity.Controls.Add(Me.BtnSetFatoraItemCost)
-        Me.GroupMaxUnity.Controls.Add(Me.BtnGarmetraAmal)
         Me.GroupMaxUnity.Controls.Add(Me.BtnKhazena)
         Me.GroupMaxUnity.Controls.Add(Me.BtnFatoraNisba)
         Me.GroupMaxUnity.Location = New System.Drawing.Point(10, 1526)
@@ -2224,8 +2237,9 @@ Partial Class FrmFatora
         Me.BtnSaveAsFinalFatora.Location = New System.Drawing.Point(1000, 4)
         Me.BtnSaveAsFinalFatora.Name = "BtnSaveAsFinalFatora"
         Me.BtnSaveAsFinalFatora.Size = New System.Drawing.Size(104, 28)
-        Me.BtnCopyFatora.Location = New System.Drawing.Point(120, 264)
+        Me.BtnCopyFatora.Location = New System.Drawing.Point(230, 98)
         Me.BtnCopyFatora.Name = "BtnCopyFatora"
+        Me.BtnCopyFatora.Text = "فاتورة مماثلة"
         Me.BtnCopyFatora.Size = New System.Drawing.Size(104, 28)
         Me.DonDocumentLable.Location = New System.Drawing.Point(230, 264)
         Me.DonDocumentLable.Name = "DonDocumentLable"
@@ -2250,7 +2264,6 @@ Partial Class FrmFatora
         Me.GroupItemCost.Controls.Add(Me.LabelReminderDate)
         Me.GroupItemCost.Controls.Add(Me.FatoraItemCount)
         Me.GroupItemCost.Controls.Add(Me.LabelReminderNote)
-        Me.GroupItemCost.Controls.Add(Me.BtnCopyFatora)
         Me.GroupItemCost.Controls.Add(Me.DonDocumentLable)
         Me.GroupItemCost.Location = New System.Drawing.Point(10, 1914)
         Me.GroupItemCost.Name = "GroupItemCost"
@@ -2291,11 +2304,13 @@ Partial Class FrmFatora
         Me.BtnPrint_Recipt.Location = New System.Drawing.Point(120, 150)
         Me.BtnPrint_Recipt.Name = "BtnPrint_Recipt"
         Me.BtnPrint_Recipt.Size = New System.Drawing.Size(104, 28)
-        Me.BtnReportDesigner.Location = New System.Drawing.Point(230, 150)
+        Me.BtnReportDesigner.Location = New System.Drawing.Point(1000, 98)
         Me.BtnReportDesigner.Name = "BtnReportDesigner"
+        Me.BtnReportDesigner.Text = "تصميم التقرير"
         Me.BtnReportDesigner.Size = New System.Drawing.Size(104, 28)
-        Me.BtnMardodPayShra.Location = New System.Drawing.Point(10, 184)
+        Me.BtnMardodPayShra.Location = New System.Drawing.Point(120, 98)
         Me.BtnMardodPayShra.Name = "BtnMardodPayShra"
+        Me.BtnMardodPayShra.Text = "فاتورة مردودات"
         Me.BtnMardodPayShra.Size = New System.Drawing.Size(104, 28)
         Me.GroupSmartDevice.Size = New System.Drawing.Size(340, 226)
         Me.GroupSmartDevice.Controls.Add(Me.CysarexBarcode)
@@ -2307,8 +2322,6 @@ Partial Class FrmFatora
         Me.GroupSmartDevice.Controls.Add(Me.XtraTabControl1)
         Me.GroupSmartDevice.Controls.Add(Me.BtnPrintAsGroup)
         Me.GroupSmartDevice.Controls.Add(Me.BtnPrint_Recipt)
-        Me.GroupSmartDevice.Controls.Add(Me.BtnReportDesigner)
-        Me.GroupSmartDevice.Controls.Add(Me.BtnMardodPayShra)
         Me.GroupSmartDevice.Location = New System.Drawing.Point(10, 2338)
         Me.GroupSmartDevice.Name = "GroupSmartDevice"
         Me.PanelItemBoxHost.Location = New System.Drawing.Point(10, 2570)
@@ -2461,8 +2474,9 @@ Partial Class FrmFatora
         Me.LabelControl21.Name = "LabelControl21"
         Me.LabelControl20.Location = New System.Drawing.Point(10, 291)
         Me.LabelControl20.Name = "LabelControl20"
-        Me.BtnFatoraMasrof.Location = New System.Drawing.Point(10, 312)
+        Me.BtnFatoraMasrof.Location = New System.Drawing.Point(670, 98)
         Me.BtnFatoraMasrof.Name = "BtnFatoraMasrof"
+        Me.BtnFatoraMasrof.Text = "مصروفات الفاتورة"
         Me.BtnFatoraMasrof.Size = New System.Drawing.Size(104, 28)
         Me.GroupDefultCurrQema.Size = New System.Drawing.Size(1260, 354)
         Me.GroupDefultCurrQema.Controls.Add(Me.FatoraAlsafy)
@@ -2476,7 +2490,6 @@ Partial Class FrmFatora
         Me.GroupDefultCurrQema.Controls.Add(Me.LabelControl23)
         Me.GroupDefultCurrQema.Controls.Add(Me.LabelControl21)
         Me.GroupDefultCurrQema.Controls.Add(Me.LabelControl20)
-        Me.GroupDefultCurrQema.Controls.Add(Me.BtnFatoraMasrof)
         Me.GroupDefultCurrQema.Location = New System.Drawing.Point(10, 288)
         Me.GroupDefultCurrQema.Name = "GroupDefultCurrQema"
         Me.LabelControl34.Location = New System.Drawing.Point(1110, 33)
@@ -2558,6 +2571,19 @@ Partial Class FrmFatora
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnSaveAsFinalFatora)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnConvertedLink)
         Me.InvoiceServiceCommands.Controls.Add(Me.BtnUndoConversion)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnMardodPayShra)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnCopyFatora)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnEsal)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnBarQaidTaswya)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnSetSarPay)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnFatoraMasrof)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnSetFatoraNote)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnSetFatoraItemCost)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnReportDesigner)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnConvertToFatoraPay)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnOpenChashDrawer)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnFinalTableFatora)
+        Me.InvoiceServiceCommands.Controls.Add(Me.BtnGarmetraAmal)
         Me.InvoiceServiceCommands.Location = New System.Drawing.Point(10, 145)
         Me.InvoiceServiceCommands.Name = "InvoiceServiceCommands"
         Me.GroupButton.Size = New System.Drawing.Size(1260, 288)
@@ -3991,11 +4017,8 @@ Partial Class FrmFatora
         '
         'PopupInvoiceMore
         '
-        Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnExcel)
-        Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnArsheef)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnEsal)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnBarQaidTaswya)
-        Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnInfo)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnConvertToFatoraPay)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnMardodPayShra)
         Me.PopupInvoiceMore.ItemLinks.Add(Me.CommandBtnCopyFatora)

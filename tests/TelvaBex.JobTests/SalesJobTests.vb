@@ -144,7 +144,10 @@ Public Class SalesJobTests
                     Assert.Equal("0", Field(invoice, "DocumentWait").Text)
                     ' «المزيد» → «قفل المستند» (the menu item, as a user clicks it) asks first, then locks its journal entry.
                     Dim qaid = CLng(Field(invoice, "QaidID").Text)
-                    Dim lock = CType(Member(invoice, "PopupInvoiceMore"), DevExpress.XtraBars.PopupMenu).ItemLinks.Cast(Of DevExpress.XtraBars.BarItemLink)().Single(Function(l) l.Item.Caption = "قفل المستند").Item
+                    Dim more = CType(Member(invoice, "PopupInvoiceMore"), DevExpress.XtraBars.PopupMenu).ItemLinks.Cast(Of DevExpress.XtraBars.BarItemLink)()
+                    ' Every «المزيد» item's button sits in the command strip, the only place the program acts on one from the menu.
+                    Assert.All(more, Sub(l) Assert.Same(Member(invoice, "InvoiceServiceCommands"), CType(l.Item.Tag, Control).Parent))
+                    Dim lock = more.Single(Function(l) l.Item.Caption = "قفل المستند").Item
                     Dim asked = Boxes(AddressOf lock.PerformClick, Function() CInt(Scalar("SELECT ISNULL(QaidDon,0) FROM dbo.TblQaidNo WHERE QaidID=@p0", qaid)) = 1)
                     Assert.Contains("مـراجـعـة وقفل الحركة", asked)
                     Assert.Equal(1, CInt(Scalar("SELECT ISNULL(QaidDon,0) FROM dbo.TblQaidNo WHERE QaidID=@p0", qaid)))
