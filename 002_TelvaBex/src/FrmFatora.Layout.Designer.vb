@@ -1859,6 +1859,7 @@ Partial Class FrmFatora
         Me.BtnExportSila.Size = New System.Drawing.Size(104, 28)
         Me.BtnCostumPrint.Location = New System.Drawing.Point(230, 280)
         Me.BtnCostumPrint.Name = "BtnCostumPrint"
+        Me.BtnCostumPrint.Text = "طباعة مصروفات الفاتورة"
         Me.BtnCostumPrint.Size = New System.Drawing.Size(104, 28)
         Me.UnitID.Location = New System.Drawing.Point(10, 30)
         Me.UnitID.Name = "UnitID"
