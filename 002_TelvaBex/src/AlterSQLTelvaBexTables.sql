@@ -4802,7 +4802,7 @@ IF OBJECT_ID(N'dbo.TblProgSetting', N'U') IS NULL CREATE TABLE [dbo].[TblProgSet
     [OrderReceiptInvoiceSheet] int NULL DEFAULT 0,
     [PaperType] int NULL DEFAULT 0,
     [PrintAfterSave] int NULL DEFAULT 0,
-    [PrintFatoraDirect] bit NULL DEFAULT 0,
+    [PrintFatoraDirect] int NULL DEFAULT 0,
     [ProgGroupNo] bigint NULL DEFAULT 0,
     [ProgLogOut] bigint NULL DEFAULT 0,
     [ProjectBudgetAlertMode] int NULL,
@@ -4957,7 +4957,9 @@ IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderProductionValuation') IS NULL ALTER 
 IF COL_LENGTH(N'dbo.TblProgSetting', N'OrderReceiptInvoiceSheet') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [OrderReceiptInvoiceSheet] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PaperType') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PaperType] int NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintAfterSave] int NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintFatoraDirect] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblProgSetting', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [PrintFatoraDirect] int NULL DEFAULT 0
+-- A right or switch that the program compares with 1 was a bit column (read back as True, -1 as a number): it becomes a number.
+IF EXISTS(SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblProgSetting') AND name=N'PrintFatoraDirect' AND system_type_id=104) EXEC(N'DECLARE @d nvarchar(400)=(SELECT N''ALTER TABLE [dbo].[TblProgSetting] DROP CONSTRAINT ''+QUOTENAME(d.name) FROM sys.default_constraints d JOIN sys.columns c ON c.object_id=d.parent_object_id AND c.column_id=d.parent_column_id WHERE d.parent_object_id=OBJECT_ID(N''dbo.TblProgSetting'') AND c.name=N''PrintFatoraDirect''); IF @d IS NOT NULL EXEC(@d); ALTER TABLE [dbo].[TblProgSetting] ALTER COLUMN [PrintFatoraDirect] int NULL; ALTER TABLE [dbo].[TblProgSetting] ADD DEFAULT 0 FOR [PrintFatoraDirect]')
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ProgGroupNo') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProgGroupNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ProgLogOut') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProgLogOut] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblProgSetting', N'ProjectBudgetAlertMode') IS NULL ALTER TABLE [dbo].[TblProgSetting] ADD [ProjectBudgetAlertMode] int NULL
@@ -5754,6 +5756,8 @@ IF COL_LENGTH(N'dbo.TblSheet', N'PaperType') IS NULL ALTER TABLE [dbo].[TblSheet
 IF COL_LENGTH(N'dbo.TblSheet', N'Prefix') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [Prefix] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintAfterSave') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintAfterSave] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraDirect') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraDirect] decimal(18,3) NULL DEFAULT 0
+-- A right or switch that the program compares with 1 was a bit column (read back as True, -1 as a number): it becomes a number.
+IF EXISTS(SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblSheet') AND name=N'PrintFatoraDirect' AND system_type_id=104) EXEC(N'DECLARE @d nvarchar(400)=(SELECT N''ALTER TABLE [dbo].[TblSheet] DROP CONSTRAINT ''+QUOTENAME(d.name) FROM sys.default_constraints d JOIN sys.columns c ON c.object_id=d.parent_object_id AND c.column_id=d.parent_column_id WHERE d.parent_object_id=OBJECT_ID(N''dbo.TblSheet'') AND c.name=N''PrintFatoraDirect''); IF @d IS NOT NULL EXEC(@d); ALTER TABLE [dbo].[TblSheet] ALTER COLUMN [PrintFatoraDirect] decimal(18,3) NULL; ALTER TABLE [dbo].[TblSheet] ADD DEFAULT 0 FOR [PrintFatoraDirect]')
 IF COL_LENGTH(N'dbo.TblSheet', N'PrintFatoraTaslem') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [PrintFatoraTaslem] decimal(18,3) NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidBottomNote') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidBottomNote] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblSheet', N'QaidCurrID') IS NULL ALTER TABLE [dbo].[TblSheet] ADD [QaidCurrID] bigint NULL DEFAULT 0
@@ -7341,8 +7345,8 @@ IF OBJECT_ID(N'dbo.TblSecurity', N'U') IS NULL CREATE TABLE [dbo].[TblSecurity] 
     [AllowPermitPrices] bit NULL DEFAULT 0,
     [AllowPostPriorYearAdjustment] bit NULL DEFAULT 0,
     [AllowPrepareFinancialStatements] bit NULL DEFAULT 0,
-    [AllowPrintFatora] bit NULL DEFAULT 0,
-    [AllowPrintTalabya] bit NULL DEFAULT 0,
+    [AllowPrintFatora] int NULL DEFAULT 0,
+    [AllowPrintTalabya] int NULL DEFAULT 0,
     [AllowPurchaseVarianceAccept] bit NULL DEFAULT 0,
     [AllowReopenFiscalYear] bit NULL DEFAULT 0,
     [AllowSameDatabaseClose] bit NULL DEFAULT 0,
@@ -7614,8 +7618,11 @@ IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPermitOverdeliver') IS NULL ALTER TABLE
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPermitPrices') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPermitPrices] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPostPriorYearAdjustment') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPostPriorYearAdjustment] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrepareFinancialStatements') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrepareFinancialStatements] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrintFatora') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrintFatora] bit NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrintTalabya') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrintTalabya] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrintFatora') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrintFatora] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPrintTalabya') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPrintTalabya] int NULL DEFAULT 0
+-- A right or switch that the program compares with 1 was a bit column (read back as True, -1 as a number): it becomes a number.
+IF EXISTS(SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblSecurity') AND name=N'AllowPrintFatora' AND system_type_id=104) EXEC(N'DECLARE @d nvarchar(400)=(SELECT N''ALTER TABLE [dbo].[TblSecurity] DROP CONSTRAINT ''+QUOTENAME(d.name) FROM sys.default_constraints d JOIN sys.columns c ON c.object_id=d.parent_object_id AND c.column_id=d.parent_column_id WHERE d.parent_object_id=OBJECT_ID(N''dbo.TblSecurity'') AND c.name=N''AllowPrintFatora''); IF @d IS NOT NULL EXEC(@d); ALTER TABLE [dbo].[TblSecurity] ALTER COLUMN [AllowPrintFatora] int NULL; ALTER TABLE [dbo].[TblSecurity] ADD DEFAULT 0 FOR [AllowPrintFatora]')
+IF EXISTS(SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblSecurity') AND name=N'AllowPrintTalabya' AND system_type_id=104) EXEC(N'DECLARE @d nvarchar(400)=(SELECT N''ALTER TABLE [dbo].[TblSecurity] DROP CONSTRAINT ''+QUOTENAME(d.name) FROM sys.default_constraints d JOIN sys.columns c ON c.object_id=d.parent_object_id AND c.column_id=d.parent_column_id WHERE d.parent_object_id=OBJECT_ID(N''dbo.TblSecurity'') AND c.name=N''AllowPrintTalabya''); IF @d IS NOT NULL EXEC(@d); ALTER TABLE [dbo].[TblSecurity] ALTER COLUMN [AllowPrintTalabya] int NULL; ALTER TABLE [dbo].[TblSecurity] ADD DEFAULT 0 FOR [AllowPrintTalabya]')
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowPurchaseVarianceAccept') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowPurchaseVarianceAccept] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowReopenFiscalYear') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowReopenFiscalYear] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblSecurity', N'AllowSameDatabaseClose') IS NULL ALTER TABLE [dbo].[TblSecurity] ADD [AllowSameDatabaseClose] bit NULL DEFAULT 0

@@ -868,9 +868,8 @@ Partial Public Class FrmFatora
                                 AllwPrintTalabya = 0
 
                             Else
-                                ' The rights are bit columns, read back as Booleans (CInt(True) is -1).
-                                AllwPrintFatora = If(CBool(UserDr("AllowPrintFatora")), 1, 0)
-                                AllwPrintTalabya = If(CBool(UserDr("AllowPrintTalabya")), 1, 0)
+                                AllwPrintFatora = CInt(UserDr("AllowPrintFatora"))
+                                AllwPrintTalabya = CInt(UserDr("AllowPrintTalabya"))
                             End If
 
                         End If

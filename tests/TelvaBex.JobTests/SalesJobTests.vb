@@ -933,7 +933,7 @@ Public Class SalesJobTests
     End Sub
 
     <Fact>
-    Public Sub ReceiptPaperOnARestaurantBookWithNoPrinterRaisesTheApprovalAlert()
+    Public Sub RestaurantOrderSuspendedAfterItsTicketAsksToTellTheKitchenAndItsReceiptWithNoPrinterRaisesTheApprovalAlert()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
         Dim book = "Receipt book " & Now.Ticks Mod 100000
@@ -943,6 +943,10 @@ Public Class SalesJobTests
                 Dim invoice = OnBook(main, book, "Fatora_Resturant", "PrintFatoraDirect")
                 Try
                     Assert.DoesNotContain("تعذر", Lines(invoice, {"6221000000066", "2", "30"})(0))
+                    ' The order's ticket sent to the kitchen, then the order suspended: the group's order print right (1) has the
+                    ' invoice ask whether to send the kitchen its suspend notice (answered No, nothing is printed).
+                    Scalar("UPDATE TblFatora SET FatoraPrinted=1 WHERE FatoraID=@p0 AND DocumentType=@p1", CLng(Field(invoice, "FatoraID").Text), invoice.DocumentType_Sheet)
+                    Assert.Contains("رسالة التعليق للمطـبخ", Boxes(AddressOf CType(Field(invoice, "BtnDocumentWait"), Button).PerformClick, answer:=DialogResult.No))
                     Dim said = Click(invoice, "BtnFatoraDon", Function() Posted(invoice))
                     Assert.True(Posted(invoice), said)
                     ' The receipt paper (80*80) picked in the paper box, then the print button: with no printer on this
