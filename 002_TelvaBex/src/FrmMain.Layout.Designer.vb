@@ -590,6 +590,7 @@ Partial Class FrmMain
         '
         Me.BarReportStudio.Id = 41
         Me.BarReportStudio.Name = "BarReportStudio"
+        Me.BarReportStudio.Caption = "استوديو سيلا"
         '
         'BarQaidTaswya
         '
@@ -643,36 +644,43 @@ Partial Class FrmMain
         '
         Me.BarOrderTrackingShra.Id = 50
         Me.BarOrderTrackingShra.Name = "BarOrderTrackingShra"
+        Me.BarOrderTrackingShra.Caption = "متابعة الأوامر"
         '
         'BarOrderTrackingPay
         '
         Me.BarOrderTrackingPay.Id = 51
         Me.BarOrderTrackingPay.Name = "BarOrderTrackingPay"
+        Me.BarOrderTrackingPay.Caption = "متابعة الأوامر"
         '
         'BarOrderQueueFulfil
         '
         Me.BarOrderQueueFulfil.Id = 52
         Me.BarOrderQueueFulfil.Name = "BarOrderQueueFulfil"
+        Me.BarOrderQueueFulfil.Caption = "بانتظار التسليم والاستلام"
         '
         'BarOrderQueueProduce
         '
         Me.BarOrderQueueProduce.Id = 53
         Me.BarOrderQueueProduce.Name = "BarOrderQueueProduce"
+        Me.BarOrderQueueProduce.Caption = "بانتظار التصنيع"
         '
         'BarOrderProductionTracking
         '
         Me.BarOrderProductionTracking.Id = 54
         Me.BarOrderProductionTracking.Name = "BarOrderProductionTracking"
+        Me.BarOrderProductionTracking.Caption = "متابعة أوامر البيع والتشغيل"
         '
         'BarOrderQueueBillShra
         '
         Me.BarOrderQueueBillShra.Id = 55
         Me.BarOrderQueueBillShra.Name = "BarOrderQueueBillShra"
+        Me.BarOrderQueueBillShra.Caption = "بانتظار الفاتورة"
         '
         'BarOrderQueueBillPay
         '
         Me.BarOrderQueueBillPay.Id = 56
         Me.BarOrderQueueBillPay.Name = "BarOrderQueueBillPay"
+        Me.BarOrderQueueBillPay.Caption = "بانتظار الفاتورة"
         '
         'BarPurchaseAnalysis
         '
@@ -714,6 +722,7 @@ Partial Class FrmMain
         '
         Me.BarSwitchBranch.Id = 63
         Me.BarSwitchBranch.Name = "BarSwitchBranch"
+        Me.BarSwitchBranch.Caption = "تبديل الفرع"
         '
         'BarEsalTahweel
         '
@@ -844,6 +853,7 @@ Partial Class FrmMain
         '
         Me.BarMarbleCatalog.Id = 86
         Me.BarMarbleCatalog.Name = "BarMarbleCatalog"
+        Me.BarMarbleCatalog.Caption = "تعريف المصنعيات"
         '
         'BarMarbleWorkerStatement
         '
@@ -855,11 +865,13 @@ Partial Class FrmMain
         '
         Me.BarMarbleSettings.Id = 88
         Me.BarMarbleSettings.Name = "BarMarbleSettings"
+        Me.BarMarbleSettings.Caption = "إعدادات الرخام"
         '
         'BarMarbleSlabs
         '
         Me.BarMarbleSlabs.Id = 89
         Me.BarMarbleSlabs.Name = "BarMarbleSlabs"
+        Me.BarMarbleSlabs.Caption = "ألواح الصنف"
         '
         'BarLogout
         '
@@ -1419,6 +1431,7 @@ Partial Class FrmMain
         Me.RibbonPageGroup_MakhzonJard.ItemLinks.Add(Me.BarItemJard)
         Me.RibbonPageGroup_MakhzonJard.ItemLinks.Add(Me.BarItemJardMemo)
         Me.RibbonPageGroup_MakhzonJard.Name = "RibbonPageGroup_MakhzonJard"
+        Me.RibbonPageGroup_MakhzonJard.Text = "الجرد والتسويات"
         '
         'RibbonPageGroup_MakhzonReports
         '
@@ -1444,6 +1457,7 @@ Partial Class FrmMain
         '
         Me.RibbonPageGroup_EsalPayments.ItemLinks.Add(Me.BarEsalSarf)
         Me.RibbonPageGroup_EsalPayments.Name = "RibbonPageGroup_EsalPayments"
+        Me.RibbonPageGroup_EsalPayments.Text = "المدفوعات"
         '
         'RibbonPageGroup_EsalSettlements
         '
@@ -1451,12 +1465,14 @@ Partial Class FrmMain
         Me.RibbonPageGroup_EsalSettlements.ItemLinks.Add(Me.BarQaidTaswya)
         Me.RibbonPageGroup_EsalSettlements.ItemLinks.Add(Me.BarQaidTaswyaCard)
         Me.RibbonPageGroup_EsalSettlements.Name = "RibbonPageGroup_EsalSettlements"
+        Me.RibbonPageGroup_EsalSettlements.Text = "التسويات"
         '
         'RibbonPageGroup_FinancialVouchers
         '
         Me.RibbonPageGroup_FinancialVouchers.ItemLinks.Add(Me.BarFinancialTxn)
         Me.RibbonPageGroup_FinancialVouchers.ItemLinks.Add(Me.BarAccountTransactions)
         Me.RibbonPageGroup_FinancialVouchers.Name = "RibbonPageGroup_FinancialVouchers"
+        Me.RibbonPageGroup_FinancialVouchers.Text = "السندات المالية"
         '
         'RibbonPageGroup_Curr
         '
@@ -1532,6 +1548,7 @@ Partial Class FrmMain
         Me.RibbonPageGroup_QaidAndPayroll.ItemLinks.Add(Me.BarQaidMaly)
         Me.RibbonPageGroup_QaidAndPayroll.ItemLinks.Add(Me.BarPayrollRun)
         Me.RibbonPageGroup_QaidAndPayroll.Name = "RibbonPageGroup_QaidAndPayroll"
+        Me.RibbonPageGroup_QaidAndPayroll.Text = "عمليات الحسابات"
         '
         'RibbonPageGroup_HesabatReport
         '
@@ -1652,6 +1669,7 @@ Partial Class FrmMain
         '
         Me.RibbonPageGroup_RoomReports.ItemLinks.Add(Me.BarRoomHaraka)
         Me.RibbonPageGroup_RoomReports.Name = "RibbonPageGroup_RoomReports"
+        Me.RibbonPageGroup_RoomReports.Text = "التقارير"
         '
         'RibbonPageHospitalCard
         '
@@ -1734,21 +1752,25 @@ Partial Class FrmMain
         '
         Me.ReportStudioPage.Groups.AddRange(New DevExpress.XtraBars.Ribbon.RibbonPageGroup() {Me.ReportStudioGroup})
         Me.ReportStudioPage.Name = "ReportStudioPage"
+        Me.ReportStudioPage.Text = "استوديو سيلا"
         '
         'ReportStudioGroup
         '
         Me.ReportStudioGroup.ItemLinks.Add(Me.BarReportStudio)
         Me.ReportStudioGroup.Name = "ReportStudioGroup"
+        Me.ReportStudioGroup.Text = "استوديو سيلا"
         '
         'RibbonPageArchive
         '
         Me.RibbonPageArchive.Groups.AddRange(New DevExpress.XtraBars.Ribbon.RibbonPageGroup() {Me.RibbonGroupArchive})
         Me.RibbonPageArchive.Name = "RibbonPageArchive"
+        Me.RibbonPageArchive.Text = "الأرشيف"
         '
         'RibbonGroupArchive
         '
         Me.RibbonGroupArchive.ItemLinks.Add(Me.BarArchiveCenter)
         Me.RibbonGroupArchive.Name = "RibbonGroupArchive"
+        Me.RibbonGroupArchive.Text = "مركز الأرشيف"
         '
         'RibbonPageSecurity
         '
@@ -1833,6 +1855,7 @@ Partial Class FrmMain
         '
         Me.ResidentStatus.Id = 1
         Me.ResidentStatus.Name = "ResidentStatus"
+        Me.ResidentStatus.Caption = "خدمات سيلا"
         '
         'ResidentExit
         '

@@ -1079,6 +1079,7 @@ Partial Class FrmMakhzonMelsavel
         '
         Me.XtraTabPage_Gartefen.Controls.Add(Me.ReportIndustryGlassLayout)
         Me.XtraTabPage_Gartefen.Name = "XtraTabPage_Gartefen"
+        Me.XtraTabPage_Gartefen.Text = "الزجاج"
         '
         'ReportIndustryGlassLayout
         '
@@ -1153,6 +1154,7 @@ Partial Class FrmMakhzonMelsavel
         '
         Me.XtraTabPage_Car.Controls.Add(Me.ReportIndustryCarLayout)
         Me.XtraTabPage_Car.Name = "XtraTabPage_Car"
+        Me.XtraTabPage_Car.Text = "السيارة"
         '
         'ReportIndustryCarLayout
         '
@@ -1222,6 +1224,7 @@ Partial Class FrmMakhzonMelsavel
         Me.ReportIndustryCarCarStore.Name = "ReportIndustryCarCarStore"
         Me.ReportIndustryCarCarStore.TextVisible = False
         Me.CarStore.Name = "CarStore"
+        Me.CarStore.Properties.Caption = "عرض السيارة"
         '
         'ReportIndustryCarCarHajez
         '
@@ -1230,6 +1233,7 @@ Partial Class FrmMakhzonMelsavel
         Me.ReportIndustryCarCarHajez.Name = "ReportIndustryCarCarHajez"
         Me.ReportIndustryCarCarHajez.TextVisible = False
         Me.CarHajez.Name = "CarHajez"
+        Me.CarHajez.Properties.Caption = "حجز السيارة"
         '
         'ReportIndustryCarCarSale
         '
@@ -1238,6 +1242,7 @@ Partial Class FrmMakhzonMelsavel
         Me.ReportIndustryCarCarSale.Name = "ReportIndustryCarCarSale"
         Me.ReportIndustryCarCarSale.TextVisible = False
         Me.CarSale.Name = "CarSale"
+        Me.CarSale.Properties.Caption = "بيع السيارة"
         Me.CarStore.Properties.AllowGrayed = True
         Me.CarHajez.Properties.AllowGrayed = True
         Me.CarSale.Properties.AllowGrayed = True
@@ -1314,11 +1319,13 @@ Partial Class FrmMakhzonMelsavel
         '
         Me.BtnRefreshItemCost.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnRefreshItemCost.Name = "BtnRefreshItemCost"
+        Me.BtnRefreshItemCost.Text = "تحديث تكلفة الأصناف"
         '
         'BtnRefreshSlahiaMelsavel
         '
         Me.BtnRefreshSlahiaMelsavel.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnRefreshSlahiaMelsavel.Name = "BtnRefreshSlahiaMelsavel"
+        Me.BtnRefreshSlahiaMelsavel.Text = "تحديث رصيد صلاحيات الأصناف"
         Me.BtnRefreshItemMelsavel.Text = "تحديث أرصدة الأصناف"
         '
         'RealItemOnly
@@ -1418,11 +1425,13 @@ Partial Class FrmMakhzonMelsavel
         '
         Me.ReportActionBtnRefreshItemCost.Id = 1
         Me.ReportActionBtnRefreshItemCost.Name = "ReportActionBtnRefreshItemCost"
+        Me.ReportActionBtnRefreshItemCost.Caption = "تحديث تكلفة الأصناف"
         '
         'ReportActionBtnRefreshSlahiaMelsavel
         '
         Me.ReportActionBtnRefreshSlahiaMelsavel.Id = 2
         Me.ReportActionBtnRefreshSlahiaMelsavel.Name = "ReportActionBtnRefreshSlahiaMelsavel"
+        Me.ReportActionBtnRefreshSlahiaMelsavel.Caption = "تحديث رصيد صلاحيات الأصناف"
         '
         'ReportCommandsMenu
         '

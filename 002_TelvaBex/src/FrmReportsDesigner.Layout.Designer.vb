@@ -289,6 +289,7 @@ Partial Class FrmReportsDesigner
         Me.msiEdit.ItemLinks.Add(Me.CommandBarItem6)
         Me.msiEdit.Id = 3
         Me.msiEdit.Name = "msiEdit"
+        Me.msiEdit.Caption = "تحرير"
         '
         'bbiUndo
         '
@@ -677,16 +678,19 @@ Partial Class FrmReportsDesigner
         '
         Me.BarSaveReport.Id = 70
         Me.BarSaveReport.Name = "BarSaveReport"
+        Me.BarSaveReport.Caption = "حفظ"
         '
         'BarDeleteReport
         '
         Me.BarDeleteReport.Id = 71
         Me.BarDeleteReport.Name = "BarDeleteReport"
+        Me.BarDeleteReport.Caption = "حذف التصميم"
         '
         'BaCopyReport
         '
         Me.BaCopyReport.Id = 72
         Me.BaCopyReport.Name = "BaCopyReport"
+        Me.BaCopyReport.Caption = "نسخ التصميم"
         '
         'BarButtonItem2
         '
@@ -697,21 +701,25 @@ Partial Class FrmReportsDesigner
         '
         Me.SavaAsXML.Id = 74
         Me.SavaAsXML.Name = "SavaAsXML"
+        Me.SavaAsXML.Caption = "حفظ تصميم التقرير"
         '
         'ImportFromXML
         '
         Me.ImportFromXML.Id = 75
         Me.ImportFromXML.Name = "ImportFromXML"
+        Me.ImportFromXML.Caption = "تحميل تصميم تقرير"
         '
         'BarFieldGuide
         '
         Me.BarFieldGuide.Id = 76
         Me.BarFieldGuide.Name = "BarFieldGuide"
+        Me.BarFieldGuide.Caption = "دليل حقول الطباعة"
         '
         'BarFieldGuideScreen
         '
         Me.BarFieldGuideScreen.Id = 77
         Me.BarFieldGuideScreen.Name = "BarFieldGuideScreen"
+        Me.BarFieldGuideScreen.Caption = "دليل حقول الطباعة"
         '
         'RecentlyUsedItemsComboBox1
         '

@@ -299,6 +299,7 @@ Partial Class FrmSheet
         Me.XtraTabPageFatora.Controls.Add(Me.InvoiceGroup)
         Me.XtraTabPageFatora.Controls.Add(Me.FatoraHiddenFields)
         Me.XtraTabPageFatora.Name = "XtraTabPageFatora"
+        Me.XtraTabPageFatora.Text = "الفواتير"
         '
         'InvoiceGroup
         '
@@ -347,6 +348,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl13.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl13.Name = "LabelControl13"
+        Me.LabelControl13.Text = "التوقيع"
         '
         'SignatureCell
         '
@@ -357,6 +359,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl12.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl12.Name = "LabelControl12"
+        Me.LabelControl12.Text = "مركز التكلفة"
         '
         'FatoraTreeCostName
         '
@@ -367,6 +370,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl27.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl27.Name = "LabelControl27"
+        Me.LabelControl27.Text = "نسبة الزيادة على سعر البيع"
         '
         'FatoraAddSarNisba
         '
@@ -387,6 +391,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl5.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl5.Name = "LabelControl5"
+        Me.LabelControl5.Text = "اسم المخزن"
         '
         'FatoraStoreName
         '
@@ -397,6 +402,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl4.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl4.Name = "LabelControl4"
+        Me.LabelControl4.Text = "العملة"
         '
         'FatoraCurrName
         '
@@ -427,6 +433,7 @@ Partial Class FrmSheet
         '
         Me.LabelPaperType.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelPaperType.Name = "LabelPaperType"
+        Me.LabelPaperType.Text = "نوع الورق"
         '
         'PaperType
         '
@@ -482,6 +489,7 @@ Partial Class FrmSheet
         Me.XtraTabPage_Pay.Controls.Add(Me.SalesAccountsGroup)
         Me.XtraTabPage_Pay.Controls.Add(Me.PayHiddenFields)
         Me.XtraTabPage_Pay.Name = "XtraTabPage_Pay"
+        Me.XtraTabPage_Pay.Text = "المبيعات"
         '
         'SalesAccountsGroup
         '
@@ -515,6 +523,7 @@ Partial Class FrmSheet
         '
         Me.LabelTotalPay.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelTotalPay.Name = "LabelTotalPay"
+        Me.LabelTotalPay.Text = "حساب إجمالي المبيعات"
         '
         'TreeName_TotalPay
         '
@@ -526,6 +535,7 @@ Partial Class FrmSheet
         '
         Me.LabelMardodPay.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelMardodPay.Name = "LabelMardodPay"
+        Me.LabelMardodPay.Text = "حساب مردود المبيعات"
         '
         'TreeName_MardodPay
         '
@@ -537,6 +547,7 @@ Partial Class FrmSheet
         '
         Me.LabelAlKhasmAlMasmoh.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelAlKhasmAlMasmoh.Name = "LabelAlKhasmAlMasmoh"
+        Me.LabelAlKhasmAlMasmoh.Text = "حساب الخصم المسموح"
         '
         'TreeName_AlKhasmAlMasmoh
         '
@@ -548,6 +559,7 @@ Partial Class FrmSheet
         '
         Me.LabelCostSale.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelCostSale.Name = "LabelCostSale"
+        Me.LabelCostSale.Text = "حساب تكلفة المبيعات"
         '
         'TreeName_CostSale
         '
@@ -622,6 +634,7 @@ Partial Class FrmSheet
         Me.XtraTabPage_Shra.Controls.Add(Me.PurchaseAccountsGroup)
         Me.XtraTabPage_Shra.Controls.Add(Me.ShraHiddenFields)
         Me.XtraTabPage_Shra.Name = "XtraTabPage_Shra"
+        Me.XtraTabPage_Shra.Text = "المشتريات"
         '
         'PurchaseAccountsGroup
         '
@@ -655,6 +668,7 @@ Partial Class FrmSheet
         '
         Me.LabelTotalShra.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelTotalShra.Name = "LabelTotalShra"
+        Me.LabelTotalShra.Text = "حساب إجمالي المشتريات"
         '
         'TreeName_TotalShra
         '
@@ -666,6 +680,7 @@ Partial Class FrmSheet
         '
         Me.LabelMardodShra.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelMardodShra.Name = "LabelMardodShra"
+        Me.LabelMardodShra.Text = "حساب مردود المشتريات"
         '
         'TreeName_MardodShra
         '
@@ -677,6 +692,7 @@ Partial Class FrmSheet
         '
         Me.LabelAlKhasmAlMoktasab.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelAlKhasmAlMoktasab.Name = "LabelAlKhasmAlMoktasab"
+        Me.LabelAlKhasmAlMoktasab.Text = "حساب الخصم المكتسب"
         '
         'TreeName_AlKhasmAlMoktasab
         '
@@ -688,6 +704,7 @@ Partial Class FrmSheet
         '
         Me.LabelAlKhasmAlMoktasab1.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelAlKhasmAlMoktasab1.Name = "LabelAlKhasmAlMoktasab1"
+        Me.LabelAlKhasmAlMoktasab1.Text = "حساب الخصم المكتسب للمخزون"
         '
         'TreeName_AlKhasmAlMoktasab1
         '
@@ -762,6 +779,7 @@ Partial Class FrmSheet
         Me.XtraTabPage_Entaj.Controls.Add(Me.EntajGroup)
         Me.XtraTabPage_Entaj.Controls.Add(Me.EntajHiddenFields)
         Me.XtraTabPage_Entaj.Name = "XtraTabPage_Entaj"
+        Me.XtraTabPage_Entaj.Text = "التصنيع"
         '
         'EntajGroup
         '
@@ -786,6 +804,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl11.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl11.Name = "LabelControl11"
+        Me.LabelControl11.Text = "اسم مخزن الإنتاج التام"
         '
         'FatoraEntajStoreName
         '
@@ -809,6 +828,7 @@ Partial Class FrmSheet
         Me.XtraTabPage_Jard.Controls.Add(Me.JardGroup)
         Me.XtraTabPage_Jard.Controls.Add(Me.JardHiddenFields)
         Me.XtraTabPage_Jard.Name = "XtraTabPage_Jard"
+        Me.XtraTabPage_Jard.Text = "تسويات جردية"
         '
         'JardGroup
         '
@@ -833,6 +853,7 @@ Partial Class FrmSheet
         '
         Me.LabelAjezFaiedStore.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelAjezFaiedStore.Name = "LabelAjezFaiedStore"
+        Me.LabelAjezFaiedStore.Text = "حساب عجز وفائض المخزون"
         '
         'TreeName_AjezFaiedStore
         '
@@ -944,6 +965,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl31.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl31.Name = "LabelControl31"
+        Me.LabelControl31.Text = "المندوب"
         '
         'FatoraTreeName_Mandob
         '
@@ -954,6 +976,7 @@ Partial Class FrmSheet
         '
         Me.LabelMandobNisba.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelMandobNisba.Name = "LabelMandobNisba"
+        Me.LabelMandobNisba.Text = "نسبة المندوب"
         '
         'FatoraMandobSarNisba
         '
@@ -1020,11 +1043,13 @@ Partial Class FrmSheet
         '
         Me.BtnAddItemGroup.Dock = System.Windows.Forms.DockStyle.Fill
         Me.BtnAddItemGroup.Name = "BtnAddItemGroup"
+        Me.BtnAddItemGroup.Text = "الإضافة"
         '
         'BtnRemoveItemGroup
         '
         Me.BtnRemoveItemGroup.Dock = System.Windows.Forms.DockStyle.Fill
         Me.BtnRemoveItemGroup.Name = "BtnRemoveItemGroup"
+        Me.BtnRemoveItemGroup.Text = "حذف"
         '
         'GroupControl17
         '
@@ -1241,6 +1266,7 @@ Partial Class FrmSheet
         Me.XtraTabPageEsal.Controls.Add(Me.ReceiptsGroup)
         Me.XtraTabPageEsal.Controls.Add(Me.EsalHiddenFields)
         Me.XtraTabPageEsal.Name = "XtraTabPageEsal"
+        Me.XtraTabPageEsal.Text = "الإيصالات"
         '
         'ReceiptsGroup
         '
@@ -1330,6 +1356,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl8.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl8.Name = "LabelControl8"
+        Me.LabelControl8.Text = "مركز التكلفة"
         '
         'EsalTreeCostName_ma
         '
@@ -1340,6 +1367,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl9.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl9.Name = "LabelControl9"
+        Me.LabelControl9.Text = "مركز التكلفة"
         '
         'EsalTreeCostName_da
         '
@@ -1350,6 +1378,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl3.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl3.Name = "LabelControl3"
+        Me.LabelControl3.Text = "العملة"
         '
         'EsalCurrName
         '
@@ -1419,6 +1448,7 @@ Partial Class FrmSheet
         Me.XtraTabPageQaidMaly.Controls.Add(Me.JournalGroup)
         Me.XtraTabPageQaidMaly.Controls.Add(Me.QaidHiddenFields)
         Me.XtraTabPageQaidMaly.Name = "XtraTabPageQaidMaly"
+        Me.XtraTabPageQaidMaly.Text = "قيد مالي"
         '
         'JournalGroup
         '
@@ -1455,6 +1485,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl6.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl6.Name = "LabelControl6"
+        Me.LabelControl6.Text = "العملة"
         '
         'QaidCurrName
         '
@@ -1465,6 +1496,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl10.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl10.Name = "LabelControl10"
+        Me.LabelControl10.Text = "مركز التكلفة"
         '
         'QaidTreeCostName
         '
@@ -1475,6 +1507,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl16.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl16.Name = "LabelControl16"
+        Me.LabelControl16.Text = "التوقيع"
         '
         'QaidSignatureCell
         '
@@ -1582,6 +1615,7 @@ Partial Class FrmSheet
         Me.XtraTabPageWelvezoEsalHajez.Controls.Add(Me.HajezGroup)
         Me.XtraTabPageWelvezoEsalHajez.Controls.Add(Me.HajezHiddenFields)
         Me.XtraTabPageWelvezoEsalHajez.Name = "XtraTabPageWelvezoEsalHajez"
+        Me.XtraTabPageWelvezoEsalHajez.Text = "إيصالات الحجز"
         '
         'HajezGroup
         '
@@ -1636,6 +1670,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl20.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl20.Name = "LabelControl20"
+        Me.LabelControl20.Text = "نوع الحجز"
         '
         'WelvezoHajezType
         '
@@ -1656,6 +1691,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl21.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl21.Name = "LabelControl21"
+        Me.LabelControl21.Text = "العملة"
         '
         'EsalHajezCurrName
         '
@@ -1666,6 +1702,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl19.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl19.Name = "LabelControl19"
+        Me.LabelControl19.Text = "مركز التكلفة"
         '
         'EsalHajezTreeCostName
         '
@@ -1820,6 +1857,7 @@ Partial Class FrmSheet
         '
         Me.XtraTabPage_OrderWorkflow.Controls.Add(Me.OrderWorkflowSheetGroup)
         Me.XtraTabPage_OrderWorkflow.Name = "XtraTabPage_OrderWorkflow"
+        Me.XtraTabPage_OrderWorkflow.Text = "دورة الأوامر"
         '
         'OrderWorkflowSheetGroup
         '
@@ -1855,6 +1893,7 @@ Partial Class FrmSheet
         '
         Me.SheetBillingPolicyLabel.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.SheetBillingPolicyLabel.Name = "SheetBillingPolicyLabel"
+        Me.SheetBillingPolicyLabel.Text = "سياسة الفوترة"
         '
         'SheetBillingPolicy
         '
@@ -1905,6 +1944,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl14.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl14.Name = "LabelControl14"
+        Me.LabelControl14.Text = "نوع المستند"
         '
         'DocumentTypeName
         '
@@ -1921,6 +1961,7 @@ Partial Class FrmSheet
         '
         Me.LabelControl2.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelControl2.Name = "LabelControl2"
+        Me.LabelControl2.Text = "الدفتر"
         '
         'SheetName
         '
@@ -1996,6 +2037,7 @@ Partial Class FrmSheet
         '
         Me.LabelNumberPrefix.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelNumberPrefix.Name = "LabelNumberPrefix"
+        Me.LabelNumberPrefix.Text = "البادئة"
         '
         'NumberPrefix
         '
@@ -2006,6 +2048,7 @@ Partial Class FrmSheet
         '
         Me.LabelNumberPadding.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelNumberPadding.Name = "LabelNumberPadding"
+        Me.LabelNumberPadding.Text = "عدد الخانات"
         '
         'NumberPadding
         '
@@ -2016,6 +2059,7 @@ Partial Class FrmSheet
         '
         Me.LabelNextNumber.Anchor = System.Windows.Forms.AnchorStyles.Right
         Me.LabelNextNumber.Name = "LabelNextNumber"
+        Me.LabelNextNumber.Text = "الرقم التالي"
         '
         'NextNumber
         '
@@ -2130,6 +2174,7 @@ Partial Class FrmSheet
         '
         Me.LblTitle.Dock = System.Windows.Forms.DockStyle.Top
         Me.LblTitle.Name = "LblTitle"
+        Me.LblTitle.Text = "الدفاتر المالية"
         '
         'LblDescription
         '
@@ -2176,6 +2221,7 @@ Partial Class FrmSheet
         '
         Me.BtnNew.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnNew.Name = "BtnNew"
+        Me.BtnNew.Text = "إنشاء"
         Me.BtnNew.Size = New System.Drawing.Size(110, 41)
         '
         'BtnPrint
@@ -2189,24 +2235,28 @@ Partial Class FrmSheet
         '
         Me.BtnMoveBooks.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnMoveBooks.Name = "BtnMoveBooks"
+        Me.BtnMoveBooks.Text = "نقل الدفاتر"
         Me.BtnMoveBooks.Size = New System.Drawing.Size(110, 41)
         '
         'BtnCopySheet
         '
         Me.BtnCopySheet.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnCopySheet.Name = "BtnCopySheet"
+        Me.BtnCopySheet.Text = "نسخ الدفتر"
         Me.BtnCopySheet.Size = New System.Drawing.Size(110, 41)
         '
         'BtnPrefixAll
         '
         Me.BtnPrefixAll.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnPrefixAll.Name = "BtnPrefixAll"
+        Me.BtnPrefixAll.Text = "بوادئ لكل الدفاتر"
         Me.BtnPrefixAll.Size = New System.Drawing.Size(110, 41)
         '
         'BtnOrderWorkflowSetup
         '
         Me.BtnOrderWorkflowSetup.Dock = System.Windows.Forms.DockStyle.Right
         Me.BtnOrderWorkflowSetup.Name = "BtnOrderWorkflowSetup"
+        Me.BtnOrderWorkflowSetup.Text = "تهيئة دورة الأوامر"
         Me.BtnOrderWorkflowSetup.Size = New System.Drawing.Size(110, 41)
         '
         'GroupInVisibleField

@@ -62,9 +62,10 @@ Public Class StoresJobTests
         Try
             Dim card = Open(Of FrmItem)(main, "BarItem")
             Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(card, "BtnSave"))
-            ' The lower tabs' headers carry their captions, and a click on the barcode's header opens its page.
+            ' The lower tabs' headers carry their captions (and the settings page's check boxes theirs), and a click on the barcode's header opens its page.
             Dim tabs = CType(Field(card, "XtraTabControl1"), TabControl), barcodes = CType(Field(card, "XtraTabPageBarcode"), TabPage), header = tabs.GetTabRect(tabs.TabPages.IndexOf(barcodes))
             Assert.True(barcodes.Text = "الباركود" AndAlso header.Height >= tabs.Font.Height, "header " & header.ToString())
+            Assert.Empty(Field(card, "XtraTabPageSetting").Controls.OfType(Of DevExpress.XtraEditors.CheckEdit)().Where(Function(c) c.Text = "").Select(Function(c) c.Name))
             GetType(Control).GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, header.X + header.Width \ 2, header.Y + header.Height \ 2, 0)})
             Assert.Same(barcodes, tabs.SelectedTab)
             For Each item In {({"Cement bag 50kg", "كيس", "12.5", "6221000000011"}), ({"Steel rod 12mm", "قطعة", "80", "6221000000028"})}
