@@ -1546,14 +1546,14 @@ Partial Class FrmItem
         Me.ChSelectAllItem.Size = New System.Drawing.Size(720, 24)
         Me.LabelControl62.Location = New System.Drawing.Point(590, 159)
         Me.LabelControl62.Name = "LabelControl62"
-        Me.LabelControl62.Text = "الهدر"
-        Me.LabelControl62.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.MarbleWastePercent.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.MarbleWastePercent.Location = New System.Drawing.Point(10, 156)
         Me.MarbleWastePercent.Name = "MarbleWastePercent"
         Me.MarbleWastePercent.Size = New System.Drawing.Size(570, 24)
-        Me.LabelMarbleWastePercent.Location = New System.Drawing.Point(10, 189)
+        Me.LabelMarbleWastePercent.Location = New System.Drawing.Point(590, 159)
         Me.LabelMarbleWastePercent.Name = "LabelMarbleWastePercent"
+        Me.LabelMarbleWastePercent.Text = "الهدر"
+        Me.LabelMarbleWastePercent.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.AddItemSarNisba.Location = New System.Drawing.Point(10, 210)
         Me.AddItemSarNisba.Name = "AddItemSarNisba"
         Me.AddItemSarNisba.Text = "زيادة"

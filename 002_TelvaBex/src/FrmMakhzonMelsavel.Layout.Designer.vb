@@ -580,6 +580,7 @@ Partial Class FrmMakhzonMelsavel
         '
         Me.colKmiaMatloba.FieldName = "KmiaMatloba"
         Me.colKmiaMatloba.Name = "colKmiaMatloba"
+        Me.colKmiaMatloba.Caption = "الكمية المطلوبة"
         Me.colKmiaMatloba.Visible = True
         Me.colKmiaMatloba.VisibleIndex = 8
         '
