@@ -1640,6 +1640,7 @@ Partial Class FrmItem
         Me.GroupSmartDevice.Location = New System.Drawing.Point(10, 314)
         Me.GroupSmartDevice.Name = "GroupSmartDevice"
         Me.XtraTabPageSetting.Size = New System.Drawing.Size(740, 240)
+        Me.XtraTabPageSetting.AutoScroll = True
         Me.XtraTabPageSetting.Controls.Add(Me.LabelControl100)
         Me.XtraTabPageSetting.Controls.Add(Me.ChangeNisba)
         Me.XtraTabPageSetting.Controls.Add(Me.ChangeType)

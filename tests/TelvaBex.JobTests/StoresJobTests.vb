@@ -66,6 +66,10 @@ Public Class StoresJobTests
             Dim tabs = CType(Field(card, "XtraTabControl1"), TabControl), barcodes = CType(Field(card, "XtraTabPageBarcode"), TabPage), header = tabs.GetTabRect(tabs.TabPages.IndexOf(barcodes))
             Assert.True(barcodes.Text = "الباركود" AndAlso header.Height >= tabs.Font.Height, "header " & header.ToString())
             Assert.Empty(Field(card, "XtraTabPageSetting").Controls.OfType(Of DevExpress.XtraEditors.CheckEdit)().Where(Function(c) c.Text = "").Select(Function(c) c.Name))
+            ' (the settings page scrolls to its lowest buttons)
+            Dim settings = CType(Field(card, "XtraTabPageSetting"), TabPage)
+            tabs.SelectedTab = settings
+            Assert.True(settings.DisplayRectangle.Height >= settings.Controls.Cast(Of Control)().Where(Function(c) c.Visible).Max(Function(c) c.Bottom), "page " & settings.DisplayRectangle.ToString())
             GetType(Control).GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, header.X + header.Width \ 2, header.Y + header.Height \ 2, 0)})
             Assert.Same(barcodes, tabs.SelectedTab)
             For Each item In {({"Cement bag 50kg", "كيس", "12.5", "6221000000011"}), ({"Steel rod 12mm", "قطعة", "80", "6221000000028"})}
