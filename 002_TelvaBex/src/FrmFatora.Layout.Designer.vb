@@ -2536,6 +2536,8 @@ Partial Class FrmFatora
         Me.BtnInvoiceTopMore.Name = "BtnInvoiceTopMore"
         Me.BtnInvoiceTopMore.Text = "المزيد"
         Me.BtnInvoiceTopMore.Size = New System.Drawing.Size(104, 28)
+        ' (its menu holds no item: every «المزيد» command is in BtnInvoiceMore's)
+        Me.BtnInvoiceTopMore.Visible = False
         Me.BtnFatoraDon.Location = New System.Drawing.Point(450, 4)
         Me.BtnFatoraDon.Text = "اعتماد المستند"
         Me.BtnFatoraDon.Name = "BtnFatoraDon"
