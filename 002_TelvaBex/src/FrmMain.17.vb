@@ -293,10 +293,11 @@ Partial Public Class FrmMain
         If FixedAssetAutoDepreciationChecked OrElse SilaBranchMode.IsBranchDatabase OrElse Not FixedAssetLicenseAllowed() OrElse Not FixedAssetUserPermissionAllowed("BarFixedAssetDepreciation") Then Exit Sub
 
         ' The flag is set before posting, so a failure is not retried in this session. Any
-        ' exception from posting is caught here so it cannot stop the caller.
+        ' exception from posting is caught here so it cannot stop the caller. This flag, cleared at
+        ' each sign-in, is the once-per-session guard; the service's own flag lasts the process.
         FixedAssetAutoDepreciationChecked = True
         Try
-            FendaTraedAssetAutoDepreciationService.PostLastCompletedMonthIfDue(True)
+            FendaTraedAssetAutoDepreciationService.PostLastCompletedMonthIfDue(False)
         Catch
         End Try
     End Sub

@@ -278,16 +278,16 @@ Public Class LedgerJobTests
         End Sub)
     End Sub
 
-    ''' <summary>A fixed asset card saved from the ribbon, in service since the first of last month.</summary>
-    Private Shared Sub Asset(name As String, cost As String)
+    ''' <summary>A fixed asset card saved from the ribbon, in service since the first of last month (or of monthsAgo).</summary>
+    Friend Shared Sub Asset(name As String, cost As String, Optional monthsAgo As Integer = 1)
         Dim card = Open(Of FrmFixedAssetCard)("BarFixedAssetCard")
         Dim T = Function(field As String) card.Controls.Find(field, True).Single()
         Try
             T("AssetName").Text = name
             T("OriginalCost").Text = cost
             T("UsefulLifeMonths").Text = "60"
-            CType(T("AcquisitionDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddDays(1 - Today.Day).AddMonths(-1)
-            CType(T("InServiceDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddDays(1 - Today.Day).AddMonths(-1)
+            CType(T("AcquisitionDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddDays(1 - Today.Day).AddMonths(-monthsAgo)
+            CType(T("InServiceDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddDays(1 - Today.Day).AddMonths(-monthsAgo)
             Boxes(Sub() Press(T("AccumDepTreeName"), Keys.Down), "214")
             Boxes(Sub() Press(T("DepExpenseTreeName"), Keys.Down), "3114")
             ' The template's chart has only the level-1 fixed assets group (which the account search leaves out): other debtors
@@ -1046,6 +1046,71 @@ Public Class YearEndJobTests
                 Next
             Finally
                 LedgerJobTests.Boxes(AddressOf statement.Close)
+            End Try
+        End Sub)
+    End Sub
+End Class
+
+''' <summary>A company of the automatic depreciation test's own (its posting would change the shared company's totals), made
+''' and signed in as YearEndCompany makes its own.</summary>
+Public Class AutoDepreciationCompany
+    Implements IDisposable
+
+    Friend ReadOnly Database As String = "JobAutoDep" & Guid.NewGuid().ToString("N").Substring(0, 8)
+
+    Public Sub New()
+        HospitalCompany.MadeInWizard("Auto depreciation job test", Database)
+        HospitalCompany.SignIn(Database)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HospitalCompany.SignIn(SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("Database"))
+        HospitalCompany.Dropped(Database)
+    End Sub
+End Class
+
+''' <summary>The automatic depreciation at the main window's start, on its own company (AutoDepreciationCompany).</summary>
+Public Class AutoDepreciationJobTests
+    Implements IClassFixture(Of AutoDepreciationCompany)
+
+    Public Sub New(company As AutoDepreciationCompany)
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowStartPostsLastMonthsDepreciationOnce()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
+            Dim main = LedgerJobTests._main, flags = BindingFlags.Instance Or BindingFlags.NonPublic, context = Threading.SynchronizationContext.Current
+            Dim Check = Sub() GetType(FrmMain).GetMethod("RunFixedAssetAutoDepreciationCheckOnce", flags).Invoke(main, Nothing)
+            Dim lastMonth = Today.AddDays(-Today.Day), data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
+            Dim runs = " FROM TblFixedAssetDepRun WHERE DepYear=" & lastMonth.Year & " AND DepMonth=" & lastMonth.Month
+            ' Last month's automatic runs posted with an entry, and their total.
+            Dim Posted = Function() data.GetValue("SELECT COUNT(*) AS Runs" & runs & " AND RunSource=N'Automatic' AND RunStatus=N'Posted' AND QaidID<>0", "Runs") & "/" &
+                                    Val(data.GetValue("SELECT SUM(TotalDepreciation) AS Total" & runs, "Total"))
+            ' An earlier session's check in this process, with nothing due yet (as another company's or test's window leaves it).
+            Check()
+            Assert.Equal("0/0", Posted())
+            ' A van of 12,000 over 60 months, in service since two months ago.
+            LedgerJobTests.Asset("Delivery van", "12000", 2)
+            ' Signed in again as the program does on opening a company: the session reset, the shell, then the user services'
+            ' deferred startup work (on the window's thread, as under Application.Run), whose check posts last month's 200.
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+            Try
+                main.PrepareForReauthentication()
+                GetType(FrmMain).GetMethod("PrepareCriticalUserServicesBeforeDisplay", flags).Invoke(main, Nothing)
+                Dim shell = main.ApplyAuthenticatedShellForLoginAsync(VelratoMainShellModeResolver.Resolve())
+                While Not shell.IsCompleted : Application.DoEvents() : End While
+                shell.GetAwaiter().GetResult()
+                Dim told = LedgerJobTests.Boxes(Sub()
+                                                    GetType(FrmMain).GetMethod("RunDeferredUserStartupServices", flags).Invoke(main, Nothing)
+                                                    Dim until = Now.AddSeconds(60)
+                                                    While Posted().StartsWith("0") AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
+                                                End Sub)
+                Assert.True(Posted() = "1/200", Posted() & " | " & told)
+                ' The start's other call of the check (the window's Load) in the same session posts nothing more.
+                Check()
+                Assert.Equal("1/200", Posted())
+            Finally
+                Threading.SynchronizationContext.SetSynchronizationContext(context)
             End Try
         End Sub)
     End Sub
