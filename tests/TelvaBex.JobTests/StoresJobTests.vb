@@ -362,7 +362,8 @@ Public Class StoresJobTests
                                                                           Do : Application.DoEvents() : Loop Until lines.RowCount > 0 OrElse Now > limit
                                                                           line = Convert.ToString(lines.GetRowCellValue(0, "ItemName")).Trim() & " " & lines.GetRowCellValue(0, "FatoraKmia")
                                                                           Click(box, "BtnFatoraDon", done:=Function() Field(box, "DocumentWait").Text = "0" AndAlso Approved(order), pick:=Function(b) b Is box)
-                                                                          box.Close()
+                                                                          ' (a question on closing is answered: this tick's own timer can't tick again under it)
+                                                                          Boxes(AddressOf box.Close)
                                                                           Return True
                                                                       End Function)
                 Assert.Contains("تم إنشاء مسودة [ إذن استلام ]", shown)
