@@ -147,16 +147,14 @@ Public Class SignInTests
         End Using
         Assert.Contains(told, Function(t) t.StartsWith("الأمـان: ") AndAlso t.Contains("ACCOUNTS-PC"))
         Assert.True(companyScreen)
-        Dim logged = Function() data.CheckRecordExsist("SELECT TOP(1) UserNo FROM TblUserHitory WHERE UserNo=1 AND HarakaWasf LIKE N'خروج تلقائي%ACCOUNTS-PC%'")
-        Dim wait = Now.AddSeconds(10)
-        While Not logged() AndAlso Now < wait : Threading.Thread.Sleep(200) : End While
-        Assert.True(logged())
+        Assert.True(Logged("تسجيل الخروج", "خروج تلقائي%ACCOUNTS-PC%"))
     End Sub
 
-    ''' <summary>Whether the admin's user history has a row of the kind (written in the background: waited for up to 10 s).</summary>
-    Private Shared Function Logged(kind As String) As Boolean
+    ''' <summary>Whether the admin's user history has a row of the kind, its description like described (written in the background:
+    ''' waited for up to 10 s).</summary>
+    Private Shared Function Logged(kind As String, Optional described As String = "%") As Boolean
         Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
-        Dim found = Function() data.CheckRecordExsist("SELECT TOP(1) UserNo FROM TblUserHitory WHERE UserNo=1 AND HarakaType=N'" & kind & "'")
+        Dim found = Function() data.CheckRecordExsist("SELECT TOP(1) UserNo FROM TblUserHitory WHERE UserNo=1 AND HarakaType=N'" & kind & "' AND HarakaWasf LIKE N'" & described & "'")
         Dim until = Now.AddSeconds(10)
         While Not found() AndAlso Now < until : Threading.Thread.Sleep(200) : End While
         Return found()
