@@ -22,6 +22,13 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Return ReadCurrencies(CaptureContext(connectionString, treeID, baseCurrencyID, baseCurrencyID, Nothing, Nothing, Nothing, Nothing, Nothing))
     End Function
 
+    Private Shared Function ReadCurrentCurrenciesAtCost(request As SilaScopedAccountBalanceRequest) As DataTable
+        ' Runs on the pool thread, so the request captured on the caller's thread is bound there
+        ' before the read.
+        BindAuthority(request)
+        Return ReadCurrencies(request)
+    End Function
+
     Private Shared Function ReadCurrencies(request As SilaScopedAccountBalanceRequest) As DataTable
         ' Unlike CaptureLocalContext, which accepts tree 0, this read needs a positive tree ID.
         ' Every failure path returns Nothing rather than raising.

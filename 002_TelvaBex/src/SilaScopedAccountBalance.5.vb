@@ -26,6 +26,14 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Return result IsNot Nothing AndAlso result.Request IsNot Nothing AndAlso LocalCurrent(result.Request)
     End Function
 
+    Private Shared Function ReadCurrencies(ByVal request As SilaScopedAccountBalanceRequest, ByVal ids() As Long, ByVal chartParents As Dictionary(Of Long, Long),
+                                           ByVal token As CancellationToken) As SilaScopedAccountCurrencyBatchResult
+        ' Runs on the pool thread, so the request captured on the caller's thread is bound there
+        ' before the read.
+        BindAuthority(request)
+        Return ReadAccountsCurrencies(request, ids, chartParents, token)
+    End Function
+
     Private Shared Function ReadAccountsCurrencies(ByVal request As SilaScopedAccountBalanceRequest, ByVal ids() As Long, ByVal chartParents As Dictionary(Of Long, Long),
                                                    ByVal token As CancellationToken) As SilaScopedAccountCurrencyBatchResult
         Dim result As New Dictionary(Of Long, IReadOnlyList(Of SilaScopedAccountCurrencyLine))

@@ -13,6 +13,15 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         "JOIN dbo.TblFiscalYearRolloverBalance b WITH(HOLDLOCK) ON b.RolloverID=r.RolloverID "
 
     ''' <summary>
+    ''' ReadAccountsAsync's worker on the pool thread: the request captured on the caller's thread is
+    ''' bound there before the read, as ReadCurrentAsync does.
+    ''' </summary>
+    Private Shared Function ReadAccountsLocal(request As SilaScopedAccountBalanceRequest, ids As Long(), token As CancellationToken) As SilaScopedAccountBalanceBatchResult
+        BindAuthority(request)
+        Return ReadAccounts(request, ids, token)
+    End Function
+
+    ''' <summary>
     ''' Reads every requested account in one serializable transaction, so existence, ledger totals
     ''' and opening balances come from a single consistent view. Any failed precondition fails the
     ''' whole batch with one state.
@@ -134,6 +143,15 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             VelratoFailureDiagnostics.Capture(ex, "ScopedAccountBalance.Batch", "", Nothing)
             Return FailedAccounts(request, ids, SilaScopedAccountBalanceState.Unavailable)
         End Try
+    End Function
+
+    ''' <summary>
+    ''' ReadOtherBalanceMarkersAsync's worker on the pool thread: the captured request is bound there
+    ''' before the read.
+    ''' </summary>
+    Private Shared Function ReadOtherBalanceMarkersLocal(request As SilaScopedAccountBalanceRequest, ids As Long(), shownCurrencyID As Long, includeCurrency As Boolean, costCenterID As Long?, projectID As Long?, token As CancellationToken) As Dictionary(Of Long, String)
+        BindAuthority(request)
+        Return ReadOtherBalanceMarkers(request, ids, shownCurrencyID, includeCurrency, costCenterID, projectID, token)
     End Function
 
     ''' <summary>

@@ -336,7 +336,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             baseCurrencyID, Nothing, Nothing, Nothing, costCenterID, Nothing)
         Dim result As DataTable = Await Task.Run(
             Function() As DataTable
-                Return ReadCurrencies(request)
+                Return ReadCurrentCurrenciesAtCost(request)
             End Function)
         ' The result is discarded if the user context changed while the read ran.
         If Not LocalCurrent(request) Then
@@ -364,7 +364,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             baseCurrencyID, Nothing, Nothing, Nothing, costCenterID, Nothing)
         Dim result As SilaScopedAccountCurrencyBatchResult = Await Task.Run(
             Function() As SilaScopedAccountCurrencyBatchResult
-                Return ReadAccountsCurrencies(request, identities, chartParents, cancellationToken)
+                Return ReadCurrencies(request, identities, chartParents, cancellationToken)
             End Function, cancellationToken)
         ' Cancellation is checked again after the await, so a cancelled call throws instead of
         ' returning a result.

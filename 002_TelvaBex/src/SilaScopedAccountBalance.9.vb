@@ -91,7 +91,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             (connectionString, 0L, currencyID, baseCurrencyID, selectedBranchID, fromInclusive, toExclusive,
              costCenterID, projectID)
         Dim result = Await Task.Run _
-            (Function() ReadAccounts(context, ids, cancellationToken), cancellationToken)
+            (Function() ReadAccountsLocal(context, ids, cancellationToken), cancellationToken)
         ' Task.Run can complete even after cancellation, so the token is checked again before the
         ' result is used.
         cancellationToken.ThrowIfCancellationRequested()
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Dim context = CaptureLocalContext _
             (connectionString, 0L, baseCurrencyID, baseCurrencyID, selectedBranchID, Nothing, Nothing, Nothing, Nothing)
         Dim result = Await Task.Run _
-            (Function() ReadOtherBalanceMarkers _
+            (Function() ReadOtherBalanceMarkersLocal _
              (context, ids, shownCurrencyID, multi, costCenterID, projectID, cancellationToken), cancellationToken)
         cancellationToken.ThrowIfCancellationRequested()
         ' Stale or missing context gives an empty marker map, not partial markers.

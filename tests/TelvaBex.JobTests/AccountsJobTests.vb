@@ -1061,6 +1061,42 @@ Public Class AccountsJobTests
     End Sub
 
     <Fact>
+    Public Sub JournalAccountSearchShowsAPostedAccountsBalance()
+        SignedInCompany.Ensure()
+        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            ' The account search as the journal opens it (Enter on a line's account cell), searched for the main cash box:
+            ' the figure its balance column shows for it once read.
+            Dim Searched = Function() As String
+                               Dim journal = LedgerJobTests.Open(Of FrmQaidMaly)("BarQaidMaly"), shown = ""
+                               Dim lines = CType(Prop(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                               Try
+                                   lines.FocusedRowHandle = lines.RowCount - 1
+                                   lines.FocusedColumn = lines.Columns("TreeName")
+                                   Dialog(Sub() LedgerJobTests.Press(CType(Prop(journal, "GridControl1"), Control), Keys.Enter), "FrmSearchTree", Sub(box)
+                                       Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), search = box.Controls.Find("TxtSearch", True).Single(), giveUp = Now.AddSeconds(30)
+                                       search.Text = "1111"
+                                       LedgerJobTests.Press(search, Keys.Enter)
+                                       Do
+                                           Application.DoEvents() : Threading.Thread.Sleep(20)
+                                           Dim row = Rows(list, "TreeNum", "1111")
+                                           shown = If(row.Count = 0, "", list.GetRowCellDisplayText(row(0), CType(Member(box, "colTreeMelsavel"), DevExpress.XtraGrid.Columns.GridColumn)))
+                                       Loop While {"", "…", "غير متاح"}.Contains(shown) AndAlso Now < giveUp
+                                   End Sub)
+                               Finally
+                                   LedgerJobTests.Boxes(AddressOf journal.Close)
+                               End Try
+                               Return shown
+                           End Function
+            Dim before = Searched()
+            Assert.NotEqual("غير متاح", before)
+            ' 50 drawn from the bank into the main cash box, posted: the search shows 50 more.
+            LedgerJobTests.Posted("Cash drawn from the bank", "1111", "1121", 50D)
+            Dim Figure = Function(text As String) Decimal.Parse(text.Split(" "c)(0), Globalization.NumberStyles.Number, Globalization.CultureInfo.CurrentCulture)
+            Assert.Equal(Figure(before) + 50D, Figure(Searched()))
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub FinancialStatementsIssueIsPreparedOnceTheNotesAreFilled()
         SignedInCompany.Ensure()
         LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
