@@ -143,9 +143,22 @@ namespace DevExpress.XtraEditors
             if (checking.Cancel) { e.NewValue = e.CurrentValue; return; }
             if (base.Items[e.Index] is CheckedListBoxItem item) item.CheckState = e.NewValue;
             var index = e.Index; var state = e.NewValue;
-            BeginInvokeOrRun(() => ItemCheck?.Invoke(this, new Controls.ItemCheckEventArgs(index, state)));
+            Action raise = () => ItemCheck?.Invoke(this, new Controls.ItemCheckEventArgs(index, state));
+            if (settingInCode > 0) checkSetInCode = raise; else BeginInvokeOrRun(raise);
         }
         private void BeginInvokeOrRun(Action a) { if (IsHandleCreated) BeginInvoke(a); else a(); }
+
+        // A state set in code raises ItemCheck within the call, once the state is in, so the caller's guards around it hold
+        // (a click's ItemCheck waits for the click to be done).
+        private int settingInCode;
+        private Action checkSetInCode;
+        public new void SetItemCheckState(int index, CheckState value)
+        {
+            settingInCode++;
+            try { base.SetItemCheckState(index, value); } finally { settingInCode--; }
+            var raise = checkSetInCode; checkSetInCode = null; raise?.Invoke();
+        }
+        public new void SetItemChecked(int index, bool value) => SetItemCheckState(index, value ? CheckState.Checked : CheckState.Unchecked);
 
         internal void SyncCheck(int index)
         {

@@ -136,7 +136,7 @@ namespace DevExpress.XtraGrid
                     grid.Columns.Clear();
                     foreach (var c in cols)
                     {
-                        DataGridViewColumn dc = IsCheck(c) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                        DataGridViewColumn dc = IsCheck(c) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn((c.ColumnEdit as DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit)?.AllowGrayed == true) : new DataGridViewTextBoxColumn();
                         dc.Tag = c;
                         dc.SortMode = DataGridViewColumnSortMode.Programmatic;
                         grid.Columns.Add(dc);
@@ -364,6 +364,8 @@ namespace DevExpress.XtraGrid
         }
 
         GridColumn ColumnAt(int index) => index >= 0 && index < shownColumns.Count ? shownColumns[index] : null;
+        /// <summary>A check cell's value: where its editor allows grayed, no value shows the grayed third state.</summary>
+        static object CheckCellValue(object value, bool allowGrayed) => allowGrayed && (value == null || value is DBNull) ? null : (object)(value is true);
 
         void HookGrid()
         {
@@ -372,7 +374,7 @@ namespace DevExpress.XtraGrid
                 var cv = View; var c = ColumnAt(e.ColumnIndex);
                 if (cv == null || c == null) return;
                 if (e.RowIndex >= cv.RowCount) { if (e.ColumnIndex == 0 && cv is GridView g0) e.Value = g0.NewItemRowText; return; }
-                e.Value = grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn ? cv.GetRowCellValue(e.RowIndex, c) is true : (object)cv.GetRowCellDisplayText(e.RowIndex, c);
+                e.Value = grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn cb ? CheckCellValue(cv.GetRowCellValue(e.RowIndex, c), cb.ThreeState) : (object)cv.GetRowCellDisplayText(e.RowIndex, c);
             };
 
             grid.RowValidating += (s, e) =>

@@ -441,6 +441,8 @@ namespace DevExpress.XtraGrid.Views.Base
             get { EnsureRows(); return pendingNew != null && focusedListIndex < 0 ? GridControl.NewItemRowHandle : focusedRowHandle; }
             set
             {
+                // Focus moved in code closes the cell's editor first, its value posted while the focus is still its cell, as a move in the grid does.
+                if (value != FocusedRowHandle) GridControl?.CloseInplaceEditor(true);
                 EnsureRows();
                 int prev = focusedRowHandle;
                 if (value != GridControl.NewItemRowHandle) CommitPending();
@@ -460,6 +462,7 @@ namespace DevExpress.XtraGrid.Views.Base
             set
             {
                 if (focusedColumn == value) return;
+                if (value != FocusedColumn) GridControl?.CloseInplaceEditor(true);
                 var prev = focusedColumn;
                 focusedColumn = value;
                 FocusedColumnChanged?.Invoke(this, new FocusedColumnChangedEventArgs(prev, value));
