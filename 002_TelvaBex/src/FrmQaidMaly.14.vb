@@ -40,6 +40,9 @@ Partial Public Class FrmQaidMaly
             SkipSetIsDirty = True
 
             OBJ.ClearControls(Me, "CLEAR")
+            ' The header of the entry on screen is not tagged for clearing: left, its number makes the
+            ' access check below lock the new entry as a loaded one.
+            QaidID.Text = "" : QaidMalyID.Text = "" : DocumentNo.Text = "" : QaidNote.Text = ""
 
             QaidResetLoadedDocumentAccess()
             SilaDimensionUi.ResetDocumentBranch(BranchID, BranchName, _sheetBranchId)

@@ -177,6 +177,35 @@ Public Class AccountsJobTests
                                          End Using
                                      End Sub)
     End Sub
+    <Fact>
+    Public Sub JournalNewRecordAfterPostingTakesTheNextEntry()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية"}, Sub()
+                                         Using main As New FrmMain()
+                                             Noting(main, AddressOf main.Show)
+                                             ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
+                                             Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single()
+                                             Dim T = Function(name As String) journal.Controls.Find(name, True).Single()
+                                             Try
+                                                 ' Cash from the bank card into the main cash box, posted.
+                                                 T("QaidNote").Text = "Cash drawn from the bank card"
+                                                 Assert.Equal("", TypeLine(journal, "1111", "Currma", 50D))
+                                                 Assert.Equal("", TypeLine(journal, "1121", "Currda", 50D))
+                                                 Dim posted = T("QaidID").Text
+                                                 Boxes(AddressOf CType(T("BtnQaidDon"), Button).PerformClick)
+                                                 Assert.Equal("0", T("DocumentWait").Text)
+                                                 ' The new-record button empties the screen; its grid takes the next entry's first line.
+                                                 Boxes(AddressOf CType(T("BtnNew"), Button).PerformClick)
+                                                 Assert.Equal("", T("QaidID").Text)
+                                                 T("QaidNote").Text = "Cash paid back to the bank card"
+                                                 Assert.Equal("", TypeLine(journal, "1121", "Currma", 50D))
+                                                 Assert.True(Val(T("QaidID").Text) > Val(posted), T("QaidID").Text)
+                                             Finally
+                                                 Boxes(AddressOf journal.Close)
+                                             End Try
+                                         End Using
+                                     End Sub)
+    End Sub
     Private Shared Function Ribbon(main As FrmMain, name As String) As DevExpress.XtraBars.BarItem
         Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
     End Function
