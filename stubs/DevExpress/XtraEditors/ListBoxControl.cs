@@ -102,7 +102,10 @@ namespace DevExpress.XtraEditors
         public void EndInit() { if (Appearance.Options.UseFont) Font = Appearance.Font; }
         protected override void OnDrawItem(DrawItemEventArgs e)
         {
-            var args = new ListBoxDrawItemEventArgs(e.Graphics, Appearance, e.Bounds, GetItem(e.Index), e.Index, e.State)
+            // Handlers get the item's painted appearance, its fore colour filled in (the selected text colour when selected).
+            var appearance = new AppearanceObject(Appearance);
+            if (appearance.ForeColor.IsEmpty) appearance.ForeColor = e.ForeColor;
+            var args = new ListBoxDrawItemEventArgs(e.Graphics, appearance, e.Bounds, GetItem(e.Index), e.Index, e.State)
             { Source = e, Text = GetItemText(e.Index), RightToLeft = RightToLeft == RightToLeft.Yes };
             drawItem?.Invoke(this, args);
             if (!args.Handled && !args.Drawn && e.Index >= 0) args.DefaultDraw();
