@@ -98,7 +98,7 @@ Public Class Sec_Ref
             If showMessage Then
                 MessageBox.Show(ex.Message, "خطأ", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
-            OnlineServerConn.Close()
+            If OnlineServerConn IsNot Nothing Then OnlineServerConn.Close()
             Return False
         End Try
 
