@@ -81,6 +81,7 @@ Public NotInheritable Class SilaImportHeaderDetector
         ' falls back to the first-row test or to positional mapping.
         For rowIndex As Integer = 0 To Math.Min(cells.Count, ScanRows) - 1
             Dim row As String() = cells(rowIndex)
+            If row Is Nothing Then Continue For
             ' Matches are counted by field, not by cell, so two cells that resolve to the same
             ' field add only one to the score.
             Dim matched As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
@@ -346,7 +347,7 @@ Public NotInheritable Class SilaImportHeaderDetector
         For lookahead As Integer = rowIndex + 1 To Math.Min(cells.Count - 1, rowIndex + 20)
             Dim following As String() = cells(lookahead)
             For Each columnIndex As Integer In textColumns
-                If columnIndex < following.Length AndAlso IsNumber(following(columnIndex)) Then Return True
+                If following IsNot Nothing AndAlso columnIndex < following.Length AndAlso IsNumber(following(columnIndex)) Then Return True
             Next
         Next
         Return False
