@@ -62,7 +62,9 @@ Public Module AdStorageHelper
                     ElseIf File.Exists(ad.AdImagePath) Then
                         ' With no image in memory, the picture is read back from the path already
                         ' on the ad, if that file exists.
-                        ad.AdImage = Image.FromFile(ad.AdImagePath)
+                        Using fs As New FileStream(ad.AdImagePath, FileMode.Open, FileAccess.Read), storedImage As Image = Image.FromStream(fs)
+                            ad.AdImage = New Bitmap(storedImage)
+                        End Using
                     End If
                 Catch ex As Exception
                     FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ أثناء حفظ صورة الإعلان.", ex, NameOf(AdStorageHelper) & "." & NameOf(SaveAdToLocal), Nothing, "خطأ أثناء حفظ صورة الإعلان: " & ex.Message, MessageBoxIcon.Error, "")
@@ -94,12 +96,13 @@ Public Module AdStorageHelper
             ' JSON.
             If File.Exists(adImagePath) Then
                 Using stream As New FileStream(adImagePath, FileMode.Open, FileAccess.Read)
-                    Dim tempImage As Image = Image.FromStream(stream)
+                    Using tempImage As Image = Image.FromStream(stream)
 
-                    ' Copying into a new Bitmap lets the stream close, since an image from
-                    ' FromStream needs its stream for its whole lifetime; the cached file is then
-                    ' left unlocked.
-                    ad.AdImage = New Bitmap(tempImage)
+                        ' Copying into a new Bitmap lets the stream close, since an image from
+                        ' FromStream needs its stream for its whole lifetime; the cached file is then
+                        ' left unlocked.
+                        ad.AdImage = New Bitmap(tempImage)
+                    End Using
                 End Using
             End If
 
