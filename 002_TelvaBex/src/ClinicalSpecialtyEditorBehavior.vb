@@ -36,8 +36,8 @@ Friend NotInheritable Class ClinicalSpecialtyEditorBehavior
             e.Cancel = True
             Return
         End If
-        ' Rejects values outside MinValue..MaxValue, and fractions when IsFloatValue is off, e.g.
-        ' 2.5.
-        e.Cancel = value < edit.Properties.MinValue OrElse value > edit.Properties.MaxValue OrElse (Not edit.Properties.IsFloatValue AndAlso value <> Decimal.Truncate(value))
+        ' Rejects values outside MinValue..MaxValue (unless both are zero, meaning no limit), and
+        ' fractions when IsFloatValue is off, e.g. 2.5.
+        e.Cancel = ((edit.Properties.MinValue <> 0D OrElse edit.Properties.MaxValue <> 0D) AndAlso (value < edit.Properties.MinValue OrElse value > edit.Properties.MaxValue)) OrElse (Not edit.Properties.IsFloatValue AndAlso value <> Decimal.Truncate(value))
     End Sub
 End Class
