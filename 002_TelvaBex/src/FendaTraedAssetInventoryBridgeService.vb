@@ -190,7 +190,7 @@ Public Module FendaTraedAssetInventoryBridgeService
             If item IsNot Nothing Then unitCost = FendaTraedAssetService.ToDecimalSafe(item("ItemCost"))
         End If
         If unitCost <= 0 Then result.ErrorMessage = "تكلفة الصنف غير محددة." : Return result
-        Dim amount = Math.Round(quantity * unitCost, 3)
+        Dim amount = Math.Round(quantity * unitCost, 3, MidpointRounding.AwayFromZero)
         Dim stockFatoraId As Long = 0, stockSheetId As Long = 0
         Dim stockError = CreateStockDocument(15, acquisitionDate, itemId, storeId, quantity, unitCost, "تحويل صنف مخزني إلى أصل ثابت",
                                             stockFatoraId, stockSheetId)
@@ -219,7 +219,8 @@ Public Module FendaTraedAssetInventoryBridgeService
                                  result.QaidID, stockFatoraId, stockSheetId, storeId, itemId, unitId, 0, True, note,
                                  result.DocumentType, result.DocumentID)
         If error2.Trim <> "" Then result.Success = False : result.ErrorMessage = error2 : Return result
-        FendaTraedAssetUnitOfWork.Execute("UPDATE TblFixedAsset SET OriginalCost=" & amount.ToString(Globalization.CultureInfo.InvariantCulture) & " WHERE FixedAssetID=" & assetId)
+        error2 = FendaTraedAssetUnitOfWork.Execute("UPDATE TblFixedAsset SET OriginalCost=" & amount.ToString(Globalization.CultureInfo.InvariantCulture) & " WHERE FixedAssetID=" & assetId)
+        If error2.Trim <> "" Then result.Success = False : result.ErrorMessage = error2 : Return result
         Dim dateText = FendaTraedAssetService.SqlDate(Date.Today)
         Dim timeText = Date.Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
         ' MovementID is 0. The stock document id goes into both LinkIDNumber and FatoraID, and the
