@@ -259,6 +259,9 @@ Public Module FendaTraedAssetPostingService
             line.OriginalDepreciationAmount = originalDep
             line.ManualDepreciationAmount = originalDep
             line.LineType = "Monthly"
+            line.DepreciationAmount = originalDep
+            line.AccumulatedAfter = line.AccumulatedBefore + originalDep
+            line.BookValueAfter = line.CostAmount - line.AccumulatedAfter
 
             Dim previewRow = FindPreviewRow(previewTable, line.FixedAssetID)
             If previewRow IsNot Nothing Then
