@@ -184,6 +184,7 @@ Public Module FendaTraedAssetService
         If OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing Then
             connectionString = OBJ.SQLconn.ConnectionString
         End If
+        Dim schemaFailed As Boolean = False
 
         If Not VelratoStartupSchemaGate.EnsureOnce("FendaTraedAssetService.EnsureFixedAssetSchema", connectionString,
             Sub()
@@ -200,20 +201,24 @@ Public Module FendaTraedAssetService
                     If showMessage Then
                         FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", err, "FendaTraedAssetService.EnsureFixedAssetSchema", Nothing, MessageBoxIcon.Exclamation)
                     End If
+                    schemaFailed = True
                     Exit Sub
                 End If
                 _schemaConnectionString = connectionString
                 _schemaEnsured = True
             End Sub) Then
             ' Set on every success the gate reports, whether or not the callback ran during this
-            ' call.
-            _schemaConnectionString = connectionString
-            _schemaEnsured = True
-            Exit Sub
+            ' call, unless the batch failed during this call.
+            If Not schemaFailed Then
+                _schemaConnectionString = connectionString
+                _schemaEnsured = True
+                Exit Sub
+            End If
         End If
 
-        ' When the gate reports failure and the flags were not set, its entry for this key and
-        ' connection string is dropped so the failure is not kept against that connection.
+        ' When the gate reports failure or the batch failed, and the flags were not set, its entry
+        ' for this key and connection string is dropped so the outcome is not kept against that
+        ' connection.
         If Not _schemaEnsured Then
             VelratoStartupSchemaGate.ForgetEnsure("FendaTraedAssetService.EnsureFixedAssetSchema", connectionString)
         End If
@@ -1414,6 +1419,7 @@ EXEC(N'CREATE INDEX IX_TblFixedAssetMovement_Asset ON dbo.TblFixedAssetMovement(
             "MovementID")
 
         Dim movementError As String = ""
+        If movementId = 0 Then Return "لم يتم العثور على الأصل."
         If movementError.Trim <> "" Then Return movementError
         ' Applied to the row just inserted, identified by MovementID.
         movementError = FendaTraedAssetPostingService.ApplyHeaderLevel("TblFixedAssetMovement", "MovementID", movementId, documentClassification)
