@@ -554,10 +554,11 @@ Public Module FendaTraedAssetUiSupport
     End Sub
 
     Public Function SelectLookup(query As String, Optional caption As String = "") As Long
-        Dim search As New FrmSearch() With {.Query = query}
-        If Not caption.Trim() = "" Then search.Text = caption
-        search.ShowDialog()
-        Return search.ReturnedNo
+        Using search As New FrmSearch() With {.Query = query}
+            If Not caption.Trim() = "" Then search.Text = caption
+            search.ShowDialog()
+            Return search.ReturnedNo
+        End Using
     End Function
 
     Public Sub SelectLookupInto(edit As ButtonEdit, query As String, Optional caption As String = "")
@@ -841,14 +842,14 @@ Public Module FendaTraedAssetUiSupport
         Return "SELECT StoreID AS i, StoreID AS no, StoreName AS name FROM TblStore ORDER BY StoreID"
     End Function
     Public Function ItemLookupSql() As String
-        Return "SELECT ItemID AS i, ItemID AS no, ItemName AS name FROM TblItem WHERE Del<>1 ORDER BY ItemID DESC"
+        Return "SELECT ItemID AS i, ItemID AS no, ItemName AS name FROM TblItem WHERE ISNULL(Del,0)<>1 ORDER BY ItemID DESC"
     End Function
     Public Function UnitLookupSql(itemId As Long) As String
         ' Units are limited to the given item. Zero returns units whose ItemID is 0.
         Return "SELECT UnitID AS i, UnitID AS no, UnitName AS name FROM TblUnity WHERE ItemID=" & itemId & " ORDER BY UnitID"
     End Function
     Public Function TreeCostLookupSql() As String
-        Return "SELECT TreeCostID AS i, TreeCostID AS no, TreeCostName AS name FROM TblTreeCost WHERE Del<>1 ORDER BY TreeCostID DESC"
+        Return "SELECT TreeCostID AS i, TreeCostID AS no, TreeCostName AS name FROM TblTreeCost WHERE ISNULL(Del,0)<>1 ORDER BY TreeCostID DESC"
     End Function
 #End Region
 
