@@ -150,9 +150,12 @@ Partial Public Class FrmShiftAnalysis
 
     Private Sub AddThermalEsalAuditCountsRows(dt As DataTable)
 
-        ' An empty type and sheet are passed, so only receipt audit rows with an empty
-        ' DocumentTypeName are returned.
-        Dim rows = GetThermalAuditRows("إيصالات", "", "")
+        ' All receipt audit rows are taken, whatever their DocumentTypeName or sheet.
+        Dim auditData = BuildShiftAuditCountsData()
+        Dim rows = If(auditData Is Nothing, New List(Of DataRow)(),
+                      auditData.AsEnumerable().
+                          Where(Function(r) String.Equals(Convert.ToString(r("SourceKind")).Trim(), "إيصالات", StringComparison.OrdinalIgnoreCase)).
+                          ToList())
 
         If rows.Count = 0 Then
             Exit Sub
