@@ -35,10 +35,10 @@ Friend NotInheritable Class FrmAccountCard
             ' 271, a viewport of 200 and a grid of 226 give 297. The result never drops below
             ' MinimumSize.
             targetHeight = Math.Max(targetHeight, AccountEditorHost.Height - CardFieldsEmployeeGridScroll.ClientSize.Height + CardFieldsEmployeeGrid.Height)
-        ElseIf XtraTabControl1.SelectedTabPage Is XtraTabPage2 AndAlso GroupShiftSettlement.Visible Then
+        ElseIf XtraTabControl1.SelectedTabPage Is XtraTabPage2 Then
             ' The shift group is docked under the address grid, so its height counts only while it
             ' is visible.
-            targetHeight = Math.Max(targetHeight, AccountEditorHost.Height - CardFieldsAddressGridScroll.ClientSize.Height + CardFieldsAddressGrid.Height + GroupShiftSettlement.Height)
+            targetHeight = Math.Max(targetHeight, AccountEditorHost.Height - CardFieldsAddressGridScroll.ClientSize.Height + CardFieldsAddressGrid.Height + If(GroupShiftSettlement.Visible, GroupShiftSettlement.Height, 0))
         End If
         ' Assign only on change, so an unchanged height triggers no relayout.
         If targetHeight <> AccountEditorHost.Height Then AccountEditorHost.Height = targetHeight
