@@ -88,7 +88,11 @@ Partial Public Class FrmAlamalyat
                                 'updete alamalia 
                                 OBJ.SqlCommand("UPDATE TblAlamalyat SET Almadfo=" & OBJ.ToDec(nasbaShareTotal) & " WHERE AmalyaNo=" & OBJ.ToDec(AmalyaNo.Text), False)
 
+                            Else
+                                OBJ.SqlCommand("UPDATE TblAlamalyat SET Almadfo=" & OBJ.ToDec(alqema.Text) & " WHERE AmalyaNo=" & OBJ.ToDec(AmalyaNo.Text), False)
                             End If
+                        Else
+                            OBJ.SqlCommand("UPDATE TblAlamalyat SET Almadfo=" & OBJ.ToDec(alqema.Text) & " WHERE AmalyaNo=" & OBJ.ToDec(AmalyaNo.Text), False)
                         End If
                     Else
 
