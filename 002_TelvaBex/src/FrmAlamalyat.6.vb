@@ -71,7 +71,7 @@ Partial Public Class FrmAlamalyat
                 Dim newOperation = OBJ.AddNewRowByTableNameWithIdentityCached("TblAlamalyat", "AmalyaNo", OBJ.ToDec(User, Nothing), Me, 0, 0)
                 ERR = newOperation.ErrorMessage
                 If ERR = "" Then
-                    Dim UpdateSQL = "UPDATE TblAlamalyat SET SaveUser=" & User & ", SaveDate='" & Format(Now, "yyyy-MM-dd") & "', SaveTime='" & Format(Now, "HH:mm:ss") & "', Del=0 WHERE AmalyaNo=" & OBJ.ToDec(AmalyaNo.Text, Nothing)
+                    Dim UpdateSQL = "UPDATE TblAlamalyat SET SaveUser=" & User & ", SaveDate='" & Format(Now, "yyyy-MM-dd") & "', SaveTime='" & Format(Now, "HH:mm:ss") & "', Del=0 WHERE AmalyaNo=" & OBJ.ToDec(newOperation.Identity, Nothing)
                     OBJ.SqlCommand(UpdateSQL, False)
                 End If
                 If ERR <> "" Then
@@ -86,7 +86,7 @@ Partial Public Class FrmAlamalyat
                 If OBJ.ToDec(AmalyaNo.Text, Nothing) = 0 Then XtraMessageBox.Show("خطأ في حفظ العملية ", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Exit Sub
                 Dim NewQaidValues As Object = "SaveUser=" & User &
                                             ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") &
-                                            ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") &
+                                            ", SaveTime= " & SaveTime.Text &
                                             ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") &
                                             ", DocumentType=" & DocumentType_Sheet &
                                             ", DocumentID=" & OBJ.ToDec(AmalyaNo.Text, Nothing) &

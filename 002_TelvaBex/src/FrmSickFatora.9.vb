@@ -315,7 +315,7 @@ Partial Public Class FrmSickFatora
                     End If
                     ' The journal header takes its dates from the SaveDate editor, not from Now.
                     ' It also carries the invoice's ShiftID.
-                    Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
+                    Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(Now, "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
                     Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                     Err = qaidIdentity.ErrorMessage
                     If Err <> "" Then
@@ -620,7 +620,7 @@ Partial Public Class FrmSickFatora
                                 HospitalSqlCommand("UPDATE TblKhedma SET EsalNo=" & OBJ.ToDec(esal_no.Text, vbNullString) & " WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text, vbNullString))
                             End If
 
-                            Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
+                            Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(Now, "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
                             Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                             Err = qaidIdentity.ErrorMessage
                             If Err <> "" Then
@@ -641,7 +641,7 @@ Partial Public Class FrmSickFatora
                             Else
                                 ' A preliminary booking gets a fresh journal header instead of an
                                 ' update.
-                                Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
+                                Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(Now, "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
                                 Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
@@ -656,7 +656,7 @@ Partial Public Class FrmSickFatora
                             ' A nonzero receipt with no journal still gets a journal header
                             ' created.
                             If Val(QaidID.Text) = 0 Then
-                                Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
+                                Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(Now, "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
                                 Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
