@@ -78,7 +78,7 @@ Partial Public Class FrmAlamalyat
                 Dim Iquery_1 = "UPDATE TblAlamalyat SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE AmalyaNo=" & OBJ.ToDec(AmalyaNo.Text, Nothing)
                 OBJ.SqlCommand(Iquery_1, False)
                 ''''''''''''''''''''''''
-                Dim ChangeDocFilter = "((DocumentType=" & DocumentType_Sheet & " AND DocumentID=" & OBJ.ToDec(AmalyaNo.Text, Nothing) & ") OR QaidID=" & OBJ.ToDec(QaidID.Text, Nothing) & ") "
+                Dim ChangeDocFilter = "((DocumentType=" & DocumentType_Sheet & " AND DocumentID=" & OBJ.ToDec(AmalyaNo.Text, Nothing) & ") OR QaidID=" & LockedQaidID & ") "
                 ' The entry header and its lines (next statement) are flagged with the same
                 ' filter, so both are hidden together.
                 Dim Iquery_2 = "UPDATE TblQaidNo SET EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "', Del=1 WHERE " & ChangeDocFilter
@@ -87,9 +87,9 @@ Partial Public Class FrmAlamalyat
                 Dim Iquery_3 = "UPDATE TblQaid SET Del=1 WHERE " & ChangeDocFilter
                 OBJ.SqlCommand(Iquery_3, False)
 
-                ' Tree balances are resynced only when the form holds an entry id.
-                If OBJ.ToDec(QaidID.Text, Nothing) <> 0 Then
-                    SetTreeMelsavelByQaidSync(OBJ.ToDec(QaidID.Text, Nothing))
+                ' Tree balances are resynced only when the operation has a stored entry id.
+                If LockedQaidID <> 0 Then
+                    SetTreeMelsavelByQaidSync(LockedQaidID)
                 End If
                 Dim Ticket = "حذف عملية جراحية رقم [ " & OBJ.ToDec(AmalyaNo.Text, Nothing) & " ] للحالة [ " & SickName.Text.Trim & " ]  عند الساعة: " & Now & " "
                 SetUserHistory(DocumentType_Sheet, OBJ.ToDec(AmalyaNo.Text, Nothing), "حذف عملية جراحية", Ticket)
@@ -186,9 +186,9 @@ Partial Public Class FrmAlamalyat
         Dim D = OBJ.GetDataTable(sqlD)
         D.TableName = "Doctors"
         DT.Tables.Add(D)
-        ' Under default constraints, this relation requires AmalyaNo to be unique in Header and
-        ' every Doctors row to have a Header parent.
-        DT.Relations.Add("HeaderDoctors", H.Columns("AmalyaNo"), D.Columns("AmalyaNo"))
+        ' The relation is added without constraints, so an empty Header does not stop the build
+        ' and the caller's empty-header check decides.
+        DT.Relations.Add("HeaderDoctors", H.Columns("AmalyaNo"), D.Columns("AmalyaNo"), False)
         Return DT
     End Function
 
@@ -228,7 +228,7 @@ Partial Public Class FrmAlamalyat
            AndAlso DateTime.TryParse(Convert.ToString(H("ExitTime")).Trim, DurationEnd) _
            AndAlso DurationEnd >= DurationStart Then
             Dim DurationSpan = DurationEnd - DurationStart
-            Dim DurationHours = CInt(DurationSpan.TotalHours)
+            Dim DurationHours = CInt(Math.Floor(DurationSpan.TotalHours))
             Dim DurationMinutes = DurationSpan.Minutes
             Dim HoursText = DurationHours.ToString("0") & " ساعة"
             ' Minutes are omitted when they are zero.
