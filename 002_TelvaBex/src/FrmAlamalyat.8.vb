@@ -7,6 +7,7 @@ Partial Public Class FrmAlamalyat
 
     Private Sub AmalyaNo_KeyDown(sender As Object, e As KeyEventArgs) Handles AmalyaNo.KeyDown
         Try
+            If e IsNot Nothing AndAlso e.KeyCode <> Keys.Enter Then Exit Sub
             If Not IsNothing(UserDr) Then
                 ' When no user row is loaded, the permission check is skipped and the load goes
                 ' ahead.
@@ -82,11 +83,12 @@ Partial Public Class FrmAlamalyat
         XtraMessageBox.Show("عـذراً... الـرجاء التـأكـد مـن رقـم الـمـلـف", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
     ''' <summary>
-    ''' This handles every key, not only Enter, so each keystroke reloads from the current text.
+    ''' A key press reloads from the current text only on Enter.
     ''' Other handlers call it with Nothing arguments.
     ''' </summary>
     Private Sub SickNo_KeyDown(sender As Object, e As KeyEventArgs) Handles SickNo.KeyDown
         Try
+            If e IsNot Nothing AndAlso e.KeyCode <> Keys.Enter Then Exit Sub
             Dim OldSickNo = OBJ.ToDec(SickNo.Text)
             BtnNew_Click(Nothing, Nothing)
             SickNo.Text = ""
@@ -125,6 +127,7 @@ Partial Public Class FrmAlamalyat
     End Sub
     Private Sub EnterNo_KeyDown(sender As Object, e As KeyEventArgs) Handles EnterNo.KeyDown
         Try
+            If e IsNot Nothing AndAlso e.KeyCode <> Keys.Enter Then Exit Sub
             Dim OldEnterNo = OBJ.ToDec(EnterNo.Text)
             BtnNew_Click(Nothing, Nothing)
             SickNo.Text = ""
