@@ -135,7 +135,7 @@ Public Class FrmAledafat
             End If
             ' Marking the wheel handled stops the grid scrolling, so it moves focus one row
             ' instead.
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -395,7 +395,7 @@ Public Class FrmCurrencySarf
           GridView1.FocusedRowHandle = currentRow + 1
         End If
       End If
-      DirectCast(e, HandledMouseEventArgs).Handled = True
+      DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
     End If
   End Sub
 

@@ -346,7 +346,7 @@ Public Class FrmCustomerGroups
             Else
                 If CurrentRow < GridView1.RowCount - 1 Then GridView1.FocusedRowHandle = CurrentRow + 1
             End If
-            CType(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

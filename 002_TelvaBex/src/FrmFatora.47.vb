@@ -98,7 +98,7 @@ Partial Public Class FrmFatora
                 If CurrentRow < GridView1.RowCount - 1 Then GridView1.FocusedRowHandle = CurrentRow + 1
             End If
             ' Marking the event handled stops the grid from also scrolling by itself.
-            CType(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

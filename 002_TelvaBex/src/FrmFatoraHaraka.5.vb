@@ -201,7 +201,7 @@ Partial Public Class FrmFatoraHaraka
             End If
             ' Marking the event handled stops the view's own scrolling, so only the focus change
             ' takes effect.
-            CType(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -287,7 +287,7 @@ Public Class FrmFatoraMasrof
                     GridView1.FocusedRowHandle = focusedRow + 1
                 End If
             End If
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 End Class

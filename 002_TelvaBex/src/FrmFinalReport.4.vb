@@ -103,7 +103,7 @@ Partial Public Class FrmFinalReport
             End If
             ' Marking the event handled stops the grid's own scrolling, so the view does not also
             ' jump by several rows.
-            DirectCast(e, Global.System.Windows.Forms.HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

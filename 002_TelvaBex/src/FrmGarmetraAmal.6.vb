@@ -250,7 +250,7 @@ Partial Public Class FrmGarmetraAmal
 
             ' Marking the wheel event handled stops the grid's own scrolling, so each notch moves
             ' focus by exactly one row.
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -286,7 +286,7 @@ Partial Public Class FrmGarmetraAmalHaraka
             End If
             ' Marking the event handled stops the grid's own scroll from running as well as the
             ' row step.
-            DirectCast(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True ' e  is the MouseEventArgs
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True ' e  is the MouseEventArgs
         End If
     End Sub
 

@@ -785,7 +785,7 @@ Public Class FrmHospitalRoom
                 If ThisRowHandle < GridView1.RowCount - 1 Then CType(GridView1, DevExpress.XtraGrid.Views.Base.ColumnView).FocusedRowHandle = ThisRowHandle + 1
             End If
 
-            DirectCast(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
 
     End Sub

@@ -347,7 +347,7 @@ Partial Public Class FrmItem
                 End If
             End If
             ' Marking the event handled stops the grid from also scrolling on its own.
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
     Private Sub BtnGridEdit_Click(sender As Object, e As EventArgs) Handles BtnGridEdit.Click

@@ -78,7 +78,7 @@ Partial Public Class FrmItemHaraka
             End If
             ' Marking the wheel event handled stops the grid's own scrolling, so only the focus
             ' move happens.
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -235,7 +235,7 @@ Partial Public Class FrmItemJard
 
         ' Marking the event handled stops the grid's own scrolling, so one wheel notch moves focus
         ' by exactly one row.
-        DirectCast(e, HandledMouseEventArgs).Handled = True
+        DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
 
     End Sub
 

@@ -374,9 +374,8 @@ Partial Public Class FrmMakhzonHaraka
                     GridView1.FocusedRowHandle = CurrentRow + 1
                 End If
             End If
-            ' Marking the event handled stops the grid from also scrolling by its own amount. The
-            ' cast throws if the arguments are not a HandledMouseEventArgs.
-            CType(e, HandledMouseEventArgs).Handled = True
+            ' Marking the event handled stops the grid from also scrolling by its own amount.
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
             'إبطال حدث التمرير
         Else
             Exit Sub

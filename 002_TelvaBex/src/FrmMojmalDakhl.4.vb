@@ -79,6 +79,6 @@ Partial Public Class FrmMojmalDakhl
         End If
         ' Marking the wheel event handled stops the grid's own scrolling, so each step moves
         ' exactly one row.
-        CType(e, HandledMouseEventArgs).Handled = True
+        DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
     End Sub
 End Class

@@ -75,7 +75,7 @@ Partial Public Class FrmQaidHaraka
             ElseIf currentRow < GridView1.RowCount - 1 Then
                 GridView1.FocusedRowHandle = currentRow + 1
             End If
-            CType(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

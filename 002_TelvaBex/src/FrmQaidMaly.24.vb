@@ -22,7 +22,7 @@ Partial Public Class FrmQaidMaly
             End If
             ' Marking the event handled stops the grid from also scrolling, so each wheel notch
             ' moves the focus exactly one row.
-            CType(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

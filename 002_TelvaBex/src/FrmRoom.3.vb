@@ -219,7 +219,7 @@ Partial Public Class FrmRoom
             If Position < GridView1.RowCount - 1 Then GridView1.FocusedRowHandle = Position + 1
         End If
         ' Marked handled so the grid doesn't also scroll by its default amount.
-        CType(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True
+        DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
     End Sub
     '#########################################################################################################
 

@@ -177,7 +177,7 @@ Public Class FrmSearch
                 ' stops the grid from scrolling as well.
                 If currentRowHandle < GridView1.RowCount - 1 Then GridView1.FocusedRowHandle = currentRowHandle + 1
             End If
-            DirectCast(CObj(e), HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -243,7 +243,7 @@ Public Class FrmSearchAddRemove
         End If
         ' Marks the wheel as handled so the grid does not also scroll; each wheel event moves
         ' focus by one row.
-        DirectCast(e, Global.System.Windows.Forms.HandledMouseEventArgs).Handled = True
+        DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
     End Sub
 
     Private _isBindingGrid As Boolean = False

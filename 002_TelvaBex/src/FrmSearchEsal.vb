@@ -625,7 +625,7 @@ Public Class FrmSearchEsal
         Else
             If FocusIndex < GridView1.RowCount - 1 Then GridView1.FocusedRowHandle = FocusIndex + 1
         End If
-        CType(e, HandledMouseEventArgs).Handled = True
+        DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
     End Sub
 
     ''' <summary>

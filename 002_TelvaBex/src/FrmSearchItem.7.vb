@@ -202,8 +202,7 @@ Partial Public Class FrmSearchItem
     End Sub
     ''' <summary>
     ''' Each wheel event moves focus by exactly one row, whatever the delta size. The event is then
-    ''' marked handled so the grid does not also scroll, which assumes the args are
-    ''' HandledMouseEventArgs.
+    ''' marked handled so the grid does not also scroll.
     ''' </summary>
     Private Sub GridView1_MouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs) Handles GridView1.MouseWheel
         If GridView1.RowCount > 0 Then
@@ -225,7 +224,7 @@ Partial Public Class FrmSearchItem
             End If
 
             ' منع حدوث تمرير إضافي
-            CType(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
 
 

@@ -238,7 +238,7 @@ Public Class FrmSearchQaid
                     GridView1.FocusedRowHandle = currentRow + 1
                 End If
             End If
-            CType(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -459,7 +459,7 @@ Partial Public Class FrmSearchTree
             End If
 
             ' Marking the event handled stops the grid from also scrolling.
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

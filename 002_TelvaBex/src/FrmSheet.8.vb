@@ -325,7 +325,7 @@ Partial Public Class FrmSheet
             End If
 
             ' Marking the event handled stops the grid from also scrolling on its own.
-            DirectCast(e, HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 

@@ -282,7 +282,7 @@ Final:
                     GridView1.FocusedRowHandle = currentRowHandle + 1
                 End If
             End If
-            CType(e, HandledMouseEventArgs).Handled = True 'Prevent Default
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True 'Prevent Default
         End If
     End Sub
 

@@ -449,7 +449,7 @@ Partial Public Class FrmTreeMelsavel
                     GridView1.FocusedRowHandle = currentIndex + 1
                 End If
             End If
-            DirectCast(e, HandledMouseEventArgs).Handled = True ' Prevents default scrolling behavior
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True ' Prevents default scrolling behavior
         End If
     End Sub
 

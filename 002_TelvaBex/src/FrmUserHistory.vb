@@ -334,7 +334,7 @@ Public Class FrmUserHistory
                     GridView1.FocusedRowHandle = row + 1
                 End If
             End If
-            CType(e, HandledMouseEventArgs).Handled = True ' No More Action
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True ' No More Action
         End If
     End Sub
     Private Sub BtnClearTable_Click(sender As Object, e As EventArgs) Handles BtnClearTable.Click

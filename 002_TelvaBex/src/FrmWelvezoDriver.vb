@@ -292,7 +292,7 @@ Public Class FrmWelvezoDriver
                     GridView1.FocusedRowHandle = V
                 End If
             End If
-            DirectCast(e, System.Windows.Forms.HandledMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 
