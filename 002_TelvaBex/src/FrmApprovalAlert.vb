@@ -261,6 +261,7 @@ Public Class FrmApprovalAlert
         table.Columns.Add("RowKind", GetType(String))
         table.Columns.Add("Entry", GetType(Object))
         table.Columns.Add("Leftover", GetType(Object))
+        table.Columns.Add("CompanySource", GetType(String))
 
         Try
             Dim companySource As String =
@@ -293,7 +294,7 @@ Public Class FrmApprovalAlert
                     If(extra.RowKind = RowKindPrint, "تعذرت الطباعة", "اعتماد لم يكتمل"),
                     extra.DocumentNo, extra.ScreenTitle,
                     extra.Reason, extra.AlertTime, extra.FatoraID, extra.Sheet,
-                    extra.BookType, extra.RowKind, extra.Entry, extra.Leftover)
+                    extra.BookType, extra.RowKind, extra.Entry, extra.Leftover, extra.CompanySource)
             Next
         End SyncLock
 
@@ -330,11 +331,13 @@ Public Class FrmApprovalAlert
         End If
         Dim fatoraId As Long = Convert.ToInt64(row("FatoraID"), System.Globalization.CultureInfo.InvariantCulture)
         Dim sheet As Long = Convert.ToInt64(row("Sheet"), System.Globalization.CultureInfo.InvariantCulture)
+        Dim rowSource As String = Convert.ToString(row("CompanySource"), System.Globalization.CultureInfo.InvariantCulture)
         ' Leftover and print alerts come from the extra list; match by company as well.
         SyncLock ExtraGate
             For Each extra In ExtraRows
                 If extra.RowKind = kind AndAlso extra.FatoraID = fatoraId AndAlso
-                   extra.Sheet = sheet AndAlso IsCurrentCompany(extra) Then
+                   extra.Sheet = sheet AndAlso extra.CompanySource = rowSource AndAlso
+                   IsCurrentCompany(extra) Then
                     Return extra
                 End If
             Next
