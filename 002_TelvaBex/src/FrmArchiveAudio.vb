@@ -67,10 +67,11 @@ Public Class FrmArchiveAudio
         authorize = guard
         save = saveAction
         session = VelratoSessionContext.Current
-        ' The "hh" format drops whole days: 5400 seconds shows 01:30:00, but 90000 seconds shows
-        ' 01:00:00.
+        ' Hours are counted in total, so whole days are kept: 5400 seconds shows 01:30:00, and
+        ' 90000 seconds shows 25:00:00.
         Destination.Text = destinationText & vbCrLf & "الميكروفون فقط  •  المدة المتاحة " &
-            System.TimeSpan.FromSeconds(draft.AvailableSeconds).ToString("hh\:mm\:ss") & "  •  مراجعة قبل الحفظ"
+            System.Math.Floor(System.TimeSpan.FromSeconds(draft.AvailableSeconds).TotalHours).ToString("00") &
+            System.TimeSpan.FromSeconds(draft.AvailableSeconds).ToString("\:mm\:ss") & "  •  مراجعة قبل الحفظ"
         TitleInput.Text = draft.Title
         DescriptionInput.Text = draft.Description
     End Sub
@@ -197,6 +198,8 @@ Public Class FrmArchiveAudio
             If Not ReferenceEquals(session, VelratoSessionContext.Current) Then
                 If recorder IsNot Nothing AndAlso Not ready Then
                     recorder.Finish()
+                    recorder.Dispose()
+                    recorder = Nothing
                 End If
                 CaptureText()
                 closingApproved = True
@@ -357,7 +360,7 @@ Public Class FrmArchiveAudio
             ' It does not undo completion.
             Try
                 draft.DeleteOwned()
-            Catch ex As System.IO.IOException
+            Catch ex As System.Exception When TypeOf ex Is System.IO.IOException OrElse TypeOf ex Is System.UnauthorizedAccessException
                 StateLabel.Text = "محفوظ؛ بقيت نسخة المسودة المحلية لاستخدامها من برنامج آخر."
             End Try
             RaiseEvent RecordingSaved(Me, System.EventArgs.Empty)
