@@ -103,11 +103,19 @@ Partial Public Class FrmArchiveCenter
                     menu.Items.Add(button.Text, SvgBitmap.Create(button.ImageOptions.SvgImage).Render(New Size(16, 16), Nothing, DefaultBoolean.Default, DefaultBoolean.Default), Sub(s, args) button.PerformClick())
                 End If
             Next
-            ' Disposal is queued until after the Closed event has returned, so the menu is not
-            ' disposed while it is still raising its own event.
-            AddHandler menu.Closed, Sub(s, args) BeginInvoke(New MethodInvoker(AddressOf menu.Dispose))
+            ' Disposal of the menu and its item icons is queued until after the Closed event has
+            ' returned, so the menu is not disposed while it is still raising its own event.
+            AddHandler menu.Closed, Sub(s, args) BeginInvoke(New MethodInvoker(Sub() DisposeMenu(menu)))
             menu.Show(FileGrid, e.Location)
         End If
+    End Sub
+
+    Private Sub DisposeMenu(menu As ContextMenuStrip)
+        Dim images = menu.Items.Cast(Of ToolStripItem)().Select(Function(item) item.Image).Where(Function(image) image IsNot Nothing).ToList()
+        menu.Dispose()
+        For Each image In images
+            image.Dispose()
+        Next
     End Sub
 
     Private Sub ClosingCenter(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
