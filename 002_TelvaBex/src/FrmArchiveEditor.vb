@@ -106,15 +106,16 @@ Partial Public Class FrmArchiveEditor
         Else
             ' The snapshot is taken before the page is changed, so undo restores the earlier
             ' rotation, brightness or contrast.
-            Remember(Nothing, EventArgs.Empty) : modified = True : Dim page = Recipe.Page(pageNumber)
+            Dim page = Recipe.Page(pageNumber)
             If sender Is EditRotate Then
                 ' Rotation cycles through quarter turns 0 to 3.
-                page.Rotation = (page.Rotation + 1) Mod 4
+                Remember(Nothing, EventArgs.Empty) : modified = True : page.Rotation = (page.Rotation + 1) Mod 4
             Else
                 Dim value As Single
                 ' Values are shown as percentages. Brightness is stored from -1 to 1, and contrast
                 ' from 0.1 to 3, so an entry of 150 sets contrast to 1.5.
                 If Not Single.TryParse(DevExpress.XtraEditors.XtraInputBox.Show(If(sender Is EditBrightness, "من -100 إلى 100", "من 10 إلى 300"), CType(sender, DevExpress.XtraEditors.SimpleButton).Text, If(sender Is EditBrightness, (page.Brightness * 100).ToString, (page.Contrast * 100).ToString)), value) Then Return
+                Remember(Nothing, EventArgs.Empty) : modified = True
                 If sender Is EditBrightness Then page.Brightness = Math.Max(-1.0F, Math.Min(1.0F, value / 100)) Else page.Contrast = Math.Max(0.1F, Math.Min(3.0F, value / 100))
             End If
         End If
