@@ -201,7 +201,8 @@ Public Class FrmArchivePhoneUpload
         currentToken = ""
         StopTimers()
         If token.Length = 0 Then Return
-        Await IngestAsync(token)
+        Dim files = Await IngestAsync(token)
+        If files.Count > 0 Then RaiseEvent FilesReceived(files.Count)
         Dim connection = ConnectionString()
         Try
             Await Task.Run(Sub() SilaArchivePhoneUpload.Close(connection, token))
