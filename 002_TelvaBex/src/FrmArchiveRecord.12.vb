@@ -12,7 +12,7 @@ Partial Public Class FrmArchiveRecord
             Text = HeaderLabel.Text
             archiveStore.SourceKey = ArchiveSourceKey
             archiveStore.RestrictSource = centerStore IsNot Nothing
-            Dim savedSplit As Integer = CInt(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\TelvaBex\Archive", "RecordSplit", 430))
+            Dim savedSplit As Integer = CInt(If(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\TelvaBex\Archive", "RecordSplit", 430), 430))
             ' The right panel gets the saved width, kept between 260 and half the form. At width
             ' 1000 the default 430 gives a distance of 570.
             MainSplit.SplitterDistance = Math.Max(MainSplit.Panel1MinSize, MainSplit.Width - Math.Max(260, Math.Min(savedSplit, MainSplit.Width \ 2)))
