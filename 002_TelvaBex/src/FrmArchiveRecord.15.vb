@@ -114,7 +114,7 @@ Partial Public Class FrmArchiveRecord
         Try
             EnsureContext(True)
             Dim deleteAll = sender Is MenuDeleteAll
-            Dim selected = SelectedEntries()
+            Dim selected = SelectedEntries().Where(Function(x) x IsNot Nothing).ToList()
             Dim targets = selected.Where(Function(x) x.IDNumber > 0).ToList()
             ' Entries with no saved IDNumber are only removed from the local list. If the
             ' selection mixes saved and unsaved entries, only the saved ones are deleted.
