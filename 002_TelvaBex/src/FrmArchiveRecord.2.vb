@@ -255,7 +255,7 @@ Partial Public Class FrmArchiveRecord
             EnsureContext(True)
             EnsureTwain()
             ' Choosing a source does not start scanning, so scanning stays False.
-            If sender Is MenuSelectSource Then
+            If TryCast(e, ItemClickEventArgs)?.Item Is MenuSelectSource Then
                 twain.SelectSource()
                 Return
             End If
