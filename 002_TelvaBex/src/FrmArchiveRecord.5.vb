@@ -282,6 +282,9 @@ Partial Public Class FrmArchiveRecord
         Next
         ' The last move target is always the empty group, which makes files unfiled.
         moveMenuItems.Add(CreateMoveItem(""))
+        For Each item In moveMenuItems
+            MenuMoveTo.AddItem(item)
+        Next
     End Sub
     Private Function CreateMoveItem(name As String) As BarButtonItem
         Dim item As New BarButtonItem(ArchiveBarManager, ChipCaption(name)) With {
