@@ -60,6 +60,8 @@ Partial Public Class FrmArchiveRecord
             End If
             ' A top-level folder ignores the current filter as parent.
             If action = "Create" Then name = ""
+            ' Creating a folder or a child folder moves no file.
+            chosen = New List(Of SilaArchiveEntry)()
         ElseIf action = "Rename" Then
             Dim parentGroup As String = Nothing
             groupParents.TryGetValue(name, parentGroup)
