@@ -26,6 +26,7 @@ Public Class FrmAttachmentPreview
     Public Sub Attach(ByVal viewer As Control, ByVal fileName As String)
         If viewer Is Nothing Then Throw New ArgumentNullException(NameOf(viewer))
 
+        If TypeOf viewer Is Form Then DirectCast(viewer, Form).TopLevel = False
         PreviewPanel.Controls.Add(viewer)
 
         Dim childForm As Form = TryCast(viewer, Form)
