@@ -434,17 +434,18 @@ Public Class FrmBackup
     Private Async Function BtnScript_CoreAsync() As Threading.Tasks.Task
 
 
-        Dim server As String = ServerName
         Dim dbName As String = DataBaseName
         Dim prefix As String = DataBaseName
+        Dim connectionString As String = SilaDatabaseBackupService.ConnectionFor(ServerName, AccessPort, DataBaseName, UserID, UserPassword, My.Settings.name_sa <> "")
 
 
         Await Threading.Tasks.Task.Run(Sub()
 
-                                           ' A ServerConnection built from a server name alone
-                                           ' uses Windows authentication, not the application's
-                                           ' SQL login.
-                                           Dim sc As New ServerConnection(server)
+                                           ' The ServerConnection is built from the same
+                                           ' connection settings as the backup, so the configured
+                                           ' login is used.
+                                           Dim settings As New SqlConnectionStringBuilder(connectionString)
+                                           Dim sc As ServerConnection = If(settings.IntegratedSecurity, New ServerConnection(settings.DataSource), New ServerConnection(settings.DataSource, settings.UserID, settings.Password))
                                            Try
                                                sc.Connect()
 
@@ -502,7 +503,6 @@ Public Class FrmBackup
         ' The prompt is skipped while an accepted administrator password is held. A value accepted
         ' here is kept until the form closes.
         If Not SilaCloudPolicy.IsConnectionAdministrator(_backupAdministrationPassword) Then
-            Dim s As String = "20098"
             Dim x As New DevExpress.XtraEditors.XtraInputBoxArgs
             Dim y As New DevExpress.XtraEditors.TextEdit
             y.Properties.UseSystemPasswordChar = True
@@ -512,7 +512,7 @@ Public Class FrmBackup
             x.DefaultResponse = ""
             Dim x_result As String = obj.ToDec(DevExpress.XtraEditors.XtraInputBox.Show(x), Nothing)
             If x_result.Trim = "" Then Exit Sub
-            If x_result.Trim <> s Then
+            If Not SilaCloudPolicy.IsConnectionAdministrator(x_result) Then
                 DevExpress.XtraEditors.XtraMessageBox.Show("عذراً... كلمة المرور غير صحيحة", "خطأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
             End If
             _backupAdministrationPassword = x_result
@@ -548,10 +548,12 @@ Public Class FrmBackup
             DevExpress.XtraSplashScreen.SplashScreenManager.ShowDefaultWaitForm(Nothing, Nothing)
         Catch : End Try
         Dim result As String
+        Dim uploaded As Boolean = False
         Try
             ' Any exception becomes a message that shows only its type name, so the dialog below
             ' always appears and the button is re-enabled.
             result = Await SilaOffsiteBackupWorker.RunNowAsync()
+            uploaded = True
         Catch ex As Exception
             result = "تعذر الرفع: " & ex.GetType().Name
         Finally
@@ -560,8 +562,8 @@ Public Class FrmBackup
             Catch : End Try
             BtnOnlineBackup.Enabled = True
         End Try
-        DevExpress.XtraEditors.XtraMessageBox.Show(Me, result, "النسخ الإحتياطي", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        SetUserHistory(0, 0, "النسخة إحتياطية", "رفع نسخة إلى خادم سيلا عند الساعة: " & Now & " ")
+        DevExpress.XtraEditors.XtraMessageBox.Show(Me, result, "النسخ الإحتياطي", MessageBoxButtons.OK, If(uploaded, MessageBoxIcon.Information, MessageBoxIcon.Warning))
+        If uploaded Then SetUserHistory(0, 0, "النسخة إحتياطية", "رفع نسخة إلى خادم سيلا عند الساعة: " & Now & " ")
     End Sub
 
 #End Region
