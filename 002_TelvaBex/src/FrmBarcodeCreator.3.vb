@@ -96,7 +96,7 @@ Partial Public Class FrmBarcodeCreator
                     End If
                     For I As Integer = 0 To TempFatoraDT.Rows.Count - 1
                         Dim REP As New RptBarcodeLabel
-                        Dim slahiaDate As String = GridView2.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
+                        Dim slahiaDate As String = GridView2.GetRowCellDisplayText(GridView2.GetRowHandle(I), colSlahiaDate).ToString.Trim
                         Dim MyText2 As String = ""
                         If ChHideSar.Checked = False Then
                             ' The price gets a line of its own so an expiry line can follow it.
@@ -105,7 +105,7 @@ Partial Public Class FrmBarcodeCreator
                         ' The expiry line is added only while its column is visible and the date
                         ' is not blank.
                         If GridView2.Columns.ColumnByName(colSlahiaDate.Name).Visible = True AndAlso slahiaDate <> "" Then
-                            MyText2 &= "تاريخ الصلاحية: " & GridView2.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
+                            MyText2 &= "تاريخ الصلاحية: " & slahiaDate
                         End If
                         ' In dimension mode Text2 is replaced outright, dropping price and expiry.
                         ' For example, Altol 2 and Alard 1.5 give "2 × 1.5 = 3", shown in the
@@ -126,7 +126,7 @@ Partial Public Class FrmBarcodeCreator
                         If Me.Sheet_ShowCysarex = 1 Then
                             ' In dimension mode the copies come from the grid's Aladad cell,
                             ' otherwise from the quantity column.
-                            CountPrint = OBJ.ToDec(GridView2.GetRowCellDisplayText(I, colAladad), Nothing)
+                            CountPrint = OBJ.ToDec(GridView2.GetRowCellDisplayText(GridView2.GetRowHandle(I), colAladad), Nothing)
                         Else
                             CountPrint = OBJ.ToDec(TempFatoraDT.Rows(I)(KmiaFeild), Nothing)
                         End If
@@ -145,13 +145,13 @@ Partial Public Class FrmBarcodeCreator
                     '****************************************************************************************************************
                     For I As Integer = 0 To TempFatoraDT.Rows.Count - 1
                         Dim REP As New RptBarcodeLabel2
-                        Dim slahiaDate As String = GridView2.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
+                        Dim slahiaDate As String = GridView2.GetRowCellDisplayText(GridView2.GetRowHandle(I), colSlahiaDate).ToString.Trim
                         Dim MyText2 As String = ""
                         If ChHideSar.Checked = False Then
                             MyText2 = "سعر البيع: " & OBJ.ToDec(TempFatoraDT.Rows(I)("ItemSar"), Nothing) & vbNewLine
                         End If
                         If GridView2.Columns.ColumnByName(colSlahiaDate.Name).Visible = True AndAlso slahiaDate <> "" Then
-                            MyText2 &= "تاريخ الصلاحية: " & GridView2.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
+                            MyText2 &= "تاريخ الصلاحية: " & slahiaDate
                         End If
                         If Me.Sheet_ShowCysarex = 1 Then
                             Dim Val1 As Object = OBJ.ToDec(TempFatoraDT.Rows(I)("Altol"), "0.00"), Val2 As Object = OBJ.ToDec(TempFatoraDT.Rows(I)("Alard"), "0.00"), Val3 As Object = OBJ.ToDec(OBJ.ToDec(TempFatoraDT.Rows(I)("Altol"), Nothing) * OBJ.ToDec(TempFatoraDT.Rows(I)("Alard"), Nothing), "0.00")
@@ -165,7 +165,7 @@ Partial Public Class FrmBarcodeCreator
                         REP.PrinterName = Me.CodePrinter.Text
                         Dim CountPrint As Integer = 0
                         If Me.Sheet_ShowCysarex = 1 Then
-                            CountPrint = OBJ.ToDec(GridView2.GetRowCellDisplayText(I, colAladad), Nothing)
+                            CountPrint = OBJ.ToDec(GridView2.GetRowCellDisplayText(GridView2.GetRowHandle(I), colAladad), Nothing)
                         Else
                             CountPrint = OBJ.ToDec(TempFatoraDT.Rows(I)(KmiaFeild), Nothing)
                         End If
