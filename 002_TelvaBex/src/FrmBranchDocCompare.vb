@@ -86,7 +86,7 @@ Public Class FrmBranchDocCompare
                                       If(_deleting, DeleteChangedLine, ChangedLine),
                                       If(_deleting, WaitingDeleteLine, WaitingLine)))
         ' A work order the branch still asks to delete is never applied from here.
-        If _workOrder AndAlso Not _changed Then
+        If _workOrder AndAlso Not _changed AndAlso Not _gone Then
             DescriptionLabel.Text = If(_moves, WorkOrderMovesLine, WorkOrderWaitingLine)
             ApplyButton.Visible = False
         End If
