@@ -42,6 +42,11 @@ Public Class FrmBranchOutbox
     ''' </summary>
     Private _held As List(Of SilaBranchHeldRow)
     ''' <summary>
+    ''' The held rows from the last background read, moved into _held on the UI thread just before
+    ''' the held grid is rebound.
+    ''' </summary>
+    Private _heldRead As List(Of SilaBranchHeldRow)
+    ''' <summary>
     ''' A status line carried across one quiet re-read. Bind shows it in place of the headline and
     ''' clears it.
     ''' </summary>
@@ -259,10 +264,10 @@ Public Class FrmBranchOutbox
                                 ' read so they reflect its outcome.
                                 If rejudge Then SilaBranchOutbox.RejudgeHeld(connectionString, Nothing, 0L)
                                 Dim counts = SilaBranchOutbox.ReadCounts(connectionString)
-                                ' _held is replaced on the pool thread before the counts are
-                                ' returned, so the continuation that binds these counts also sees
-                                ' this list.
-                                _held = SilaBranchOutbox.ReadHeld(connectionString)
+                                ' The list is stored aside on the pool thread before the counts
+                                ' are returned. Bind moves it into _held just before the grid is
+                                ' rebound.
+                                _heldRead = SilaBranchOutbox.ReadHeld(connectionString)
                                 Return counts
                             End Function)
         End If
@@ -388,6 +393,10 @@ Public Class FrmBranchOutbox
         _actionLine = Nothing
         ' The held list is rebound only after a successful read, so the list and the counts on
         ' screen come from the same read.
+        If _heldRead IsNot Nothing Then
+            _held = _heldRead
+            _heldRead = Nothing
+        End If
         BindHeld()
     End Sub
 
@@ -468,8 +477,8 @@ Public Class FrmBranchOutbox
 
     Private Function FocusedHeldRow() As SilaBranchHeldRow
         ' The data-source index matches _held because BindHeld adds rows in _held order, and grid
-        ' sorting does not change that index. The bounds check covers a _held already replaced by
-        ' a newer background read before the grid is rebound.
+        ' sorting does not change that index. The bounds check covers a _held and a grid that do
+        ' not have the same row count.
         Dim index = HeldView.GetFocusedDataSourceRowIndex()
         If index < 0 OrElse _held Is Nothing OrElse index >= _held.Count Then Return Nothing
         Return _held(index)
@@ -635,6 +644,7 @@ Public Class FrmBranchOutbox
             If SilaOfflineActor.IsSilaAdministrator(userNo) Then Return True
         End If
         Return UserDr.Table.Columns.Contains("BarSecurity") AndAlso
+               Not IsDBNull(UserDr("BarSecurity")) AndAlso
                Convert.ToDecimal(UserDr("BarSecurity"), Globalization.CultureInfo.InvariantCulture) <> 0D
     End Function
 
