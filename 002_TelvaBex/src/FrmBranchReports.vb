@@ -154,8 +154,8 @@ Public Class FrmBranchReports
             End If
 
             Dim title As String = Tabs.SelectedTabPage.Text
-            Dim ps As New DevExpress.XtraPrinting.PrintingSystem
-            Dim composite As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+            Using ps As New DevExpress.XtraPrinting.PrintingSystem
+            Using composite As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(composite)
             composite.Component = grid
             SilaGridPrint.PrepareRightToLeft(composite)
@@ -169,6 +169,8 @@ Public Class FrmBranchReports
                 f.docViewer.Refresh()
                 f.DocumentTitel = title
                 f.ShowDialog(Me)
+            End Using
+            End Using
             End Using
 
             TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & title & " ]  عند الساعة: " & CStr(Now) & " ")
