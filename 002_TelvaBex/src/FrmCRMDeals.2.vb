@@ -384,7 +384,12 @@ Partial Public Class FrmCrmDeals
 
         ' The reset is posted with BeginInvoke so that it runs after the clicked item's handler.
         ' Handlers that read selectedRow still see the card's row.
-        AddHandler cardMenu.Closed, Sub() BeginInvoke(New Action(Sub() selectedRow = Nothing))
+        Dim menuFont = cardMenu.Font
+        AddHandler cardMenu.Closed, Sub() BeginInvoke(New Action(Sub()
+                                                                     selectedRow = Nothing
+                                                                     cardMenu.Dispose()
+                                                                     menuFont.Dispose()
+                                                                 End Sub))
         cardMenu.Show(screenPoint)
     End Sub
 
