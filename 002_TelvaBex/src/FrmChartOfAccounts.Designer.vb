@@ -111,7 +111,7 @@ Partial Class FrmChartOfAccounts
         Me.AccountNumberDisplay.AccessibleName = "رقم الحساب"
         Me.AccountNumberDisplay.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 10.0!)
         Me.AccountNumberDisplay.Properties.Appearance.Options.UseFont = True
-        Me.AccountNumberDisplay.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
+        Me.AccountNumberDisplay.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.AccountNumberDisplay.Properties.AutoHeight = False
         Me.AccountNumberDisplay.Properties.NullValuePrompt = "تلقائي"
         Me.ChartAccountName.Name = "ChartAccountName"
@@ -438,7 +438,7 @@ Partial Class FrmChartOfAccounts
         Me.AccountVisibilityChoice.ToolTip = "ظهور الحساب في الدليل"
         Me.AccountVisibilityChoice.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 10.0!)
         Me.AccountVisibilityChoice.Properties.Appearance.Options.UseFont = True
-        Me.AccountVisibilityChoice.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
+        Me.AccountVisibilityChoice.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.AccountVisibilityChoice.Properties.Buttons.Clear()
         Me.AccountVisibilityChoice.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
         Me.AccountVisibilityChoice.Properties.Items.AddRange(New Object() {"ظاهر", "مخفي"})
