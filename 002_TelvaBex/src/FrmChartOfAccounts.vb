@@ -29,8 +29,8 @@ Friend NotInheritable Class FrmChartOfAccounts
         InitializeEditor(HeaderLabel, True)
         RecordStatus.Visible = False
         ConfigureChartActions(Me)
-        ' This pass runs with _chartColumnsLive False, so the amounts and cost-center columns stay
-        ' hidden until OnLoad repeats it.
+        ' This pass runs with _chartColumnsLive False, so the amounts and cost-center columns keep
+        ' their designed visibility until OnLoad repeats it.
         ApplyChartColumnRules()
         AddHandler TreeList1.ShowCustomizationForm, _
             Sub(sender As Object, e As EventArgs)
@@ -116,7 +116,7 @@ Friend NotInheritable Class FrmChartOfAccounts
                 If column Is colTreeName Then
                     If Not column.Visible Then column.Visible = True
                     column.FilterMode = DevExpress.XtraGrid.ColumnFilterMode.DisplayText
-                ElseIf Not chooserVisible AndAlso column.Visible Then
+                ElseIf Not chooserVisible AndAlso column.Visible AndAlso (_chartColumnsLive OrElse Not (column Is colTreeMelsavel OrElse column Is colTreeCostName)) Then
                     column.Visible = False
                 End If
             Next
