@@ -346,7 +346,7 @@ Partial Public Class FrmChoseCombany
         Install_Update()
 
         Try
-            lbllogo.Text = "© " & Now.Year & " VELRATO Technology. All Rights Reserved"
+            If SystemTypeName = VelratoName Then lbllogo.Text = "© " & Now.Year & " VELRATO Technology. All Rights Reserved"
 
             Me.Tag = "الإصدار: " & TelvaBexModule.TelvaBexVersion + " بتاريخ: (" + TelvaBexModule.TelvaBexVersionDate + ") م"
 
