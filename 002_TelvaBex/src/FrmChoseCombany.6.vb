@@ -117,7 +117,7 @@ Partial Public Class FrmChoseCombany
                 Else
                     GridControl1.DataSource = CreateEmptyCompanyTable()
                     FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
-                        ex, "FrmChoseCombany.RefreshCloudCompanies", Me, ex.Message, MessageBoxIcon.Asterisk, "")
+                        ex, "FrmChoseCombany.RefreshCloudCompanies", Me, ex.Message, MessageBoxIcon.Error, "")
                 End If
             End If
         Finally
