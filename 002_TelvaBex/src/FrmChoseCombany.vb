@@ -678,6 +678,10 @@ Partial Public Class FrmChoseCombany
         _markerBoldFont = Nothing
         If _markerTips IsNot Nothing Then _markerTips.Dispose()
         _markerTips = Nothing
+        If _markerStar IsNot Nothing Then _markerStar.Dispose()
+        _markerStar = Nothing
+        If _markerServer IsNot Nothing Then _markerServer.Dispose()
+        _markerServer = Nothing
 
     End Sub
 
