@@ -69,7 +69,6 @@ Public Class FrmCompanyCard
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         ' Any answer other than No goes ahead; No is the default button.
         If DevExpress.XtraEditors.XtraMessageBox.Show("هل تريد تأكـيــد الـحـذف ؟", "تأكيد الـحـذف", Windows.Forms.MessageBoxButtons.YesNo, Windows.Forms.MessageBoxIcon.Warning, Windows.Forms.MessageBoxDefaultButton.Button2) <> DialogResult.No Then
-            BtnNew_Click(Nothing, Nothing)
             ch_private.Checked = True
             ch_company.Checked = False
             ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblSick WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & " AND ISNULL(Del,0)<>1", Me)
@@ -226,7 +225,7 @@ Public Class FrmCompanyCard
                     "(SELECT TOP(1) ComName FROM TblCompany where ComNo=a.ComNo AND ISNULL(Del,0)<>1) AS ComName, " &
                     "PriceExamNo, " &
                     "(SELECT TOP(1) PriceExamName AS name FROM TblPriceExamNo WHERE PriceExamNo=a.PriceExamNo AND ComNo=a.ComNo AND ISNULL(Del,0)<>1) AS PriceExamName " &
-                    "FROM TblSick a WHERE a.SickNo =" & Z & " AND a.Del<>1"
+                    "FROM TblSick a WHERE a.SickNo =" & Z & " AND ISNULL(a.Del,0)<>1"
                 OBJ.GetDataRowByQuery(Query, Me)
             End If
         Catch ex As Exception
