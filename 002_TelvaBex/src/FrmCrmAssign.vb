@@ -124,12 +124,13 @@ Public Class FrmCrmAssign
     Private Sub BtnRemoveParty_Click(sender As Object, e As EventArgs) Handles BtnRemoveParty.Click
         SafeRun(Sub()
                     Dim removed As Integer
+                    Dim selected As Integer = PartiesList.SelectedIndex
                     ' Walk backwards because deleting a row shifts the indices of the items after
                     ' it.
                     For i As Integer = PartiesList.ItemCount - 1 To 0 Step -1
                         ' Removes every checked item and also the selected one, even if that one
                         ' is unchecked.
-                        If PartiesList.GetItemChecked(i) OrElse i = PartiesList.SelectedIndex Then
+                        If PartiesList.GetItemChecked(i) OrElse i = selected Then
                             ' These rows were added and never accepted, so Delete takes them out
                             ' of the table instead of marking them as deleted.
                             DirectCast(PartiesList.GetItem(i), DataRowView).Row.Delete()
