@@ -11,6 +11,7 @@ Public Class FrmCrmCollectionReminder
     Private ReadOnly balance As Decimal
     Private ReadOnly currencyName As String
     Private ReadOnly whatsappAllowed As Boolean
+    Private createdFollowUpId As Long?
 
     Public Sub New(s As SilaCrmService, partyId As Long, partyName As String,
                    treeId As Long, treeName As String, partyBalance As Decimal, currName As String)
@@ -50,7 +51,10 @@ Public Class FrmCrmCollectionReminder
 
             ' The follow-up is committed before the WhatsApp step. If that step throws, the
             ' follow-up stays created while the dialog remains open showing the error.
-            Dim followUpId As Long = Me.service.CreateCollectionFollowUp(Me.crmPartyId, promisedDate, Me.NoteEdit.Text)
+            If Not Me.createdFollowUpId.HasValue Then
+                Me.createdFollowUpId = Me.service.CreateCollectionFollowUp(Me.crmPartyId, promisedDate, Me.NoteEdit.Text)
+            End If
+            Dim followUpId As Long = Me.createdFollowUpId.Value
 
             Dim claimNote As String = ""
             ' Checked alone is not enough: the box may be hidden or disabled, and a claim needs an
@@ -110,18 +114,21 @@ Public Class FrmCrmCollectionReminder
 
         ' Using disposes the runtime on every early Return as well.
         Using whatsappRuntime As SilaWhatsAppCenterRuntime = whatsappRuntimeResult.Runtime
-            Dim frm As New FrmMultiLineInputBox()
-            frm.Text = "مراجعة مطالبة واتساب"
-            frm.LblText.Text = "الرجاء مراجعة أو تعديل نص رسالة واتساب..."
-            Dim whatsAppText As String = whatsappRuntime.ReadWhatsAppLastMelsavelMessage(programSettingsNumber)
-            frm.TempReturnedText = If(String.IsNullOrWhiteSpace(whatsAppText), SMS_Sender.BuildDefaultMelsavelSmsTemplate(), whatsAppText)
-            frm.ShowDialog()
+            Dim reviewedText As String
+            Using frm As New FrmMultiLineInputBox()
+                frm.Text = "مراجعة مطالبة واتساب"
+                frm.LblText.Text = "الرجاء مراجعة أو تعديل نص رسالة واتساب..."
+                Dim whatsAppText As String = whatsappRuntime.ReadWhatsAppLastMelsavelMessage(programSettingsNumber)
+                frm.TempReturnedText = If(String.IsNullOrWhiteSpace(whatsAppText), SMS_Sender.BuildDefaultMelsavelSmsTemplate(), whatsAppText)
+                frm.ShowDialog()
+                reviewedText = frm.TempReturnedText
+            End Using
             ' The input box signals cancel with the literal text "Cancel", so a message of exactly
             ' that text also counts as cancelled.
-            If frm.TempReturnedText = "Cancel" Then
+            If reviewedText = "Cancel" Then
                 Return "لم ترسل مطالبة واتساب."
             End If
-            Dim message As String = If(frm.TempReturnedText, String.Empty).Trim()
+            Dim message As String = If(reviewedText, String.Empty).Trim()
             If message = String.Empty Then
                 Throw New ArgumentException("لا يمكن إضافة مطالبة بدون نص.")
             End If
