@@ -193,7 +193,7 @@ Partial Class FrmCrmCompose
         Me.DetailsTable.Controls.Add(Me.TemplatesEdit, 1, 1)
         Me.DetailsTable.Controls.Add(Me.LblAttachment, 0, 2)
         Me.DetailsTable.Controls.Add(Me.AttachmentValue, 1, 2)
-        Me.DetailsTable.Controls.Add(Me.BtnRemoveAttach, 1, 2)
+        Me.AttachmentValue.Controls.Add(Me.BtnRemoveAttach)
         '
         'MessageGroup
         '
