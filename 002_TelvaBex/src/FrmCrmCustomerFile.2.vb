@@ -297,7 +297,7 @@ Partial Public Class FrmCrmCustomerFile
                     If crmPartyId <= 0 Then Exit Sub
                     Using assign As New FrmCrmAssign(service, New Long() {crmPartyId}, 0, 0, "")
                         VelratoFormPlacement.CenterOnOwner(assign, Me, False)
-                        assign.ShowDialog(Me)
+                        If assign.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
                     End Using
                     ReloadCore()
                     StatusLabel.Text = "كُلِّف المندوب بمتابعة على هذا العميل؛ سيصله تنبيه «تكليف جديد»."

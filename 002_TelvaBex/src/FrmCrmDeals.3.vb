@@ -269,7 +269,7 @@ Partial Public Class FrmCrmDeals
         If selectedRow IsNot Nothing Then SafeRun(Sub()
                                                       Using form As New FrmCrmAssign(service, {CLng(selectedRow("PartyId"))}, CLng(selectedRow("ID")), 0, "")
                                                           VelratoFormPlacement.CenterOnOwner(form, Me, False)
-                                                          form.ShowDialog(Me)
+                                                          If form.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
                                                       End Using
                                                       Reload()
                                                       StatusLabel.Text = "أُسندت خطوة للفرصة «" & CStr(selectedRow("Name")) &
