@@ -8,13 +8,20 @@ Partial Public Class FrmCrmDeals
             .Font = New Font("Segoe UI", 10)
         }
         stageMenu.Items.Add("فرصة جديدة في هذه المرحلة", Nothing, Sub() NewRecord("Deal", stageId))
-        stageMenu.Items.Add(If(collapsed.Contains(stageId), "توسيع المرحلة", "طي المرحلة"), Nothing, Sub() ToggleColumn(stageId))
+        stageMenu.Items.Add(If(collapsed.Contains(stageId), "توسيع المرحلة", "طي المرحلة"), Nothing, Sub() SafeRun(Sub() ToggleColumn(stageId)))
         stageMenu.Items.Add(New ToolStripSeparator())
         stageMenu.Items.Add("تعديل الاسم واللون", Nothing, Sub() EditStage(stageId))
         stageMenu.Items.Add("نقل يمينًا", Nothing, Sub() MoveStage(stageId, -1))
         stageMenu.Items.Add("نقل يسارًا", Nothing, Sub() MoveStage(stageId, +1))
         stageMenu.Items.Add("أرشفة المرحلة", Nothing, Sub() ConfirmAndArchive("مرحلة دورة الحياة", "Stage", stageId, AddressOf Reload))
-        AddHandler stageMenu.Closed, Sub() Board.ClearSelection()
+        AddHandler stageMenu.Closed, Sub()
+                                         Board.ClearSelection()
+                                         BeginInvoke(Sub()
+                                                         Dim menuFont = stageMenu.Font
+                                                         stageMenu.Dispose()
+                                                         menuFont.Dispose()
+                                                     End Sub)
+                                     End Sub
         stageMenu.Show(screenPoint)
     End Sub
 
