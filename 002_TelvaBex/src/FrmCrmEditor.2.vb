@@ -269,7 +269,7 @@ Partial Public Class FrmCrmEditor
                     Select Case e.Button.Kind
                         Case ButtonPredefines.Delete
                             typedEditor.EditValue = Nothing
-                        Case ButtonPredefines.Ellipsis
+                        Case ButtonPredefines.Ellipsis, ButtonPredefines.Plus
                             Using picker As New FrmCrmPartySearch()
                                 If picker.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
                                 typedEditor.EditValue = picker.SelectedId
