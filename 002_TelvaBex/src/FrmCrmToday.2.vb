@@ -295,7 +295,7 @@ Partial Public Class FrmCrmToday
         Dim requestedDay As Date = If(RouteDayEdit.EditValue Is Nothing OrElse IsDBNull(RouteDayEdit.EditValue), Date.Today, RouteDayEdit.DateTime.Date)
         Dim needsUsers = Not routeUsersLoaded
         ' User precedence: the argument, then the user left by a team-board double-click (used
-        ' once), then the lookup's current value, then the first team row.
+        ' once), then the lookup's current value, then the first listed user.
         If userNo <= 0 Then
             userNo = pendingRouteUser
             pendingRouteUser = 0
@@ -306,8 +306,8 @@ Partial Public Class FrmCrmToday
         Task.Run(Sub()
             Try
                 Dim dayData = service.Route(userNo, requestedDay)
-                ' The team list is fetched only until the lookup has been filled once.
-                Dim teams = If(needsUsers, service.TeamBoard(), Nothing)
+                ' The user list is fetched only until the lookup has been filled once.
+                Dim teams = If(needsUsers, service.RouteUsers(), Nothing)
                 OnUi(Sub()
                     RouteDayEdit.DateTime = requestedDay
                     ' Called on every load. It clears columns and buttons first, so repeated calls
@@ -316,7 +316,7 @@ Partial Public Class FrmCrmToday
                     If teams IsNot Nothing Then
                         RouteUserEdit.Properties.DataSource = teams
                         routeUsersLoaded = True
-                        If userNo <= 0 AndAlso teams.Rows.Count > 0 Then userNo = CType(teams.Rows(0)("UserNo"), Long)
+                        If userNo <= 0 AndAlso teams.Rows.Count > 0 Then userNo = CType(teams.Rows(0)("ID"), Long)
                     End If
                     If userNo > 0 Then RouteUserEdit.EditValue = userNo
                     FillRoute(dayData)
@@ -324,7 +324,10 @@ Partial Public Class FrmCrmToday
                     StatusLabel.Text = "خط سير " & RouteUserName() & " — " & RouteView.RowCount.ToString("n0") & " زيارة"
                 End Sub)
             Catch ex As Exception
-                OnUi(Sub() CommandFailed(ex, "تعذر تحميل خط السير.", AddressOf LoadRoute))
+                OnUi(Sub()
+                    routeBusy = False
+                    CommandFailed(ex, "تعذر تحميل خط السير.", AddressOf LoadRoute)
+                End Sub)
             End Try
         End Sub)
     End Sub
