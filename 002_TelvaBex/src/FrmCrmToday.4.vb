@@ -68,7 +68,7 @@ Partial Public Class FrmCrmToday
                 If loadUsers Then users = service.RouteUsers()
                 ' Fallback order for the route owner: the selected user, then the first route
                 ' user, then the current user.
-                If userNo <= 0 AndAlso users IsNot Nothing AndAlso users.Rows.Count > 0 Then userNo = CLng(users.Rows(0)("ID"))
+                If users IsNot Nothing AndAlso users.Rows.Count > 0 AndAlso (userNo <= 0 OrElse Not users.AsEnumerable().Any(Function(r) CLng(r("ID")) = userNo)) Then userNo = CLng(users.Rows(0)("ID"))
                 If userNo <= 0 Then userNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
                 Dim rows As DataTable = service.Route(userNo, routeDate)
                 OnUi(
