@@ -137,9 +137,8 @@ Partial Public Class FrmCurrencyEsal
                 TreeName_ma.Text = ""
                 TreeID_ma.Text = ""
                 TreeMelsavel_ma.Text = ""
-                If FormType_Number = 20 Then
-                    MobileNo.Text = ""
-                ElseIf FormType_Number = 19 Then
+                ' In form 20 this is the cash-box side, so the party's mobile number stays.
+                If FormType_Number = 19 Then
                     MobileNo.Text = ""
                 End If
             End If
@@ -242,9 +241,9 @@ Partial Public Class FrmCurrencyEsal
 
             ' Form 20 takes the stored CurrCost, while form 19 takes the prefilled rate.
             If FormType_Number = 20 Then
-                CurrCost_da.Text = OBJ.ToDec(OBJ.GetValue("SELECT CurrCost FROM TblCurrency WHERE CurrID=" & OBJ.ToDec(CurrID_da.Text, Nothing), "CurrCost"), "n3")
+                CurrCost_da.Text = OBJ.ToDec(OBJ.GetValue("SELECT CurrCost FROM TblCurrency WHERE CurrID=" & OBJ.ToDec(CurrID_da.Text, Nothing), "CurrCost"), "n4")
             ElseIf FormType_Number = 19 Then
-                CurrCost_da.Text = OBJ.ToDec(TempCurr, "n3")
+                CurrCost_da.Text = OBJ.ToDec(TempCurr, "n4")
             End If
             CurrName_da.Text = CurrName & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
             ' Recomputes from the amount with the new rate.
@@ -279,9 +278,8 @@ Partial Public Class FrmCurrencyEsal
                 TreeName_da.Text = ""
                 TreeID_da.Text = ""
                 TreeMelsavel_da.Text = ""
+                ' In form 19 this is the cash-box side, so the party's mobile number stays.
                 If FormType_Number = 20 Then
-                    MobileNo.Text = ""
-                ElseIf FormType_Number = 19 Then
                     MobileNo.Text = ""
                 End If
             End If
