@@ -55,7 +55,7 @@ Partial Public Class FrmCurrencyEsal
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             ' In Standard style the keys edit the text normally. Otherwise the name and its ID are
             ' cleared together, so they never disagree.
-            If TreeCostName_da.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If Not TreeCostName_da.ReadOnly AndAlso TreeCostName_da.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 TreeCostName_da.Text = "" : TreeCostID_da.Text = ""
             End If
         End If
@@ -149,7 +149,7 @@ Partial Public Class FrmCurrencyEsal
             TreeCostName_ma_ButtonClick(Nothing, Nothing)
             Exit Sub
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If TreeCostName_ma.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If Not TreeCostName_ma.ReadOnly AndAlso TreeCostName_ma.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 TreeCostName_ma.Text = "" : TreeCostID_ma.Text = ""
             End If
         End If
@@ -337,7 +337,9 @@ Partial Public Class FrmCurrencyEsal
             EsalAlQema_ma.Text = EsalAlQema_da.Text
             ' The ma foreign amount is the local amount over the ma rate, to 3 decimals. For
             ' example, 1500 / 3.75 gives 400.000.
-            CurrEsalAlQema_ma.Text = OBJ.ToDec(OBJ.ToDec(EsalAlQema_da.Text, Nothing) / OBJ.ToDec(CurrSarf_ma.Text, Nothing), "n3")
+            If OBJ.ToDec(CurrSarf_ma.Text, Nothing) <> 0 Then
+                CurrEsalAlQema_ma.Text = OBJ.ToDec(OBJ.ToDec(EsalAlQema_da.Text, Nothing) / OBJ.ToDec(CurrSarf_ma.Text, Nothing), "n3")
+            End If
         End If
         ' The currency name is shown as "name - rate". Any earlier rate after the first '-' is
         ' replaced, so "X - 3.7500" becomes "X - 3.7600" rather than gaining a second rate.
