@@ -341,10 +341,10 @@ Partial Public Class FrmCurrencyEsal
                 CurrEsalAlQema_ma.Text = OBJ.ToDec(OBJ.ToDec(EsalAlQema_da.Text, Nothing) / OBJ.ToDec(CurrSarf_ma.Text, Nothing), "n3")
             End If
         End If
-        ' The currency name is shown as "name - rate". Any earlier rate after the first '-' is
+        ' The currency name is shown as "name - rate". Any earlier rate after the last " - " is
         ' replaced, so "X - 3.7500" becomes "X - 3.7600" rather than gaining a second rate.
         If CurrName_da.Text.Contains(" - ") Then
-            CurrName_da.Text = CurrName_da.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
+            CurrName_da.Text = CurrName_da.Text.Substring(0, CurrName_da.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
         Else
             CurrName_da.Text = CurrName_da.Text & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
         End If

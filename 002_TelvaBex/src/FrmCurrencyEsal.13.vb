@@ -71,7 +71,7 @@ Partial Public Class FrmCurrencyEsal
             ElseIf FormType_Number = 19 Then
                 CurrCost_da.Text = OBJ.ToDec(Rate, "n4")
             End If
-            CurrName_da.Text = CurrName_da.Text.Split("-")(0) & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
+            SyncCurrNameRateText(CurrName_da, CurrSarf_da)
         End If
         '.................................
         CurrEsalAlQema_da_TextChanged(Nothing, Nothing)
@@ -137,7 +137,7 @@ Partial Public Class FrmCurrencyEsal
         ' The result always contains " - ", so a repeated pass rebuilds the same text and does not
         ' append a second rate suffix.
         If CurrName_da.Text.Contains(" - ") Then
-            CurrName_da.Text = CurrName_da.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
+            CurrName_da.Text = CurrName_da.Text.Substring(0, CurrName_da.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
         Else
             CurrName_da.Text = CurrName_da.Text & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
         End If

@@ -81,7 +81,7 @@ Partial Public Class FrmCurrencyEsal
 
             End If
 
-            CurrName_ma.Text = CurrName_ma.Text.Split("-")(0) & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
+            SyncCurrNameRateText(CurrName_ma, CurrSarf_ma)
         End If
         ' Totals and the amount in words depend on the new rate and cost, so they are recomputed
         ' here. The handler does not read its arguments.
@@ -149,7 +149,7 @@ Partial Public Class FrmCurrencyEsal
         ' Writing Text here re-enters this handler. The rebuilt text already has the "name - rate"
         ' form, so a second pass produces the same string.
         If CurrName_ma.Text.Contains(" - ") Then
-            CurrName_ma.Text = CurrName_ma.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
+            CurrName_ma.Text = CurrName_ma.Text.Substring(0, CurrName_ma.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
         Else
             CurrName_ma.Text = CurrName_ma.Text & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
         End If
@@ -197,7 +197,7 @@ Partial Public Class FrmCurrencyEsal
                 End If
 
                 If CurrName_ma.Text.Contains(" - ") Then
-                    CurrName_ma.Text = CurrName_ma.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
+                    CurrName_ma.Text = CurrName_ma.Text.Substring(0, CurrName_ma.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
                 Else
                     CurrName_ma.Text = CurrName_ma.Text & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
                 End If
@@ -342,7 +342,7 @@ Partial Public Class FrmCurrencyEsal
             End If
 
             If CurrName_ma.Text.Contains(" - ") Then
-                CurrName_ma.Text = CurrName_ma.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
+                CurrName_ma.Text = CurrName_ma.Text.Substring(0, CurrName_ma.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
             Else
                 CurrName_ma.Text = CurrName_ma.Text & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
             End If

@@ -53,7 +53,7 @@ Partial Public Class FrmCurrencyEsal
         ' Drops any earlier rate suffix before adding the current one, so repeated calls don't
         ' stack rates, e.g. "Name - 3.7500".
         If nameEdit.Text.Contains(" - ") Then
-            nameEdit.Text = nameEdit.Text.Split("-"c)(0).Trim() & " - " & OBJ.ToDec(sarfEdit.Text, "n4")
+            nameEdit.Text = nameEdit.Text.Substring(0, nameEdit.Text.LastIndexOf(" - ")).Trim() & " - " & OBJ.ToDec(sarfEdit.Text, "n4")
         Else
             nameEdit.Text = nameEdit.Text & " - " & OBJ.ToDec(sarfEdit.Text, "n4")
         End If

@@ -61,7 +61,7 @@ Partial Public Class FrmEsal
 
         ' Replaces any earlier rate suffix so the name never carries two rates.
         If CurrName.Text.Contains(" - ") = True Then
-            CurrName.Text = CurrName.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            CurrName.Text = CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         Else
             CurrName.Text = CurrName.Text & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         End If
@@ -139,7 +139,7 @@ Partial Public Class FrmEsal
                 CurrSarfR = 1
             End If
             CurrSarf.Text = OBJ.ToDec(CurrSarfR, "n4")
-            CurrName.Text = CurrName.Text.Split("-")(0) & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            CurrName.Text = If(CurrName.Text.Contains(" - "), CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")), CurrName.Text) & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         End If
 
         CompleteEsalCurrencyChange()
@@ -189,7 +189,7 @@ Go:
             ' An unchanged rate skips the recalculation and balance refresh.
             If OBJ.ToDec(LaravRate.Value) = OBJ.ToDec(CurrSarf.Text) Then Exit Sub
             CurrSarf.Text = OBJ.ToDec(LaravRate.Value, "n4")
-            CurrName.Text = CurrName.Text.Split("-")(0) & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            CurrName.Text = If(CurrName.Text.Contains(" - "), CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")), CurrName.Text) & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
             CompleteEsalCurrencyChange()
         End If
     End Sub
@@ -244,7 +244,7 @@ Go:
     ''' </summary>
     Private Sub CurrName_EditValueChanged(sender As Object, e As EventArgs) Handles CurrName.EditValueChanged
         If CurrName.Text.Contains(" - ") = True Then
-            CurrName.Text = CurrName.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            CurrName.Text = CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         Else
             CurrName.Text = CurrName.Text & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         End If

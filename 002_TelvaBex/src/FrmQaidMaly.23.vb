@@ -63,9 +63,9 @@ Partial Public Class FrmQaidMaly
         ' recalculated for nothing.
         If rate IsNot Nothing AndAlso OBJ.ToDec(rate) <> OBJ.ToDec(CurrSarf.Text) Then
             CurrSarf.Text = OBJ.ToDec(rate, "n4")
-            ' Keeps the text before the first "-" and appends the new rate with four decimals, for
+            ' Keeps the text before the last " - " and appends the new rate with four decimals, for
             ' example "USD - 3.7600".
-            CurrName.Text = CurrName.Text.Split("-"c)(0) & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            CurrName.Text = If(CurrName.Text.Contains(" - "), CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")), CurrName.Text) & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
             CompleteQaidCurrencyChange()
         End If
     End Sub
@@ -113,7 +113,7 @@ Partial Public Class FrmQaidMaly
         ' Rebuilds the text as "name - rate" from CurrSarf. An existing suffix is replaced rather
         ' than appended a second time.
         If CurrName.Text.Contains(" - ") Then
-            CurrName.Text = CurrName.Text.Split("-"c)(0).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            CurrName.Text = CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         Else
             CurrName.Text = CurrName.Text & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
         End If
