@@ -42,6 +42,7 @@ Partial Public Class FrmCurrencyEsal
                         "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
                         "لم يتم تعديل السجل" & vbCrLf & ERR.Trim,
                         "FrmCurrencyEsal.SaveTblQaid", Me, Windows.Forms.MessageBoxIcon.Error)
+                    Exit Sub
                 End If
             Else
                 OBJ.SqlCommand("DELETE FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text) & "")
@@ -56,9 +57,9 @@ Partial Public Class FrmCurrencyEsal
             OBJ.SqlCommand("DELETE FROM TblQaid WHERE (DocumentID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & ") OR DocumentID=0")
             OBJ.SqlCommand("DELETE FROM TblQaidNo WHERE (DocumentID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & ") OR DocumentID=0")
             ERR = OBJ.AddNewRowByTableName("TblQaidNo", Me)
-            ' The new id is the highest QaidID saved by this user, so it depends on the row just
-            ' added being that user's newest.
-            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & User)
+            ' The new id is the highest QaidID with this header's SaveUser, so it depends on the row
+            ' just added being that user's newest.
+            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & OBJ.ToDec(SaveUser.Text))
             ' Stops before any line is written if the header could not be added or its id was not
             ' found.
             If ERR <> "" OrElse OBJ.ToDec(QaidID.Text) = 0 Then

@@ -51,6 +51,7 @@ Partial Public Class FrmEsalHajez
                 ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text), Me)
                 If ERR.Trim() <> "" Then
                     FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
+                    Exit Sub
                 End If
             Else
                 OBJ.SqlCommand("DELETE FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text) & "")
@@ -70,9 +71,9 @@ Partial Public Class FrmEsalHajez
 
 
             ERR = OBJ.AddNewRowByTableName("TblQaidNo", Me)
-            ' The new QaidID is taken as the highest one saved by this user. This assumes the same
-            ' user saves no other header between the insert and this read.
-            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & User)
+            ' The new QaidID is taken as the highest one with this header's SaveUser. This assumes the
+            ' same user saves no other header between the insert and this read.
+            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & OBJ.ToDec(SaveUser.Text))
             ' A QaidID of 0 counts as a failure even when no error text was returned.
             If ERR <> "" OrElse OBJ.ToDec(QaidID.Text) = 0 Then
                 FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & Microsoft.VisualBasic.vbCrLf & ERR.Trim(), "FrmEsalHajez.SaveTblQaid", Me, MessageBoxIcon.Error)
