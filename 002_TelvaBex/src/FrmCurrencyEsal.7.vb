@@ -132,6 +132,7 @@ Partial Public Class FrmCurrencyEsal
             If OBJ.ToDec(SaveUser.Text) = 0 Then SaveUser.Text = User
             ' Del is reset to 0 before writing. A new receipt also starts with DocumentWait set to
             ' 0.
+            Dim wasDeleted As Boolean = OBJ.ToDec(Del.Text) = 1
             Del.Text = 0 : If OBJ.ToDec(EsalID.Text) = 0 Then DocumentWait.Text = 0
 
             If EsalNote.Text.Trim = "" Then
@@ -183,7 +184,7 @@ Partial Public Class FrmCurrencyEsal
                     FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "خطأ في حفظ السجل" & vbNewLine & ERR.Trim(), "FrmCurrencyEsal.BtnSave_Click", Me, MessageBoxIcon.Error) : Return
                 Else
                     ERR = OBJ.AddNewRowByTableName("TblEsal", Me, False, Nothing)
-                    If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim(), "FrmCurrencyEsal.BtnSave_Click", Me, MessageBoxIcon.Error)
+                    If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim(), "FrmCurrencyEsal.BtnSave_Click", Me, MessageBoxIcon.Error) : Return
                     IsEsalSaved = True ' True OK Data Saved -->
 
                     Dim details As String = "الحساب المدين: [ " & TreeName_ma.Text & " ]  - الحساب الدائن: [ " & TreeName_da.Text & " ]  - القيمة: [ " & OBJ.ToDec(CurrEsalAlQema_da.Text, "0.000") & " ]  - البيان: [ " & EsalNote.Text.Trim() & " ]   "
@@ -209,7 +210,7 @@ Partial Public Class FrmCurrencyEsal
                     ERR = OBJ.SqlCommand("UPDATE TblEsal SET Del=0, EditUser=" & User & ", EditDate='" & Format(Now(), "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "', DeleteUser=NULL, DeleteDate=NULL, DeleteTime=NULL WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & "", False) : If ERR <> "" Then FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim(), "FrmCurrencyEsal.BtnSave_Click", Me, MessageBoxIcon.Error) : Return
 
                     Dim details As String = "الحساب المدين: [ " & TreeName_ma.Text & " ]  - القيمة المدينة: [ " & OBJ.ToDec(CurrEsalAlQema_ma.Text, "0.000") & " ]  - الحساب الدائن: [ " & TreeName_da.Text & " ]  - القيمة الدائنة: [ " & OBJ.ToDec(CurrEsalAlQema_da.Text, "0.000") & " ]  - البيان: [ " & EsalNote.Text.Trim() & " ]   "
-                    If OBJ.ToDec(Del.Text) = 1 Then
+                    If wasDeleted Then
                         Dim Ms As String = "إلغاء حذف [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(EsalID.Text) & " ]  إلى:- " & details & " عند الساعة: " & Now & "  " : SetUserHistory(DocumentType_Sheet, OBJ.ToDec(EsalID.Text), "إلغاء حذف إيصال", Ms)
                     Else
                         Dim Ms As String = "تعديل [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(EsalID.Text) & " ]  إلى:- " & details & " عند الساعة: " & Now & "  " : SetUserHistory(DocumentType_Sheet, OBJ.ToDec(EsalID.Text), "تعديل إيصال", Ms)

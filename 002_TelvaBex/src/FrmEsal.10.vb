@@ -170,6 +170,7 @@ Partial Public Class FrmEsal
             End If
 
             ' The row is saved as not deleted.
+            Dim WasDeleted As Boolean = OBJ.ToDec(Del.Text, Nothing) = 1
             Del.Text = 0
             ' New receipts always start out not waiting.
             If OBJ.ToDec(EsalID.Text, Nothing) = 0 Then DocumentWait.Text = 0
@@ -277,7 +278,7 @@ Partial Public Class FrmEsal
                 '---------------------------------------------------------------- User History ----------------------------------------------------------------------
                 Dim DebitAdditions As String
                 DebitAdditions = "الحساب المدين: [ " & TreeName_ma.Text & " ]  - الحساب الدائن: [ " & TreeName_da.Text & " ]  - القيمة: [ " & OBJ.ToDec(CurrEsalAlQema.Text, "0.000") & " ]  - الخصم: [ " & OBJ.ToDec(CurrEsalAlkhasm.Text, "0.000") & " ]  - البيان: [ " & EsalNote.Text.Trim & " ]   "
-                If OBJ.ToDec(Del.Text, Nothing) = 1 Then
+                If WasDeleted Then
                     Dim Des As String = "إلغاء حذف [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(EsalID.Text, Nothing) & " ]  إلى:- " & DebitAdditions & " عند الساعة: " & Now & "  "
                     SetUserHistory(DocumentType_Sheet, OBJ.ToDec(EsalID.Text, Nothing), "إلغاء حذف إيصال", Des)
                 Else
