@@ -352,12 +352,18 @@ Public Class FrmCurrencySarf
     FrmReport.HesabNum = ""
     FrmReport.reciver_number = ""
     FrmReport.ShowDialog()
+    FrmReport.docViewer.DocumentSource = Nothing
+    printableComponentLink.Dispose()
+    printingSystem.Dispose()
     SetUserHistory(0, 0, "طباعة العملات", "طباعة قائمة العملات  عند الساعة: " & Now & " ")
   End Sub
   ''' <summary>
   ''' Entering the system currency id resets the form instead of loading it.
   ''' </summary>
   Private Sub CurrID_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles CurrID.KeyDown
+    If e IsNot Nothing AndAlso e.KeyCode <> Keys.Enter Then
+      Exit Sub
+    End If
     If OBJ.ToDec(CurrID.Text, Nothing) = SysCurrID Then
       BtnNew_Click(Nothing, Nothing)
       Exit Sub
