@@ -190,6 +190,9 @@ Public Class FrmCustomerGroups
             FrmReport.HesabNum = ""
             FrmReport.reciver_number = ""
             FrmReport.ShowDialog()
+            FrmReport.docViewer.DocumentSource = Nothing
+            link1.Dispose()
+            printingSystem1.Dispose()
 
             SetUserHistory(0, 0, "طباعة مجموعات العملاء", "طباعة قائمة مجموعات العملاء  عند الساعة: " & Now & " ")
         End If
@@ -355,6 +358,6 @@ Public Class FrmCustomerGroups
     End Sub
 
     Private Sub CustomerEstehqaqDay_KeyPress(sender As Object, e As KeyPressEventArgs) Handles CustomerEstehqaqDay.KeyPress
-        OBJ.AllowDicemal(CustomerMaxMelsavel, e, 0)
+        OBJ.AllowDicemal(CustomerEstehqaqDay, e, 0)
     End Sub
 End Class
