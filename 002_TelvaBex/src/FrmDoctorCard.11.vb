@@ -106,7 +106,7 @@ Partial Public Class FrmDoctorCard
 
             Dim qry_rep As String
             qry_rep = "SELECT b.SaveDate AS VisitDate,* FROM TblSick a JOIN TblKhedma b ON a.SickNo =b.SickNo JOIN TblDoctor c ON b.DocNo =c.DocNo JOIN TblEiada d ON b.EiadaNo =d.EiadaNo WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND ISNULL(c.Del,0)<>1 AND ISNULL(d.Del,0)<>1 " & _
-                      "AND b.FatoraID=" & OBJ.ToDec(FatoraID.Text, Nothing) & " AND a.Del=0 "
+                      "AND b.FatoraID=" & OBJ.ToDec(FatoraID.Text, Nothing) & " AND ISNULL(a.Del,0)=0 "
             Dim dt As DataTable
             dt = OBJ.GetDataTable(qry_rep)
             If dt.Rows.Count = 0 Then
