@@ -158,14 +158,14 @@ Partial Public Class FrmDoctorCard
                 XtraMessageBox.Show("الرجاء اختيار الطبيب أولاً", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return
             End If
-            Dim F As New FrmDoctorCardVisits
+            Using F As New FrmDoctorCardVisits
             F.SelectedEiadaNo = OBJ.ToDec(EiadaNo.Text, Nothing)
             F.SelectedDocNo = OBJ.ToDec(DocNo.Text, Nothing)
             F.SelectedDocName = DocName.Text.Trim
             If F.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
                 LoadVisitFromVisitsList(F.ReturnedSickNo, F.ReturnedFatoraID)
             End If
-            F.Dispose()
+            End Using
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmDoctorCard.BtnShowVisits_Click", Me, ex.Message, Windows.Forms.MessageBoxIcon.Exclamation, "")
         End Try
@@ -269,9 +269,9 @@ Partial Public Class FrmDoctorCard
                                          "FROM TblEiadaType a JOIN TblEiada b ON a.EiadaTypeNo=b.EiadaTypeNo " &
                                          "WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND EiadaNo=" & OBJ.ToDec(EiadaNo.Text, Nothing)
                     Dim DT = OBJ.GetDataTable(SqlQ)
-                    ' With no live clinic type row, nothing opens and Using still disposes the
-                    ' form.
-                    If DT.Rows.Count = 0 Then Return
+                    ' With a clinic chosen but no live clinic type row, nothing opens and Using
+                    ' still disposes the form.
+                    If DT.Rows.Count = 0 AndAlso OBJ.ToDec(EiadaNo.Text, Nothing) <> 0 Then Return
                     ' Clinic and doctor are passed only when a clinic is chosen. Otherwise the
                     ' invoice form keeps its own defaults.
                     If OBJ.ToDec(EiadaNo.Text, Nothing) <> 0 Then
