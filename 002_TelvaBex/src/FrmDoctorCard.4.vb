@@ -278,14 +278,18 @@ Partial Class FrmDoctorCard
                 ReturnToMyPatients(Nothing, EventArgs.Empty)
                 If ShowingPatient Then Return
             End If
-            Dim admission = WorkspaceQuery(
+            Dim patientNo As Long
+            Dim clinicNo As Long
+            Dim doctorNo As Long
+            Using admission = WorkspaceQuery(
                 "SELECT SickNo,EiadaNo,DocNo FROM dbo.TblEwa WHERE EnterNo=@enter AND ISNULL(Del,0)<>1",
                 WorkspaceId("@enter", enterNo))
-            If admission.Rows.Count <> 1 Then Throw New InvalidOperationException("ملف الدخول غير موجود.")
-            Dim patientNo As Long = CLng(OBJ.ToDec(admission.Rows(0)("SickNo"), Nothing))
-            Dim clinicNo As Long = CLng(OBJ.ToDec(admission.Rows(0)("EiadaNo"), Nothing))
-            Dim doctorNo As Long = If(WorkspaceSession.LinkedDoctorNo > 0, WorkspaceSession.LinkedDoctorNo,
-                                      CLng(OBJ.ToDec(admission.Rows(0)("DocNo"), Nothing)))
+                If admission.Rows.Count <> 1 Then Throw New InvalidOperationException("ملف الدخول غير موجود.")
+                patientNo = CLng(OBJ.ToDec(admission.Rows(0)("SickNo"), Nothing))
+                clinicNo = CLng(OBJ.ToDec(admission.Rows(0)("EiadaNo"), Nothing))
+                doctorNo = If(WorkspaceSession.LinkedDoctorNo > 0, WorkspaceSession.LinkedDoctorNo,
+                              CLng(OBJ.ToDec(admission.Rows(0)("DocNo"), Nothing)))
+            End Using
             EiadaNo.Text = clinicNo.ToString(CultureInfo.InvariantCulture)
             DocNo.Text = doctorNo.ToString(CultureInfo.InvariantCulture)
             ' This needs ShowingPatient to be False, which the return above ensures.
