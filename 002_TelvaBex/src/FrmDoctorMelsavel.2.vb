@@ -185,6 +185,7 @@ Partial Public Class FrmDoctorMelsavel
             Dim qaidIds As String = "SELECT a.QaidID" _
                 & " FROM TblKhedma a JOIN TblFatoraHaraka b ON a.FatoraID=b.FatoraID" _
                 & " WHERE a.VisitFatra=N'" & v_fatra & "' AND a.SaveDate ='" & Format(dat, "yyyy-MM-dd") & "'  " + where0 & " AND a.Del<>1" _
+                & " AND b.EiadaNo IN (SELECT EiadaNo FROM TblEiada WHERE EiadaName=@EiadaName)" _
                 & " AND (b.HideRow=0 OR b.HideRow IS NULL)"
 
             ' The net is debit minus credit, shown without sign to three decimals: da 100 and ma
@@ -192,7 +193,12 @@ Partial Public Class FrmDoctorMelsavel
             Dim sq As String = "SELECT FORMAT(ABS(SUM(da-ma)),'n3') AS Alsafy" _
             & " FROM TblQaid WHERE TreeID=" & tree_id & " AND Del<>1 AND QaidID IN (" & qaidIds & ")"
 
-            MyDt.Rows(i)("Alsafy") = OBJ.GetValue(sq, "Alsafy")
+            ' The row's clinic name is passed as a parameter.
+            Using con As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sq, con)
+                cmd.Parameters.AddWithValue("@EiadaName", MyDt.Rows(i)("EiadaName").ToString)
+                con.Open()
+                MyDt.Rows(i)("Alsafy") = Convert.ToString(cmd.ExecuteScalar())
+            End Using
         Next
 
         GridControl1.DataSource = MyDt
