@@ -117,9 +117,9 @@ Partial Public Class FrmDoctorMelsavel
     Private Sub EiadaTypeName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles EiadaTypeName.ButtonClick
         If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
-            ' The clear button is routed through the Delete-key path. The mark lets the Click that
+            ' The clear button clears the name and number. The mark lets the Click that
             ' follows be ignored, so the search dialog does not open.
-            EiadaTypeName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
+            EiadaTypeName.Text = "" : EiadaTypeNo.Text = ""
             Return
         End If
         Dim frm = New FrmSearch
@@ -163,7 +163,7 @@ Partial Public Class FrmDoctorMelsavel
     Private Sub EiadaName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles EiadaName.ButtonClick
         If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
-            EiadaName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
+            EiadaName.Text = "" : EiadaNo.Text = ""
             Return
         End If
         ' Departments are listed only within a chosen type.
@@ -201,7 +201,7 @@ Partial Public Class FrmDoctorMelsavel
     Private Sub DocName_ButtonClick(sender As Object, e As ButtonPressedEventArgs) Handles DocName.ButtonClick
         If VelratoComboBoxEditDeleteSupport.IsDeleteButton(e) Then
             VelratoComboBoxEditDeleteSupport.MarkDeleteButtonClick(sender)
-            DocName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
+            DocName.Text = "" : DocNo.Text = ""
             Return
         End If
         ' Doctors are listed only within a chosen department.
