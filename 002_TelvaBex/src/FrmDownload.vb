@@ -17,6 +17,8 @@ Public Class FrmDownload
     Private _installerMode As Boolean
     Private _deltaMode As Boolean
     Private _updateReady As Boolean
+    Private ReadOnly speedTimer As New Stopwatch()
+    Private speedStartBytes As Long
 
     Public Property ExpectedVersion As Version
     Public Property Offer As SilaClientUpdateOffer
@@ -53,7 +55,12 @@ Public Class FrmDownload
 
     Private Sub client_ProgressChanged(senderValue As Object, e As DownloadProgressChangedEventArgs)
         Try
-            lbl_speed.Text = $"{(e.BytesReceived / 1024).ToString("00")} Kb/s"
+            If Not speedTimer.IsRunning Then
+                speedStartBytes = e.BytesReceived
+                speedTimer.Start()
+            End If
+            Dim elapsedSeconds = Math.Max(speedTimer.Elapsed.TotalSeconds, 0.001)
+            lbl_speed.Text = $"{((e.BytesReceived - speedStartBytes) / 1024 / elapsedSeconds).ToString("00")} Kb/s"
             ProgressBarControl1.EditValue = e.ProgressPercentage
             ProgressBarControl1.Update()
             lbl_downloaded.Text = $"{(e.BytesReceived / 1024 / 1024).ToString("00")} MB's   /   {(e.TotalBytesToReceive / 1024 / 1024).ToString("00")} MB's"
