@@ -10,6 +10,7 @@ Partial Public Class FrmEsal
         Dim strSql As Object
         ' With no receipt number or document type, the grid is cleared and no query runs.
         If esalNumber = 0 OrElse docType = 0 Then
+            Interlocked.Increment(EsalGridLoadVersion)
             GridControl2.DataSource = Nothing
             Return
         End If
