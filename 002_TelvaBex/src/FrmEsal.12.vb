@@ -53,7 +53,7 @@ Partial Public Class FrmEsal
                                 ElseIf FormType_Number = 9 Then ' Payment يمنع اظهار البيانات لشجرة الحسابات المدين فقط للمستخدم
                                     Dim FindtreeKhazena = "SELECT TOP(1) TreeID_da FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & ""
                                     Dim khazena = OBJ.ToDec(OBJ.GetValue(FindtreeKhazena, "TreeID_da"))
-                                    If OBJ.ToDec(UserDr("KhazenaID")) = khazena Then
+                                    If OBJ.ToDec(UserDr("KhazenaID")) <> khazena Then
                                         XtraMessageBox.Show("لا يمكن عرض هذا المستند, الرجاء التحقق من الصلاحيات والأمان", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                         Exit Sub
                                     End If
@@ -292,6 +292,9 @@ Partial Public Class FrmEsal
             EsalID_KeyDown(Nothing, Nothing)
             BtnPrev.Enabled = True
         Catch ex As Exception
+            BtnPrev.Enabled = True
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
+                                            ex, "FrmEsal.BtnPrev_Click", Me, ex.Message, "")
         End Try
     End Sub
 

@@ -239,7 +239,7 @@ PrintNow:
         SkipSetNisba = True
         ' This check applies only to users with ShowHideTree = 0, and only when either account on
         ' the receipt is hidden. Form 21 allows the receipt only if the user's KhazenaID equals
-        ' TreeID_ma. Form 22 refuses it if the user's KhazenaID equals TreeID_da.
+        ' TreeID_ma. Form 22 allows it only if the user's KhazenaID equals TreeID_da.
         If Not IsNothing(UserDr) AndAlso UserDr("ShowHideTree") = 0 Then
             Dim SQLSTR0 As String = "SELECT HideTree FROM TblTree WHERE TreeID=( SELECT TOP(1) TreeID_ma FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & " )"
             Dim SQLSTR1 As String = "SELECT HideTree FROM TblTree WHERE TreeID=( SELECT TOP(1) TreeID_da FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & " )"
@@ -256,7 +256,7 @@ PrintNow:
                 ElseIf FormType_Number = 22 Then
                     Dim SqlSTR2 As String = "SELECT TOP(1) TreeID_da FROM TblEsal a WHERE EsalID=" & EsalID.Text & "  AND DocumentType=" & DocumentType_Sheet & ""
                     Dim TreeID_da As Object = OBJ.ToDec(OBJ.GetValue(SqlSTR2, "TreeID_da"))
-                    If OBJ.ToDec(UserDr("KhazenaID")) = TreeID_da Then
+                    If OBJ.ToDec(UserDr("KhazenaID")) <> TreeID_da Then
                         XtraMessageBox.Show("لا يمكن عرض هذا المستند, الرجاء التحقق من الصلاحيات والأمان", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Return False
                     End If
                 End If

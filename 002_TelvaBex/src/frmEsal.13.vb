@@ -44,7 +44,9 @@ Partial Public Class FrmEsal
             BtnNext.Enabled = True
 
         Catch ex As Exception
-
+            BtnNext.Enabled = True
+            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.",
+                                            ex, "FrmEsal.BtnNext_Click", Me, ex.Message, "")
         End Try
 
     End Sub
