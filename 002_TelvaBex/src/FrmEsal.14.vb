@@ -212,19 +212,26 @@ Partial Public Class FrmEsal
                 CurrencyIDForAccount = TempFrmSearchTree_ma.TreeCurrID
             End If
             If Not IsNothing(CurrencyIDForAccount) Then
+                Dim previousCurrID As String = CurrID.Text
+                Dim previousCurrName As String = CurrName.Text
                 CurrID.Text = CurrencyIDForAccount.Value
                 Dim rate As Object = OBJ.ToDec(OBJ.GetValue("SELECT CurrSarf FROM TblCurrency WHERE CurrID=" & OBJ.ToDec(CurrID.Text, Nothing), "CurrSarf"), "n4")
                 Dim currencyName As String = GetStaticCurrencyName(CurrID.Text)
-                CurrName.Text = currencyName & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+                CurrName.Text = currencyName & " - " & OBJ.ToDec(rate, "n4")
                 If Not IsSystemCurrency(CurrID.Text) Then
                     rate = ResolveDocumentCurrencyRate(Me, CurrID.Text, CurrName.Text, CDec(OBJ.ToDec(rate, Nothing)), False)
                     ' Nothing from the rate prompt ends the handler before CurrSarf and the
                     ' balances are updated.
-                    If IsNothing(rate) Then Exit Sub
+                    If IsNothing(rate) Then
+                        CurrID.Text = previousCurrID
+                        CurrName.Text = previousCurrName
+                        Exit Sub
+                    End If
                 Else
                     rate = 1
                 End If
                 CurrSarf.Text = OBJ.ToDec(rate, "n4")
+                CurrName.Text = currencyName & " - " & OBJ.ToDec(rate, "n4")
             End If
             ' The credit side is filled from the user's KhazenaID only while it is still empty.
             If Not IsNothing(UserDr) AndAlso OBJ.ToDec(UserDr("KhazenaID"), Nothing) <> 0 AndAlso OBJ.ToDec(TreeID_da.Text, Nothing) = 0 Then
