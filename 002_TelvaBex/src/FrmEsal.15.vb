@@ -117,20 +117,22 @@ Partial Public Class FrmEsal
                 End If
             End If
             If IsNothing(SelectedTreeCurrID) = False Then
+                Dim PrevCurrID As String = CurrID.Text : Dim PrevCurrName As String = CurrName.Text
                 CurrID.Text = SelectedTreeCurrID.Value
                 Dim NewCurrSarf As Object = OBJ.ToDec(OBJ.GetValue("SELECT CurrSarf FROM TblCurrency WHERE CurrID=" & OBJ.ToDec(CurrID.Text), "CurrSarf"), "n4")
                 Dim StaticCurrName As String = GetStaticCurrencyName(CurrID.Text)
-                CurrName.Text = StaticCurrName & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+                CurrName.Text = StaticCurrName & " - " & OBJ.ToDec(NewCurrSarf, "n4")
                 If IsSystemCurrency(CurrID.Text) = False Then
-                    ' A Nothing result aborts here. CurrID and CurrName are already changed at
-                    ' this point, while CurrSarf keeps its previous value.
+                    ' A Nothing result restores the previous CurrID and CurrName and aborts
+                    ' here, while CurrSarf keeps its previous value.
                     NewCurrSarf = ResolveDocumentCurrencyRate(Me, CurrID.Text, CurrName.Text, OBJ.ToDec(NewCurrSarf), False)
-                    If IsNothing(NewCurrSarf) Then Exit Sub
+                    If IsNothing(NewCurrSarf) Then CurrID.Text = PrevCurrID : CurrName.Text = PrevCurrName : Exit Sub
                 Else
                     ' The system currency always has a rate of 1, and no rate is looked up for it.
                     NewCurrSarf = 1
                 End If
                 CurrSarf.Text = OBJ.ToDec(NewCurrSarf, "n4")
+                CurrName.Text = StaticCurrName & " - " & OBJ.ToDec(NewCurrSarf, "n4")
             End If
 
             ' The user's cashbox is filled in only when the user has one and the TreeID_ma side is
