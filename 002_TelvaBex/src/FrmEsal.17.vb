@@ -330,7 +330,7 @@ Partial Public Class FrmEsal
 
         Dim NewAmalName = GarmetraAmalName.Text.Trim
         ' The change is logged only for a receipt that already has an ID.
-        If OBJ.ToDec(EsalID.Text) <> 0 Then
+        If OBJ.ToDec(EsalID.Text) <> 0 AndAlso NewAmalName <> TempOldValue Then
             Dim AlertMsg = "تعديل أمر العمل في [ " & LblTitel.Text & " ] " &
                            "رقم: [ " & OBJ.ToDec(EsalID.Text) & " ]  " &
                            "من: [ " & TempOldValue & " ] " &
