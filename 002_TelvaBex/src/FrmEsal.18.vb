@@ -225,6 +225,7 @@ Partial Public Class FrmEsal
 
             If ERR.Trim <> "" Then
                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال الحذف. أعد فتح المستند للتحقق من حالته وصلاحيتك قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.DeleteEsalAndFatora", Me, ERR, "")
+                Return
             End If
 
             Dim UserNotesAdd As String
