@@ -39,7 +39,7 @@ Partial Public Class FrmEsal
         Dim SqlP As String = "SELECT " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_ma", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma)") & " AS TreeName_ma, " & VelratoPartyLinkService.AccountDisplaySql("a.TreeID_da", "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da)") & " AS TreeName_da, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_ma) AS TreeCostName_ma, (SELECT TreeCostName FROM TblTreeCost WHERE TreeCostID=a.TreeCostID_da) AS TreeCostName_da, (SELECT ProjectName FROM TblProject WHERE ProjectID=a.ProjectID) AS ProjectName, (SELECT BranchName FROM TblBranch WHERE BranchID=a.BranchID) AS BranchName, (SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=CASE WHEN ISNULL(a.CurrID,0)=0 THEN " & CLng(SysCurrID).ToString(Globalization.CultureInfo.InvariantCulture) & " ELSE a.CurrID END) AS __VelratoBalanceCurrencyName, s.DocumentType AS __VelratoReceiptType, a.* FROM TblEsal a INNER JOIN TblSheet s ON s.SheetID=a.DocumentType WHERE a.EsalID=" & EsalID.ToString(Globalization.CultureInfo.InvariantCulture) & " AND a.DocumentType=" & DocumentType.ToString(Globalization.CultureInfo.InvariantCulture)
         Dim Dr As DataTable = Await VelratoReadOnlyDataLoader.ExecuteCapturedDataTableAsync(SqlP, CompanySource)
 
-        If IsNothing(Dr) OrElse Dr.Rows.Count = 0 Then Exit Sub
+        If IsNothing(Dr) OrElse Dr.Rows.Count = 0 Then Rpt.Dispose() : Exit Sub
 
         ' Checks the loaded row against the captured user, form type and company. This catches a
         ' receipt that changed or went out of scope during the load.
@@ -65,7 +65,10 @@ Partial Public Class FrmEsal
         End If
         ' LogoSetting 0, 1 and 2 align the logo centre, right and left. Any other value keeps the
         ' layout's alignment.
-        Rpt.Logo.ImageUrl = Application.StartupPath & "\rsc\" & ImagePath : Rpt.Parameters("FatoraTitel").Value = FatoraTitel : Rpt.Parameters("FatoraSubTitel").Value = FatoraSubTitel : Rpt.Parameters("Adress").Value = Adress : Rpt.Parameters("FatoraTitel_2").Value = FatoraTitel_2 : Rpt.Parameters("FatoraSubTitel_2").Value = FatoraSubTitel_2 : Rpt.Parameters("Adress_2").Value = Adress_2 : Rpt.Parameters("Note").Value = Note : If LogoSetting = 0 Then Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter Else If LogoSetting = 1 Then Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight Else If LogoSetting = 2 Then Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleLeft
+        Rpt.Logo.ImageUrl = Application.StartupPath & "\rsc\" & ImagePath : Rpt.Parameters("FatoraTitel").Value = FatoraTitel : Rpt.Parameters("FatoraSubTitel").Value = FatoraSubTitel : Rpt.Parameters("Adress").Value = Adress : Rpt.Parameters("FatoraTitel_2").Value = FatoraTitel_2 : Rpt.Parameters("FatoraSubTitel_2").Value = FatoraSubTitel_2 : Rpt.Parameters("Adress_2").Value = Adress_2 : Rpt.Parameters("Note").Value = Note
+        If LogoSetting <> "" Then
+            If LogoSetting = 0 Then Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter Else If LogoSetting = 1 Then Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight Else If LogoSetting = 2 Then Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleLeft
+        End If
 
         Dim UserSing As String = Convert.ToString(VelratoReadOnlyDataLoader.ExecuteScalar("SELECT UserSingPath FROM TblUser WHERE UserNo=" & CLng(User).ToString(Globalization.CultureInfo.InvariantCulture)))
         Rpt.UserSingImage.ImageUrl = Application.StartupPath & "\rsc\" & UserSing
