@@ -69,6 +69,7 @@ Partial Public Class FrmEsal
                         Me,
                         ERR,
                         "")
+                    Exit Sub
                 End If
             Else
                 ' The header row is gone, so drop any lines left under that QaidID and reset it to
@@ -87,8 +88,8 @@ Partial Public Class FrmEsal
             OBJ.SqlCommand("DELETE FROM TblQaidNo WHERE (DocumentID=" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet & ") OR DocumentID=0", False)
 
             ERR = OBJ.AddNewRowByTableName("TblQaidNo", Me, False, Nothing)
-            ' The new QaidID is read back as the highest QaidID saved by the current user.
-            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & User)
+            ' The new QaidID is read back as the highest QaidID stored under this header's SaveUser.
+            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & OBJ.ToDec(SaveUser.Text, Nothing))
             ' A zero id means no header was found, so stop before writing lines that would have no
             ' header.
             If ERR <> "" OrElse OBJ.ToDec(QaidID.Text, Nothing) = 0 Then
@@ -202,7 +203,7 @@ Partial Public Class FrmEsal
                     {"Del", OBJ.ToDec(Del.Text, Nothing)}
                     }, New String() {QaidDimensions, EnterNoText})
 
-                ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo1)
+                ERR = ERR & OBJ.AddFieldRow("TblQaid", SaveConvertInfo1)
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
@@ -261,7 +262,7 @@ Partial Public Class FrmEsal
                     }, New String() {QaidDimensions, EnterNoText})
 
 
-                ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo3)
+                ERR = ERR & OBJ.AddFieldRow("TblQaid", SaveConvertInfo3)
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
@@ -324,7 +325,7 @@ Partial Public Class FrmEsal
                     }, New String() {QaidDimensions})
 
 
-                ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo1)
+                ERR = ERR & OBJ.AddFieldRow("TblQaid", SaveConvertInfo1)
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
@@ -379,7 +380,7 @@ Partial Public Class FrmEsal
                     }, New String() {QaidDimensions})
 
 
-                ERR = OBJ.AddFieldRow("TblQaid", SaveConvertInfo3)
+                ERR = ERR & OBJ.AddFieldRow("TblQaid", SaveConvertInfo3)
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowFailure(
                         "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.",
