@@ -71,7 +71,12 @@ Partial Public Class FrmEsal
         FatoraID.Text = OBJ.ToDec(TempFatoraID)
         FatoraType.Text = OBJ.ToDec(TempFatoraType)
         FatoraMasrofID.Text = OBJ.ToDec(TempFatoraMasrofID)
-        RaiseLevelToSource()
+        Try
+            RaiseLevelToSource()
+        Catch ex As Exception
+            _fastSaveFallbackReason = ex.GetBaseException.Message
+            Return False
+        End Try
         ItemID.Text = OBJ.ToDec(TempItemID)
         SaveUser.Text = User
         SaveDate.Text = Format(Now, SysDateFormat)
@@ -258,6 +263,7 @@ Partial Public Class FrmEsal
             If SourceLevel > editorClearance Then SourceLevel = editorClearance
             If SourceLevel > ClassificationEditor.Level Then ClassificationEditor.Level = SourceLevel
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+            Throw
         End Try
     End Sub
 
