@@ -79,6 +79,8 @@ Partial Public Class FrmEsalHajez
                 CustomerMaxMelsavel.Text = ""
             ElseIf FormType_Number = 22 Then
                 MobileNo.Text = ""
+                TreeMobile1.Text = ""
+                TreeNote.Text = ""
                 CustomerMaxMelsavel.Text = ""
             End If
         End If
@@ -285,6 +287,8 @@ Partial Public Class FrmEsalHajez
             TreeID_da.Text = ""
             If FormType_Number = 21 Then
                 MobileNo.Text = ""
+                TreeMobile1.Text = ""
+                TreeNote.Text = ""
                 CustomerMaxMelsavel.Text = ""
             ElseIf FormType_Number = 22 Then
                 MobileNo.Text = ""
