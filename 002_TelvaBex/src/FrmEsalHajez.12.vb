@@ -204,6 +204,8 @@ Partial Public Class FrmEsalHajez
         If Not IsNothing(DT) AndAlso DT.Rows.Count > 0 Then
             DocumentType = OBJ.ToDec(DT.Rows(0)("DocumentType"))
             SarfEsalID = OBJ.ToDec(DT.Rows(0)("EsalID"))
+        Else
+            SarfEsalID = 0
         End If
         ' For booking type index 0 with a linked payment receipt, that receipt opens non-modally.
         ' Otherwise a new payment receipt opens pre-filled from this booking.
