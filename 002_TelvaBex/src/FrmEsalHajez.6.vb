@@ -108,6 +108,7 @@ Partial Public Class FrmEsalHajez
         End If
         ' Every save clears the deleted and waiting flags. An edit also clears Del and the delete
         ' stamps in TblEsal below.
+        Dim WasDeleted As Boolean = OBJ.ToDec(Del.Text) = 1
         Del.Text = 0
         DocumentWait.Text = 0
         If OBJ.ToDec(WelvezoReturnQaidID.Text) = 0 Then
@@ -258,7 +259,7 @@ Partial Public Class FrmEsalHajez
             OBJ.SqlCommand("UPDATE  TblEsal SET EsalPrinted=0 WHERE Del<>1 AND EsalID=" & OBJ.ToDec(EsalID.Text) & " AND DocumentType=" & DocumentType_Sheet & "", False)
 
             Dim ShabkatArsheed As String = "الحساب المدين: [ " & TreeName_ma.Text & " ]  - الحساب الدائن: [ " & TreeName_da.Text & " ]  - القيمة: [ " & OBJ.ToDec(EsalAlQema.Text, "0.000") & " ]  - الخصم: [ " & OBJ.ToDec(EsalAlkhasm.Text, "0.000") & " ]  - البيان: [ " & EsalNote.Text.Trim & " ]   "
-            If OBJ.ToDec(Del.Text) = 1 Then
+            If WasDeleted Then
                 Dim BayanTaded As String = "إلغاء حذف [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(EsalID.Text) & " ]  إلى:- " & ShabkatArsheed & " عند الساعة: " & Now & "  "
                 SetUserHistory(DocumentType_Sheet, OBJ.ToDec(EsalID.Text), "إلغاء حذف إيصال", BayanTaded)
             Else
