@@ -232,6 +232,8 @@ Partial Public Class FrmCurrencyEsal
             EsalID_KeyDown(Nothing, Nothing, False)
             BtnPrev.Enabled = True
         Catch ex As Exception
+            BtnPrev.Enabled = True
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -265,6 +267,8 @@ Partial Public Class FrmCurrencyEsal
             EsalID_KeyDown(Nothing, Nothing, False)
             BtnNext.Enabled = True
         Catch ex As Exception
+            BtnNext.Enabled = True
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 

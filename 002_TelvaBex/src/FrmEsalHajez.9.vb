@@ -179,7 +179,8 @@ Partial Public Class FrmEsalHajez
             EsalID_KeyDown(Nothing, Nothing, False)
             BtnPrev.Enabled = True
         Catch ex As Exception
-
+            BtnPrev.Enabled = True
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
     Private Sub BtnNext_Click(sender As Object, e As EventArgs) Handles BtnNext.Click
@@ -211,7 +212,8 @@ Partial Public Class FrmEsalHajez
             EsalID_KeyDown(Nothing, Nothing, False)
             BtnNext.Enabled = True
         Catch ex As Exception
-
+            BtnNext.Enabled = True
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -234,6 +236,8 @@ Partial Public Class FrmEsalHajez
         AlqemaText.Text = OBJ.NumericStrings(OBJ.ToDec(EsalAlQema.Text), SysCurrName, "جزء")
     End Sub
     Private Sub CurrEsalAlkhasm_TextChanged(sender As Object, e As EventArgs) Handles EsalAlkhasm.TextChanged
+        ' While the user is typing, the Leave handler formats the value instead.
+        If EsalAlkhasm.ContainsFocus Then Exit Sub
         ' Multiplying by 1 keeps the value. This only reformats the text to three decimals.
         EsalAlkhasm.Text = OBJ.ToDec(OBJ.ToDec(EsalAlkhasm.Text) * OBJ.ToDec(1), "n3")
     End Sub
