@@ -334,6 +334,7 @@ Partial Class FrmExam
         '
         Me.SideRight.BorderThickness = 0
         Me.SideRight.Controls.Add(Me.Group_2)
+        Me.SideRight.Controls.Add(Me.GroupLab)
         Me.SideRight.Controls.Add(Me.Group_1)
         Me.SideRight.Dock = System.Windows.Forms.DockStyle.Left
         Me.SideRight.Location = New System.Drawing.Point(0, 0)
