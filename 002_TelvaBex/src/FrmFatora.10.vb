@@ -238,6 +238,9 @@ Partial Public Class FrmFatora
                     ' ApplyInvoiceSnapshotRead can supply it.
                     For Each loadedTable As DataTable In rowData.Tables
                         loadedTable.ExtendedProperties("InvoiceDocumentSnapshot") = snapshot
+                        If manufacturingOutput IsNot Nothing Then
+                            loadedTable.ExtendedProperties("ManufacturingOutput") = manufacturingOutput
+                        End If
                         If manufacturingBatchDocument IsNot Nothing Then
                             loadedTable.ExtendedProperties("ManufacturingBatchDocument") = manufacturingBatchDocument
                             loadedTable.ExtendedProperties("ManufacturingOutputNames") = manufacturingOutput
