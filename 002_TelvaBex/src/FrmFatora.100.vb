@@ -88,6 +88,7 @@ Partial Public Class FrmFatora
 
                 ' There is one combined message after all units, not one per unit.
                 If Not ERR.Trim = "" Then ShowWriterRefusal("FrmFatora.UpdateGridFirstSalePriceFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
+                If Not IsCurrentGridPriceOperation(BillID, BillType, TempItemID) Then Exit Function
             End If
         End If
 
