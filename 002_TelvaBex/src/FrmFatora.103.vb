@@ -94,12 +94,12 @@ Partial Public Class FrmFatora
         End If
 
         Try
-            Await Task.Run(Async Sub()
+            Await Task.Run(Async Function()
                                    Await ExceuteOnlyAsync(cmd:="UPDATE TblFatoraHaraka SET StoreID=" & newStoreID & " WHERE IDNumber=" & lineID &
                                                               " AND FatoraID=" & FatoraIDValue & " AND DocumentType=" & DocumentTypeValue &
                                                               " AND ISNULL(IsEntajRow,0)<>1",
                                                           IsDocumentLine:=True, IDNumber:=lineID, FatoraID:=FatoraIDValue)
-                               End Sub)
+                               End Function)
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailure("لم يُعدَّل مخزن الصنف: " & ex.GetBaseException.Message, ex, "FrmFatora.UpdateGridLineStoreFromUserAsync", Me, ex.GetBaseException.Message, "")
             Exit Function
