@@ -30,10 +30,10 @@ Partial Public Class FrmFatora
         End If
         MarkInvoiceEntryGap("header-total-barrier")
 
-        ' An existing integrated expense document is committed in one atomic call and skips every
-        ' step below. A failure surfaces as InvoiceSaveReportedException.
+        ' An existing integrated expense document is committed in one atomic call when UpdateData
+        ' is set, and skips every step below. A failure surfaces as InvoiceSaveReportedException.
         If IsIntegratedExpenseDocument AndAlso OBJ.ToDec(FatoraID.Text) > 0 Then
-            If Not CommitInvoiceDocumentAtomic(TempDocumentWait, False, Nothing, Nothing) Then
+            If UpdateData AndAlso Not CommitInvoiceDocumentAtomic(TempDocumentWait, False, Nothing, Nothing) Then
                 Throw New InvoiceSaveReportedException()
             End If
             Exit Function
@@ -317,8 +317,9 @@ Partial Public Class FrmFatora
 
             ' A zero production unit quantity defaults to 1 and does not mark the form dirty.
             If OBJ.ToDec(EntajUnitKmia.Text) = 0 Then
+                Dim KeepDirty As Boolean = is_Dirty
                 EntajUnitKmia.Text = 1
-                is_Dirty = False
+                is_Dirty = KeepDirty
             End If
 
             ' The hidden production line is updated by its IDNumber. Sar is CurrSar times the
