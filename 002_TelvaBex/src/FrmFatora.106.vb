@@ -31,6 +31,7 @@ Public Partial Class FrmFatora
             Dim TempCurrFatoraAlbaqy = OBJ.ToDec(CurrFatoraAlbaqy.Text, Nothing)
 
             Dim ItemCost As String = ""
+            Dim NewCurrSar As String = "CurrSar"
             ' For these form types, ItemCost is the local price per base unit. A null or zero
             ' UnitKmia counts as 1. CurrSar 10 at rate 3.75 with UnitKmia 12 gives 3.125.
             If TempFormType = 2 Or TempFormType = 5 Or TempFormType = 17 Or TempFormType = 13 Or TempFormType = 18 Or TempFormType = 16 Then
@@ -43,14 +44,16 @@ Public Partial Class FrmFatora
                 ' gives a Sum of 150.
                 If TempOldCurrSarf <> Nothing AndAlso TempCurrID = SysCurrID Then
                     ItemCost = ", CurrSar=(CurrSar*" & OBJ.ToDec(TempOldCurrSarf, Nothing) & "), Sum=FatoraKmia*(CurrSar*" & OBJ.ToDec(TempOldCurrSarf, Nothing) & ")"
+                    NewCurrSar = "(CurrSar*" & OBJ.ToDec(TempOldCurrSarf, Nothing) & ")"
                 ElseIf TempOldCurrSarf <> Nothing AndAlso TempCurrID <> SysCurrID Then
                     ' Moving to a non-system currency divides by the new rate instead. At a
                     ' rate of 3.75, CurrSar 37.5 becomes 10.
                     ItemCost = ", CurrSar=(CurrSar/" & CurrSarf & "), Sum=FatoraKmia*(CurrSar/" & CurrSarf & ")"
+                    NewCurrSar = "(CurrSar/" & CurrSarf & ")"
                 End If
             End If
 
-            Dim SQL As String = "UPDATE TblFatoraHaraka SET CurrID=" & TempCurrID & ", CurrSarf=" & CurrSarf & ", Sar=(CurrSar*" & CurrSarf & ") " & ItemCost & "  WHERE FatoraID=" & TempFatoraID & "  AND DocumentType=" & TempDoucmentType & " "
+            Dim SQL As String = "UPDATE TblFatoraHaraka SET CurrID=" & TempCurrID & ", CurrSarf=" & CurrSarf & ", Sar=(" & NewCurrSar & "*" & CurrSarf & ") " & ItemCost & "  WHERE FatoraID=" & TempFatoraID & "  AND DocumentType=" & TempDoucmentType & " "
             ' Clears ItemAledafat on every line of the document once prices have been
             ' rewritten.
             Dim ResetManualAllocationSql = "UPDATE TblFatoraHaraka SET ItemAledafat=NULL WHERE FatoraID=" & TempFatoraID & "  AND DocumentType=" & TempDoucmentType & " "
@@ -226,12 +229,13 @@ Public Partial Class FrmFatora
         ' Runs on a pool thread with its own clsOBJ, so the form's OBJ connection is not used.
         Await Task.Run(Sub()
                            Using IsolatedOBJ As New clsOBJ()
-                               ' The flag is written only if some row of the document still
-                               ' matches at least one of the loaded header values.
+                               ' The flag is written only if the document's header still
+                               ' matches every one of the loaded header values.
                                Using command = IsolatedOBJ.CreateParameterizedCommand(
                                    "UPDATE TblFatoraHaraka SET [Printed]=@Printed WHERE [FatoraID]=@FatoraID AND [DocumentType]=@DocumentType " &
-                                   "AND EXISTS (SELECT 1 FROM TblFatoraHaraka WHERE [FatoraID]=@FatoraID AND [DocumentType]=@DocumentType " &
-                                   "AND ([SaveUser]=@SaveUser OR [QaidID]=@QaidID OR [DocumentWait]=@DocumentWait OR [EditDate]=@EditDate OR [EditTime]=@EditTime))",
+                                   "AND EXISTS (SELECT 1 FROM TblFatora WHERE [FatoraID]=@FatoraID AND [DocumentType]=@DocumentType " &
+                                   "AND (ISNULL([SaveUser],0)=@SaveUser AND ISNULL([QaidID],0)=@QaidID AND ISNULL([DocumentWait],0)=@DocumentWait " &
+                                   "AND ([EditDate]=@EditDate OR ([EditDate] IS NULL AND @EditDate IS NULL)) AND ([EditTime]=@EditTime OR ([EditTime] IS NULL AND @EditTime IS NULL))))",
                                    connectionString)
                                    command.Parameters.Add("@Printed", SqlDbType.Bit).Value = printed
                                    command.Parameters.Add("@FatoraID", SqlDbType.BigInt).Value = stampFatoraID
