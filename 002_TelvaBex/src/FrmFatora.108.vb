@@ -32,8 +32,10 @@ Partial Public Class FrmFatora
         ' reading.
         If OBJ.ToDec(FatoraID.Text) > 0 AndAlso OBJ.ToDec(DocumentWait.Text) = 1 AndAlso is_Dirty AndAlso Not DonDocumentLable.Visible AndAlso Not DeletedDocumentLable.Visible Then
             Try
-                SaveInvoiceDraftWithoutPosting()
-            Catch
+                If Not SaveInvoiceDraftWithoutPosting() Then Return False
+            Catch ex As Exception
+                FrmVelratoErrorDetails.ShowFailure("تعذر حفظ تعديلات الفاتورة قبل الطباعة: " & ex.Message, ex, "Invoice.PrintDraftSave", Me, ex.Message, "")
+                Return False
             End Try
         End If
 
