@@ -417,7 +417,7 @@ Partial Public Class FrmFatora
         Try
             Using New InvoiceInputBlock(Me)
                 ' Poll every 15 ms, pumping UI messages and progress until the posting task ends.
-                While Not workTask.Wait(15)
+                While Not DirectCast(workTask, IAsyncResult).AsyncWaitHandle.WaitOne(15)
                     Application.DoEvents()
                     relay.Pump()
                 End While
