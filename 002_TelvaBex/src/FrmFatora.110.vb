@@ -183,8 +183,8 @@ Partial Public Class FrmFatora
         ' This runs only when the batch succeeded.
         If errBatch.Trim = "" Then SetItemMelsavel(0, 0, False)
 
-        ' Errors and skip reports are shown only when the grid refresh succeeded.
-        If gridOK AndAlso errBatch.Trim <> "" Then
+        ' Batch errors are always shown; skip reports are shown only when the grid refresh succeeded.
+        If errBatch.Trim <> "" Then
             FrmVelratoErrorDetails.ShowFailure("تعذر إدراج أصناف الفاتورة؛ لم يُدرج أي صنف. أعد المحاولة.", New InvalidOperationException(errBatch), "FrmFatora.SaveFatoraHarakaAsync", Me, errBatch, "")
             Exit Function
         End If
