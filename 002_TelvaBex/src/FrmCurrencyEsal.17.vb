@@ -110,7 +110,8 @@ Partial Public Class FrmCurrencyEsal
 
             ' 0 centres the logo, 1 aligns it right and 2 aligns it left. Any other value keeps
             ' the alignment set in the report designer.
-            If LogoSetting = 0 Then
+            If LogoSetting = "" Then
+            ElseIf LogoSetting = 0 Then
 
                 rep.Logo.ImageAlignment = ImageAlignment.MiddleCenter
             ElseIf LogoSetting = 1 Then

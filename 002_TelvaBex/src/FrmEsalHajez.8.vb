@@ -73,7 +73,8 @@ PrintNow:
         RPT.Parameters("Adress_2").Value = Adress_2
         RPT.Parameters("Note").Value = Note
         ' Values other than 0, 1 and 2 keep the logo alignment from the layout.
-        If LogoSetting = 0 Then
+        If LogoSetting = "" Then
+        ElseIf LogoSetting = 0 Then
             RPT.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter
         ElseIf LogoSetting = 1 Then
             RPT.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight

@@ -239,7 +239,8 @@ Partial Public Class FrmFatora
                     FatoraRep.Parameters("FatoraSubTitel_2").Value = ShowSubTitel_2
                     FatoraRep.Parameters("Adress_2").Value = ShowAdress_2
                     FatoraRep.Parameters("Note").Value = ShowNote
-                    If LogoSetting = 0 Then
+                    If LogoSetting = "" Then
+                    ElseIf LogoSetting = 0 Then
                         FatoraRep.Logo.ImageAlignment = ImageAlignment.MiddleCenter
                     ElseIf LogoSetting = 1 Then
                         FatoraRep.Logo.ImageAlignment = ImageAlignment.MiddleRight
@@ -613,7 +614,8 @@ Partial Public Class FrmFatora
                     FatoraRep.Parameters("FatoraSubTitel_2").Value = ShowSubTitel_2
                     FatoraRep.Parameters("Adress_2").Value = ShowAdress_2
                     FatoraRep.Parameters("Note").Value = ShowNote
-                    If LogoSetting = 0 Then
+                    If LogoSetting = "" Then
+                    ElseIf LogoSetting = 0 Then
                         FatoraRep.Logo.ImageAlignment = ImageAlignment.MiddleCenter
                     ElseIf LogoSetting = 1 Then
                         FatoraRep.Logo.ImageAlignment = ImageAlignment.MiddleRight
@@ -1142,7 +1144,7 @@ Partial Public Class FrmFatora
                         ' A card payment line replaces the due-amount info only when there is both
                         ' a card account and a non-zero card amount.
                         If receiptPrintSnapshot.TreeID_Card <> 0 AndAlso receiptPrintSnapshot.CurrFatoraAlmadfoCard <> 0 Then
-                            SetReportParameterSafe(rec, "FatoraInfo", "المدفــوع : " & OBJ.ToDec(receiptPrintSnapshot.CurrFatoraAlmadfoCard, "n3") & " د.ل. " & "بـالمصرف")
+                            SetReportParameterSafe(rec, "FatoraInfo", "المدفــوع : " & OBJ.ToDec(receiptPrintSnapshot.CurrFatoraAlmadfoCard, "n3") & " " & (receiptPrintSnapshot.CurrName & "").Split("-"c)(0).Trim() & " " & "بـالمصرف")
                         Else
                             SetReportParameterSafe(rec, "FatoraInfo", receiptPrintSnapshot.EstehqaqInfo)
                         End If
@@ -1316,6 +1318,9 @@ Partial Public Class FrmFatora
                                         End If
                                         If Not RepeatBarAdded.Contains(RepeatBar) AndAlso SilaTalabyaPrintPlanner.ShouldPrintTicket(RepeatBar) Then
                                             Dim RepeatBarRep As New RptMessage()
+                                            RepeatBarRep.XrLabelTalabya.Visible = False
+                                            RepeatBarRep.XrLabelBar.Visible = True
+                                            RepeatBarRep.Parameters("ReportTitel").Value = " طـلبيـة مجمعة "
                                             RepeatBarRep.DataSource = Nothing
                                             RepeatBarRep.PrinterName = RepeatBar
                                             RepeatBarRep.Parameters("TalabyaNo").Value = receiptPrintSnapshot.TalabyaID
@@ -1445,7 +1450,7 @@ Partial Public Class FrmFatora
                             IsPrinted = Val(ReadSavedInvoicePrintValue(sql, "FatoraPrinted", CurrentReadContext))
 
 
-                            If Sheet_PrintFatoraTaslem = 1 Or IsPrinted = 0 Then
+                            If IsPrinted = 0 Then
 
                                 ' The nested call prints the delivery note through the full-layout
                                 ' branch because IsPrintTaslem is True.

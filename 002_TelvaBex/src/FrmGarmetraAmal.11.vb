@@ -238,7 +238,8 @@ Partial Public Class FrmGarmetraAmal
                     rpt.Parameters("FatoraSubTitel_2").Value = FatoraSubTitel_2
                     rpt.Parameters("Adress_2").Value = Adress_2
                     rpt.Parameters("Note").Value = Note
-                    If LogoSetting = 0 Then
+                    If LogoSetting = "" Then
+                    ElseIf LogoSetting = 0 Then
                         rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter
                     ElseIf LogoSetting = 1 Then
                         rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight
@@ -359,7 +360,8 @@ Partial Public Class FrmGarmetraAmal
                     rpt.Parameters("FatoraSubTitel_2").Value = FatoraSubTitel_2
                     rpt.Parameters("Adress_2").Value = Adress_2
                     rpt.Parameters("Note").Value = Note
-                    If LogoSetting = 0 Then
+                    If LogoSetting = "" Then
+                    ElseIf LogoSetting = 0 Then
                         rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter
                     ElseIf LogoSetting = 1 Then
                         rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight
