@@ -23,7 +23,10 @@ Partial Public Class FrmFatora
 
             ' The first Await may finish after the form closed or after ItemID changed. In either
             ' case the unit list belongs to the wrong line and is not shown.
-            If IsDisposed OrElse Disposing OrElse itemCode <> OBJ.ToDec(ItemID.Text) Then Exit Function
+            If IsDisposed OrElse Disposing OrElse itemCode <> OBJ.ToDec(ItemID.Text) Then
+                F.Dispose()
+                Exit Function
+            End If
             F.GridView1.Columns.ColumnByName("colName").Caption = "الوحدة"
 
             F.GridView1.Columns.ColumnByName("colCol5").Visible = True
