@@ -151,7 +151,7 @@ Partial Public Class FrmFatora
 
                     Dim LastItemSarShraStr As Object = "" _
                     & "SELECT TOP(1)  " _
-                    & "FORMAT(CurrSar/ISNULL(NULLIF(UnitKmia, 0), 1), 'n3') As LastItemSarShra " _
+                    & "CAST(CurrSar AS FLOAT)/ISNULL(NULLIF(UnitKmia, 0), 1) As LastItemSarShra " _
                     & "FROM TblFatoraHaraka a " _
                     & "JOIN TblFatora b ON ( a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) " _
                     & "JOIN TblSheet s ON a.DocumentType=s.SheetID   " _

@@ -288,13 +288,13 @@ Partial Public Class FrmFatora
 
                 If OBJ.ToDec(ProgDr("MezanCode")) <> 0 Then
                     If IsNumeric(ItemBarcode.Text.Trim()) Then
-                        If ItemBarcode.Text.Length > 2 Then
+                        If ItemBarcode.Text.Trim().Length >= 12 Then
                             ' A scale barcode is split by position: characters 2–6 become the item
                             ' code, and characters 7–11 divided by 1000 become FatoraKmia. The
                             ' prefix is compared as a number with MezanCode. For example, with
                             ' MezanCode 21, "211234501250" gives code "12345" and FatoraKmia
-                            ' 1.250. Text shorter than 12 characters throws inside Substring and
-                            ' ends in the general Catch.
+                            ' 1.250. Text shorter than 12 characters is not split and is looked
+                            ' up as typed.
                             If ItemBarcode.Text.Trim().Substring(0, 2) = OBJ.ToDec(ProgDr("MezanCode")) Then
                                 ItemBarcodeText = ItemBarcode.Text.Trim().Substring(2, 5)
                                 FatoraKmia.Text = OBJ.ToDec(OBJ.ToDec(ItemBarcode.Text.Trim().Substring(7, 5)) / 1000, "0.000")
@@ -786,7 +786,7 @@ Partial Public Class FrmFatora
                 ' It comes from non-waiting, non-deleted documents, newest by DocumentDate, then
                 ' IDNumber. A zero UnitKmia counts as 1. For example, CurrSar 60 for UnitKmia 12
                 ' gives 5.000, and a unit of 6 is then priced at 30.
-                Dim DatePricee = OBJ.ToDec(Await GetItemEntryValueAsync(useAsyncHeader, "SELECT TOP(1)  FORMAT(CurrSar/ISNULL(NULLIF(UnitKmia, 0), 1), 'n3') As LastItemSarShra FROM TblFatoraHaraka a JOIN TblFatora b ON ( a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) " &
+                Dim DatePricee = OBJ.ToDec(Await GetItemEntryValueAsync(useAsyncHeader, "SELECT TOP(1)  CAST(CurrSar AS FLOAT)/ISNULL(NULLIF(UnitKmia, 0), 1) As LastItemSarShra FROM TblFatoraHaraka a JOIN TblFatora b ON ( a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) " &
                                                                    "JOIN TblSheet s ON a.DocumentType=s.SheetID  " &
                                                                    " WHERE a.ItemID=" & ProddRow("ItemID") & " AND a.CurrID=" & OBJ.ToDec(CurrID.Text) &
                                                                    " AND (s.DocumentType=2 OR s.DocumentType=6 OR s.DocumentType=14) " &
@@ -998,7 +998,7 @@ Partial Public Class FrmFatora
             Else
 
                 If Not EntryFocusFirstStopAfterPick() Then
-                    If Sheet_StopAutoSelectUnity = 1 Or default_Currsar = False Then
+                    If default_Currsar = False Then
                         If ProgDr("SystemEdit_Car") = 1 Then
                             CurrSar.Select()
                             CurrSar.SelectAll()
