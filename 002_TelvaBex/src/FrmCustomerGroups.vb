@@ -322,9 +322,9 @@ Public Class FrmCustomerGroups
     Private Sub FatoraAddSarNisba_DoubleClick(sender As Object, e As EventArgs) Handles FatoraAddSarNisba.DoubleClick
         Dim OutNisbat As Double = 0
         OutNisbat = OBJ.ToDec(XtraInputBox.Show("الـرجـاء إدخـال نسـبـة الزيـادة عـلى سـعر البيع [" & FatoraSarType.Text & "] ...", "نسبة زيادة السعر", ""), Nothing)
-        ' Any value below 1 is read as a fraction and scaled to a percent: 0.15 becomes 15 and 15
-        ' stays 15. Negatives are scaled as well, so -0.5 becomes -50.
-        If OutNisbat < 1 Then OutNisbat = OutNisbat * 100
+        ' Any value between -1 and 1 is read as a fraction and scaled to a percent: 0.15 becomes
+        ' 15 and 15 stays 15; -0.5 becomes -50 and -5 stays -5.
+        If Math.Abs(OutNisbat) < 1 Then OutNisbat = OutNisbat * 100
         ' Tag holds the bare number and Text holds the display form, such as "15 %". The box is
         ' read-only, so this double-click is the only way to change the markup.
         FatoraAddSarNisba.Tag = OutNisbat

@@ -7,8 +7,8 @@ Partial Public Class FrmFatora
     Private Async Sub AddSarNisba_DoubleClick(sender As Object, e As EventArgs) Handles AddSarNisba.DoubleClick
         Dim AddSar As String = AddSarNisba.Text
         Dim SarNisba = OBJ.ToDec(XtraInputBox.Show("الـرجـاء إدخـال نسـبـة الزيـادة عـلى سـعر البيع [" & FatoraSarType.Text & "] ...", "نسبة زيادة السعر", AddSar))
-        ' A value below 1 is read as a fraction, so 0.15 becomes 15.
-        If SarNisba < 1 Then SarNisba *= 100
+        ' A value between -1 and 1 is read as a fraction, so 0.15 becomes 15.
+        If Math.Abs(SarNisba) < 1 Then SarNisba *= 100
         AddSarNisba.Tag = SarNisba : AddSarNisba.Text = SarNisba & " %"
         If OBJ.ToDec(FatoraID.Text) <> 0 Then
             Dim sarText = "تغيير نسبة السعر في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text) & " ]  إلى: [ " & AddSarNisba.Text & " ]  عند الساعة: " & Now & " "

@@ -122,9 +122,9 @@ Partial Public Class FrmSheet
         Dim xSarNisba As Double = 0
         xSarNisba = OBJ.ToDec(XtraInputBox.Show("الـرجـاء إدخـال نسـبـة الزيـادة عـلى سـعر البيع [" & FatoraSarType.Text & "] ...", "نسبة زيادة السعر", ""), Nothing)
 
-        ' Input below 1 is read as a fraction and scaled to a percentage: 0.15 becomes 15, while
-        ' 15 stays 15. This also means 0.5 becomes 50, not half a percent.
-        If xSarNisba < 1 Then xSarNisba *= 100
+        ' Input between -1 and 1 is read as a fraction and scaled to a percentage: 0.15 becomes
+        ' 15, while 15 stays 15. This also means 0.5 becomes 50, not half a percent.
+        If Math.Abs(xSarNisba) < 1 Then xSarNisba *= 100
 
         ' Tag keeps the bare number. Text keeps the display form, for example "15 %".
         FatoraAddSarNisba.Tag = xSarNisba
