@@ -136,6 +136,7 @@ Partial Public Class FrmFatora
             End If
             FormLoadOk = False
         Catch ex As Exception
+            XtraMessageBox.Show(ex.Message, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If EnabeFormLoadOk Then FormLoadOk = False
         End Try
