@@ -108,6 +108,7 @@ Partial Public Class FrmFatora
             Try
                 FrmItem.RefreshItemMelsavel(TempItemID)
                 Dim FrmC As New FrmSearch()
+                Try
                 ' The aliases i, no, Col5 and name map to the search grid's columns. Reserved
                 ' counts non-waiting, non-deleted sheets of DocumentType 1 with FatoraType 2.
                 ' In-transit counts DocumentType 13 with FatoraType 3. ISNULL shows 0 for stores
@@ -234,7 +235,9 @@ LEFT JOIN (
                 FrmC.GridView1.Columns.ColumnByName("colName").MinWidth = 100
                 FrmC.GridView1.Columns.ColumnByName("colName").Fixed = DevExpress.XtraGrid.Columns.FixedStyle.Right
                 FrmC.ShowDialog()
-                FrmC.Dispose()
+                Finally
+                    FrmC.Dispose()
+                End Try
             Catch ex As Exception
                 FrmVelratoErrorDetails.ShowFailure("تعذر عرض البيانات. أعد فتح الشاشة ثم حاول مرة أخرى.", ex, "FrmFatora.BarShowMelsavel_ItemClick", Me, "", "")
             End Try
