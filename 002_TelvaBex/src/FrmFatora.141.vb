@@ -225,7 +225,7 @@ Partial Public Class FrmFatora
             End If
 
             vFatoraKmia = vOff
-            vCurrentKmia = OBJ.ToDec(GridView1.GetFocusedRowCellValue(colFatoraKmia))
+            vCurrentKmia = OBJ.ToDec(GridView1.GetRowCellValue(vSmartDeviceMinute, colFatoraKmia))
             If vFatoraKmia > 0 Then
                 ' SetKmia receives the change from the quantity already on the line, for example
                 ' 1.6 − 1 = 0.6.
@@ -247,17 +247,17 @@ Partial Public Class FrmFatora
         Else
 
 
-            ' Cancel the scheduled shut-off so it cannot fire again after a manual stop.
-            If TelvaBexModule.KeyTimers.ContainsKey(smartDeviceKey) Then
-                TelvaBexModule.KeyTimers(smartDeviceKey).Item1.Stop()
-                TelvaBexModule.KeyTimers.Remove(smartDeviceKey)
-            End If
-
             Dim vDownNewClock As DateTime = CurrentDownClock.AddMinutes(OBJ.ToDec(smartDeviceMinutes))
             ' Stopping after the scheduled stop time is refused.
             If Now > vDownNewClock Then
                 XtraMessageBox.Show("لا يمكن الإيقاف لأن هذا القيم منتهى", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
+            End If
+
+            ' Cancel the scheduled shut-off so it cannot fire again after a manual stop.
+            If TelvaBexModule.KeyTimers.ContainsKey(smartDeviceKey) Then
+                TelvaBexModule.KeyTimers(smartDeviceKey).Item1.Stop()
+                TelvaBexModule.KeyTimers.Remove(smartDeviceKey)
             End If
 
         End If
