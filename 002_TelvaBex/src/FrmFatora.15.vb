@@ -451,6 +451,7 @@ Partial Public Class FrmFatora
         Finally
             _entrySyncingRepeat = False
         End Try
+        If _entryRowReady Then GridControl1.Invalidate()
     End Sub
 
     Private Sub BarEntryNewBarcodeItem_ItemClick(sender As Object, e As ItemClickEventArgs)
