@@ -39,7 +39,7 @@ Partial Public Class FrmFatora
         ' totals refresh.
         If Not Await RefreshManufacturingRawCostSnapshotsAsync(useAsyncIO) Then Return
         Dim HisU = "تعديل سعر الصنف: [ " & itemID & " - " & itemName & " ]  في [ " & dovcTitel & " ] رقم: [ " & currentFatoraID & " ]  من: [ " & oldCurrencyPrice & " ] إلى: [ " & NewCurrSar & " ]  عند الساعة: " & Now & " "
-        SetUserHistory(docType, currentFatoraID, "تعديل سعر الصنف", HisU)
+        If updateResult.Trim = "" Then SetUserHistory(docType, currentFatoraID, "تعديل سعر الصنف", HisU)
         ClearItemDetails(False)
         FillGrid("", TempIDNumber, False, FatoraGridRefreshMode.SingleRow)
         Await EditTblFatoraCoreAsync(useAsyncIO, 1, True)

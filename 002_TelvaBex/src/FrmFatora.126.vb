@@ -102,11 +102,11 @@ Partial Public Class FrmFatora
                             batchSqL.Add("UPDATE TblFatoraHaraka SET ItemCost=" & SilaItemCostService.ConvertToBaseUnitCost(row.NewCurrSar, operationCurrSarf, row.UnitFactor) & " WHERE IDNumber=" & row.IDNumber)
                         End If
                         Dim result As String = Await RunItemEntrySqlBatchAsync(useAsyncIO, batchSqL)
-                        ' A failed batch is reported but does not stop the loop, and the history
-                        ' entry below is still written.
+                        ' A failed batch is reported but does not stop the loop; the history
+                        ' entry below is written only for a line whose batch succeeded.
                         If result.Trim <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(result), "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, result, "")
                         Dim sarText = "تعديل سعر الصنف: [ " & focusedItemID & " - " & focusedItemName & " ]  في [ " & operationTitle & " ] رقم: [ " & operationFatoraID & " ]  من: [ " & focusedOldSar & " ] إلى: [ " & row.NewCurrSar & " ]  عند الساعة: " & Now & " "
-                        SetUserHistory(operationDocumentType, operationFatoraID, "تعديل سعر الصنف", sarText)
+                        If result.Trim = "" Then SetUserHistory(operationDocumentType, operationFatoraID, "تعديل سعر الصنف", sarText)
                     Catch ex As Exception
                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, "", "")
                     End Try

@@ -148,15 +148,15 @@ Partial Public Class FrmFatora
                 Dim batchError As String = DataAccess.SqlCommandBatch(commands)
                 If batchError.Trim = "" Then FatoraForm._fastGridSaveWrote = True
 
-                ' After a failure the method continues. The history entry and the grid refresh
-                ' still run, and only the offer to other lines waits on success.
+                ' After a failure the method continues. The grid refresh still runs, and the
+                ' history entry and the offer to other lines wait on success.
                 If Not batchError.Trim = "" Then
                     FatoraForm.ShowWriterRefusal("FrmFatora.SetSar", batchError, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
                 End If
                 ' The entry records the old and new price with the current time, using the values
                 ' held in this object.
                 Dim historyText = "تعديل سعر الصنف: [ " & ItemCode & " - " & ItemName & " ] " & " في [ " & DocumentName & " ] رقم: [ " & DocumentNumber & " ] " & " من: [ " & OldPrice & " ] " & " إلى: [ " & NewPrice & " ] " & " عند الساعة: " & Now & " "
-                TelvaBexModule.SetUserHistory(FatoraForm.DocumentType_Sheet, DocumentNumber, "تعديل سعر الصنف", historyText)
+                If batchError.Trim = "" Then TelvaBexModule.SetUserHistory(FatoraForm.DocumentType_Sheet, DocumentNumber, "تعديل سعر الصنف", historyText)
                 ' SkipRefresh lets callers that change many lines skip the per-line grid reload.
                 If Not SkipRefresh Then
                     If RefreshAction Is Nothing Then RefreshAction = AddressOf RefreshAfterPriceEdit
