@@ -233,7 +233,7 @@ Partial Public Class FrmFatora
         ' Ranks are captured now because later Enter events overwrite them before the posted
         ' callback runs. When the previous rank is lower, the user is moving forward and that
         ' direction is tried first, then the opposite one.
-        Dim backward As Boolean = _entryPreviousRank < _entryCurrentRank
+        Dim backward As Boolean = _entryPreviousRank > _entryCurrentRank
         Dim rank As Integer = _entryCurrentRank
         Try
             BeginInvoke(CType(
