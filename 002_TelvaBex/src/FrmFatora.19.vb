@@ -411,6 +411,7 @@ Partial Public Class FrmFatora
                 g.DrawImage(draw, New Rectangle(0, 0, size, size), 0, 0, draw.Width, draw.Height, GraphicsUnit.Pixel, attr)
             End Using
         End Using
+        draw.Dispose()
         ' The old bitmap is disposed only after its replacement is built.
         If _entryMarbleDimBitmap IsNot Nothing Then _entryMarbleDimBitmap.Dispose()
         _entryMarbleDimBitmap = bmp
