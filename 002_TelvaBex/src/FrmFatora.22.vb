@@ -333,7 +333,7 @@ Partial Public Class FrmFatora
             Dim scan As New List(Of SilaInvoiceApprovalLeftover)
             Using wrk As New SqlClient.SqlConnection(source)
                 wrk.Open()
-                Using cmd As New SqlClient.SqlCommand(sql.ToString(), wrk) With {.CommandTimeout = InvoiceMinimumRowHeight}
+                Using cmd As New SqlClient.SqlCommand(sql.ToString(), wrk)
                     For index As Integer = 0 To leftovers.Count - 1
                         cmd.Parameters.Add("@i" & index.ToString(Globalization.CultureInfo.InvariantCulture), SqlDbType.BigInt).Value = leftovers(index).FatoraID
                         cmd.Parameters.Add("@s" & index.ToString(Globalization.CultureInfo.InvariantCulture), SqlDbType.BigInt).Value = leftovers(index).Sheet
