@@ -15,6 +15,7 @@ Partial Public Class FrmFatora
            ItemBarcode.ReadOnly AndAlso ItemBarcode.Enabled AndAlso
            OBJ.ToDec(ItemID.Text, Nothing) = 0 AndAlso
            Not DonDocumentLable.Visible AndAlso
+           Not DeletedDocumentShown() AndAlso
            Not _invoiceEntryRequiresReopen Then
             ItemBarcode.ReadOnly = False
         End If
