@@ -156,6 +156,7 @@ Partial Public Class FrmFatora
                     ERR = OBJ.UpdateRowByQuery("SELECT * FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing), Me)
                     If ERR.Trim <> "" Then
                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveTblQaid", Me, ERR, "")
+                        Exit Sub
                     End If
                 Else
                     OBJ.SqlCommand("DELETE FROM TblQaid WHERE " & FatoraCriteria, False)
