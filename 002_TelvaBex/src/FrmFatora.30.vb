@@ -177,6 +177,10 @@ Partial Public Class FrmFatora
 
                     ' The task's result is a message. An empty string means the write succeeded
                     ' and any check passed.
+                    If previousTask IsNot Nothing AndAlso previousTask.Status = TaskStatus.RanToCompletion AndAlso
+                       Not String.IsNullOrEmpty(previousTask.Result) Then
+                        Return previousTask.Result
+                    End If
                     Return validateWork()
                 End Function, Threading.CancellationToken.None, TaskContinuationOptions.None, TaskScheduler.Default)
             JournalSaveTail = currentTask
@@ -455,7 +459,8 @@ Partial Public Class FrmFatora
         End If
 
         report.Parameters("FatoraPCs").Value = quantity
-        RegisterSavedInvoiceNumberOutput(report, context, GetPrintDecimal(rows.Rows(0), "CurrFatoraAlsafy", 0D),
+        RegisterSavedInvoiceNumberOutput(report, context,
+            If(rows IsNot Nothing AndAlso rows.Rows.Count > 0, GetPrintDecimal(rows.Rows(0), "CurrFatoraAlsafy", 0D), 0D),
             rawQuantity)
     End Sub
 
