@@ -226,6 +226,11 @@ Partial Public Class FrmFatora
                         FatoraAlsafy_ = Decimal.Round(CDec(OBJ.ToDec(CurrFatoraAlsafy.Text)) * Sarf_, 3, MidpointRounding.AwayFromZero)
                         EntajSum.Text = Decimal.Round((FatoraAlsafy_ + CDec(FatoraTotalMasrof_) + CDec(Altahmel_)) / Sarf_, 3, MidpointRounding.AwayFromZero).ToString("0.000")
                     Else
+                        If OBJ.ToDec(EntajFatoraKmia.Text) <= 0 Then
+                            XtraMessageBox.Show("تأكد من كمية الإنتاج قبل الاعتماد.",
+                                                "تكلفة التصنيع")
+                            Return False
+                        End If
                         EntajSum.Text = OBJ.ToDec(CurrFatoraTotal_ + FatoraTotalMasrof_ + Altahmel_, "n3")
                     End If
                     ' Unit cost is the total over the produced quantity to 6 places, e.g. 106.667
