@@ -187,9 +187,9 @@ Partial Public Class FrmFatora
             If Sheet_ShowCysarex = 1 Then
                 ' Rows already sold are left out only when the user answered Yes above.
                 If SkipCysarexSoldItems AndAlso OBJ.ToDec(TarkebaDT.Rows(TarkebaItemIndex)("BarcodeSale")) = 1 Then Continue For
-                TempAlhozma = TarkebaDT.Rows(TarkebaItemIndex)("Alhozma").ToString.Trim
+                TempAlhozma = TarkebaDT.Rows(TarkebaItemIndex)("Alhozma").ToString.Trim.Replace(",", " ")
                 TempBarcodeID = OBJ.ToDec(TarkebaDT.Rows(TarkebaItemIndex)("BarcodeID"))
-                TempBarcode = TarkebaDT.Rows(TarkebaItemIndex)("ItemBarcode").ToString.Trim
+                TempBarcode = TarkebaDT.Rows(TarkebaItemIndex)("ItemBarcode").ToString.Trim.Replace(",", " ")
                 TempAltol = OBJ.ToDec(TarkebaDT.Rows(TarkebaItemIndex)("Altol"))
                 TempAlard = OBJ.ToDec(TarkebaDT.Rows(TarkebaItemIndex)("Alard"))
                 TempAlertefa = OBJ.ToDec(TarkebaDT.Rows(TarkebaItemIndex)("Alertefa"))
@@ -242,13 +242,13 @@ Partial Public Class FrmFatora
                         TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("UnitSar")) / IIf(OBJ.ToDec(TempCurrSarf) = 0, 1, OBJ.ToDec(TempCurrSarf)) * OBJ.ToDec(TempUnitKmia), "n3")
                     End If
                 ElseIf FatoraSarType.SelectedIndex = 3 Then
-                    TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("ItemCost")) / OBJ.ToDec(CurrSarf.Text) * OBJ.ToDec(ItemDr("UnitKmia")), "n6")
+                    TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("ItemCost")) / IIf(OBJ.ToDec(CurrSarf.Text) = 0, 1, OBJ.ToDec(CurrSarf.Text)) * OBJ.ToDec(ItemDr("UnitKmia")), "n6")
                 ElseIf FatoraSarType.SelectedIndex = 2 Then
-                    TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("ItemSarJJ")) / OBJ.ToDec(CurrSarf.Text) * OBJ.ToDec(ItemDr("UnitKmia")), "n6")
+                    TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("ItemSarJJ")) / IIf(OBJ.ToDec(CurrSarf.Text) = 0, 1, OBJ.ToDec(CurrSarf.Text)) * OBJ.ToDec(ItemDr("UnitKmia")), "n6")
                 ElseIf FatoraSarType.SelectedIndex = 1 Then
-                    TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("ItemSarJ")) / OBJ.ToDec(CurrSarf.Text) * OBJ.ToDec(ItemDr("UnitKmia")), "n6")
+                    TempCurrSar = OBJ.ToDec(OBJ.ToDec(ItemDr("ItemSarJ")) / IIf(OBJ.ToDec(CurrSarf.Text) = 0, 1, OBJ.ToDec(CurrSarf.Text)) * OBJ.ToDec(ItemDr("UnitKmia")), "n6")
                 Else
-                    TempCurrSar = OBJ.ToDec(ItemDr("UnitSar") / OBJ.ToDec(CurrSarf.Text), "n3")
+                    TempCurrSar = OBJ.ToDec(ItemDr("UnitSar") / IIf(OBJ.ToDec(CurrSarf.Text) = 0, 1, OBJ.ToDec(CurrSarf.Text)), "n3")
                 End If
 
                 ' The total uses the invoice quantity, not Kmia.
