@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
             End If
         End If
 
-        If (IsNothing(BookDT) OrElse BookDT.Rows.Count = 0) Or FormType_Number = 0 Or DocumentType_Sheet = 0 Or TblFatoraNo = "" Then
+        If (IsNothing(BookDT) OrElse BookDT.Rows.Count = 0) Or FormType_Number = 0 Or Me.DocumentType_Sheet = 0 Or TblFatoraNo = "" Then
 
             XtraMessageBox.Show("لم يتم إختيار دفتر", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -237,6 +237,8 @@ Partial Public Class FrmFatora
                     AnyGoodRows = True
                 End If
 
+            Else
+                ErrStr &= "لا توجد وحدة افتراضية للصـنف: [ " & OBJ.ToDec(ItemIDFielad) & " - " & ItemNameFielad & " ] " & vbNewLine
             End If
         Next
 
@@ -251,7 +253,7 @@ Partial Public Class FrmFatora
         'History.Text:
         Dim buttonNameStr As String = "إدراج أصناف فاتورة"
         Dim ObjectString = "إدراج أصناف  في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text) & " ]  عند الساعة: " & Now & " "
-        Call SetUserHistory(DocumentType_Sheet, rowID, buttonNameStr, ObjectString)
+        Call SetUserHistory(Me.DocumentType_Sheet, rowID, buttonNameStr, ObjectString)
 
         Call SetFatoraBusy(OBJ.ToDec(FatoraID.Text), 0)
         FatoraID.Text = rowID
