@@ -994,13 +994,13 @@ Partial Public Class FrmFatora
                 GridView1.Columns.ColumnByName(colAladad.Name).Visible = False
 
                 GridView1.Columns.ColumnByName(colAltol.Name).Visible = True
-                GridView1.Columns.ColumnByName(colAltol.Name).VisibleIndex = GridView1.Columns.ColumnByName(colFatoraKmia.Name).VisibleIndex - 1
+                GridView1.Columns.ColumnByName(colAltol.Name).VisibleIndex = GridView1.Columns.ColumnByName(colFatoraKmia.Name).VisibleIndex
 
                 GridView1.Columns.ColumnByName(colAlard.Name).Visible = True
-                GridView1.Columns.ColumnByName(colAlard.Name).VisibleIndex = GridView1.Columns.ColumnByName(colFatoraKmia.Name).VisibleIndex - 1
+                GridView1.Columns.ColumnByName(colAlard.Name).VisibleIndex = GridView1.Columns.ColumnByName(colFatoraKmia.Name).VisibleIndex
 
                 GridView1.Columns.ColumnByName(colAladad.Name).Visible = True
-                GridView1.Columns.ColumnByName(colAladad.Name).VisibleIndex = GridView1.Columns.ColumnByName(colFatoraKmia.Name).VisibleIndex - 1
+                GridView1.Columns.ColumnByName(colAladad.Name).VisibleIndex = GridView1.Columns.ColumnByName(colFatoraKmia.Name).VisibleIndex
 
             Else
 
