@@ -283,10 +283,10 @@ Partial Public Class FrmFatora
                                     VelratoDocumentStateMark.ApplyToReport(TFatoraR, Me)
                                     TFatoraR.Print("")
                                     'بعد ما يتم تحديد الاصناف المشتركة نقوم الان بتنفيذ الطلبية وليس الباركود
-                                    CurrentGroupPrint += " " & CurrentTalabyaPrint
+                                    CurrentGroupPrint += "|" & CurrentTalabyaPrint
                                 End If
 
-                                If Not CurrentGroupPrint.Contains(CurrentTalabyaPrint) AndAlso ShouldPrintTicket(CurrentTalabyaPrint) Then
+                                If Not (CurrentGroupPrint & "|").Contains("|" & CurrentTalabyaPrint & "|") AndAlso ShouldPrintTicket(CurrentTalabyaPrint) Then
 
                                     Dim TFatoraR2 As New RptMessage
                                     TFatoraR2.DataSource = Nothing
@@ -298,7 +298,7 @@ Partial Public Class FrmFatora
                                     TFatoraR2.PrintingSystem.ShowMarginsWarning = True
                                     VelratoDocumentStateMark.ApplyToReport(TFatoraR2, Me)
                                     TFatoraR2.Print("")
-                                    CurrentGroupPrint += " " & CurrentTalabyaPrint
+                                    CurrentGroupPrint += "|" & CurrentTalabyaPrint
                                 End If
                             Next
                             'طباعة الباركود بعد ذلك
@@ -324,10 +324,13 @@ Partial Public Class FrmFatora
                                     Tbar.PrintingSystem.ShowMarginsWarning = True
                                     VelratoDocumentStateMark.ApplyToReport(Tbar, Me)
                                     Tbar.Print("")
-                                    GroupCurrentPrint += " " & CurrentBarPrint
+                                    GroupCurrentPrint += "|" & CurrentBarPrint
                                 End If
-                                If Not GroupCurrentPrint.Contains(CurrentBarPrint) AndAlso ShouldPrintTicket(CurrentBarPrint) Then
+                                If Not (GroupCurrentPrint & "|").Contains("|" & CurrentBarPrint & "|") AndAlso ShouldPrintTicket(CurrentBarPrint) Then
                                     Dim Tbar As New RptMessage
+                                    Tbar.XrLabelTalabya.Visible = False
+                                    Tbar.XrLabelBar.Visible = True
+                                    Tbar.Parameters("ReportTitel").Value = " طـلبيـة مجمعة "
                                     Tbar.DataSource = Nothing
                                     Tbar.PrinterName = CurrentBarPrint
                                     Tbar.Parameters("TalabyaNo").Value = OBJ.ToDec(TalabyaID.Text)
@@ -338,7 +341,7 @@ Partial Public Class FrmFatora
                                     VelratoDocumentStateMark.ApplyToReport(Tbar, Me)
                                     Tbar.Print("")
 
-                                    GroupCurrentPrint += " " & CurrentBarPrint
+                                    GroupCurrentPrint += "|" & CurrentBarPrint
                                 End If
                             Next
                         End If
