@@ -23,7 +23,7 @@ Partial Public Class FrmFatora
         If toGiftLong <= 0 OrElse kmiaLong <= 0 Then Return 0
 
         Dim giftLong As Long = CLng(If(kmiaGift <= 0, 1D, kmiaGift))
-        Return CInt(kmiaLong \ toGiftLong * giftLong)
+        Return CInt((kmiaLong \ toGiftLong) * giftLong)
     End Function
 
     Private Function GiftParentHasLaterGridRows(parentIDNumber As Long) As Boolean
