@@ -4,12 +4,13 @@ Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub FatoraID_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
-        ' Both guards run on every KeyDown, not only on Enter. If either returns False,
+        ' Both guards run only on Enter or a Nothing argument. If either returns False,
         ' nothing is cleared or loaded.
-        If Not ConfirmedProductionQuantityReady() OrElse
-           Not PersistPendingInvoiceExpensesBeforeNavigation() Then Return
+        If (IsNothing(e) OrElse e.KeyCode = Keys.Enter) AndAlso
+           (Not ConfirmedProductionQuantityReady() OrElse
+            Not PersistPendingInvoiceExpensesBeforeNavigation()) Then Return
         ' A Nothing argument forces a load without a key press. Any key other than Enter does
-        ' nothing past the guard above.
+        ' nothing.
         If (IsNothing(e) OrElse e.KeyCode = Keys.Enter) Then
             ' This scope is disposed in the Finally block, so the loading status ends on every
             ' exit path. That includes the Exit Sub taken when the document is refused, and
