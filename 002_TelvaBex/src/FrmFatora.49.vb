@@ -76,7 +76,7 @@ Partial Public Class FrmFatora
                             SetFatoraBusy(OBJ.ToDec(FatoraID.Text), 0, False)
                             BtnNewFatore_Click(Nothing, Nothing)
                         End If
-                    ElseIf result = DialogResult.No OrElse result = DialogResult.Cancel Then
+                    ElseIf result = DialogResult.Cancel Then
                         Exit Sub
                     End If
                 End If
@@ -327,7 +327,7 @@ Partial Public Class FrmFatora
                 Exit Sub
             End If
             ' Disabling the button blocks repeat clicks during the load. Finally re-enables it,
-            ' and any exception ends the move without a message.
+            ' and any exception ends the move with an error message.
             BtnPrev.Enabled = False
             FatoraID.Text = TempFatoraID0
             _navigateWithoutWaitSplash = True
@@ -338,6 +338,7 @@ Partial Public Class FrmFatora
             End Try
             BtnPrev.Enabled = True
         Catch ex As Exception
+            XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             BtnPrev.Enabled = True
         End Try
@@ -380,6 +381,7 @@ Partial Public Class FrmFatora
             End Try
             BtnNext.Enabled = True
         Catch ex As Exception
+            XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             BtnNext.Enabled = True
         End Try
