@@ -84,7 +84,7 @@ Partial Public Class FrmFatora
             TempFrmSearchTree.ShowDialog()
             ' When the picker returns a party with no account, the posting account is resolved
             ' from the party and its control account. The name lookup expects a TblTree row for
-            ' that ID; without one, the Catch ends the handler with nothing filled.
+            ' that ID; without one, the Catch reports the error and ends the handler with nothing filled.
             If TempFrmSearchTree.TreeID = 0 AndAlso TempFrmSearchTree.SelectedPartyID > 0 AndAlso TempFrmSearchTree.SelectedControlTreeID > 0 Then
                 Dim PostingTreeID As Long = VelratoPartyLinkService.ResolvePostingAccount(OBJ.SQLconn.ConnectionString, TempFrmSearchTree.SelectedPartyID, TempFrmSearchTree.SelectedControlTreeID, TempFrmSearchTree.SubLedgerTypeHint, VelratoPartyLinkService.CurrentUserNumber())
                 TempFrmSearchTree.TreeID = PostingTreeID
@@ -128,14 +128,13 @@ Partial Public Class FrmFatora
             End If
 
             If Sheet_Fatora_DeviceFix = 1 Then 'بيانات العميل في الصيانة الأجهزة
-                ' Split("-")(1) needs a "-" in the name. Without one it raises, and the Catch
-                ' skips the shipping steps below.
-                DeviceCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                ' Split("-")(1) needs a "-" in the name. Without one the whole name is used.
+                DeviceCustomerName.Text = If(TreeName.Text.Contains("-"), TreeName.Text.Trim.Split("-")(1), TreeName.Text.Trim)
                 DeviceCustomerMobile.Text = MobileNo.Text.Trim.Replace("+218", "0")
             End If
 
             If OBJ.ToDec(ShippingComID.Text) <> 0 Then 'بيانات الشحن
-                ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                ShippingCustomerName.Text = If(TreeName.Text.Contains("-"), TreeName.Text.Trim.Split("-")(1), TreeName.Text.Trim)
                 ' A mobile that is not numeric clears the shipping mobile instead of copying it.
                 If IsNumeric(MobileNo.Text.Trim) = False Then
                     ShippingCustomerMobile.Text = ""
@@ -151,6 +150,7 @@ Partial Public Class FrmFatora
             End If
 
         Catch ex As Exception
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
