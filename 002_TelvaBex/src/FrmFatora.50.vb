@@ -134,7 +134,7 @@ Partial Public Class FrmFatora
             End If
 
             If OBJ.ToDec(ShippingComID.Text) <> 0 Then 'بيانات الشحن
-                ShippingCustomerName.Text = If(TreeName.Text.Contains("-"), TreeName.Text.Trim.Split("-")(1), TreeName.Text.Trim)
+                ShippingCustomerName.Text = If(TreeName.Text.Contains("-"), TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1), TreeName.Text.Trim)
                 ' A mobile that is not numeric clears the shipping mobile instead of copying it.
                 If IsNumeric(MobileNo.Text.Trim) = False Then
                     ShippingCustomerMobile.Text = ""

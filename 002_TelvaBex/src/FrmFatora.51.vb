@@ -92,6 +92,10 @@ Partial Public Class FrmFatora
             Exit Sub
         End If
 
+        If TreeCostName.ReadOnly Then
+            Exit Sub
+        End If
+
         ' Filters, find text, grouping and sorting are dropped before the cost centre picker
         ' opens.
         GridView1.ClearColumnsFilter()
@@ -373,10 +377,10 @@ Partial Public Class FrmFatora
             SetUserHistory(DocumentType_Sheet, OBJ.ToDec(FatoraID.Text, Nothing), "تعديل اسم شركة الشحـن", his13)
         End If
 
-        ' Split takes the second hyphen-separated part only. "12-Name" gives "Name", "12-Al-Name"
-        ' gives "Al", and spaces around the hyphen stay in the result.
+        ' Split keeps everything after the first hyphen. "12-Name" gives "Name", "12-Al-Name"
+        ' gives "Al-Name", and spaces around the hyphen stay in the result.
         If TreeName.Text.Contains("-") Then
-            ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+            ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
         Else
             ShippingCustomerName.Text = TreeName.Text.Trim
         End If
@@ -406,7 +410,7 @@ Partial Public Class FrmFatora
     Private Sub ShippingComName_KeyDown(sender As Object, e As KeyEventArgs) Handles ShippingComName.KeyDown
         If (e.KeyCode = Keys.Enter AndAlso ShippingComName.Text.Trim() = "") OrElse e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down Then
             ShippingComName_ButtonClick(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Back OrElse e.KeyCode = Keys.Delete Then
+        ElseIf (e.KeyCode = Keys.Back OrElse e.KeyCode = Keys.Delete) AndAlso Not ShippingComName.ReadOnly Then
             ' Removing the company also wipes the customer-derived shipping fields and hides the
             ' tab. A later pick therefore refills them from the current customer.
             ShippingComID.Text = ""

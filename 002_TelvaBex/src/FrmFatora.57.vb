@@ -68,9 +68,9 @@ Partial Public Class FrmFatora
             ' already set, the party picker runs instead and the new card's ID is not used.
             If OBJ.ToDec(TreeID.Text) = 0 Then
                 TreeID.Text = CustomerID
-                ' The name is shown as "TreeNum-TreeName". Later steps take Split("-")(1), the
-                ' text between the first and second dash; for example, "105-North-Shop" gives
-                ' "North".
+                ' The name is shown as "TreeNum-TreeName". The note and repair steps take
+                ' Split("-")(1), the text between the first and second dash, so "105-North-Shop"
+                ' gives "North"; the shipping name keeps all after the first dash, "North-Shop".
                 TreeName.Text = OBJ.GetValue("SELECT (TreeNum + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=" & OBJ.ToDec(TreeID.Text), "TreeName")
                 MobileNo.Text = OBJ.GetValue(FromMobileNO & OBJ.ToDec(TreeID.Text), "MobileNo")
                 If OBJ.ToDec(CurrID.Text) = SysCurrID Then
@@ -110,7 +110,7 @@ Partial Public Class FrmFatora
                 ' The shipping details and tab are filled only when a shipping company is already
                 ' chosen.
                 If OBJ.ToDec(ShippingComID.Text) <> 0 Then
-                    ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                    ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
 
                     ' VB's IsNumeric accepts a leading "+", so an international number passes. A
                     ' mobile containing spaces or letters fails and clears the shipping mobile.
@@ -174,7 +174,7 @@ Partial Public Class FrmFatora
 
                 If OBJ.ToDec(ShippingComID.Text) <> 0 Then
 
-                    ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                    ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
 
                     If Not IsNumeric(MobileNo.Text.Trim) Then
                         ShippingCustomerMobile.Text = ""
@@ -231,7 +231,7 @@ Partial Public Class FrmFatora
 
                 If OBJ.ToDec(ShippingComID.Text) <> 0 Then
 
-                    ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                    ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
 
                     If Not IsNumeric(MobileNo.Text.Trim) Then
                         ShippingCustomerMobile.Text = ""
@@ -288,7 +288,7 @@ Partial Public Class FrmFatora
 
                 If OBJ.ToDec(ShippingComID.Text) <> 0 Then
 
-                    ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                    ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
 
                     If Not IsNumeric(MobileNo.Text.Trim) Then
                         ShippingCustomerMobile.Text = ""
@@ -344,7 +344,7 @@ Partial Public Class FrmFatora
 
                 If OBJ.ToDec(ShippingComID.Text) <> 0 Then
 
-                    ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                    ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
 
                     If Not IsNumeric(MobileNo.Text.Trim) Then
                         ShippingCustomerMobile.Text = ""
@@ -401,7 +401,7 @@ Partial Public Class FrmFatora
                 End If
 
                 If OBJ.ToDec(ShippingComID.Text) <> 0 Then
-                    ShippingCustomerName.Text = TreeName.Text.Trim.Split("-")(1)
+                    ShippingCustomerName.Text = TreeName.Text.Trim.Split(New Char() {"-"c}, 2)(1)
 
                     If Not IsNumeric(MobileNo.Text.Trim) Then
                         ShippingCustomerMobile.Text = ""
