@@ -86,7 +86,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub BtnSearchSlahiaDate_Click(sender As Object, e As EventArgs) Handles BtnSearchSlahiaDate.Click
-        If FormType_Number = 2 And FormType_Number = 6 Then
+        If FormType_Number <> 2 And FormType_Number <> 6 Then
             Dim frm As New FrmSearch()
             ' Lists each expiry date for the item in the source store with its summed balance,
             ' largest balance first. i and no are fixed at 0, so the pick is read from
