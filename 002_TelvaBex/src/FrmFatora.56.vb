@@ -65,7 +65,9 @@ Partial Public Class FrmFatora
 
             ' 0 centres the logo, 1 aligns it right and 2 aligns it left. Any other value leaves
             ' the alignment the report already has.
-            If FatoraLogoSetting = 0 Then
+            If FatoraLogoSetting = "" Then
+                ' No stored setting, so the report keeps its own alignment.
+            ElseIf FatoraLogoSetting = 0 Then
                 Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter
             ElseIf FatoraLogoSetting = 1 Then
                 Rpt.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight
@@ -85,8 +87,8 @@ Partial Public Class FrmFatora
             FrmReport.ShowDialog()
 
             Dim ActionDetails As String = "طباعة بيانات التوصيل  في [ " & LblTitel.Text & " ] رقم: [ " & OBJ.ToDec(FatoraID.Text, Nothing) & " ] " &
-                " كالتالي: [ " & DeviceCustomerName.Text.Trim & " | " & DeviceCustomerMobile.Text.Trim & " | " & DeviceFixType.Text.Trim & " | " & DeviceFixerName.Text.Trim & " | " &
-                DeviceNote.Text.Trim & " ] " &
+                " كالتالي: [ " & ShippingCustomerName.Text.Trim & " | " & ShippingCustomerMobile.Text.Trim & " | " & ShippingAdress.Text.Trim & " | " & ShippingItemDetails.Text.Trim & " | " & ShippingKmia.Text.Trim & " | " & ShippingRajaa.Text.Trim & " | " &
+                ShippingNote.Text.Trim & " ] " &
             " عند الساعة:  " & Now & "  "
 
             SetUserHistory(DocumentType_Sheet, OBJ.ToDec(FatoraID.Text, Nothing), "طباعة بيانات التوصيل", ActionDetails)

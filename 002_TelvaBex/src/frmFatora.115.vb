@@ -152,7 +152,8 @@ Partial Public Class FrmFatora
 
                 ' 0 centres the logo, 1 aligns it right and 2 aligns it left. Any other value
                 ' keeps the report's own alignment.
-                If LogoSetting = 0 Then
+                If LogoSetting = "" Then
+                ElseIf LogoSetting = 0 Then
                     rptFatora.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleCenter
                 ElseIf LogoSetting = 1 Then
                     rptFatora.Logo.ImageAlignment = DevExpress.XtraPrinting.ImageAlignment.MiddleRight
