@@ -85,12 +85,14 @@ Partial Public Class FrmFatora
             ' instead of stacking headers.
             If FatoraNote.Text.StartsWith("إجمالي مصاريف الفاتورة :") Then
                 Dim Lines() As String = FatoraNote.Text.Trim().Split(New String() {Environment.NewLine}, StringSplitOptions.None)
-                NewNote = String.Join(Environment.NewLine, Lines.Skip(1))
+                NewNote = String.Join(Environment.NewLine, Lines.Skip(1)).Trim()
             End If
             If FatoraTotalMasrof2 <> 0 Then
                 ' For example, expenses of 150 give a note starting with the header, then 150 and
                 ' the currency, then a blank line, then the old note.
                 FatoraNote.Text = "إجمالي مصاريف الفاتورة : " & FatoraTotalMasrof2 & " " & SysCurrName & vbNewLine & vbNewLine & NewNote
+            ElseIf FatoraNote.Text.StartsWith("إجمالي مصاريف الفاتورة :") Then
+                FatoraNote.Text = NewNote
             End If
 
             ClearItemDetails(False)
@@ -132,11 +134,11 @@ Partial Public Class FrmFatora
         End If
 
         Try
-            Dim MyDay = OBJ.ToDec(XtraInputBox.Show("الـرجـاء إدخـال عدد أيام الإستحقاق...", "عدد أيام الإستحقاق", ""))
+            Dim MyDay = XtraInputBox.Show("الـرجـاء إدخـال عدد أيام الإستحقاق...", "عدد أيام الإستحقاق", "")
             If IsNothing(MyDay) OrElse MyDay.ToString.Trim = "" Then Exit Sub
             ' Days are added to the document date, not today. A 30-day entry on a document dated
             ' the 1st gives a due date of the 31st.
-            EstehqaqDate.EditValue = CDate(DocumentDate.EditValue).AddDays(MyDay)
+            EstehqaqDate.EditValue = CDate(DocumentDate.EditValue).AddDays(OBJ.ToDec(MyDay))
         Catch ex As Exception
 
         End Try

@@ -252,18 +252,17 @@ Partial Public Class FrmFatora
 
         Try
             Dim InputBox As Object
-            InputBox = OBJ.ToDec(XtraInputBox.Show("الـرجـاء إدخـال عدد أيام الحجز...", "عدد أيام الإستحقاق", ""))
+            InputBox = XtraInputBox.Show("الـرجـاء إدخـال عدد أيام الحجز...", "عدد أيام الإستحقاق", "")
 
-            ' The input goes through ToDec before this check, so this check only catches an empty
-            ' result.
+            ' A cancelled or empty input leaves both dates as they are.
             If IsNothing(InputBox) OrElse InputBox.ToString.Trim = "" Then Exit Sub
             ' An empty check-in defaults to today. For example, an input of 3 sets check-out to
             ' today plus 3 days. Any conversion error is ignored, and the dates stay as they were.
             If CheckInDate.EditValue = Nothing Then
                 CheckInDate.EditValue = Now.Date
-                CheckOutDate.EditValue = Now.Date.AddDays(InputBox)
+                CheckOutDate.EditValue = Now.Date.AddDays(OBJ.ToDec(InputBox))
             Else
-                CheckOutDate.EditValue = CDate(CheckInDate.EditValue).AddDays(InputBox)
+                CheckOutDate.EditValue = CDate(CheckInDate.EditValue).AddDays(OBJ.ToDec(InputBox))
             End If
         Catch ex As Exception
         End Try
