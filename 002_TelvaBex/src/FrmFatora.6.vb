@@ -202,7 +202,7 @@ Partial Public Class FrmFatora
                 .Padding = New Padding(10, 4, 10, 4),
                 .AutoSizeMode = LabelAutoSizeMode.Horizontal,
                 .Text = "تاريخ المذكرة: " & DocumentDate.Text & Environment.NewLine &
-                "حركات التكلفة: " & preview.Changes.Rows.Count & "  ·  تعديلات القيد: " & preview.JournalChanges.Rows.Count & "  ·  توزيع التكلفة: " & preview.AllocationChanges.Rows.Count &
+                "حركات التكلفة: " & If(linkedWithdrawal, preview.EffectiveChanges, preview.Changes).Rows.Count & "  ·  تعديلات القيد: " & preview.JournalChanges.Rows.Count & "  ·  توزيع التكلفة: " & preview.AllocationChanges.Rows.Count &
                 If(preview.NegativeBalances.Rows.Count > 0, "  ·  أرصدة سالبة للمراجعة: " & preview.NegativeBalances.Rows.Count, "")}
             summary.Name = "ManufacturingValuationSummary"
             summary.Appearance.Options.UseTextOptions = True
