@@ -230,7 +230,7 @@ LEFT JOIN (
                 FrmC.DT = dt
                 FrmC.GridView1.Columns.ColumnByName("colCol5").Visible = True
                 FrmC.GridView1.Columns.ColumnByName("colCol5").Caption = "اسـم المخزن"
-                FrmC.GridView1.Columns.ColumnByName("colCol5").MinWidth = GridMoveAutoRowHeightMaxRows
+                FrmC.GridView1.Columns.ColumnByName("colCol5").MinWidth = 200
                 FrmC.GridView1.Columns.ColumnByName("colName").Caption = "رصيد المخزن"
                 FrmC.GridView1.Columns.ColumnByName("colName").MinWidth = 100
                 FrmC.GridView1.Columns.ColumnByName("colName").Fixed = DevExpress.XtraGrid.Columns.FixedStyle.Right

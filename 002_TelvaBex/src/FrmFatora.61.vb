@@ -62,7 +62,7 @@ Partial Public Class FrmFatora
                 End If
                 f.GridView1.Columns.ColumnByName("colCol5").Visible = True
                 f.GridView1.Columns.ColumnByName("colCol5").Caption = "الاسـم"
-                f.GridView1.Columns.ColumnByName("colCol5").MinWidth = GridMoveAutoRowHeightMaxRows
+                f.GridView1.Columns.ColumnByName("colCol5").MinWidth = 200
                 f.GridView1.Columns.ColumnByName("colName").Caption = "الـسـعـر"
                 f.GridView1.Columns.ColumnByName("colName").MinWidth = 100
                 f.GridView1.Columns.ColumnByName("colName").Fixed = DevExpress.XtraGrid.Columns.FixedStyle.Right
