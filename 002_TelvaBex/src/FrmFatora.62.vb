@@ -224,7 +224,9 @@ Partial Public Class FrmFatora
                 If c.Name = colMontajItemNisba.Name Then s = s.Replace("%", "")
                 If s.Trim <> "" Then
                     Dim v As Double = CalcQema(s)
-                    If IsNothing(v) Then
+                    ' Text that is neither a number nor a calculation is refused; a calculation that
+                    ' comes to 0, such as 5-5, is kept.
+                    If v = 0 AndAlso Not IsNumeric(s) AndAlso Not System.Text.RegularExpressions.Regex.IsMatch(s, "^[\d.,\s+\-*/\\()]+$") Then
                         e.Valid = False
                         e.ErrorText = "القيمة غير صحيحة"
                         Exit Sub
