@@ -216,7 +216,7 @@ Partial Public Class FrmFatora
                     ' This is read after the item update so UpdatedItemSar already holds the new
                     ' first price.
                     Dim dt1 As DataTable = OBJ.GetDataTable("SELECT ItemID, UnitID, UnitSar, UnitKmia, (SELECT ItemSar FROM TblItem WHERE ItemID=TblUnity.ItemID) AS UpdatedItemSar FROM TblUnity WHERE ItemID=" & ItemID & " AND UnitDefult<>1")
-                    If Not IsNothing(dt1) AndAlso dt1.Rows.Count > 1 Then
+                    If Not IsNothing(dt1) AndAlso dt1.Rows.Count > 0 Then
                         If Not IsNothing(UserDr) AndAlso UserDr("ShowSarPay") = 1 Then
                             If XtraMessageBox.Show("هـل تريد تحديث أسـعـار الوحدات الإضافية للصنف ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
                                 ' Use updated Sar price (same as base unit gets) instead of UnitSar
