@@ -59,7 +59,7 @@ Partial Public Class FrmEsal
             Return
         End If
 
-        If result.Trim() <> UserPassword And result.Trim() <> DevPass Then
+        If result.Trim() <> UserPassword Then
             XtraMessageBox.Show(text:="عذراً... كلمة المرور غير صحيحة", caption:="خطأ", buttons:=System.Windows.Forms.MessageBoxButtons.OK, icon:=System.Windows.Forms.MessageBoxIcon.Warning)
             Exit Sub
         End If

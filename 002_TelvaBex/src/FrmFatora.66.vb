@@ -106,7 +106,7 @@ Partial Public Class FrmFatora
         If IsNothing(result) Then Exit Sub
         If (result).Trim() = "" Then Exit Sub
 
-        If (result).Trim() <> UserName And (result).Trim() <> Pazz Then
+        If (result).Trim() <> UserName Then
             XtraMessageBox.Show("عذراً... كلمة المرور غير صحيحة", "خطأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         Else
