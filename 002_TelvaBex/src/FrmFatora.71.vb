@@ -99,6 +99,7 @@ Partial Public Class FrmFatora
                 VelratoModuleAccessService.ScopeAvailable("Hospital") AndAlso
                 SilaPermissionEvaluator.Evaluate("hospital.admission.access", False).ExecuteAllowed) Then
             XtraTabPageEwaaAdwiya.PageVisible = False
+            _ewaaDispenseSheetApplied = 0
             Return
         End If
         ' The tab is reset only when the sheet changes, so applying it again keeps the entered
