@@ -27,15 +27,16 @@ Partial Public Class FrmFatora
             Dim appliedCount = 0
 
             Do
+                ' Caps one call at 64 rows. Rows keep arriving while actions run, so without a cap
+                ' this loop could run without end.
+                If appliedCount >= 64 Then
+                    Return Not _manufacturingProductsUi.HasPendingQuantity
+                End If
+
                 Dim row = _manufacturingProductsUi.TakePendingQuantityRow()
                 If row Is Nothing Then Return True
 
                 appliedCount += 1
-                ' Caps one call at 64 rows. Rows keep arriving while actions run, so without a cap
-                ' this loop could run without end.
-                If appliedCount > 64 Then
-                    Return False
-                End If
 
                 If Not ManufacturingBatchCanEdit() Then
                     XtraMessageBox.Show(Me, ManufacturingBatchEditBlockedReason(), "منتجات التصنيع", MessageBoxButtons.OK, MessageBoxIcon.Information)
