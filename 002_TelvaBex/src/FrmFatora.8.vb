@@ -105,7 +105,7 @@ Partial Public Class FrmFatora
         ' Deleted and detached rows are excluded. A missing table or column totals 0.
         e.TotalValue = If(table Is Nothing OrElse Not table.Columns.Contains(item.FieldName),
             0D,
-            table.Rows.Cast(Of DataRow)().Where(Function(row) row.RowState <> DataRowState.Deleted AndAlso row.RowState <> DataRowState.Detached).Sum(Function(row) CDec(row(item.FieldName))))
+            table.Rows.Cast(Of DataRow)().Where(Function(row) row.RowState <> DataRowState.Deleted AndAlso row.RowState <> DataRowState.Detached).Sum(Function(row) If(row.IsNull(item.FieldName), 0D, CDec(row(item.FieldName)))))
     End Sub
 
     Friend Sub RefreshInvoiceExpenseUi()
