@@ -82,8 +82,9 @@ Partial Public Class FrmFatora
         Next
 
         Dim uiExistingIds As New HashSet(Of Long)(uiValues.Select(Function(line) line.ExpenseID))
-        ' Only lines whose ExpenseID is not already on screen are added, so the user's pending
-        ' edits to existing lines are kept.
+        uiExistingIds.UnionWith(dbBaseline.Select(Function(line) line.ExpenseID))
+        ' Only lines whose ExpenseID is neither on screen nor in the baseline are added, so the
+        ' user's pending edits and deletions of existing lines are kept.
         Dim merged = databaseRows.Where(Function(line) Not uiExistingIds.Contains(line.ExpenseID)).ToList()
 
         If merged.Count = 0 Then Return
