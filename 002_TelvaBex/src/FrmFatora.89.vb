@@ -75,8 +75,8 @@ Partial Public Class FrmFatora
             ' screen.
             If invoice = CLng(TelvaBexModule.OBJ.ToDec(FatoraID.Text, Nothing)) AndAlso sheet = CLng(DocumentType_Sheet) Then
                 AcceptOwnMarbleHeaderFlag(False)
+                HasMarbleDetails.Text = "0"
             End If
-            HasMarbleDetails.Text = "0"
             ' An empty string means success. Failures come back as the message instead of being
             ' thrown.
             Return String.Empty
