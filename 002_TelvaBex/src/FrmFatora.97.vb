@@ -58,7 +58,10 @@ Partial Public Class FrmFatora
                 ' The output item is not reloaded while batch UI, an integrated expense or a
                 ' pending production quantity is active.
                 If Not IsManufacturingBatchUiActive AndAlso Not IsIntegratedExpenseDocument AndAlso Not _productionQuantityPending Then
-                    ERR = OBJ.GetDataRowByQuery(EntajSql, GroupEntaj) : CaptureConfirmedProductionQuantity()
+                    ERR = OBJ.GetDataRowByQuery(EntajSql, GroupEntaj)
+                    ' A document with no output line yet reads no row; that is not a failure.
+                    If ERR.Trim <> "" AndAlso ERR.Trim <> "عذراً... هذا السجل غير موجود" Then Throw New Exception(ERR)
+                    CaptureConfirmedProductionQuantity()
                 End If
                 ' Adds per-line ratio columns from TblTarkeba for the current output item.
                 If Not IsManufacturingBatchUiActive Then kmiaNisbaSql = ", (SELECT ISNULL(kmia, 0) FROM TblTarkeba WHERE MontajID=" & OBJ.ToDec(EntajItemID.Text, Nothing) & " AND ItemID=b.ItemID) AS KmiaNisba, (SELECT ISNULL(ItemKmia, 0) FROM TblTarkeba  WHERE MontajID=" & OBJ.ToDec(EntajItemID.Text, Nothing) & " AND ItemID=b.ItemID) AS ItemKmiaNisba "
