@@ -55,7 +55,7 @@ Partial Public Class FrmFatora
 
                 Dim SarType = FatoraSarType.SelectedIndex
 
-                Dim FRM As New FrmSearch
+                Using FRM As New FrmSearch
 
                 ' The balance column gives stock in the listed unit, so 120 base units with
                 ' UnitKmia 12 shows 10.000.
@@ -90,8 +90,6 @@ Partial Public Class FrmFatora
                 FRM.GridView1.Columns.ColumnByName("colCol7").Caption = "الرصيـد"
 
                 FRM.GridView1.Columns.ColumnByName("colCol7").Fixed = DevExpress.XtraGrid.Columns.FixedStyle.Right
-
-                Using FRM
 
                     FRM.ShowDialog()
 
@@ -328,7 +326,7 @@ Partial Public Class FrmFatora
 
                     ' Form type 10 keeps a paired row at the next IDNumber. That row receives the
                     ' same unit and price.
-                    ERR = Await RunItemEntrySqlCommandAsync(useAsyncIO, SQLL & "  WHERE IDNumber=" & (TempIDNumber + 1))
+                    ERR = ERR & Await RunItemEntrySqlCommandAsync(useAsyncIO, SQLL & "  WHERE IDNumber=" & (TempIDNumber + 1))
 
                 End If
 
@@ -407,7 +405,7 @@ Partial Public Class FrmFatora
                 End If
 
                 If Not ERR.Trim = "" Then
-                    ShowWriterRefusal("FrmFatora.UpdateGridUnitFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
+                    If Sheet_ShowCysarex <> 1 Then ShowWriterRefusal("FrmFatora.UpdateGridUnitFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
 
                 Else
 
