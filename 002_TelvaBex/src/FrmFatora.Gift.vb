@@ -38,6 +38,7 @@ Partial Public Class FrmFatora
         If IsNothing(GiftDT) OrElse GiftDT.Rows.Count <= 0 Then Return ERR
 
         Dim AddedAny = False
+        Dim giftInsertErr As String = ""
         Dim smartImportInsertRequested = False
         Dim hasLaterGridRows = False
         ' A parent with no saved IDNumber gets neither a delete nor a link stamp.
@@ -137,9 +138,11 @@ Partial Public Class FrmFatora
                     })
                 End If
                 ERR = Await AddItemEntryFieldRowAsync(useAsyncHeader, "TblFatoraHaraka", values)
+                If giftInsertErr.Trim = "" AndAlso ERR.Trim <> "" Then giftInsertErr = ERR
                 AddedAny = True
             End If
         Next
+        If giftInsertErr.Trim <> "" Then ERR = giftInsertErr
 
         If ERR.Trim <> "" Then
             ' When smart import records the warning, no dialog is shown. Either way, the error is
