@@ -29,7 +29,7 @@ Partial Public Class FrmFatora
 
         ERR = Await RunItemEntrySqlBatchAsync(useAsyncIO, New String() {TempID})
 
-        If ERR.Trim <> "" Then ShowWriterRefusal("FrmFatora.UpdateGridThirdSalePriceFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
+        If ERR.Trim <> "" Then ShowWriterRefusal("FrmFatora.UpdateGridThirdSalePriceFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.") : Exit Function
 
         ' The user can switch connection or document while the write is awaited. The history entry
         ' and row refresh are then skipped so they cannot land on another document.
@@ -103,6 +103,7 @@ Partial Public Class FrmFatora
            Not IsCurrentGridPriceOperation(CDec(FatoraID_Ref), CInt(DocumentType_Sheet_Ref), TempItemID) OrElse
            FormType_Number_Ref <> FormType_Number OrElse
            StoreID_Ref <> OBJ.ToDec(StoreID.Text, Nothing) Then
+            frm.Dispose()
             Exit Function
         End If
 
@@ -145,7 +146,7 @@ Partial Public Class FrmFatora
 
         End If
 
-        If ERR.Trim <> "" Then ShowWriterRefusal("FrmFatora.UpdateGridExpiryDateFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
+        If ERR.Trim <> "" Then ShowWriterRefusal("FrmFatora.UpdateGridExpiryDateFromUserAsync", ERR, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.") : Exit Function
 
         If Not String.Equals(CurrentConnectionString, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse
            Not IsCurrentGridPriceOperation(CDec(FatoraID_Ref), CInt(DocumentType_Sheet_Ref), TempItemID) OrElse
