@@ -83,7 +83,7 @@ Partial Public Class FrmFatora
             If cacheUnitKmia = 0 Then cacheUnitKmia = 1
             ' With FatoraKmia 2, an addition of 3, UnitKmia 12 and cacheUnitKmia 24, MaxUnitKmia
             ' becomes 5*12/24 = 2.5.
-            UnitMaxKmiaStr = " , MaxUnitKmia=(FatoraKmia+" & AddingFatoraKmia1 & ")*UnitKmia/" & cacheUnitKmia & ""
+            UnitMaxKmiaStr = " , MaxUnitKmia=(FatoraKmia+" & AddingFatoraKmia1 & ")*UnitKmia/" & cacheUnitKmia.ToString(CultureInfo.InvariantCulture) & ""
         End If
         ' The awaits above may have let a newer command replace this one, so it is checked again
         ' before writing.
@@ -183,6 +183,8 @@ Partial Public Class FrmFatora
         SetUserHistory(sheetId2, id2, "تعديل كمية الصنف", "تعديل كمية الصنف: [ " & TempItemId & " - " & itemName2 & " ]  في [ " & title2 & " ] رقم: [ " & id2 & " ]  من: [ " & OldKmia2 & " ] إلى: [ " & newKmia2 & " ]  عند الساعة: " & Now & " ")
         If If(OBJ.ToDec(ProgDr("AllowGift"), Nothing) = 1 AndAlso (FormType_Number = 1 Or FormType_Number = 5), Await GiftLinkColumnReadyAsync(useAsyncWriter), False) Then
             ERR = Await SyncGiftLinesAsync(useAsyncWriter, TempIDNumber, TempItemId, newKmia2, New List(Of VelratoUserHistoryBatchEntry))
+            ' The gift sync has already reported its own failure, so the edit only stops here.
+            If Not String.IsNullOrWhiteSpace(ERR) Then Return
         End If
         ClearItemDetails(FastEditMode)
         ' When gift lines changed, the whole grid is reloaded. Otherwise only the edited line is.
