@@ -420,6 +420,10 @@ Partial Public Class FrmFatoraHaraka
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Dim printSystem = printableLink.PrintingSystem
+        printableLink.Dispose()
+        printSystem.Dispose()
         ' The history entry is written only after the preview dialog closes.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
     End Sub
