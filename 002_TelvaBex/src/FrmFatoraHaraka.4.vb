@@ -387,12 +387,12 @@ Partial Public Class FrmFatoraHaraka
 
     Private Sub EstehqaqDay_DoubleClick(sender As Object, e As EventArgs) Handles EstehqaqDay.DoubleClick
         Try
-            Dim Days As Object = OBJ.ToDec(DevExpress.XtraEditors.XtraInputBox.Show("الـرجـاء إدخـال عدد أيام الإستحقاق...", "عدد أيام الإستحقاق", ""))
+            Dim Days As Object = DevExpress.XtraEditors.XtraInputBox.Show("الـرجـاء إدخـال عدد أيام الإستحقاق...", "عدد أيام الإستحقاق", "")
             If IsNothing(Days) Then Exit Sub
             If Days.ToString.Trim = "" Then Exit Sub
             ' The inverse of the day count. Entering 30 sets the due date 30 days before
             ' today, and EditValueChanged then shows 30 again.
-            EstehqaqDate.EditValue = Now.Date.AddDays(Days * -1)
+            EstehqaqDate.EditValue = Now.Date.AddDays(OBJ.ToDec(Days) * -1)
         Catch ex As Exception
         End Try
     End Sub
