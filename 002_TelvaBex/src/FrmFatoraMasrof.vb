@@ -149,10 +149,11 @@ Public Class FrmFatoraMasrof
             ' opening.
             If TempID = 0 Or DefaultSTR = 0 Then Exit Sub
 
-            Dim frm As New FrmEsal With {
+            Using frm As New FrmEsal With {
                 .FormType_Number = DefaultSTR, .DocumentType_Sheet = _DocumentType, .SelectedEsalID = TempID, .TempFatoraType = OBJ.ToDec(FatroaType_Sheet, Nothing), .TempFatoraMasrofID = OBJ.ToDec(TempFatoraMasrofID, Nothing), .TempItemID = OBJ.ToDec(TempItemID, Nothing), .MinimizeBox = False
             }
-            frm.ShowDialog(Me)
+                frm.ShowDialog(Me)
+            End Using
             ' The grid and total are reloaded because the receipt may have been edited or deleted
             ' in the dialog.
             FillGrid()
@@ -172,6 +173,7 @@ Public Class FrmFatoraMasrof
             .TempTreeID = StoreTreeID,
             .TempItemID = OBJ.ToDec(TempItemID, Nothing)}
         frm.ShowDialog(Me)
+        frm.Dispose()
         FillGrid()
     End Sub
 
@@ -191,7 +193,8 @@ Public Class FrmFatoraMasrof
             Dim includeElectronicAsCash As Boolean = ((Not ProgDr Is Nothing) AndAlso OBJ.ToDec(ProgDr("CostAsSarShra"), Nothing) <> 0)
 
             ' The vehicle path runs only when this setting is 1 and a vehicle is loaded. Otherwise
-            ' a vehicle screen falls through to the branches below.
+            ' a vehicle screen distributes nothing.
+            If TempItemID <> 0 AndAlso ProgDr("SystemEdit_Car") <> 1 Then Exit Sub
             If ProgDr("SystemEdit_Car") = 1 AndAlso TempItemID <> 0 Then
                 If XtraMessageBox.Show("هل تريد تأكيد إعادة حساب تكلفة المركبة وتوزيع مصروفاتها؟", "رسالة", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
                     Exit Sub
