@@ -91,6 +91,7 @@ Public Class FrmFatoraNisba
         _percentageSession = Nothing
         ' An editable session is tried only when the invoice allows it and the dialog was not
         ' opened for review. A refused open falls back to review.
+        Dim openFailure As Exception = Nothing
         If editable AndAlso Not OpenedForReview Then
             Try
                 _percentageSession = SilaInvoicePercentageSession.Open(OBJ.SQLconn.ConnectionString, invoice, TempDocumentType, CInt(TempFormType_Number), Nothing)
@@ -98,12 +99,17 @@ Public Class FrmFatoraNisba
                 TempCurrFatoraAlsafy = _percentageSession.NetAmount
             Catch ex As UnauthorizedAccessException
                 _percentageSession = Nothing
+            Catch ex As Exception
+                ' Any other failure shows the invoice read-only first, then reports the error.
+                _percentageSession = Nothing
+                openFailure = ex
             End Try
         End If
         ' Review mode must be set before binding, because BindRatios checks _reviewOnly.
         SetReviewMode(_percentageSession Is Nothing)
         If _percentageSession IsNot Nothing Then FillTreeFromGroupGrid() Else BindRatios(rows)
         Text = "نسـب على الفاتورة رقم " & invoice.ToString() & If(_reviewOnly, " — للعرض والمراجعة", "")
+        If openFailure IsNot Nothing Then System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(openFailure).Throw()
     End Sub
 
     Private Sub SetReviewMode(review As Boolean)
