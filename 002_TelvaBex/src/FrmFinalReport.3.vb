@@ -284,6 +284,8 @@ Partial Public Class FrmFinalReport
         header.Header.Content.Clear()
         link.CreateDocument()
         link.ShowPreviewDialog()
+        link.Dispose()
+        ps.Dispose()
     End Sub
 
 
