@@ -67,6 +67,7 @@ Partial Public Class FrmFinalReport
                 Me.TreeCostName.Text = FRM.ReturnedName
                 Me.TreeCostName.Text.Trim()
             End If
+            FRM.Dispose()
         End If
     End Sub
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown
