@@ -127,7 +127,7 @@ Partial Public Class FrmFinalReport
 
                             conn.Open()
                             ' The archive is registered in COMPANY before the clone runs. If the
-                            ' clone fails, this row remains.
+                            ' clone fails, this row is removed again.
                             Dim c As New SqlCommand("insert into COMPANY(COMPANY,databasename)values( @COMPANY,@databasename )", conn)
                             c.Parameters.AddWithValue("@COMPANY", CompName)
                             c.Parameters.AddWithValue("@databasename", DBName_Old)
@@ -225,8 +225,8 @@ PRINT N'LDF : ' + @LogFile;
 "
 
                             ' Runs on OBJ.SQLconn against the current database, which must be open
-                            ' here. Exceptions from this archive step are raised before the Try
-                            ' below and are not caught by it.
+                            ' here. A failure of this archive step is handled here and ends the run
+                            ' before the Try below.
                             With New SqlCommand(_sql, OBJ.SQLconn)
 
                                 .CommandType = CommandType.Text
@@ -240,7 +240,22 @@ PRINT N'LDF : ' + @LogFile;
                                 .Parameters.AddWithValue("@pBackupPath", backupFile6)
                                 .Parameters.AddWithValue("@pDataPath", DirPath)
 
-                                .ExecuteNonQuery()
+                                Try
+                                    .ExecuteNonQuery()
+                                Catch cloneEx As Exception
+                                    Try
+                                        Using undoConn As New SqlConnection(str_connection_config)
+                                            undoConn.Open()
+                                            Dim undo As New SqlCommand("delete top (1) from COMPANY where COMPANY=@COMPANY and databasename=@databasename", undoConn)
+                                            undo.Parameters.AddWithValue("@COMPANY", CompName)
+                                            undo.Parameters.AddWithValue("@databasename", DBName_Old)
+                                            undo.ExecuteNonQuery()
+                                        End Using
+                                    Catch
+                                    End Try
+                                    FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", cloneEx, "FrmFinalReport.BtnTarhel_Legacy", Me, cloneEx.Message, MessageBoxIcon.Exclamation, "")
+                                    Exit Sub
+                                End Try
 
                             End With
 
@@ -280,9 +295,9 @@ PRINT N'LDF : ' + @LogFile;
                         ' A second, independent backup is written under the application's DATA
                         ' folder. Both backups must succeed before deletion starts.
                         Dim AddDoc As String = Application.StartupPath & "\DATA\" & DataBaseName & "BeforeTarheel_" & Format(Now(), "yyyy-MM-dd_hh.mm.ss").ToString() & ".bak"
-                        If Not IO.Directory.Exists(Application.StartupPath & "\BakUps") Then
+                        If Not IO.Directory.Exists(Application.StartupPath & "\DATA") Then
 
-                            Directory.CreateDirectory(Application.StartupPath & "\BakUps")
+                            Directory.CreateDirectory(Application.StartupPath & "\DATA")
                         End If
                         If AccessPort = "" Then
 
@@ -637,6 +652,7 @@ UPDATE TblItem SET ItemMelsavel=0
                                                   )
                                     If ERR.Trim() <> "" Then
                                         FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & ControlChars.NewLine & ERR.Trim(), "FrmFinalReport.BtnTarhel_Legacy", Me, MessageBoxIcon.Error)
+                                        Exit Sub
                                     Else
                                         ' The new number is taken as the largest FatoraID saved by
                                         ' this user. It is the row just inserted only if no other
