@@ -25,7 +25,7 @@ Partial Public Class FrmFinalReport
         Try
             Dim RefreshBalances As DialogResult = DialogResult.No
             Dim ConfirmRefresh As String = "هل تـريـد تحـديث قيـمة المـخزون قـبـل عرض الـحـسابـات الـختـامـيـة ؟"
-            RefreshBalances = XtraMessageBox.Show(ConfirmRefresh, "تأكيد تحديث قيمة المخزون", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button3)
+            RefreshBalances = XtraMessageBox.Show(ConfirmRefresh, "تأكيد تحديث قيمة المخزون", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2)
 
             ' تـجهيز متـغيـرات الـقـيـم المـدخلة
             Dim f_fromdate As Object = Me.FromDate.EditValue
