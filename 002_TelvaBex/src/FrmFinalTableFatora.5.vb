@@ -86,6 +86,7 @@ Partial Public Class FrmFinalTableFatora
                 End If
             Next
         Else
+            rpt.Dispose()
             Exit Sub
         End If
 
@@ -103,6 +104,7 @@ Partial Public Class FrmFinalTableFatora
             rpt.DataSource = dt_Fatora
         Else
             ' With no printable rows, nothing is printed and no message is shown.
+            rpt.Dispose()
             Exit Sub
         End If
 
@@ -124,12 +126,12 @@ Partial Public Class FrmFinalTableFatora
         rpt.XrFatoraAlsafy.Visible = False
         rpt.XrFinalAlsafy.Visible = True
         ' For example, rows with Sum 10.5 and 4.25 give 14.750.
-        rpt.Parameters("FinalAlsafy").Value = OBJ.ToDec(dt_Fatora.AsEnumerable().Sum(Function(x) System.Convert.ToDecimal(x("Sum"))), "n3")
+        rpt.Parameters("FinalAlsafy").Value = OBJ.ToDec(dt_Fatora.AsEnumerable().Sum(Function(x) If(x.IsNull("Sum"), 0D, System.Convert.ToDecimal(x("Sum")))), "n3")
         Dim HesabName As String = OBJ.GetValue("SELECT TreeName FROM TblTree WHERE TreeID=" & TreeID, "TreeName")
         rpt.Parameters("TreeName").Value = HesabName
         rpt.Parameters("FatoraNote").Value = ""
 
-        rpt.Parameters("FatoraPCs").Value = OBJ.ToDec(dt_Fatora.AsEnumerable().Sum(Function(x) System.Convert.ToDecimal(x("FatoraKmia"))), "0.000")
+        rpt.Parameters("FatoraPCs").Value = OBJ.ToDec(dt_Fatora.AsEnumerable().Sum(Function(x) If(x.IsNull("FatoraKmia"), 0D, System.Convert.ToDecimal(x("FatoraKmia")))), "0.000")
 
         ApplyFinalBranchBalanceOutputPolicy(rpt, initialBranchBalance, initialCurrencyName)
         rpt.XrFatoraTotal.Visible = False
@@ -172,6 +174,7 @@ Partial Public Class FrmFinalTableFatora
                 Catch printEx As Exception
                     FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", printEx, "FrmFinalTableFatora.BtnPrint_MouseDown", Me, printEx.Message, MessageBoxIcon.Exclamation, "")
                     ' A failed print exits here, so the receipt proposal below is not offered.
+                    rpt.Dispose()
                     Exit Sub
                 End Try
             End If
@@ -201,6 +204,7 @@ Partial Public Class FrmFinalTableFatora
 
         ' After output, this offers the receipt proposal. That handler repeats its own permission
         ' and balance checks and closes this form.
+        rpt.Dispose()
         BtnEsal_Click(Nothing, Nothing)
     End Sub
 
