@@ -87,7 +87,11 @@ Public Class FrmFinancialComparativeImport
 
             ' The import runs off the UI thread so the wait form stays responsive. Await resumes
             ' on the UI thread, so the status text and dialog result are set there.
-            Dim outcome = Await Task.Run(Function() SilaFinancialStatementsService.ImportComparative(SourceDatabase.Text.Trim(), CDate(SourceFromDate.EditValue), CDate(SourceToDate.EditValue), TargetPeriodID))
+            Dim sourceName = SourceDatabase.Text.Trim()
+            Dim fromDate = CDate(SourceFromDate.EditValue)
+            Dim toDate = CDate(SourceToDate.EditValue)
+            Dim periodID = TargetPeriodID
+            Dim outcome = Await Task.Run(Function() SilaFinancialStatementsService.ImportComparative(sourceName, fromDate, toDate, periodID))
             Me.ImportStatus.Text = outcome.Message
             If Not outcome.Success Then
                 XtraMessageBox.Show(outcome.Message, "استيراد المقارنة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
