@@ -219,11 +219,12 @@ Partial Public Class FrmFinancialStatements
     Private Sub ViewNotes_DoubleClick(sender As Object, e As EventArgs) Handles ViewNotes.DoubleClick
         If ViewNotes.FocusedRowHandle < 0 Then Exit Sub
         Dim noteCode As String = Convert.ToString(ViewNotes.GetRowCellValue(ViewNotes.FocusedRowHandle, "NoteCode"))
-        Dim form As New FrmFinancialStatementSetup With {
+        Using form As New FrmFinancialStatementSetup With {
             .InitialPeriodID = CurrentPeriodID(),
             .InitialNoteCode = noteCode
         }
-        form.ShowDialog(Me)
+            form.ShowDialog(Me)
+        End Using
     End Sub
 
     Private Sub ViewDiagnostics_DoubleClick(sender As Object, e As EventArgs) Handles ViewDiagnostics.DoubleClick
