@@ -89,8 +89,9 @@ Partial Public Class FrmFinancialStatements
     End Sub
 
     Private Async Sub BtnSetup_Click(sender As Object, e As EventArgs) Handles BtnSetup.Click
-        Dim frm As New FrmFinancialStatementSetup With {.InitialPeriodID = CurrentPeriodID()}
-        frm.ShowDialog(Me)
+        Using frm As New FrmFinancialStatementSetup With {.InitialPeriodID = CurrentPeriodID()}
+            frm.ShowDialog(Me)
+        End Using
         ' Setup may change periods, so the list is rebuilt while keeping the current period.
         Await ReloadPeriodsAsync(CurrentPeriodID())
     End Sub
