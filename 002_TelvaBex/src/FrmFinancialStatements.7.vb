@@ -18,12 +18,13 @@ Partial Public Class FrmFinancialStatements
 
 
     Private Async Sub BtnImport_Click(sender As Object, e As EventArgs) Handles BtnImport.Click
-        Dim dialog As New FrmFinancialComparativeImport() With {
+        Using dialog As New FrmFinancialComparativeImport() With {
             .TargetPeriodID = CurrentPeriodID()
         }
-        If dialog.ShowDialog(Me) = DialogResult.OK Then
-            Await ReloadPeriodsAsync(CurrentPeriodID())
-        End If
+            If dialog.ShowDialog(Me) = DialogResult.OK Then
+                Await ReloadPeriodsAsync(CurrentPeriodID())
+            End If
+        End Using
     End Sub
 
 
@@ -69,17 +70,18 @@ Partial Public Class FrmFinancialStatements
         End If
 
         Dim details As DataTable = SilaFinancialStatementsService.GetLineDetails(_currentRequest, statementCode, lineCode, lineKey, _currentScope)
-        Dim statementDetailsDialog As New FrmFinancialStatementDetails() With {
+        Using statementDetailsDialog As New FrmFinancialStatementDetails() With {
             .Details = details,
             .DetailsTitle = lineName
         }
-        ' Reclassification is offered only on equity lines, when CurrentIssueID() is 0 and the
-        ' user holds the prepare permission.
-        statementDetailsDialog.EnableEquityClassification = view Is ViewEquity AndAlso CurrentIssueID() = 0 AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
-        statementDetailsDialog.ShowDialog(Me)
-        If statementDetailsDialog.ClassificationChanged Then
-            Await ShowSelectedPackageAsync()
-        End If
+            ' Reclassification is offered only on equity lines, when CurrentIssueID() is 0 and the
+            ' user holds the prepare permission.
+            statementDetailsDialog.EnableEquityClassification = view Is ViewEquity AndAlso CurrentIssueID() = 0 AndAlso VelratoFinancialStatementsSchemaService.HasPermission("AllowPrepareFinancialStatements", Nothing)
+            statementDetailsDialog.ShowDialog(Me)
+            If statementDetailsDialog.ClassificationChanged Then
+                Await ShowSelectedPackageAsync()
+            End If
+        End Using
     End Sub
 
 End Class
