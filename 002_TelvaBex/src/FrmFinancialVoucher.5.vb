@@ -311,7 +311,7 @@ Partial Public Class FrmFinancialVoucher
             ' lines and the header.
             lineNumber += 1
             ' سطر له حساب لا يُقبل بمبلغ صفر.
-            If LongOf(row, "TreeID") > 0 AndAlso AmountOf(row, "Amount") = Decimal.Zero Then
+            If (LongOf(row, "TreeID") > 0 OrElse LongOf(row, "PendingPartyID") > 0) AndAlso AmountOf(row, "Amount") = Decimal.Zero Then
                 Return "السطر " & lineNumber.ToString(CultureInfo.InvariantCulture) &
                        ": اكتب المبلغ بالسالب لما يخرج من الحساب الرئيسي وبالموجب لما يدخل إليه (لا يُقبل صفر)."
             End If
@@ -460,9 +460,7 @@ Partial Public Class FrmFinancialVoucher
             Case DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph
                 ShowCategoryMenu(line)
             Case DevExpress.XtraEditors.Controls.ButtonPredefines.Delete
-                line("TreeID") = 0L
-                line("TreeName") = ""
-                MarkDirty()
+                SetLineAccount(line, 0L, "")
             Case Else
                 PickLineAccount(line, Nothing)
         End Select
