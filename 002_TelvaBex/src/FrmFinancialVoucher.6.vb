@@ -40,7 +40,10 @@ Partial Public Class FrmFinancialVoucher
             AddHandler manage.Click, AddressOf ManageCategories
             menu.Items.Add(manage)
         End If
-        AddHandler menu.Closed, Sub(s, ev) ClassificationEditor.FocusNormal()
+        AddHandler menu.Closed, Sub(s, ev)
+                                    ClassificationEditor.FocusNormal()
+                                    BeginInvoke(New MethodInvoker(AddressOf menu.Dispose))
+                                End Sub
         menu.Show(MousePosition)
     End Sub
 
@@ -80,7 +83,10 @@ Partial Public Class FrmFinancialVoucher
     Friend Function HandleGridEnter() As Boolean
         If Not CanEditDocument() Then Return False
         '-- first press: just commit the open editor, leaving the focus on the cell
-        If LinesView.ActiveEditor IsNot Nothing AndAlso Not LinesView.PostEditor() Then Return True
+        If LinesView.ActiveEditor IsNot Nothing Then
+            If LinesView.PostEditor() Then LinesView.CloseEditor()
+            Return True
+        End If
         LinesView.CloseEditor()
         LinesView.UpdateCurrentRow()
         Dim row As DataRow = FocusedLine()
