@@ -35,7 +35,7 @@ Public Class FrmFiscalYearClosingHelp
         ' The form is right-to-left, so Near puts the Arabic text against the right edge.
         memo.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
         memo.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Top
-        memo.Properties.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.NoWrap
+        memo.Properties.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
         ' The memo is read-only so the user cannot edit the help text, though it can still be
         ' selected.
         memo.Properties.ReadOnly = True
