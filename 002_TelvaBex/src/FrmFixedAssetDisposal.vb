@@ -123,6 +123,7 @@ Public Class FrmFixedAssetDisposal
         If frm.TreeID <> 0 Then
             SetAccountEditor(ProceedsTreeID, ProceedsTreeName, frm.TreeID, frm.TreeName)
         End If
+        frm.Dispose()
     End Sub
 
     Private Sub SetAccountEditor(ByVal idEdit As BaseEdit, ByVal nameEdit As ComboBoxEdit, ByVal treeId As Long, ByVal treeName As String)
