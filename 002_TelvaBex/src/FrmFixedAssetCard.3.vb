@@ -174,6 +174,7 @@ Partial Public Class FrmFixedAssetCard
         ' center is set.
         frm.SelectedTreeCostID = SelectedTreeCostId()
         frm.ShowDialog()
+        frm.Dispose()
         ' A TreeID of zero means the picker was closed without a choice, and the current account
         ' is kept.
         If frm.TreeID = 0 Then Return

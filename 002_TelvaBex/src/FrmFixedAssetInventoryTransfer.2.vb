@@ -193,13 +193,14 @@ Partial Public Class FrmFixedAssetInventoryTransfer
     Private Sub PickAccount(ByVal nameEdit As ComboBoxEdit)
         Dim idEditor As BaseEdit = AccountIdEditor(nameEdit)
         If idEditor IsNot Nothing Then
-            Dim frm As New FrmSearchTree()
-            frm.Text = "بحث الحسابات"
-            frm.ChildOnly = False
-            frm.ShowDialog()
-            ' TreeID 0 means the dialog closed without a selection, so the current account is
-            ' kept.
-            If frm.TreeID <> 0 Then SetAccountEditor(idEditor, nameEdit, frm.TreeID, frm.TreeName)
+            Using frm As New FrmSearchTree()
+                frm.Text = "بحث الحسابات"
+                frm.ChildOnly = False
+                frm.ShowDialog()
+                ' TreeID 0 means the dialog closed without a selection, so the current account is
+                ' kept.
+                If frm.TreeID <> 0 Then SetAccountEditor(idEditor, nameEdit, frm.TreeID, frm.TreeName)
+            End Using
         End If
     End Sub
 

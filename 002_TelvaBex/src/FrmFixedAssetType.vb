@@ -206,6 +206,7 @@ Public Class FrmFixedAssetType
         frm.ShowDialog()
         ' A TreeID of 0 means nothing was picked, so the current account is kept.
         If frm.TreeID <> 0 Then SetAccountEditor(idEdit, nameEdit, frm.TreeID, frm.TreeName)
+        frm.Dispose()
     End Sub
 
     ''' <summary>
