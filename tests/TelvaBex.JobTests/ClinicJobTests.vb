@@ -1093,6 +1093,26 @@ Public Class ClinicJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub InsuranceCardDeletedOnALoadedPatientUpdatesThatPatientAndKeepsHisName()
+        Dim main = SignedInMain()
+        Dim patient = Registered(main, {"Mona", "Ali", "Saad", "Zawi"}, "0925556666")
+        Dim name As String
+        Using card As New FrmCompanyCard()
+            Field(card, "SickNo").Text = patient
+            Boxes(AddressOf card.Show)
+            name = Field(card, "SickName").Text
+            Assert.NotEqual("", name)
+            ' The confirmation is answered Yes; the update must find the loaded patient, not patient zero.
+            Assert.DoesNotContain("تعذر تأكيد نتيجة العملية", Click(card, "BtnDelete"))
+        End Using
+        Using card As New FrmCompanyCard()
+            Field(card, "SickNo").Text = patient
+            Boxes(AddressOf card.Show)
+            Assert.Equal(name, Field(card, "SickName").Text)
+        End Using
+    End Sub
+
     ''' <summary>Runs search on the statement and waits (up to a minute) for the invoice's line; returns its side and amount.</summary>
     Private Shared Function Posted(statement As FrmTreeHaraka, search As Action, invoice As String) As String
         Dim rows = CType(Member(statement, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
