@@ -113,6 +113,41 @@ Public Class SalesJobTests
     End Sub
 
     <Fact>
+    Public Sub ShortNumericBarcodeBeginningWithTheScalePrefixBringsItsItem()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        ' The company weighs on a scale whose barcodes begin with 21; an item's own barcode of seven digits begins so too.
+        Dim settings = CType(SignedInCompany.Session("ProgDr"), DataRow), was = settings("MezanCode")
+        Dim barcode = "21" & (Now.Ticks Mod 100000).ToString("00000")
+        Try
+            Using main As New FrmMain()
+                Dim card = Open(Of FrmItem)(main, "BarItem")
+                Click(card, "BtnNew") : Click(card, "BtnNew")
+                Field(card, "ItemName").Text = "Salt 1kg " & barcode : Field(card, "DefultUnitName").Text = "كيس"
+                Field(card, "ItemSar").Text = "4" : Field(card, "ItemBarcode").Text = barcode
+                Assert.Equal("", Click(card, "BtnSave"))
+                card.Close()
+                settings("MezanCode") = 21
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Boxes(Sub() Return, Function() Not CBool(busy.GetValue(invoice)) AndAlso Field(invoice, "StoreID").Text <> "")
+                    ' Too short to be a scale barcode, it is looked up as typed and brings its item.
+                    Field(invoice, "ItemBarcode").Text = barcode
+                    Dim said = Enter(invoice, "ItemBarcode", Function() Not CBool(busy.GetValue(invoice)) AndAlso Field(invoice, "ItemID").Text <> "")
+                    Assert.True(Field(invoice, "ItemID").Text <> "", said)
+                    Assert.Equal("كيس", Field(invoice, "UnitName").Text)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            settings("MezanCode") = was
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SalesInvoiceSavesTwoItemsWithUnitsAndPricesAndShowsThemAgain()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
