@@ -28,4 +28,11 @@ Public Class ProgramRulesTests
         Assert.False(VelratoPatientAge.TryParseInput("36.30", months))
         Assert.False(VelratoPatientAge.TryParseInput("-2", months))
     End Sub
+
+    <Fact>
+    Public Sub InvoiceGiftCountIsFullStepsTimesGiftsPerStep()
+        ' Two gifts for every three sold: 7 sold are two full steps, so four gifts.
+        Dim gifts = GetType(FrmFatora).GetMethod("GiftQuantity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Assert.Equal(4, CInt(gifts.Invoke(Nothing, New Object() {7D, 3D, 2D})))
+    End Sub
 End Class
