@@ -394,6 +394,28 @@ Public Class SalesJobTests
         End Try
     End Sub
     <Fact>
+    Public Sub InvoiceMovementDueDaysPromptCancelledKeepsTheDueDate()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                Dim report = Open(Of FrmFatoraHaraka)(main, "BarFatoraHaraka")
+                Try
+                    ' A due date 10 days back shows 10 due days; the due-days prompt (a double click on them) cancelled leaves both.
+                    Dim due = CType(Field(report, "EstehqaqDate"), DevExpress.XtraEditors.DateEdit), days = Field(report, "EstehqaqDay")
+                    due.EditValue = Date.Today.AddDays(-10)
+                    Boxes(Sub() days.GetType().GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(days, {EventArgs.Empty}), answer:=DialogResult.Cancel)
+                    Assert.Equal({Date.Today.AddDays(-10).ToString("yyyy-MM-dd"), "10"}, {CDate(due.EditValue).ToString("yyyy-MM-dd"), days.Text})
+                Finally
+                    report.Close()
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PurchaseReturnFindsTheApprovedPurchaseInvoiceAndSendsPartOfALineBack()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
