@@ -191,6 +191,31 @@ Public Class LedgerJobTests
         End Sub)
     End Sub
 
+    <Fact>
+    Public Sub HyphenatedCurrencyNameStaysWholeBesideTheRateTypedOnAPurchase()
+        SignedInCompany.Ensure()
+        Behind({"تعدد العملات", "المحاسبة المالية", "الحسابات"}, Sub()
+            Dim rates = Open(Of FrmCurrencySarf)("BarCurrencySarf")
+            Try
+                rates.Controls.Find("CurrName", True).Single().Text = "Hong-Kong dollar"
+                rates.Controls.Find("CurrSarf", True).Single().Text = "0.48"
+                Assert.Equal("", Click(rates, "BtnSave"))
+            Finally
+                Boxes(AddressOf rates.Close)
+            End Try
+            ' Bought at a rate typed on the voucher: the name keeps its hyphen and shows the new rate.
+            Dim bought = Open(Of FrmCurrencyEsal)("BarCurrencyEsalShra")
+            Dim B = Function(name As String) bought.Controls.Find(name, True).Single()
+            Try
+                Boxes(Sub() Press(B("CurrName_ma"), Keys.Enter), "Hong-Kong dollar")
+                Type(B("CurrSarf_ma"), "0.5")
+                Assert.Equal("Hong-Kong dollar - 0.5000", B("CurrName_ma").Text)
+            Finally
+                Boxes(AddressOf bought.Close)
+            End Try
+        End Sub)
+    End Sub
+
     ''' <summary>A receipt into the main cash box from other income, approved; its number.</summary>
     Friend Shared Function Receipt(amount As String, note As String) As String
         Dim esal = Open(Of FrmEsal)("BarEsalQabd")
