@@ -25,11 +25,7 @@ Partial Public Class FrmCurrencyEsal
 
             ' The name carries a " - rate" suffix. Replace any existing suffix so repeated exits
             ' don't stack one per visit.
-            If CurrName_da.Text.Contains(" - ") Then
-                CurrName_da.Text = CurrName_da.Text.Substring(0, CurrName_da.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
-            Else
-                CurrName_da.Text = CurrName_da.Text & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
-            End If
+            SyncCurrNameRateText(CurrName_da, CurrSarf_da)
 
         ElseIf FormType_Number = 20 Then
 

@@ -343,11 +343,7 @@ Partial Public Class FrmCurrencyEsal
         End If
         ' The currency name is shown as "name - rate". Any earlier rate after the last " - " is
         ' replaced, so "X - 3.7500" becomes "X - 3.7600" rather than gaining a second rate.
-        If CurrName_da.Text.Contains(" - ") Then
-            CurrName_da.Text = CurrName_da.Text.Substring(0, CurrName_da.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
-        Else
-            CurrName_da.Text = CurrName_da.Text & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
-        End If
+        SyncCurrNameRateText(CurrName_da, CurrSarf_da)
 
         EsalNote.Select()
     End Sub

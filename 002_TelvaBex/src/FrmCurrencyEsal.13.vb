@@ -136,11 +136,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub CurrName_EditValueChanged(sender As Object, e As EventArgs) Handles CurrName_da.EditValueChanged
         ' The result always contains " - ", so a repeated pass rebuilds the same text and does not
         ' append a second rate suffix.
-        If CurrName_da.Text.Contains(" - ") Then
-            CurrName_da.Text = CurrName_da.Text.Substring(0, CurrName_da.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
-        Else
-            CurrName_da.Text = CurrName_da.Text & " - " & OBJ.ToDec(CurrSarf_da.Text, "n4")
-        End If
+        SyncCurrNameRateText(CurrName_da, CurrSarf_da)
     End Sub
 
     Private Sub CurrID_TextChanged(sender As Object, e As EventArgs) Handles CurrID_da.TextChanged

@@ -148,11 +148,7 @@ Partial Public Class FrmCurrencyEsal
     Private Sub CurrName_ma_EditValueChanged(ByVal sender As Object, e As EventArgs) Handles CurrName_ma.EditValueChanged
         ' Writing Text here re-enters this handler. The rebuilt text already has the "name - rate"
         ' form, so a second pass produces the same string.
-        If CurrName_ma.Text.Contains(" - ") Then
-            CurrName_ma.Text = CurrName_ma.Text.Substring(0, CurrName_ma.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
-        Else
-            CurrName_ma.Text = CurrName_ma.Text & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
-        End If
+        SyncCurrNameRateText(CurrName_ma, CurrSarf_ma)
     End Sub
 
     ' ____________________________________ CurrID_ma_TextChanged ____________________________________
@@ -196,11 +192,7 @@ Partial Public Class FrmCurrencyEsal
                     End If
                 End If
 
-                If CurrName_ma.Text.Contains(" - ") Then
-                    CurrName_ma.Text = CurrName_ma.Text.Substring(0, CurrName_ma.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
-                Else
-                    CurrName_ma.Text = CurrName_ma.Text & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
-                End If
+                SyncCurrNameRateText(CurrName_ma, CurrSarf_ma)
 
             End If
 
@@ -341,11 +333,7 @@ Partial Public Class FrmCurrencyEsal
 
             End If
 
-            If CurrName_ma.Text.Contains(" - ") Then
-                CurrName_ma.Text = CurrName_ma.Text.Substring(0, CurrName_ma.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
-            Else
-                CurrName_ma.Text = CurrName_ma.Text & " - " & OBJ.ToDec(CurrSarf_ma.Text, "n4")
-            End If
+            SyncCurrNameRateText(CurrName_ma, CurrSarf_ma)
 
 
             EsalNote.Select()
