@@ -190,7 +190,7 @@ Partial Public Class FrmEsalHaraka
                 End If
             End If
             ' Marking the event handled suppresses the grid's own wheel scrolling.
-            CType(e, DevExpress.Utils.DXMouseEventArgs).Handled = True
+            DevExpress.Utils.DXMouseEventArgs.GetMouseArgs(e).Handled = True
         End If
     End Sub
 
