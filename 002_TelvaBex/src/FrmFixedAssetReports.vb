@@ -201,9 +201,10 @@ Public Class FrmFixedAssetReports
         If assetName.Trim = "" Then assetName = FendaTraedAssetUiSupport.LookupDisplay(FendaTraedAssetUiSupport.FixedAssetLookupKind.Asset, assetId, 0)
         ' The asset filter is set to the opened asset before the card is shown modally.
         FendaTraedAssetUiSupport.SetLookupEditor(FixedAssetID, FixedAssetName, assetId, assetName)
-        Dim card As New FrmFixedAssetCard()
-        card.OpenAsset(assetId)
-        card.ShowDialog()
+        Using card As New FrmFixedAssetCard()
+            card.OpenAsset(assetId)
+            card.ShowDialog()
+        End Using
     End Sub
 
     Private Sub OpenQaid(qaidId As Long, qaidDocumentType As Long, qaidDocumentId As Long)
