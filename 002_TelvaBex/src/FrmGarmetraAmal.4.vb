@@ -234,6 +234,10 @@ Partial Public Class FrmGarmetraAmal
         If OBJ.ToDec(GarmetraAmalTahmelValue.Text) <> 0 Then
             ' Rate per unit = EntajCostQema / WahadatAsasAltahmel, and WahadatAsasAltahmel must be
             ' non-zero. Example: 1000 / 200 = 5 per unit; a value of 12 gives 60.000.
+            If OBJ.ToDec(ProgDr("WahadatAsasAltahmel")) = 0 Then
+                XtraMessageBox.Show("الرجـاء التأكد من إعداد وحدات أساس التحميل", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
             Dim WahadaTahmel As Object = OBJ.ToDec(ProgDr("EntajCostQema")) / OBJ.ToDec(ProgDr("WahadatAsasAltahmel"))
             AltahmelQema.Text = OBJ.ToDec(WahadaTahmel * OBJ.ToDec(GarmetraAmalTahmelValue.Text), "n3")
         Else

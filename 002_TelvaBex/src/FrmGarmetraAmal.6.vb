@@ -358,7 +358,7 @@ Partial Public Class FrmGarmetraAmal
     Private Sub GarmetraAmalTahmelValue_Leave(sender As Object, e As EventArgs) Handles GarmetraAmalTahmelValue.Leave
         ' Only bases 3 and 4 make the value editable, so only they compute a cost here.
         If GarmetraAmalTahmelValue.ReadOnly = True Then Exit Sub
-        If OBJ.ToDec(GarmetraAmalTahmelValue.Text) <> 0 Then
+        If OBJ.ToDec(GarmetraAmalTahmelValue.Text) <> 0 AndAlso OBJ.ToDec(ProgDr("WahadatAsasAltahmel")) <> 0 Then
             ' The per-unit cost is EntajCostQema divided by WahadatAsasAltahmel, so
             ' WahadatAsasAltahmel must be non-zero. For example, 900 / 30 = 30 per unit, and a
             ' value of 4 gives 120.000.

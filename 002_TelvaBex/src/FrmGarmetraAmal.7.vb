@@ -321,7 +321,7 @@ Partial Public Class FrmGarmetraAmal
             End If
 
         End If
-        If OBJ.ToDec(GarmetraAmalTahmelValue.Text) <> 0 Then
+        If OBJ.ToDec(GarmetraAmalTahmelValue.Text) <> 0 AndAlso OBJ.ToDec(ProgDr("WahadatAsasAltahmel")) <> 0 Then
             ' This is the overhead rate per basis unit. For example, EntajCostQema 500 with
             ' WahadatAsasAltahmel 100 gives 5, and a basis value of 30 gives 150.000.
             Dim EntajCostQema As Object = OBJ.ToDec(ProgDr("EntajCostQema")) / OBJ.ToDec(ProgDr("WahadatAsasAltahmel"))
