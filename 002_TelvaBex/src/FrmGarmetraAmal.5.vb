@@ -124,6 +124,9 @@ Partial Public Class FrmGarmetraAmal
         FrmReport.reciver_number = ""
 
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Link.Dispose()
+        PS.Dispose()
 
         SetUserHistory(0, 0, "طباعة أوامر العمل", "طباعة قائمة أوامر العمل  عند الساعة: " & Now & " ")
 
@@ -157,9 +160,11 @@ Partial Public Class FrmGarmetraAmal
                 FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmGarmetraAmal.GarmetraAmalID_KeyDown", Me, MessageBoxIcon.Error)
             End If
             ' Once the cost entry in QaidID_GarmetraAmalCost exists and is not deleted, the load value
-            ' is locked. Nothing in this handler unlocks it again.
+            ' is locked. Otherwise the order's basis decides, as when the basis is picked.
             If OBJ.CheckRecordExsist("SELECT QaidID FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID_GarmetraAmalCost.Text) & " AND Del<>1") Then
                 GarmetraAmalTahmelValue.ReadOnly = True
+            Else
+                AsasAltahmel_SelectedIndexChanged(Nothing, Nothing)
             End If
             SkipEvent = False
             TreeMelsavel.Text = WorkOrderBranchBalanceText()
