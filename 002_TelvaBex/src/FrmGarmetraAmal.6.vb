@@ -103,6 +103,8 @@ Partial Public Class FrmGarmetraAmal
                 BtnPrev.Enabled = True
             End If
         Catch ex As Exception
+            BtnPrev.Enabled = True
+            XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
@@ -139,6 +141,8 @@ Partial Public Class FrmGarmetraAmal
                 BtnNext.Enabled = True
             End If
         Catch ex As Exception
+            BtnNext.Enabled = True
+            XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
