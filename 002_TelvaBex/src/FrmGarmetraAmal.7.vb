@@ -228,7 +228,9 @@ Partial Public Class FrmGarmetraAmal
         Kmia.Text = OBJ.ToDec(OBJ.ToDec(FatoraKmia.Text) * OBJ.ToDec(UnitKmia.Text))
 
         ' The unit price is per base unit, for example a Sum of 90 over 30 gives 3.000.
-        Sar.Text = OBJ.ToDec(OBJ.ToDec(Sum.Text) / OBJ.ToDec(Kmia.Text), "n3")
+        If OBJ.ToDec(Kmia.Text) <> 0 Then
+            Sar.Text = OBJ.ToDec(OBJ.ToDec(Sum.Text) / OBJ.ToDec(Kmia.Text), "n3")
+        End If
 
         ' Under the quantity basis, the basis unit follows whichever unit is selected.
         If AsasAltahmel.SelectedIndex = 0 Then
