@@ -35,6 +35,7 @@ Partial Public Class FrmGarmetraAmal
         f.TempTreeCostID = OBJ.ToDec(Me.TreeCostID.Text)
         f.TempGarmetraAmalCost = OBJ.ToDec(TreeCostID.Text)
         f.ShowDialog(Me)
+        f.Dispose()
 
         ' Re-runs the order lookup after the dialog closes, so the screen shows what the dialog
         ' posted.
@@ -169,7 +170,7 @@ Partial Public Class FrmGarmetraAmal
             ' The menu is built outside the check below because its ResponseButton is read later.
             ' When a live closing entry already exists, the menu is never shown and no account is
             ' chosen here.
-            Dim msg As New FrmMessageList()
+            Using msg As New FrmMessageList()
             msg.Text = "إنجـاز وقفل"
             msg.lbl_text.Text = "الـرجـاء إخـتـيار طريقة إنجـاز وقفل أمر العمل"
             msg.Btn1.Text = "قفل في حساب : [ " & TreeName.Text.Trim & " ] "
@@ -229,7 +230,7 @@ Partial Public Class FrmGarmetraAmal
                 Exit Sub
             End If
 
-            Dim f As New FrmQaidMaly()
+            Using f As New FrmQaidMaly()
             f.MinimizeBox = False
             f.FormType_Number = 11
             f.SelectedGarmetraAmalQaidID = QaidID
@@ -241,7 +242,7 @@ Partial Public Class FrmGarmetraAmal
                 f.TempTreeID = OBJ.ToDec(TreeID.Text)
 
             ElseIf msg.ResponseButton = "Btn2" Then
-                Dim frm As New FrmSearchTree
+                Using frm As New FrmSearchTree
                 ' Only accounts that are nobody's parent are offered, so the cost posts to a leaf
                 ' account.
                 frm.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
@@ -265,10 +266,12 @@ Partial Public Class FrmGarmetraAmal
                 If XtraMessageBox.Show("هـل تريد تأكيد إنجـاز وقفل أمر العمل في حساب [ " & frm.TreeName & " ] ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.No Then
                     Exit Sub
                 End If
+                End Using
             End If
             f.TempTreeCostID = OBJ.ToDec(Me.TreeCostID.Text)
 
             f.ShowDialog(Me)
+            End Using
 
             GarmetraAmalID_KeyDown(Nothing, Nothing)
 
@@ -282,6 +285,7 @@ Partial Public Class FrmGarmetraAmal
                 GarmetraAmalState.SelectedIndex = 1
                 GarmetraAmalDateClose.EditValue = Nothing
             End If
+            End Using
         End If
 
         ' The final state is saved for both closing paths.
