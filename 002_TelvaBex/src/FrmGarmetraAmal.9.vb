@@ -203,9 +203,13 @@ Partial Public Class FrmGarmetraAmal
             ' The permission check runs only when UserDr exists. A zero in the column blocks the
             ' action.
             If Not IsNothing(UserDr) Then If UserDr("BarFatoraSarf") = 0 Then XtraMessageBox.Show("عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Exit Sub
-            ' TreeCostID below is read from the form as currently loaded, not from the focused
-            ' row.
+            ' The focused order is loaded into the form first, so the TreeCostID passed below
+            ' belongs to that order.
             Dim TempGarmetraAmalID = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colGarmetraAmalID), Nothing)
+            If OBJ.ToDec(TempGarmetraAmalID, Nothing) = 0 Then Exit Sub
+
+            GarmetraAmalID.Text = TempGarmetraAmalID
+            GarmetraAmalID_KeyDown(Nothing, Nothing)
 
             Dim FatoraTanfez As New FrmFatora
             FatoraTanfez.Text = ""
