@@ -93,9 +93,9 @@ Partial Public Class FrmGarmetraAmalHaraka
 
         Dim TrxatSqlMalAsAggregate As String = "(SELECT ISNULL(SUM(ma), 0) FROM TblQaidNo y JOIN TblQaid z ON y.QaidID=z.QaidID  JOIN TblTree c ON z.TreeID=c.TreeID JOIN TblSheet s ON y.DocumentType=s.SheetID WHERE z.DocumentWait<>1 AND z.Del<>1 AND z.GarmetraAmalID=a.GarmetraAmalID AND z.GarmetraAmalHarakaType=2)"
 
-        ' When no invoice row matches, this subquery is NULL despite the ISNULL, so AlRebah is
-        ' NULL for that order.
-        Dim FatoraAlsafySql As String = "(SELECT TOP(1) ISNULL(FatoraAlsafy, 0) FROM TblFatora y WHERE y.FatoraID=a.FatoraID AND y.DocumentType=a.FatoraType AND y.Del<>1)"
+        ' When no invoice row matches, the ISNULL around the subquery yields 0, so AlRebah
+        ' keeps a value for that order.
+        Dim FatoraAlsafySql As String = "ISNULL((SELECT TOP(1) FatoraAlsafy FROM TblFatora y WHERE y.FatoraID=a.FatoraID AND y.DocumentType=a.FatoraType AND y.Del<>1), 0)"
 
         ' Profit is invoice net minus net materials, labour and additional costs, e.g. 5000 −
         ' 850 − 1200 − 300 = 2650. The sum uses the numeric subqueries, because FORMAT yields
