@@ -116,7 +116,7 @@ Partial Public Class FrmHarakatAmalyat
 
         ' SumTotal adds DocAlqema over the printed rows, e.g. 12.500 + 7.250 = 19.750.
         report.Parameters("SumTotal").Value = OBJ.ToDec(dt.AsEnumerable().Sum(Function(x) Convert.ToDecimal(x("DocAlqema"))), "n3")
-        dt.Copy().DefaultView.Sort = "AmalyaNo DESC"
+        dt.DefaultView.Sort = "AmalyaNo DESC"
         report.Parameters("UserName").Value = User
         report.CreateDocument()
         FrmReport.docViewer.DocumentSource = report
