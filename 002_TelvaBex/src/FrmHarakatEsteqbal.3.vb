@@ -88,11 +88,11 @@ Partial Public Class FrmHarakatEsteqbal
                     If(HasSplit, MyDt.Rows(r).Item("HospitalCashAmount"), Nothing),
                     If(HasSplit, MyDt.Rows(r).Item("HospitalCardAmount"), Nothing))
             Next
+            GridControl1.DataSource = MyDt
             ' Columns are best-fitted only on a manual search, not on timer refreshes.
             If SplashShown Then
                 Me.GridView1.BestFitColumns()
             End If
-            GridControl1.DataSource = MyDt
             BtnPrint.Select()
         Finally
             If SplashShown Then DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm()
