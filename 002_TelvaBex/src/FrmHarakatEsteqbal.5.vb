@@ -30,6 +30,7 @@ Partial Public Class FrmHarakatEsteqbal
                 QH.QaidID = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colQaidID))
                 QH.MinimizeBox = False
                 QH.ShowDialog()
+                QH.Dispose()
 
             Else
                 ' Opens the invoice only when the row has a nonzero invoice number and is not
@@ -48,6 +49,7 @@ Partial Public Class FrmHarakatEsteqbal
                     F.MinimizeBox = False
                     F.ShowDialog()
                     F.Frm_load = 1
+                    F.Dispose()
 
 
                 End If
@@ -59,8 +61,8 @@ Partial Public Class FrmHarakatEsteqbal
 
     Private Sub GridView1_RowCountChanged(sender As Object, e As EventArgs) Handles GridView1.RowCountChanged
 
-        ' Any failure here, such as a null Del, PayMethod or amount, is swallowed, and the totals
-        ' keep their previous text.
+        ' Any failure here, such as a null Del, PayMethod or amount, is caught, and the totals
+        ' are cleared.
         Try
 
             ' Only rows with Del = 0 feed the totals, so deleted invoices are left out of every
@@ -135,7 +137,11 @@ Partial Public Class FrmHarakatEsteqbal
             End If
 
         Catch ex As Exception
-
+            TxtSumNaqdyPrivate.Text = ""
+            TxtSumAjelPrivate.Text = ""
+            TxtSumNaqdyCompany.Text = ""
+            TxtSumAjelCompany.Text = ""
+            TxtSumAll.Text = ""
         End Try
         ' Numbering runs outside the Try, so rows are still numbered 1..RowCount when the totals
         ' fail.
