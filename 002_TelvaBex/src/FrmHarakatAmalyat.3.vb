@@ -10,6 +10,7 @@ Partial Public Class FrmHarakatAmalyat
     ''' </summary>
     Private Sub btn_Search_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_Search.Click
         SplashScreenManager.ShowDefaultWaitForm()
+        Try
         Dim filter As String = ""
 
         ' Each condition starts with " AND " so it can follow the fixed "a.Del<>1" clause in any
@@ -75,19 +76,19 @@ Partial Public Class FrmHarakatAmalyat
         Next
         GridControl1.DataSource = MyDt
         GridView1.BestFitColumns()
-        SplashScreenManager.CloseDefaultWaitForm()
+        Finally
+            SplashScreenManager.CloseDefaultWaitForm()
+        End Try
         ' Moves focus to the print button so the results can be printed straight away.
         BtnPrint.Select()
     End Sub
 
     ''' <summary>
-    ''' Resets the form, shows an unfiltered search, then reapplies the user's shift and cost centre
-    ''' settings.
+    ''' Resets the form, reapplies the user's shift and cost centre settings, then runs the search.
     ''' </summary>
     Private Sub BtnNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnNew.Click
         OBJ.ClearControls(Me, "CLEAR")
         If Not IsNothing(MyDt) Then MyDt.Clear()
-        btn_Search_Click(Nothing, Nothing)
         VelratoHospitalShiftGuard.FillShiftFilterCombo(CmbShift, "TblAlamalyat")
         ' With User 0 the cost centre stays editable and gets no default.
         If User <> 0 Then
@@ -101,6 +102,7 @@ Partial Public Class FrmHarakatAmalyat
             End If
         End If
         SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
+        btn_Search_Click(Nothing, Nothing)
     End Sub
 
     Private Sub BtnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPrint.Click

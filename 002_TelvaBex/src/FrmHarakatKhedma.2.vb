@@ -118,6 +118,7 @@ Partial Public Class FrmHarakatKhedma
     Private Sub btn_Search_Click(sender As Object, e As EventArgs) Handles btn_Search.Click
         Dim Mywhere, Myitem As String
         SplashScreenManager.ShowDefaultWaitForm()
+        Try
         Mywhere = ""
         ' Tag holds the user number. Zero means no cashier filter.
         If OBJ.ToDec(SaveUserName.Tag) <> 0 Then
@@ -206,7 +207,9 @@ Partial Public Class FrmHarakatKhedma
         Next
         GridControl1.DataSource = MyDt
         GridView1.BestFitColumns()
-        SplashScreenManager.CloseDefaultWaitForm()
+        Finally
+            SplashScreenManager.CloseDefaultWaitForm()
+        End Try
         ' Focus moves to Print so a keyboard user can print the result right away.
         BtnPrint.Select()
     End Sub
@@ -232,8 +235,6 @@ Partial Public Class FrmHarakatKhedma
         CmbAlfatra.SelectedIndex = 0
         CmbPayMethod.SelectedIndex = 0
         ch_private.Checked = True : ch_company.Checked = True
-        btn_Search_Click(Nothing, Nothing)
-        SaveUserName.Select()
 
         If User <> 0 Then
             ' A user record with ChangeTreeCost = 0 cannot change the cost-center field.
@@ -247,6 +248,8 @@ Partial Public Class FrmHarakatKhedma
         SilaReportDimensions.ResetCostCenterFilter(TreeCostID, TreeCostName)
         OBJ.FillDxList(FatoraNote, "SELECT DISTINCT FatoraNote FROM TblKhedma WHERE FatoraNote <> '' AND FatoraNote IS NOT NULL", "FatoraNote")
         VelratoHospitalShiftGuard.FillShiftFilterCombo(CmbShift, "TblKhedma")
+        btn_Search_Click(Nothing, Nothing)
+        SaveUserName.Select()
     End Sub
 
 End Class
