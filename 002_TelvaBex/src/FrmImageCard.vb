@@ -23,17 +23,31 @@ Public Class FrmImageCard
 
             ' Every earlier image row for this patient is soft-deleted before the new row is
             ' added, so the new one replaces it.
-            Dim Query As String = "UPDATE TblFingerPrint SET Del=1, DeleteUser=" & [User] & ", DeleteDate='" & Format([Now], "yyyy-MM-dd") & "', DeleteTime='" & Format([Now], "HH:mm:ss") & "' WHERE SickNo=" & SelectedSickNo
+            Dim Stamp As Date = [Now]
+            Dim Query As String = "UPDATE TblFingerPrint SET Del=1, DeleteUser=" & [User] & ", DeleteDate='" & Format(Stamp, "yyyy-MM-dd") & "', DeleteTime='" & Format(Stamp, "HH:mm:ss") & "' WHERE SickNo=" & SelectedSickNo & " AND ISNULL(Del,0)<>1"
             OBJ.SqlCommand(Query)
             ERR = OBJ.AddNewRowByTableName("TblFingerPrint", Me)
-            ' The soft delete above has already run when this fails.
+            ' When this fails, the rows soft-deleted above are made live again.
             If ERR <> "" Then
+                Try
+                    Using cn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString),
+                          cmd As New SqlClient.SqlCommand("UPDATE TblFingerPrint SET Del=0 WHERE SickNo=@SickNo AND Del=1 AND DeleteUser=@DeleteUser AND DeleteDate=@DeleteDate AND DeleteTime=@DeleteTime", cn)
+                        cmd.Parameters.AddWithValue("@SickNo", SelectedSickNo)
+                        cmd.Parameters.AddWithValue("@DeleteUser", CLng(OBJ.ToDec([User])))
+                        cmd.Parameters.AddWithValue("@DeleteDate", Stamp.Date)
+                        cmd.Parameters.AddWithValue("@DeleteTime", Format(Stamp, "HH:mm:ss"))
+                        cn.Open()
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Catch ex As Exception
+                    ERR &= vbNewLine & ex.Message
+                End Try
                 FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmImageCard.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
             XtraMessageBox.Show("تـم إدخـال بـصـمـة الإصـبـع بـنـجـاح", "الحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ' Time is 24-hour, so 2:05 PM is stored as "14:05:00".
-            Dim Query1 As String = "UPDATE TblFingerPrint SET SaveUser=" & [User] & ", SaveDate='" & Format([Now], "yyyy-MM-dd") & "', SaveTime='" & Format([Now], "HH:mm:ss") & "', Del=0 WHERE SickNo=" & OBJ.ToDec(SickNo.Text)
+            Dim Query1 As String = "UPDATE TblFingerPrint SET SaveUser=" & [User] & ", SaveDate='" & Format([Now], "yyyy-MM-dd") & "', SaveTime='" & Format([Now], "HH:mm:ss") & "', Del=0 WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & " AND ISNULL(Del,0)<>1"
             OBJ.SqlCommand(Query1)
             SetUserHistory(0, OBJ.ToDec(SickNo.Text), "حفظ بصمة مريض", "حفظ بصمة مريض رقم [ " & OBJ.ToDec(SickNo.Text) & " ]  عند الساعة: " & [Now] & " ")
         End If
