@@ -116,7 +116,9 @@ Public Class FrmInfo
                 Directory.CreateDirectory(Application.StartupPath & "\rsc")
             End If
             ' Overwrites any file of the same name already in rsc.
-            My.Computer.FileSystem.CopyFile(oldImagePath, img, True)
+            If Not String.Equals(Path.GetFullPath(oldImagePath), Path.GetFullPath(img), StringComparison.OrdinalIgnoreCase) Then
+                My.Computer.FileSystem.CopyFile(oldImagePath, img, True)
+            End If
         Catch ex As Exception
             ' Clears the name even if it was loaded earlier, so a name without a copied file is
             ' not saved.

@@ -47,7 +47,9 @@ Partial Public Class FrmSetting
             Dim DesPath = Application.StartupPath + "\rsc\" + BarcodeReaderImagePath.Text
             If Not IO.Directory.Exists(Application.StartupPath + "\rsc") Then IO.Directory.CreateDirectory(Application.StartupPath + "\rsc")
             ' Overwrite is on, so an image with the same name already in rsc is replaced.
-            My.Computer.FileSystem.CopyFile(ImageLocation, DesPath, True)
+            If Not String.Equals(IO.Path.GetFullPath(ImageLocation), IO.Path.GetFullPath(DesPath), StringComparison.OrdinalIgnoreCase) Then
+                My.Computer.FileSystem.CopyFile(ImageLocation, DesPath, True)
+            End If
         Catch ex As Exception
             ' Any failure blanks the name, so the setting never names an image that did not reach
             ' rsc.

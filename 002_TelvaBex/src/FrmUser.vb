@@ -1213,7 +1213,9 @@ Public Class FrmUser
                 IO.Directory.CreateDirectory(Application.StartupPath + "\rsc")
             End If
             ' Copy Selected Pic
-            My.Computer.FileSystem.CopyFile(Path, Dest, True)
+            If Not String.Equals(IO.Path.GetFullPath(Path), IO.Path.GetFullPath(Dest), StringComparison.OrdinalIgnoreCase) Then
+                My.Computer.FileSystem.CopyFile(Path, Dest, True)
+            End If
         Catch ex As Exception
             ' If the copy fails, the name is cleared so the field never names a file that was not
             ' copied.
