@@ -52,8 +52,8 @@ Partial Public Class FrmItem
             Dim ExistingBarcodeItemID As Object = If(ExistingBarcodeTable.Rows.Count = 0, 0D, OBJ.ToDec(ExistingBarcodeTable.Rows(0)("ItemID"), Nothing))
             ' There are three outcomes. If another item owns the barcode, the save is rejected. If
             ' this item owns it and no row is selected, the user is sent to edit that row. If this
-            ' item owns it and a row is selected, that row is updated. A barcode found nowhere is
-            ' inserted as a new row.
+            ' item owns it and a row is selected, that row is updated. A barcode found nowhere
+            ' updates the selected row, or is inserted as a new row when no row is selected.
             If ExistingBarcodeItemID <> 0 Then
                 If ExistingBarcodeItemID <> OBJ.ToDec(ItemID.Text, Nothing) Then
                     XtraMessageBox.Show("رقم الباركود هذا موجود مسبقاً للصنف رقم: [ " & ExistingBarcodeItemID & " ], الرجاء التأكد", "الـحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -86,7 +86,11 @@ Partial Public Class FrmItem
                 End If
             Else
                 ' This is reached only when the trimmed barcode exists on no item.
-                ERR = OBJ.AddNewRowByTableName("TblBarcode", Me, False, Nothing)
+                If OBJ.ToDec(BarcodeID.Text, Nothing) <> 0 Then
+                    ERR = OBJ.UpdateRowByTableName("TblBarcode", "BarcodeID", BarcodeID.Text, Me, False, False, Nothing)
+                Else
+                    ERR = OBJ.AddNewRowByTableName("TblBarcode", Me, False, Nothing)
+                End If
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnSaveBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
                 End If
@@ -129,7 +133,10 @@ Partial Public Class FrmItem
         ' The deleted barcode may have been the default, so the default is recomputed the same way
         ' as after an insert.
         Dim SqlUpdateNewDefaultBarcode As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=" & OBJ.ToDec(ItemID.Text, Nothing) & " "
-        ERR &= vbNewLine & OBJ.SqlCommand(SqlUpdateNewDefaultBarcode, False)
+        ERR = OBJ.SqlCommand(SqlUpdateNewDefaultBarcode, False)
+        If ERR.Trim <> "" Then
+            FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnDeleteBarcode_Click", Me, MessageBoxIcon.Error)
+        End If
         ' ItemBarcode still holds the deleted value here because the refresh comes after this
         ' line.
         Dim strSave As String = "حذف الباركود: [ " & ItemBarcode.Text & " ]  من الصنف: [ " & OBJ.ToDec(ItemID.Text, Nothing) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " "
@@ -233,6 +240,7 @@ Partial Public Class FrmItem
             UnitName.Text = FrmSearchClass.ReturnedName
             UnitName.Select()
         End If
+        FrmSearchClass.Dispose()
     End Sub
 
     Private Sub UnitName_1_KeyDown(sender As Object, e As KeyEventArgs) Handles UnitName.KeyDown
@@ -261,6 +269,7 @@ Partial Public Class FrmItem
             DefultUnitName.Text = FrmSearchClass.ReturnedName
             DefultUnitName.Select()
         End If
+        FrmSearchClass.Dispose()
     End Sub
     Private Sub DefultUnitName_KeyDown(sender As Object, e As KeyEventArgs) Handles DefultUnitName.KeyDown
         ' Here those keys are swallowed instead of opening the search.
