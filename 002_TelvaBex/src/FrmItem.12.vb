@@ -288,7 +288,7 @@ Partial Public Class FrmItem
             BarcodeUnitName_KeyDown(sender, New KeyEventArgs(Keys.Delete))
             Exit Sub
         End If
-        Dim search As New FrmSearch
+        Using search As New FrmSearch
         ' Lists only the units of the current item. Col5 shows each unit's conversion factor.
         search.Query = "SELECT UnitID AS i, UnitID AS no, UnitName AS name, UnitKmia AS Col5 FROM TblUnity WHERE ItemID=" & OBJ.ToDec(ItemID.Text, Nothing)
         search.GridView1.Columns.ColumnByName("colName").Caption = "الوحدة"
@@ -307,6 +307,7 @@ Partial Public Class FrmItem
                 Me.ItemBarcode.Select()
             End If
         End If
+        End Using
     End Sub
 
     Private Sub BarcodeUnitName_KeyDown(sender As Object, e As KeyEventArgs) Handles BarcodeUnitName.KeyDown
@@ -342,7 +343,7 @@ Partial Public Class FrmItem
     Private Sub ItemAlraqmAltejary_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles ItemStoreName.ButtonClick, ItemModel.ButtonClick, ItemNote.ButtonClick, ItemCarModel.ButtonClick, ItemMadeYear.ButtonClick, ItemCarName.ButtonClick, ItemPartNumber.ButtonClick, ItemAlraqmAltejary.ButtonClick, ItemSecondName.ButtonClick, ItemAlmaqas.ButtonClick, ItemGlassColor.ButtonClick, ItemGlassType.ButtonClick
         Dim Combo As DevExpress.XtraEditors.ComboBoxEdit = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
         If IsNothing(Combo) Then Exit Sub
-        Dim search As New FrmSearch
+        Using search As New FrmSearch
         ' The editor's Name is used as the TblItem column name and its Tag as the caption, so each
         ' handled editor must be named after its column. The constant i and no fill the columns
         ' the search grid expects.
@@ -354,6 +355,7 @@ Partial Public Class FrmItem
             Combo.Text = search.ReturnedName
             Combo.Select()
         End If
+        End Using
     End Sub
 
     Private Sub ItemAlraqmAltejary_KeyDown(sender As Object, e As KeyEventArgs) Handles ItemStoreName.KeyDown, ItemModel.KeyDown, ItemNote.KeyDown, ItemCarModel.KeyDown, ItemMadeYear.KeyDown, ItemCarName.KeyDown, ItemPartNumber.KeyDown, ItemAlraqmAltejary.KeyDown, ItemSecondName.KeyDown, ItemAlmaqas.KeyDown, ItemGlassColor.KeyDown, ItemGlassType.KeyDown

@@ -101,6 +101,7 @@ Partial Public Class FrmItem
         frm.ShowDialog()
         ' An empty result means nothing was picked, so the typed text is kept.
         If frm.ReturnedName <> "" Then Cmb.Text = frm.ReturnedName : Cmb.Select()
+        frm.Dispose()
     End Sub
 
     Private Sub CarColor_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CarColor.KeyDown, CarCountry.KeyDown, CarMoreInfo.KeyDown, CarYearMade.KeyDown, ItemGearBox.KeyDown, CarStoreName.KeyDown, CarSaleName.KeyDown, CarHajezName.KeyDown

@@ -189,6 +189,7 @@ Partial Public Class FrmItem
         ' The list column is captioned with the field's tooltip.
         f.GridView1.Columns.ColumnByName("colName").Caption = cmb.ToolTip
         f.ShowDialog()
+        f.Dispose()
         ' An empty return means nothing was picked, so the field is left as it was.
         If f.ReturnedName = "" Then Return
         cmb.Text = f.ReturnedName
