@@ -65,6 +65,7 @@ Partial Public Class FrmItem
                 OBJShorCut.ItemID = 0
             End If
             OBJShorCut.ShowDialog()
+            OBJShorCut.Dispose()
         End If
     End Sub
 
@@ -240,11 +241,15 @@ Partial Public Class FrmItem
             Next
             ' Covers the store rows whose subquery matched nothing.
             ERR += OBJ.SqlCommand("UPDATE TblSlahiaDate SET SlahiaMelsavel=0 WHERE SlahiaMelsavel IS NULL", False)
+            If ERR.Trim <> "" Then Throw New Exception(ERR.Trim)
             SetUserHistory(0, 0, "تحديث رصيد صلاحيات الأصناف", "تحديث رصيد صلاحيات الأصناف " & " عند الساعة: " & Now & " ")
             If CalcDocumentWait = False Then
                 Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
             End If
         Catch ex As Exception
+            If CalcDocumentWait = False Then
+                Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
+            End If
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.RefreshSlahiaMelsavel", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
@@ -272,6 +277,7 @@ Partial Public Class FrmItem
         For l As Integer = 0 To DT.Rows.Count - 1
             selectedItemIDs.Add(OBJ.ToDec(DT.Rows(l)!ItemID, Nothing))
         Next
+        ERR = ""
         If selectedItemIDs.Count > 0 Then
             Dim itemsWhere As String = String.Join(",", selectedItemIDs)
             Dim Taqreep = OBJ.ToDec(SpinTaqreep.Text, Nothing)
@@ -312,7 +318,7 @@ Partial Public Class FrmItem
         If gridFilterText <> "" Then
             filterText = " حسب الفلتر: " & gridFilterText & " "
         End If
-        SetUserHistory(0, 0, "تحديث سعر الصرف", Condition & " أسعار بيع الأصناف بنسبة [ " & SarNisba & " % ] " & filterText & " " & " عند الساعة: " & Now & " ")
+        If ERR.Trim = "" Then SetUserHistory(0, 0, "تحديث سعر الصرف", Condition & " أسعار بيع الأصناف بنسبة [ " & SarNisba & " % ] " & filterText & " " & " عند الساعة: " & Now & " ")
         Try : DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm() : Catch : End Try
         BtnNew_Click(Nothing, Nothing)
     End Sub
