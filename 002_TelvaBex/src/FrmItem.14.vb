@@ -381,6 +381,8 @@ Partial Public Class FrmItem
             ItemID_KeyDown(Nothing, Nothing)
             BtnPrev.Enabled = True
         Catch ex As Exception
+            BtnPrev.Enabled = True
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnPrev_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
         End Try
     End Sub
 

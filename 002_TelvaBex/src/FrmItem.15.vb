@@ -26,6 +26,8 @@ Partial Public Class FrmItem
             ItemID_KeyDown(Nothing, Nothing)
             btnNext.Enabled = True
         Catch ex As Exception
+            btnNext.Enabled = True
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.BtnNext_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
 
         End Try
     End Sub
@@ -107,7 +109,7 @@ Partial Public Class FrmItem
     Private Sub CarColor_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CarColor.KeyDown, CarCountry.KeyDown, CarMoreInfo.KeyDown, CarYearMade.KeyDown, ItemGearBox.KeyDown, CarStoreName.KeyDown, CarSaleName.KeyDown, CarHajezName.KeyDown
         Dim Cmb As DevExpress.XtraEditors.ComboBoxEdit = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
         If IsNothing(Cmb) Then Exit Sub
-        If ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter And CStr(Cmb.Text).Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then CarColor_ButtonClick(Nothing, Nothing) : Exit Sub
+        If ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter And CStr(Cmb.Text).Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then CarColor_ButtonClick(sender, Nothing) : Exit Sub
         ' Back or Delete empties the whole value only when the combo is not free-typed. In
         ' Standard style, normal character editing applies.
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then If Cmb.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Cmb.Text = ""
@@ -121,7 +123,7 @@ Partial Public Class FrmItem
         If IsNothing(Cmb) Then Exit Sub
         ' Standard-style combos accept typing, so a click opens the search only for the other
         ' styles.
-        If Cmb.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub Else CarColor_ButtonClick(Nothing, Nothing)
+        If Cmb.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Exit Sub Else CarColor_ButtonClick(sender, Nothing)
     End Sub
 
 
@@ -281,6 +283,9 @@ Partial Public Class FrmItem
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        printableComponentLink1.Dispose()
+        ps.Dispose()
         ' The history entry is written after the preview closes, whether or not anything was
         ' printed.
         Dim Note As String = "تقرير بالأرقام التسلسلية للصنف : " & ItemID.Text & " - " & ItemName.Text.Trim & "  عند الساعة: " & Now & " "

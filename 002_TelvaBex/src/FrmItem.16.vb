@@ -220,7 +220,7 @@ Partial Public Class FrmItem
         ' Same precedence as the tree field: Up and Down always open the list, and Enter opens it
         ' only on an empty field with StopAutoSelectUnity at 1.
         If (ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter) And cmb.Text.Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
-            CarColor_ButtonClick(Nothing, Nothing)
+            ItemKham1_ButtonClick(sender, Nothing)
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             If cmb.Properties.TextEditStyle <> TextEditStyles.Standard Then
                 cmb.Text = ""
@@ -232,7 +232,7 @@ Partial Public Class FrmItem
         Dim cmb As DevExpress.XtraEditors.ComboBoxEdit = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
         If IsNothing(cmb) Then Return
         If cmb.Properties.TextEditStyle = TextEditStyles.Standard Then Return
-        CarColor_ButtonClick(Nothing, Nothing)
+        ItemKham1_ButtonClick(sender, Nothing)
     End Sub
 #End Region
 #End Region
