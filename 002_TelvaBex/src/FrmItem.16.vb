@@ -23,6 +23,7 @@ Partial Public Class FrmItem
         If IsNothing(dt) Then Return
         ' Failures of the wait form are ignored so the update still runs.
         Try : SplashScreenManager.ShowDefaultWaitForm() : Catch : End Try
+        ERR = ""
         For i As Integer = 0 To dt.Rows.Count - 1
             Dim ItemID As Object = OBJ.ToDec(dt.Rows(i)("ItemID"))
             Dim ItemCost As Double = 0
@@ -33,7 +34,7 @@ Partial Public Class FrmItem
             ' Prices are built from ItemCost, not from the current price, with SpinTaqreep giving
             ' the decimal places. For example, cost 80 at 25 gives 100. ItemSarJ and ItemSarJJ
             ' both take the second rate.
-            ERR = OBJ.SqlCommand("UPDATE TblItem SET ItemSar=ROUND(ItemCost+(ItemCost*(CAST(" & nsba & " AS FLOAT) / CAST(100 AS FLOAT))), " & ItemTaqreep & "), " &
+            ERR &= OBJ.SqlCommand("UPDATE TblItem SET ItemSar=ROUND(ItemCost+(ItemCost*(CAST(" & nsba & " AS FLOAT) / CAST(100 AS FLOAT))), " & ItemTaqreep & "), " &
                                    "ItemSarJ=ROUND(ItemCost+(ItemCost*(CAST(" & nsba1 & " AS FLOAT) / CAST(100 AS FLOAT))), " & ItemTaqreep & "), " &
                                    "ItemSarJJ=ROUND(ItemCost+(ItemCost*(CAST(" & nsba1 & " AS FLOAT) / CAST(100 AS FLOAT))), " & ItemTaqreep & ") " &
                                    "WHERE ItemID=" & ItemID, False)
