@@ -43,7 +43,7 @@ Partial Public Class FrmItem
         Dim newRow As DataRow = tbl.NewRow()
         newRow("ItemID") = OBJ.ToDec(ItemID.Text, Nothing)
         tbl.Rows.Add(newRow)
-        GridViewItemNisba.FocusedRowHandle = GridViewItemNisba.GetRowHandle(tbl.Rows.Count - 1)
+        GridViewItemNisba.FocusedRowHandle = GridViewItemNisba.GetRowHandle(tbl.DefaultView.Count - 1)
         Return newRow
     End Function
 
@@ -210,6 +210,7 @@ Partial Public Class FrmItem
         Dim [handles] As Integer() = GridViewItemNisba.GetSelectedRows
         ' With no selection, the focused row is deleted instead.
         If IsNothing([handles]) OrElse [handles].Length = 0 Then [handles] = {GridViewItemNisba.FocusedRowHandle}
+        Array.Sort([handles])
         ' Runs from last to first so removing a row does not shift the handles still to be
         ' processed.
         For i As Integer = [handles].Length - 1 To 0 Step -1
