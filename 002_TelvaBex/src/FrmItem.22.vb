@@ -172,6 +172,7 @@ Partial Public Class FrmItem
                 XtraMessageBox.Show($"خطأ في جلب الأجهزة: {response.StatusCode}", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         Catch ex As Exception
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("خطأ في جلب الأجهزة.", ex, "FrmItem.LoadDevicesAsync", Me, "خطأ في جلب الأجهزة: " & ex.Message, MessageBoxIcon.Error)
         End Try
     End Function
 
