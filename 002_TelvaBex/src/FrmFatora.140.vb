@@ -107,8 +107,15 @@ Partial Public Class FrmFatora
         Dim url As String = $"{HA_URL}/api/services/{domain}/{service}"
         Dim data As String = $"{{ ""entity_id"": ""{entityId}"" }}"
         Dim content As New StringContent(data, Encoding.UTF8, "application/json")
-        Dim response As HttpResponseMessage = Await client.PostAsync(url, content)
-        Dim responseBody As String = Await response.Content.ReadAsStringAsync()
+        Dim response As HttpResponseMessage = Nothing
+        Dim responseBody As String
+        Try
+            response = Await client.PostAsync(url, content)
+            responseBody = Await response.Content.ReadAsStringAsync()
+        Catch ex As Exception When TypeOf ex Is HttpRequestException OrElse TypeOf ex Is TaskCanceledException
+            XtraMessageBox.Show($"خطأ في التنفيذ{vbNewLine}{ex.Message}", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
+        End Try
         If Not response.IsSuccessStatusCode Then
             XtraMessageBox.Show($"خطأ في التنفيذ {response.StatusCode}{vbNewLine}{responseBody}", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
@@ -138,14 +145,21 @@ Partial Public Class FrmFatora
 
         For attempt As Integer = 1 To maxRetries
             Dim data As String = $"{{ ""entity_id"": ""{entityId}"" }}"
-            Using content As New StringContent(data, Encoding.UTF8, "application/json")
-                ' ✅ تنفيذ الأمر
-                Await client.PostAsync(url, content)
-            End Using
+            Dim response As HttpResponseMessage = Nothing
+            Dim result As String = Nothing
+            Try
+                Using content As New StringContent(data, Encoding.UTF8, "application/json")
+                    ' ✅ تنفيذ الأمر
+                    Await client.PostAsync(url, content)
+                End Using
 
-            ' 🔍 استعلام عن حالة الميديا بلاير
-            Dim response As HttpResponseMessage = Await client.GetAsync(stateUrl)
-            Dim result As String = Await response.Content.ReadAsStringAsync()
+                ' 🔍 استعلام عن حالة الميديا بلاير
+                response = Await client.GetAsync(stateUrl)
+                result = Await response.Content.ReadAsStringAsync()
+            Catch ex As Exception When TypeOf ex Is HttpRequestException OrElse TypeOf ex Is TaskCanceledException
+                XtraMessageBox.Show($"خطأ في التنفيذ{vbNewLine}{ex.Message}", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Function
+            End Try
 
             ' A failed state read ends the function at once, without retrying.
             If response.IsSuccessStatusCode Then

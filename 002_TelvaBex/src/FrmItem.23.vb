@@ -31,8 +31,14 @@ Partial Public Class FrmItem
 
         Dim content As StringContent = New StringContent(body, System.Text.Encoding.UTF8, "application/json")
         Dim result As String
-        Dim response As HttpResponseMessage = Await client.PostAsync(url, content)
-        result = Await response.Content.ReadAsStringAsync
+        Dim response As HttpResponseMessage = Nothing
+        Try
+            response = Await client.PostAsync(url, content)
+            result = Await response.Content.ReadAsStringAsync
+        Catch ex As Exception When TypeOf ex Is HttpRequestException OrElse TypeOf ex Is TaskCanceledException
+            XtraMessageBox.Show($"خطأ في التنفيذ{vbNewLine}{ex.Message}", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Function
+        End Try
 
         ' Only the HTTP status decides which message appears; the response body is shown only on
         ' failure.
@@ -68,15 +74,21 @@ Partial Public Class FrmItem
         ' With maxRetries of 0 or less the loop never runs and the failure message shows at once.
         For i As Integer = 1 To maxRetries
             Dim body As String = $"{{ ""entity_id"": ""{entityId}"" }}"
-            Using content As New StringContent(body, System.Text.Encoding.UTF8, "application/json")
-                ' The POST response is not checked; success is judged only by the state read
-                ' below.
-                Await client.PostAsync(url, content) 'send the command (open/close/play/pause)
-            End Using
+            Dim result As String = Nothing
+            Dim state As HttpResponseMessage = Nothing
+            Try
+                Using content As New StringContent(body, System.Text.Encoding.UTF8, "application/json")
+                    ' The POST response is not checked; success is judged only by the state read
+                    ' below.
+                    Await client.PostAsync(url, content) 'send the command (open/close/play/pause)
+                End Using
 
-            Dim result As String
-            Dim state As HttpResponseMessage = Await client.GetAsync(STATE_URL) 'fetch the current state from the server
-            result = Await state.Content.ReadAsStringAsync
+                state = Await client.GetAsync(STATE_URL) 'fetch the current state from the server
+                result = Await state.Content.ReadAsStringAsync
+            Catch ex As Exception When TypeOf ex Is HttpRequestException OrElse TypeOf ex Is TaskCanceledException
+                XtraMessageBox.Show($"خطأ في التنفيذ{vbNewLine}{ex.Message}", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Function
+            End Try
 
             ' A failed state read ends the method with no further attempts.
             If state.IsSuccessStatusCode Then
