@@ -195,6 +195,7 @@ Partial Public Class FrmItem
         Try
             _refreshingItemFilterEditors = True
             RefreshFilterGroupItems()
+            _itemFilterClassificationsSkipArmed = False
             RefreshFilterClassificationItems(NullableMasterID(ItemFilterGroupID))
         Finally
             _refreshingItemFilterEditors = wasRefreshing
