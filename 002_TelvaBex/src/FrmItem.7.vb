@@ -147,14 +147,22 @@ Partial Public Class FrmItem
                 ItemCurrName.Text = SysCurrName
             End If
 
+            ' The description is rebuilt before the full name is composed. For example, 120 and 80
+            ' with height 0 give "120 * 80"; a height of 30 appends " * 30".
+            If ProgDr("SystemEdit_PelteZa") = 1 Then
+                ItemAlwasf.Text = OBJ.ToDec(ItemAltol.Text, "n0") & " * " & OBJ.ToDec(ItemAlard.Text, "n0")
+                If OBJ.ToDec(ItemAlertefa.Text, Nothing) <> 0 Then ItemAlwasf.Text &= " * " & OBJ.ToDec(ItemAlertefa.Text, "n0")
+            End If
+
             ' Each part is followed by a space so the mode-specific parts appended below stay
             ' separated. Empty fields leave runs of spaces.
             ItemFullName.Text = ItemCategoryName.Text.Trim & " " & ItemAlwasf.Text.Trim & " " & ItemStoreName.Text.Trim & " " & ItemSecondName.Text.Trim & " " & ItemPartNumber.Text.Trim & " " & ItemNote.Text.Trim & " " & ItemModel.Text.Trim & " " & ItemMadeYear.Text.Trim & " "
 
             If ProgDr("SystemEdit_Gartefen") = 1 Then
                 ItemFullName.Text &= ItemAlraqmAltejary.Text.Trim & " " & ItemCarName.Text.Trim & " " & ItemCarModel.Text.Trim & " " & ItemGlassType.Text.Trim & " " & ItemGlassColor.Text.Trim & " " & ItemAlmaqas.Text.Trim & " " & ItemStoreName.Text.Trim
-                ' This overwrites the name after the empty-name check above has already passed.
-                ItemName.Text = ItemGlassType.Text.Trim & " " & ItemCarName.Text.Trim & " " & ItemCarModel.Text.Trim & " " & ItemGlassColor.Text.Trim
+                ' The composed name replaces the entered one only when it is not blank.
+                Dim glassItemName As String = ItemGlassType.Text.Trim & " " & ItemCarName.Text.Trim & " " & ItemCarModel.Text.Trim & " " & ItemGlassColor.Text.Trim
+                If glassItemName.Trim <> "" Then ItemName.Text = glassItemName
             End If
 
             If ProgDr("SystemEdit_Car") = 1 Then
@@ -162,13 +170,7 @@ Partial Public Class FrmItem
             End If
 
             If ProgDr("SystemEdit_PelteZa") = 1 Then
-                ItemFullName.Text &= ItemTreeName.Text.Trim & " " & ItemKham2.Text.Trim & " " & ItemKham1.Text.Trim & " " & ItemKham3.Text.Trim & " " & ItemKham2Wazn.Text & " " & ItemKham1Wazn.Text.Trim & " " & ItemKham3Wazn.Text.Trim & " " & ItemTadlee.Text.Trim & " " & ItemSenf.Text.Trim & " " & ItemAltol.Text.Trim & " " & ItemAlard.Text & " " & ItemAlertefa.Text.Trim & " " & ItemSharehaAltol.Text.Trim & " " & ItemSharehaAlard.Text.Trim & " " & ItemForma.Text.Trim & " " & ItemAdadInForma.Text.Trim & " " & ItemMasaha.Text.Trim & " " & MontajNote.Text & " " & ItemClolorCount.Text.Trim & " " & ItemKlasheh.Text.Trim & " " & MontajColor1.Text.Trim & " " & MontajColor2.Text.Trim & " " & MontajColor3.Text.Trim & " " & MontajColor4.Text.Trim & " " & MontajColor4.Text.Trim & " " & MontajColor5.Text & " " & ItemTaglef.Text.Trim & " " & ItemTransfer.Text.Trim
-
-                ' The description is rebuilt after the full name was composed, so the full name
-                ' carries the previous description. For example, 120 and 80 with height 0 give
-                ' "120 * 80"; a height of 30 appends " * 30".
-                ItemAlwasf.Text = OBJ.ToDec(ItemAltol.Text, "n0") & " * " & OBJ.ToDec(ItemAlard.Text, "n0")
-                If OBJ.ToDec(ItemAlertefa.Text, Nothing) <> 0 Then ItemAlwasf.Text &= " * " & OBJ.ToDec(ItemAlertefa.Text, "n0")
+                ItemFullName.Text &= ItemTreeName.Text.Trim & " " & ItemKham2.Text.Trim & " " & ItemKham1.Text.Trim & " " & ItemKham3.Text.Trim & " " & ItemKham2Wazn.Text & " " & ItemKham1Wazn.Text.Trim & " " & ItemKham3Wazn.Text.Trim & " " & ItemTadlee.Text.Trim & " " & ItemSenf.Text.Trim & " " & ItemAltol.Text.Trim & " " & ItemAlard.Text & " " & ItemAlertefa.Text.Trim & " " & ItemSharehaAltol.Text.Trim & " " & ItemSharehaAlard.Text.Trim & " " & ItemForma.Text.Trim & " " & ItemAdadInForma.Text.Trim & " " & ItemMasaha.Text.Trim & " " & MontajNote.Text & " " & ItemClolorCount.Text.Trim & " " & ItemKlasheh.Text.Trim & " " & MontajColor1.Text.Trim & " " & MontajColor2.Text.Trim & " " & MontajColor3.Text.Trim & " " & MontajColor4.Text.Trim & " " & MontajColor5.Text & " " & ItemTaglef.Text.Trim & " " & ItemTransfer.Text.Trim
             End If
 
             If ProgDr("SystemEdit_Resturant") = 1 Then
