@@ -233,6 +233,9 @@ Partial Public Class FrmItem
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Link1.Dispose()
+        PS.Dispose()
         ' ShowDialog is modal, so the print is logged only after the preview closes.
         SetUserHistory(0, 0, "طباعة الأصناف", "طباعة قائمة الأصناف " & " عند الساعة: " & Now & " ")
 
@@ -312,11 +315,9 @@ Partial Public Class FrmItem
                 ' or "CLEAR" means there is nothing to attach.
                 Dim txt = TxtItemBarcode.Tag.ToString.Trim
                 If txt <> "" And txt <> "CLEAR" Then
-                    ' Answering No leaves before the rest of the load runs. The currency label,
-                    ' child grids, history entry and is_Dirty reset are all skipped.
-                    If XtraMessageBox.Show("هـل تريد تأكيد دمج رقم الباركود [ " & txt & " ] مع الصـنف [ " & ItemName.Text.Trim & " ] ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.No Then
-                        Exit Sub
-                    End If
+                    ' Answering No skips only the merge. The currency label, child grids,
+                    ' history entry and is_Dirty reset still run.
+                    If XtraMessageBox.Show("هـل تريد تأكيد دمج رقم الباركود [ " & txt & " ] مع الصـنف [ " & ItemName.Text.Trim & " ] ؟", "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.No Then
 
                     ' The barcode goes to the item's default unit. The value is 0 when the item
                     ' has no default unit.
@@ -331,8 +332,9 @@ Partial Public Class FrmItem
                         ' Alhozma value.
                         Dim cmd1 As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " "
                         ERR = ERR & vbCrLf & OBJ.SqlCommand(cmd1)
-                        Dim saveTitel = "إضافة الباركود: [ " & ItemBarcode.Text & " ]  إلى الصنف: [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " "
+                        Dim saveTitel = "إضافة الباركود: [ " & txt & " ]  إلى الصنف: [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " "
                         SetUserHistory(0, 0, "إضافة باركود", saveTitel)
+                    End If
                     End If
                 End If
 
