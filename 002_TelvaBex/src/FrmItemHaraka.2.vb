@@ -383,6 +383,10 @@ Partial Public Class FrmItemHaraka
         FrmReport.docViewer.Refresh()
         FrmReport.DocumentTitel = Text : FrmReport.DocumentNo = "" : FrmReport.HesabNum = "" : FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Dim LinkPrintingSystem = Link.PrintingSystem
+        Link.Dispose()
+        LinkPrintingSystem.Dispose()
 
         ' The print is logged after the modal preview closes.
         Dim UserMsg As String = "طباعة [ " + Text + " ]  للصنف: [ " & ItemID.Text & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " "
