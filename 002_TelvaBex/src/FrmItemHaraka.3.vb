@@ -350,6 +350,7 @@ Partial Public Class FrmItemHaraka
         If FRM.ReturnedName <> "" Then
             SlahiaDate.Text = CDate(FRM.ReturnedName)
         End If
+        FRM.Dispose()
     End Sub
 
     Private Sub SlahiaDate_KeyDown(sender As Object, e As KeyEventArgs) Handles SlahiaDate.KeyDown
@@ -395,6 +396,7 @@ Partial Public Class FrmItemHaraka
             ' The ID and name are set together so the store filter and its caption stay in step.
             StoreID.Text = FRM.ReturnedNo : StoreName.Text = FRM.ReturnedName
         End If
+        FRM.Dispose()
     End Sub
 
     Private Sub StoreName_KeyDown(sender As Object, e As KeyEventArgs) Handles StoreName.KeyDown
@@ -402,7 +404,7 @@ Partial Public Class FrmItemHaraka
              e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             StoreName_ButtonClick(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard AndAlso StoreName.ReadOnly = False Then
                 ' The ID is cleared along with the name, so no hidden store filter remains.
                 StoreID.Text = "" : StoreName.Text = ""
             End If
@@ -434,6 +436,7 @@ Partial Public Class FrmItemHaraka
         If FRM.ReturnedNo <> 0 Then
             TreeCostID.Text = FRM.ReturnedNo : TreeCostName.Text = FRM.ReturnedName : TreeCostName.Text.Trim()
         End If
+        FRM.Dispose()
     End Sub
 
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown
@@ -441,7 +444,7 @@ Partial Public Class FrmItemHaraka
              e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             TreeCostName_ButtonClick(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard AndAlso TreeCostName.ReadOnly = False Then
                 ' The ID is cleared along with the name, so no hidden cost centre filter remains.
                 TreeCostName.Text = "" : TreeCostID.Text = ""
             End If

@@ -335,7 +335,7 @@ Partial Public Class FrmItemJard
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             ' Clearing happens only outside Standard text style; in Standard style Backspace edits
             ' the text as usual.
-            If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard AndAlso TreeCostName.ReadOnly = False Then
                 TreeCostName.Text = "" : TreeCostID.Text = ""
             End If
         End If
