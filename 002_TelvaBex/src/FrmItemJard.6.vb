@@ -148,8 +148,8 @@ Partial Public Class FrmItemJard
 
                 SearchedItemID.Text = ItemID.Text
                 SlahiaDate.Text = ""
-                CurrentItemHasSlahia = False
-                GroupSlahiaDate.Visible = False
+                CurrentItemHasSlahia = tempItemHasSlahia
+                GroupSlahiaDate.Visible = CurrentItemHasSlahia
 
 
 
@@ -279,7 +279,7 @@ Partial Public Class FrmItemJard
             UnitName.Select()
 
         Catch ex As Exception
-
+            XtraMessageBox.Show(ex.Message, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
