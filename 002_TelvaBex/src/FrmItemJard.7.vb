@@ -183,7 +183,7 @@ Partial Public Class FrmItemJard
         End If
 
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If StoreName.ReadOnly = False AndAlso StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 StoreID.Text = ""
                 StoreName.Text = ""
             End If
