@@ -25,6 +25,9 @@ Partial Public Class FrmItemJardMemo
         Dim storeNo As Long = CLng(OBJ.ToDec(StoreID.Text))
         If storeNo = 0 Then
             BindRows(Nothing)
+            _loadingRows = False
+            HideLoadingPanel()
+            UpdateCommandState()
             SetStatus("")
             Return
         End If
