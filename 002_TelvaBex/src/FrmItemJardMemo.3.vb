@@ -156,7 +156,7 @@ Partial Public Class FrmItemJardMemo
         ' The column aliases i, no, name and Col5 line up with the FrmSearch columns that are
         ' captioned and shown below.
         Qry = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=24" & VelratoInvoiceStartupCache.BuildSheetUserFilter() & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
-        Dim Srch As New FrmSearch
+        Using Srch As New FrmSearch
         Srch.Query = Qry
         Srch.GridView1.Columns.ColumnByName("colName").Caption = "اسم الدفتر"
         Srch.GridView1.Columns.ColumnByName("colCol5").Visible = True
@@ -165,6 +165,7 @@ Partial Public Class FrmItemJardMemo
         Srch.Text = "الرجاء اختيار دفتر مذكرة الجرد"
         Srch.ShowDialog()
         Return OBJ.ToDec(Srch.ReturnedNo, Nothing)
+        End Using
     End Function
 
     Private Sub ShowBookBranchNoticeOnce(sheetId As Long, sheetBranchId As Long)
