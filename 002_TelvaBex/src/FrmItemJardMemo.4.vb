@@ -354,10 +354,11 @@ Partial Public Class FrmItemJardMemo
 
         If message <> "" Then
             Using drawFont As New Font("Segoe UI", 11.0!, FontStyle.Bold)
-                Dim format As New StringFormat() With {
+                Using format As New StringFormat() With {
                     .Alignment = StringAlignment.Center,
                     .LineAlignment = StringAlignment.Center}
-                e.Cache.DrawString(message, drawFont, e.Cache.GetSolidBrush(SystemColors.GrayText), e.Bounds, format)
+                    e.Cache.DrawString(message, drawFont, e.Cache.GetSolidBrush(SystemColors.GrayText), e.Bounds, format)
+                End Using
             End Using
             ' The event is marked handled only when a hint is drawn, so otherwise the grid draws
             ' its normal empty area.
