@@ -153,7 +153,7 @@ Partial Public Class FrmItemJardMemo
                                                   CultureInfo.InvariantCulture)
 
         If row("SlahiaDate") IsNot DBNull.Value Then
-            SlahiaDate.Text = Format(CDate(row("SlahiaDate")), "yyyy-MM-dd")
+            SlahiaDate.Text = CDate(row("SlahiaDate")).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         Else
             SlahiaDate.Text = ""
         End If

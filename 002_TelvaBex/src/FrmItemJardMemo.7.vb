@@ -371,7 +371,7 @@ Partial Public Class FrmItemJardMemo
         ' A cancelled box returns Nothing, which leaves the date unchanged.
         If result IsNot Nothing AndAlso IsDate(result) Then
             ' Written as yyyy-MM-dd to match the dates listed by SlahiaDate_ButtonClick.
-            SlahiaDate.Text = CDate(result).ToString("yyyy-MM-dd")
+            SlahiaDate.Text = CDate(result).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
             AfterExpiryChosen()
         End If
     End Sub
