@@ -467,16 +467,16 @@ Partial Public Class FrmItemJardMemo
     End Sub
 
     ''' <summary>
-    ''' Clone copies only the schema. Rows are imported in grid order, and only those the grid
-    ''' currently shows, so the active filter and sort apply to the print. Returns Nothing when no
+    ''' Clone copies only the schema. Rows are imported in grid order, and only those that pass the
+    ''' grid's filter, so the active filter and sort apply to the print. Returns Nothing when no
     ''' rows are loaded.
     ''' </summary>
     Private Function VisibleRowsForPrint() As DataTable
         If _rows Is Nothing Then Return Nothing
         Dim copy As DataTable = _rows.Clone()
-        For i As Integer = 0 To GridView1.RowCount - 1
+        For i As Integer = 0 To GridView1.DataRowCount - 1
             Dim row As DataRow = GridView1.GetDataRow(i)
-            ' Group rows give no DataRow and are skipped.
+            ' Handles that give no DataRow are skipped.
             If row IsNot Nothing Then copy.ImportRow(row)
         Next
         Return copy
