@@ -86,16 +86,18 @@ Public Class FrmItemJardValueAudit
         ' Documents of type 24 open in the memo form; every other type opens the count form in
         ' mode 7.
         If CLng(OBJ.ToDec(row("JardDocumentType"))) = 24 Then
-            Dim frm As New FrmItemJardMemo
-            frm.SelectedFatoraID = CLng(OBJ.ToDec(row("FatoraID")))
-            frm.DocumentType_Sheet = CLng(OBJ.ToDec(row("DocumentType")))
-            frm.ShowDialog()
+            Using frm As New FrmItemJardMemo
+                frm.SelectedFatoraID = CLng(OBJ.ToDec(row("FatoraID")))
+                frm.DocumentType_Sheet = CLng(OBJ.ToDec(row("DocumentType")))
+                frm.ShowDialog()
+            End Using
         Else
-            Dim frm As New FrmItemJard
-            frm.FormType_Number = 7
-            frm.SelectedFatoraID = CLng(OBJ.ToDec(row("FatoraID")))
-            frm.DocumentType_Sheet = CLng(OBJ.ToDec(row("DocumentType")))
-            frm.ShowDialog()
+            Using frm As New FrmItemJard
+                frm.FormType_Number = 7
+                frm.SelectedFatoraID = CLng(OBJ.ToDec(row("FatoraID")))
+                frm.DocumentType_Sheet = CLng(OBJ.ToDec(row("DocumentType")))
+                frm.ShowDialog()
+            End Using
         End If
     End Sub
 
