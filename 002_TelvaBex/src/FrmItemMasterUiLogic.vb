@@ -108,7 +108,8 @@ Partial Public NotInheritable Class FrmItemMasterUiLogic
     End Function
 
     Public Shared Function CanBeginManagementShortcut(origin As FrmItemMasterEntryOrigin, isNewItem As Boolean) As Boolean
-        Return origin = FrmItemMasterEntryOrigin.CategoryShortcut
+        Return origin = FrmItemMasterEntryOrigin.CategoryShortcut OrElse
+               (origin = FrmItemMasterEntryOrigin.CodeSeriesShortcut AndAlso isNewItem)
     End Function
 
     ''' <summary>
