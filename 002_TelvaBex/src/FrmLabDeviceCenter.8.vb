@@ -139,6 +139,10 @@ Partial Public Class FrmLabDeviceCenter
                 Catch
                     templateIds = Nothing
                 End Try
+                If Not IsLive() OrElse requestId <> codesVersion Then
+                    initialItemResolved = False
+                    Return
+                End If
                 initialItemFieldIds = FieldIdsOfTemplates(result.Choices, templateIds)
             End If
             BindCodes(result, keepItemID, keepTopRow)
