@@ -21,6 +21,7 @@ Public Class FrmLabDeviceInbox
     Private messages As DataTable
     Private values As DataTable
     Private loadVersion As Integer
+    Private rebindingMessages As Boolean
 
     Public Sub New()
         InitializeComponent()
@@ -323,11 +324,16 @@ Public Class FrmLabDeviceInbox
                 Next
                 messageTable.AcceptChanges()
                 messages = messageTable
-                MessagesGrid.DataSource = messages
-                If keepMessage > 0 Then
-                    Dim messageRow As Integer = MessagesView.LocateByValue("MessageID", keepMessage)
-                    If messageRow >= 0 Then MessagesView.FocusedRowHandle = messageRow
-                End If
+                rebindingMessages = True
+                Try
+                    MessagesGrid.DataSource = messages
+                    If keepMessage > 0 Then
+                        Dim messageRow As Integer = MessagesView.LocateByValue("MessageID", keepMessage)
+                        If messageRow >= 0 Then MessagesView.FocusedRowHandle = messageRow
+                    End If
+                Finally
+                    rebindingMessages = False
+                End Try
                 Await LoadMessageValuesAsync(keepResult)
             End If
             ShowSummary()
@@ -355,7 +361,7 @@ Public Class FrmLabDeviceInbox
     End Function
 
     Private Async Sub MessageFocusChanged(ByVal sender As Object, ByVal e As FocusedRowChangedEventArgs) Handles MessagesView.FocusedRowChanged
-        If RequestScope Then
+        If RequestScope OrElse rebindingMessages Then
             Return
         End If
         Try
