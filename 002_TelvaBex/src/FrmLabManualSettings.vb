@@ -589,7 +589,7 @@ Public Class FrmLabManualSettings
             Dim activeLots = lots.Copy()
             activeLots.DefaultView.RowFilter = "IsActive=true"
             QcLot.Properties.DataSource = activeLots.DefaultView
-            RefreshCatalog()
+            RefreshCatalog(If(CurrentCategory() = "profile", profileId, 0L))
         Catch ex As Exception
             Fail(ex)
         End Try
