@@ -203,16 +203,17 @@ Partial Public Class FrmLabRequestEditor
         Try
             approvals = LabResultService.ReadApprovalStates(RequestContext, CurrentUser)
         Catch ex As Exception
-            ' Only the exception type is traced. Approvals stay Nothing, so every service is shown
-            ' without an approval.
+            ' Only the exception type is traced. Approvals stay Nothing, so every service keeps
+            ' its last known approval.
             Trace.TraceWarning("Lab approval states: " & ex.GetType().Name)
+            SetStatus("تعذرت قراءة حالات المصادقة: " & ex.Message, True)
         End Try
         For Each choice As ServiceChoice In list
             Dim approval As LabApprovalInfo = Nothing
             If approvals IsNot Nothing Then
                 approvals.TryGetValue(choice.Context.MedicalServiceID, approval)
+                choice.Approval = approval
             End If
-            choice.Approval = approval
             choice.LocalDraft = pending.ContainsKey(choice.Context.MedicalServiceID)
         Next
     End Sub
