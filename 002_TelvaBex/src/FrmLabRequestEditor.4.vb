@@ -208,7 +208,7 @@ Partial Public Class FrmLabRequestEditor
             If(synced > 0, SyncedNote(synced) & " ", "") &
                 "صودق على «" & name & "» باسمك؛ يُطبع الآن مع نتائج الطلب المصادق عليها.",
             "أُلغيت مصادقة «" & name & "»؛ لن يُطبع حتى يُصادق من جديد.") &
-            If(archiveNote.Length > 0, " " & archiveNote, ""), archiveFailed)
+            If(archiveNote.Length > 0, " " & archiveNote, ""), approve AndAlso archiveFailed)
     End Sub
 
     Private Sub ApproveAllClicked(sender As Object, e As EventArgs) Handles BtnApproveAll.Click
