@@ -170,7 +170,7 @@ Partial Public Class FrmLabResult
         Try
             ' Doctor number 0 means no doctor is chosen, so the list is cleared instead of
             ' queried.
-            If DocNo.Text = 0 Then
+            If OBJ.ToDec(DocNo.Text, Nothing) = 0 Then
                 GridControl1.DataSource = Nothing
                 Return
             End If
@@ -181,7 +181,7 @@ Partial Public Class FrmLabResult
                 StrVisitFatra = " AND VisitFatra=N'" & VisitFatra.Text.Trim.Replace("'", "''") & "' "
             End If
 
-            Dim strSql = "SELECT HajezNo=0, FatoraID, a.SickNo, (SELECT TOP(1) SickName FROM TblSick WHERE SickNo=a.SickNo AND ISNULL(Del,0)<>1) AS SickName, VisitType, VisitDon, SaveDate FROM TblKhedma a WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text, Nothing) & " AND DocNo=" & OBJ.ToDec(DocNo.Text, Nothing) & " AND SaveDate='" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & "' " & StrVisitFatra & " AND Del<>1 ORDER BY IDNumber"
+            Dim strSql = "SELECT HajezNo=0, FatoraID, a.SickNo, (SELECT TOP(1) SickName FROM TblSick WHERE SickNo=a.SickNo AND ISNULL(Del,0)<>1) AS SickName, VisitType, VisitDon, SaveDate FROM TblKhedma a WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text, Nothing) & " AND DocNo=" & OBJ.ToDec(DocNo.Text, Nothing) & " AND SaveDate='" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & "' " & StrVisitFatra & " AND ISNULL(Del,0)<>1 ORDER BY IDNumber"
             Dim dt As DataTable = OBJ.GetDataTable(strSql)
 
             ' A copy is bound so that rows deleted from the view below do not touch the queried
@@ -203,7 +203,7 @@ Partial Public Class FrmLabResult
             ElseIf ch_show_lab_don_list.IsOn Then
                 For I = GridView1.RowCount - 1 To 0 Step -1
                     ' The finished list drops rows whose VisitDon is null or shows "0".
-                    If IsDBNull(GridView1.GetRowCellDisplayText(I, G_visit_don)) OrElse GridView1.GetRowCellDisplayText(I, G_visit_don) = "0" Then
+                    If IsDBNull(GridView1.GetRowCellValue(I, G_visit_don)) OrElse GridView1.GetRowCellDisplayText(I, G_visit_don) = "0" Then
                         GridView1.DeleteRow(I)
                     End If
                 Next
@@ -213,7 +213,7 @@ Partial Public Class FrmLabResult
             End If
 
         Catch ex As Exception
-
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.FillGrid", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 End Class

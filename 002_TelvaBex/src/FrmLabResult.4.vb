@@ -347,7 +347,7 @@ Partial Public Class FrmLabResult
             Dim sql = "SELECT FatoraID, VisitNo, a.EiadaNo, " &
                 "(SELECT TOP(1) EiadaName FROM TblEiada WHERE EiadaNo=a.EiadaNo AND ISNULL(Del,0)<>1) AS EiadaName, " &
                 "a.DocNo, (SELECT TOP(1) DocName FROM TblDoctor WHERE DocNo=a.DocNo AND ISNULL(Del,0)<>1) AS DocName, SaveDate, " &
-                "VisitType FROM TblKhedma a WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & "  AND Del<>1 ORDER BY IDNumber DESC"
+                "VisitType FROM TblKhedma a WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & "  AND ISNULL(Del,0)<>1 ORDER BY IDNumber DESC"
             Dim Dt = OBJ.GetDataTable(sql)
             Frm.GridControl1.DataSource = Dt
             Frm.ShowDialog()
@@ -367,7 +367,7 @@ Partial Public Class FrmLabResult
         ' HajezNo is a placeholder. RowCountChanged renumbers it 1..N once the rows are bound.
         ' Only visits still pending (VisitDon=0) for this department and doctor are listed, in
         ' entry order.
-        Dim sql = "SELECT HajezNo=0, FatoraID, a.SickNo, (SELECT TOP(1) SickName FROM TblSick WHERE SickNo=a.SickNo AND ISNULL(Del,0)<>1) AS SickName, VisitType, VisitDon, SaveDate FROM TblKhedma a WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text) & " AND DocNo=" & OBJ.ToDec(DocNo.Text) & " AND VisitDon=0 AND Del<>1 ORDER BY IDNumber"
+        Dim sql = "SELECT HajezNo=0, FatoraID, a.SickNo, (SELECT TOP(1) SickName FROM TblSick WHERE SickNo=a.SickNo AND ISNULL(Del,0)<>1) AS SickName, VisitType, VisitDon, SaveDate FROM TblKhedma a WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text) & " AND DocNo=" & OBJ.ToDec(DocNo.Text) & " AND VisitDon=0 AND ISNULL(Del,0)<>1 ORDER BY IDNumber"
 
         Dim Dt = OBJ.GetDataTable(sql)
         GridControl1.DataSource = Dt

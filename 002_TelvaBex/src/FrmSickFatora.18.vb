@@ -197,7 +197,7 @@ Partial Public Class FrmSickFatora
         End If
         ' Lists the doctor's non-deleted visits at this clinic on the selected date, ordered by
         ' IDNumber.
-        Dim sql = "SELECT HajezNo=0, FatoraID, a.SickNo, (SELECT TOP(1) SickName FROM TblSick WHERE SickNo=a.SickNo) AS SickName, VisitType, VisitDon FROM TblKhedma a WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text) & " AND DocNo=" & OBJ.ToDec(DocNo.Text) & " AND SaveDate='" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & "'  " & filter & " AND Del<>1 ORDER BY IDNumber"
+        Dim sql = "SELECT HajezNo=0, FatoraID, a.SickNo, (SELECT TOP(1) SickName FROM TblSick WHERE SickNo=a.SickNo) AS SickName, VisitType, VisitDon FROM TblKhedma a WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text) & " AND DocNo=" & OBJ.ToDec(DocNo.Text) & " AND SaveDate='" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & "'  " & filter & " AND ISNULL(Del,0)<>1 ORDER BY IDNumber"
         Dim dt As DataTable = OBJ.GetDataTable(sql)
         For i As Integer = 0 To dt.Rows.Count - 1
             ' For service invoices, the visit type is replaced by the invoice's first visible
