@@ -70,8 +70,7 @@ Partial Public Class FrmLabResult
         Dim DT_user_doc As DataTable = OBJ.GetDataTable(sql)
         If Not IsNothing(DT_user_doc) Then
             ' Only the first doctor and clinic row for this user in the laboratory clinic type is
-            ' used. If there is none, the fields stay empty, the grid is not filled and no history
-            ' is written.
+            ' used. If there is none, the fields stay empty and the grid is not filled.
             If DT_user_doc.Rows.Count > 0 Then
                 EiadaNo.Text = DT_user_doc.Rows(0)("EiadaNo")
                 EiadaName.Text = DT_user_doc.Rows(0)("EiadaName")
@@ -79,7 +78,6 @@ Partial Public Class FrmLabResult
                 DocName.Text = DT_user_doc.Rows(0)("DocName")
                 doc_tree_num.Text = DT_user_doc.Rows(0)("DocTreeID")
                 FillGrid()
-                SetUserHistory(0, OBJ.ToDec(FatoraID.Text), "حفظ نتيجة معمل", "حفظ نتيجة معمل للفاتورة رقم [ " & OBJ.ToDec(FatoraID.Text) & " ]  عند الساعة: " & Now & " ")
             End If
         End If
     End Sub
@@ -138,6 +136,7 @@ Partial Public Class FrmLabResult
                 ' from the database after the save.
                 GetLabRow()
                 FillGrid()
+                SetUserHistory(0, OBJ.ToDec(FatoraID.Text), "حفظ نتيجة معمل", "حفظ نتيجة معمل للفاتورة رقم [ " & OBJ.ToDec(FatoraID.Text) & " ]  عند الساعة: " & Now & " ")
                 XtraMessageBox.Show("تـمـت عملية إدراج نتيجة التحاليل بنجاح", "الـحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         End If
@@ -220,7 +219,7 @@ Partial Public Class FrmLabResult
         Try
             ' First confirms the visit exists with its patient, doctor and clinic not deleted. The
             ' next query separately checks that some result was entered.
-            Dim sql As String = "SELECT * FROM TblSick a JOIN TblKhedma b ON a.SickNo =b.SickNo JOIN TblDoctor c ON b.DocNo =c.DocNo JOIN TblEiada d ON b.EiadaNo =d.EiadaNo WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND ISNULL(c.Del,0)<>1 AND ISNULL(d.Del,0)<>1 AND b.FatoraID=" & OBJ.ToDec(FatoraID.Text) & " AND a.Del=0 "
+            Dim sql As String = "SELECT * FROM TblSick a JOIN TblKhedma b ON a.SickNo =b.SickNo JOIN TblDoctor c ON b.DocNo =c.DocNo JOIN TblEiada d ON b.EiadaNo =d.EiadaNo WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND ISNULL(c.Del,0)<>1 AND ISNULL(d.Del,0)<>1 AND b.FatoraID=" & OBJ.ToDec(FatoraID.Text)
             If OBJ.GetDataTable(sql).Rows.Count = 0 Then XtraMessageBox.Show("عذراً... هــذه التحاليل غـيـر مـوجـودة, الرجاء التـأكـد مـن حـفـظ التحاليل", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
             ' Only lines with a non-empty result are printed. The printed result is the result
             ' text, a space, and the legacy classification name. GROUP BY collapses rows repeated
@@ -273,8 +272,10 @@ Partial Public Class FrmLabResult
             ' preview is logged.
             If IsNothing(e) OrElse e.Button = MouseButtons.Left Then
                 Rpt.PrinterName = PrinterName
-                Dim tool As ReportPrintTool = New ReportPrintTool(Rpt, False)
-                tool.Print(PrinterName)
+                Using tool As ReportPrintTool = New ReportPrintTool(Rpt, False)
+                    tool.Print(PrinterName)
+                End Using
+                Rpt.Dispose()
             ElseIf e.Button = MouseButtons.Right Then
                 FrmReport.docViewer.DocumentSource = Rpt
                 FrmReport.docViewer.Refresh()
