@@ -303,7 +303,8 @@ Partial Public Class FrmLabResult
 
                 Dim ___sql = "SELECT TOP(1) a.EiadaTypeNo, a.EiadaTypeName FROM TblEiadaType a JOIN TblEiada b ON a.EiadaTypeNo=b.EiadaTypeNo WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND EiadaNo=" & OBJ.ToDec(EiadaNo.Text)
                 Dim Dt2 = OBJ.GetDataTable(___sql)
-                If Dt2.Rows.Count = 0 Then
+                If Dt2.Rows.Count = 0 AndAlso OBJ.ToDec(EiadaNo.Text) <> 0 Then
+                    SplashScreenManager.CloseForm(False)
                     Exit Sub
                 End If
                 If OBJ.ToDec(EiadaNo.Text) <> 0 Then
@@ -325,7 +326,8 @@ Partial Public Class FrmLabResult
                              MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Catch ex As Exception
-
+            SplashScreenManager.CloseForm(False)
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabResult.btn_sick_fatora_Click", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
