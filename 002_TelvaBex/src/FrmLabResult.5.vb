@@ -143,5 +143,6 @@ Partial Public Class FrmLabResult
         Dim TempBool As Boolean = OBJ.ToDec(SickNo.Text, Nothing)
         Dim FrmScanner As New FrmScanner With {.TempSickNo = TempBool}
         FrmScanner.ShowDialog(Me)
+        FrmScanner.Dispose()
     End Sub
 End Class
