@@ -11,6 +11,9 @@ Partial Class FrmLabResultEditor
     Protected Overrides Sub Dispose(disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
+            For Each menuItem In New Windows.Forms.ToolStripMenuItem() {Me.MenuCorrect, Me.MenuRevisions}
+                If menuItem IsNot Nothing AndAlso menuItem.Image IsNot Nothing Then menuItem.Image.Dispose()
+            Next
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -488,6 +491,7 @@ Partial Class FrmLabResultEditor
             commandButton.Visible = False
             Me.components.Add(commandButton)
         Next
+        Me.components.Add(Me.ActionsMenu)
         Me.ActionsMenu.Name = "ActionsMenu"
         Me.ActionsMenu.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.ActionsMenu.Items.AddRange(New Windows.Forms.ToolStripItem() {Me.MenuCorrect, Me.MenuRevisions})
