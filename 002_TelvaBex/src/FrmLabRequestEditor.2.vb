@@ -416,7 +416,7 @@ Partial Public Class FrmLabRequestEditor
             e.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(e.Appearance.BackColor)
             e.Appearance.Options.UseBackColor = True
             e.Appearance.Options.UseForeColor = True
-            e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, System.Drawing.FontStyle.Bold)
+            e.Appearance.FontStyleDelta = System.Drawing.FontStyle.Bold
             e.Appearance.Options.UseFont = True
         End If
     End Sub

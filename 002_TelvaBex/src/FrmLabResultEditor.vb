@@ -188,6 +188,7 @@ Public Class FrmLabResultEditor
             If ColApprove.Visible Then ColApprove.VisibleIndex = View.VisibleColumns.Count
             Dim deviceGuidance = String.Empty
             Dim deviceGuidanceIsWarning = False
+            Dim deviceBound = False
             ' A pending device hand-off pre-populates the result grid of a new
             ' result, together with its specimen and test date.
             If canEdit AndAlso Not RequestMode AndAlso draft Is Nothing AndAlso currentReportId = 0 Then
@@ -195,6 +196,7 @@ Public Class FrmLabResultEditor
                     Dim pending = LabDeviceIngestService.ReadPendingDraft(Context, CurrentUser)
                     If pending IsNot Nothing Then
                         BindTemplateRows(template, pending.Draft)
+                        deviceBound = True
                         EnsureSpecimenChoice(pending.Draft.SpecimenID)
                         SpecimenSelector.EditValue = pending.Draft.SpecimenID
                         TestDate.EditValue = pending.Draft.TestDate
@@ -207,9 +209,9 @@ Public Class FrmLabResultEditor
                         ' reference ranges to review.
                         deviceGuidanceIsWarning = DeviceNotesText(pending).Length > 0
                     End If
-                Catch
-                    deviceGuidance = String.Empty
-                    deviceGuidanceIsWarning = False
+                Catch ex As Exception
+                    deviceGuidance = If(deviceBound, "تعذر إكمال قيم الجهاز؛ راجعها ثم احفظ: " & ex.Message, String.Empty)
+                    deviceGuidanceIsWarning = deviceBound
                 End Try
             End If
 
@@ -838,7 +840,7 @@ Public Class FrmLabResultEditor
         If Equals(e.Column, ColResult) AndAlso LabResultService.FlagFromExpected(Convert.ToString(row("ValueText"), Globalization.CultureInfo.CurrentCulture), Convert.ToString(row("ExpectedText"), Globalization.CultureInfo.CurrentCulture)).Length <> 0 Then
             e.Appearance.BackColor = FrmLabWorklist.RowTint(VelratoWorkspaceThemeHelper.WarningColor)
             e.Appearance.Options.UseBackColor = True
-            e.Appearance.Font = New Drawing.Font(e.Appearance.Font, Drawing.FontStyle.Bold)
+            e.Appearance.FontStyleDelta = Drawing.FontStyle.Bold
             e.Appearance.Options.UseFont = True
         End If
     End Sub
