@@ -413,7 +413,7 @@ Partial Public Class FrmLabTemplateMap
         If e.KeyCode <> Keys.Enter Then Return
         e.Handled = True : e.SuppressKeyPress = True
         If sender Is QuickLabel Then
-            QuickUnit.Focus()
+            If QuickUnit.Enabled Then QuickUnit.Focus() Else QuickExpected.Focus()
         ElseIf sender Is QuickUnit Then
             QuickExpected.Focus()
         Else
