@@ -225,15 +225,20 @@ Partial Public Class FrmLabTemplateMap
             End If
             ' The tube type is sent even when it is zero, which clears it. The print note is sent
             ' only when it is not blank.
+            StatusLabel.Text = ""
             ApplyTubeTypeAfterSave(templateId, tubeTypeId)
+            Dim tubeFailure = StatusLabel.Text
+            StatusLabel.Text = ""
             ApplyPrintNoteAfterSave(templateId, printNote)
+            Dim applyFailure = (tubeFailure & " " & StatusLabel.Text).Trim()
             RefreshCatalog(templateId)
             If serviceId > 0 AndAlso Not wasCopy Then ServiceSelector.EditValue = serviceId
             ' A copy is reselected without a service because it is not linked to one.
             RestoreSelection(If(wasCopy, 0, serviceId), selectedKey)
             StatusLabel.Text = If(wasCopy, "حُفظت نسخة مستقلة. اختر خدمة أخرى ثم اربطها بها من المزيد.",
                 If(serviceId > 0, "حُفظ التحليل ورُبط بالخدمة. النتائج السابقة لم تتغير.",
-                "حُفظ القالب. اختر خدمة لربطه بها.")) & If(String.IsNullOrEmpty(mapNotice), "", " " & mapNotice)
+                "حُفظ القالب. اختر خدمة لربطه بها.")) & If(String.IsNullOrEmpty(mapNotice), "", " " & mapNotice) &
+                If(String.IsNullOrEmpty(applyFailure), "", " " & applyFailure)
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmLabTemplateMap.SaveClicked", Me, ex.Message, MessageBoxIcon.Exclamation, "")
