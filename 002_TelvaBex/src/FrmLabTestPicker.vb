@@ -55,6 +55,8 @@ Public Class FrmLabTestPicker
     End Sub
 
     Private Sub GridDoubleClicked(ByVal sender As Object, ByVal e As EventArgs) Handles View.DoubleClick
+        Dim hit = Me.View.CalcHitInfo(Me.Grid.PointToClient(System.Windows.Forms.Control.MousePosition))
+        If Not hit.InRow Then Return
         If Me.View.GetFocusedDataRow() Is Nothing Then Return
         PickClicked(sender, e)
     End Sub

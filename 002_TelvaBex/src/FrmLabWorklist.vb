@@ -1274,7 +1274,7 @@ Partial Public Class FrmLabWorklist
     End Sub
 
     Private Sub GridDoubleClick(sender As Object, e As EventArgs) Handles View.DoubleClick
-        If FocusedRow() IsNot Nothing Then OpenResult()
+        If View.CalcHitInfo(Grid.PointToClient(MousePosition)).InRow AndAlso FocusedRow() IsNot Nothing Then OpenResult()
     End Sub
 
     Private Sub PrintClicked(sender As Object, e As EventArgs) Handles BtnPrint.Click
