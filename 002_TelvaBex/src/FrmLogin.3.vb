@@ -64,8 +64,8 @@ Partial Public Class FrmLogin
         ' Work-order numbers follow the same empty-or-NULL rule.
         ERR = ERR & vbCrLf & OBJ.SqlCommand("UPDATE TblGarmetraAmal SET DocumentNo=GarmetraAmalID WHERE DocumentNo='' OR DocumentNo IS NULL", True)
         ' This reports the document-number pass separately. Its condition on ToDec(User, Nothing)
-        ' differs from the one on the currency report above.
-        If OBJ.ToDec(User, Nothing) And ERR.Trim <> "" Then
+        ' matches the one on the currency report above.
+        If OBJ.ToDec(User, Nothing) = 0 And ERR.Trim <> "" Then
             FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmLogin.DocumentType_Currency_Insert", Me, MessageBoxIcon.Exclamation)
         End If
 
@@ -94,7 +94,7 @@ Partial Public Class FrmLogin
             ' deleted from the source. IDENTITY_INSERT lets the explicit EsalID go into the
             ' identity column of each No table. SQL Server allows it on only one table per
             ' session, so each OFF must come before the next ON. Rows of any other DocumentType
-            ' are not copied. The DROP statements below remove whatever is left. Only the Sarf
+            ' are not copied; the DROP statements below keep any table that still holds rows. Only the Sarf
             ' part carries FatoraMasrofID.
             Dim Sql As String = vbCrLf & "INSERT INTO TblEsal (EsalID, QaidID, DocumentType, FatoraID, FatoraType, DocumentDate," & vbCrLf &
                "                     TreeID_ma, TreeID_da, TreeCostID, CurrEsalAlQema, CurrEsalAlkhasm," & vbCrLf &
@@ -230,11 +230,11 @@ Partial Public Class FrmLogin
             ERR = ERR & vbCrLf & OBJ.SqlCommand("UPDATE TblSheet SET TblNoName='TblEsalSarfNo' WHERE DocumentType=9; ", True)
             ERR = ERR & vbCrLf & OBJ.SqlCommand("UPDATE TblSheet SET TblNoName='TblEsalTahweelNo' WHERE DocumentType=12; ", True)
 
-            ' The drops do not depend on ERR either. They run even when both copy attempts
-            ' returned errors.
-            ERR = ERR & vbCrLf & OBJ.SqlCommand("DROP TABLE TblEsalQabd; ", True)
-            ERR = ERR & vbCrLf & OBJ.SqlCommand("DROP TABLE TblEsalSarf; ", True)
-            ERR = ERR & vbCrLf & OBJ.SqlCommand("DROP TABLE TblEsalTahweel; ", True)
+            ' The drops do not depend on ERR either. Each table is dropped only when it holds no
+            ' rows, so rows that were not moved stay where they are.
+            ERR = ERR & vbCrLf & OBJ.SqlCommand("IF NOT EXISTS (SELECT 1 FROM TblEsalQabd) DROP TABLE TblEsalQabd; ", True)
+            ERR = ERR & vbCrLf & OBJ.SqlCommand("IF NOT EXISTS (SELECT 1 FROM TblEsalSarf) DROP TABLE TblEsalSarf; ", True)
+            ERR = ERR & vbCrLf & OBJ.SqlCommand("IF NOT EXISTS (SELECT 1 FROM TblEsalTahweel) DROP TABLE TblEsalTahweel; ", True)
 
             ' This report has no check on User. Any error text from the move, the TblSheet updates
             ' or the drops is shown.
