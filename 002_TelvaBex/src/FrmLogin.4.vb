@@ -403,22 +403,22 @@ Partial Public Class FrmLogin
                     Dim Path As String = Application.StartupPath & "\ConnectionSetting.txt"
 
                     If System.IO.File.Exists(Path) = True Then
-                        Dim Reader As New System.IO.StreamReader(Path)
+                        Using Reader As New System.IO.StreamReader(Path)
                         Dim Counter As Integer = 0
 
                         Do While Reader.Peek <> -1
                             If Counter = 0 Then
-                                My.Settings.ServerName = Reader.ReadLine.Split(":")(1)
+                                My.Settings.ServerName = Reader.ReadLine.Split(New Char() {":"c}, 2)(1)
                                 My.Settings.Save()
                             ElseIf Counter = 1 Then
-                                My.Settings.UserID = Reader.ReadLine.Split(":")(1)
+                                My.Settings.UserID = Reader.ReadLine.Split(New Char() {":"c}, 2)(1)
                                 My.Settings.Save()
                             ElseIf Counter = 2 Then
-                                My.Settings.UserPassword = Reader.ReadLine.Split(":")(1)
+                                My.Settings.UserPassword = Reader.ReadLine.Split(New Char() {":"c}, 2)(1)
                                 My.Settings.Save()
 
                             ElseIf Counter = 3 Then
-                                My.Settings.SharingPath = Reader.ReadLine.Split(":")(1)
+                                My.Settings.SharingPath = Reader.ReadLine.Split(New Char() {":"c}, 2)(1)
                                 My.Settings.Save()
                             ElseIf Counter = 4 Then
                                 VelratoConnectionSettings.Company_db = Reader.ReadLine.Split(":")(1)
@@ -434,6 +434,7 @@ Partial Public Class FrmLogin
                             End If
                             Counter += 1
                         Loop
+                        End Using
 
                         ' Reloads the form with the settings just saved. Because e is Nothing on
                         ' this second call, the file branch cannot run again, which stops endless
