@@ -58,9 +58,9 @@ Partial Public Class FrmMain
             ' is restored.
             If activeRoot Is Nothing OrElse activeRoot.IsDisposed Then Return
 
-            ' Uses the snapshot, so every form mapped to the active root is shown, not just those
-            ' this pass hid.
-            Dim rootsNeedingRestore = roots.Where(Function(pair) ReferenceEquals(pair.Value, activeRoot)).Select(Function(pair) pair.Key).ToArray()
+            ' Uses the snapshot, but only forms of the active root that were hidden here and are
+            ' still alive are shown.
+            Dim rootsNeedingRestore = roots.Where(Function(pair) ReferenceEquals(pair.Value, activeRoot)).Select(Function(pair) pair.Key).Where(Function(hiddenFrm) hiddenFrm IsNot Nothing AndAlso Not hiddenFrm.IsDisposed AndAlso _workspaceHiddenFloatingForms.Contains(hiddenFrm)).ToArray()
             For Each frm In rootsNeedingRestore
                 _workspaceHiddenFloatingForms.Remove(frm)
                 frm.Show()
@@ -326,9 +326,11 @@ Partial Public Class FrmMain
             End If
         End If
 
+        Dim adoptedAny = False
         For Each frm In newCandidates
             If IsWorkspaceHomeFloatingCandidate(frm) Then
                 AttachWorkspaceFloatingForm(frm, _workspaceHomeForm)
+                adoptedAny = True
                 RegisterWorkspaceRoute(frm, command.Route)
                 If Not frm.Visible Then frm.Show(_workspaceHomeForm)
                 frm.BringToFront()
@@ -338,7 +340,7 @@ Partial Public Class FrmMain
 
         ' If anything was adopted synchronously, the timer backup is cancelled. Otherwise it keeps
         ' polling.
-        If newCandidates.Count > 0 Then
+        If adoptedAny Then
             If _workspaceMdiAdoptionTimer IsNot Nothing Then _workspaceMdiAdoptionTimer.Stop()
             ClearWorkspaceCommandAdoption()
         End If
