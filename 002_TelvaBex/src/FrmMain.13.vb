@@ -70,12 +70,12 @@ Partial Public Class FrmMain
 
         ' Keys are copied to an array first so that removing entries does not change the
         ' collection being enumerated.
-        For Each ownerRoot In _workspaceLastFocusedFloatingForm.
+        For Each focusedRoot In _workspaceLastFocusedFloatingForm.
             Where(Function(pair) ReferenceEquals(pair.Value, child)).
             Select(Function(pair) pair.Key).
             ToArray()
 
-            _workspaceLastFocusedFloatingForm.Remove(ownerRoot)
+            _workspaceLastFocusedFloatingForm.Remove(focusedRoot)
         Next
 
         _workspaceFormRoots.Remove(child)
@@ -100,8 +100,6 @@ Partial Public Class FrmMain
     ''' home tab as they are.
     ''' </summary>
     Private Sub CloseWorkspaceActiveModule()
-        _workspaceActiveModuleForm = Nothing
-
         For Each item In _workspaceModuleForms.ToArray()
             If item IsNot Nothing AndAlso Not item.IsDisposed Then
                 item.Close()
@@ -111,6 +109,8 @@ Partial Public Class FrmMain
                 Exit Sub
             End If
         Next
+
+        _workspaceActiveModuleForm = Nothing
 
         ' Reached only when every module form actually closed. From here on, all per-form maps,
         ' pending command state and the navigation history are dropped together.
@@ -560,7 +560,7 @@ Partial Public Class FrmMain
         Dim definition = GetWorkspaceCatalogModule(route.ModuleKey)
         If definition Is Nothing AndAlso Not String.IsNullOrWhiteSpace(route.SourceCommandName) Then
             ' Used when the route's module key is not in the catalog.
-            definition = WorkspaceModules.Values.FirstOrDefault(Function(item) FindWorkspaceCommand(item, route.SourceCommandName) IsNot Nothing OrElse FindWorkspaceRibbonItem(route.SourceCommandName) IsNot Nothing)
+            definition = WorkspaceModules.Values.FirstOrDefault(Function(item) FindWorkspaceCommand(item, route.SourceCommandName) IsNot Nothing)
         End If
         Return definition
     End Function
