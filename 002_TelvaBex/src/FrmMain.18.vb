@@ -339,6 +339,7 @@ Partial Public Class FrmMain
             AddHandler menu.Closed,
                Sub(s As Object, args As ToolStripDropDownClosedEventArgs)
                    RibbonBsMenus.Visibility = BarItemVisibility.Always
+                   BeginInvoke(New Action(AddressOf menu.Dispose))
                End Sub
 
             menu.Show(Cursor.Position)
@@ -470,7 +471,7 @@ Partial Public Class FrmMain
                         End If
 
                     Catch ex As Exception
-
+                        XtraMessageBox.Show(ex.Message, "Startup", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                     Try
                         SplashScreenManager.CloseForm()
