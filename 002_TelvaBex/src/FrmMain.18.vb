@@ -530,7 +530,7 @@ Partial Public Class FrmMain
 
                 If System.IO.File.Exists(FileName) Then
 
-                    PictureEditLogo.Image = Image.FromFile(FileName)
+                    ShowLogoFromFile(FileName)
                 End If
 
                 RefreshMainShellModeFromSettings(True)

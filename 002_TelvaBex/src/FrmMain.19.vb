@@ -204,6 +204,20 @@ Partial Public Class FrmMain
         SidePanel1.Visible = Not String.IsNullOrWhiteSpace(ImagePath) AndAlso File.Exists(ImagePath)
     End Sub
 
+    Private _fileLogo As Drawing.Image
+
+    ''' <summary>
+    ''' Shows a copy of the logo file, so the file is not kept locked, and disposes the copy shown
+    ''' before it. Brand images are shared and are never disposed here.
+    ''' </summary>
+    Private Sub ShowLogoFromFile(ByVal imagePath As String)
+        Using fileLogo = Image.FromFile(imagePath)
+            PictureEditLogo.Image = New Drawing.Bitmap(fileLogo)
+        End Using
+        If _fileLogo IsNot Nothing Then _fileLogo.Dispose()
+        _fileLogo = PictureEditLogo.Image
+    End Sub
+
     Private Sub InitializeAuthenticatedSessionState(Optional ByVal resolvedMode As SilaMainShellMode? = Nothing)
         If IsNothing(ProgDr) Then Throw New InvalidOperationException("Program settings are not loaded.")
         ' UserDr may be missing only when User converts to 0. That same user always gets the Quick
@@ -227,7 +241,7 @@ Partial Public Class FrmMain
         'logo
         Dim ImagePath As String = Application.StartupPath & "\rsc\" & Convert.ToString(ProgDr("BarcodeReaderImagePath"))
         If File.Exists(ImagePath) Then
-            PictureEditLogo.Image = Image.FromFile(ImagePath)
+            ShowLogoFromFile(ImagePath)
         End If
         ApplyMainShellMode()
         Skip_Event = True
