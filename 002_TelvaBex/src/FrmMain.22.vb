@@ -471,6 +471,11 @@ Partial Public Class FrmMain
                     Else
                         ERR = OBJ.BackupDataBase(ServerName, AccessPort, DataBaseName, UserID, UserPassword, BackUpSql.FileName)
                     End If
+                    If ERR <> "تمت عملية النسخ الإحتياطي بنجاح" Then
+                        XtraMessageBox.Show(ERR & "", "النسخ الإحتياطي", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        e.Cancel = True
+                        Exit Sub
+                    End If
                     RunExitStep("history",
                         Sub()
                             SetUserHistory(0, 0, "تسجيل الخروج", "تسجيل خروج من النظام باسم مستخدم: [ " & UserCaption & " ]  عند الساعة: " & Now & " ")
