@@ -315,6 +315,7 @@ Partial Public Class FrmFinalReport
                 ' above other windows.
                 OpenTabs.TopMost = True
                 OpenTabs.TopMost = False
+                Frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -342,6 +343,7 @@ Partial Public Class FrmFinalReport
                     OpenTabs.WindowState = FormWindowState.Normal
                     OpenTabs.TopMost = True
                     OpenTabs.TopMost = False
+                    Frm.Dispose()
                     Exit Sub
                 End If
             Next
@@ -390,6 +392,7 @@ Partial Public Class FrmFinalReport
                     OpenTabs.WindowState = FormWindowState.Normal
                     OpenTabs.TopMost = True
                     OpenTabs.TopMost = False
+                    Frm.Dispose()
                     Exit Sub
                 End If
             Next

@@ -31,6 +31,7 @@ Partial Public Class FrmFinalReport
                         ' pinned above other windows.
                         OpenedForm.TopMost = True
                         OpenedForm.TopMost = False
+                        FRM.Dispose()
                         Exit Sub
                     End If
                 Next

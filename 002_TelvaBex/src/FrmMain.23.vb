@@ -138,6 +138,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -154,6 +155,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -167,6 +169,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -322,6 +325,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -366,6 +370,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -383,6 +388,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -421,6 +427,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next
@@ -472,6 +479,7 @@ Partial Public Class FrmMain
                 ' Bring form to front
                 frm.TopMost = True
                 frm.TopMost = False
+                fr.Dispose()
                 Exit Sub
             End If
         Next

@@ -37,6 +37,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -51,6 +52,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -65,6 +67,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -79,6 +82,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -92,6 +96,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                fm.Dispose()
                 Exit Sub
             End If
         Next
@@ -105,6 +110,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -119,6 +125,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -133,6 +140,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -150,6 +158,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = False
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -168,6 +177,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = False
                 FF.TopMost = False
+                frm.Dispose()
                 Return
             End If
         Next
@@ -185,6 +195,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -219,6 +230,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -232,6 +244,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -245,6 +258,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = False
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -305,6 +319,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -400,6 +415,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -414,6 +430,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -437,6 +454,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -456,6 +474,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -475,6 +494,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -494,6 +514,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next
@@ -508,6 +529,7 @@ Partial Public Class FrmMain
                 FF.WindowState = FormWindowState.Normal
                 FF.TopMost = True
                 FF.TopMost = False
+                frm.Dispose()
                 Exit Sub
             End If
         Next

@@ -36,6 +36,7 @@ Partial Public Class FrmMain
                 ' without leaving it pinned above other windows.
                 openform.TopMost = True
                 openform.TopMost = False
+                x.Dispose()
                 Exit Sub
             End If
         Next
@@ -53,6 +54,7 @@ Partial Public Class FrmMain
                 openform.WindowState = FormWindowState.Normal
                 openform.TopMost = True
                 openform.TopMost = False
+                labForm.Dispose()
                 Exit Sub
             End If
         Next

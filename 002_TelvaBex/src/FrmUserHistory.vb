@@ -206,6 +206,7 @@ Public Class FrmUserHistory
                         If openForm.WindowState = FormWindowState.Minimized Then openForm.WindowState = FormWindowState.Normal
                         openForm.TopMost = True
                         openForm.TopMost = False
+                        fatorat.Dispose()
                         Exit Sub
                     End If
                 Next
@@ -221,6 +222,7 @@ Public Class FrmUserHistory
                         openForm.WindowState = FormWindowState.Normal
                         openForm.TopMost = True
                         openForm.TopMost = False
+                        esalat.Dispose()
                         Exit Sub
                     End If
                 Next
@@ -236,6 +238,7 @@ Public Class FrmUserHistory
                         openForm.WindowState = FormWindowState.Normal
                         openForm.TopMost = True
                         openForm.TopMost = False
+                        qaid.Dispose()
                         Exit Sub
                     End If
                 Next
