@@ -222,6 +222,7 @@ Partial Public Class FrmMain
                     FrmMdi.WindowState = FormWindowState.Normal
                     FrmMdi.TopMost = True
                     FrmMdi.TopMost = False
+                    CType(FrmSubLedgerSetup, IDisposable).Dispose()
                     Return
                 End If
             Next
@@ -236,6 +237,7 @@ Partial Public Class FrmMain
                     FrmMdi.WindowState = FormWindowState.Normal
                     FrmMdi.TopMost = True
                     FrmMdi.TopMost = False
+                    CType(FrmSubLedgerParties, IDisposable).Dispose()
                     Return
                 End If
             Next
@@ -250,6 +252,7 @@ Partial Public Class FrmMain
                     FrmMdi.WindowState = FormWindowState.Normal
                     FrmMdi.TopMost = True
                     FrmMdi.TopMost = False
+                    CType(FrmParty, IDisposable).Dispose()
                     Return
                 End If
             Next
@@ -265,6 +268,7 @@ Partial Public Class FrmMain
                     FrmMdi.WindowState = FormWindowState.Normal
                     FrmMdi.TopMost = True
                     FrmMdi.TopMost = False
+                    CType(FrmSubLedger, IDisposable).Dispose()
                     Return
                 End If
             Next
@@ -302,6 +306,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmTreeStatic, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -315,6 +320,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmQaidMaly, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -331,6 +337,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmMezanAlmoraja, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -344,6 +351,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmFinalReport, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -360,6 +368,7 @@ Partial Public Class FrmMain
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
                 FrmMdi.Activate()
+                CType(FrmFinancialStatements, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -373,6 +382,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmSetting, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -387,6 +397,7 @@ Partial Public Class FrmMain
                     FrmMdi.WindowState = FormWindowState.Normal
                     FrmMdi.TopMost = True
                     FrmMdi.TopMost = False
+                    CType(FrmSheet, IDisposable).Dispose()
                     Return
                 End If
             Next
@@ -401,6 +412,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmWelvezoNaqlList, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -414,6 +426,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmWelvezoDriver, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -429,6 +442,7 @@ Partial Public Class FrmMain
                     FrmMdi.WindowState = FormWindowState.Maximized
                     FrmMdi.TopMost = True
                     FrmMdi.TopMost = False
+                    CType(FrmUserHistory, IDisposable).Dispose()
                     Return
                 End If
             Next
@@ -444,6 +458,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmSecurity, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -457,6 +472,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(FrmInfo, IDisposable).Dispose()
                 Return
             End If
         Next
@@ -479,6 +495,7 @@ Partial Public Class FrmMain
                 FrmMdi.WindowState = FormWindowState.Normal
                 FrmMdi.TopMost = True
                 FrmMdi.TopMost = False
+                CType(backupForm, IDisposable).Dispose()
                 Return
             End If
         Next
