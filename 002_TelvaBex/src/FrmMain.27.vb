@@ -172,7 +172,7 @@ Partial Public Class FrmMain
             Await connectTask
             ' A probe that finishes after the form closed or the company changed is dropped, so it
             ' cannot paint another target's status.
-            If Not IsDisposed AndAlso connectionString = OBJ.SQLconn.ConnectionString Then
+            If Not IsDisposed AndAlso OBJ.SQLconn IsNot Nothing AndAlso connectionString = OBJ.SQLconn.ConnectionString Then
                 _connectionHealthFailures = 0
                 _connectionHealthSamples.Enqueue(probe.ElapsedMilliseconds)
                 While _connectionHealthSamples.Count > 5
@@ -200,7 +200,7 @@ Partial Public Class FrmMain
         Catch ex As Exception
             ' The same rule applies to failures: a stale target does not count toward the failure
             ' streak.
-            If IsDisposed OrElse connectionString <> OBJ.SQLconn.ConnectionString Then Exit Sub
+            If IsDisposed OrElse OBJ.SQLconn Is Nothing OrElse connectionString <> OBJ.SQLconn.ConnectionString Then Exit Sub
             _connectionHealthFailures += 1
             If _connectionHealthTimer IsNot Nothing AndAlso Not SilaCloudRuntime.IsOnline AndAlso
                     VelratoBranchProfileStore.HasAny() AndAlso _connectionHealthTimer.Interval > 3000 Then
