@@ -164,6 +164,9 @@ Partial Public Class FrmMakhzonHaraka
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Print.Dispose()
+        ps.Dispose()
         ' Written after the preview closes, whether or not the user actually printed.
         TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]   عند الساعة: " & Now & " ")
     End Sub
