@@ -454,6 +454,10 @@ Partial Public Class FrmMakhzonHaraka
                 Dim qselectUnity As String = "SELECT CASE WHEN EXISTS(SELECT TOP(1) a.FatoraID FROM " & effectiveSource & " a JOIN TblFatora b On (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType)  WHERE Del<>1 AND ItemID=" & TelvaBexModule.OBJ.ToDec(ItemID.Text) & ") THEN 1 ELSE 0 END AS HasHaraka,(SELECT TOP(1) ISNULL(UnitKmia, 1) FROM TblUnity WHERE ItemID=" & TelvaBexModule.OBJ.ToDec(ItemID.Text) & " ORDER BY UnitKmia DESC) AS UnitKmia"
                 Dim Tableqry As DataTable = Await TelvaBexModule.OBJ.GetDataTableAsync(qselectUnity)
 
+                If searchVersion <> _searchVersion OrElse IsDisposed Then
+                    Return False
+                End If
+
                 Dim itemRow As DataRow = Nothing
                 If Tableqry IsNot Nothing AndAlso Tableqry.Rows.Count > 0 Then
                     itemRow = Tableqry.Rows(0)
