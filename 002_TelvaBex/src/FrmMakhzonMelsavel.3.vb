@@ -286,6 +286,7 @@ Partial Public Class FrmMakhzonMelsavel
                     Return
                 End If
 
+                Try
                 BeginInvoke(Sub()
                                 ' A result from an older generation is disposed, not cached. Its
                                 ' pending entry was already removed by ClearItemThumbnails.
@@ -294,7 +295,8 @@ Partial Public Class FrmMakhzonMelsavel
                                     Return
                                 End If
 
-                                _itemThumbnailPending.Remove(lookupID)
+                                ' An item with no image stays pending, so refreshes do not queue it again.
+                                If thumbnail IsNot Nothing Then _itemThumbnailPending.Remove(lookupID)
                                 ' Only the first image for an item is kept; any later duplicate is
                                 ' disposed.
                                 If thumbnail IsNot Nothing AndAlso Not _itemThumbnailCache.ContainsKey(lookupID) Then
@@ -314,6 +316,11 @@ Partial Public Class FrmMakhzonMelsavel
                                                 End Sub)
                                 End If
                             End Sub)
+                Catch ex As ObjectDisposedException
+                    If thumbnail IsNot Nothing Then thumbnail.Dispose()
+                Catch ex As InvalidOperationException
+                    If thumbnail IsNot Nothing Then thumbnail.Dispose()
+                End Try
             End Sub, itemID)
     End Sub
     Private Sub GridView1_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles GridView1.CustomUnboundColumnData
