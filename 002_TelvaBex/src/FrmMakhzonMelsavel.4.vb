@@ -305,7 +305,14 @@ Partial Public Class FrmMakhzonMelsavel
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
 
-        FrmReport.ShowDialog()
+        Try
+            FrmReport.ShowDialog()
+        Finally
+            FrmReport.docViewer.DocumentSource = Nothing
+            Dim printSystem As DevExpress.XtraPrinting.PrintingSystemBase = compositeLink.PrintingSystem
+            compositeLink.Dispose()
+            If printSystem IsNot Nothing Then printSystem.Dispose()
+        End Try
         ' History is written only after the preview dialog closes.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Text & " ]  عند الساعة: " & [Now] & " ")
     End Sub
