@@ -45,6 +45,7 @@ Partial Public Class FrmItem
         frm.HozmaItemID = selectedItemId
         frm.TempBarcode = hozmaCode
         frm.ShowDialog(Me)
+        frm.Dispose()
     End Sub
     Private Sub BtnSaveUnity_Click(sender As Object, e As EventArgs) Handles BtnSaveUnity.Click
         If Not AllowItemChildMutation(False) Then

@@ -100,6 +100,7 @@ Partial Public Class FrmItem
             End If
         End If
         f.ShowDialog(Me)
+        f.Dispose()
     End Sub
     Private Sub ItemID_EditValueChanged(sender As Object, e As EventArgs) Handles ItemID.TextChanged, ItemName.TextChanged
         ' Keeps the second copy of the ID and name fields in step with the main ones.

@@ -49,7 +49,7 @@ Partial Public Class FrmMakhzonMelsavel
             If GridView1.Columns.ColumnByName(colSlahiaDate.Name).Visible AndAlso SlahiaDate <> "" Then
                 Txt2 += vbCrLf & "تاريخ الصلاحية: " & GridView1.GetFocusedRowCellDisplayText(colSlahiaDate).ToString.Trim
             End If
-            Dim Frm As New FrmBarcodeCreator
+            Using Frm As New FrmBarcodeCreator
             Frm.MinimizeBox = False
             Frm.MaximizeBox = False
             If GridView1.SelectedRowsCount = 1 Then
@@ -101,6 +101,7 @@ Partial Public Class FrmMakhzonMelsavel
             End If
 
             Frm.ShowDialog(Me)
+            End Using
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmMakhzonMelsavel.BarBarcodeCreator_ItemClick", Me, ex.Message, System.Windows.Forms.MessageBoxIcon.Exclamation, "")
         End Try
