@@ -146,7 +146,7 @@ Partial Public Class FrmManufacturingDemandPreview
         ' Nothing before the first successful preview, so no maps are sent.
         If _returnTable Is Nothing Then Return map
         For Each row As DataRow In _returnTable.Rows
-            Dim quantity = Convert.ToDecimal(row("Quantity"), Globalization.CultureInfo.InvariantCulture)
+            Dim quantity = If(row.IsNull("Quantity"), 0D, Convert.ToDecimal(row("Quantity"), Globalization.CultureInfo.InvariantCulture))
             ' Zero rows are left out, so clearing a quantity removes that link.
             If quantity = 0D Then Continue For
             map.Add(New SilaManufacturingDemandReturnMap With {
