@@ -274,7 +274,17 @@ Partial Public Class FrmMarbleCatalog
                    "إن كانت مستعملة في فواتير فلن تُحذف بل تُوقف، والفواتير السابقة تبقى كما هي.", "حذف مصنعية") Then
             'مصنعية لم تُحفظ بعد: تُزال من الشبكة ومن المهام فقط
             If Not _catalog.Services.Any(Function(s) s.ServiceItemID = serviceID) Then
-                _queue.RemoveAll(Function(j) j.Row Is row)
+                Dim rateRows = _rates.Rows.Cast(Of DataRow)().
+                    Where(Function(r) Lng(r("ServiceItemID")) = serviceID).ToList()
+                _queue.RemoveAll(Function(j) j.Row Is row OrElse (j.Row IsNot Nothing AndAlso rateRows.Contains(j.Row)))
+                _binding = True
+                Try
+                    For Each rw As DataRow In rateRows
+                        _rates.Rows.Remove(rw)
+                    Next
+                Finally
+                    _binding = False
+                End Try
                 DropRow(_services, row)
                 ShowRatesOfFocusedService()
                 SetStatus("أُزيلت المصنعية «" & serviceName & "» التي لم تُحفظ.")
@@ -305,6 +315,8 @@ Partial Public Class FrmMarbleCatalog
     ''' فيُضاف فنيوها الذين لا يوجدون لدى المصنعية المختارة، وتُسجَّل العملية
     ''' كمهمة «نسخ فنيين» واحدة.
     ''' </summary>
+    Private _copyTargetRow As DataRow
+
     Friend Sub ShowCopyPanel()
         'أي تعديل مفتوح قبل أن تتغير اللوحة
         CommitEdits()
@@ -336,6 +348,7 @@ Partial Public Class FrmMarbleCatalog
         End If
         GroupCopy.Text = "نسخ الفنيين إلى المصنعية: " & Txt(targetRow("ServiceName"))
         GridControlCopy.DataSource = dt
+        _copyTargetRow = targetRow
         GroupCopy.Visible = True
         'التركيز على اختيار المصدر، لا يُحفظ شيء إلى حين الموافقة
         GridControlCopy.Focus()
@@ -368,15 +381,15 @@ Partial Public Class FrmMarbleCatalog
         ' Enter and double click reach here too, so nothing happens while the panel is hidden.
         If Not GroupCopy.Visible Then Return
         Dim srcRow = GridViewCopy.GetFocusedDataRow()
-        Dim targetRow = FocusedServiceRow()
-        If srcRow Is Nothing OrElse targetRow Is Nothing Then Return
+        Dim targetRow = _copyTargetRow
+        If srcRow Is Nothing OrElse targetRow Is Nothing OrElse targetRow.RowState = DataRowState.Detached Then Return
         Dim job As New SaveJob With {
             .Kind = JobKind.CopyRates,
             .ServiceID = Lng(targetRow("ServiceItemID")),
             .SourceServiceID = Lng(srcRow("ServiceItemID")),
             .Label = Txt(targetRow("ServiceName"))}
-        ' The target is read from the focused service row at the moment of applying, before the
-        ' panel closes.
+        ' The target is the service row that was focused when the panel was opened, read before
+        ' the panel closes.
         CloseCopyPanel()
         Enqueue(job)
     End Sub
