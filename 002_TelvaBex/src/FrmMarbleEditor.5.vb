@@ -431,6 +431,7 @@ Partial Public Class FrmMarbleEditor
     End Sub
 
     Private Sub CutManualLeave(sender As Object, e As EventArgs) Handles CutManualQuantity.Leave
+        If _switching OrElse _binding Then Return
         CommitCutManual()
     End Sub
 
