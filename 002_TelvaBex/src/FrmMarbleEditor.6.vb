@@ -474,9 +474,9 @@ Partial Public Class FrmMarbleEditor
                 ' ItemID is reset before the dialog, so 0 afterwards means nothing was picked.
                 search.ItemID = 0 : search.RememberStateKey = "FrmMarbleEditor" : search.ShowDialog(Me)
 
-                ' This match does not check Enabled; the search list has already been restricted
-                ' to enabled services.
-                Dim service = _catalog.Services.FirstOrDefault(Function(x) x.ServiceItemID = search.ItemID)
+                ' This match checks Enabled, so a disabled entry listed under the same ID is
+                ' never applied.
+                Dim service = _catalog.Services.FirstOrDefault(Function(x) x.Enabled AndAlso x.ServiceItemID = search.ItemID)
                 If search.ItemID = 0 Then Return
                 If service Is Nothing Then
                     XtraMessageBox.Show(Me, "هذا الصنف غير معرّف كمصنعية رخام. عرّفه من إعداد المصنعيات أولًا.", "المصنعيات", MessageBoxButtons.OK, MessageBoxIcon.Information)
