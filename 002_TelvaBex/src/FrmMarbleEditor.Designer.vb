@@ -588,7 +588,7 @@ Partial Class FrmMarbleEditor
         Me.ServiceLookup.ShowHeader = False
         Me.ServiceLookup.PopupWidth = 340
         Me.ServiceLookup.Buttons.Clear()
-        Me.ServiceLookup.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo), New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Down)})
+        Me.ServiceLookup.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo), New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis)})
         Me.ServiceLookup.Buttons(1).ToolTip = "بحث في المصنعيات"
         Me.ServiceLookup.Columns.AddRange(New DevExpress.XtraEditors.Controls.LookUpColumnInfo() {New DevExpress.XtraEditors.Controls.LookUpColumnInfo("ServiceName", "المصنعية", 230), New DevExpress.XtraEditors.Controls.LookUpColumnInfo("UnitText", "الوحدة", 70)})
         '
@@ -1311,6 +1311,7 @@ Partial Class FrmMarbleEditor
         Me.CutLayout.ResumeLayout(False)
         CType(Me.PanelCutWage, System.ComponentModel.ISupportInitialize).EndInit()
         Me.PanelCutWage.ResumeLayout(False)
+        CType(Me.GroupOperations, System.ComponentModel.ISupportInitialize).EndInit()
         Me.GroupOperations.ResumeLayout(False)
         CType(Me.PanelPresets, System.ComponentModel.ISupportInitialize).EndInit()
         Me.PanelPresets.ResumeLayout(False)
