@@ -28,6 +28,11 @@ Partial Public Class FrmMarbleSettings
     ''' column depends on it. It is set inside the load task, before the Await returns.
     ''' </summary>
     Private _wasteReady As Boolean
+    ''' <summary>
+    ''' Connection string that the settings row was loaded from. SaveSettings writes only when the
+    ''' current connection still matches it.
+    ''' </summary>
+    Private _loadedConnection As String
 
     Private ReadOnly Property Connection As String
         Get
@@ -112,9 +117,9 @@ Partial Public Class FrmMarbleSettings
             Exit Sub
         End If
         Dim connectionString As String = Me.Connection
-        ' OrElse skips the second test when Connection is empty. That covers OBJ or SQLconn being
-        ' missing, which would otherwise throw.
-        If String.IsNullOrEmpty(connectionString) OrElse Not String.Equals(connectionString, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then
+        ' An empty Connection covers OBJ or SQLconn being missing. A connection other than the one
+        ' the row was loaded from means the active company changed.
+        If String.IsNullOrEmpty(connectionString) OrElse Not String.Equals(connectionString, _loadedConnection, StringComparison.Ordinal) Then
             Me.StatusLabel.Text = "تغيرت الشركة؛ أغلق الشاشة وافتحها من جديد."
             Exit Sub
         End If
@@ -325,6 +330,7 @@ Partial Public Class FrmMarbleSettings
             End If
             Dim row = table.Rows(0)
             _settingsRowID = OBJ.ToDec(row("IDNumber"), Nothing)
+            _loadedConnection = connectionString
             ExpenseAccountID.Text = CLng(OBJ.ToDec(row("MarbleExpenseTreeID"), Nothing)).ToString(System.Globalization.CultureInfo.InvariantCulture)
             JournalBookID.Text = CLng(OBJ.ToDec(row("MarbleJournalSheetID"), Nothing)).ToString(System.Globalization.CultureInfo.InvariantCulture)
             ExpenseAccountName.Text = If(row.IsNull("MarbleExpenseTreeName"), String.Empty, Convert.ToString(row("MarbleExpenseTreeName")))
