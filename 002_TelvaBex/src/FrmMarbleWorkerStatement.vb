@@ -318,7 +318,8 @@ Public Class FrmMarbleWorkerStatement
             Dim table = Await LoadStatementAsync(worker, fromDate, toDate, token)
             ' Authorization can change while the load is awaited, so it is checked again here. A
             ' table that will not be shown is disposed here, because nothing else holds it.
-            If Not EnsureCurrentMarbleAuthorization() Then
+            If token.IsCancellationRequested OrElse _closing OrElse IsDisposed OrElse Disposing OrElse
+               Not EnsureCurrentMarbleAuthorization() Then
                 table?.Dispose()
                 Return
             End If
