@@ -35,6 +35,7 @@ Partial Public Class FrmMedicinePicker
     '''     غير قابلة للعرض حاليًا بسبب تصفية النص.
     ''' </summary>
     Private ReadOnly picked As New Dictionary(Of Long, String)
+    Private ReadOnly pickOrder As New List(Of Long)
 
     Private rootCategoryId As Long
     Private loadingRows As Boolean
@@ -153,12 +154,15 @@ Partial Public Class FrmMedicinePicker
                 oldTable.Dispose()
             End If
 
-            ' With no pharmacy root, a non-empty result leaves the text alone, so the
-            ' missing-category note from FormLoaded stays visible.
+            ' With no pharmacy root, a non-empty result shows the missing-category note from
+            ' FormLoaded again.
             If data.Rows.Count = 0 AndAlso search.Length > 0 Then
                 StatusLabel.Text = "لا يوجد دواء يطابق «" & search & "»؛ جرّب جزءًا من الاسم، أو أضفه من «دواء خارج المخزون» في الوصفة."
             ElseIf rootCategoryId > 0 Then
                 StatusLabel.Text = "اضغط مربع «اختيار» أو مفتاح المسافة لتحديد الدواء، والنقر المزدوج يضيفه مباشرة."
+            Else
+                StatusLabel.Text = "فئة «الصيدلية» غير موجودة بعد؛ تظهر كل الأصناف المخزنية." &
+                                     " استورد كتالوج الصيدلية من إعدادات المستشفى."
             End If
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(
@@ -215,9 +219,11 @@ Partial Public Class FrmMedicinePicker
         If value Then
             ' The name is stored when the item is ticked, so it can still be returned after the
             ' row leaves the grid.
+            If Not picked.ContainsKey(id) Then pickOrder.Add(id)
             picked(id) = Convert.ToString(row("ItemName"), Globalization.CultureInfo.CurrentCulture)
         Else
             picked.Remove(id)
+            pickOrder.Remove(id)
         End If
         UpdateCount()
     End Sub
@@ -317,6 +323,7 @@ Partial Public Class FrmMedicinePicker
     Private Sub ClearClicked(sender As Object, e As EventArgs) Handles BtnClearSelection.Click
         ' The grid is reloaded so the visible ticks are rebuilt from the now empty map.
         picked.Clear()
+        pickOrder.Clear()
         LoadRows()
     End Sub
 
@@ -333,8 +340,8 @@ Partial Public Class FrmMedicinePicker
         End If
 
         SelectedMedicines.Clear()
-        For Each p In picked
-            SelectedMedicines.Add(New PickedMedicine With {.ItemID = p.Key, .ItemName = p.Value})
+        For Each id In pickOrder
+            SelectedMedicines.Add(New PickedMedicine With {.ItemID = id, .ItemName = picked(id)})
         Next
         DialogResult = DialogResult.OK
     End Sub
