@@ -34,6 +34,7 @@ Public Class FrmMessageComboBox
                 MessageComboboxName.Text = Fos.ReturnedName
                 MessageComboboxID.Text = Fos.ReturnedCol5
             End If
+            Fos.Dispose()
         End If
     End Sub
 
