@@ -329,6 +329,7 @@ Partial Public Class FrmMojmalDakhl
             StoreID.Text = Fr.ReturnedNo
             StoreName.Text = Fr.ReturnedName
         End If
+        Fr.Dispose()
     End Sub
     Private Sub StoreName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles StoreName.KeyDown
         If e.KeyCode = Keys.Enter And StoreName.Text.Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
@@ -368,6 +369,7 @@ Partial Public Class FrmMojmalDakhl
             TreeID.Text = Fr.TreeID
             TreeName.Text = Fr.TreeName
         End If
+        Fr.Dispose()
     End Sub
     Private Sub TreeName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeName.KeyDown
         If e.KeyCode = Keys.Enter And TreeName.Text.Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
@@ -408,6 +410,7 @@ Partial Public Class FrmMojmalDakhl
             If Not Fr.ReturnedName = "" Then
                 ItemAlraqmAltejary.Text = Fr.ReturnedName
             End If
+            Fr.Dispose()
         End If
     End Sub
 
@@ -455,6 +458,7 @@ Partial Public Class FrmMojmalDakhl
             TreeCostName.Text = Fr.ReturnedName
             TreeCostName.Text.Trim()
         End If
+        Fr.Dispose()
     End Sub
     Private Sub TreeCostName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TreeCostName.KeyDown
         If e.KeyCode = Keys.Enter And TreeCostName.Text.Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
@@ -496,6 +500,7 @@ Partial Public Class FrmMojmalDakhl
             TreeID_Mandob.Text = Fr.TreeID
             TreeName_Mandob.Text = Fr.TreeName
         End If
+        Fr.Dispose()
     End Sub
 
 #End Region
