@@ -248,9 +248,9 @@ SkipSlahiaDate:
         If ProgDr("YearStartDate") <> Nothing AndAlso IsDate(ProgDr("YearStartDate")) Then
             FromDate.EditValue = CDate(ProgDr("YearStartDate"))
         Else
-            ' Day and month are both 01, so this gives 1 January of the current year under either
-            ' day-first or month-first parsing.
-            FromDate.EditValue = CDate("01-01-" & Now.Year)
+            ' The date is built from its parts in the Gregorian calendar, so this gives 1 January of
+            ' the current year whatever the culture.
+            FromDate.EditValue = New Date(Now.Year, 1, 1)
         End If
         ToDate.EditValue = Now.Date
 

@@ -24,9 +24,9 @@ Partial Public Class FrmMakhzonMelsavel
     ''' </summary>
     Private Sub FromSlahiaDate_ToSlahiaDate_DoubleClick(sender As Object, e As EventArgs) Handles FromSlahiaDate.DoubleClick, ToSlahiaDate.DoubleClick
 
-        ' Day and month are both 01, so the string means January 1 whichever day/month order the
-        ' current culture uses.
-        FromSlahiaDate.EditValue = CDate("01-01-" & Now.Year)
+        ' The date is built from its parts in the Gregorian calendar, so it is January 1 whatever
+        ' the current culture.
+        FromSlahiaDate.EditValue = New Date(Now.Year, 1, 1)
         ToSlahiaDate.EditValue = Now.Date.AddDays(30)
         ' The search handler receives Nothing for sender and e, so it must not depend on either.
         BtnSearch_Click(Nothing, Nothing)

@@ -34,9 +34,9 @@ Partial Public Class FrmNewCompany
             TxtPassConfirm.Text = TXT_PASS.Text
             CmbTreeType.SelectedIndex = 2
 
-            ' Day and month are both 1, so the date reads the same whatever the culture's
-            ' day/month order. The result is January 1 of the current year.
-            YearStartDate.EditValue = CDate("01-01-" & Now.Year)
+            ' The date is built from its parts in the Gregorian calendar, so the culture does
+            ' not affect it. The result is January 1 of the current year.
+            YearStartDate.EditValue = New Date(Now.Year, 1, 1)
 
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",

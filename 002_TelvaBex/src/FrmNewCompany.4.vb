@@ -487,9 +487,9 @@ COLLATE Arabic_CI_AS;
     End Function
 
     Private Sub YearStartDate_DoubleClick(sender As Object, e As EventArgs) Handles YearStartDate.DoubleClick
-        ' Day and month are both 01, so the result is the first of January of the current year
-        ' whatever day/month order the culture uses.
-        YearStartDate.EditValue = CDate("01-01-" & Now.Year)
+        ' The date is built from its parts in the Gregorian calendar, so the result is the first of
+        ' January of the current year whatever the culture.
+        YearStartDate.EditValue = New Date(Now.Year, 1, 1)
     End Sub
 
 End Class

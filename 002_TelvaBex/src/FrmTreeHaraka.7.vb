@@ -87,9 +87,9 @@ Partial Public Class FrmTreeHaraka
         ElseIf Not ProgDr.IsNull("YearStartDate") AndAlso IsDate(ProgDr("YearStartDate")) Then
             FromDate.EditValue = CDate(ProgDr("YearStartDate"))
         Else
-            ' Day and month are both 01, so this parses the same whichever of the two the culture
-            ' reads first.
-            FromDate.EditValue = CDate("01-01-" & Now.Year)
+            ' The date is built from its parts in the Gregorian calendar, so the culture does not
+            ' affect it.
+            FromDate.EditValue = New Date(Now.Year, 1, 1)
         End If
         ToDate.EditValue = Now.Date
         ApplyStatementSelectionPolicy()

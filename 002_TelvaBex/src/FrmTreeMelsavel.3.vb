@@ -415,12 +415,12 @@ Partial Public Class FrmTreeMelsavel
             Exit Sub
         End If
         If ProgDr("YearStartDate") <> Nothing AndAlso IsDate(ProgDr("YearStartDate")) Then
-            If FromDate.EditValue = Nothing Then FromDate.EditValue = CDate("01-01-" & Now.Year)
+            If FromDate.EditValue = Nothing Then FromDate.EditValue = New Date(Now.Year, 1, 1)
         Else
-            If FromDate.EditValue = Nothing Then FromDate.EditValue = CDate("01-01-" & Now.Year)
+            If FromDate.EditValue = Nothing Then FromDate.EditValue = New Date(Now.Year, 1, 1)
         End If
         ' FromDate defaults to 1 January of the current year only when it is empty.
-        If FromDate.EditValue = Nothing Then FromDate.EditValue = CDate("01-01-" & Now.Year)
+        If FromDate.EditValue = Nothing Then FromDate.EditValue = New Date(Now.Year, 1, 1)
         ' ToDate is the current moment minus the day count. For example, 30 gives the moment 30
         ' days ago.
         ToDate.EditValue = Now.AddDays(OBJ.ToDec(DayNumber.Text) * -1)
