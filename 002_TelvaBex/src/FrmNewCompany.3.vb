@@ -16,6 +16,7 @@ Partial Public Class FrmNewCompany
         EnsureNewCompanyShiftCloseIndexes()
 
         Dim Conn As SqlConnection = New SqlConnection(str_connection_newdatabase)
+        Try
         If Conn.State = ConnectionState.Open Then Conn.Close()
         Conn.Open()
         Conn.Close()
@@ -2187,7 +2188,7 @@ INSERT [dbo].[TblTree] ([TreeID], [TreeParentID], [TreeNum], [TreeNumDoted], [Tr
                         [EditTime], [TreeCurrID], [TreeCostID], [EmpDepart], [EmpNickName],
                         [EmpDateStart], [EmpBioID], [EmpBank], [EmpBankNo], [EmpIdNo],
                         [EmpHoures], [EmpHouresMoratab], [EmpHouresPlusMoratab], [EmpNote], [TreeGroup]) VALUES (77, 76, N'61', N'6-1', N'ميزانية',
-                        N'حسابات ختامية', 0, NULL, NULL, NULL,
+                        N'حسابات ختامية', 1, NULL, NULL, NULL,
                         NULL, N'+218', NULL, 0, NULL,
                         NULL, NULL, NULL, NULL, NULL,
                         NULL, NULL, NULL, NULL, NULL,
@@ -2207,7 +2208,7 @@ INSERT [dbo].[TblTree] ([TreeID], [TreeParentID], [TreeNum], [TreeNumDoted], [Tr
                         [EditTime], [TreeCurrID], [TreeCostID], [EmpDepart], [EmpNickName],
                         [EmpDateStart], [EmpBioID], [EmpBank], [EmpBankNo], [EmpIdNo],
                         [EmpHoures], [EmpHouresMoratab], [EmpHouresPlusMoratab], [EmpNote], [TreeGroup]) VALUES (78, 76, N'62', N'6-2', N'أرباح وخسائر',
-                        N'حسابات ختامية', 0, NULL, NULL, NULL,
+                        N'حسابات ختامية', 1, NULL, NULL, NULL,
                         NULL, N'+218', NULL, 0, NULL,
                         NULL, NULL, NULL, NULL, NULL,
                         NULL, NULL, NULL, NULL, NULL,
@@ -2227,7 +2228,7 @@ INSERT [dbo].[TblTree] ([TreeID], [TreeParentID], [TreeNum], [TreeNumDoted], [Tr
                         [EditTime], [TreeCurrID], [TreeCostID], [EmpDepart], [EmpNickName],
                         [EmpDateStart], [EmpBioID], [EmpBank], [EmpBankNo], [EmpIdNo],
                         [EmpHoures], [EmpHouresMoratab], [EmpHouresPlusMoratab], [EmpNote], [TreeGroup]) VALUES (79, 76, N'63', N'6-3', N'متاجرة',
-                        N'حسابات ختامية', 0, NULL, NULL, NULL,
+                        N'حسابات ختامية', 1, NULL, NULL, NULL,
                         NULL, N'+218', NULL, 0, NULL,
                         NULL, NULL, NULL, NULL, NULL,
                         NULL, NULL, NULL, NULL, NULL,
@@ -2450,6 +2451,9 @@ SET IDENTITY_INSERT [dbo].[TblTreeStatic] OFF
         SeedSubLedgerControls(str_connection_newdatabase, CmbTreeType.SelectedIndex)
         Dim statementsSchemaError As String = VelratoFinancialStatementsSchemaService.EnsureSchema(str_connection_newdatabase)
         If statementsSchemaError.Trim <> "" Then Throw New Exception(statementsSchemaError)
+        Finally
+            Conn.Dispose()
+        End Try
 
     End Sub
 
