@@ -171,7 +171,7 @@ Public Class FrmNisba
         End If
 
         Try
-            Dim frmS As New FrmSearch
+            Using frmS As New FrmSearch
             ' Services are limited to the chosen department, matching the ExamNo and EiadaNo join
             ' used by the grid queries.
             Dim SQL As String = "SELECT ExamNo AS i, ExamNo AS no, ItemName AS name FROM TblItem WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text, Nothing)
@@ -207,6 +207,7 @@ Public Class FrmNisba
                 ' stays 0, which makes Save insert.
                 alnisba.Text = OBJ.GetValue("SELECT DocNisba FROM TblDoctor WHERE ISNULL(Del,0)<>1 AND DocNo=" & OBJ.ToDec(DocNo.Text, Nothing), "DocNisba")
             End If
+            End Using
         Catch ex As Exception
             ' Any failure clears the service and its number, so the zero check at the top of Save
             ' blocks saving.
@@ -244,7 +245,7 @@ Public Class FrmNisba
             Exit Sub
         End If
 
-        Dim frmS As New FrmSearch
+        Using frmS As New FrmSearch
         Dim SQL As String = "SELECT EiadaTypeNo AS i, EiadaTypeNo AS no, EiadaTypeName AS name FROM TblEiadaType WHERE ISNULL(Del,0)<>1"
         frmS.Query = SQL
         frmS.GridView1.Columns.ColumnByName("colName").Caption = "نـوع الـقـسـم"
@@ -255,6 +256,7 @@ Public Class FrmNisba
         ' doctor before New runs.
         EiadaTypeNo.Text = frmS.ReturnedNo
         EiadaTypeName.Text = frmS.ReturnedName
+        End Using
 
         BtnNew_Click(Nothing, Nothing)
     End Sub
@@ -295,7 +297,7 @@ Public Class FrmNisba
         ' does nothing.
         If OBJ.ToDec(EiadaTypeNo.Text, Nothing) <> 0 Then
 
-            Dim frmS As New FrmSearch
+            Using frmS As New FrmSearch
             Dim SQL As String = "SELECT EiadaNo AS i, EiadaNo AS no, EiadaName AS name FROM TblEiada WHERE ISNULL(Del,0)<>1 AND EiadaTypeNo=" & OBJ.ToDec(EiadaTypeNo.Text, Nothing)
             frmS.Query = SQL
             frmS.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الـقـسـم"
@@ -312,6 +314,7 @@ Public Class FrmNisba
                        "JOIN TblPrice e ON a.PriceNo=e.PriceNo " &
                     "WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND ISNULL(d.Del,0)<>1 AND ISNULL(e.Del,0)<>1 AND a.EiadaNo =" & OBJ.ToDec(EiadaNo.Text, Nothing) & " ORDER BY a.IDNumber"
             OBJ.FillDataGrid(GridControl1, SQL, False)
+            End Using
         End If
     End Sub
 
@@ -348,7 +351,7 @@ Public Class FrmNisba
         End If
 
         If OBJ.ToDec(EiadaNo.Text, Nothing) <> 0 Then
-            Dim frmS As New FrmSearch
+            Using frmS As New FrmSearch
             ' Only doctors linked to this department through TblDocEiada are offered, and deleted
             ' links or doctors are excluded.
             Dim SQL As String = "SELECT a.DocNo AS i, a.DocNo AS no, b.DocName AS name FROM TblDocEiada a JOIN TblDoctor b ON a.DocNo =b.DocNo WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND a.EiadaNo =" & OBJ.ToDec(EiadaNo.Text, Nothing)
@@ -370,6 +373,7 @@ Public Class FrmNisba
 
             ' Moves on to the service, which is the next choice after the doctor.
             ItemName.Select()
+            End Using
         End If
     End Sub
 
@@ -405,7 +409,7 @@ Public Class FrmNisba
             Exit Sub
         End If
 
-        Dim frmS As New FrmSearch
+        Using frmS As New FrmSearch
         Dim SQL As String = "SELECT PriceNo AS i, PriceNo AS no, PriceName AS name FROM TblPrice WHERE ISNULL(Del,0)<>1"
         frmS.Query = SQL
         frmS.GridView1.Columns.ColumnByName("colName").Caption = "الـفئـة السعـريـة"
@@ -414,6 +418,7 @@ Public Class FrmNisba
         If frmS.ReturnedNo = 0 Then Exit Sub
         PriceNo.Text = frmS.ReturnedNo
         PriceName.Text = frmS.ReturnedName
+        End Using
     End Sub
 
     Private Sub PriceName_KeyDown(sender As Object, e As KeyEventArgs) Handles PriceName.KeyDown
