@@ -538,9 +538,9 @@ Partial Public Class FrmNursingStation
                 End Using
             End Using
         Catch
-            ' Any failure returns 0, the same as no encounter, so the caller shows the "ask
-            ' the doctor" message.
-            Return 0
+            ' A failure is passed on to the caller, which reports it as a failure rather than
+            ' as a missing encounter.
+            Throw
         End Try
     End Function
 
@@ -860,8 +860,8 @@ Partial Public Class FrmNursingStation
             ' Groups are expanded after EndUpdate so the printed chart shows every row.
             view.ExpandAllGroups()
 
-            Dim ps As New DevExpress.XtraPrinting.PrintingSystem()
-            Dim printLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+            Using ps As New DevExpress.XtraPrinting.PrintingSystem()
+            Using printLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(printLink)
             printLink.Component = chartGrid
             SilaGridPrint.PrepareRightToLeft(printLink)
@@ -881,6 +881,8 @@ Partial Public Class FrmNursingStation
                 reportForm.docViewer.Refresh()
                 reportForm.DocumentTitel = "جدول العلاج"
                 reportForm.ShowDialog(Me)
+            End Using
+            End Using
             End Using
         End Using
         ' This runs after the preview closes. It is not wrapped, so a failure here reaches
@@ -906,8 +908,8 @@ Partial Public Class FrmNursingStation
             Return
         End If
         Try
-            Dim ps As New DevExpress.XtraPrinting.PrintingSystem()
-            Dim printLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+            Using ps As New DevExpress.XtraPrinting.PrintingSystem()
+            Using printLink As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(printLink)
             printLink.Component = DosesGrid
             SilaGridPrint.PrepareRightToLeft(printLink)
@@ -929,6 +931,8 @@ Partial Public Class FrmNursingStation
                 reportForm.docViewer.Refresh()
                 reportForm.DocumentTitel = "جدول العلاج"
                 reportForm.ShowDialog(Me)
+            End Using
+            End Using
             End Using
             SetUserHistory(0, selectedEnter, "طباعة جدول العلاج", "طباعة جدول العلاج " & ScopeName() & " عند الساعة: " & Now & " ")
         Catch ex As Exception
