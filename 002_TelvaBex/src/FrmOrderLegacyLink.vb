@@ -23,6 +23,11 @@ Public Class FrmOrderLegacyLink
         Close()
     End Sub
 
+    Private Sub FrmOrderLegacyLink_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+        ' The window stays open while applying so it cannot close mid-transaction.
+        If _busy AndAlso e.CloseReason = CloseReason.UserClosing Then e.Cancel = True
+    End Sub
+
     Protected Overrides Function ProcessCmdKey(ByRef msg As Message, keyData As Keys) As Boolean
         ' Escape is ignored while applying so the window cannot close mid-transaction.
         If keyData = Keys.Escape AndAlso Not _busy Then
@@ -115,6 +120,7 @@ Public Class FrmOrderLegacyLink
             SetUserHistory(0, 0, "ربط مستندات الأوامر القديمة", "ربط مستندات الأوامر القديمة: " & result.Summary() & " عند الساعة: " & Date.Now.ToString("yyyy-MM-dd HH:mm", Globalization.CultureInfo.InvariantCulture))
             UseWaitCursor = False
             XtraMessageBox.Show(Me, result.Summary(), "ربط مستندات الأوامر القديمة", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            _busy = False
             DialogResult = DialogResult.OK
             Close()
         Catch ex As InvalidOperationException
