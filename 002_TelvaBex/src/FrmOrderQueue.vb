@@ -8,6 +8,7 @@ Public Class FrmOrderQueue
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private _loading As Boolean
+    Private _reloadPending As Boolean
     Private _version As Integer
     ' صلاحيات أذونات الإصدار/الاستلام تُفحص عند التحميل لاستبعاد ما لا يحقّ للمستخدم فتحه...
     Private _allowedIssue As Boolean
@@ -276,9 +277,12 @@ Public Class FrmOrderQueue
     ' تحميل الطابور بخلفية غير متزامنة ... يشير "_loading" إلى وجود تحميل سابق قيد التنفيذ لتجنب التكرارات ...
     ' يُمسك "_version" بأحدث نسخة من التحميل فقط ، لتفادي عرض نتائج قديمة إذا انتهت مهمة سابقة بعد الجديدة ...
     Private Async Sub ShowQueue()
-        ' A call made while a load is running is dropped, not queued. For example, a scope change
-        ' during a load does not start a second one.
-        If _loading Then Return
+        ' A call made while a load is running is not started at once but queued; one more load
+        ' runs when the current one ends. For example, a scope change during a load reloads after it.
+        If _loading Then
+            _reloadPending = True
+            Return
+        End If
         _loading = True
         ' Each load takes a new number. Only the load that still holds the latest number may bind
         ' its result.
@@ -355,6 +359,10 @@ Public Class FrmOrderQueue
         Finally
             _loading = False
             BtnRefresh.Enabled = True
+            If _reloadPending AndAlso Not IsDisposed Then
+                _reloadPending = False
+                ShowQueue()
+            End If
         End Try
     End Sub
 
