@@ -464,7 +464,8 @@ Partial Public Class FrmParty
                 ' The pending state is kept on failure, so the next click retries again.
                 _partyLoadedId = 0 : ReloadParties(_partyKnownPending)
                 If _partyLoadedId <> _partyKnownPending Then Throw New InvalidOperationException("لم تُفتح البطاقة المحفوظة كاملة بعد؛ لا تكرر الحفظ.")
-                _partyKnownPending = 0
+                SavedPartyID = _partyKnownPending : _partyKnownPending = 0
+                If ReturnSavedPartyOnSave Then DialogResult = DialogResult.OK : Close()
                 Return
             End If
             ' Editing an existing card needs ChEditHaraka. A new card (id 0) needs no extra
@@ -857,7 +858,8 @@ Partial Public Class FrmParty
     End Sub
 
     Private Sub PrintRegister()
-        Dim printing As New DevExpress.XtraPrinting.PrintingSystem(), link As New DevExpress.XtraPrinting.PrintableComponentLink(printing) : printing.Links.Add(link)
+        Using printing As New DevExpress.XtraPrinting.PrintingSystem(), link As New DevExpress.XtraPrinting.PrintableComponentLink(printing)
+        printing.Links.Add(link)
         ' Any tab other than Contacts prints the party register.
         Dim selected As DevExpress.XtraGrid.GridControl = If(Tabs.SelectedTabPage Is ContactsPage, ContactsGrid, Grid) : link.Component = selected
         SilaGridPrint.PrepareRightToLeft(link) : link.RightToLeftLayout = True
@@ -866,6 +868,7 @@ Partial Public Class FrmParty
         printing.ExportOptions.PrintPreview.DefaultFileName = "البطاقات الموحدة" : link.CreateDocument()
         Using viewer As New FrmReport() : viewer.docViewer.DocumentSource = link : viewer.docViewer.Refresh()
             viewer.DocumentTitel = "البطاقات الموحدة للعملاء والموردين" : viewer.ShowDialog(Me)
+        End Using
         End Using
         SetUserHistory(0, 0, "طباعة البطاقات الموحدة", "طباعة " & Tabs.SelectedTabPage.Text & " عند الساعة: " & Now & " ")
     End Sub
@@ -925,7 +928,7 @@ Partial Public Class FrmParty
             Dim amount As Decimal
             ' Tries the invariant culture first, matching the default text. It then tries the
             ' current culture for typed amounts.
-            If Not Decimal.TryParse(amountText.Trim(), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, amount) AndAlso
+            If Not Decimal.TryParse(amountText.Trim(), System.Globalization.NumberStyles.Number And Not System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, amount) AndAlso
                Not Decimal.TryParse(amountText.Trim(), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.CurrentCulture, amount) Then
                 Throw New ArgumentException("أدخل مبلغًا صحيحًا.")
             End If
