@@ -73,7 +73,7 @@ Public Class FrmPatientPicker
     End Function
 
     Private Shared Function DigitsOnly(value As String) As String
-        Return New String(value.Where(Function(c As Char) Char.IsDigit(c)).ToArray)
+        Return New String(value.Where(Function(c As Char) Char.IsDigit(c)).Select(Function(c As Char) ChrW(AscW("0"c) + CInt(Char.GetNumericValue(c)))).ToArray)
     End Function
 
     ''' <summary>
@@ -226,8 +226,8 @@ Public Class FrmPatientPicker
                 If Not SearchDelay.Enabled AndAlso String.Equals(typed, lastSearch, StringComparison.Ordinal) AndAlso View.RowCount > 0 Then
                     If View.RowCount = 1 Then AcceptSelection() Else Grid.Focus()
                 Else
-                    ' Consumed by RunSearch when results arrive: one row is picked at once,
-                    ' several move focus to the grid.
+                    ' Taken by the RunSearch started here; when its results arrive one row is
+                    ' picked at once, several move focus to the grid.
                     pickSingleResult = True
                     RunSearch()
                 End If
@@ -359,6 +359,8 @@ Public Class FrmPatientPicker
         Dim cancel = searchCts.Token
         searchVersion += 1
         Dim version = searchVersion
+        Dim pick = pickSingleResult
+        pickSingleResult = False
         Dim typedText = If(SearchText.Text, "").Trim
         Dim parameters As New List(Of SqlParameter)
         Dim sql = BuildSearch(typedText, CurrentScope(), parameters)
@@ -385,8 +387,7 @@ Public Class FrmPatientPicker
             Grid.DataSource = dt
             previous?.Dispose() ' release the old result set
             ShowStatus(dt.Rows.Count, typedText)
-            If pickSingleResult Then
-                pickSingleResult = False
+            If pick Then
                 If dt.Rows.Count = 1 Then
                     AcceptSelection() ' Enter selects a single result directly
                 ElseIf dt.Rows.Count > 0 Then
