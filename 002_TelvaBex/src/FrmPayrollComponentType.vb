@@ -363,7 +363,7 @@ Public Class FrmPayrollComponentType
     Private Sub PickTree(target As DevExpress.XtraEditors.TextEdit, nameEdit As DevExpress.XtraEditors.ComboBoxEdit)
         If target Is Nothing OrElse nameEdit Is Nothing Then Exit Sub
         ' Limits the picker to accounts that are not the parent of any other account in TblTree.
-        Dim search = New FrmSearchTree With {
+        Using search As New FrmSearchTree With {
             .SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)",
             .ChildOnly = False
         }
@@ -371,6 +371,7 @@ Public Class FrmPayrollComponentType
         search.ShowDialog()
         ' A TreeID of 0 means nothing was picked, and the current account stays in both editors.
         If search.TreeID <> 0 Then SetAccountEditor(target, nameEdit, search.TreeID, search.TreeName)
+        End Using
     End Sub
 
     Private Sub SetAccountEditor(idEdit As DevExpress.XtraEditors.TextEdit, nameEdit As DevExpress.XtraEditors.ComboBoxEdit, treeId As Long, treeName As String)
