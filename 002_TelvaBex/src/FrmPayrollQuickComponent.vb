@@ -246,6 +246,9 @@ Public Class FrmPayrollQuickComponent
             If treeID <> 0 Then
                 AccountTreeID.Text = treeID.ToString()
                 If AccountName.Text.Trim() = "" Then AccountName.Text = "حساب معرف في نوع البند"
+            Else
+                AccountTreeID.Text = ""
+                AccountName.Text = ""
             End If
 
             ApplySelectedTypeDefaultAmount(row)
@@ -323,7 +326,7 @@ Public Class FrmPayrollQuickComponent
         ' A disabled account field means the post mode is not Account, so no picker opens.
         If Not AccountName.Enabled Then Exit Sub
 
-        Dim form As New FrmSearchTree
+        Using form As New FrmSearchTree
         ' This excludes any tree node that is a parent of another, so only leaf accounts can be
         ' picked.
         form.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
@@ -335,6 +338,7 @@ Public Class FrmPayrollQuickComponent
             AccountTreeID.Text = form.TreeID.ToString()
             AccountName.Text = form.TreeName
         End If
+        End Using
     End Sub
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
