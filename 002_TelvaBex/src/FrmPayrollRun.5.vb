@@ -334,16 +334,16 @@ Partial Public Class FrmPayrollRun
 
             Dim componentIncrease As Decimal = ExistingNonBioTimeComponentTotal(output, treeId, "Earning")
             Dim componentDeduction As Decimal = ExistingNonBioTimeComponentTotal(output, treeId, "Deduction")
-            ' The difference keeps its sign. Example: a line showing an increase of 300 with 250
-            ' in components adds a 50 earning row.
+            ' A negative difference is added in the opposite direction. Example: a line showing an
+            ' increase of 300 with 250 in components adds a 50 earning row.
             Dim increaseDiff As Decimal = Math.Round(uiIncrease - componentIncrease, 3)
             Dim deductionDiff As Decimal = Math.Round(uiDeduction - componentDeduction, 3)
 
             If Math.Abs(increaseDiff) >= 0.001D Then
-                AddManualComponent(output, treeId, "SILA_MANUAL_EARNING", "زيادة يدوية من سيلا", "Earning", increaseDiff)
+                AddManualComponent(output, treeId, "SILA_MANUAL_EARNING", "زيادة يدوية من سيلا", If(increaseDiff > 0D, "Earning", "Deduction"), Math.Abs(increaseDiff))
             End If
             If Math.Abs(deductionDiff) >= 0.001D Then
-                AddManualComponent(output, treeId, "SILA_MANUAL_DEDUCTION", "خصم يدوي من سيلا", "Deduction", deductionDiff)
+                AddManualComponent(output, treeId, "SILA_MANUAL_DEDUCTION", "خصم يدوي من سيلا", If(deductionDiff > 0D, "Deduction", "Earning"), Math.Abs(deductionDiff))
             End If
         Next
         Return output
