@@ -53,7 +53,7 @@ Partial Class FrmPermissionTemplatePreview
         DescriptionLabel.Height = 56
         DescriptionLabel.Padding = New Padding(10, 4, 10, 4)
         DescriptionLabel.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.None
-        DescriptionLabel.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.NoWrap
+        DescriptionLabel.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
         DescriptionLabel.Appearance.Options.UseTextOptions = True
         ' 
         ' StatusLabel
@@ -63,7 +63,7 @@ Partial Class FrmPermissionTemplatePreview
         StatusLabel.Height = 70
         StatusLabel.Padding = New Padding(8)
         StatusLabel.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.None
-        StatusLabel.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.NoWrap
+        StatusLabel.Appearance.TextOptions.WordWrap = DevExpress.Utils.WordWrap.Wrap
         StatusLabel.Appearance.Options.UseTextOptions = True
         ' 
         ' BooksGrid
