@@ -122,19 +122,18 @@ Public Class FrmPrescription
 
     Private Function save_pres() As Boolean
         If Not prescriptionLoaded OrElse savingPrescription Then Return Not savingPrescription
-        If Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.CanExecuteResource(
-               "hospital.prescription", "Create",
-               OBJ.ToDec(UserDr("BarHospitalDoctorCard")) <> 0) Then
-            XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء هذا المستند.", "الصلاحيات",
-                                MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Return False
-        End If
-
         savingPrescription = True
         Try
             GridView1.PostEditor()
             GridView1.UpdateCurrentRow()
             If PrescriptionTextSnapshot() = savedPrescriptionText Then Return True
+            If Not IsNothing(UserDr) AndAlso Not SilaPermissionEvaluator.CanExecuteResource(
+                   "hospital.prescription", "Create",
+                   OBJ.ToDec(UserDr("BarHospitalDoctorCard")) <> 0) Then
+                XtraMessageBox.Show("عذرًا... ليست لديك صلاحية إنشاء هذا المستند.", "الصلاحيات",
+                                    MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Return False
+            End If
             If FatNo <= 0 AndAlso Not EncounterMode Then _
                 Throw New InvalidOperationException("اختر زيارة محفوظة قبل حفظ الوصفة.")
             For i = 0 To GridDt.Rows.Count - 1
@@ -1143,7 +1142,7 @@ Public Class FrmPrescription
                     ' Other/free-text medicine catalogue.
                     query = "SELECT MedicationId AS ItemID,MedicationName AS ItemName," &
                         "CONVERT(nvarchar(200),N'') AS ItemSecondName,CONVERT(nvarchar(200),N'') AS ItemCode,0 AS UsedCount " &
-                        "FROM dbo.TblPresName ORDER BY MedicationName"
+                        "FROM dbo.TblPresName WHERE ISNULL(Del,0)<>1 ORDER BY MedicationName"
                 End If
                 Using cmd As New SqlCommand(query, conn), adapter As New SqlDataAdapter(cmd)
                     cmd.CommandTimeout = 30
