@@ -739,6 +739,7 @@ Public Class FrmDoctor
         ' Only the part before the first "%" is parsed.
         Dim dec = OBJ.ToDec(Eb.Text.Split("%"c)(0))
         Eb.Text = dec & " %"
+        Eb.SelectionStart = Eb.Text.Length - 2
     End Sub
     Private Sub doc_nisba_KeyPress(sender As Object, e As KeyPressEventArgs) Handles doc_nisba.KeyPress, call_nisba.KeyPress, doc_call_nisba.KeyPress, moraja_day.KeyPress
         Dim Eb = TryCast(sender, TextEdit)

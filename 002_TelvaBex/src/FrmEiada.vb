@@ -503,6 +503,7 @@ Public Class FrmEiada
         ' and "12%" becomes "12 %".
         Dim num As Object = OBJ.ToDec(mostatmer_nisba.Text.Split("%"c)(0))
         mostatmer_nisba.Text = num & " %"
+        mostatmer_nisba.SelectionStart = mostatmer_nisba.Text.Length - 2
     End Sub
 
     ''' <summary>

@@ -483,6 +483,7 @@ Public Class FrmNisba
         ' its own sign is still reduced to a number and gets exactly one " %" suffix.
         Dim tt As Object = OBJ.ToDec(alnisba.Text.Split("%"c)(0), Nothing)
         alnisba.Text = tt & " %"
+        alnisba.SelectionStart = alnisba.Text.Length - 2
     End Sub
 
     Private Sub txt_KeyPress(sender As Object, e As KeyPressEventArgs) Handles alnisba.KeyPress

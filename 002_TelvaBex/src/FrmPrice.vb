@@ -29,8 +29,8 @@ Public Class FrmPrice
         ' Insert or update is decided by whether an undeleted row has this number. A soft-deleted
         ' number takes the insert path.
         If Not OBJ.CheckRecordExsist("SELECT * FROM TblPrice WHERE PriceNo=" & OBJ.ToDec(PriceNo.Text, Nothing) & " AND ISNULL(Del,0)<>1") Then
-            ' The duplicate-markup check runs only on insert, and it compares the box's text (such
-            ' as "15 %") rather than a number.
+            ' The duplicate-markup check compares the box's text (such as "15 %") rather than a
+            ' number.
             If OBJ.CheckRecordExsist("SELECT * FROM TblPrice WHERE PriceNisba=N'" & price_nisba.Text.Trim.Replace("'", "''") & "' AND ISNULL(Del,0)<>1") Then
                 DevExpress.XtraEditors.XtraMessageBox.Show("عـذراً... تـوجـد فـئـة سـعرية بـنـفـس نـسـبـة الـزيادة", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 price_nisba.Select() : price_nisba.SelectAll() : Exit Sub
@@ -51,6 +51,13 @@ Public Class FrmPrice
                 SetUserHistory(0, OBJ.ToDec(PriceNo.Text, Nothing), "إضافة فئة سعرية", "إضافة فئة سعرية [ " & OBJ.ToDec(PriceNo.Text, Nothing) & " - " & PriceName.Text.Trim() & " ]  عند الساعة: " & Now() & " ")
             End If
         Else
+            Using cn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
+                cn.Open()
+                If VelratoStoreRepository.Scalar(cn, Nothing, "SELECT TOP(1) 1 FROM TblPrice WHERE PriceNisba=@PriceNisba AND PriceNo<>@PriceNo AND ISNULL(Del,0)<>1", "@PriceNisba", price_nisba.Text.Trim, "@PriceNo", OBJ.ToDec(PriceNo.Text, Nothing)) IsNot Nothing Then
+                    DevExpress.XtraEditors.XtraMessageBox.Show("عـذراً... تـوجـد فـئـة سـعرية بـنـفـس نـسـبـة الـزيادة", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    price_nisba.Select() : price_nisba.SelectAll() : Exit Sub
+                End If
+            End Using
             ' No is the default button, so pressing Enter cancels the edit.
             If DevExpress.XtraEditors.XtraMessageBox.Show("هل تريد تأكـيـد التعديل ؟", "تأكيد التعديل", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then Exit Sub
             ERR = OBJ.UpdateRowByTableName("TblPrice", "PriceNo", OBJ.ToDec(PriceNo.Text, Nothing), Me, False, False, Nothing)
@@ -143,6 +150,7 @@ Public Class FrmPrice
         Dim x = OBJ.ToDec(price_nisba.Text.Split("%")(0), Nothing)
         ' Example: typing "15" becomes "15 %".
         Me.price_nisba.Text = x & " %"
+        Me.price_nisba.SelectionStart = Me.price_nisba.Text.Length - 2
     End Sub
 
     Private Sub txt_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles price_nisba.KeyPress

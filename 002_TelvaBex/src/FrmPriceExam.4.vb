@@ -352,6 +352,7 @@ Partial Public Class FrmPriceExam
         Dim nisba As New Object
         nisba = OBJ.ToDec(txt.Text.Split("%")(0))
         txt.Text = nisba & " %"
+        txt.SelectionStart = txt.Text.Length - 2
 
     End Sub
 

@@ -59,6 +59,7 @@ Partial Public Class FrmSecurity
         If (TextControl.Text = "" Or TextControl.Text.Contains(" %")) = False Then
             Dim Ret = OBJ.ToDec(TextControl.Text.Split("%"c)(0), Nothing)
             TextControl.Text = Ret & " %"
+            TextControl.SelectionStart = TextControl.Text.Length - 2
 
         End If
 
@@ -92,6 +93,7 @@ Partial Public Class FrmSecurity
         If (TextControl.Text = "" Or TextControl.Text.Contains(" %")) = False Then
             Dim Ret = OBJ.ToDec(TextControl.Text.Split("%"c)(0), Nothing)
             TextControl.Text = Ret & " %"
+            TextControl.SelectionStart = TextControl.Text.Length - 2
 
         End If
     End Sub

@@ -338,7 +338,7 @@ Partial Public Class FrmSetting
         ' Setting Text raises this handler again. The " %" check ends that second pass, so "12.5"
         ' becomes "12.5 %" exactly once.
         Dim TT = TryCast(sender, DevExpress.XtraEditors.TextEdit) : If TT.Text = "" Or TT.Text.Contains(" %") Then Exit Sub
-        Dim ValX = OBJ.ToDec(TT.Text.Split("%")(0)) : TT.Text = ValX & " %"
+        Dim ValX = OBJ.ToDec(TT.Text.Split("%")(0)) : TT.Text = ValX & " %" : TT.SelectionStart = TT.Text.Length - 2
     End Sub
 
     Private Sub TempCardMasrofNisba_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TempCardMasrofNisba.KeyPress

@@ -82,6 +82,7 @@ Partial Public Class FrmSickFatora
         ElseIf Not (txt.Text = "" Or txt.Text.Contains(" %")) Then
             Dim nok = OBJ.ToDec(txt.Text.Split("%")(0))
             txt.Text = nok & " %"
+            txt.SelectionStart = txt.Text.Length - 2
             If OBJ.ToDec(total.Text) > 0 Then
                 If Not Skip_Event Then
                     ' Amount = percent × total / 100, rounded to a whole number: 12.5 % of 1,234
