@@ -47,9 +47,11 @@ Partial Public Class FrmPriceExam
                 Is_Fill_exam = True
             End If
         Catch ex As Exception
-            ' On any error the grid keeps its previous source and the flag is cleared for the next
-            ' fill.
+            ' On any error the grid is emptied, the error is shown and the flag is cleared for the
+            ' next fill.
             Is_Fill_exam = False
+            GridControl1.DataSource = Nothing
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmPriceExam.Fill_exam", Me, ex.Message, MessageBoxIcon.Error, "")
         End Try
     End Sub
 
