@@ -203,10 +203,20 @@ Partial Public Class FrmPriceExam
                 If PriceExamNo.Text.Trim = "" Then
                     ' Duplicate names are refused, without a message, only for lists that belong
                     ' to no company. Company lists are not checked for duplicate names.
+                    If PriceExamName.Text.Trim = "" Then Exit Sub
                     If Group_1.Visible = False AndAlso OBJ.CheckRecordExsist("SELECT PriceExamName FROM TblPriceExamNo WHERE PriceExamName=N'" & PriceExamName.Text.Trim.Replace("'", "''") & "' AND ISNULL(Del,0)<>1") Then Exit Sub
-                    ' The new list's number is read back as the current highest id. That row is
-                    ' then stamped with the saving user, date and time, and with Del=0.
-                    ERR = OBJ.AddNewRowByTableName("TblPriceExamNo", Me, False, Nothing) : PriceExamNo.Text = OBJ.GetMaxID("TblPriceExamNo", "PriceExamNo", "") : Dim StrTbl1 As String = "UPDATE TblPriceExamNo SET SaveUser=" & User & ", SaveDate='" & Format(Now, "yyyy-MM-dd") & "', SaveTime='" & Format(Now, "HH:mm:ss") & "', Del=0 WHERE PriceExamNo=" & OBJ.ToDec(PriceExamNo.Text) : OBJ.SqlCommand(StrTbl1, False)
+                    ' The new list's number is read back as the current highest id. If that row
+                    ' carries the typed name, it is stamped with the saving user, date and time,
+                    ' and with Del=0.
+                    ERR = OBJ.AddNewRowByTableName("TblPriceExamNo", Me, False, Nothing)
+                    If ERR = "" Then
+                        PriceExamNo.Text = OBJ.GetMaxID("TblPriceExamNo", "PriceExamNo", "")
+                        Using cn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
+                            cn.Open()
+                            If VelratoStoreRepository.Scalar(cn, Nothing, "SELECT PriceExamNo FROM TblPriceExamNo WHERE PriceExamNo=@PriceExamNo AND PriceExamName=@PriceExamName", "@PriceExamNo", OBJ.ToDec(PriceExamNo.Text), "@PriceExamName", PriceExamName.Text) Is Nothing Then PriceExamNo.Text = "" : Exit Sub
+                        End Using
+                        Dim StrTbl1 As String = "UPDATE TblPriceExamNo SET SaveUser=" & User & ", SaveDate='" & Format(Now, "yyyy-MM-dd") & "', SaveTime='" & Format(Now, "HH:mm:ss") & "', Del=0 WHERE PriceExamNo=" & OBJ.ToDec(PriceExamNo.Text) : OBJ.SqlCommand(StrTbl1, False)
+                    End If
                 Else
                     Dim EditRec1 = XtraMessageBox.Show("هل تريد تأكـيـد التعديل ؟", "تأكيد التعديل", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2)
                     If EditRec1 = vbNo Then Exit Sub
