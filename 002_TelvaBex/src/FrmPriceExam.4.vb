@@ -276,7 +276,7 @@ Partial Public Class FrmPriceExam
             If GridView1.RowCount = 0 Then Exit Sub
             ' Rows with no exam number are skipped, and so is a negative handle such as the
             ' new-item row.
-            If GridView1.FocusedRowHandle < 0 Or OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(G_exam_no)) = 0 Then Exit Sub
+            If e.PrevFocusedRowHandle < 0 Or OBJ.ToDec(GridView1.GetRowCellDisplayText(e.PrevFocusedRowHandle, G_exam_no)) = 0 Then Exit Sub
             Dim Itm_sar_pay As New Object
             Dim exam_rase As New Object
 
@@ -307,11 +307,13 @@ Partial Public Class FrmPriceExam
                 If Com_nisba > 100 Then Com_nisba = 100
                 sck_nsb = 100 - Com_nisba
                 GridView1.SetRowCellValue(e.PrevFocusedRowHandle, G_com_nisba, Com_nisba & " %")
+                GridView1.SetRowCellValue(e.PrevFocusedRowHandle, G_sick_nisba, sck_nsb & " %")
             ElseIf GridView1.FocusedColumn.Name = "G_sick_nisba" Then
                 sck_nsb = OBJ.ToDec(GridView1.GetRowCellDisplayText(e.PrevFocusedRowHandle, G_sick_nisba).ToString.Split("%")(0))
                 If sck_nsb > 100 Then sck_nsb = 100
                 Com_nisba = 100 - sck_nsb
                 GridView1.SetRowCellValue(e.PrevFocusedRowHandle, G_sick_nisba, sck_nsb & " %")
+                GridView1.SetRowCellValue(e.PrevFocusedRowHandle, G_com_nisba, Com_nisba & " %")
             End If
 
         Catch ex As Exception
