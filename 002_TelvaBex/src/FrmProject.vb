@@ -436,8 +436,8 @@ Public Class FrmProject
         End If
 
         Try
-            Dim printingSystem As New DevExpress.XtraPrinting.PrintingSystem()
-            Dim printableComponentLink1 As New DevExpress.XtraPrinting.PrintableComponentLink(printingSystem)
+            Using printingSystem As New DevExpress.XtraPrinting.PrintingSystem()
+            Using printableComponentLink1 As New DevExpress.XtraPrinting.PrintableComponentLink(printingSystem)
             printingSystem.Links.Add(printableComponentLink1)
             printableComponentLink1.Component = Grid
             SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
@@ -451,6 +451,8 @@ Public Class FrmProject
                 reportForm.docViewer.Refresh()
                 reportForm.DocumentTitel = "المشاريع"
                 reportForm.ShowDialog(Me)
+            End Using
+            End Using
             End Using
             TelvaBexModule.SetUserHistory(0L, 0L, "طباعة المشاريع",
                 "طباعة سجل المشاريع عند الساعة: " & Now & " ")
@@ -559,12 +561,12 @@ Public Class FrmProject
         ItemsView.Columns("HideItem").Visible = False
     End Sub
 
-    ' فتح بنود المشروع مباشرة إن وُجدت؛ يُعاد false إن تعذر أو خلا المشروع من البنود
+    ' فتح بنود المشروع مباشرة إن وُجدت؛ يُعاد false إن خلا المشروع من البنود أو تعذرت قراءتها عند الاختيار من القائمة
     Private Function ShowPickerItems(projectId As Long, projectTitle As String) As Boolean
         Dim items As System.Data.DataTable
         Try
             items = SilaProjectItemService.ReadItems(Cs(), projectId, False)
-        Catch
+        Catch ex As Exception When PickerProjectID = 0
             Return False
         End Try
         If items.Rows.Count = 0 Then Return False
