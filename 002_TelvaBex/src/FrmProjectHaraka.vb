@@ -248,8 +248,8 @@ Public Class FrmProjectHaraka
 
     Private Sub PrintClick(sender As Object, e As EventArgs) Handles BtnPrint.Click
         Try
-            Dim ps As New DevExpress.XtraPrinting.PrintingSystem()
-            Dim pcl As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+            Using ps As New DevExpress.XtraPrinting.PrintingSystem()
+            Using pcl As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(pcl)
             pcl.Component = Grid
 
@@ -267,6 +267,8 @@ Public Class FrmProjectHaraka
                 oFrmReport.docViewer.Refresh()
                 oFrmReport.DocumentTitel = "حركة المشاريع"
                 oFrmReport.ShowDialog(Me)
+            End Using
+            End Using
             End Using
         Catch ex As Exception
             ' Print failures are reported in the status line only, unlike search and statement,
