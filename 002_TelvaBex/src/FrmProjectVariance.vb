@@ -301,8 +301,8 @@ Partial Public Class FrmProjectVariance
         ' DataSource stays Nothing until the first successful search.
         If Grid.DataSource Is Nothing Then StatusLabel.Text = "اعرض الانحرافات أولًا بـ «بحث»." : Exit Sub
         Try
-            Dim printingSystem1 As New DevExpress.XtraPrinting.PrintingSystem()
-            Dim printableComponentLink1 As New DevExpress.XtraPrinting.PrintableComponentLink(printingSystem1)
+            Using printingSystem1 As New DevExpress.XtraPrinting.PrintingSystem()
+            Using printableComponentLink1 As New DevExpress.XtraPrinting.PrintableComponentLink(printingSystem1)
             printingSystem1.Links.Add(printableComponentLink1)
             printableComponentLink1.Component = Grid
             printableComponentLink1.RightToLeftLayout = True
@@ -318,6 +318,8 @@ Partial Public Class FrmProjectVariance
                 printReport.ShowDialog(Me)
             End Using
             TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ] للمشروع [ " & ProjectName.Text.Trim() & " ] عند الساعة: " & Now & " ")
+            End Using
+            End Using
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmProjectVariance.PrintClick", ex.Message)
         End Try
