@@ -153,7 +153,13 @@ Partial Public Class FrmPurchaseAnalysis
         ItemID.Text = ChosenItem.ToString(System.Globalization.CultureInfo.InvariantCulture)
         Dim Cs As String = Me.Cs
         Dim Target As DevExpress.XtraEditors.ComboBoxEdit = ItemName
-        Target.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(Cs, ChosenItem))
+        Try
+            Target.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(Cs, ChosenItem))
+        Catch Ex As Exception
+            If IsDisposed Then Exit Function
+            ItemID.Text = "" : Target.Text = ""
+            StatusLabel.Text = "تعذر قراءة اسم الصنف: " & Ex.Message
+        End Try
     End Function
 
 End Class

@@ -61,6 +61,12 @@ Partial Public Class FrmSupplierPerformance
         If selectedItemID <= 0 Then Return
         ItemID.Text = selectedItemID.ToString(Globalization.CultureInfo.InvariantCulture)
         Dim connectionString As String = Cs()
-        ItemName.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(connectionString, selectedItemID))
+        Try
+            ItemName.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(connectionString, selectedItemID))
+        Catch ex As Exception
+            If IsDisposed Then Return
+            ItemID.Text = "" : ItemName.Text = ""
+            StatusLabel.Text = "تعذر قراءة اسم الصنف: " & ex.Message
+        End Try
     End Function
 End Class

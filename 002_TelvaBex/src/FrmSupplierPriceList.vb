@@ -355,7 +355,14 @@ Public Class FrmSupplierPriceList
         ' accepts this item.
         ItemID.Text = chosen.ToString(CultureInfo.InvariantCulture)
         Dim schemaConnection As String = Cs()
-        ItemName.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(schemaConnection, chosen))
+        Try
+            ItemName.Text = Await Task.Run(Function() VelratoSupplierPriceListService.ItemName(schemaConnection, chosen))
+        Catch ex As Exception
+            If IsDisposed Then Return
+            ItemID.Text = "" : ItemName.Text = ""
+            StatusLabel.Text = "تعذر قراءة اسم الصنف: " & ex.Message
+            Return
+        End Try
         Await LoadUnitsAsync(chosen, 0L)
         PriceEditor.Select()
     End Function
