@@ -219,6 +219,9 @@ Partial Public Class FrmQaidHaraka
             report.HesabNum = TreeID.Text
             report.reciver_number = MobileNo.Text
             report.ShowDialog()
+            report.Dispose()
+            printableComponentLink1.PrintingSystemBase.Dispose()
+            printableComponentLink1.Dispose()
         Catch ex As Exception
             Try
                 ' Closing the wait form may fail here too, and that is swallowed so the error
