@@ -168,10 +168,10 @@ Partial Public Class FrmQaidHaraka
         ' Zero or empty means no account filter. The same holds for cost centre and job order
         ' below.
         If OBJ.ToDec(TreeID.Text) <> 0 Then
-            TheFilter &= " AND TreeID=" & OBJ.ToDec(TreeID.Text)
+            TheFilter &= " AND a.TreeID=" & OBJ.ToDec(TreeID.Text)
         End If
         If OBJ.ToDec(TreeCostID.Text) <> 0 Then
-            TheFilter &= " AND TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
+            TheFilter &= " AND a.TreeCostID=" & OBJ.ToDec(TreeCostID.Text)
         End If
         TheFilter &= SilaDimensionTags.ProjectCondition("a.ProjectID", ProjectID.Text)
         TheFilter &= VelratoBranchScope.ReportFilter("a.BranchID", BranchID.Text)
@@ -198,7 +198,8 @@ Partial Public Class FrmQaidHaraka
         ElseIf OBJ.ToDec(CurrID.Text) <> 0 Then
             CaseMoreCurrency = " SUM(Currma) AS ma, SUM(Currda) AS da, "
             CaseMelsavelCurrency = " SUM(Currma-Currda) "
-            CurrencyFilter = " AND b.CurrID=" & OBJ.ToDec(CurrID.Text)
+            CurrencyFilter = " AND a.CurrID=" & OBJ.ToDec(CurrID.Text)
+            duplicateFilter &= " AND y.CurrID=" & OBJ.ToDec(CurrID.Text)
         End If
         If OBJ.ToDec(GarmetraAmalID.Text) <> 0 Then
             TheFilter &= " AND GarmetraAmalID=" & OBJ.ToDec(GarmetraAmalID.Text)
