@@ -23,6 +23,8 @@ Partial Public Class FrmQaidLineOptions
     Public Property BranchText As String = ""
     ''' <summary>حُفظت البيانات (نتيجة مفيدة للمستدعي).</summary>
     Public Property Saved As Boolean
+    ''' <summary>حالة أمر العمل المختار من البحث في هذا الحوار.</summary>
+    Private pickedWorkOrderState As Integer?
 
     ''' <summary>محرّر اختيار بزرّي حذف واختيار، بلا كتابة مباشرة.</summary>
     Private Shared Sub ConfigurePicker(ByVal editor As ComboBoxEdit, ByVal name As String, ByVal hint As String)
@@ -124,9 +126,13 @@ Partial Public Class FrmQaidLineOptions
         Line.TreeCostName = If(Line.TreeCostID > 0, TreeCostName.Text.Trim, "")
         Line.GarmetraAmalID = selectedWorkOrderID
         Line.GarmetraAmalName = If(selectedWorkOrderID > 0, GarmetraAmalName.Text.Trim, "")
-        ' The work-order state is reset only when the order is removed; otherwise its stored value
-        ' is kept.
-        If selectedWorkOrderID = 0 Then Line.GarmetraAmalState = 0
+        ' The work-order state is reset when the order is removed and taken from the search when
+        ' an order was picked here; otherwise its stored value is kept.
+        If selectedWorkOrderID = 0 Then
+            Line.GarmetraAmalState = 0
+        ElseIf pickedWorkOrderState.HasValue Then
+            Line.GarmetraAmalState = pickedWorkOrderState.Value
+        End If
         Line.GarmetraAmalHarakaType = If(selectedWorkOrderID > 0, GarmetraAmalHarakaType.SelectedIndex, -1)
         ' البند يُحفظ مع المشروع فقط.
         Dim selectedProjectID As Long = SilaDimensionTags.ToId(ProjectID.Text)
@@ -232,6 +238,7 @@ Partial Public Class FrmQaidLineOptions
                 Return
             End If
             GarmetraAmalID.Text = garmetraAmalForm.TempGarmetraAmalID.ToString(Globalization.CultureInfo.InvariantCulture)
+            pickedWorkOrderState = CInt(garmetraAmalForm.TempGarmetraAmalState)
             ' The display name carries the ID prefix, for example "12 - Name", and is saved in
             ' that form.
             GarmetraAmalName.Text = garmetraAmalForm.TempGarmetraAmalID & " - " & garmetraAmalForm.TempGarmetraAmalName
