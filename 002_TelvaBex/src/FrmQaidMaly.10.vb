@@ -32,15 +32,15 @@ Partial Public Class FrmQaidMaly
     ''' Otherwise the header is created or updated, then the line is inserted.
     ''' </summary>
     Public Sub SaveTblQaid()
+        ' These are reset before any early exit, so a caller reading them after an aborted save
+        ' sees False and 0, not the previous save's result.
+        QaidGridLastSaveSucceeded = False
+        QaidGridLastSavedIDNumber = 0
         If SilaBranchMode.IsBranchDatabase AndAlso
                SilaBranchMode.RefuseSeededDocument(Me, SilaBranchHeader.Journal, OBJ.ToDec(QaidID.Text, Nothing), 0) Then
             Return
         End If
 
-        ' These are reset before any early exit, so a caller reading them after an aborted save
-        ' sees False and 0, not the previous save's result.
-        QaidGridLastSaveSucceeded = False
-        QaidGridLastSavedIDNumber = 0
         Dim pendingSaveReloadCode = QaidPendingSaveReloadCode()
         If pendingSaveReloadCode <> "" Then
             XtraMessageBox.Show(SilaQaidSaveFeedback.MessageFor(VelratoQaidLineSaveResult.Failure("",
