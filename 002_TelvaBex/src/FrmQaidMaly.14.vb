@@ -319,6 +319,9 @@ Partial Public Class FrmQaidMaly
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        printableComponentLink1.Dispose()
+        printingSystem1.Dispose()
 
         'تسجيل تاريخ العمل
         SetUserHistory(DocumentType_Sheet, OBJ.ToDec(QaidMalyID.Text), "طباعة قيد", "طباعة [ القيد المالي ] رقـم تسلسل: [ " & QaidMalyID.Text & " ]  عند الساعة: " & Now & " ")
