@@ -194,7 +194,7 @@ Partial Public Class FrmQaidMaly
                 ' The settlement account row supplies the name for the notes and the id for the
                 ' balancing lines.
                 Dim Tree2 As DataTable = OBJ.GetDataTable("SELECT TreeID, TreeName, TreeMelsavel FROM TblTree WHERE TreeID=" & TreeID_QaidTaswya)
-                If Not IsNothing(Tree2) AndAlso Tree2.Rows.Count = 0 Then
+                If IsNothing(Tree2) OrElse Tree2.Rows.Count = 0 Then
                     XtraMessageBox.Show("لم يتم حفظ السجل" & vbNewLine & "خطـأ في جلـب بيانات الحساب", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 End If
