@@ -160,6 +160,7 @@ Partial Public Class FrmQaidMaly
                 TreeCostName.TabStop = False
             Else
                 TreeCostName.ReadOnly = False
+                TreeCostName.TabStop = True
             End If
 
             ' The settlement account comes from TreeDr according to the settlement type. Any other

@@ -315,6 +315,7 @@ Partial Public Class FrmQaidMaly
             TreeCostName.TabStop = False
         Else
             TreeCostName.ReadOnly = False
+            TreeCostName.TabStop = True
         End If
         ' The zeros have three decimals to match the "n3" argument the Leave handlers pass.
         KhazenaMelsavelAlbaky.Text = "0.000"
