@@ -236,7 +236,7 @@ Partial Public Class FrmQaidMaly
             QaidEditorClearPendingParty()
 
             If BarQaidTaswya = False Then
-                SetTreeMelsavel(OBJ.ToDec(TreeID.Text, Nothing))
+                SetTreeMelsavel(OBJ.ToDec(TempFrmSearchTree.TreeID, Nothing))
             End If
 
             If BarQaidTaswya = True Then
