@@ -296,7 +296,7 @@ Partial Public Class FrmQaidMaly
     Private Function QaidGridEnsureFocusedDataRow() As DataRow
         Call QaidGridEnsureDataSource()
         If GridView1.FocusedRowHandle = DevExpress.XtraGrid.GridControl.NewItemRowHandle Then GridView1.AddNewRow()
-        If GridView1.FocusedRowHandle < 0 Then GridView1.AddNewRow()
+        If GridView1.FocusedRowHandle < 0 AndAlso GridView1.FocusedRowHandle <> DevExpress.XtraGrid.GridControl.NewItemRowHandle Then GridView1.AddNewRow()
         Return QaidGridGetDataRow(GridView1.FocusedRowHandle)
     End Function
 
