@@ -356,8 +356,10 @@ Partial Public Class FrmQaidMaly
                 e.Value = 0D
                 Exit Sub
             End If
+            ' CalcQema gives 0 for text it cannot evaluate, so a zero is taken only from a number
+            ' or a calculation, such as 5-5.
             Dim S As Double = CalcQema(str)
-            If IsNothing(S) Then e.Valid = False : e.ErrorText = "القيمة غير صحيحة" Else e.Value = OBJ.ToDec(S, Nothing)
+            If S = 0 AndAlso Not IsNumeric(str) AndAlso Not System.Text.RegularExpressions.Regex.IsMatch(str, "^[\d.,\s+\-*/\\()]+$") Then e.Valid = False : e.ErrorText = "القيمة غير صحيحة" Else e.Value = OBJ.ToDec(S, Nothing)
         End If
     End Sub
 
