@@ -181,8 +181,8 @@ Partial Public Class FrmQaidMaly
 
 
         CurrID = 0 : TreeCostID = 0 : TreeID = 0
-        ' Saldo2 is the rate on every line written here, so ma and da always equal Currma and
-        ' Currda.
+        ' Saldo2 is 1 for the system currency and the row's average rate otherwise; the closing
+        ' lines are posted in the system currency with a rate of 1.
         Dim ma As Decimal = 0, da As Decimal = 0, Saldo2 As Decimal = 1
         ' في حالة الجرد الدوري
         If InventorySaldo <> 0 Then
@@ -203,6 +203,7 @@ Partial Public Class FrmQaidMaly
             TreeID = OBJ.ToDec(dtCurr.Rows(n).Item("TreeID"))
             CurrID = OBJ.ToDec(dtCurr.Rows(n).Item("CurrID"))
             TreeCostID = OBJ.ToDec(dtCurr.Rows(n).Item("TreeCostID"))
+            Saldo2 = If(CurrID = CLng(SysCurrID), 1, OBJ.ToDec(dtCurr.Rows(n).Item("AvgCurrSarf")))
             ' A negative balance goes to ma, a positive one to da, always as an absolute value;
             ' zero balances write no line.
             If OBJ.ToDec(dtCurr.Rows(n).Item("TreeCurrMelsavel")) < 0 Then
@@ -239,6 +240,8 @@ Partial Public Class FrmQaidMaly
         '=======================================================
         Dim CashSql As String = "SELECT SUM(Ma-Da) AS AlfarqAlmaly FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text) & " AND DocumentType=" & DocumentType_Sheet & ""
         Dim AlfarqAlmaly = OBJ.ToDec(OBJ.GetValue(CashSql, "AlfarqAlmaly"))
+        Saldo2 = 1
+        CurrID = SysCurrID
         If AlfarqAlmaly < 0 Then
             ma = Math.Abs(AlfarqAlmaly)
             da = "0.000"
@@ -249,7 +252,7 @@ Partial Public Class FrmQaidMaly
 
         TreeID = OBJ.ToDec(OBJ.GetValue("SELECT TreeID FROM TblTree WHERE TreeName=N'متاجرة'", "TreeID"))
 
-        ' TreeCostID and CurrID still hold the values of the last row processed in the loop.
+        ' TreeCostID still holds the value of the last row processed in the loop.
         Dim AddRow = New Dictionary(Of String, Object) From {
             {"QaidID", QaidID.Text},
             {"DocumentType", DocumentType_Sheet},
@@ -266,7 +269,9 @@ Partial Public Class FrmQaidMaly
             {"CurrSarf", OBJ.ToDec(Saldo2)},
             {"Del", OBJ.ToDec(Del.Text)}
             }
-        ERR &= vbCrLf & OBJ.AddFieldRow("TblQaid", AddRow)
+        If AlfarqAlmaly <> 0 Then
+            ERR &= vbCrLf & OBJ.AddFieldRow("TblQaid", AddRow)
+        End If
 
 
         '=======================================================
@@ -296,7 +301,9 @@ Partial Public Class FrmQaidMaly
             {"CurrSarf", OBJ.ToDec(Saldo2)},
             {"Del", OBJ.ToDec(Del.Text)}
             }
-        ERR &= vbCrLf & OBJ.AddFieldRow("TblQaid", AddRow2)
+        If AlfarqAlmaly <> 0 Then
+            ERR &= vbCrLf & OBJ.AddFieldRow("TblQaid", AddRow2)
+        End If
 
         If ERR.Trim <> "" Then
             FrmVelratoErrorDetails.ShowFailure("تعذر إكمال العملية. راجع البيانات ثم أعد المحاولة.", New InvalidOperationException(ERR), "FrmQaidMaly.QaidLastMotajara", Me, ERR, "")

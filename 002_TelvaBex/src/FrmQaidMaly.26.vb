@@ -23,7 +23,8 @@ Partial Public Class FrmQaidMaly
         Dim TreeID As Long = 0
         Dim ma As Decimal = 0
         Dim da As Decimal = 0
-        ' Sarf stays 1, so ma and da always equal Currma and Currda.
+        ' Sarf is 1 for the system currency and the row's average rate otherwise; the closing line
+        ' is posted in the system currency with a rate of 1.
         Dim Sarf As Decimal = 1
 
         DT.DefaultView.Sort = "TreeCurrMelsavel ASC"
@@ -32,6 +33,7 @@ Partial Public Class FrmQaidMaly
             TreeID = OBJ.ToDec(DT.Rows(I)("TreeID"))
             CurrID = OBJ.ToDec(DT.Rows(I)("CurrID"))
             TreeCostID = OBJ.ToDec(DT.Rows(I)("TreeCostID"))
+            Sarf = If(CurrID = CLng(SysCurrID), 1, OBJ.ToDec(DT.Rows(I)("AvgCurrSarf")))
             ' A negative balance goes to the ma side and a positive one to the da side. For
             ' example, -250 gives ma 250 and da 0.
             If OBJ.ToDec(DT.Rows(I)("TreeCurrMelsavel")) < 0 Then
@@ -69,6 +71,8 @@ Partial Public Class FrmQaidMaly
         ' rows just added. For example, ma 300 and da 120 give 180, which is posted as da 180.
         SQL = "SELECT SUM(Ma-Da) AS AlfarqAlmaly FROM TblQaid WHERE QaidID=" & Val(QaidID.Text) & " AND DocumentType=" & DocumentType_Sheet & ""
         Dim AlfarqAlmaly As Object = OBJ.ToDec(OBJ.GetValue(SQL, "AlfarqAlmaly"))
+        Sarf = 1
+        CurrID = SysCurrID
         If AlfarqAlmaly < 0 Then
             ma = Math.Abs(AlfarqAlmaly)
             da = "0.000"
@@ -78,8 +82,8 @@ Partial Public Class FrmQaidMaly
         End If
 
         TreeID = OBJ.ToDec(OBJ.GetValue("SELECT TreeID FROM TblTree WHERE TreeName=N'أرباح وخسائر'", "TreeID"))
-        ' TreeCostID and CurrID still hold the last row of the loop. With the ascending sort, that
-        ' is the account with the largest balance.
+        ' TreeCostID still holds the last row of the loop. With the ascending sort, that is the
+        ' account with the largest balance.
         Dim VAL1 As New Dictionary(Of String, Object) From {
                     {"QaidID", QaidID.Text},
                     {"DocumentType", DocumentType_Sheet},
@@ -97,7 +101,9 @@ Partial Public Class FrmQaidMaly
                     {"Del", OBJ.ToDec(Del.Text)}
                     }
 
-        ERR = ERR & vbCrLf & OBJ.AddFieldRow("TblQaid", VAL1)
+        If AlfarqAlmaly <> 0 Then
+            ERR = ERR & vbCrLf & OBJ.AddFieldRow("TblQaid", VAL1)
+        End If
 
         ' Trim drops the vbCrLf separators, so the failure dialog shows only when some insert
         ' returned text.
