@@ -91,6 +91,8 @@ Partial Public Class FrmQaidMaly
         ' before this call. A sum of -300 puts 300 on the debit side of the balancing row.
         Dim SQLLaw = "SELECT SUM(Ma-Da) AS AlfarqAlmaly FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text) & " AND DocumentType=" & DocumentType_Sheet & ""
         Dim Law = OBJ.ToDec(OBJ.GetValue(SQLLaw, "AlfarqAlmaly"))
+        Currma = 0
+        Currda = 0
 
         If Law < 0 Then
             Currma = Math.Abs(Law)
@@ -101,8 +103,10 @@ Partial Public Class FrmQaidMaly
         End If
 
         MyTreeID = OBJ.ToDec(OBJ.GetValue("SELECT TreeID FROM TblTree WHERE TreeName=N'ميزانية'", "TreeID"))
-        ' MyTreeCostID, MyCurrID and Cust still hold the values of the last loop row, which is the
-        ' stock row when stock is nonzero.
+        ' MyTreeCostID still holds the value of the last loop row, which is the
+        ' stock row when stock is nonzero. The difference is already in the system currency.
+        MyCurrID = SysCurrID
+        Cust = 1
         Dim Values As New Dictionary(Of String, Object) From {
             {"QaidID", QaidID.Text},
             {"DocumentType", DocumentType_Sheet},
@@ -174,6 +178,8 @@ Partial Public Class FrmQaidMaly
         Dim SQLLaw2 = "SELECT SUM(Ma-Da) AS AlfarqAlmaly FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text) & " AND DocumentType=" & DocumentType_Sheet & ""
         ' Recomputed across both passes, so the profit row absorbs whatever difference remains.
         Law = OBJ.ToDec(OBJ.GetValue(SQLLaw2, "AlfarqAlmaly"))
+        Currma = 0
+        Currda = 0
         If Law < 0 Then
             Currma = Math.Abs(Law)
             Currda = "0.000"
@@ -183,6 +189,8 @@ Partial Public Class FrmQaidMaly
         End If
 
         MyTreeID = OBJ.ToDec(TreeDr("TreeID_Alrebah"))
+        MyCurrID = SysCurrID
+        Cust = 1
         Dim Values2 As New Dictionary(Of String, Object) From {
             {"QaidID", QaidID.Text},
             {"DocumentType", DocumentType_Sheet},
