@@ -297,7 +297,7 @@ Partial Public Class FrmQaidMaly
 
         Dim index As Integer = -1
         If _qaidDefaultColumns IsNot Nothing Then
-            _qaidDefaultColumns.TryGetValue(column.Name, index)
+            If Not _qaidDefaultColumns.TryGetValue(column.Name, index) Then index = -1
         End If
         ' Paired columns are placed directly after their partner column, overriding the default
         ' index.
@@ -370,7 +370,7 @@ Partial Public Class FrmQaidMaly
             For Each column As GridColumn In QaidOptionalColumns()
                 Dim index As Integer = -1
                 If _qaidDefaultColumns IsNot Nothing Then
-                    _qaidDefaultColumns.TryGetValue(column.Name, index)
+                    If Not _qaidDefaultColumns.TryGetValue(column.Name, index) Then index = -1
                 End If
                 ' Columns missing from the defaults are hidden. Default columns that are hidden
                 ' are shown at their default index.
