@@ -232,6 +232,7 @@ Partial Public Class FrmQaidMaly
         End Try
 
         _qaidQuickLoading = False
+        _qaidQuickLoadFailed = False
         QaidQuickApplyModeLayout()
 
         Dim documentID As Long = If(currentQaidID > 0, QaidLoadedDocumentID(), CLng(OBJ.ToDec(QaidMalyID.Text, Nothing)))
@@ -248,6 +249,7 @@ Partial Public Class FrmQaidMaly
         GridControl1.DataSource = _qaidQuickBook.Lines
         QaidQuickRefreshTotals()
         QaidAcknowledgeCopyPublication()
+        If focusedRowIDNumber > 0 Then QaidQuickFocusLine(_qaidQuickBook.FindByIDNumber(focusedRowIDNumber), colNote, False)
     End Sub
 
     Private Sub QaidQuickApplyLoadedCurrencyDefaults(ByVal line As VelratoQaidLineDraft)
