@@ -28,10 +28,10 @@ Partial Public Class FrmQaidMaly
                 For Each rowCurrency As DataRow In _qaidOpeningSnapshot.Tables("Currency").Rows
                     If CLng(OBJ.ToDec(rowCurrency("CurrID"))) = line.CurrID Then CurrName = Convert.ToString(rowCurrency("CurrName"))
                 Next
-                ' The dialog returns a whole number, so a rate typed here has no fractional part.
+                ' The dialog returns a decimal, so a rate typed here may have a fractional part.
                 ' Nothing means the user cancelled. Leaving here keeps the draft, and rates
                 ' already entered on earlier lines stay on those lines.
-                Dim CurrSarfDialog As Integer? = XtraInputBox.Show("الرجاء إدخال سعر الصرف لـ [ " & CurrName & " ] للمتابعة...", "سعر الصرف", 0)
+                Dim CurrSarfDialog As Decimal? = XtraInputBox.Show("الرجاء إدخال سعر الصرف لـ [ " & CurrName & " ] للمتابعة...", "سعر الصرف", 0D)
                 If CurrSarfDialog Is Nothing OrElse CurrSarfDialog.ToString.Trim = "" Then Exit Sub
                 line.CurrSarf = OBJ.ToDec(CalcQema(CurrSarfDialog.ToString))
                 If line.CurrSarf <= 0 Then Exit Sub
