@@ -278,7 +278,7 @@ Dta:
                 GridControl1.DataSource = rowsTable
                 QaidGridHideDraftKeyColumn()
                 QaidGridBoundQaidID = parentMaID
-                CaptureQaidOutputTotals(CDec(sumOfOutputAmount), CDec(sumOfInputAmount))
+                CaptureQaidOutputTotals(If(IsDBNull(sumOfOutputAmount), 0D, CDec(sumOfOutputAmount)), If(IsDBNull(sumOfInputAmount), 0D, CDec(sumOfInputAmount)))
                 SumMa.Text = TelvaBexModule.OBJ.ToDec(sumOfOutputAmount, "n3")
                 SumDa.Text = TelvaBexModule.OBJ.ToDec(sumOfInputAmount, "n3")
                 HasCurr = hasOtherCurrency
@@ -287,7 +287,10 @@ Dta:
                 If startedDrafts.Count > 0 Then
                     QaidGridRefreshTotalsFromRows()
                 End If
-                GridView1.RefreshRow(focusedRowIDNumber)
+                Dim focusedHandle As Integer = QaidGridFindRowHandle(New QaidGridRowToken With {.IDNumber = focusedRowIDNumber})
+                If focusedHandle >= 0 Then
+                    GridView1.RefreshRow(focusedHandle)
+                End If
                 FocusRowByID(focusedRowIDNumber)
             Finally
                 GridView1.EndDataUpdate()
