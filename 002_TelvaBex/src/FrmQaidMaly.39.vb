@@ -103,9 +103,16 @@ Partial Public Class FrmQaidMaly
 
             Dim Result As Object = XtraInputBox.Show(xtr)
 
-            ERR += OBJ.SqlCommand("UPDATE TblProgSetting SET YearStartDate='" & CDate(Result) & "'", False)
+            If Result IsNot Nothing Then
+                ERR += OBJ.SqlCommand("UPDATE TblProgSetting SET YearStartDate='" & CDate(Result) & "'", False)
+            End If
             XtraMessageBox.Show("تم إنشاء قيد ختامي للحسابات بنجاح ", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+        Else
+            Try
+                DevExpress.XtraSplashScreen.SplashScreenManager.CloseDefaultWaitForm()
+            Catch
+            End Try
         End If
     End Sub
 
