@@ -64,10 +64,10 @@ Partial Public Class FrmQaidMaly
                     ' 100 gives 3.6725, kept to four decimals.
                     CurrSarf.Text = OBJ.ToDec(OBJ.ToDec(NewValue, Nothing) / OBJ.ToDec(Currma.Text, Nothing), "n4")
 
-                    ' CurrName carries a " - rate" suffix. Text before the first "-" is kept and
+                    ' CurrName carries a " - rate" suffix. Text before the last " - " is kept and
                     ' the suffix replaced, so repeated edits do not stack rates.
                     If CurrName.Text.Contains(" - ") Then
-                        CurrName.Text = CurrName.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+                        CurrName.Text = CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
                     Else
                         CurrName.Text = CurrName.Text & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
                     End If
@@ -97,7 +97,7 @@ Partial Public Class FrmQaidMaly
                     CurrSarf.Text = OBJ.ToDec(OBJ.ToDec(NewValue, Nothing) / OBJ.ToDec(Currda.Text, Nothing), "n4")
 
                     If CurrName.Text.Contains(" - ") Then
-                        CurrName.Text = CurrName.Text.Split("-")(0).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+                        CurrName.Text = CurrName.Text.Substring(0, CurrName.Text.LastIndexOf(" - ")).Trim & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
                     Else
                         CurrName.Text = CurrName.Text & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
                     End If

@@ -377,9 +377,8 @@ Partial Public Class FrmQaidMaly
             End If
             CurrSarf.Text = OBJ.ToDec(lTmp, "n4")
             ' This relies on CurrName holding "name - rate" as set when a currency is picked. For
-            ' example, "X - 3.7500" keeps "X " and appends the new rate. A name that itself
-            ' contains "-" keeps only the part before its first dash.
-            CurrName.Text = CurrName.Text.Split("-")(0).ToString & " - " & OBJ.ToDec(CurrSarf.Text, "n4")
+            ' example, "X - 3.7500" keeps "X" and appends the new rate.
+            CurrName.Text = QaidGridCurrencyDisplay(CurrName.Text, OBJ.ToDec(CurrSarf.Text, Nothing))
         End If
         ' Runs after both branches so the amounts and the focus follow the new rate.
         CompleteQaidCurrencyChange()

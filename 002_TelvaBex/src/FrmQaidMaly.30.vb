@@ -270,10 +270,10 @@ Partial Public Class FrmQaidMaly
     End Sub
 
     Private Function QaidQuickCurrencyDisplay(ByVal name As String, ByVal rate As Decimal) As String
-        ' The name is cut at the first "-". Applying this to an already formatted name therefore
-        ' replaces the rate instead of appending another one. Any part of a raw name after a "-"
-        ' is dropped, and an empty name gives "".
-        Dim shortName As String = If(name, "").Split("-"c)(0).Trim
+        ' The name is cut at its last " - ". Applying this to an already formatted name therefore
+        ' replaces the rate instead of appending another one. An empty name gives "".
+        Dim shortName As String = If(name, "").Trim
+        If shortName.Contains(" - ") Then shortName = shortName.Substring(0, shortName.LastIndexOf(" - ")).Trim
         If shortName = "" Then Return ""
         Return shortName & " - " & OBJ.ToDec(rate, "n4")
     End Function

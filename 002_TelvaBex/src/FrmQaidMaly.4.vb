@@ -100,7 +100,7 @@ Partial Public Class FrmQaidMaly
         currNameText = (If(currNameText, "")).Trim()
         ' Drops an existing rate suffix so the display is rebuilt, not stacked. "Name - 1.0000"
         ' with rate 2 becomes "Name - " and then 2 formatted with "n4".
-        If currNameText.Contains(" - ") Then currNameText = currNameText.Split("-"c)(0).Trim()
+        If currNameText.Contains(" - ") Then currNameText = currNameText.Substring(0, currNameText.LastIndexOf(" - ")).Trim()
         If currNameText = "" Then currNameText = CStr(SysCurrName)
         Return currNameText & " - " & OBJ.ToDec(currSarfValue, "n4")
     End Function
