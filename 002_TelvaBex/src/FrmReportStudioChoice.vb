@@ -1,3 +1,4 @@
+Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
 Imports Newtonsoft.Json.Linq
 
@@ -86,6 +87,11 @@ Public Class FrmReportStudioChoice
             ApplyButton.Enabled = True
         End If
 
+    End Sub
+
+    Private Sub ChoiceFocusChanged(sender As Object, e As FocusedRowChangedEventArgs) Handles ChoiceView.FocusedRowChanged
+        explicitlySelected = False
+        ApplyButton.Enabled = False
     End Sub
 
     Private Sub Apply(sender As Object, e As EventArgs) Handles ApplyButton.Click
