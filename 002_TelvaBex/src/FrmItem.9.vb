@@ -177,7 +177,7 @@ Partial Public Class FrmItem
             Dim hitInfo As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = View.CalcHitInfo(MouseArg.Location)
             ' Double-clicks on headers or empty grid space do nothing.
             If Not hitInfo.InRow AndAlso Not hitInfo.InRowCell Then Exit Sub
-            If hitInfo.Column.FieldName = colItemImage.FieldName Then
+            If hitInfo.Column IsNot Nothing AndAlso hitInfo.Column.FieldName = colItemImage.FieldName Then
                 '-----------------
                 Dim imageData As Byte() = DirectCast(View.GetRowCellValue(hitInfo.RowHandle, hitInfo.Column), Byte())
                 ' A cell with no image bytes opens no preview.

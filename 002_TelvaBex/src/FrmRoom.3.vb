@@ -67,7 +67,7 @@ Partial Public Class FrmRoom
                     Me.Close()
                     Exit Sub
                 End If
-                Dim FullFieldName As String = info.Column.FieldName
+                Dim FullFieldName As String = If(info.Column Is Nothing, "", info.Column.FieldName)
                 ' Only a double-click on the status column goes to the invoice. Any other column
                 ' reloads the room's details.
                 If FullFieldName = colStatus.FieldName Then
