@@ -226,7 +226,7 @@ ORDER BY ItemID;
         GridControl1.DataSource = Nothing
         OBJ.FillDataGrid(GridControl1, SQLtxt, False)
 
-        If CDate(FromDate.EditValue).Month = Now.Month Then
+        If CDate(FromDate.EditValue).Month = Now.Month AndAlso CDate(FromDate.EditValue).Year = Now.Year Then
             Dim strTTTT As String = Date.Today.Day.ToString
             Dim lastDayOfMonth As Integer = Date.DaysInMonth(Now.Year, Now.Month)
             ' محاولة تحديد اليوم الحالي أو آخر يوم متاح في الشهر
@@ -379,6 +379,9 @@ ORDER BY ItemID;
         FrmReport.ShowDialog()
         ' ShowDialog is modal, so the print entry is written only after the preview is closed.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Text & " ]  عند الساعة: " & Now & " ")
+        FrmReport.docViewer.DocumentSource = Nothing
+        Link.PrintingSystem.Dispose()
+        Link.Dispose()
     End Sub
 
     Private Sub BtnPrev_Click(sender As Object, e As EventArgs) Handles BtnPrev.Click
