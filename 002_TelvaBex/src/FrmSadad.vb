@@ -137,6 +137,14 @@ Public Class FrmSadad
             Return False
         End If
 
+        Dim Nisba As Integer = 100
+        If Not IsNothing(UserDr) Then Nisba = OBJ.ToDec(UserDr("CurrAlkhasmNisba").ToString.Split("%"c)(0))
+        If (Nisba <> 100) AndAlso (Nisba < OBJ.ToDec(CurrAlkhasmNisba.Text.Split("%"c)(0))) Then
+            XtraMessageBox.Show("عذراً... قيمة الخصم أكبر من القيمة المسموحة لك", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            CurrFatoraAlkhasm.Select()
+            Return False
+        End If
+
         If OBJ.ToDec(CurrFatoraAlkhasm.Text) > OBJ.ToDec(CurrFatoraTotal.Text) OrElse
            OBJ.ToDec(CurrFatoraAlsafy.Text) < 0 Then
             XtraMessageBox.Show("عذراً... قيمة الخصم أكبر من إجمالي الفاتورة", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -216,12 +224,13 @@ Public Class FrmSadad
 
     Private Sub FrmSadad_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         If e.KeyCode = Keys.Escape Then
-            ' When HospitalEscapeCancels is False, Escape closes with SadadOK set to True and no
-            ' validation runs.
+            ' When HospitalEscapeCancels is False, Escape closes with SadadOK set to True only
+            ' after the entries pass validation.
             If HospitalEscapeCancels Then
                 SadadOK = False
                 DialogResult = System.Windows.Forms.DialogResult.Cancel
             Else
+                If Not ValidateSadadEntry() Then Exit Sub
                 SadadOK = True
             End If
             Close()
@@ -253,6 +262,7 @@ Public Class FrmSadad
             Me.TreeName_Card.Text = frm.TreeName
             CurrFatoraAlmadfoCard.ReadOnly = False
         End If
+        frm.Dispose()
     End Sub
 
     Private Sub TreeName_Card_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeName_Card.KeyDown
