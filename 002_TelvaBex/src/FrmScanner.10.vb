@@ -87,6 +87,7 @@ Partial Public Class FrmScanner
         ApplyAvailability()
         Dim notice = ""
         Dim conflict = False
+        Dim saved = False
         Try
             ' 52428800 bytes is 50 × 1024 × 1024. The check runs before anything is saved, so the
             ' original is unchanged.
@@ -96,6 +97,7 @@ Partial Public Class FrmScanner
             Await Task.Run(Sub() reviewStore.SaveRevision(original.IDNumber, draft.Request, draft.Parent, draft.Path, draft.Name, draft.Recipe, draft.Description))
             selectedRevisions(original.IDNumber) = draft.Request
             pendingRevisions.Remove(original.IDNumber)
+            saved = True
             notice = "حُفظ الإصدار الجديد — " & draft.Description
             Dim reloaded As New SilaArchiveEntry With {.IDNumber = original.IDNumber, .FileName = draft.Name, .LocalPath = draft.Path}
             Dim prepareList As New List(Of SilaArchiveEntry) From {reloaded}
@@ -106,7 +108,7 @@ Partial Public Class FrmScanner
         Catch ex As DBConcurrencyException
             conflict = True
         Catch ex As Exception
-            notice = "لم يُؤكد حفظ الإصدار؛ المسودة باقية لإعادة المحاولة بزر تحرير. " & ex.Message
+            notice = If(saved, notice & vbCrLf & ex.Message, "لم يُؤكد حفظ الإصدار؛ المسودة باقية لإعادة المحاولة بزر تحرير. " & ex.Message)
         Finally
             busy = False
             ApplyAvailability()
