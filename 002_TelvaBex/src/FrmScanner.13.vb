@@ -92,8 +92,8 @@ Partial Public Class FrmScanner
             archiveStore.RestrictSource = centerStore IsNot Nothing
             Text = ArchiveTitle.Text
             ' The width defaults to 420 when no value is stored.
-            Dim saved As Integer = CInt(Registry.GetValue(
-                "HKEY_CURRENT_USER\Software\TelvaBex\Archive", "ListWidth", 420))
+            Dim saved As Integer = CInt(If(Registry.GetValue(
+                "HKEY_CURRENT_USER\Software\TelvaBex\Archive", "ListWidth", 420), 420))
             ' The list width is the larger of 340 and the lesser of the stored width and half the
             ' split. For example, a 1000 split with 420 stored gives a distance of 580.
             ArchiveSplit.SplitterDistance = Math.Max(ArchiveSplit.Panel1MinSize,
