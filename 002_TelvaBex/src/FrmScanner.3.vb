@@ -200,6 +200,7 @@ Partial Public Class FrmScanner
     End Sub
 
     Private Sub WorkspaceDropOver(sender As Object, e As DragEventArgs) Handles FolderGrid.DragOver
+        e.Effect = DragDropEffects.None
         If Not CanWrite() OrElse busy OrElse scanning Then Return
         Dim p = FolderGrid.PointToClient(New Point(e.X, e.Y))
         Dim hit = If(FolderGrid.MainView Is FolderView, CType(FolderView.CalcHitInfo(p).RowHandle, Integer), FolderDetails.CalcHitInfo(p).RowHandle)
