@@ -15,7 +15,7 @@ Partial Public Class FrmArchiveRecord
     Private Function GroupBranch(name As String) As List(Of String)
         Dim result As New List(Of String) From {name}, index As Integer
         While index < result.Count
-            result.AddRange(groupParents.Where(Function(x) x.Value = result(index)).Select(Function(x) x.Key).ToList())
+            result.AddRange(groupParents.Where(Function(x) x.Value = result(index) AndAlso Not result.Contains(x.Key)).Select(Function(x) x.Key).ToList())
             index += 1
         End While
         Return result

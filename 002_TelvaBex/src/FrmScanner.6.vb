@@ -213,7 +213,7 @@ Partial Public Class FrmScanner
         Dim result As New List(Of String) From {name}
         Dim index As Integer = 0
         Do While index < result.Count
-            result.AddRange(groupParents.Where(Function(x) x.Value = result(index)).Select(Function(x) x.Key).ToList())
+            result.AddRange(groupParents.Where(Function(x) x.Value = result(index) AndAlso Not result.Contains(x.Key)).Select(Function(x) x.Key).ToList())
             index += 1
         Loop
         Return result
