@@ -154,6 +154,11 @@ Partial Public Class FrmArchiveRecord
                 entry.FileType = format
                 entry.FileName = IO.Path.ChangeExtension(entry.FileName, format)
             End Using
+            If Not String.Equals(IO.Path.GetExtension(path), entry.FileType, StringComparison.OrdinalIgnoreCase) Then
+                Dim renamed = staging.NewPath(entry.FileName)
+                IO.File.Move(path, renamed)
+                path = renamed
+            End If
         End If
         entry.LocalPath = path
         Return path

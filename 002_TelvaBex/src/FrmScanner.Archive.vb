@@ -327,10 +327,16 @@ Partial Public Class FrmScanner
         If entry.LegacyImage Then
             ' Image.FromFile keeps the file locked until disposed, so the Using block releases
             ' it before the path is returned.
+            Dim extension As String
             Using picture = Drawing.Image.FromFile(path)
-                Dim extension As String = If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Jpeg.Guid, ".jpg", If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Bmp.Guid, ".bmp", If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Tiff.Guid, ".tif", If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Gif.Guid, ".gif", ".png"))))
+                extension = If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Jpeg.Guid, ".jpg", If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Bmp.Guid, ".bmp", If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Tiff.Guid, ".tif", If(picture.RawFormat.Guid = Drawing.Imaging.ImageFormat.Gif.Guid, ".gif", ".png"))))
                 entry.FileType = extension : entry.FileName = IO.Path.ChangeExtension(entry.FileName, extension)
             End Using
+            If Not String.Equals(IO.Path.GetExtension(path), extension, StringComparison.OrdinalIgnoreCase) Then
+                Dim renamed As String = staging.NewPath(entry.FileName)
+                IO.File.Move(path, renamed)
+                path = renamed
+            End If
         End If
         entry.LocalPath = path : Return path
     End Function
