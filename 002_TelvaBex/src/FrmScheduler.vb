@@ -42,7 +42,7 @@ Public Class FrmScheduler
         Me.SchedulerControl1.ActiveViewType = DevExpress.XtraScheduler.SchedulerViewType.FullWeek
         Me.SchedulerControl1.Views.FullWeekView.VisibleTime.Start = TimeSpan.Zero 'Set the start time to midnight.
         Me.SchedulerControl1.Views.FullWeekView.VisibleTime.End = TimeSpan.FromHours(24.0)
-        Me.SchedulerControl1.Views.FullWeekView.TimeScale = TimeSpan.FromHours(60.0)
+        Me.SchedulerControl1.Views.FullWeekView.TimeScale = TimeSpan.FromMinutes(60.0)
 
         If Me.SchedulerControl1.Storage Is Nothing Then
             Dim Storage As New DevExpress.XtraScheduler.SchedulerStorage()
