@@ -200,7 +200,7 @@ Public Class FrmSearchAlkhadamat
             Exit Sub
         End If
 
-        Dim frm As New FrmSearch
+        Using frm As New FrmSearch
         frm.Query = "SELECT EiadaTypeNo AS i, EiadaTypeNo AS no, EiadaTypeName AS name FROM TblEiadaType WHERE ISNULL(Del,0)<>1"
         frm.GridView1.Columns.ColumnByName("colName").Caption = "نـوع الـقـسـم"
         frm.ShowDialog()
@@ -208,6 +208,7 @@ Public Class FrmSearchAlkhadamat
         If Not ConfirmContextChange() Then Exit Sub
         EiadaTypeNo.Text = frm.ReturnedNo
         EiadaTypeName.Text = frm.ReturnedName
+        End Using
     End Sub
     Private Sub EiadaTypeName_KeyDown(sender As Object, e As KeyEventArgs) Handles EiadaTypeName.KeyDown
         If (e.KeyCode = Keys.Enter And EiadaTypeName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
@@ -237,7 +238,7 @@ Public Class FrmSearchAlkhadamat
         End If
 
         If OBJ.ToDec(EiadaTypeNo.Text, Nothing) <> 0 Then
-            Dim frm As New FrmSearch
+            Using frm As New FrmSearch
             Dim Qeury As String
             Dim Criteria As String = "WHERE ISNULL(Del,0)<>1 "
             Qeury = "SELECT EiadaNo AS i, EiadaNo AS no, EiadaName AS name FROM TblEiada "
@@ -257,7 +258,7 @@ Public Class FrmSearchAlkhadamat
             If Not ConfirmContextChange() Then Exit Sub
             EiadaNo.Text = frm.ReturnedNo
             EiadaName.Text = frm.ReturnedName
-
+            End Using
         End If
     End Sub
     Private Sub EiadaName_KeyDown(sender As Object, e As KeyEventArgs) Handles EiadaName.KeyDown
@@ -345,7 +346,7 @@ Public Class FrmSearchAlkhadamat
             End If
             Exit Sub
         End If
-        Dim frm2 As New FrmSearch
+        Using frm2 As New FrmSearch
         Dim query = "SELECT a.DocNo AS i, a.DocNo AS no, b.DocName AS name FROM TblDocEiada a JOIN TblDoctor b ON a.DocNo =b.DocNo "
         Dim criteria = "WHERE ISNULL(a.Del,0)<>1 AND ISNULL(b.Del,0)<>1 AND (ISNULL(b.PriceNo,0)>0 OR ISNULL(b.PriceExamNo,0)>0) AND a.EiadaNo =" & OBJ.ToDec(EiadaNo.Text, Nothing)
         If Not ServiceRequestMode AndAlso Not IsNothing(UserDr) AndAlso UserDr("IsDoctor") = 1 Then
@@ -360,6 +361,7 @@ Public Class FrmSearchAlkhadamat
         DocNo.Text = frm2.ReturnedNo
         DocName.Text = frm2.ReturnedName
         GridControl1.Select()
+        End Using
     End Sub
     Private Sub DocName_KeyDown(sender As Object, e As KeyEventArgs) Handles DocName.KeyDown
         If (e.KeyCode = Keys.Enter And DocName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
@@ -388,17 +390,20 @@ Public Class FrmSearchAlkhadamat
                 End If
             Next
             ' With nothing ticked, the focused row alone is taken as the pick.
+            Dim fallbackItemId As Long = 0
             If selectedServices.Count = 0 Then
                 If Not GridView1.IsDataRow(GridView1.FocusedRowHandle) Then Exit Sub
                 Dim itemId As Long = OBJ.ToDec(GridView1.GetFocusedRowCellValue(colItemID), Nothing)
                 If itemId <= 0 Then Exit Sub
                 selectedServices.Add(itemId)
+                fallbackItemId = itemId
             End If
             ' Choosing Yes opens the doctor picker and stops here. Setting a doctor passes through
             ' ConfirmContextChange and DoctorChanged, which clear the ticks, so the user accepts
             ' again afterwards.
             If Not GlobalCatalogMode AndAlso PromptForOptionalDoctor AndAlso OBJ.ToDec(DocNo.Text, Nothing) = 0 Then
                 If XtraMessageBox.Show("هل تريد إختيار طبيب أولاً ؟", "الـخـدمـات", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
+                    If fallbackItemId > 0 Then selectedServices.Remove(fallbackItemId)
                     DocName_ButtonClick(Nothing, Nothing)
                     Exit Sub
                 End If
