@@ -54,7 +54,14 @@ Public Class FrmSearchChecked
         If IsNothing(Rows) Then
             Rows = New ArrayList
         Else
-            Rows.Clear()
+            ' Drop only the entries whose rows are visible now; entries hidden by the filter stay.
+            For K As Integer = Rows.Count - 1 To 0 Step -1
+                For I As Integer = 0 To GridView1.RowCount - 1
+                    If OBJ.ToDec(GridView1.GetRowCellValue(I, G_no), Nothing) = Rows(K) Then
+                        Rows.RemoveAt(K) : Exit For
+                    End If
+                Next
+            Next
         End If
 
         Dim SelectedRows As Integer() = GridView1.GetSelectedRows()
@@ -67,7 +74,7 @@ Public Class FrmSearchChecked
     Private Sub GridView1_RowCountChanged(sender As Object, e As EventArgs) Handles GridView1.RowCountChanged
         If Not IsNothing(Rows) Then
 
-            ' Take a copy first, because SyncRowsFromSelection clears Rows before rebuilding it.
+            ' Take a copy first, because SyncRowsFromSelection changes Rows while rebuilding it.
             Dim previousRows As ArrayList = New ArrayList(Rows)
             ' While this flag is set, SelectionChanged does not rebuild Rows for every row ticked
             ' here. Rows is rebuilt once after EndSelection.
