@@ -30,6 +30,7 @@ Partial Public Class FrmEsalHaraka
                 TreeCostName.Text = frm.ReturnedName
                 TreeCostName.Text.Trim()
             End If
+            frm.Dispose()
         End If
     End Sub
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown

@@ -109,6 +109,7 @@ Partial Public Class FrmMakhzonHaraka
                 TreeName = TreeCostName.Text.Trim
 
             End If
+            Frm.Dispose()
 
         End If
 

@@ -535,18 +535,19 @@ Public Class FrmSearchEsal
         If Me.TreeCostName.ReadOnly Then Exit Sub
         Dim Na As String = Me.TreeCostName.Text.Trim
 
-        Dim FormSearch = New FrmTreeCost
+        Using FormSearch = New FrmTreeCost
 
-        FormSearch.FormBorderStyle = FormBorderStyle.FixedToolWindow
-        FormSearch.ShowDialog()
-        ' ReturnedNo 0 means the picker closed without a choice. Setting TreeCostID raises
-        ' TextChanged, which reloads the grid.
-        If FormSearch.ReturnedNo <> 0 Then
+            FormSearch.FormBorderStyle = FormBorderStyle.FixedToolWindow
+            FormSearch.ShowDialog()
+            ' ReturnedNo 0 means the picker closed without a choice. Setting TreeCostID raises
+            ' TextChanged, which reloads the grid.
+            If FormSearch.ReturnedNo <> 0 Then
 
-            Me.TreeCostID.Text = FormSearch.ReturnedNo
-            Me.TreeCostName.Text = FormSearch.ReturnedName
-            Me.TreeCostName.Text.Trim()
-        End If
+                Me.TreeCostID.Text = FormSearch.ReturnedNo
+                Me.TreeCostName.Text = FormSearch.ReturnedName
+                Me.TreeCostName.Text.Trim()
+            End If
+        End Using
     End Sub
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown
         Dim KEY = False

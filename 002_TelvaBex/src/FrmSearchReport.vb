@@ -112,6 +112,7 @@ Public Class FrmSearchReport
             TreeCostID.Text = Frm.ReturnedNo
             TreeCostName.Text = Frm.ReturnedName
         End If
+        Frm.Dispose()
 
     End Sub
 

@@ -152,7 +152,7 @@ Partial Public Class FrmSheet
         ' ReadOnly check in KeyDown.
         If EsalTreeCostName_da.ReadOnly = True Then Exit Sub
 
-        Dim Frm As New FrmTreeCost
+        Using Frm As New FrmTreeCost
         Frm.FormBorderStyle = FormBorderStyle.FixedToolWindow
         Frm.ShowDialog()
 
@@ -161,6 +161,7 @@ Partial Public Class FrmSheet
         If Frm.ReturnedNo = 0 Then Exit Sub
         EsalTreeCostID_da.Text = Frm.ReturnedNo
         EsalTreeCostName_da.Text = Frm.ReturnedName
+        End Using
     End Sub
 
     Private Sub EsalTreeCostName_da_KeyDown(sender As Object, e As KeyEventArgs) Handles EsalTreeCostName_da.KeyDown
@@ -199,13 +200,14 @@ Partial Public Class FrmSheet
 
         If EsalHajezTreeCostName.ReadOnly = True Then Exit Sub
 
-        Dim Frm As New FrmTreeCost
+        Using Frm As New FrmTreeCost
         Frm.FormBorderStyle = FormBorderStyle.FixedToolWindow
         Frm.ShowDialog()
 
         If Frm.ReturnedNo = 0 Then Exit Sub
         EsalHajezTreeCostID.Text = Frm.ReturnedNo
         EsalHajezTreeCostName.Text = Frm.ReturnedName
+        End Using
     End Sub
 
     Private Sub EsalHajezTreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles EsalHajezTreeCostName.KeyDown
@@ -364,13 +366,14 @@ Partial Public Class FrmSheet
 
         If QaidTreeCostName.ReadOnly = True Then Exit Sub
 
-        Dim Frm As New FrmTreeCost
+        Using Frm As New FrmTreeCost
         Frm.FormBorderStyle = FormBorderStyle.FixedToolWindow
         Frm.ShowDialog()
 
         If Frm.ReturnedNo = 0 Then Exit Sub
         QaidTreeCostID.Text = Frm.ReturnedNo
         QaidTreeCostName.Text = Frm.ReturnedName
+        End Using
     End Sub
 
     Private Sub QaidTreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles QaidTreeCostName.KeyDown

@@ -241,6 +241,7 @@ Partial Public Class FrmTree
             TreeCostName.Text = F.ReturnedName
             TreeCostName.Text.Trim()
         End If
+        F.Dispose()
     End Sub
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown
         If (e.KeyCode = Keys.Enter And TreeCostName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
