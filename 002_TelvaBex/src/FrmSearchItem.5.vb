@@ -280,12 +280,13 @@ Partial Public Class FrmSearchItem
                 ' anywhere else in the row selects the item.
                 If hInfo.Column IsNot Nothing AndAlso hInfo.Column.FieldName = colItemImage.FieldName Then
 
-                    Dim imageBytes As Byte() = CType(view.GetRowCellValue(hInfo.RowHandle, hInfo.Column), Byte())
+                    Dim imageBytes As Byte() = TryCast(view.GetRowCellValue(hInfo.RowHandle, hInfo.Column), Byte())
                     If imageBytes IsNot Nothing Then
 
-                        Dim img As Image = Image.FromStream(New System.IO.MemoryStream(imageBytes))
+                        Using imgStream As New System.IO.MemoryStream(imageBytes)
+                        Using img As Image = Image.FromStream(imgStream)
 
-                        Dim formImg As New Form
+                        Using formImg As New Form
                         With formImg
                             .Text = "عرض الصورة بحجم أكبر"
                             .Size = New Size(600, 600)
@@ -299,6 +300,9 @@ Partial Public Class FrmSearchItem
 
                         formImg.Controls.Add(imgResized)
                         formImg.ShowDialog()
+                        End Using
+                        End Using
+                        End Using
                     End If
                 Else
                     If OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colItemID), Nothing) = 0 Then
