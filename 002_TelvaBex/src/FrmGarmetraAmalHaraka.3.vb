@@ -41,6 +41,9 @@ Partial Public Class FrmGarmetraAmalHaraka
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        link.PrintingSystem.Dispose()
+        link.Dispose()
         ' The log entry is written after the viewer closes, so it is recorded each time the
         ' preview is opened, whether or not anything was printed.
         SetUserHistory(0, 0, "طباعة أوامر العمل", "طباعة قائمة أوامر العمل  عند الساعة: " & Now() & " ")
