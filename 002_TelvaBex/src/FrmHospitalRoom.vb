@@ -857,6 +857,7 @@ Public Class FrmHospitalRoom
             RoomFloor.Text = frm.ReturnedName
             RoomFloor.Select()
         End If
+        frm.Dispose()
 
     End Sub
 
