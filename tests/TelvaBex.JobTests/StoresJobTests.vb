@@ -825,6 +825,34 @@ Public Class StoresJobTests
     End Sub
 
     <Fact>
+    Public Sub WorkOrderMovementReportShowsAZeroProfitForAnOrderWithNoInvoiceOrCosts()
+        Dim main = SignedInMain()
+        Try
+            Dim order = Open(Of FrmGarmetraAmal)(main, "BarGarmetraAmal")
+            Try
+                CType(Field(order, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Field(order, "XtraTabPageGarmetraAmal"), DevExpress.XtraTab.XtraTabPage)
+                Field(order, "GarmetraAmalName").Text = "Shelf unit, store 4"
+                Assert.Equal("", Click(order, "BtnSave"))
+            Finally
+                order.Close()
+            End Try
+            Boxes(Sub() GetType(FrmMain).GetMethod("FrmSearchFatora_ModuleReportRequested", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(main, {main, "Manufacturing", 0}))
+            Dim report = Application.OpenForms.OfType(Of FrmGarmetraAmalHaraka)().Single()
+            Try
+                CType(Member(report, "FromDate"), DevExpress.XtraEditors.DateEdit).EditValue = Now.Date.AddDays(-1)
+                Click(report, "BtnSearch", done:=Function() Rows(report, Nothing, "GarmetraAmalName").Contains("Shelf unit, store 4"))
+                ' Nothing sold and nothing spent: the profit is 0, not empty.
+                Dim profit = Rows(report, Nothing, "GarmetraAmalName", "AlRebah").First(Function(r) r.StartsWith("Shelf unit, store 4 ")).Substring(20)
+                Assert.Equal(0D, Decimal.Parse(profit))
+            Finally
+                report.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BarcodeLabelMadeFromTheItemCardPreviewsTheItemsLabelAndIsKeptAmongTheSavedLabels()
         Dim main = SignedInMain()
         Try
