@@ -194,6 +194,8 @@ Partial Public Class FrmItem
 
                     imageForm.Controls.Add(pictureEdit)
                     imageForm.ShowDialog()
+                    imageForm.Dispose()
+                    previewImage.Dispose()
                 End If
             Else
                 ' Rows whose item number is 0 are not loaded.
@@ -209,7 +211,8 @@ Partial Public Class FrmItem
                 End If
             End If
         Catch ex As Exception
-
+            SkipSearch = False
+            FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmItem.GridView1_DoubleClick", Me, ex.Message, MessageBoxIcon.Warning, "")
         End Try
     End Sub
 
@@ -222,8 +225,8 @@ Partial Public Class FrmItem
             IsGridEditForm = True
             Dim NewValue As String = GridView1.GetFocusedRowCellValue(e.Column).ToString.Trim
             If NewValue <> "" Then
-                If e.Column.Name = UnitKmia.Name Or e.Column.Name = UnitSar.Name Or e.Column.Name = ItemSarJJ.Name Or e.Column.Name = ItemSarJ.Name Or e.Column.Name = ItemSar.Name Then
-                    OBJ.ToDec(CalcQema(NewValue), "0.000")
+                If e.Column.Name = "col" & UnitKmia.Name Or e.Column.Name = "col" & UnitSar.Name Or e.Column.Name = "col" & ItemSarJJ.Name Or e.Column.Name = "col" & ItemSarJ.Name Or e.Column.Name = "col" & ItemSar.Name Then
+                    NewValue = OBJ.ToDec(CalcQema(NewValue), "0.000")
                 End If
                 If NewValue = "" Then Exit Sub
                 ' The table field is the column name after its first three characters. For
