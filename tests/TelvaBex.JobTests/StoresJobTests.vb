@@ -95,6 +95,34 @@ Public Class StoresJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ItemCardChangesTheSelectedBarcodeToANewOneInsteadOfAddingARow()
+        Dim main = SignedInMain()
+        Try
+            Dim card = Open(Of FrmItem)(main, "BarItem")
+            Try
+                Click(card, "BtnNew") : Click(card, "BtnNew")
+                Field(card, "ItemName").Text = "Grout bag 5kg" : Field(card, "DefultUnitName").Text = "كيس"
+                Field(card, "ItemBarcode").Text = "6221000000806"
+                Assert.Equal("", Click(card, "BtnSave"))
+                ' The item's barcode row opened for editing (as a double-click on it does), given a barcode no item has, saved.
+                Dim list = CType(Member(card, "GridView3"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Dim codes = Function() Enumerable.Range(0, list.RowCount).Select(Function(r) Convert.ToString(list.GetRowCellValue(r, "ItemBarcode"))).ToArray()
+                Dim until = Now.AddSeconds(20)
+                While codes().Length = 0 AndAlso Now < until : Application.DoEvents() : End While
+                Assert.True(CBool(GetType(FrmItem).GetMethod("LoadBarcodeEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(card, {0})))
+                Field(card, "ItemBarcode").Text = "6221000000813"
+                CType(Field(card, "XtraTabControl1"), TabControl).SelectedTab = CType(Field(card, "XtraTabPageBarcode"), TabPage)
+                Click(card, "BtnSaveBarcode", done:=Function() codes().Contains("6221000000813"))
+                Assert.Equal({"6221000000813"}, codes())
+            Finally
+                card.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>A key pressed in the form's field (its KeyDown), answering what it opens.</summary>
     Private Shared Sub Press(form As Control, name As String, key As Keys, Optional done As Func(Of Boolean) = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing)
         Dim c = Field(form, name)
