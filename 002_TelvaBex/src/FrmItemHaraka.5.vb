@@ -77,7 +77,7 @@ Partial Public Class FrmItemHaraka
             UnityExample = "(SELECT TOP(1) ISNULL(NULLIF(UnitKmia, 0), 1) FROM TblUnity WHERE ItemID=a.ItemID ORDER BY UnitKmia DESC)"
             UnityExample1 = "(SELECT TOP(1) UnitName FROM TblUnity WHERE ItemID=a.ItemID ORDER BY UnitKmia DESC)"
 
-            UnityText = " CAST(KmiaShra/" & UnityExample & " AS decimal(28,6)) AS KmiaShra, CAST(KmiaPay/" & UnityExample & " AS decimal(28,6)) AS KmiaPay, " & UnityExample1 & " AS UnitName, "
+            UnityText = " CAST(a.KmiaShra/" & UnityExample & " AS decimal(28,6)) AS KmiaShra, CAST(a.KmiaPay/" & UnityExample & " AS decimal(28,6)) AS KmiaPay, " & UnityExample1 & " AS UnitName, "
         Else
             UnityText = " (SELECT TOP(1) UnitName FROM TblUnity WHERE ItemID=a.ItemID AND UnitDefult=1) AS UnitName, "
         End If
