@@ -818,6 +818,40 @@ Public Class AccountsJobTests
                                                  End Sub)
     End Sub
     <Fact>
+    Public Sub GroupedMovementReportForOneAccountInOneCurrencyListsThatAccount()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+                                                     Using main As New FrmMain()
+                                                         Noting(main, AddressOf main.Show)
+                                                         ' Stationery of 12 paid from the main cash box, posted.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidMaly").PerformClick)
+                                                         Dim journal = Application.OpenForms.OfType(Of FrmQaidMaly)().Single()
+                                                         Try
+                                                             journal.Controls.Find("QaidNote", True).Single().Text = "Stationery for the office"
+                                                             TypeLine(journal, "3112", "Currma", 12D)
+                                                             TypeLine(journal, "1111", "Currda", 12D)
+                                                             Boxes(AddressOf CType(journal.Controls.Find("BtnQaidDon", True).Single(), Button).PerformClick)
+                                                         Finally
+                                                             Boxes(AddressOf journal.Close)
+                                                         End Try
+                                                         ' The grouped report for that account in its line's currency has the account's one row.
+                                                         ClosingBoxes(AddressOf Ribbon(main, "BarQaidHaraka").PerformClick)
+                                                         Dim movement = Application.OpenForms.OfType(Of FrmQaidHaraka)().Single(), report As DataTable = Nothing
+                                                         Try
+                                                             Dim lines = Shown(movement, "BtnSearch", "GridView1")
+                                                             Dim line = Enumerable.Range(0, lines.RowCount).First(Function(r) Convert.ToString(lines.GetRowCellValue(r, "TreeName")).StartsWith("3112-"))
+                                                             movement.Controls.Find("TreeID", True).Single().Text = CStr(lines.GetRowCellValue(line, "TreeID"))
+                                                             movement.Controls.Find("CurrID", True).Single().Text = CStr(lines.GetRowCellValue(line, "CurrID"))
+                                                             Dialog(AddressOf CType(Prop(movement, "ReportActionBtnGroupPrint"), DevExpress.XtraBars.BarItem).PerformClick, "FrmReport",
+                                                                    Sub(f) report = CType(CType(CType(Prop(f, "docViewer"), DevExpress.XtraPrinting.Preview.DocumentViewer).DocumentSource, DevExpress.XtraReports.UI.XtraReport).DataSource, DataTable))
+                                                             Assert.Equal({"3112"}, report.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("TreeNum"))))
+                                                         Finally
+                                                             Boxes(AddressOf movement.Close)
+                                                         End Try
+                                                     End Using
+                                                 End Sub)
+    End Sub
+    <Fact>
     Public Sub AccountBalancesShowAnAccountsPostedBalance()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات"}, Sub()
