@@ -670,6 +670,25 @@ Public Class SalesJobTests
     End Sub
 
     <Fact>
+    Public Sub PaymentScreenRefusesOnOkADiscountAboveTheUsersAllowedPercentage()
+        SignedInCompany.Ensure()
+        Dim user = CType(SignedInCompany.Session("UserDr"), DataRow), limit = user("CurrAlkhasmNisba")
+        user("CurrAlkhasmNisba") = "10"
+        Try
+            ' 20 off 100 entered from the keypad (focus on its buttons, so no box is left) against a 10% limit.
+            Using pay As New FrmSadad()
+                pay.Show()
+                Dim names = {"CurrFatoraTotal", "CurrFatoraAlkhasm", "CurrAlkhasmNisba", "CurrFatoraAlsafy", "CurrFatoraAlmadfo"}, values = {"100", "20", "20", "80", "80"}
+                For i = 0 To 4 : Field(pay, names(i)).Text = values(i) : Next
+                Dim shown = Boxes(AddressOf CType(Field(pay, "BtnOk"), Button).PerformClick)
+                Assert.True(Not pay.SadadOK AndAlso shown.Contains("القيمة المسموحة لك"), shown)
+            End Using
+        Finally
+            user("CurrAlkhasmNisba") = limit
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PurchaseInvoiceExpenseRefusesAnEmptyPaymentTakesFreightFromTheCashBoxAndListsIt()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
