@@ -266,4 +266,16 @@ Public Class ClinicSetupJobTests
             SalesJobTests.Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub CheckedPickerKeepsTickedRowsThatItsFilterHides()
+        SignedInCompany.Ensure()
+        Using picker As New FrmSearchChecked With {.Query = "SELECT 1 AS no, N'alpha' AS name UNION ALL SELECT 2 AS no, N'beta' AS name", .Rows = New ArrayList From {1D, 2D}}
+            picker.Show()
+            ' Both rows come up ticked; the find text then hides «alpha», and Enter takes the pick.
+            CType(Member(picker, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView).ApplyFindFilter("beta")
+            picker.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(picker, {Nothing, Nothing})
+            Assert.Equal({1D, 2D}, picker.Rows.Cast(Of Object)().Select(Function(x) CDec(x)).OrderBy(Function(x) x))
+        End Using
+    End Sub
 End Class
