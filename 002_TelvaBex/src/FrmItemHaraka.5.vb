@@ -123,8 +123,8 @@ Partial Public Class FrmItemHaraka
             ' displayed unit.
             Dim movementKmiaShraExpression As String = If(UnityExample = "", "a.KmiaShra", "CAST(a.KmiaShra/" & UnityExample & " AS decimal(28,6))")
             Dim movementKmiaPayExpression As String = If(UnityExample = "", "a.KmiaPay", "CAST(a.KmiaPay/" & UnityExample & " AS decimal(28,6))")
-            Dim hiddenTotalsCommand As String = "SELECT ISNULL(SUM(" & movementKmiaShraExpression & "),0) AS KmiaShra, ISNULL(SUM(" & movementKmiaPayExpression & "),0) AS KmiaPay" &
-                                               SQL & WhereCondition & Condition & Condition1
+            Dim hiddenTotalsCommand As String = "SELECT ISNULL(SUM(KmiaShra),0) AS KmiaShra, ISNULL(SUM(KmiaPay),0) AS KmiaPay FROM (SELECT " & movementKmiaShraExpression & " AS KmiaShra, " & movementKmiaPayExpression & " AS KmiaPay" &
+                                               SQL & WhereCondition & Condition & Condition1 & ") t"
             Dim hiddenTotals As DataTable = Await VelratoReadOnlyDataLoader.ExecuteBusinessDataTableAsync(hiddenTotalsCommand, SqlParameters, 60, Nothing)
             If searchVersion <> _searchVersion OrElse IsDisposed Then Exit Sub
             If hiddenTotals.Rows.Count > 0 Then
