@@ -314,6 +314,30 @@ Public Class StoresJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ItemMovementInTheLargeUnitShowsTheMovementInThatUnitAsItsBalance()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True)
+        Try
+            SaveItem(main, "Grout 1kg", "5", "6221000000997")
+            Document(main, "BarFatoraFirst", {"6221000000997", "24"})
+            ' A box of 12 added to the item's units.
+            SalesJobTests.Scalar("INSERT INTO dbo.TblUnity(ItemID, UnitName, UnitKmia, UnitDefult) SELECT ItemID, N'box', 12, 0 FROM dbo.TblItem WHERE ItemBarcode=@p0", "6221000000997")
+            Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
+            Try
+                Raise(report, "TxtItemBarcode", "Click", "6221000000997", Function() Field(report, "ItemName").Text <> "")
+                CType(Field(report, "ChReportWithBigUnity"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                Click(report, "BtnSearch", done:=Function() Rows(report, Nothing).Length > 1)
+                ' 24 in the base unit are 2 boxes: the movement, the quantity in and the balance after it.
+                Assert.Equal({"رصيد سابق  0 0 0", "مخزون أول المدة 2.000000 2.000000 0.000000 2.000000"}, Rows(report, Nothing, "DocumentTypeName", "ItemHarak", "KmiaShra", "KmiaPay", "Melsavel"))
+            Finally
+                report.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Whether the work order's production receipt is approved in the company: the approval goes on in the
     ''' background after the receipt's screen shows it done.</summary>
     Private Shared Function Approved(order As FrmGarmetraAmal) As Boolean
