@@ -89,4 +89,22 @@ Public Class ScreenTests
             Assert.Contains("Adenocarcinoma", shown)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ManufacturingDemandReturnLineWithItsQuantityClearedIsLeftOutOfTheReturnMaps()
+        Using preview As New FrmManufacturingDemandPreview()
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim returns As New DataTable()
+            For Each name In {"ReturnDocumentType", "ReturnFatoraID", "ReturnMovementID", "SourceDocumentType", "SourceFatoraID", "SourceMovementID"}
+                returns.Columns.Add(name, GetType(Long))
+            Next
+            returns.Columns.Add("Quantity", GetType(Decimal))
+            ' Two return lines: one linked for 2, the other's quantity cell cleared by the user.
+            returns.Rows.Add(3L, 10L, 100L, 1L, 5L, 50L, 2D)
+            returns.Rows.Add(3L, 10L, 101L, 1L, 5L, 51L, DBNull.Value)
+            GetType(FrmManufacturingDemandPreview).GetField("_returnTable", flags).SetValue(preview, returns)
+            Dim maps = CType(GetType(FrmManufacturingDemandPreview).GetMethod("CollectReturnMaps", flags).Invoke(preview, Nothing), List(Of SilaManufacturingDemandReturnMap))
+            Assert.Equal({100L}, maps.Select(Function(map) map.ReturnMovementID))
+        End Using
+    End Sub
 End Class
