@@ -120,6 +120,14 @@ Public Class ClinicCardJobTests
     End Sub
 
     <Fact>
+    Public Sub PatientPickerSearchesAFileNumberTypedInArabicDigits()
+        ' Staff type file 123 as ١٢٣: the search looks for the file number 123 and the phone digits 123.
+        Dim parameters As New List(Of SqlClient.SqlParameter)
+        GetType(FrmPatientPicker).GetMethod("BuildSearch", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {"١٢٣", 0, parameters})
+        Assert.Equal({"123", "%123%"}, parameters.Where(Function(p) p.ParameterName = "@n" OrElse p.ParameterName = "@d").Select(Function(p) Convert.ToString(p.Value)))
+    End Sub
+
+    <Fact>
     Public Sub PatientPickerAndTheOpenAdmissionsListFindTheAdmittedPatient()
         Dim main = ClinicJobTests.SignedInMain()
         Try
