@@ -48,6 +48,7 @@ Partial Public Class FrmMojmalDakhl
         If F.ReturnedNo <> Nothing Then
             ShippingComID.Text = F.ReturnedNo : ShippingComName.Text = F.ReturnedName
         End If
+        F.Dispose()
 
     End Sub
 
