@@ -77,4 +77,19 @@ Public Class CompanyTemplateTests
             End Using
         End Try
     End Sub
+
+    ' Under a culture whose calendar is not Gregorian (ar-SA: Umm al-Qura) the wizard still proposes 1 January of this year.
+    <Fact>
+    Public Sub NewCompanyYearStartsOnJanuaryFirstUnderAHijriCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ar-SA")
+        Try
+            Using wizard As New FrmNewCompany()
+                Noting(wizard, AddressOf wizard.Show)
+                Assert.Equal(New Date(Now.Year, 1, 1), CDate(Find(Of DevExpress.XtraEditors.DateEdit)(wizard, "YearStartDate").EditValue))
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
 End Class
