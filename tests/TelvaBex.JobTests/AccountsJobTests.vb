@@ -1544,4 +1544,11 @@ Public Class AccountsJobTests
             End Try
         End Sub)
     End Sub
+    ' The full chart (tree type 2, the wizard's default): the closing accounts under 76 all sit one level below it.
+    <Fact>
+    Public Sub NewCompanyClosingAccountsSitOneLevelBelowTheirParent()
+        SignedInCompany.Ensure()
+        Dim rows = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetDataTable("SELECT TreeID, TreeLevel FROM TblTree WHERE TreeParentID=76 ORDER BY TreeID").Rows.Cast(Of DataRow)()
+        Assert.Equal("77:1 78:1 79:1 80:1 81:1 84:1", String.Join(" ", rows.Select(Function(r) CLng(r("TreeID")) & ":" & CLng(r("TreeLevel")))))
+    End Sub
 End Class
