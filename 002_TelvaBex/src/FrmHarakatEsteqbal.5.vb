@@ -69,13 +69,13 @@ Partial Public Class FrmHarakatEsteqbal
             ' sum.
             Dim dt = OBJ.GetDtFromGridView(GridView1)
             Dim query = From r In dt.AsEnumerable()
-                        Where r.Field(Of Integer)("Del") = 0
+                        Where Convert.ToInt32(r("Del")) = 0
                         Select r
 
             ' Private cash counts the amount paid (TotalAlmadfo), and only rows that are private
             ' and not company.
             Dim query_0 = From r In query
-                          Where r.Field(Of Integer)("PayMethod") = 0 AndAlso r.Field(Of Integer)("ChPrivate") = 1 AndAlso r.Field(Of Integer)("ChCompany") = 0
+                          Where Convert.ToInt32(r("PayMethod")) = 0 AndAlso Convert.ToInt32(r("ChPrivate")) = 1 AndAlso Convert.ToInt32(r("ChCompany")) = 0
                           Select r
 
             Dim TotalNaqdyMared = query_0.Sum(Function(x) Convert.ToDecimal(x("TotalAlmadfo")))
@@ -87,7 +87,7 @@ Partial Public Class FrmHarakatEsteqbal
             End If
 
             Dim query_1 = From r In query
-                          Where r.Field(Of Integer)("PayMethod") = 1 AndAlso r.Field(Of Integer)("ChPrivate") = 1 AndAlso r.Field(Of Integer)("ChCompany") = 0
+                          Where Convert.ToInt32(r("PayMethod")) = 1 AndAlso Convert.ToInt32(r("ChPrivate")) = 1 AndAlso Convert.ToInt32(r("ChCompany")) = 0
                           Select r
 
             ' Private credit sums the net amount (Alsafy) instead of the amount paid.
@@ -101,7 +101,7 @@ Partial Public Class FrmHarakatEsteqbal
 
 
             Dim query_2 = From r In query
-                          Where r.Field(Of Integer)("PayMethod") = 0 AndAlso r.Field(Of Integer)("ChPrivate") = 0 AndAlso r.Field(Of Integer)("ChCompany") = 1
+                          Where Convert.ToInt32(r("PayMethod")) = 0 AndAlso Convert.ToInt32(r("ChPrivate")) = 0 AndAlso Convert.ToInt32(r("ChCompany")) = 1
                           Select r
 
             Dim TotalNaqdyShari = query_2.Sum(Function(x) Convert.ToDecimal(x("TotalAlmadfo")))
@@ -115,7 +115,7 @@ Partial Public Class FrmHarakatEsteqbal
             ' Company credit takes every company row whatever its PayMethod and sums the remaining
             ' balance (Albaqy).
             Dim query_3 = From r In query
-                          Where r.Field(Of Integer)("ChCompany") = 1
+                          Where Convert.ToInt32(r("ChCompany")) = 1
                           Select r
 
 
