@@ -30,14 +30,10 @@ Public Class FrmImageCard
             ' When this fails, the rows soft-deleted above are made live again.
             If ERR <> "" Then
                 Try
-                    Using cn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString),
-                          cmd As New SqlClient.SqlCommand("UPDATE TblFingerPrint SET Del=0 WHERE SickNo=@SickNo AND Del=1 AND DeleteUser=@DeleteUser AND DeleteDate=@DeleteDate AND DeleteTime=@DeleteTime", cn)
-                        cmd.Parameters.AddWithValue("@SickNo", SelectedSickNo)
-                        cmd.Parameters.AddWithValue("@DeleteUser", CLng(OBJ.ToDec([User])))
-                        cmd.Parameters.AddWithValue("@DeleteDate", Stamp.Date)
-                        cmd.Parameters.AddWithValue("@DeleteTime", Format(Stamp, "HH:mm:ss"))
+                    Using cn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
                         cn.Open()
-                        cmd.ExecuteNonQuery()
+                        VelratoStoreRepository.Exec(cn, Nothing, "UPDATE TblFingerPrint SET Del=0 WHERE SickNo=@SickNo AND Del=1 AND DeleteUser=@DeleteUser AND DeleteDate=@DeleteDate AND DeleteTime=@DeleteTime",
+                                                    "@SickNo", SelectedSickNo, "@DeleteUser", CLng(OBJ.ToDec([User])), "@DeleteDate", Stamp.Date, "@DeleteTime", Format(Stamp, "HH:mm:ss"))
                     End Using
                 Catch ex As Exception
                     ERR &= vbNewLine & ex.Message
