@@ -72,17 +72,19 @@ Public Class FrmSadad
         End If
     End Sub
 
+    ''' <summary>
+    ''' The user's limit may be stored as "15%". The part before "%" is assigned to an Integer,
+    ''' so a fractional limit is rounded. A value of 100 means no limit, and so does having no
+    ''' user row.
+    ''' </summary>
+    Private Function DiscountAboveUserLimit() As Boolean
+        Dim Nisba As Integer = 100
+        If Not IsNothing(UserDr) Then Nisba = OBJ.ToDec(UserDr("CurrAlkhasmNisba").ToString.Split("%"c)(0))
+        Return (Nisba <> 100) AndAlso (Nisba < OBJ.ToDec(CurrAlkhasmNisba.Text.Split("%"c)(0)))
+    End Function
+
     Private Sub FatoraAlkhasm_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles CurrFatoraAlkhasm.Leave, CurrAlkhasmNisba.Leave
-        ' The user's limit may be stored as "15%". The part before "%" is assigned to an Integer,
-        ' so a fractional limit is rounded. A value of 100 means no limit, and so does having no
-        ' user row.
-        Dim Nisba As Integer = 0
-        If Not IsNothing(UserDr) Then
-            Nisba = OBJ.ToDec(UserDr("CurrAlkhasmNisba").ToString.Split("%"c)(0))
-        Else
-            Nisba = 100
-        End If
-        If (Nisba <> 100) AndAlso (Nisba < OBJ.ToDec(CurrAlkhasmNisba.Text.Split("%"c)(0))) Then
+        If DiscountAboveUserLimit() Then
             XtraMessageBox.Show("عذراً... قيمة الخصم أكبر من القيمة المسموحة لك, تم إلغاء الخصم", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             CurrFatoraAlkhasm.Text = "0.000"
         End If
@@ -137,9 +139,7 @@ Public Class FrmSadad
             Return False
         End If
 
-        Dim Nisba As Integer = 100
-        If Not IsNothing(UserDr) Then Nisba = OBJ.ToDec(UserDr("CurrAlkhasmNisba").ToString.Split("%"c)(0))
-        If (Nisba <> 100) AndAlso (Nisba < OBJ.ToDec(CurrAlkhasmNisba.Text.Split("%"c)(0))) Then
+        If DiscountAboveUserLimit() Then
             XtraMessageBox.Show("عذراً... قيمة الخصم أكبر من القيمة المسموحة لك", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             CurrFatoraAlkhasm.Select()
             Return False
