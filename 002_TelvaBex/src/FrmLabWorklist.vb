@@ -58,8 +58,6 @@ Partial Public Class FrmLabWorklist
     ' Running count of device messages not yet linked to a patient,
     ' surfaced on the device button.
     Private attentionMessages As Integer
-    ' Bold font for the status column, created once and released when the form closes.
-    Private boldStatusFont As Font
 
     ''' <summary>
     ''' Read on every use rather than cached.
@@ -1103,10 +1101,6 @@ Partial Public Class FrmLabWorklist
         RefreshTimer.Stop()
         SearchTimer.Stop()
         SearchTimer.Dispose()
-        If boldStatusFont IsNot Nothing Then
-            boldStatusFont.Dispose()
-            boldStatusFont = Nothing
-        End If
     End Sub
 
     Private Sub ClearSearch(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles SearchText.ButtonClick
@@ -1466,8 +1460,7 @@ Partial Public Class FrmLabWorklist
         Dim hasProgress As Boolean = row IsNot Nothing AndAlso row.Table.Columns.Contains("ApprovedCount")
         If Not hasProgress Then Return
 
-        If boldStatusFont Is Nothing Then boldStatusFont = New Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = boldStatusFont
+        e.Appearance.FontStyleDelta = FontStyle.Bold
         e.Appearance.Options.UseFont = True
         ' Focused and selected rows keep the selection colors, and under-processing rows keep the
         ' default text color.
