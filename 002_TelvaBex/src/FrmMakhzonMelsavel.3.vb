@@ -316,8 +316,6 @@ Partial Public Class FrmMakhzonMelsavel
                                                 End Sub)
                                 End If
                             End Sub)
-                Catch ex As ObjectDisposedException
-                    If thumbnail IsNot Nothing Then thumbnail.Dispose()
                 Catch ex As InvalidOperationException
                     If thumbnail IsNot Nothing Then thumbnail.Dispose()
                 End Try
