@@ -310,13 +310,13 @@ Partial Public Class FrmMarbleCatalog
 #End Region
 
 #Region "اللوحة: إضافة فنيين ناقصين من مصنعية أخرى"
+    Private _copyTargetRow As DataRow
+
     ''' <summary>
     ''' لوحة «إضافة فنيين ناقصين من مصنعية أخرى»: يختار المستخدم مصنعية مصدر
     ''' فيُضاف فنيوها الذين لا يوجدون لدى المصنعية المختارة، وتُسجَّل العملية
     ''' كمهمة «نسخ فنيين» واحدة.
     ''' </summary>
-    Private _copyTargetRow As DataRow
-
     Friend Sub ShowCopyPanel()
         'أي تعديل مفتوح قبل أن تتغير اللوحة
         CommitEdits()
