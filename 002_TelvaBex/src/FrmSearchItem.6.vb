@@ -135,6 +135,7 @@ Partial Public Class FrmSearchItem
                         "FrmSearchItem.BarAddToFatoraTempShra_ItemClick",
                         Me,
                         MessageBoxIcon.Error)
+                    Exit Sub
                 Else
                     _FatoraID = OBJ.ToDec(OBJ.GetMaxID(TblFatoraName, "FatoraID", "WHERE SaveUser=" & User), Nothing)
                 End If
@@ -203,6 +204,8 @@ Partial Public Class FrmSearchItem
 
             If OBJ.ToDec(ItemID, Nothing) = 0 Or OBJ.ToDec(UnityID, Nothing) = 0 Then
                 ResultString &= "خـطأ في حفظ بيانات الصـنف: [ " & OBJ.ToDec(ItemID, Nothing) & " - " & StoreItemNo & " ] " & ControlChars.NewLine
+                XtraMessageBox.Show(ResultString, "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
             End If
 
             Dim ExpireDateSQL As String = ""
