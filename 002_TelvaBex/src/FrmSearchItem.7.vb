@@ -170,7 +170,7 @@ Partial Public Class FrmSearchItem
                     Else
                         e.Appearance.BackColor2 = e.Appearance.BackColor
                         If OBJ.ToDec(GridView1.GetRowCellDisplayText(e.RowHandle, colCarStore)) = 1 Then
-                            e.Appearance.BackColor = Color.FromArgb(150, Color.LightBlue)
+                            e.Appearance.BackColor2 = Color.FromArgb(150, Color.LightBlue)
                         Else
                             e.Appearance.BackColor2 = e.Appearance.BackColor
                         End If
