@@ -197,6 +197,8 @@ Partial Public Class FrmSearchItem
             _itemFilterLookupsLoaded = True
         Catch ex As OperationCanceledException When itemFilterCancellationToken.IsCancellationRequested
             Return
+        Catch ex As Exception
+            VelratoFailureDiagnostics.Capture(ex, "FrmSearchItem.FrmSearchItem_Load", "", Nothing)
         Finally
             ' The token source is disposed once the load ends, whether it succeeded, failed or was
             ' cancelled.
