@@ -288,6 +288,7 @@ Public Class FrmSearchListEditor
         Dim deleteQuery As String = "DELETE FROM " & Tbl_Name & " WHERE " & Col_Id & "=" & focusedNo
         ' When the data carries "Del", only a row with Del=0 is deleted.
         If GridHasDel() Then deleteQuery += " AND Del=0"
+        If GridHasDel() AndAlso (IsDBNull(View.GetFocusedRowCellValue("Del")) OrElse OBJ.ToDec(View.GetFocusedRowCellValue("Del"), Nothing) <> 0) Then StatusLabel.Text = "لا يمكن حذف " & ItemCaption.Trim() & " «" & focusedName & "» لأنه موقوف." : Return
         ERR = OBJ.DeleteRowByQuery(deleteQuery)
         If ERR.Trim() <> "" Then
             FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
@@ -333,7 +334,7 @@ Public Class FrmSearchListEditor
             Case Keys.Delete
                 ' Only when the grid has focus, so Delete inside the search box still edits the
                 ' text.
-                If BtnDelete.Visible AndAlso View.IsFocusedView Then DeleteFocusedRow() : Return True
+                If BtnDelete.Visible AndAlso Grid.ContainsFocus Then DeleteFocusedRow() : Return True
             Case Keys.Escape
                 ' Escape always closes with no selection, from any control.
                 CancelSelection() : Return True
