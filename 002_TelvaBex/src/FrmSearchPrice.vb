@@ -16,7 +16,7 @@ Public Class FrmSearchPrice
     Public Property Frm_load As Long = 0
     Public Property PriceExamNo As Long = 0
     Public Property PriceExamName As String = ""
-    Private Sub FrmSearchPrice_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub FrmSearchPrice_Load(sender As Object, e As EventArgs) Handles Me.Shown
         ' Group_1's visibility must be set before the form loads. When it is hidden, the grid
         ' shows only lists with no company (ComNo IS NULL).
         If Group_1.Visible = True Then
