@@ -34,7 +34,7 @@ Public Class FrmSearchSick
     ''' </summary>
     Private Sub GridView1_RowCountChanged(sender As Object, e As EventArgs) Handles GridView1.RowCountChanged
         For i As Integer = 0 To GridView1.RowCount - 1
-            If Not IsDBNull(GridView1.GetRowCellDisplayText(i, G_hajez_no)) Then
+            If Not IsDBNull(GridView1.GetRowCellDisplayText(i, G_hajez_no)) AndAlso GridView1.GetRowCellDisplayText(i, G_hajez_no) <> "" Then
                 If GridView1.GetRowCellDisplayText(i, G_hajez_no) = 0 Then
                     GridView1.SetRowCellValue(i, G_hajez_no, i + 1)
                 End If
@@ -141,9 +141,9 @@ Public Class FrmSearchSick
             Next
         ElseIf ch_show_kashf_don_list.IsOn Then
             For i As Integer = GridView1.RowCount - 1 To 0 Step -1
-                ' Rows with an empty VisitDon are dropped, while the waiting view drops only "1",
+                ' Rows whose VisitDon is not "1" are dropped, while the waiting view drops only "1",
                 ' so both lists are built from the same snapshot.
-                If IsDBNull(GridView1.GetRowCellDisplayText(i, G_visit_don)) OrElse GridView1.GetRowCellDisplayText(i, G_visit_don) = "" Then
+                If IsDBNull(GridView1.GetRowCellDisplayText(i, G_visit_don)) OrElse GridView1.GetRowCellDisplayText(i, G_visit_don) <> "1" Then
                     GridView1.DeleteRow(i)
                 End If
             Next
