@@ -189,7 +189,7 @@ Partial Class FrmSearchTree
         Me.colTreeNum.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
         Me.colTreeNum.Caption = "رقـم الـحسـاب"
         Me.colTreeNum.FieldName = "TreeNum"
-        Me.colTreeNum.MaxWidth = 75
+        Me.colTreeNum.MaxWidth = 80
         Me.colTreeNum.MinWidth = 80
         Me.colTreeNum.Name = "colTreeNum"
         Me.colTreeNum.OptionsColumn.AllowFocus = False
