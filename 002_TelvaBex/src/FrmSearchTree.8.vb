@@ -44,8 +44,18 @@ Partial Public Class FrmSearchTree
         End Try
     End Function
     Private Async Sub RefreshAfterEscClear()
-        ' Any failure is swallowed because an Async Sub has no caller to observe it.
-        Try : Await RefreshCurrentGridAsync(False) : Catch : End Try
+        ' Failures are handled here because an Async Sub has no caller to observe them.
+        Try
+            Await RefreshCurrentGridAsync(False)
+        Catch ex As OperationCanceledException
+        Catch ex As ObjectDisposedException
+        Catch ex As Exception
+            If Not IsFormUnavailable() Then
+                FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", _
+                    ex, "FrmSearchTree.RefreshAfterEscClear", Me, ex.Message, _
+                    MessageBoxIcon.Exclamation, "")
+            End If
+        End Try
     End Sub
     Private Async Function AwaitSubLedgerScopeAsync() As System.Threading.Tasks.Task
         ' The field is copied first so that a task assigned meanwhile does not change which task
