@@ -59,7 +59,7 @@ Partial Public Class FrmSecurity
                 Function(entry) searchWords.Length = 0 OrElse searchWords.All(Function(word) entry.SearchText.Contains(word))).
                 OrderBy(Function(entry) If(entry.IsApplication, -1, 0)).ToList()
             PermissionFunctions.DataSource = visibleEntries
-            If selectedEntry IsNot Nothing Then
+            If selectedEntry IsNot Nothing AndAlso selectedEntry.PinRoute IsNot Nothing Then
                 ' DataSource was replaced, so the previous selection is found again by command
                 ' name. If the search filtered it out, focus is left where the grid puts it.
                 Dim selectedIndex = visibleEntries.FindIndex(
@@ -269,12 +269,12 @@ Partial Public Class FrmSecurity
         PermissionFunctionsView.BeginUpdate()
         Try
             ' Distinct makes an ID shared by several entries set only once.
-            For Each rowID In PermissionWorkbenchEntries.Where(Function(entry) Not entry.IsApplication).
+            For Each rowID In PermissionWorkbenchEntries.Where(Function(entry) Not entry.IsApplication AndAlso entry.ModuleKey = department.Key).
                 SelectMany(Function(entry) entry.PermissionIDs).Distinct()
                 SetWorkbenchPermission(rowID, allowed)
             Next
             If allowed Then
-                For Each entry In PermissionWorkbenchEntries.Where(Function(item) Not item.IsApplication)
+                For Each entry In PermissionWorkbenchEntries.Where(Function(item) Not item.IsApplication AndAlso item.ModuleKey = department.Key)
                     GrantFullDocumentScope(FindPermissionDataRow(entry.RowID))
                 Next
             End If

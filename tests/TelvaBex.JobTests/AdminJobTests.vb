@@ -1251,6 +1251,28 @@ Public Class AdminJobTests
     End Sub
 
     <Fact>
+    Public Sub DepartmentGrantedWithItsButtonLeavesOtherDepartmentsFunctionsDenied()
+        SignedInCompany.Ensure()
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim security As New FrmSecurity()
+        Boxes(AddressOf security.Show)
+        Find(Of Control)(security, "GroupName").Text = "Department grant"
+        ' The first department granted whole with its button: its functions allowed, another department's not all.
+        Dim departments = Find(Of DevExpress.XtraEditors.ListBoxControl)(security, "PermissionDepartments")
+        departments.SelectedIndex = 0
+        Dim key = CStr(Member(departments.SelectedItem, "Key"))
+        Dim told = Boxes(AddressOf Find(Of DevExpress.XtraEditors.SimpleButton)(security, "PermissionGrantFunction").PerformClick)
+        Dim rows = CType(GetType(FrmSecurity).GetField("PermissionTreeData", flags).GetValue(security), DataTable)
+        Dim entries = CType(GetType(FrmSecurity).GetField("PermissionWorkbenchEntries", flags).GetValue(security), IList).Cast(Of Object)().Where(Function(x) Not CBool(Member(x, "IsApplication"))).ToList()
+        Dim allowed = Function(x As Object) CType(Member(x, "PermissionIDs"), List(Of Integer)).All(Function(id) rows.Select("ID=" & id).All(Function(r) Equals(r("Allowed"), True)))
+        ' Closed unsaved (its question on the changes closed unanswered).
+        Boxes(AddressOf security.Close)
+        security.Dispose()
+        Assert.True(entries.Where(Function(x) CStr(Member(x, "ModuleKey")) = key).All(allowed), key & " " & String.Join(" | ", told))
+        Assert.Contains(entries.Where(Function(x) CStr(Member(x, "ModuleKey")) <> key), Function(x) Not allowed(x))
+    End Sub
+
+    <Fact>
     Public Sub OrderWorkflowSetUpInItsWizardIsSwitchedOnWithItsBooks()
         ' On a company of its own (switching the workflow on changes the books the shared company's tests use).
         Dim database = "JobWizard" & Guid.NewGuid().ToString("N").Substring(0, 8)
