@@ -478,7 +478,7 @@ Partial Public Class FrmSecurity
             ' Known concurrency codes produce a reload prompt. Every other PERMISSION_PRIOR_ code
             ' is reported as a data fault.
             If ex.Message.StartsWith("PERMISSION_PRIOR_", StringComparison.Ordinal) OrElse SaveSecurityGroupPriorCode = "PERMISSION_PRIOR_STALE_PROFILE" Then
-                If IsConcurrentPermissionSaveCode(ex.Message) Then Return "عدّل جهاز آخر هذه المجموعة الآن. أُعيد تحميلها؛ راجع ثم احفظ."
+                If IsConcurrentPermissionSaveCode(SaveSecurityGroupPriorCode) Then Return "عدّل جهاز آخر هذه المجموعة الآن. أُعيد تحميلها؛ راجع ثم احفظ."
                 Return "تعذر حفظ المجموعة بسبب خلل في بيانات الصلاحيات. أعد المحاولة، وإن تكرر الأمر أرسل التشخيص للدعم."
             End If
             Return ex.Message
