@@ -148,7 +148,7 @@ Partial Public Class FrmSecurity
                 newRow("SortOrder") = -1
             End If
             If owner IsNot Nothing Then
-                Dim command = owner.Item2.Commands.FirstOrDefault(Function(item) item.Key = fieldName)
+                Dim command = owner.Item2.Commands.FirstOrDefault(Function(item) String.Equals(item.Key, fieldName, StringComparison.OrdinalIgnoreCase))
                 If command IsNot Nothing AndAlso String.Equals(command.Key, fieldName, StringComparison.OrdinalIgnoreCase) AndAlso resourceKey <> String.Empty AndAlso Not resourceKey.StartsWith("archive.", StringComparison.OrdinalIgnoreCase) AndAlso resourceKey <> "hospital.invoice" Then
                     newRow("BaseCaption") = If(resourceKey = "receipts.reports", command.Caption & " (مشترك مع الدفع والتسويات)", command.Caption)
                     newRow("Caption") = newRow("BaseCaption")
