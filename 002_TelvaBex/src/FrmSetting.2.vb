@@ -446,6 +446,7 @@ Partial Public Class FrmSetting
         ' Acceptance is recorded only for an acknowledged change from stored off to on.
         If OfflineWorkToggle.IsOn AndAlso _offlineAcknowledged AndAlso Not _offlineSavedOn Then
             VelratoOfflineDialogs.RecordAcceptance(OBJ, CLng(OBJ.ToDec(User)), Environment.MachineName, TelvaBexVersion)
+            _offlineAcknowledged = False
         End If
         ' If the mailbox save fails, _offlineSavedOn keeps the old state, so the offline value is
         ' written again on the next save.
