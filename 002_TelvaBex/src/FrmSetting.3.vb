@@ -118,7 +118,7 @@ Partial Public Class FrmSetting
         Using frm As New FrmSearch
             frm.Query =
                 "SELECT ItemID AS i, ItemID AS no, ItemName AS name, " &
-                "FORMAT(ItemSar, 'n3') AS colCol5 FROM TblItem WHERE ItemType=1 AND ISNULL(Del,0)<>1"
+                "FORMAT(ItemSar, 'n3') AS Col5 FROM TblItem WHERE ItemType=1 AND ISNULL(Del,0)<>1"
             frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الخدمـة"
             frm.GridView1.Columns.ColumnByName("colCol5").Visible = True
             frm.GridView1.Columns.ColumnByName("colCol5").Caption = "السعر"
