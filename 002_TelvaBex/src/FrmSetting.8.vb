@@ -130,10 +130,11 @@ Partial Public Class FrmSetting
         ' Updated only after ApplySwitchedOnProvisioning, because BuildSwitchedOnSettings reads
         ' this flag to detect a toggle switched on in this save.
         _orderWorkflowSavedOn = OrderWorkflowToggle.Enabled AndAlso OrderWorkflowToggle.IsOn
-        ' If the refresh fails, the session values below (currency name, default unit) are not
+        ' If the refresh fails, the session values below (currency, default unit) are not
         ' updated.
         If Not RefreshRuntimeProgramSettings() Then Exit Sub
 
+        SysCurrID = OBJ.ToDec(ProgDr("CurrID"))
         SysCurrName = OBJ.GetValue("SELECT CurrName FROM TblCurrency WHERE CurrID=" & ProgDr("CurrID"), "CurrName")
         ' An empty or "0" default unit falls back to the built-in unit name.
         If ProgDr("DefultUnity").ToString <> "" And ProgDr("DefultUnity").ToString <> "0" Then
@@ -416,7 +417,7 @@ Partial Public Class FrmSetting
         End If
         If CurrName.ReadOnly Then Exit Sub
 
-        Dim finder As New FrmSearchListEditor With {
+        Using finder As New FrmSearchListEditor With {
             .RightToLeft = Me.RightToLeft,
             .RightToLeftLayout = True,
             .Text = "الـبـحـث",
@@ -447,8 +448,7 @@ Partial Public Class FrmSetting
                 Exit Sub
             End If
             Dim oldCurrID As Object = OBJ.ToDec(CurrID.Text, Nothing)
-            ' The session currency changes at once, before Save is pressed.
-            SysCurrID = finder.ReturnedNo
+            ' The session currency changes only after Save succeeds.
             CurrID.Text = finder.ReturnedNo
             CurrName.Text = finder.ReturnedName
             ' أعد بيان التغيير فقط إذا تغيّر الاختيار فعلاً عن القيمة السابقة.
@@ -456,6 +456,7 @@ Partial Public Class FrmSetting
                 SaveStatus.ReportEdited()
             End If
         End If
+        End Using
     End Sub
 
 End Class

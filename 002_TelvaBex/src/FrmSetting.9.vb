@@ -11,7 +11,7 @@ Partial Public Class FrmSetting
             If CurrName.Properties.TextEditStyle Then
                 If Not OBJ.CheckRecordExsist("SELECT TOP(1) CurrID FROM TblQaid") Then
                     If Not OBJ.CheckRecordExsist("SELECT TOP(1) CurrID FROM TblFatoraHaraka") Then
-                        SysCurrID = 0 : CurrName.Text = ""
+                        CurrName.Text = ""
                     End If
                 End If
             End If
