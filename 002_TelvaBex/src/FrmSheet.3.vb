@@ -77,7 +77,7 @@ Partial Class FrmSheet
         button.Dock = System.Windows.Forms.DockStyle.Right
         button.Size = New System.Drawing.Size(51, 41)
         button.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
-        button.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.TopLeft
+        button.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
         ' The resource key is built from the name argument, so that name must match the
         ' "<name>.ImageOptions.SvgImage" entry in the form's resources. A missing entry leaves the
         ' button without an icon; an entry of another type makes the cast throw.
