@@ -178,6 +178,7 @@ Partial Public Class FrmSheet
             Return
         End If
 
+        If FatoraTreeName_Mandob.ReadOnly Then Exit Sub
         Dim xFrmSearchTree As New FrmSearchTree
         ' Only direct children of the account in TreeDr("TreeID_Mandob") are offered as sales
         ' representatives.
@@ -198,7 +199,7 @@ Partial Public Class FrmSheet
             FatoraTreeName_Mandob_ButtonClick(Nothing, Nothing) : Exit Sub
         End If
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If FatoraTreeName_Mandob.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            If Not FatoraTreeName_Mandob.ReadOnly AndAlso FatoraTreeName_Mandob.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 FatoraTreeName_Mandob.Text = "" : FatoraTreeID_Mandob.Text = ""
             End If
         End If
