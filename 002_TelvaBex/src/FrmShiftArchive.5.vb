@@ -120,6 +120,10 @@ Partial Public Class FrmShiftArchive
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Dim ps = link.PrintingSystem
+        link.Dispose()
+        If ps IsNot Nothing Then ps.Dispose()
         ' The history entry is written after the report dialog closes, whatever the user did in
         ' it.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ] عند الساعة: " & Now())
