@@ -3,6 +3,7 @@ Imports DevExpress.XtraEditors
 Public Class FrmShiftOpen
     Public Property AllowOpenShift As Boolean = True
     Public Property AllowJoinShift As Boolean = True
+    Private JoinModeShown As Boolean = False
 
     Public Sub New()
 
@@ -49,6 +50,7 @@ Public Class FrmShiftOpen
         BtnSave.Visible = CanOpenShift
         BtnJoin.Visible = CanJoinShift
         BtnRefresh.Visible = CanJoinShift
+        JoinModeShown = CanJoinShift
 
         TxtShiftNo.Text = SilaShiftService.GetNextShiftNoPreview(-1)
         TxtUser.Text = If(UserCaption.Trim() <> "", UserCaption.Trim(), Convert.ToString(OBJ.GetValue("SELECT UserName FROM TblUser WHERE UserNo=" & OBJ.ToDec(User, Nothing), "UserName")))
@@ -106,9 +108,9 @@ Public Class FrmShiftOpen
 
         Dim OpenShiftsCount As Integer = If(GridViewOpenShifts Is Nothing, 0, GridViewOpenShifts.DataRowCount)
         ' Join is enabled only when the button is visible and at least one shift is listed.
-        BtnJoin.Enabled = BtnJoin.Visible AndAlso OpenShiftsCount > 0
+        BtnJoin.Enabled = JoinModeShown AndAlso OpenShiftsCount > 0
         If LblOpenShiftStatus IsNot Nothing Then
-            LblOpenShiftStatus.Visible = JoinGroup.Visible AndAlso OpenShiftsCount > 0
+            LblOpenShiftStatus.Visible = JoinModeShown AndAlso OpenShiftsCount > 0
             LblOpenShiftStatus.Text = "توجد ورديات مفتوحة: " & OpenShiftsCount
         End If
 
