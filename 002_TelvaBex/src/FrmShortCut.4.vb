@@ -163,7 +163,7 @@ Partial Public Class FrmShortCut
 
                 Dim tabText As String = Nothing
                 If tabTextByName.TryGetValue(tb.Name, tabText) Then
-                    If TabControl1.SelectedTabPage IsNot Nothing AndAlso TabControl1.SelectedTabPage.Text.Contains("XtraTabPage") Then
+                    If tabText.Contains("XtraTabPage") Then
                         ' Page numbers are 1-based, so the first page gets the number 1.
                         tb.Text = "الصفحة رقم " & (i + 1)
                     Else
