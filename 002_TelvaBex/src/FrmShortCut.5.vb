@@ -84,8 +84,9 @@ Partial Public Class FrmShortCut
     End Sub
 
     Private Sub FrmShortCut_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
-        ' Closing only hides the form, so the instance, its queue and its timer stay alive for
-        ' reuse.
+        ' Closing by the user only hides the form, so the instance, its queue and its timer stay
+        ' alive for reuse.
+        If e.CloseReason <> CloseReason.UserClosing Then Exit Sub
         e.Cancel = True
         Me.Hide()
     End Sub
@@ -162,6 +163,10 @@ Partial Public Class FrmShortCut
             If Not IsNothing(S) AndAlso S.Trim <> "" Then
                 ERR = OBJ.ReplaceFieldRow("TblTabControl", "TabName", TabControl1.SelectedTabPage.Name,
                                           New Dictionary(Of String, Object) From {{"TabName", TabControl1.SelectedTabPage.Name}, {"TabText", S}}, True)
+                If ERR <> "" Then
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ إسم الصفحة" & vbNewLine & ERR.Trim, "FrmShortCut.TabControl1_DoubleClick", Me, MessageBoxIcon.Error)
+                    Exit Sub
+                End If
                 TabControl1.SelectedTabPage.Text = S
             End If
         End If
