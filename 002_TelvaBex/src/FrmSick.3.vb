@@ -136,7 +136,7 @@ Partial Public Class FrmSick
         Else
             ' Keeps only the part after the parent number. An empty result falls back to the
             ' parent number.
-            Dim lastSubNum = LastNum.ToString.Replace(TreeNum_old, "")
+            Dim lastSubNum = If(LastNum.ToString.StartsWith(TreeNum_old.ToString, StringComparison.Ordinal), LastNum.ToString.Substring(TreeNum_old.ToString.Length), LastNum.ToString)
             If lastSubNum = "" Then lastSubNum = TreeNum_old
             TreeNum = TreeNum_old & GetNextSerial(lastSubNum)
         End If
