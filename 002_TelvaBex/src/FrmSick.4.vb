@@ -146,6 +146,12 @@ UI:
         ' No match means a new patient is created. Any match loads the existing record and stops
         ' without saving.
         If FoundSick.Rows.Count = 0 Then
+            ' This is a substring match, so an existing "Ali Omar" blocks a new "Ali". It runs
+            ' before the TblSickNo insert, so a rejection here inserts no row.
+            If OBJ.CheckRecordExsist("SELECT * FROM TblSick WHERE SickName LIKE N'%" & VelratoSqlText.EscapeLikeText(SickName.Text.Trim) & "%' AND Del<>1") Then
+                XtraMessageBox.Show("اســم الحـالة مـوجـود مـسـبـقـاً, الرجــاء التأكـد", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
             ' A TblSickNo row is inserted before TblSick, and its number becomes the patient's
             ' SickNo.
             ERR = OBJ.AddFieldRow("TblSickNo", New Dictionary(Of String, Object) From
@@ -167,12 +173,6 @@ UI:
             ' A zero here means no number was read back after the TblSickNo insert.
             If (OBJ.ToDec(SickNo.Text, Nothing) = 0) Then
                 XtraMessageBox.Show("خـطـأ فـي حـفـظ بـيـانـات الحـالة", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                Exit Sub
-            End If
-            ' This is a substring match, so an existing "Ali Omar" blocks a new "Ali". It runs
-            ' after the TblSickNo insert, so a rejection here leaves that row in place.
-            If OBJ.CheckRecordExsist("SELECT * FROM TblSick WHERE SickName LIKE N'%" & VelratoSqlText.EscapeLikeText(SickName.Text.Trim) & "%' AND Del<>1") Then
-                XtraMessageBox.Show("اســم الحـالة مـوجـود مـسـبـقـاً, الرجــاء التأكـد", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
@@ -374,7 +374,7 @@ UI:
             Skip_Fill_Grid = True
             ' The list shows the 50 newest non-deleted patients that also have a TblSickNo row.
             OBJ.FillDataGrid(GridControl1, "Select TOP(50) a.SickNo,a.SickName,a.Mobile,a.BirthDate,a.SickPlace,a.SaveDate FROM TblSick a JOIN TblSickNo b On a.SickNo =b.SickNo WHERE a.Del<>1 ORDER BY a.SickNo DESC", False)
-            Skip_Fill_Grid = True
+            Skip_Fill_Grid = False
         End If
         SickName.ReadOnly = True
         BtnSave.Enabled = False
