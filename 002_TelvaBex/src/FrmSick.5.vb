@@ -20,7 +20,7 @@ Partial Public Class FrmSick
 
         ' Delete is blocked while the account has live ledger entries or the patient has live
         ' service invoices. ISNULL counts a null Del as not deleted.
-        Dim HasFatora1 = OBJ.CheckRecordExsist("Select QaidID FROM TblQaid WHERE TreeID=" & OBJ.ToDec(TreeID.Text) & " AND ISNULL(Del,0)<>1")
+        Dim HasFatora1 = OBJ.ToDec(TreeID.Text) <> TreeDr("TreeID_HospitalOutsideEiada") AndAlso OBJ.CheckRecordExsist("Select QaidID FROM TblQaid WHERE TreeID=" & OBJ.ToDec(TreeID.Text) & " AND ISNULL(Del,0)<>1")
         Dim HasFatora2 = OBJ.CheckRecordExsist("Select FatoraID FROM TblKhedma WHERE SickNo=" & OBJ.ToDec(SickNo.Text) & " AND ISNULL(Del,0)<>1")
         If HasFatora1 OrElse HasFatora2 Then
             Call XtraMessageBox.Show("لا يـمـكن حـذف هـذه الحـالة لأن لـديــها حــركــة", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Exit Sub
@@ -59,11 +59,19 @@ Partial Public Class FrmSick
             End If
         Else
             Dim Sql1 = "UPDATE TblSickNo SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE SickNo=" & OBJ.ToDec(SickNo.Text)
-            OBJ.SqlCommand(Sql1)
+            ERR = OBJ.SqlCommand(Sql1)
             Dim Sql = "UPDATE TblSick SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE SickNo=" & OBJ.ToDec(SickNo.Text)
-            OBJ.SqlCommand(Sql)
+            If ERR = "" Then ERR = OBJ.SqlCommand(Sql)
             Dim Sql2 = "UPDATE TblFingerPrint SET Del=1, DeleteUser=" & User & ", DeleteDate='" & Format(Now, "yyyy-MM-dd") & "', DeleteTime='" & Format(Now, "HH:mm:ss") & "' WHERE SickNo=" & OBJ.ToDec(SickNo.Text)
-            OBJ.SqlCommand(Sql2)
+            If ERR = "" Then ERR = OBJ.SqlCommand(Sql2)
+            If ERR <> "" Then
+                FrmVelratoErrorDetails.ShowOpaqueFailure(
+                    "تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.",
+                    ERR,
+                    "FrmSick.BtnDelete_Click",
+                    Me,
+                    MessageBoxIcon.Exclamation)
+            End If
         End If
 
         ' The form is reset after the delete attempt whatever its outcome.
@@ -276,6 +284,8 @@ Partial Public Class FrmSick
             BtnSave.Enabled = False
             GridControl1.Select()
         Catch ex As Exception
+            Skip_Fill_Grid = False
+            SickName.Tag = ""
             FrmVelratoErrorDetails.ShowFailureWithSeverity(
                 "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.",
                 ex,
