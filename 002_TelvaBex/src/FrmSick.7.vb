@@ -44,8 +44,8 @@ Partial Public Class FrmSick
             If e.KeyCode = Keys.Enter Then
                 Dim num, SNo As String
                 ' Validation uses the stripped digits, so "(092) 123-4567" becomes "0921234567",
-                ' but the lookup below matches the text as typed.
-                num = mobile_search.Text.Trim.Replace("(", "") : SNo = mobile_search.Text : num = num.Replace(")", "") : num = num.Replace("-", "") : num = num.Trim.Replace(" ", "")
+                ' and the lookup below matches those same digits.
+                num = mobile_search.Text.Trim.Replace("(", "") : num = num.Replace(")", "") : num = num.Replace("-", "") : num = num.Trim.Replace(" ", "") : SNo = num
                 SickName.Tag = "CLEAR" : BtnNew_Click(Nothing, Nothing) : SickName.Tag = ""
                 Dim iptStr As Boolean
                 ' Only numbers starting with 091 to 095 are accepted.
