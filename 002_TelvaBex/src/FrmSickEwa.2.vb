@@ -191,7 +191,8 @@ Partial Public Class FrmSickEwa
                                                  OBJ.ToDec(ItemID.Text, Nothing), OBJ.ToDec(EnterNo.Text, Nothing))
                 bed_no.Properties.Items.Add(free_bed_no)
             Next
-        Catch
+        Catch ex As Exception
+            StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSickEwa.FillFreeBeds", "تعذر قراءة الأسرة الشاغرة للغرفة: " & ex.Message)
         End Try
     End Sub
 
