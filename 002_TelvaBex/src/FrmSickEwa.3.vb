@@ -83,8 +83,7 @@ Partial Class FrmSickEwa
         ' twice.
         editor.Properties.Buttons.Clear()
         editor.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {
-            New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo),
-            New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Down)})
+            New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
         ' The text box is hidden, so a value can only be chosen from the list, not typed. The
         ' prompt shows while nothing is chosen.
         editor.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
