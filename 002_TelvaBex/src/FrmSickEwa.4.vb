@@ -38,7 +38,8 @@ Partial Public Class FrmSickEwa
         Else
             ' The serial is the last child's number with the parent number removed. The next
             ' number is the parent number followed by the serial that comes after it.
-            Dim NewSerial As String = LastTreeNum.ToString.Replace(TreeParentNum, "")
+            Dim NewSerial As String = LastTreeNum.ToString
+            If NewSerial.StartsWith(TreeParentNum.ToString, StringComparison.Ordinal) Then NewSerial = NewSerial.Substring(TreeParentNum.ToString.Length)
             If NewSerial = "" Then
                 NewSerial = TreeParentNum
             End If
