@@ -273,10 +273,12 @@ Partial Public Class FrmSickEwa
         FrmSearchReportObj.ShowDialog()
         ' A cancelled search dialog prints nothing and logs nothing.
         If FrmSearchReportObj.DoSearch = False Then
+            FrmSearchReportObj.Dispose()
             Return
         End If
         Dim from_dateObj = FrmSearchReportObj.FromDate.EditValue
         Dim to_dateObj = FrmSearchReportObj.ToDate.EditValue
+        FrmSearchReportObj.Dispose()
         Dim WhereStr As String = ""
         ' The date filter depends on the start date alone. A missing end date becomes today, and
         ' an end date with no start date is ignored.
