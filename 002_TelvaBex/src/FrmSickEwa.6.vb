@@ -44,9 +44,9 @@ Partial Public Class FrmSickEwa
     End Sub
 
     Friend Function BuildAdmissionFormReport(enterNoValue As Long) As Rpt_file_enter
-        ' The inner joins on TblEiada, TblDoctor and TblItem drop any admission missing one of
-        ' them, so it is reported as not found. The screen load in EnterNo_KeyDown left-joins
-        ' TblItem, so it can show an admission that this query cannot print.
+        ' The inner joins on TblEiada and TblDoctor drop any admission missing one of them, so it
+        ' is reported as not found. TblItem is left-joined, as in the screen load in
+        ' EnterNo_KeyDown, so an admission without a room item can still be printed.
         Dim query = "SELECT e.ItemName, a.EnterNo, a.EnterDate, a.EnterTime, a.ExitDate, a.ExitTime, a.AlqesmName, " &
             "a.RoomNo, a.BedNo, a.Note, a.SaveDate AS FileSaveDate, a.SaveTime AS FileSaveTime, c.EiadaName, d.DocName, " &
             "b.SickNo, b.SickName, b.SickBarcode, b.BirthDate, b.Sex, b.SickPlace, b.Mobile, b.MotherName, b.KafilName, " &
@@ -57,7 +57,7 @@ Partial Public Class FrmSickEwa
             "JOIN TblSick b ON a.SickNo =b.SickNo " &
             "JOIN TblEiada c ON a.EiadaNo =c.EiadaNo " &
             "JOIN TblDoctor d ON a.DocNo =d.DocNo " &
-            "JOIN TblItem e ON a.ItemID=e.ItemID " &
+            "LEFT JOIN TblItem e ON a.ItemID=e.ItemID " &
             "WHERE a.EnterNo =" & OBJ.ToDec(enterNoValue) & " AND a.Del<>1"
 
         Dim ds = OBJ.GetDataTable(query)
@@ -258,6 +258,7 @@ Partial Public Class FrmSickEwa
                     Dim query = "SELECT TOP(1) a.EiadaTypeNo, a.EiadaTypeName FROM TblEiadaType a JOIN TblEiada b ON a.EiadaTypeNo=b.EiadaTypeNo WHERE EiadaNo=" & OBJ.ToDec(EiadaNo.Text)
                     Dim dt = OBJ.GetDataTable(query)
                     If dt.Rows.Count = 0 Then
+                        SplashScreenManager.CloseDefaultWaitForm()
                         Exit Sub
                     Else
                         Dim new_sick_fatora = New FrmSickFatora()
@@ -275,6 +276,7 @@ Partial Public Class FrmSickEwa
                         If btn.Name = btn_bad_fatora.Name Then
                             ' validate dates
                             If enter_date.Text = "" OrElse txt_enter_time.Text = "" OrElse exit_date.Text = "" OrElse txt_exit_time.Text = "" Then
+                                SplashScreenManager.CloseDefaultWaitForm()
                                 XtraMessageBox.Show("الرجــاء إدخال تاريخ ووقت الدخول والخروج أولاً", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 Exit Sub
                             End If
@@ -293,6 +295,7 @@ Partial Public Class FrmSickEwa
                             ' A negative stay is rejected here, before it can reach the day count
                             ' below.
                             If exitDT < entryDT Then
+                                SplashScreenManager.CloseDefaultWaitForm()
                                 XtraMessageBox.Show("وقت/تاريخ الخروج أقل من الدخول", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 Exit Sub
                             End If
