@@ -89,9 +89,9 @@ Partial Public Class FrmSickEwa
                     If btn_file_exit.Visible AndAlso btn_file_exit.Enabled Then btn_file_exit.PerformClick()
                     Return True
                 Case Keys.F3
-                    ' F3 checks the editors group instead of the search button's own visibility,
-                    ' because the search button sits inside that group.
-                    If EditorsGroup.Visible AndAlso BtnSearchSick.Enabled Then BtnSearchSick.PerformClick()
+                    ' F3 checks the search button's own visibility, which is also false while the
+                    ' editors group that holds it is hidden.
+                    If BtnSearchSick.Visible AndAlso BtnSearchSick.Enabled Then BtnSearchSick.PerformClick()
                     Return True
             End Select
         End If
@@ -157,7 +157,8 @@ Partial Public Class FrmSickEwa
                 "عدد الملاحظات: " & notes.Rows.Count.ToString(CultureInfo.CurrentCulture) & " — للقراءة، والجديدة من «ملاحظة تمريض».")
         Catch ex As Exception
             ' Failures show in the hint label instead of throwing, so the tab stays usable. The
-            ' grid keeps whatever was bound before.
+            ' grid is cleared so no earlier admission's notes stay in view.
+            NursingGrid.DataSource = Nothing
             NursingHint.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSickEwa.RefreshNursingTab", "تعذر تحميل ملاحظات التمريض: " & ex.Message)
         End Try
     End Sub
