@@ -180,7 +180,10 @@ Partial Public Class FrmSickFatora
                     deliverySink.Invoke(Rpt, prnName)
                 Else
                     Rpt.PrinterName = prnName
-                    Call New ReportPrintTool(Rpt, False).Print(prnName)
+                    Using printTool As New ReportPrintTool(Rpt, False)
+                        printTool.Print(prnName)
+                    End Using
+                    Rpt.Dispose()
                 End If
 
                 Dim Fdesc = "طباعة فاتورة خدمة مستشفى رقم [ " & OBJ.ToDec(FatoraID.Text, Nothing) & " ]  عند الساعة: " & Now & " "
