@@ -84,8 +84,10 @@ Partial Public Class FrmSickFatora
             ' without showing it.
             If IsNothing(e) OrElse e.Button = MouseButtons.Left Then
                 Rpt.PrinterName = NamePrint
-                Dim Tool As ReportPrintTool = New ReportPrintTool(Rpt, False)
-                Tool.Print(NamePrint)
+                Using Tool As ReportPrintTool = New ReportPrintTool(Rpt, False)
+                    Tool.Print(NamePrint)
+                End Using
+                Rpt.Dispose()
             ElseIf e.Button = MouseButtons.Right Then
                 My.Forms.FrmReport.docViewer.DocumentSource = Rpt
                 My.Forms.FrmReport.docViewer.Refresh()
