@@ -23,6 +23,7 @@ Partial Public Class FrmSickFatora
         Dim selDocName As String = DocName.Text
         Dim dt As New ArrayList
         Dim selectedLineSnapshot As New Dictionary(Of Long, MedicalServiceSelectionLine)
+        Dim clearExistingLines As Boolean = False
         If button Is btn_search_khedma Then
             If SelectedEiadaNo > 0 AndAlso OBJ.ToDec(SickNo.Text) = 0 Then
                 XtraMessageBox.Show(Me, "اختر المريض أولاً، ثم أضف تحاليل المختبر.",
@@ -167,7 +168,7 @@ Partial Public Class FrmSickFatora
                     Return
                 End If
             End If
-            If Not IsNothing(khedmaDt) Then khedmaDt.Clear()
+            clearExistingLines = True
             Is_Visit_Esal = True
             visit_type.Text = "كشف"
             visit_type.Visible = True
@@ -185,7 +186,7 @@ Partial Public Class FrmSickFatora
                     Return
                 End If
             End If
-            If Not IsNothing(khedmaDt) Then khedmaDt.Clear()
+            clearExistingLines = True
             Is_Visit_Esal = True
             visit_type.Text = "مراجعة"
             visit_type.Visible = True
@@ -202,7 +203,7 @@ Partial Public Class FrmSickFatora
                     Return
                 End If
             End If
-            If Not IsNothing(khedmaDt) Then khedmaDt.Clear()
+            clearExistingLines = True
             Is_Visit_Esal = True
             visit_type.Text = "حجز مبدئي"
             visit_type.Visible = True
@@ -383,7 +384,7 @@ Partial Public Class FrmSickFatora
             newRow("LineIndex") = 0
             ' LineIndex is 1-based and counts the grid rows plus the lines already pending. With 3
             ' rows in the grid, the second new line gets 5.
-            newRow("LineIndex") = GridView1.RowCount + pendingRows.Count + 1
+            newRow("LineIndex") = If(clearExistingLines, 0, GridView1.RowCount) + pendingRows.Count + 1
             newRow("EiadaTypeNo") = 0
             newRow("EiadaTypeNo") = selEiadaTypeNo
             newRow("EiadaTypeName") = ""
@@ -445,6 +446,11 @@ Partial Public Class FrmSickFatora
                                                        "")
             Return
         End Try
+        If clearExistingLines Then
+            For i As Integer = 1 To startRowIndex
+                khedmaDt.Rows.RemoveAt(0)
+            Next
+        End If
         GridControl1.RefreshDataSource()
         GridControl1.DataSource = khedmaDt
         GridControl1.Select()

@@ -211,6 +211,37 @@ Public Class ClinicSetupJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub VisitReceiptKeepsItsConsultationLineWhenTheFollowUpFindsNoService()
+        Dim main = ClinicJobTests.SignedInMain()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim doctor = "Dr. Samia Visit " & tag
+        Try
+            Dim patient = ClinicJobTests.Registered(main, {"Hana", "Tarek", "Fathi", "Misrati"}, "0926667777")
+            ClinicJobTests.PricedDoctor(main, doctor, "Pediatrics", "Follow-ups " & tag, "75")
+            Dim unit = ClinicJobTests.Linked(main, doctor)
+            Dim receipt = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalEsalSick")
+            Try
+                Field(receipt, "SickNo").Text = patient
+                ClinicJobTests.Key(receipt, "SickNo_KeyDown")
+                CType(Field(receipt, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+                ClinicJobTests.Picking(receipt, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicJobTests.Picking(receipt, "EiadaName_ButtonClick", unit(1))
+                ClinicJobTests.Picking(receipt, "DocName_ButtonClick", doctor)
+                Assert.Equal("", Click(receipt, "btn_kashf"))
+                ' «مراجعة» finds no follow-up service in the department: the batch is refused and the consultation stays.
+                Assert.Contains("تحتوي المجموعة المختارة على خدمة غير صالحة", Click(receipt, "btn_morajaa"))
+                Dim lines = CType(Member(receipt, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal(1, lines.RowCount)
+                Assert.StartsWith("كشف", Convert.ToString(lines.GetRowCellValue(0, "ItemName")).Trim())
+            Finally
+                receipt.Close()
+            End Try
+        Finally
+            SalesJobTests.Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Runs act, which opens a window of type T as a dialog, and hands it to use before it is closed.</summary>
     Private Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
         Dim busy As Form = Nothing
