@@ -251,7 +251,8 @@ Partial Public Class FrmSickFatora
                     OpenSickSearch()
                     Exit Sub
                 End If
-
+            ElseIf Not IsNothing(e) Then
+                Exit Sub
             End If
             ClearHospitalLookupCache()
             ' The number is captured before BtnNew_Click and the field resets below, because they

@@ -480,6 +480,20 @@ Public Class ClinicJobTests
         End Try
     End Sub
     <Fact>
+    Public Sub ServiceInvoiceLeavesThePatientNumberAsTypedUntilEnter()
+        Dim main = SignedInMain()
+        Dim bill = Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+        Try
+            ' A digit typed after "98765" neither resets the invoice nor empties the number typed so far.
+            Field(bill, "SickNo").Text = "98765"
+            Assert.Equal("", Boxes(Sub() bill.GetType().GetMethod("SickNo_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, {Nothing, New KeyEventArgs(Keys.D4)})))
+            Assert.Equal("98765", Field(bill, "SickNo").Text)
+        Finally
+            bill.Close()
+            Licence(Nothing)
+        End Try
+    End Sub
+    <Fact>
     Public Sub DischargeWithTheAutomaticRoomInvoiceSwitchedOnSavesTheRoomInvoiceThatTheFileAndTheServicesMovementShow()
         Dim main = SignedInMain()
         Dim unit As String() = Nothing
