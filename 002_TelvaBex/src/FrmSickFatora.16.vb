@@ -56,6 +56,8 @@ Partial Public Class FrmSickFatora
             End If
 
         Catch ex As Exception
+            e.Valid = False
+            e.ErrorText = ex.Message
         End Try
 
 
@@ -219,7 +221,7 @@ Partial Public Class FrmSickFatora
             End If
 
         Catch ex As Exception
-
+            DevExpress.XtraEditors.XtraMessageBox.Show(ex.Message, "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
     End Sub
