@@ -10,7 +10,7 @@ Partial Public Class FrmSickFatora
 
     ''' <summary>
     ''' Applies the doctor's call-out percentage to the price of every grid row when the box is
-    ''' checked; when it is unchecked, each price is written back as currently shown.
+    ''' checked; when it is unchecked, that percentage is taken back out of each price.
     ''' </summary>
     Private Sub ch_doc_call_CheckedChanged(sender As Object, e As EventArgs) Handles ch_doc_call.CheckedChanged
         For RHandle = 0 To GridView1.RowCount - 1
@@ -24,6 +24,8 @@ Partial Public Class FrmSickFatora
                 ' Example: price 200 with a percentage of 15 gives 200 + 30 = 230.000, formatted
                 ' to three decimals.
                 ItemSar = Format(ItemSar + (ItemSar * (OBJ.ToDec(Nsba) / 100)), "n3")
+            Else
+                ItemSar = Format(ItemSar / (1 + (OBJ.ToDec(Nsba) / 100)), "n3")
             End If
             GridView1.SetRowCellValue(RHandle, G_ItemSar, ItemSar)
         Next RHandle
