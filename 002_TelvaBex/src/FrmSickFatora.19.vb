@@ -39,10 +39,12 @@ Partial Public Class FrmSickFatora
             If ok <> 100 AndAlso ok < OBJ.ToDec(alkhasm_nisba.Text.Split("%")(0)) Then
                 XtraMessageBox.Show("عـذراً... قيـمـة الـخـصـم أكـبـر مـن القيمة المسموحة لـك", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 alkhasm.Text = OBJ.ToDec(0, "n3")
+                If txt.Name = alkhasm.Name Then Skip_Event = False
                 Exit Sub
             ElseIf OBJ.ToDec(alkhasm.Text) <> 0 AndAlso OBJ.ToDec(alkhasm.Text) > OBJ.ToDec(total.Text) Then
                 XtraMessageBox.Show("عـذراً... قيـمـة الـخـصـم أكـبـر مـن إجمـالي الـفـاتـورة", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 alkhasm.Text = OBJ.ToDec(0, "n3")
+                If txt.Name = alkhasm.Name Then Skip_Event = False
                 Exit Sub
             End If
         ElseIf alkhasm_type.SelectedIndex = 1 Then
@@ -51,12 +53,14 @@ Partial Public Class FrmSickFatora
                 ' Here the discount is capped at the department share rather than reset to zero as
                 ' in the first branch.
                 alkhasm.Text = OBJ.ToDec(all_eiada_sar.Text, "n3")
+                If txt.Name = alkhasm.Name Then Skip_Event = False
                 Exit Sub
             End If
         ElseIf alkhasm_type.SelectedIndex = 2 Then
             If OBJ.ToDec(alkhasm.Text) <> 0 AndAlso OBJ.ToDec(alkhasm.Text) > OBJ.ToDec(all_doc_sar.Text) Then
                 XtraMessageBox.Show("عـذراً... قيـمـة الـخـصـم أكـبـر مـن نصـيـب الـطـبـيـب", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 alkhasm.Text = OBJ.ToDec(all_doc_sar.Text, "n3")
+                If txt.Name = alkhasm.Name Then Skip_Event = False
                 Exit Sub
             End If
         End If
@@ -67,6 +71,7 @@ Partial Public Class FrmSickFatora
             If OBJ.ToDec(alkhasm.Text) <> 0 AndAlso OBJ.ToDec(alkhasm.Text) > OBJ.ToDec(total_almadfo.Tag) Then
                 XtraMessageBox.Show("عـذراً... قيـمـة الـخـصـم أكـبـر مـن القيمة المدفوعة للمريض", "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 alkhasm.Text = OBJ.ToDec(total_almadfo.Tag, "n3")
+                If txt.Name = alkhasm.Name Then Skip_Event = False
                 Exit Sub
             End If
         End If
