@@ -153,13 +153,13 @@ Partial Public Class FrmSickFatora
     End Sub
 
     ''' <summary>
-    ''' Builds drafts only from visible grid rows whose item has ItemType 1. Group rows return
+    ''' Builds drafts only from grid data rows, collapsed groups included, whose item has ItemType 1. Group rows return
     ''' Nothing and are skipped. A missing, unparsable or empty id is replaced and written back
     ''' to the row, so a second call returns the same ids. Each row runs its own ItemType query.
     ''' </summary>
     Private Function MedicalDrafts() As List(Of MedicalServiceLineDraft)
         Dim result As New List(Of MedicalServiceLineDraft)()
-        For rowIndex As Integer = 0 To GridView1.RowCount - 1
+        For rowIndex As Integer = 0 To GridView1.DataRowCount - 1
             Dim row = GridView1.GetDataRow(rowIndex)
             If row Is Nothing Then Continue For
             Dim itemNo = CLng(OBJ.ToDec(row("ItemID"), Nothing))
