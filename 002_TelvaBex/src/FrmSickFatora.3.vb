@@ -383,6 +383,7 @@ Inherits XtraForm
         Catch ex As Exception
             QuickServiceLookup.Properties.DataSource = Nothing
             QuickServicePanel.Visible = False
+            btn_search_khedma.Visible = True
             ' Reaching this point needs a clinic above zero, so -1 never matches and the next
             ' refresh retries the load.
             quickServiceClinic = -1
