@@ -15,7 +15,7 @@ Partial Public Class FrmSickFatora
         Using connection As New SqlClient.SqlConnection(MedicalClinicalSql.ConnectionString())
             connection.Open()
             Using command As New SqlClient.SqlCommand(
-                "IF OBJECT_ID(N'dbo.TblLabResultReport',N'U') IS NULL OR OBJECT_ID(N'dbo.TblLabResultApproval',N'U') IS NULL SELECT CAST(0 AS bigint),0 ELSE SELECT ISNULL((SELECT TOP(1) r.IDNumber FROM dbo.TblLabResultReport r JOIN dbo.TblMedicalServiceExecution e ON e.MedicalServiceID=r.MedicalServiceID WHERE e.FatoraID=@bill AND e.DocumentType=@type AND e.Status<>N'Cancelled' AND r.ReportStatus=N'Current' AND (@service IS NULL OR e.MedicalServiceID=@service) ORDER BY CASE WHEN EXISTS(SELECT 1 FROM dbo.TblLabResultApproval a WHERE a.ReportID=r.IDNumber AND a.RevokedAt IS NULL AND a.Del=0) THEN 0 ELSE 1 END,r.IDNumber),0),CASE WHEN EXISTS(SELECT 1 FROM dbo.TblLabResultReport r JOIN dbo.TblMedicalServiceExecution e ON e.MedicalServiceID=r.MedicalServiceID WHERE e.FatoraID=@bill AND e.DocumentType=@type) THEN 1 ELSE 0 END",
+                "IF OBJECT_ID(N'dbo.TblLabResultReport',N'U') IS NULL OR OBJECT_ID(N'dbo.TblLabResultApproval',N'U') IS NULL SELECT CAST(0 AS bigint),0 ELSE SELECT ISNULL((SELECT TOP(1) r.IDNumber FROM dbo.TblLabResultReport r JOIN dbo.TblMedicalServiceExecution e ON e.MedicalServiceID=r.MedicalServiceID WHERE e.FatoraID=@bill AND e.DocumentType=@type AND e.Status<>N'Cancelled' AND r.ReportStatus=N'Current' AND (@service IS NULL OR e.MedicalServiceID=@service) AND EXISTS(SELECT 1 FROM dbo.TblLabResultApproval a WHERE a.ReportID=r.IDNumber AND a.RevokedAt IS NULL AND a.Del=0) ORDER BY r.IDNumber),0),CASE WHEN EXISTS(SELECT 1 FROM dbo.TblLabResultReport r JOIN dbo.TblMedicalServiceExecution e ON e.MedicalServiceID=r.MedicalServiceID WHERE e.FatoraID=@bill AND e.DocumentType=@type) THEN 1 ELSE 0 END",
                 connection)
                 command.Parameters.Add("@bill", SqlDbType.BigInt).Value = Convert.ToInt64(OBJ.ToDec(FatoraID.Text, Nothing))
                 command.Parameters.Add("@type", SqlDbType.BigInt).Value = Convert.ToInt64(DocumentType_Sheet, Globalization.CultureInfo.InvariantCulture)
@@ -406,6 +406,7 @@ Partial Public Class FrmSickFatora
                     End Using
                 End Using
             Catch
+                Return "حُفظت فاتورة إيواء لهذا الدخول من نافذة أخرى، وتعذر إلغاء هذه الفاتورة المكررة؛ راجعها وألغها يدوياً."
             End Try
             Return "حُفظت فاتورة إيواء لهذا الدخول من نافذة أخرى؛ لم تُنشأ فاتورة ثانية."
         End Try
