@@ -112,7 +112,7 @@ Public Class FrmCompany
                         Dim StrIsSimpleNature As String = NewNo22.ToString
                         ' Strips the parent's number to leave the child suffix, e.g. parent 12 and
                         ' last child 12005 leave 005.
-                        Dim RetStr As String = StrIsSimpleNature.Replace(TreeNum, "")
+                        Dim RetStr As String = If(StrIsSimpleNature.StartsWith(TreeNum.ToString()), StrIsSimpleNature.Substring(TreeNum.ToString().Length), StrIsSimpleNature)
                         ' When the last child's number is exactly the parent's, the parent's
                         ' number serves as the suffix base.
                         If RetStr = "" Then

@@ -345,9 +345,9 @@ Public Class FrmDoctor
                                 FindLastTnum = TreeNum & "-" & LastChild
                             Else
                                 ' Strips the parent's number from the highest child number so that
-                                ' only the suffix goes to GetNextSerial. Replace removes every
-                                ' occurrence of TreeNum, not just the leading one.
-                                Dim TreeLastNum = FindLastTnum.ToString().Replace(TreeNum, "")
+                                ' only the suffix goes to GetNextSerial; only the leading
+                                ' TreeNum is removed.
+                                Dim TreeLastNum = If(FindLastTnum.ToString().StartsWith(TreeNum.ToString()), FindLastTnum.ToString().Substring(TreeNum.ToString().Length), FindLastTnum.ToString())
                                 ' The suffix is empty when the highest child number equals the
                                 ' parent's own number. In that case the parent's number is used as
                                 ' the suffix.

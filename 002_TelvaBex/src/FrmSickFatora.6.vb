@@ -73,7 +73,7 @@ Partial Public Class FrmSickFatora
         Else
             ' Otherwise the parent number is removed from the highest child number and the rest is
             ' advanced by GetNextSerial.
-            Dim numPart = max_treenum.ToString.Replace(parent_treeNum, "")
+            Dim numPart = If(max_treenum.ToString.StartsWith(parent_treeNum.ToString), max_treenum.ToString.Substring(parent_treeNum.ToString.Length), max_treenum.ToString)
             If numPart = "" Then numPart = parent_treeNum
             new_treenum = parent_treeNum & GetNextSerial(numPart)
         End If

@@ -267,6 +267,29 @@ Public Class ClinicJobTests
     End Sub
 
     <Fact>
+    Public Sub DoctorsAccountIsNumberedAfterTheLastAccountUnderTheDoctorsParent()
+        Dim main = SignedInMain()
+        ' The doctors' parent (number P) already holds an account numbered P & "0" & P (parent "12": "12012"); the next
+        ' doctor's account follows it ("12013").
+        Dim parent = CLng(SalesJobTests.Scalar("SELECT TOP (1) TreeID_HospitalDoctor FROM dbo.TblTreeStatic"))
+        Dim parentNum = CStr(SalesJobTests.Scalar("SELECT TreeNum FROM dbo.TblTree WHERE TreeID=@p0", parent)).Trim()
+        Dim last = parentNum & "0" & parentNum
+        SalesJobTests.Scalar("INSERT dbo.TblTree (TreeParentID, TreeLevel, TreeNum, TreeName, TreeType, MelsavelFirstMa, MelsavelFirstDa, HideTree, TreeCurrID, TreeCostID) " &
+                             "SELECT TreeID, TreeLevel + 1, @p1, N'Doctors before', TreeType, 0, 0, 0, TreeCurrID, 0 FROM dbo.TblTree WHERE TreeID=@p0", parent, last)
+        Dim card = Open(Of FrmDoctor)(main, "BarHospitalDoctor")
+        Try
+            Field(card, "DocName").Text = "Dr. Sami Numbered"
+            Field(card, "takhasos").Text = "Cardiology"
+            Assert.Contains("تم حفظ الحسابات  بنجاح", Click(card, "BtnSave"))
+            Assert.Equal((CLng(last) + 1).ToString(), CStr(SalesJobTests.Scalar("SELECT TreeNum FROM dbo.TblTree WHERE TreeParentID=@p0 AND TreeName=N'Dr. Sami Numbered'", parent)))
+        Finally
+            card.Close()
+            SalesJobTests.Scalar("DELETE dbo.TblTree WHERE TreeParentID=@p0 AND TreeNum=@p1", parent, last)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RoomsScreenMakesARoomThatItsListShowsWithBedsAndPrice()
         Dim main = SignedInMain()
         Dim rooms = Open(Of FrmRoom)(main, "BarHospitalRooms")
