@@ -221,7 +221,7 @@ Partial Public Class FrmSickFatora
             End If
         End If
 
-        Dim frmsadad As New FrmSadad
+        Using frmsadad As New FrmSadad
         frmsadad.HospitalEscapeCancels = True
         frmsadad.CurrFatoraTotal.Text = OBJ.ToDec(total.Text, "n3")
         frmsadad.CurrFatoraAlkhasm.Text = OBJ.ToDec(alkhasm.Text, "n3")
@@ -320,6 +320,7 @@ Partial Public Class FrmSickFatora
         ' Paid becomes the cash plus card sum. Example: cash 50 and card 100 gives 150.
         total_almadfo.Text = OBJ.ToDec(cashAmount + cardAmount, "n3")
         Return True
+        End Using
     End Function
 
     ''' <summary>
