@@ -83,6 +83,8 @@ Public Class FrmSilaReminderToast
                 OrElse Not SilaReminderService.CanReadPersonal(ConnectionString, _current.ReminderID, VelratoWorkspaceAuthorizationService.CurrentUserNumber()))
             If _queue.Count = 0 Then
                 _current = Nothing
+                _shownCount = 0
+                _totalCount = 0
                 Hide()
                 Return
             End If
