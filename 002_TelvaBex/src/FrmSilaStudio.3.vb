@@ -156,6 +156,9 @@ Partial Public Class FrmSilaStudio
             Status(ResultSummaryText())
         Catch ex As OperationCanceledException
         Catch ex As ObjectDisposedException
+        Catch ex As Exception
+            VelratoFailureDiagnostics.Capture(ex, "SilaStudio.Reconcile", "", Nothing)
+            If Not IsDisposed Then Status(FriendlyError(ex))
         End Try
     End Sub
 
