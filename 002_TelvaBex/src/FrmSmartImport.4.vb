@@ -10,6 +10,9 @@ Imports DevExpress.XtraGrid.Views.Grid
 Partial Public Class FrmSmartImport
     Inherits DevExpress.XtraEditors.XtraForm
 
+    ' Set while a sheet switch loads, so LoadCells clears the existing rows only once the load is accepted.
+    Private _replaceOnLoad As Boolean
+
     Private Sub OpenFile(filePath As String)
         Try
             _sheets = SilaImportFileReader.ReadWorkbook(filePath)
@@ -81,8 +84,12 @@ Partial Public Class FrmSmartImport
                                "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
             Return
         End If
-        _engine.ClearAll()
-        LoadCells(chosen.Cells, Path.GetFileName(_sourceFile) & " - " & chosen.Name, chosen.SkipRows, chosen.Fingerprint)
+        _replaceOnLoad = True
+        Try
+            LoadCells(chosen.Cells, Path.GetFileName(_sourceFile) & " - " & chosen.Name, chosen.SkipRows, chosen.Fingerprint)
+        Finally
+            _replaceOnLoad = False
+        End Try
     End Sub
 
     Private Sub GridControl1_DragEnter(sender As Object, e As DragEventArgs) Handles GridControl1.DragEnter
@@ -113,6 +120,7 @@ Partial Public Class FrmSmartImport
             If Not ShowMapping(plan) Then Return
         End If
 
+        If _replaceOnLoad Then _engine.ClearAll()
         ' Kept so BtnMapping can re-run the mapping on the same source.
         _lastPlan = plan
         AutoShowGroupsFor(plan.Detection.Map.Values)
