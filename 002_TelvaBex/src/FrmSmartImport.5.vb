@@ -212,8 +212,8 @@ Partial Public Class FrmSmartImport
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
         ' Nothing is printed while busy or when the book has no rows.
         If _busy OrElse _engine.Summarize().Total = 0 Then Return
-        Dim ps As New DevExpress.XtraPrinting.PrintingSystem()
-        Dim link As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+        Using ps As New DevExpress.XtraPrinting.PrintingSystem()
+        Using link As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
         ps.Links.Add(link)
         link.Component = GridControl1
         SilaGridPrint.PrepareRightToLeft(link)
@@ -229,7 +229,10 @@ Partial Public Class FrmSmartImport
             .HesabNum = ""
             .reciver_number = ""
             .ShowDialog()
+            .docViewer.DocumentSource = Nothing
         End With
+        End Using
+        End Using
         ' Written after the preview dialog closes, whether or not anything was actually printed.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Text & " ]  عند الساعة: " & Now & " ")
     End Sub
