@@ -331,12 +331,16 @@ Public Class FrmSubLedgerParties
             XtraMessageBox.Show(Me, "عذرأ... ليـس لديك الصلاحيـات الازمـة!", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
-        Using form As New FrmParty()
-            form.OpenForAccount(treeID)
-            form.MinimizeBox = False
-            form.ShowDialog(Me)
-        End Using
-        ReloadParties(treeID)
+        Try
+            Using form As New FrmParty()
+                form.OpenForAccount(treeID)
+                form.MinimizeBox = False
+                form.ShowDialog(Me)
+            End Using
+            ReloadParties(treeID)
+        Catch ex As Exception
+            ShowError(ex)
+        End Try
     End Sub
 
     Private Sub GridDoubleClick(sender As Object, e As EventArgs) Handles View.DoubleClick
