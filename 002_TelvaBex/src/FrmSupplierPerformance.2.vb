@@ -139,8 +139,8 @@ Partial Public Class FrmSupplierPerformance
             Exit Sub
         End If
         Try
-            Dim ps As New DevExpress.XtraPrinting.PrintingSystem()
-            Dim link As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+            Using ps As New DevExpress.XtraPrinting.PrintingSystem()
+            Using link As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(link)
             link.Component = Grid
             link.RightToLeftLayout = True
@@ -157,6 +157,8 @@ Partial Public Class FrmSupplierPerformance
                 documentViewer.ShowDialog(Me)
             End Using
             SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ] عند الساعة: " & Now & " ")
+            End Using
+            End Using
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmSupplierPerformance.PrintClick", ex.Message)
         End Try
