@@ -312,6 +312,10 @@ Partial Public Class FrmSystemAlertsCenter
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Dim printingSystem = link.PrintingSystem
+        link.Dispose()
+        If printingSystem IsNot Nothing Then printingSystem.Dispose()
 
         ' A failure to write history must not turn a completed print into an error.
         Try
