@@ -207,8 +207,8 @@ Partial Public Class FrmSystemAlertsCenter
 
     Private Async Sub FrmSystemAlertsCenter_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.F11 OrElse e.KeyCode = Keys.F5 Then
-            Await RefreshAlertsAsync(userAction:=True)
             e.Handled = True
+            Await RefreshAlertsAsync(userAction:=True)
         ElseIf e.KeyCode = Keys.F12 Then
             BtnPrint_Click(Nothing, Nothing)
             e.Handled = True
