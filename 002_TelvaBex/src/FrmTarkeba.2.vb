@@ -275,6 +275,7 @@ Partial Public Class FrmTarkeba
             ' copied in before saving.
             For i As Integer = 0 To GridDt_1.Rows.Count - 1
 
+                If GridDt_1.Rows(i).RowState = DataRowState.Deleted Then Continue For
                 GridDt_1.Rows(i)("MontajKmia") = OBJ.ToDec(MontajKmia.Text)
                 GridDt_1.Rows(i)("MontajUnitID") = OBJ.ToDec(MontajUnitID.Text)
 

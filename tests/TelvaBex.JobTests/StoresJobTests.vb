@@ -480,6 +480,30 @@ Public Class StoresJobTests
     End Sub
 
     <Fact>
+    Public Sub ManufacturingTemplateSavedAfterAComponentLineIsDeletedOnTheGridKeepsTheOtherLine()
+        Dim main = SignedInMain()
+        Dim screen As FrmTarkeba = Nothing
+        Try
+            screen = Template(main, "Corner shelf 40cm", "6221000000965", {({"Pine board 1m", "30", "6221000000972", "2"}), ({"Shelf bracket", "5", "6221000000989", "4"})})
+            Dim lines = CType(Member(screen, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim reload = Sub()
+                             Click(screen, "BtnNew")
+                             Press(screen, "MontajName", Keys.Enter, pick:=Function(box) Pick(box, "Corner shelf 40cm"), done:=Function() Field(screen, "MontajID").Text <> "")
+                         End Sub
+            ' Loaded back, the bracket line deleted on the grid itself (as the grid's own Ctrl+Del does) and saved again: the
+            ' board line stays, alone.
+            reload()
+            lines.DeleteRow(1)
+            Assert.Contains("تأكيد تعديل", Click(screen, "BtnSave"))
+            reload()
+            Assert.Equal({"Pine board 1m"}, Enumerable.Range(0, lines.RowCount).Select(Function(r) Convert.ToString(lines.GetRowCellValue(r, "ItemName"))))
+        Finally
+            If screen IsNot Nothing Then screen.Close()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ManufacturingTemplateCostFollowsATypedQuantityAndKeepsAnExpenseLineTypedInItsEditor()
         Dim main = SignedInMain()
         Dim screen As FrmTarkeba = Nothing
