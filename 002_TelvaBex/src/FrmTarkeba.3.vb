@@ -192,6 +192,8 @@ Partial Public Class FrmTarkeba
             Exit Sub
         End If
 
+        Dim ps As DevExpress.XtraPrinting.PrintingSystem = Nothing
+        Dim pcl As DevExpress.XtraPrinting.PrintableComponentLink = Nothing
         Try
             ' The open cell edit and current row are committed so the printout and totals include
             ' them.
@@ -201,8 +203,8 @@ Partial Public Class FrmTarkeba
 
             ' Cost totals are printed only when the cost column is visible, matching the grid.
             Dim includeCosts As Boolean = colTarkebaItemCost.Visible
-            Dim ps As New DevExpress.XtraPrinting.PrintingSystem
-            Dim pcl As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
+            ps = New DevExpress.XtraPrinting.PrintingSystem
+            pcl = New DevExpress.XtraPrinting.PrintableComponentLink(ps)
             ps.Links.Add(pcl)
             pcl.Component = GridControl1
             SilaGridPrint.PrepareRightToLeft(pcl)
@@ -242,6 +244,9 @@ Partial Public Class FrmTarkeba
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.",
             ex, "FrmTarkeba.Btn_print_template_Click", Me, ex.Message, MessageBoxIcon.Exclamation, "")
+        Finally
+            If pcl IsNot Nothing Then pcl.Dispose()
+            If ps IsNot Nothing Then ps.Dispose()
         End Try
 
     End Sub
