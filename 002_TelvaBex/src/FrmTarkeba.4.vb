@@ -226,7 +226,7 @@ Partial Public Class FrmTarkeba
                 Dim ItemID As Object = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colItemID))
                 Dim UnitName As Object = GridView1.GetFocusedRowCellDisplayText(colUnitName)
                 If ItemID = 0 Then Exit Sub
-                Dim frm = New FrmSearch()
+                Using frm As New FrmSearch()
 
                 ' The price is UnitSar times the currency rate. The LEFT JOIN gives a null price
                 ' when the item has no currency.
@@ -251,6 +251,7 @@ Partial Public Class FrmTarkeba
                 ' False is passed because the unit changed, not the entered quantity.
                 RecalculateComponentRowAndTotals(componentRow, False)
                 FocusComponentQuantityDeferred(componentRow)
+                End Using
             End If
         End If
     End Sub
@@ -364,7 +365,7 @@ Partial Public Class FrmTarkeba
         End If
 
         Dim ItemID As Object = OBJ.ToDec(MontajID.Text)
-        Dim frm = New FrmSearch()
+        Using frm As New FrmSearch()
         Dim dt As String = "SELECT UnitID AS i, UnitID AS no, UnitName AS name, UnitKmia AS Col5, (UnitSar * d.CurrSarf) AS Col6 FROM TblUnity a  JOIN TblItem b On a.ItemID=b.ItemID LEFT JOIN TblCurrency d ON b.ItemCurrID = d.CurrID WHERE a.ItemID=" & ItemID
         frm.Query = dt
         frm.GridView1.Columns.ColumnByName("colName").Caption = "الوحدة"
@@ -385,6 +386,7 @@ Partial Public Class FrmTarkeba
         ' quantity text was already 1.0000 and no TextChanged fired at all.
         MontajKmia.Text = "1.0000"
         montaj_ItemKmia_TextChanged(Nothing, Nothing)
+        End Using
     End Sub
 
     Private Sub UnitName_KeyDown(sender As Object, e As KeyEventArgs) Handles MontajUnitName.KeyDown
