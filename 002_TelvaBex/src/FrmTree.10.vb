@@ -139,8 +139,11 @@ Partial Public Class FrmTree
         ' matches the settlement handler.
         If e.KeyCode = Keys.Enter And TreeParentName.Text.Trim() = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             TreeParentName_ButtonClick(Nothing, Nothing)
-        ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If TreeParentName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then TreeParentName.Text = ""
+        ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso TreeParentName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+            TreeParentID.Text = 0
+            TreeParentNum.Text = ""
+            TreeParentLevel.Text = ""
+            TreeParentName.Text = ""
         End If
     End Sub
 
