@@ -98,7 +98,7 @@ Partial Public Class FrmTree
                 Tdt = OBJ.GetDataTable("SELECT * FROM TblTree WHERE TreeID=" & NewItem)
                 ' A non-zero parent ID whose row no longer exists stops the load. A zero parent ID
                 ' means a top-level account and continues with the parent fields cleared.
-                If NewItem <> 0 AndAlso Not IsNothing(Tdt) AndAlso Tdt.Rows.Count = 0 Then Exit Sub
+                If NewItem <> 0 AndAlso Not IsNothing(Tdt) AndAlso Tdt.Rows.Count = 0 Then SkipEvent = False : Exit Sub
                 ' Double-clicking the account that is already loaded, while the parent name is
                 ' editable, turns it into the parent of a new account. Its values move into the
                 ' parent fields and the account fields are cleared ready for the new entry.
