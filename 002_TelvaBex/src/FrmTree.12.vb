@@ -350,6 +350,7 @@ Partial Public Class FrmTree
             TreeCurrID.Text = FRM.ReturnedNo
             TreeCurrName.Text = FRM.ReturnedName
         End If
+        FRM.Dispose()
     End Sub
 
     Private Sub CurrName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCurrName.KeyDown
