@@ -27,7 +27,7 @@ Partial Public Class FrmTree
         Dim Trg As DevExpress.XtraEditors.ComboBoxEdit
         Trg = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
         If Not IsNothing(Trg) Then
-            Dim F As New FrmSearch()
+            Using F As New FrmSearch()
             ' Trg.Name is used as the TblTree column name, so each control handled here must be
             ' named exactly after its column. Suggestions come only from accounts under the
             ' current TreeParentID.
@@ -38,6 +38,7 @@ Partial Public Class FrmTree
                 Trg.Text = F.ReturnedName
                 Trg.Select()
             End If
+            End Using
         End If
     End Sub
     Private Sub TreeNat_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeNat.KeyDown, TreeLocation.KeyDown, TreeCity.KeyDown, TreeIdType.KeyDown, TreeGroup.KeyDown
