@@ -218,7 +218,8 @@ Partial Public Class FrmTree
             If XtraMessageBox.Show("سيتم إعادة ترقيم حسابات الحساب الرئيسي [ " & parentNumber & " - " & parentName & " ]." & vbCrLf & "عدد الحسابات: " & childCount & vbCrLf & "النطاق: " & firstNumber.ToString() & " إلى " & lastNumber.ToString() & vbCrLf & "هل تريد المتابعة؟", "تأكيد إعادة الترقيم", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                 updateError = ""
                 ' The date and time are taken once so the edit stamp matches every updated row.
-                If Not TryExecuteTreeRenumberUpdate(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(parentId), parentNumber, firstNumber, lastNumber, childCount, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)), Now.Date, Now.ToString("HH:mm:ss"), updateError, 5000) Then
+                Dim editStamp As DateTime = Now
+                If Not TryExecuteTreeRenumberUpdate(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(parentId), parentNumber, firstNumber, lastNumber, childCount, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)), editStamp.Date, editStamp.ToString("HH:mm:ss"), updateError, 5000) Then
                     XtraMessageBox.Show("لم تتم إعادة ترقيم الحسابات." & vbCrLf & updateError, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                     Return
                 End If
