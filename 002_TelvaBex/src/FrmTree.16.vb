@@ -88,6 +88,9 @@ Partial Public Class FrmTree
 		Dim chartPrintSystem As PrintingSystem = Nothing
 		Dim chartPrintLink As LinkBase = Nothing
 		Dim chartScopedPrintReturned = False
+		Dim chartPrintTable As New DevExpress.XtraTreeList.TreeList()
+		Dim chartPrintEditor As New RepositoryItemTextEdit() With {.NullText = ""}
+		Dim chartPrintMemoEditor As New RepositoryItemMemoEdit() With {.NullText = "", .WordWrap = True}
 
 		Try
 			Dim printTitle As String = "دليل الحسابات"
@@ -116,9 +119,6 @@ Partial Public Class FrmTree
 				CollectExpandedChartNodes(TreeList1.Nodes, expandedChartTreeIds)
 			End If
 			Using chartPrintStream As New System.IO.MemoryStream()
-				Using chartPrintTable As New DevExpress.XtraTreeList.TreeList()
-					Using chartPrintEditor As New RepositoryItemTextEdit() With {.NullText = ""}
-						Using chartPrintMemoEditor As New RepositoryItemMemoEdit() With {.NullText = "", .WordWrap = True}
 							' The layout is saved before the columns are copied. It is restored at
 							' position 0 only after the data is bound.
 							TreeList1.SaveLayoutToStream(chartPrintStream)
@@ -251,6 +251,14 @@ Partial Public Class FrmTree
 							End If
 
 							chartPrintSystem.Links.Add(chartPrintLink)
+							' The printable tree and its editors live as long as the link, so the
+							' preview can rebuild the pages after settings change.
+							AddHandler chartPrintLink.Disposed,
+								Sub(disposedSender As Object, disposedArgs As EventArgs)
+									chartPrintTable.Dispose()
+									chartPrintEditor.Dispose()
+									chartPrintMemoEditor.Dispose()
+								End Sub
 							chartPrintSystem.ExportOptions.PrintPreview.DefaultFileName = printTitle
 							If chartPrintServiceScope IsNot Nothing AndAlso Not chartPrintServiceScope.IsAvailable Then chartPrintServiceScope = Nothing
 							chartScopedPrint = New ChartScopedPrintDocument(chartPrintLink, printTitle,
@@ -263,9 +271,6 @@ Partial Public Class FrmTree
 							chartScopedPrintReturned = True
 
 							Return chartScopedPrint
-						End Using
-					End Using
-				End Using
 			End Using
 		Catch ex As Exception
 			VelratoFailureDiagnostics.Capture(ex, "AccountCard.ScopedPrint", "", Nothing)
@@ -281,6 +286,9 @@ Partial Public Class FrmTree
 					chartPrintSystem?.Dispose()
 					chartPrintSource.Dispose()
 				End If
+				chartPrintTable.Dispose()
+				chartPrintEditor.Dispose()
+				chartPrintMemoEditor.Dispose()
 			End If
 		End Try
 	End Function
