@@ -22,7 +22,7 @@ Partial Public Class FrmTreeHaraka
                 Return
             End If
 
-            Dim frm As New FrmSearchReport
+            Using frm As New FrmSearchReport
             frm.TreeID.Text = TreeID.Text
             frm.SelectedTreeParentID = SelectedTreeParentID
             If Not _canChooseGeneralAccount Then
@@ -218,6 +218,7 @@ Partial Public Class FrmTreeHaraka
                     FrmReport.ShowDialog()
                 End If
             End If
+            End Using
 
         End If
     End Sub
