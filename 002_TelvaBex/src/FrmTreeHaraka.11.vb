@@ -39,7 +39,7 @@ Partial Public Class FrmTreeHaraka
         ' Each row's statement result is appended here. A non-empty ERR after the loop means at
         ' least one row failed, while rows sent before it stay updated.
         ERR = ""
-        For I As Integer = 0 To GridView1.RowCount
+        For I As Integer = 0 To GridView1.RowCount - 1
             ' Values are read from the display text and parsed back to numbers, so the parse
             ' depends on how these columns are formatted.
             Dim DocumentID = OBJ.ToDec(GridView1.GetRowCellDisplayText(I, colDocumentID.FieldName), Nothing)
