@@ -72,9 +72,9 @@ Partial Public Class FrmTreeHaraka
             If OBJ.ToDec(GarmetraAmalID.Text) = 0 Then
                 ' With no account, cost centre, project or active party chosen, and a scope that
                 ' allows it, the form is reset instead of running an unbounded statement. Exit
-                ' Function still runs the Finally block.
+                ' Try still runs the Finally block and re-enables the buttons.
                 If OBJ.ToDec(TreeID.Text) = 0 And OBJ.ToDec(TreeCostID.Text) = 0 AndAlso SilaDimensionTags.ToId(ProjectID.Text) = 0 AndAlso
-                   (Not VelratoPartyLinkService.Active() OrElse SilaDimensionTags.ToId(PartyID.Text) = 0) AndAlso (_canChooseGeneralAccount OrElse Not _openingStatementScope.HasScope) Then BtnNew_Click(Nothing, Nothing) : Exit Function
+                   (Not VelratoPartyLinkService.Active() OrElse SilaDimensionTags.ToId(PartyID.Text) = 0) AndAlso (_canChooseGeneralAccount OrElse Not _openingStatementScope.HasScope) Then BtnNew_Click(Nothing, Nothing) : Exit Try
                 If OBJ.ToDec(TreeID.Text) <> 0 Then
                     ' =============================== تحديد المستوي اذا كان في مجموعة او بند فرعي =========================
                     Dim nodeData = Await OBJ.GetDataTableAsync("SELECT TreeLevel, CASE WHEN TreeID NOT IN (SELECT TreeParentID FROM TblTree) THEN 1 ELSE 0 END AS IsLeaf FROM TblTree WHERE TreeID=" & OBJ.ToDec(TreeID.Text))
@@ -88,11 +88,11 @@ Partial Public Class FrmTreeHaraka
                     Else
                         ' مجموعة أو حساب رئيسي -> وسع النطاق مع سلف Par
                         Dim treeStringField As Object = "TreeID_" & OBJ.ToDec(TreeParentLevel.Text)
-                        ' When no parent level is set, the node's own TreeLevel is written back
+                        ' When no parent level is set, the node's own TreeLevel is read
                         ' and the next level's column is used. For example, level 2 gives
                         ' TreeID_3, and level 0 falls back to plain TreeID.
                         If OBJ.ToDec(TreeParentLevel.Text) = 0 Then
-                            TreeParentLevel.Text = OBJ.ToDec(If(nodeRow IsNot Nothing, nodeRow("TreeLevel"), "")) : treeStringField = "TreeID_" & (OBJ.ToDec(TreeParentLevel.Text) + 1) : If OBJ.ToDec(TreeParentLevel.Text) = 0 Then treeStringField = "TreeID"
+                            Dim nodeLevel = OBJ.ToDec(If(nodeRow IsNot Nothing, nodeRow("TreeLevel"), "")) : treeStringField = "TreeID_" & (nodeLevel + 1) : If nodeLevel = 0 Then treeStringField = "TreeID"
                         End If
                         ' This replaces, rather than appends to, any earlier condition. It selects
                         ' every account whose ancestor column at that level is the chosen group.
@@ -131,7 +131,7 @@ Partial Public Class FrmTreeHaraka
             WhereTempCondition = WhereTempCondition & StatementScopeQaidConstraint("b.TreeID", "b.GarmetraAmalID")
             ' فلتر من / إلى على حقل QaidID: إذا تم تحديد كلا الطرفين نجعلهما نطاقاً،
             ' أو طرفاً واحداً (> فقط أو < فقط) حسب ما وُضع في الحقلَين.
-            If FromDate.EditValue <> Nothing And ToDate.EditValue <> Nothing Then StrCondition = StrCondition & " AND a.DocumentDate BETWEEN '" & Format(FromDate.EditValue, "yyyy-MM-dd") & "' AND '" & StatementEndDateText() & "' "
+            If FromDate.EditValue <> Nothing And ToDate.EditValue <> Nothing And OBJ.ToDec(FromQaidID.Text) = 0 And OBJ.ToDec(ToQaidID.Text) = 0 Then StrCondition = StrCondition & " AND a.DocumentDate BETWEEN '" & Format(FromDate.EditValue, "yyyy-MM-dd") & "' AND '" & StatementEndDateText() & "' "
             ' Any voucher number clears both date editors, so the opening balance below is
             ' measured by voucher number instead of by date. When both numbers are set, the lower
             ' bound is also added again in the next block.
@@ -567,7 +567,7 @@ Partial Public Class FrmTreeHaraka
                 hospColumns <> HospitalColumns OrElse
                 Not String.Equals(statementAuthorityIdentity, SilaAccountStatementQueryScope.CurrentAuthorityIdentity(), StringComparison.Ordinal) OrElse
                 Not String.Equals(NativeConditionDetailsBranch, VelratoBranchScope.SelectedDocumentCondition("b.BranchID", BranchID.Text), StringComparison.Ordinal) Then
-                GridControl1.DataSource = Nothing : _scopedFinalBalanceSql = "" : _scopedFinalCurrenciesSql = "" : Exit Function
+                GridControl1.DataSource = Nothing : _scopedFinalBalanceSql = "" : _scopedFinalCurrenciesSql = "" : Exit Try
             End If
             _statementFullBalanceAvailable = statementTotals.IsComplete
             _statementCompleteBranchText = SilaScopedAccountBalance.PrintBranchName(statementScope)

@@ -335,6 +335,33 @@ Public Class AccountsJobTests
                                                               End Sub)
     End Sub
     <Fact>
+    Public Sub VoucherNumberRangeListsItsVoucherWhateverDatesAreLeftInTheStatement()
+        SignedInCompany.Ensure()
+        Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+                                                                  Using main As New FrmMain()
+                                                                      Noting(main, AddressOf main.Show)
+                                                                      Dim receipt = Voucher(main, "BarEsalQabd", "1111", "4211", "75", "Key deposit")
+                                                                      ClosingBoxes(AddressOf Ribbon(main, "BarTreeHarakaKhazena").PerformClick)
+                                                                      Dim statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                                                                      Dim T = Function(name As String) statement.Controls.Find(name, True).Single()
+                                                                      Try
+                                                                          Boxes(Sub() Press(T("TreeName"), Keys.Enter), "1111")
+                                                                          Dim lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Dim qaid = Convert.ToString(lines.GetRowCellValue(Rows(lines, "DocumentNo", receipt).Single(), "QaidID"))
+                                                                          ' The dates are left on last month while the receipt's voucher number is typed: the number chooses the lines.
+                                                                          CType(T("FromDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddMonths(-1)
+                                                                          CType(T("ToDate"), DevExpress.XtraEditors.DateEdit).DateTime = Today.AddMonths(-1)
+                                                                          T("FromQaidID").Text = qaid
+                                                                          T("ToQaidID").Text = qaid
+                                                                          lines = Shown(statement, "BtnSearch", "GridView1")
+                                                                          Assert.Equal(75D, CDec(lines.GetRowCellValue(Rows(lines, "DocumentNo", receipt).Single(), "ma")))
+                                                                      Finally
+                                                                          Boxes(AddressOf statement.Close)
+                                                                      End Try
+                                                                  End Using
+                                                              End Sub)
+    End Sub
+    <Fact>
     Public Sub DepreciationRunOfAFixedAssetPostsItsEntry()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
