@@ -285,9 +285,8 @@ Partial Public Class FrmTreeHaraka
                 frmOpen.TempCurrSarf = 0
                 frmOpen.TempTreeID = TreeID.Text
                 frmOpen.TempAlqema = OBJ.ToDec(0, "n3")
-                ' For a name such as "1203 - Name", only the text between the first and second "-"
-                ' goes into the note.
-                frmOpen.TempNote = "استلام مبلغ من " & (If(TreeName.Text.Contains("-"), TreeName.Text.Split("-")(1).Trim(), TreeName.Text.Trim()))
+                ' For a name such as "1203 - Name", the text after the first "-" goes into the note.
+                frmOpen.TempNote = "استلام مبلغ من " & (If(TreeName.Text.Contains("-"), TreeName.Text.Substring(TreeName.Text.IndexOf("-"c) + 1).Trim(), TreeName.Text.Trim()))
                 frmOpen.ShowDialog(Me)
             ElseIf frm.ResponseButton = "Btn2" Then  'دفع
                 If Not IsNothing(UserDr) Then
@@ -306,7 +305,7 @@ Partial Public Class FrmTreeHaraka
                 frmOpen.TempCurrSarf = 0
                 frmOpen.TempTreeID = TreeID.Text
                 frmOpen.TempAlqema = OBJ.ToDec(0, "n3")
-                frmOpen.TempNote = "دفـع مبلغ إلى " & (If(TreeName.Text.Contains("-"), TreeName.Text.Split("-")(1).Trim(), TreeName.Text.Trim()))
+                frmOpen.TempNote = "دفـع مبلغ إلى " & (If(TreeName.Text.Contains("-"), TreeName.Text.Substring(TreeName.Text.IndexOf("-"c) + 1).Trim(), TreeName.Text.Trim()))
                 frmOpen.ShowDialog(Me)
             End If
             ' The grid is refreshed after any choice, including cancel.

@@ -41,7 +41,7 @@ Partial Public Class FrmTreeHaraka
             Try
                 ' Keeps the text after the first dash, e.g. "120 - Alpha" gives "Alpha". A name
                 ' without a dash is used whole.
-                Titel = If(TreeName.Text.Contains("-"), TreeName.Text.Split("-")(1).Trim(), TreeName.Text.Trim())
+                Titel = If(TreeName.Text.Contains("-"), TreeName.Text.Substring(TreeName.Text.IndexOf("-"c) + 1).Trim(), TreeName.Text.Trim())
             Catch
             End Try
             Dim name_com As String = OBJ.GetValue("SELECT TOP(1) ComTamenName FROM TblCompany WHERE TreeID=" & OBJ.ToDec(TreeID.Text), "ComTamenName")
