@@ -280,13 +280,20 @@ Partial Public Class FrmTreeMelsavel
         ' thrown in CreateScopedBalancePrintLink.
         If Not BalanceOutputIsCurrent() Then Return
         Dim printableComponentLink1 = CreateScopedBalancePrintLink()
-        FrmReport.docViewer.DocumentSource = printableComponentLink1
-        FrmReport.docViewer.Refresh()
-        FrmReport.DocumentTitel = Me.Text
-        FrmReport.DocumentNo = ""
-        FrmReport.HesabNum = ""
-        FrmReport.reciver_number = ""
-        FrmReport.ShowDialog()
+        Try
+            FrmReport.docViewer.DocumentSource = printableComponentLink1
+            FrmReport.docViewer.Refresh()
+            FrmReport.DocumentTitel = Me.Text
+            FrmReport.DocumentNo = ""
+            FrmReport.HesabNum = ""
+            FrmReport.reciver_number = ""
+            FrmReport.ShowDialog()
+        Finally
+            FrmReport.docViewer.DocumentSource = Nothing
+            Dim ps = printableComponentLink1.PrintingSystemBase
+            printableComponentLink1.Dispose()
+            If ps IsNot Nothing Then ps.Dispose()
+        End Try
         ' The print is logged after the preview closes, together with the scope caption of the
         ' search.
         TelvaBexModule.SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ] ضمن [ " & _balanceScopeCaption & " ]")
