@@ -44,19 +44,22 @@ Partial Public Class FrmTreeMelsavel
             Exit Sub
         End If
 
-        Dim reviewForm As New FrmMultiLineInputBox
-        reviewForm.Text = "مراجعة رسالة SMS"
-        reviewForm.LblText.Text = "الـرجـاء مراجعة أو تعديل نص الرسالة..."
-        reviewForm.TempReturnedText = GetLastMelsavelSmsTemplate()
-        reviewForm.ShowDialog()
+        Dim returnedText As String
+        Using reviewForm As New FrmMultiLineInputBox
+            reviewForm.Text = "مراجعة رسالة SMS"
+            reviewForm.LblText.Text = "الـرجـاء مراجعة أو تعديل نص الرسالة..."
+            reviewForm.TempReturnedText = GetLastMelsavelSmsTemplate()
+            reviewForm.ShowDialog()
+            returnedText = reviewForm.TempReturnedText
+        End Using
 
         ' The dialog's literal "Cancel" text means the user cancelled.
-        If reviewForm.TempReturnedText = "Cancel" Then
+        If returnedText = "Cancel" Then
             Exit Sub
         End If
 
         ' Nothing becomes "" so the empty check covers both.
-        Dim smsTemplate = If(reviewForm.TempReturnedText, "").Trim
+        Dim smsTemplate = If(returnedText, "").Trim
         If smsTemplate = "" Then
             XtraMessageBox.Show("لا يمكن إرسال رسالة بدون نص", "إرسال الرسائل", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
