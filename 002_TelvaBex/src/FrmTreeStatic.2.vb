@@ -82,7 +82,7 @@ Partial Public Class FrmTreeStatic
             End If
         End If
         If Not IsNothing(TreeID) Then
-            Dim SearchTree As New FrmSearchTree
+            Using SearchTree As New FrmSearchTree
             ' The condition TreeID=TreeID matches every account with a TreeID, so the dialog lists
             ' the whole tree. TreeParentName falls back to the account's own name when it has no
             ' parent.
@@ -101,6 +101,7 @@ Partial Public Class FrmTreeStatic
                 TreeID.Text = SearchTree.TreeID
                 TreeName.Text = SearchTree.TreeName
             End If
+            End Using
         End If
     End Sub
     Private Sub TreeName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeName_Customer.KeyDown, TreeName_Supplier.KeyDown, TreeName_Employee.KeyDown, TreeName_Masrof.KeyDown, TreeName_Khazena.KeyDown, TreeName_Bank.KeyDown, TreeName_TotalPay.KeyDown, TreeName_MardodPay.KeyDown, TreeName_TotalShra.KeyDown, TreeName_MardodShra.KeyDown, TreeName_AlKhasmAlMasmoh.KeyDown, TreeName_AlKhasmAlMoktasab.KeyDown, TreeName_MakhzonFirst.KeyDown, TreeName_Alrebah.KeyDown, TreeName_AjezFaied.KeyDown, TreeName_EradKhazena.KeyDown, TreeName_Mandob.KeyDown, TreeName_MandobMasrof.KeyDown, TreeName_Makhzon.KeyDown, TreeName_CostSale.KeyDown, TreeName_AjezFaiedStore.KeyDown, TreeName_AlKhasmAlMoktasab1.KeyDown, TreeName_MawadCost.KeyDown, TreeName_TahtAltashgelCost.KeyDown, TreeName_AlmohamalaCost.KeyDown, TreeName_AlfealyaCost.KeyDown, TreeName_AlamalCost.KeyDown, TreeName_AltamCost.KeyDown, TreeName_AlmoqadaraCost.KeyDown, TreeName_CardKhazena.KeyDown, TreeName_CurrencyRebah.KeyDown, TreeName_CurrencyKhasara.KeyDown, TreeName_Moratabat.KeyDown, TreeName_EradCard.KeyDown, TreeName_CardMasrof.KeyDown, TreeName_MakhzonLast.KeyDown, TreeName_OtherDaen.KeyDown, TreeName_OtherMaden.KeyDown, TreeName_HospitalCompany.KeyDown, TreeName_HospitalDoctor.KeyDown, TreeName_HospitalEiada.KeyDown, TreeName_HospitalDoctorNisba.KeyDown, TreeName_HospitalOutsideEiada.KeyDown
