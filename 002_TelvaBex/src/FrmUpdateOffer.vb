@@ -54,6 +54,8 @@ Public Class FrmUpdateOffer
 
             StatusLabel.Text = "اضغط «حدّث الآن» للتنزيل، أو «لاحقًا» للتذكير غدًا؛ يُطبَّق التحديث عند إعادة تشغيل البرنامج."
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            StatusLabel.Text = "تعذّر عرض تفاصيل التحديث: " & ex.Message
         End Try
     End Sub
 
