@@ -473,7 +473,7 @@ Public Class FrmUser
 
     Private Sub UserName_ButtonClick(sender As Object, e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles UserName.ButtonClick
 
-        Dim Frm As New FrmSearch
+        Using Frm As New FrmSearch
         Frm.Query = "SELECT UserNo AS i, UserNo AS no, UserName AS name, (SELECT GroupName FROM TblSecurity WHERE a.GroupNo=GroupNo) AS Col5 FROM TblUser a"
         Frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الـمـسـتـخـدم"
         Frm.GridView1.Columns.ColumnByName("colCol5").Visible = True
@@ -483,6 +483,7 @@ Public Class FrmUser
         If Not Frm.ReturnedNo = Nothing Then
             LoadUserByNumber(Frm.ReturnedNo, Frm.ReturnedName)
         End If
+        End Using
 
     End Sub
 
@@ -716,7 +717,7 @@ Public Class FrmUser
             Exit Sub
         End If
 
-        Dim Frm As New FrmSearch
+        Using Frm As New FrmSearch
         Frm.Query = "SELECT GroupNo AS i, GroupNo AS no, GroupName AS name, CONVERT(nvarchar(36),PermissionInstanceID) AS Col5 FROM TblSecurity"
         Frm.GridView1.Columns.ColumnByName("colName").Caption = "الـمـجـموعـة"
         Frm.ShowDialog()
@@ -734,6 +735,7 @@ Public Class FrmUser
             GroupNo.Text = Frm.ReturnedNo
             GroupName.Text = Frm.ReturnedName
         End If
+        End Using
 
     End Sub
 
@@ -768,7 +770,7 @@ Public Class FrmUser
             Exit Sub
         End If
 
-        Dim Frm As New FrmSearchTree
+        Using Frm As New FrmSearchTree
         ' Only leaf accounts are offered: rows that are no other row's TreeParentID.
         Frm.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
         Frm.ChildOnly = False ' False = تظهر كل الاشجار الفرعية وويندوز القابضة
@@ -782,6 +784,7 @@ Public Class FrmUser
             KhazenaID.Text = Frm.TreeID
             KhazenaName.Text = Frm.TreeName
         End If
+        End Using
 
     End Sub
 
@@ -813,7 +816,7 @@ Public Class FrmUser
             Exit Sub
         End If
 
-        Dim Frm As New FrmSearchTree
+        Using Frm As New FrmSearchTree
         Frm.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
         Frm.ChildOnly = False ' False = تظهر كل الاشجار الفرعية وويندوز القابضة
         Frm.SelectedTreeCostID = CLng(TelvaBexModule.OBJ.ToDec(TreeCostID.Text, Nothing))
@@ -825,6 +828,7 @@ Public Class FrmUser
             CardKhazenaID.Text = Frm.TreeID
             CardKhazenaName.Text = Frm.TreeName
         End If
+        End Using
 
     End Sub
 
@@ -856,7 +860,7 @@ Public Class FrmUser
             Exit Sub
         End If
 
-        Dim Frm As New FrmSearch
+        Using Frm As New FrmSearch
         Frm.Query = "SELECT StoreID AS i, StoreID AS no, StoreName AS name FROM TblStore"
         Frm.GridView1.Columns.ColumnByName("colName").Caption = "اسم المخـزن"
         Frm.ShowDialog()
@@ -864,6 +868,7 @@ Public Class FrmUser
             StoreID.Text = Frm.ReturnedNo
             StoreName.Text = Frm.ReturnedName
         End If
+        End Using
 
     End Sub
 
@@ -898,7 +903,7 @@ Public Class FrmUser
         ' The cost centre picker opens only while the editor is not read-only.
         If TreeCostName.ReadOnly = False Then
 
-            Dim Frm As New FrmSearch
+            Using Frm As New FrmSearch
             Frm.Query = "SELECT TreeCostID AS i, TreeCostID AS no, TreeCostName AS name FROM TblTreeCost "
             Frm.GridView1.Columns.ColumnByName("colName").Caption = "مركز التكلفة"
             Frm.ShowDialog()
@@ -906,6 +911,7 @@ Public Class FrmUser
                 TreeCostID.Text = Frm.ReturnedNo
                 TreeCostName.Text = Frm.ReturnedName
             End If
+            End Using
 
         End If
 
@@ -1121,7 +1127,7 @@ Public Class FrmUser
         End If
 
         If GroupHospital.Visible AndAlso IsDoctor.IsOn Then
-            Dim Frm As New FrmSearch
+            Using Frm As New FrmSearch
             Frm.Query = "SELECT DocNo AS i, DocNo AS no, DocName AS name FROM TblDoctor WHERE Del<>1 ORDER BY DocNo DESC"
             Frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الـطـبـيـب"
             Frm.ShowDialog()
@@ -1129,6 +1135,7 @@ Public Class FrmUser
                 DocNo.Text = Frm.ReturnedNo
                 DocName.Text = Frm.ReturnedName
             End If
+            End Using
         End If
 
     End Sub
