@@ -141,6 +141,7 @@ Public Class FrmUserGuide
         If SearchBox.Text <> String.Empty Then
             ' Recursion runs at most once more, because the search text is then empty.
             SearchBox.Text = String.Empty
+            _searchTimer.Stop()
             BuildTree(String.Empty)
             SelectTopicNode(topic)
         End If
