@@ -180,6 +180,10 @@ Public Class FrmUserHistory
         FrmReport.HesabNum = ""
         FrmReport.reciver_number = ""
         FrmReport.ShowDialog()
+        FrmReport.docViewer.DocumentSource = Nothing
+        Dim printSystem = link.PrintingSystem
+        link.Dispose()
+        printSystem.Dispose()
         ' The print is logged after the preview dialog closes.
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now() & " ")
     End Sub
