@@ -329,10 +329,11 @@ Public Class FrmUserSecurityRoles
             FrmVelratoErrorDetails.ShowResultFailure("تم الحفظ. أعد فتح السجل لتحديث العرض.",
                 saveResult.ErrorMessage,
                 "FrmUserSecurityRoles.SaveAssignments.Refresh", Me, MessageBoxIcon.Information)
-        ElseIf secrecyNotice <> String.Empty Then
+        End If
+        If secrecyNotice <> String.Empty Then
             XtraMessageBox.Show(secrecyNotice, "سرية المستندات",
                                 MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-        Else
+        ElseIf Not saveResult.NeedsRefresh Then
             XtraMessageBox.Show("تم حفظ أدوار واستثناءات المستخدم.", "الصلاحيات",
                                 MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
