@@ -504,7 +504,7 @@ Partial Public Class FrmVelratoErrorDetails
         Try
             Dim path = Await EnsureProblemBundleAsync()
             ' Stop if the box closed while exporting. The path stays cached for a later export.
-            If _nativeDialog IsNot Nothing AndAlso _nativeDialog.IsDisposed Then Return
+            If _nativeDialog Is Nothing OrElse _nativeDialog.IsDisposed Then Return
             BtnFolder.Tag = IO.Path.GetDirectoryName(path)
             BtnFolder.Enabled = True
             BtnExport.Hint = path
