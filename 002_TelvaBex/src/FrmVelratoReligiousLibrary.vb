@@ -310,7 +310,7 @@ Partial Public Class FrmVelratoReligiousLibrary
             If _canManageCompanySettings Then
                 _runtime.SaveCompanySettings(New SilaReligiousCompanySettings With {
                     .PanelEnabled = chkCompanyPanel.Checked,
-                    .CityCode = _runtime.CompanySettings.CityCode,
+                    .CityCode = If(SilaReligiousCitySelection.SelectedCode(_companyCityItems, cmbCompanyCity.SelectedIndex), _runtime.CompanySettings.CityCode),
                     .PrayerNotifications = chkCompanyPrayer.Checked,
                     .DailyContentNotifications = chkCompanyContent.Checked,
                     .OccasionNotifications = chkCompanyOccasion.Checked,
