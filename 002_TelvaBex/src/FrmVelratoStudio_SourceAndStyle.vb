@@ -142,8 +142,8 @@ End Class
 
 Friend NotInheritable Class VelratoReportStudioColumnProbe
     ''' <summary>
-    ''' This is a process-wide cache keyed by source, table and column, with no eviction. A false
-    ''' caused by a failed connection stays cached as well.
+    ''' This is a process-wide cache keyed by source, table and column, with no eviction. A probe
+    ''' that fails with an exception returns false and is not cached.
     ''' </summary>
     Private Shared ReadOnly Found As New Dictionary(Of String, Boolean)(StringComparer.Ordinal)
 
@@ -176,7 +176,7 @@ Friend NotInheritable Class VelratoReportStudioColumnProbe
                     "@table", table, "@column", column))
             End Using
         Catch
-            resolved = False
+            Return False
         End Try
         SyncLock Found
             Found(key) = resolved
