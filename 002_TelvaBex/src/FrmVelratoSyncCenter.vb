@@ -23,14 +23,14 @@ Partial Public Class FrmSilaSyncCenter
             'The connection and the user number are read here and handed to
             'the import.
             Dim connectionString As String = String.Empty
-            ' When the connection or the user cannot be read, the import still runs, with -1 as
-            ' the user number.
+            ' When the connection or the user cannot be read, the import does not run and the
+            ' import_failed line is shown.
             Dim userNumber As Long = -1
             Try
                 connectionString = OBJ.SQLconn.ConnectionString
                 userNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             Catch
-                userNumber = -1
+                Throw
             End Try
             Dim outcome = Await SilaOfflineDeskSync.ImportAsync(connectionString, path, userNumber)
             line = outcome.Line
