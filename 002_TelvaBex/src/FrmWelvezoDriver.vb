@@ -427,6 +427,7 @@ Public Class FrmWelvezoDriver
                     If Me.FormBorderStyle = Windows.Forms.FormBorderStyle.FixedToolWindow Then
                         ReturnWelvezoDriver()
                     Else
+                        WelvezoDriverID.Text = OBJ.ToDec(GridView1.GetFocusedRowCellValue(colWelvezoDriverID))
                         WelvezoDriverID_KeyDown(Nothing, Nothing)
                     End If
                 End If
