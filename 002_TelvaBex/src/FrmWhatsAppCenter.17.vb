@@ -17,6 +17,7 @@ Partial Public Class FrmWhatsAppCenter
         Dim targetPage As Integer = Math.Max(1, pageNumber)
         _logPageSize = ReadLogPageSize()
         Dim loadCancellation As New Threading.CancellationTokenSource()
+        Dim loadToken As Threading.CancellationToken = loadCancellation.Token
         ' Swap in the new source atomically so only the newest load holds a live token; the load
         ' it replaces is cancelled.
         Dim previous = Threading.Interlocked.Exchange(_logLoadCancellation, loadCancellation)
@@ -44,7 +45,7 @@ Partial Public Class FrmWhatsAppCenter
             shouldShowFailure = Not loadCancellation.IsCancellationRequested AndAlso loadVersion = Threading.Interlocked.Read(_logLoadVersion) AndAlso Not IsDisposed AndAlso Not Disposing
         End Try
         If completed AndAlso Not loadCancellation.IsCancellationRequested AndAlso Not IsDisposed AndAlso Not Disposing Then
-            Await ApplyOnUiAsync(Sub() TryApplyLogPage(loadedPage, loadVersion, loadCancellation.Token)).ConfigureAwait(False)
+            Await ApplyOnUiAsync(Sub() TryApplyLogPage(loadedPage, loadVersion, loadToken)).ConfigureAwait(False)
         ElseIf shouldShowFailure Then
             Await ApplyOnUiAsync(Sub()
                                      ' Recheck on the UI thread, because a newer load or disposal
