@@ -238,7 +238,7 @@ Partial Class FrmWhatsAppCenter
         TxtTemplateName.TabIndex = 57
         TxtTemplateBody.TabIndex = 58
         BtnTemplateSave.TabIndex = 59
-        BtnTemplateCancel.TabIndex = 49
+        BtnTemplateCancel.TabIndex = 60
         TxtRuleSearch.TabIndex = 60
         BtnRefreshRules.TabIndex = 61
         RulesGrid.TabIndex = 62
