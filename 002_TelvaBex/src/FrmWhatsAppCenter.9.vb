@@ -306,8 +306,9 @@ Partial Public Class FrmWhatsAppCenter
         If table Is Nothing Then Return
 
         ' Single quotes are doubled so the search text cannot end the string literal inside the
-        ' RowFilter expression.
-        Dim filterText = If(searchText, String.Empty).Trim().Replace("'", "''")
+        ' RowFilter expression. LIKE wildcard and bracket characters are wrapped in brackets so
+        ' they match literally.
+        Dim filterText = String.Concat(If(searchText, String.Empty).Trim().Replace("'", "''").Select(Function(c) If("%*[]".IndexOf(c) >= 0, "[" & c & "]", c.ToString())))
         If filterText.Length = 0 Then
             table.DefaultView.RowFilter = String.Empty
             Return
