@@ -38,7 +38,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' </summary>
     Private ReadOnly _pagedProvider As ISilaWorkspacePagedModuleDashboardProvider = _provider
     ''' <summary>
-    ''' Linked into every load token. It is cancelled and disposed only in FormClosing.
+    ''' Linked into every load token. It is cancelled and disposed only in FormClosed.
     ''' </summary>
     Private _lifetimeCancellation As New CancellationTokenSource()
     Private _loadCancellation As CancellationTokenSource
@@ -536,8 +536,8 @@ Public Class FrmWorkspaceForeignCurrency
     ''' <summary>
     ''' The _closing flag makes a repeated FormClosing a no-op. Idle and reveal work is stopped
     ''' first. Both version counters are then bumped so any in-flight completion drops its result.
-    ''' The current load is cancelled before the lifetime source because that load's token is linked
-    ''' to it.
+    ''' The lifetime source, to which every load token is linked, is released in FormClosed once the
+    ''' close can no longer be cancelled.
     ''' </summary>
     Private Sub FrmWorkspaceForeignCurrency_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         If _closing Then Return
@@ -552,6 +552,9 @@ Public Class FrmWorkspaceForeignCurrency
         _dynamicRibbonManager.Dispose()
         CancelCurrentLoad()
         RemoveHandler UserLookAndFeel.Default.StyleChanged, AddressOf WorkspaceThemeChanged
+    End Sub
+
+    Private Sub FrmWorkspaceForeignCurrency_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
         CancelAndDispose(_lifetimeCancellation)
     End Sub
 
@@ -743,7 +746,7 @@ Public Class FrmWorkspaceForeignCurrency
             End If
             _dynamicRibbonManager.FailLoad(loadVersion, ex.Message)
             _referenceLoadGate.MarkFailed()
-            If _lifetimeCancellation.IsCancellationRequested OrElse IsDisposed OrElse Disposing Then Return
+            If _closing OrElse _lifetimeCancellation Is Nothing OrElse _lifetimeCancellation.IsCancellationRequested OrElse IsDisposed OrElse Disposing Then Return
             moduleDashboard.ShowError("تعذر تحميل إدارة العملات الأجنبية: " & ex.Message)
             myWork.ShowNotice("تعذر تحميل دفاتر العملات الأجنبية. " & VelratoFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
         End Try
