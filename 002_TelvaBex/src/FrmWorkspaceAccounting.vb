@@ -1056,8 +1056,9 @@ Public Class FrmWorkspaceAccounting
     End Sub
 
     Private Async Sub dashboard_MovementReloadRequested() Handles dashboard.MovementReloadRequested
+        If Not _autoLoadEligibility.LoadStarted Then Return
         BeginExplicitLoad()
-        If Not _autoLoadEligibility.LoadStarted OrElse QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard Then Return
+        If QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard Then Return
         Await RefreshMovementAsync(CreateAuthorizedDashboardContext(1))
     End Sub
 

@@ -663,9 +663,10 @@ Public Class FrmWorkspaceForeignCurrency
     End Sub
 
     Private Async Sub moduleDashboard_MovementReloadRequested() Handles moduleDashboard.MovementReloadRequested
-        BeginExplicitLoad()
         ' Movement reloads, paging and drilldown are ignored until some load has started.
-        If Not _autoLoadEligibility.LoadStarted OrElse QueueDashboardRequestUntilReady(False) Then Return
+        If Not _autoLoadEligibility.LoadStarted Then Return
+        BeginExplicitLoad()
+        If QueueDashboardRequestUntilReady(False) Then Return
         Await RefreshMovementAsync(0)
     End Sub
 

@@ -1499,8 +1499,9 @@ Public Class FrmWorkspaceInventory
 
     Private Async Sub dashboard_MovementReloadRequested() Handles dashboard.MovementReloadRequested
 
+        If Not _autoLoadEligibility.LoadStarted Then Return
         BeginExplicitLoad()
-        If Not _autoLoadEligibility.LoadStarted OrElse QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard Then Return
+        If QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard Then Return
         Await RefreshMovementAsync(1)
 
     End Sub

@@ -1342,10 +1342,11 @@ Partial Public Class FrmWorkspaceManufacturing
     End Sub
 
     Private Async Sub dashboard_MovementReloadRequested() Handles dashboard.MovementReloadRequested
-        BeginExplicitLoad()
         ' Movement reloads are ignored until a first load has started. Before readiness they are
         ' queued with a page reset.
-        If Not _autoLoadEligibility.LoadStarted OrElse QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard Then Return
+        If Not _autoLoadEligibility.LoadStarted Then Return
+        BeginExplicitLoad()
+        If QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard Then Return
         Await RefreshMovementAsync(CreateAuthorizedDashboardContext(_activeDocumentType, 1))
     End Sub
 

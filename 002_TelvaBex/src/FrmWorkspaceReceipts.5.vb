@@ -72,8 +72,9 @@ Partial Public Class FrmWorkspaceReceipts
         Await RefreshMovementAsync(CreateDashboardContext(Me._activeDocumentType, pageIndex))
     End Sub
     Private Async Sub dashboard_MovementReloadRequested() Handles dashboard.MovementReloadRequested
+        If Not Me._autoLoadEligibility.LoadStarted Then Return
         BeginExplicitLoad()
-        If Not Me._autoLoadEligibility.LoadStarted OrElse QueueDashboardRequestUntilReady(True) Then Return
+        If QueueDashboardRequestUntilReady(True) Then Return
 
         ' An active document type of zero means no document type is selected, so no movement page
         ' is requested.

@@ -128,10 +128,10 @@ Partial Public Class FrmWorkspaceSales
     End Sub
 
     Private Async Sub dashboard_MovementReloadRequested() Handles dashboard.MovementReloadRequested
-        BeginExplicitLoad()
         If Not _autoLoadEligibility.LoadStarted Then
             Return
         End If
+        BeginExplicitLoad()
         ' No movement list is loaded without an active document type.
         If QueueDashboardRequestUntilReady(True) OrElse Not _canViewDashboard OrElse _activeDocumentType = 0 Then
             Return
