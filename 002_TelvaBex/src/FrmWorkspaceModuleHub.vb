@@ -314,13 +314,11 @@ Partial Public Class FrmWorkspaceModuleHub
     End Sub
 
     Private Async Sub moduleDashboard_MovementReloadRequested() Handles moduleDashboard.MovementReloadRequested
-        ' The manual load is recorded here even when the movement reload below does not run
-        ' because no load has started yet.
-        Me.BeginExplicitLoad()
         If Not Me._autoLoadEligibility.LoadStarted Then
             Return
         End If
 
+        Me.BeginExplicitLoad()
         Await Me.RefreshMovementAsync(0)
     End Sub
 
