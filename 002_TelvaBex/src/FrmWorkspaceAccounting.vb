@@ -892,7 +892,13 @@ Public Class FrmWorkspaceAccounting
             End If
             ' The deferred refresh runs only when at least one journal book is allowed. With none,
             ' RefreshDashboardAsync would return without loading anyway.
-            If hasDeferredRequest AndAlso _allowedSheetIDs.Count > 0 Then Await RefreshDashboardAsync()
+            If hasDeferredRequest AndAlso _allowedSheetIDs.Count > 0 Then
+                Try
+                    Await RefreshDashboardAsync()
+                Catch refreshEx As Exception When Not TypeOf refreshEx Is OperationCanceledException
+                    dashboard?.ShowError(refreshEx.Message)
+                End Try
+            End If
         Catch ex As OperationCanceledException
             RetryStaleReferenceLoad()
         Catch ex As Exception

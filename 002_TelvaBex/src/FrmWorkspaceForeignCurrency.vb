@@ -735,7 +735,11 @@ Public Class FrmWorkspaceForeignCurrency
                 If resetPage Then moduleDashboard.ResetPage()
             End If
             If shouldRefresh AndAlso _canViewDashboard Then
-                Await RefreshDashboardAsync()
+                Try
+                    Await RefreshDashboardAsync()
+                Catch refreshEx As Exception When Not TypeOf refreshEx Is OperationCanceledException
+                    moduleDashboard?.ShowError(refreshEx.Message)
+                End Try
             End If
         Catch ex As OperationCanceledException
             RetryStaleReferenceLoad()

@@ -1164,7 +1164,13 @@ Partial Public Class FrmWorkspaceManufacturing
             If resetPage Then dashboard.ResetPage()
             Dim owner As FrmMain = TryCast(Me.Owner, FrmMain)
             If owner IsNot Nothing Then owner.RefreshWorkspaceShortcutMenuCandidates(Me)
-            If shouldRefreshDashboard AndAlso _canViewDashboard Then Await RefreshDashboardAsync()
+            If shouldRefreshDashboard AndAlso _canViewDashboard Then
+                Try
+                    Await RefreshDashboardAsync()
+                Catch refreshEx As Exception When Not TypeOf refreshEx Is OperationCanceledException
+                    dashboard?.ShowError(refreshEx.Message)
+                End Try
+            End If
         Catch ex As OperationCanceledException
             RetryStaleReferenceLoad()
         Catch ex As Exception

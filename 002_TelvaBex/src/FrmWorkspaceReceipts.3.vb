@@ -38,7 +38,7 @@ Partial Public Class FrmWorkspaceReceipts
         Dim definition = ModuleDefinition.Groups.
             Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing).
             SelectMany(Function(group) group.Commands).
-            FirstOrDefault(Function(command) String.Equals(If(command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name), sourceItemName, StringComparison.OrdinalIgnoreCase) OrElse
+            FirstOrDefault(Function(command) (Not String.IsNullOrEmpty(sourceItemName) AndAlso String.Equals(If(command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name), sourceItemName, StringComparison.OrdinalIgnoreCase)) OrElse
                           (command.DocumentInfo IsNot Nothing AndAlso command.DocumentInfo.DocumentType = documentType))
         If definition Is Nothing Then
             Return Nothing
@@ -285,7 +285,11 @@ Partial Public Class FrmWorkspaceReceipts
                 End If
             End If
             If consumed AndAlso _canViewDashboard Then
-                Await RefreshDashboardAsync()
+                Try
+                    Await RefreshDashboardAsync()
+                Catch refreshEx As Exception When Not TypeOf refreshEx Is OperationCanceledException
+                    dashboard?.ShowError(refreshEx.Message)
+                End Try
             End If
         Catch ex As OperationCanceledException
             RetryStaleReferenceLoad()

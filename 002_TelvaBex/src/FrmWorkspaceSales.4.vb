@@ -441,7 +441,11 @@ Partial Public Class FrmWorkspaceSales
                 End If
             End If
             If refreshNeeded AndAlso _canViewDashboard Then
-                Await RefreshDashboardAsync()
+                Try
+                    Await RefreshDashboardAsync()
+                Catch refreshEx As Exception When Not TypeOf refreshEx Is OperationCanceledException
+                    dashboard?.ShowError(refreshEx.Message)
+                End Try
             End If
         Catch ex As OperationCanceledException
             RetryStaleReferenceLoad()
