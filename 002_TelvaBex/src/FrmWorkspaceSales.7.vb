@@ -63,7 +63,7 @@ Partial Public Class FrmWorkspaceSales
         _ordersVersion += 1
         Dim version = _ordersVersion
         ' Cancels the load still running, if any, before the new token replaces it.
-        _ordersCancellation?.Cancel()
+        CancelAndDispose(_ordersCancellation)
         _ordersCancellation = New CancellationTokenSource()
         Dim token = _ordersCancellation.Token
         Dim context = ordersModule.CreateContext(_ordersModule)
