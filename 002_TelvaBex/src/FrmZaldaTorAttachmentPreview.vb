@@ -95,7 +95,11 @@ Public Class FrmZaldaTorAttachmentPreview
         If content.Length >= 2 AndAlso content(0) = 254 AndAlso content(1) = 255 Then
             Return Encoding.BigEndianUnicode.GetString(content, 2, content.Length - 2)
         End If
-        Return New UTF8Encoding(False, throwOnInvalidBytes:=True).GetString(content)
+        Try
+            Return New UTF8Encoding(False, throwOnInvalidBytes:=True).GetString(content)
+        Catch ex As DecoderFallbackException
+            Return Encoding.Default.GetString(content)
+        End Try
     End Function
 
     Private Shared Function FormatSize(bytes As Long) As String
