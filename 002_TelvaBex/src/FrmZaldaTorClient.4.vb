@@ -164,7 +164,14 @@ Partial Public Class FrmZaldaTorClient
             XtraMessageBox.Show("حجم المرفق يتجاوز 10 ميجابايت.", "مرفقات طلب الدعم", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
         End If
-        Return StageAttachmentContent(System.IO.Path.GetFileName(filePath), System.IO.File.ReadAllBytes(filePath))
+        Dim content As Byte()
+        Try
+            content = System.IO.File.ReadAllBytes(filePath)
+        Catch ex As System.IO.IOException
+            XtraMessageBox.Show("تعذر قراءة المرفق. أغلق الملف في البرنامج الآخر ثم أعد المحاولة.", "مرفقات طلب الدعم", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return False
+        End Try
+        Return StageAttachmentContent(System.IO.Path.GetFileName(filePath), content)
     End Function
 
     ' Stages one in-memory attachment (also used by the problem-report dialog).
