@@ -505,7 +505,7 @@ Partial Public Class FrmZaldaTorClient
         ' is also the only one scanned for references.
         Dim hasCurrentTrace As Boolean =
             traceFiles.Count > 0 AndAlso File.Exists(traceFiles(0)) AndAlso New FileInfo(traceFiles(0)).Length > 0
-        outcome.HasTrace = True
+        outcome.HasTrace = hasCurrentTrace
 
         Dim entries As New List(Of KeyValuePair(Of String, Byte()))
         Dim reportedNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
