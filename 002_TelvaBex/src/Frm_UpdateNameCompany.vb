@@ -26,7 +26,7 @@ Public Class Frm_UpdateNameCompany
                 connectionString = " Data Source=" & My.Settings.server_name & ";Initial Catalog=" & My.Settings.Company_db & ";Integrated Security=True"
             End If
 
-            Dim cnn2 As New SqlConnection(connectionString)
+            Using cnn2 As New SqlConnection(connectionString)
 
             If (cnn2.State = ConnectionState.Open) Then
                 cnn2.Close()
@@ -35,7 +35,7 @@ Public Class Frm_UpdateNameCompany
 
             Dim sql1 As String
             sql1 = "update COMPANY set COMPANY=@COMPANY, databasename=@databasename where  databasename=@old_databasename "
-            Dim cmd1 As SqlCommand = New SqlCommand(sql1, cnn2)
+            Using cmd1 As SqlCommand = New SqlCommand(sql1, cnn2)
             cmd1.Parameters.AddWithValue("@COMPANY", COMPANY.Text.Trim())
             cmd1.Parameters.AddWithValue("@databasename", databasename.Text.Trim())
             ' The row is found by the hidden, read-only txt_database, which nothing in this form
@@ -43,7 +43,9 @@ Public Class Frm_UpdateNameCompany
             cmd1.Parameters.AddWithValue("@old_databasename", txt_database.Text)
             ' If no row matches, nothing changes, no error is raised, and the form still closes.
             cmd1.ExecuteNonQuery()
+            End Using
             cnn2.Close()
+            End Using
             Me.Close()
         Catch ex As Exception
             ' On failure the form stays open so the user can retry.
