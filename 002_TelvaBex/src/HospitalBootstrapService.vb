@@ -633,7 +633,7 @@ Public NotInheritable Class HospitalBootstrapService
                     If ReadMap(connection, transaction,
                                "Item", item.Key, TemplateKey) <= 0 AndAlso
                        existingItemNames.Contains(NormalizeName(
-                           item.Name)) Then
+                           CatalogItemName(item.Kind, item.EnglishName, item.Name))) Then
                         Throw New InvalidOperationException(
                             "توجد خدمة بنفس الاسم دون ربط بالقالب، " &
                             "ولن يتم استبدالها: " &
@@ -717,7 +717,7 @@ Public NotInheritable Class HospitalBootstrapService
                 ' Items already mapped to the supplement key count neither as clashes nor as
                 ' pending work.
                 If ReadMap(connection, transaction, "Item", item.Key, SupplementalTemplateKey) > 0 Then Continue For
-                If existingItemNames.Contains(NormalizeName(item.Name)) Then
+                If existingItemNames.Contains(NormalizeName(CatalogItemName(item.Kind, item.EnglishName, item.Name))) Then
                     Throw New InvalidOperationException(
                         "توجد خدمة إضافية بنفس الاسم دون ربط بالقالب، ولن يتم استبدالها: " &
                         department.Name & " / " & item.Name)
@@ -1187,6 +1187,18 @@ Public NotInheritable Class HospitalBootstrapService
     End Function
     Private Shared Function NormalizeName(ByVal value As String) As String
         Return SilaItemMasterCore.NormalizeLegacyDisplayName(value)
+    End Function
+
+    ''' <summary>
+    ''' Returns the name an item is created under: lab items use their English name with
+    ''' whitespace collapsed, and all other items use their template name.
+    ''' </summary>
+    Private Shared Function CatalogItemName(ByVal kind As String,
+                                            ByVal englishName As String,
+                                            ByVal name As String) As String
+        Dim labName = If(String.Equals(kind, "Lab", StringComparison.OrdinalIgnoreCase),
+            Regex.Replace(If(englishName, "").Trim(), "\s+", " "), String.Empty)
+        Return If(labName.Length > 0, labName, name)
     End Function
 
     ''' <summary>
