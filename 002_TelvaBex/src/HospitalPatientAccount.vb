@@ -62,7 +62,7 @@ Public Module HospitalPatientAccount
         Else
             ' The parent number is stripped from the last child's number to leave the serial that
             ' GetNextSerial receives.
-            Dim lastTree = firstTree.ToString.Replace(parentNum, "")
+            Dim lastTree = If(firstTree.ToString.StartsWith(parentNum.ToString), firstTree.ToString.Substring(parentNum.ToString.Length), firstTree.ToString)
             If lastTree = "" Then lastTree = parentNum
 
             TreeNum = parentNum & GetNextSerial(lastTree)
