@@ -8,7 +8,7 @@ Public NotInheritable Class LabChemistryCatalog
         "URINE", "URIN", "CSF", "FLUID", "24H", "24HR", "24HOUR", "OGTT", "TOLERANCE", "CLEARANCE",
         "SYNOVIAL", "PLEURAL", "ASCITIC", "PERITONEAL", "HPLC", "TITER", "TITRE", "STOOL", "SEMEN",
         "ABG", "VBG", "GASES", "RATIOURINE"}
-    Private Shared ReadOnly MethodSuffix As New Text.RegularExpressions.Regex("[\s\-_]+(II|III|IV|G|S|V|D|H|HK|J|L|P|O|E|U|\d)$", Text.RegularExpressions.RegexOptions.CultureInvariant)
+    Private Shared ReadOnly MethodSuffix As New Text.RegularExpressions.Regex("[\s\-_]+(II|III|IV|(?<!IG[\s\-_]+)G|S|V|(?<!BIL[\s\-_]+)D|H|HK|J|L|P|O|(?<!IG[\s\-_]+)E|U|\d)$", Text.RegularExpressions.RegexOptions.CultureInvariant)
     ''' <summary>
     ''' Removes only bracketed text of four or more characters. "GLUCOSE (HEXOKINASE)" becomes
     ''' "GLUCOSE", while "LP(A)" keeps "(A)" and squashes to "LPA".
