@@ -26,14 +26,14 @@ Public NotInheritable Class LabSpecimenRecord
         Get
             ' The bare daily number is returned only when a positive DailyNo has a date and the
             ' tube condition does not hold; otherwise this falls back to SampleCode.
-            If DailyNo <= 0 OrElse Not DailyDate.HasValue OrElse (TubeIndex > 0 AndAlso DocumentType <> 900001L) Then Return SampleCode
+            If DailyNo <= 0 OrElse Not DailyDate.HasValue OrElse (TubeIndex > 0 AndAlso FatoraID > 0 AndAlso DocumentType <> 900001L) Then Return SampleCode
             Return DailyNo.ToString(System.Globalization.CultureInfo.InvariantCulture)
         End Get
     End Property
     Public ReadOnly Property BarcodeText As String
         Get
             ' Same condition as DailyCode, so both move to the dated daily form together.
-            If DailyNo <= 0 OrElse Not DailyDate.HasValue OrElse (TubeIndex > 0 AndAlso DocumentType <> 900001L) Then Return SampleCode
+            If DailyNo <= 0 OrElse Not DailyDate.HasValue OrElse (TubeIndex > 0 AndAlso FatoraID > 0 AndAlso DocumentType <> 900001L) Then Return SampleCode
             Return LabResultService.DailyBarcodeOf(DailyDate.Value, DailyNo)
         End Get
     End Property
