@@ -524,8 +524,11 @@ Public NotInheritable Class LabDeviceConfigurationService
         DemandAdmin(user)
         If id <= 0 Then Throw New ArgumentException("اختر سطر التعيين.")
         Using connection = OpenReady(cs)
+            Dim owner As DataTable = Table(connection, "SELECT InstrumentID FROM dbo.TblLabDeviceCodeMap WHERE IDNumber=@id AND Del=0", P("@id", SqlDbType.BigInt, id, 0))
+            If owner.Rows.Count <> 1 Then Throw New InvalidOperationException("سطر التعيين لم يعد موجودًا.")
+            MedicalServiceExecutionService.Authorize(connection, Nothing, user, InstrumentClinic(connection, Convert.ToInt64(owner.Rows(0)(0), Globalization.CultureInfo.InvariantCulture)), "Read", 0, 0, False)
             ' A soft delete: the row keeps its data with Del=1. A second delete of the same ID
-            ' raises the error below.
+            ' raises the not-found error.
             Using command As New SqlCommand("UPDATE dbo.TblLabDeviceCodeMap SET Del=1,DeleteUser=@user,DeleteDate=CONVERT(date,GETDATE()),DeleteTime=CONVERT(time(7),GETDATE())" &
                                             " WHERE IDNumber=@id AND Del=0", connection)
                 command.Parameters.AddRange(New SqlParameter() {P("@user", SqlDbType.BigInt, user, 0), P("@id", SqlDbType.BigInt, id, 0)})
