@@ -758,7 +758,7 @@ Public NotInheritable Class LabDeviceListener
                 ' is built from the returned code and text.
                 Dim result = LabDeviceIngestService.Receive(ConnectionString, InstrumentID, remote, MachineName, text)
                 ' The counters change only after Receive returns without an exception.
-                received += 1
+                Interlocked.Increment(received)
                 lastMessageAt = DateTime.Now
                 detail = "آخر رسالة " & lastMessageAt.Value.ToString("HH:mm:ss", CultureInfo.InvariantCulture) & " — " & result.Status
                 reply = If(String.IsNullOrEmpty(result.ReplyText), Acknowledge(result.Message, result.AckCode, result.AckText), result.ReplyText)
