@@ -227,7 +227,7 @@ Public NotInheritable Class LabExternalRequestService
                 ' hospital is 0 when TblTreeStatic is absent or its value is null. The patient's
                 ' TreeID is then stored as NULL. The clinic's TreeID must be non-zero or
                 ' registration stops.
-                Using hospitalSelect As New SqlCommand("SELECT ISNULL((SELECT CASE WHEN OBJECT_ID(N'dbo.TblTreeStatic',N'U') IS NULL THEN 0 ELSE (SELECT TOP(1) ISNULL(TreeID_HospitalOutsideEiada,0) FROM dbo.TblTreeStatic) END),0),ISNULL((SELECT TreeID FROM dbo.TblEiada WHERE EiadaNo=@clinic),0)", cn, tx)
+                Using hospitalSelect As New SqlCommand("DECLARE @hospital bigint=0; IF OBJECT_ID(N'dbo.TblTreeStatic',N'U') IS NOT NULL SELECT TOP(1) @hospital=ISNULL(TreeID_HospitalOutsideEiada,0) FROM dbo.TblTreeStatic; SELECT ISNULL(@hospital,0),ISNULL((SELECT TreeID FROM dbo.TblEiada WHERE EiadaNo=@clinic),0)", cn, tx)
                     MedicalServiceExecutionService.Add(hospitalSelect, "@clinic", SqlDbType.BigInt, draft.EiadaNo, 0)
                     Dim row = MedicalServiceExecutionService.Table(hospitalSelect).Rows(0)
                     hospital = Convert.ToInt64(row(0), CultureInfo.InvariantCulture)
