@@ -263,13 +263,11 @@ Public NotInheritable Class LabResultPrinting
         End If
         Dim report = CreateDesignPreview(grouped)
         Try
-            ' The backup below copies the stored row after this call, so it holds the layout as
-            ' ApplySavedLayout left it.
-            ApplySavedLayout(report, connectionString, grouped)
-            ' Keep a timestamped copy of the stored layout.
+            ' Keep a timestamped copy of the stored layout. A layout last written by the automatic
+            ' upgrade is not copied: its original already has a backup, which restore must find.
             Using connection As New SqlConnection(connectionString)
                 connection.Open()
-                Using backup As New SqlCommand("IF NOT EXISTS(SELECT 1 FROM dbo.TblReports WHERE ReportName=@backup AND DocumentType=0) INSERT dbo.TblReports(ReportName,DocumentType,ReportLayout,CreatedBy,CreatedOn) SELECT TOP(1) @backup,0,ReportLayout,N'LabUiV2',SYSUTCDATETIME() FROM dbo.TblReports WHERE ReportName=@name AND DocumentType=0 ORDER BY ReportId", connection)
+                Using backup As New SqlCommand("IF NOT EXISTS(SELECT 1 FROM dbo.TblReports WHERE ReportName=@backup AND DocumentType=0) INSERT dbo.TblReports(ReportName,DocumentType,ReportLayout,CreatedBy,CreatedOn) SELECT TOP(1) @backup,0,ReportLayout,N'LabUiV2',SYSUTCDATETIME() FROM dbo.TblReports WHERE ReportName=@name AND DocumentType=0 AND ISNULL(UpdatedBy,N'')<>N'LabUiV2' ORDER BY ReportId", connection)
                     ' A UTC timestamp to the millisecond in invariant culture gives each preview
                     ' backup its own name; IF NOT EXISTS covers two calls within the same
                     ' millisecond.
@@ -279,6 +277,9 @@ Public NotInheritable Class LabResultPrinting
                     backup.ExecuteNonQuery()
                 End Using
             End Using
+            ' The backup above copies the stored row before this call, so it holds the layout as
+            ' it was stored.
+            ApplySavedLayout(report, connectionString, grouped)
             ' The moved QR code and the new band change only the returned preview; this method
             ' does not save the layout.
             Dim qr = TryCast(report.FindControl("AccessionQr", True), DevExpress.XtraReports.UI.XRBarCode)
@@ -905,8 +906,9 @@ Public NotInheritable Class LabResultPrinting
             Dim printer = (New System.Drawing.Printing.PrinterSettings).PrinterName
             If String.IsNullOrWhiteSpace(printer) Then Throw New InvalidOperationException("لا توجد طابعة افتراضية.")
             report.PrinterName = printer
-            Dim tool As New DevExpress.XtraReports.UI.ReportPrintTool(report, False)
-            tool.Print(printer)
+            Using tool As New DevExpress.XtraReports.UI.ReportPrintTool(report, False)
+                tool.Print(printer)
+            End Using
         End Using
     End Sub
 End Class
