@@ -83,7 +83,7 @@ Partial Public NotInheritable Class LabResultService
                 If value Is Nothing OrElse Convert.IsDBNull(value) Then Return values
                 previousReport = Convert.ToInt64(value, Globalization.CultureInfo.InvariantCulture)
             End Using
-            Using command = Cmd(connection, Nothing, "SELECT FieldKey,ISNULL(ValueText,N'') FROM dbo.TblLabResultValue WHERE ReportID=@report AND ISNULL(Del,0)=0")
+            Using command = Cmd(connection, Nothing, "SELECT FieldKey,ISNULL(ValueText,N'') ValueText FROM dbo.TblLabResultValue WHERE ReportID=@report AND ISNULL(Del,0)=0")
                 Add(command, "@report", SqlDbType.BigInt, previousReport, 0)
                 For Each row As DataRow In ReadTable(command).Rows
                     ' A repeated FieldKey overwrites the earlier value. The query has no ORDER BY,

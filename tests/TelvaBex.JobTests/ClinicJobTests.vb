@@ -651,6 +651,75 @@ Public Class ClinicJobTests
     End Sub
 
     <Fact>
+    Public Sub ResultsEditorCopiesThePatientsPreviousResultOfAnAnalysisIntoHisNextRequestOfIt()
+        Dim main = SignedInMain()
+        Dim patient = Registered(main, {"Huda", "Salem", "Ali", "Zawi"}, "0925678902")
+        Dim worklist = Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+        Try
+            Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+                  Function(box)
+                      If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
+                      Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
+                      tree.FocusedNode = tree.Nodes(0).Nodes(0)
+                      Click(box, "BtnSelect")
+                      Return True
+                  End Function)
+            ' Two paid requests of the same analysis: the first one's result is saved, the second one's editor copies it
+            ' from the test's menu (Copy previous result).
+            Dim saved = "", copied = ""
+            For Each value In {"7", ""}
+                Click(worklist, "BtnNewRequest")
+                Dim bill = Application.OpenForms.OfType(Of FrmSickFatora)().First()
+                Dim number As String
+                Try
+                    Field(bill, "SickNo").Text = patient
+                    Key(bill, "SickNo_KeyDown")
+                    CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+                    Dim quick = CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit)
+                    quick.EditValue = CType(quick.Properties.DataSource, DataTable).Rows(0)("ItemID")
+                    Assert.Equal("", Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing)))
+                    Dim paid = ""
+                    Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
+                          Function(box)
+                              If Not TypeOf box Is FrmSadad Then Return False
+                              If paid <> "" Then box.Close() Else paid = "paid " & Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick)
+                              Return True
+                          End Function)
+                    number = Field(bill, "FatoraID").Text
+                Finally
+                    bill.Close()
+                End Try
+                Click(worklist, "BtnRefresh")
+                Dim view = CType(Member(worklist, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                view.FocusedRowHandle = Enumerable.Range(0, view.RowCount).Single(Function(r) CStr(view.GetRowCellValue(r, "FatoraID")) = number)
+                Dim entered = False
+                Boxes(AddressOf CType(Field(worklist, "BtnResult"), Button).PerformClick,
+                      Function(box)
+                          If Not TypeOf box Is FrmLabRequestEditor Then Return False
+                          If entered Then Return True
+                          entered = True
+                          Dim first = CType(CType(Member(box, "GroupedView"), DevExpress.XtraGrid.Views.Grid.GridView).DataSource, DataTable).Rows(0)
+                          If value <> "" Then
+                              first("ValueText") = value
+                              saved = Boxes(AddressOf CType(Field(box, "BtnSave"), Button).PerformClick, Function(f) f Is box) & " " & Field(box, "StatusLabel").Text
+                          Else
+                              box.GetType().GetField("menuServiceId", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(box, first("MedicalServiceID"))
+                              box.GetType().GetMethod("CopyPreviousClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, EventArgs.Empty})
+                              copied = Convert.ToString(first("ValueText")) & " | " & Field(box, "StatusLabel").Text
+                          End If
+                          Boxes(AddressOf box.Close)
+                          Return True
+                      End Function)
+            Next
+            Assert.True(saved.Contains("حُفظت نتائج 1 تحليل"), saved)
+            Assert.True(copied.StartsWith("7 | "), copied)
+        Finally
+            worklist.Close()
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub InsuranceCompaniesScreenSavesTwoInsuredCompaniesUnderTheirInsurerAndListsThem()
         Dim main = SignedInMain()
         Dim screen = Open(Of FrmCompany)(main, "BarHospitalCompany")
