@@ -192,8 +192,8 @@ Partial Public NotInheritable Class LabResultService
                     Dim value As String = Nothing : draft.Values.TryGetValue(field.FieldKey, value)
                     ' A manual reference override suppresses the automatic critical check for that
                     ' field.
-                    Dim autoFlag = If(draft.References.ContainsKey(field.FieldKey), "",
-                        ResultFlag(value, reference))
+                    Dim autoFlag = If(draft.References.ContainsKey(field.FieldKey) OrElse reference Is Nothing OrElse String.IsNullOrWhiteSpace(value), "",
+                        PreviewFlag(value, Nothing, reference))
                     If autoFlag = "CriticalLow" OrElse autoFlag = "CriticalHigh" Then _
                         warnings.Add(field.FieldLabel & ": نتيجة خارج الحد الحرج؛ راجع القيمة قبل الطباعة.")
                 Next

@@ -140,7 +140,7 @@ Partial Public NotInheritable Class LabResultService
             Dim expected As String = If(profile Is Nothing, ReferenceForUnit(connection, tx, field, sexCode, ageYears, draft.Method, chosenUnit), If(profileRef Is Nothing, Nothing, LabResultTemplates.CleanReferenceText(S(profileRef, "ExpectedText"))))
             ' A profile with no matching reference row gets a Nothing expected text, and its flag
             ' comes from FlagFromExpected.
-            Dim flag As String = If(profileRef Is Nothing, FlagFromExpected(raw, expected), ResultFlag(raw, profileRef))
+            Dim flag As String = PreviewFlag(raw, expected, profileRef)
             Using save = Cmd(connection, tx, "INSERT dbo.TblLabResultValue(ReportID,TemplateFieldID,FieldKey,FieldLabel,FieldKind,IsRequired,ConfigOptions,GroupName,UnitLabel,ValueText,ExpectedText,DisplayOrder,ProfileID,ReagentLotID,InstrumentName,MethodName,ReagentLotName,ResultFlag,SaveUser,SaveDate,SaveTime,Del) VALUES(@report,@field,@key,@label,@kind,@required,@options,@group,@unit,@value,@expected,@order,@profile,@lot,@instrument,@method,@lotName,@flag,@user,CONVERT(date,GETDATE()),CONVERT(time(7),GETDATE()),0)")
                 Add(save, "@report", SqlDbType.BigInt, reportId, 0)
                 ' Field ID 0 is stored as NULL.
