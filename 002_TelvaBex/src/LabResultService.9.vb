@@ -119,7 +119,7 @@ Partial Public NotInheritable Class LabResultService
                 "CASE WHEN la.ApprovedAt IS NULL THEN 0 ELSE 1 END LineApproved,la.ApprovedAt LineApprovedAt,ISNULL(la.Origin,N'') LineOrigin,ISNULL(lu.UserName,N'') LineApprovedBy " &
                 "FROM dbo.TblLabResultValue v JOIN dbo.TblLabResultReport r ON r.IDNumber=v.ReportID " &
                 "OUTER APPLY (" & String.Format(CultureInfo.InvariantCulture, LineApprovalSql, "r", "v.FieldKey") & ") la LEFT JOIN dbo.TblUser lu ON lu.UserNo=la.ApprovedBy " &
-                "WHERE v.ReportID=@report ORDER BY v.DisplayOrder,v.IDNumber")
+                "WHERE v.ReportID=@report AND ISNULL(v.Del,0)=0 ORDER BY v.DisplayOrder,v.IDNumber")
                 Add(valuesCmd, "@report", SqlDbType.BigInt, reportId, 0)
                 For Each valueRow As DataRow In ReadTable(valuesCmd).Rows
                     ' A line is approved only on the Current revision and only when its value is
