@@ -183,7 +183,7 @@ Partial Public NotInheritable Class LabResultService
         End If
         ' Scanner formats can be 0000001/0000015... It is treated as 00001/00015.
         If latinSample.Length > 5 AndAlso latinSample.All(Function(c As Char) c >= "0"c AndAlso c <= "9"c) AndAlso latinSample.TrimStart("0"c).Length <= 5 Then
-            latinSample = latinSample.TrimStart("0"c)
+            latinSample = latinSample.TrimStart("0"c).PadLeft(5, "0"c)
             result.Text = latinSample
         End If
         If Regex.IsMatch(latinSample, "^\d{5}$") Then result.Kind = LabSampleKeyKind.Legacy : Return result

@@ -30,6 +30,13 @@ Public Class ProgramRulesTests
     End Sub
 
     <Fact>
+    Public Sub LabSampleScannedWithLeadingZerosIsItsFiveDigitAccession()
+        Dim key = LabResultService.ParseSampleKey("0000015")
+        Assert.Equal(LabSampleKeyKind.Legacy, key.Kind)
+        Assert.Equal("00015", key.Text)
+    End Sub
+
+    <Fact>
     Public Sub InvoiceGiftCountIsFullStepsTimesGiftsPerStep()
         ' Two gifts for every three sold: 7 sold are two full steps, so four gifts.
         Dim gifts = GetType(FrmFatora).GetMethod("GiftQuantity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
