@@ -183,7 +183,7 @@ Public NotInheritable Class LabResultTemplates
             End Using
         End Using
 
-        Dim best As DataRow = Nothing, bestScore = -1
+        Dim best As DataRow = Nothing, bestScore = -1, bestConflict = False
         Dim unmatchedChoices As New List(Of String)
         Dim unmatched As New List(Of DataRow)
         For Each row As DataRow In matches.Rows
@@ -206,11 +206,12 @@ Public NotInheritable Class LabResultTemplates
             ' scores 4+2+1=7.
             Dim score = (If(row.IsNull("Sex"), 0, 8) + If(row.IsNull("Method"), 0, 4) + If(row.IsNull("UnitLabel"), 0, 2) + If(row.IsNull("AgeFrom") AndAlso row.IsNull("AgeTo"), 0, 1))
             If score > bestScore Then
-                best = row : bestScore = score
+                best = row : bestScore = score : bestConflict = False
             ElseIf score = bestScore AndAlso best IsNot Nothing AndAlso Not String.Equals(CStr(best("ExpectedText")), CStr(row("ExpectedText")), StringComparison.Ordinal) Then
-                Throw New InvalidOperationException("توجد قيم مرجعية متعارضة بنفس درجة المطابقة؛ راجع إعدادات التحليل.")
+                bestConflict = True
             End If
         Next
+        If bestConflict Then Throw New InvalidOperationException("توجد قيم مرجعية متعارضة بنفس درجة المطابقة؛ راجع إعدادات التحليل.")
 
         If unmatchedChoices.Count > 0 Then
             ' A decided best row wins over the undecidable ones. Otherwise a single adult
