@@ -71,9 +71,11 @@ Public NotInheritable Class LabTemplateSettingsService
                 End Select
             Case "lab-r0075-v0-lab"
                 Select Case fieldKey
-                    Case "ALT", "AST", "ALP", "GGT" : Return New ReferenceSuggestion("U/L", "30-65 female; 40-65 male", "https://medlineplus.gov/lab-tests/liver-function-tests/")
+                    Case "ALT", "AST" : Return New ReferenceSuggestion("U/L", "30-65 female; 40-65 male", "https://medlineplus.gov/lab-tests/liver-function-tests/")
+                    Case "ALP", "GGT" : Return New ReferenceSuggestion("U/L", "", "https://medlineplus.gov/lab-tests/liver-function-tests/")
                     Case "BILIT", "BILID" : Return New ReferenceSuggestion("mg/dL", "0.1-1.2", "https://medlineplus.gov/lab-tests/liver-function-tests/")
-                    Case "ALBUMIN", "PROTEIN" : Return New ReferenceSuggestion("g/dL", "3.5-5.0", "https://medlineplus.gov/lab-tests/liver-function-tests/")
+                    Case "ALBUMIN" : Return New ReferenceSuggestion("g/dL", "3.5-5.0", "https://medlineplus.gov/lab-tests/liver-function-tests/")
+                    Case "PROTEIN" : Return New ReferenceSuggestion("g/dL", "", "https://medlineplus.gov/lab-tests/liver-function-tests/")
                 End Select
             Case "lab-r0264-v0-lab", "lab-r0325-v0-lab"
                 If fieldKey = "SG" Then Return New ReferenceSuggestion("1", "1.005-1.030", "https://medlineplus.gov/ency/article/003587.htm")
