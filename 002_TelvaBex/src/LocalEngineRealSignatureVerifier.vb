@@ -158,10 +158,12 @@ Friend NotInheritable Class LocalEngineRealSignatureVerifier
             .hFile = IntPtr.Zero,
             .pgKnownSubject = IntPtr.Zero}
         Dim filePtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(GetType(WinTrustFileInfo)))
+        Dim structureWritten As Boolean = False
         Try
             ' False is passed because the freshly allocated memory holds no earlier structure to
             ' release.
             Marshal.StructureToPtr(fileInfo, filePtr, False)
+            structureWritten = True
             Dim data As New WinTrustData() With {
                 .cbStruct = CUInt(Marshal.SizeOf(GetType(WinTrustData))),
                 .pPolicyCallbackData = IntPtr.Zero,
@@ -186,6 +188,7 @@ Friend NotInheritable Class LocalEngineRealSignatureVerifier
         Finally
             ' The unmanaged file structure is freed only after the close call, because both calls
             ' read it through pFile.
+            If structureWritten Then Marshal.DestroyStructure(filePtr, GetType(WinTrustFileInfo))
             Marshal.FreeHGlobal(filePtr)
         End Try
     End Function
