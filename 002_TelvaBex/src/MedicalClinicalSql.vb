@@ -20,11 +20,11 @@ Module MedicalClinicalSql
     End Function
 
     Public Function NowDateSql() As String
-        Return Now.ToString("yyyy/MM/dd")
+        Return Now.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Function NowTimeSql() As String
-        Return Now.ToString("HH:mm:ss")
+        Return Now.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Function UserNo() As Long
