@@ -289,7 +289,10 @@ Public NotInheritable Class MedicalPatientFileService
             ' The execution join depends on MedicalServiceID, so it is only added when that
             ' column was found on TblFatoraHaraka.
             If kind = MedicalPatientFileKind.Results AndAlso medicalServiceColumn = "s.MedicalServiceID" _
-               AndAlso HasColumn(connection, "TblMedicalServiceExecution", "Documentation") AndAlso HasColumn(connection, "TblMedicalServiceExecution", "Status") Then
+               AndAlso HasColumn(connection, "TblMedicalServiceExecution", "Documentation") AndAlso HasColumn(connection, "TblMedicalServiceExecution", "Status") _
+               AndAlso HasColumn(connection, "TblFatoraHaraka", "DocumentType") AndAlso HasColumn(connection, "TblMedicalServiceExecution", "MedicalServiceID") _
+               AndAlso HasColumn(connection, "TblMedicalServiceExecution", "SickNo") AndAlso HasColumn(connection, "TblMedicalServiceExecution", "FatoraID") _
+               AndAlso HasColumn(connection, "TblMedicalServiceExecution", "DocumentType") AndAlso HasColumn(connection, "TblMedicalServiceExecution", "LabResult") Then
                 fromSql &= " LEFT JOIN dbo.TblMedicalServiceExecution execution ON execution.MedicalServiceID=s.MedicalServiceID AND execution.SickNo=@SickNo AND execution.FatoraID=s.FatoraID AND execution.DocumentType=s.DocumentType"
                 statusColumn = "execution.Status"
                 ' For Results, this replaces the filter set above, so a line also qualifies
