@@ -157,7 +157,12 @@ Public NotInheritable Class MedicalPrescriptionService
     Public Shared Function PharmacyRootCategoryID(ByVal connectionString As String) As Long
         Using connection As New SqlConnection(connectionString)
             connection.Open()
-            Using command As New SqlCommand("SELECT TOP(1) c.CategoryID FROM dbo.TblItemCategory c WHERE ISNULL(c.Del,0)=0 AND c.IsActive=1 AND c.ParentCategoryID IS NULL AND ( c.CategoryID IN (SELECT m.TargetID FROM dbo.TblHospitalTemplateMap m WHERE OBJECT_ID(N'dbo.TblHospitalTemplateMap',N'U') IS NOT NULL AND m.EntityType=N'Category' AND m.SourceKey=N'Pharmacy' AND ISNULL(m.Del,0)=0) OR c.CategoryName=@name) ORDER BY CASE WHEN c.CategoryName=@name THEN 1 ELSE 0 END, c.CategoryID", connection)
+            Dim hasMap As Boolean
+            Using check As New SqlCommand("SELECT CASE WHEN OBJECT_ID(N'dbo.TblHospitalTemplateMap',N'U') IS NULL THEN 0 ELSE 1 END", connection)
+                hasMap = AdmissionRoomChargeService.ToLong(check.ExecuteScalar()) > 0
+            End Using
+            Dim sql As String = If(hasMap, "SELECT TOP(1) c.CategoryID FROM dbo.TblItemCategory c WHERE ISNULL(c.Del,0)=0 AND c.IsActive=1 AND c.ParentCategoryID IS NULL AND ( c.CategoryID IN (SELECT m.TargetID FROM dbo.TblHospitalTemplateMap m WHERE OBJECT_ID(N'dbo.TblHospitalTemplateMap',N'U') IS NOT NULL AND m.EntityType=N'Category' AND m.SourceKey=N'Pharmacy' AND ISNULL(m.Del,0)=0) OR c.CategoryName=@name) ORDER BY CASE WHEN c.CategoryName=@name THEN 1 ELSE 0 END, c.CategoryID", "SELECT TOP(1) c.CategoryID FROM dbo.TblItemCategory c WHERE ISNULL(c.Del,0)=0 AND c.IsActive=1 AND c.ParentCategoryID IS NULL AND c.CategoryName=@name ORDER BY c.CategoryID")
+            Using command As New SqlCommand(sql, connection)
                 command.Parameters.Add("@name", SqlDbType.NVarChar, 200).Value = "الصيدلية"
                 Return AdmissionRoomChargeService.ToLong(command.ExecuteScalar())
             End Using
