@@ -190,7 +190,7 @@ Public NotInheritable Class MedicalServicePermissions
             Return clinicNo.ToString(CultureInfo.InvariantCulture) & "|?"
         End Try
         Return clinicNo.ToString(CultureInfo.InvariantCulture) & "|" &
-            If(builder.IntegratedSecurity, "@integrated", builder.UserID & "@" & builder.DataSource & "\" & builder.InitialCatalog)
+            If(builder.IntegratedSecurity, "@integrated@" & builder.DataSource & "\" & builder.InitialCatalog, builder.UserID & "@" & builder.DataSource & "\" & builder.InitialCatalog)
     End Function
 
     Private Shared Sub RememberLaboratoryClinic(key As String)
