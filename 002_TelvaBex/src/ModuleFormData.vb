@@ -91,7 +91,8 @@ Module ModuleFormData
                 state.Value = timeEd.Time.ToString("HH:mm:ss")
 
             ElseIf TypeOf ctrl Is DevExpress.XtraEditors.DateTimeOffsetEdit Then
-                state.Value = CType(DirectCast(ctrl, DevExpress.XtraEditors.DateTimeOffsetEdit).EditValue, Date)
+                Dim dtoVal = DirectCast(ctrl, DevExpress.XtraEditors.DateTimeOffsetEdit).EditValue
+                state.Value = If(dtoVal Is Nothing OrElse IsDBNull(dtoVal), Nothing, CStr(DirectCast(dtoVal, DateTimeOffset).DateTime))
 
             ElseIf TypeOf ctrl Is DevExpress.XtraEditors.TextEdit Then
                 ' ComboBoxEdit, LookUpEdit, DateEdit and TimeEdit derive from TextEdit, so this
