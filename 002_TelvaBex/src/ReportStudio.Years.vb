@@ -190,10 +190,12 @@ Friend NotInheritable Class SilaReportStudioYears
                     End If
                 End If
             Next
-            ' The current year runs when it is listed, when all years are asked for, or when the
-            ' requested dates overlap its period, even if it is not listed.
+            ' The current year runs when it is listed, when all years are asked for, or when a
+            ' requested date_from or date_to is given and overlaps its period, even if it is not
+            ' listed.
             If executionDefinition.AllYears OrElse executionDefinition.Years.Contains(activeFiscalYear) _
-                OrElse PeriodReaches(requestedFrom, requestedTo, activeYear) Then
+                OrElse ((requestedFrom.HasValue OrElse requestedTo.HasValue) _
+                        AndAlso PeriodReaches(requestedFrom, requestedTo, activeYear)) Then
                 runs.Add(New YearRun With {
                          .FiscalYear = activeFiscalYear,
                          .Context = parent,
