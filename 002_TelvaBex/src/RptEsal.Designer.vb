@@ -443,7 +443,7 @@ Partial Class RptEsal
         Me.XrLabel14.Multiline = True
         Me.XrLabel14.Name = "XrLabel14"
         Me.XrLabel14.Padding = New DevExpress.XtraPrinting.PaddingInfo(2, 2, 0, 0, 100.0!)
-        Me.XrLabel14.SizeF = New System.Drawing.SizeF(653.6592!, 131.1314!)
+        Me.XrLabel14.SizeF = New System.Drawing.SizeF(371.804!, 79.6667!)
         Me.XrLabel14.StylePriority.UseBackColor = False
         Me.XrLabel14.StylePriority.UseFont = False
         Me.XrLabel14.StylePriority.UseTextAlignment = False
@@ -623,7 +623,7 @@ Partial Class RptEsal
         Me.XrPageInfo2.PageInfo = DevExpress.XtraPrinting.PageInfo.DateTime
         Me.XrPageInfo2.SizeF = New System.Drawing.SizeF(113.2025!, 18.83335!)
         Me.XrPageInfo2.StylePriority.UseFont = False
-        Me.XrPageInfo2.TextFormatString = "{0:hh:mm:ss dd-MM-yyyy}"
+        Me.XrPageInfo2.TextFormatString = "{0:HH:mm:ss dd-MM-yyyy}"
         '
         'XrLabel22
         '
