@@ -62,7 +62,15 @@ Public Module RptFatoraFromGrid
         ' feeds only the footer summaries. The second goes into the report's data source.
         Dim gridSummaryDT As DataTable = BuildDataTableFromGrid(gridView1, cols, imageCols, addGroupKey:=True)
         Dim gridDT As DataTable = BuildDataTableFromGrid(gridView1, cols, imageCols, addGroupKey:=False)
+        Dim gridNames As New List(Of String)
+        For Each dc As DataColumn In gridDT.Columns
+            gridNames.Add(dc.ColumnName)
+        Next
         Dim mergedDT As DataTable = MergeHeaderAndGrid(ReportDetailsDT, gridDT)
+        Dim renamed As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        For i As Integer = 0 To gridNames.Count - 1
+            If gridDT.Columns(i).ColumnName <> gridNames(i) Then renamed(gridNames(i)) = gridDT.Columns(i).ColumnName
+        Next
 
         ' Both the invoice details and the grid columns bind to this merged table.
         rpt.DataSource = mergedDT
@@ -93,8 +101,13 @@ Public Module RptFatoraFromGrid
         det.KeepTogether = False
         det.Padding = New PaddingInfo(0, 0, 0, 0, 100.0F)
 
-        Dim ctx = New DynamicRowContext(imageCols)
+        Dim rowImageCols As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        For Each ic As String In imageCols
+            rowImageCols.Add(If(renamed.ContainsKey(ic), renamed(ic), ic))
+        Next
+        Dim ctx = New DynamicRowContext(rowImageCols)
         Dim detailTable As XRTable = CreateDetailTable_Modern(printableW, cols, detailFont, imageCols, ctx)
+        RebindRenamedColumns(detailTable, renamed)
         detailTable.LocationF = New PointF(0, 0)
         detailTable.WidthF = printableW
 
@@ -431,6 +444,24 @@ Public Module RptFatoraFromGrid
         Return result
     End Function
 
+    Private Sub RebindRenamedColumns(t As XRTable, renamed As Dictionary(Of String, String))
+        If renamed.Count = 0 Then Return
+        For Each row As XRTableRow In t.Rows
+            For Each cell As XRTableCell In row.Cells
+                Dim targets As New List(Of XRControl) From {cell}
+                For Each child As XRControl In cell.Controls
+                    targets.Add(child)
+                Next
+                For Each c As XRControl In targets
+                    For Each eb As ExpressionBinding In c.ExpressionBindings
+                        Dim key As String = eb.Expression.Trim("["c, "]"c)
+                        If renamed.ContainsKey(key) Then eb.Expression = "[" & renamed(key) & "]"
+                    Next
+                Next
+            Next
+        Next
+    End Sub
+
     Private Function NormalizeKey(s As String) As String
         If s Is Nothing Then Return ""
         Return s.Trim()
@@ -438,7 +469,7 @@ Public Module RptFatoraFromGrid
 
     Private Function SafeColumnName(c As GridColumn) As String
         Dim n As String = If(String.IsNullOrWhiteSpace(c.FieldName), c.Name, c.FieldName)
-        If String.IsNullOrWhiteSpace(n) Then n = "Col" & Guid.NewGuid().ToString("N")
+        If String.IsNullOrWhiteSpace(n) Then n = "Col" & c.AbsoluteIndex.ToString(CultureInfo.InvariantCulture)
         Return n
     End Function
 
@@ -590,7 +621,7 @@ Public Module RptFatoraFromGrid
     ''' </summary>
     Private Function DetectImageColumns(view As GridView, cols As List(Of GridColumn)) As HashSet(Of String)
         Dim imgs As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Dim maxR As Integer = Math.Min(30, view.RowCount) - 1
+        Dim maxR As Integer = Math.Min(30, view.DataRowCount) - 1
 
         For r As Integer = 0 To maxR
             If view.IsDataRow(r) Then
@@ -627,7 +658,7 @@ Public Module RptFatoraFromGrid
             End If
         Next
 
-        For r As Integer = 0 To view.RowCount - 1
+        For r As Integer = 0 To view.DataRowCount - 1
             ' Group rows are skipped; only data rows become report rows.
             If Not view.IsDataRow(r) Then Continue For
             Dim row As DataRow = dt.NewRow()
