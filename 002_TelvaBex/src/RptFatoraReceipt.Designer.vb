@@ -105,7 +105,7 @@ Class RptFatoraReceipt
         '
         'XrTableCell8
         '
-        Me.XrTableCell8.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Font.Bold", "' - ' + [ItemName]"), New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "' - ' + [ItemName] + ' .' + NewLine() +  " & Global.Microsoft.VisualBasic.ChrW(10) & "'   ' +FormatString('{0:#.00}',[FatoraKmia]) + ' ' + [UnitName] + ' × ' + [Sar] + ' د.ل . '  + NewLine() + [ItemAledafat]")})
+        Me.XrTableCell8.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Font.Bold", "Not IsNullOrEmpty([ItemName])"), New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "' - ' + [ItemName] + ' .' + NewLine() +  " & Global.Microsoft.VisualBasic.ChrW(10) & "'   ' +FormatString('{0:#.00}',[FatoraKmia]) + ' ' + [UnitName] + ' × ' + [Sar] + ' د.ل . '  + NewLine() + [ItemAledafat]")})
         Me.XrTableCell8.Font = New DevExpress.Drawing.DXFont("Segoe UI", 9.0!)
         Me.XrTableCell8.Multiline = True
         Me.XrTableCell8.Name = "XrTableCell8"
