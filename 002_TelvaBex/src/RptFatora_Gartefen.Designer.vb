@@ -997,8 +997,8 @@ Partial Class RptFatora_Gartefen
         '
         Me.Adress_2.Description = "Adress_2"
         Me.Adress_2.Name = "Adress_2"
-        Me.Adress_2.Type = GetType(Integer)
-        Me.Adress_2.ValueInfo = "0"
+        Me.Adress_2.Type = GetType(String)
+        Me.Adress_2.ValueInfo = ""
         Me.Adress_2.Visible = False
         '
         'TreeInfo
