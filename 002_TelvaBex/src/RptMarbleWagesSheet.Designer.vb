@@ -761,7 +761,7 @@ Partial Class RptMarbleWagesSheet
         Me.PrintTime.PageInfo = DevExpress.XtraPrinting.PageInfo.DateTime
         Me.PrintTime.SizeF = New System.Drawing.SizeF(113.2025!, 18.83335!)
         Me.PrintTime.StylePriority.UseFont = False
-        Me.PrintTime.TextFormatString = "{0:hh:mm:ss dd-MM-yyyy}"
+        Me.PrintTime.TextFormatString = "{0:HH:mm:ss dd-MM-yyyy}"
         '
         'PageFooter
         '
