@@ -499,7 +499,7 @@ Partial Class RptMarbleWorkOrderSketch
         Me.PrintTime.PageInfo = DevExpress.XtraPrinting.PageInfo.DateTime
         Me.PrintTime.SizeF = New System.Drawing.SizeF(113.2025!, 18.83335!)
         Me.PrintTime.StylePriority.UseFont = False
-        Me.PrintTime.TextFormatString = "{0:hh:mm:ss dd-MM-yyyy}"
+        Me.PrintTime.TextFormatString = "{0:HH:mm:ss dd-MM-yyyy}"
         Me.PageFooter.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {Me.LblVelratoBrand, Me.PageNumberInfo, Me.UserCaption, Me.UserValue, Me.PrintTime})
         '
         'FatoraTitel
