@@ -1015,7 +1015,7 @@ Partial Class Rpt_Alamalya
         XrPageInfo2.PageInfo = DevExpress.XtraPrinting.PageInfo.DateTime
         XrPageInfo2.SizeF = New SizeF(113.2025F, 18.83335F)
         XrPageInfo2.StylePriority.UseFont = False
-        XrPageInfo2.TextFormatString = "{0:hh:mm:ss dd-MM-yyyy}"
+        XrPageInfo2.TextFormatString = "{0:HH:mm:ss dd-MM-yyyy}"
         ' 
         ' XrLabel22
         ' 
