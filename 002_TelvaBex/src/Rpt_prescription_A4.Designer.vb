@@ -701,7 +701,7 @@ Partial Class Rpt_prescription_A4
         Me.XrPageInfo2.PageInfo = DevExpress.XtraPrinting.PageInfo.DateTime
         Me.XrPageInfo2.SizeF = New System.Drawing.SizeF(113.2025!, 18.83335!)
         Me.XrPageInfo2.StylePriority.UseFont = False
-        Me.XrPageInfo2.TextFormatString = "{0:hh:mm:ss dd-MM-yyyy}"
+        Me.XrPageInfo2.TextFormatString = "{0:HH:mm:ss dd-MM-yyyy}"
         '
         'XrLabel22
         '
