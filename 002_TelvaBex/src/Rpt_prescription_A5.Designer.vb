@@ -290,11 +290,11 @@ Partial Class Rpt_prescription_A5
         '
         Me.Bands.AddRange(New DevExpress.XtraReports.UI.Band() {Me.TopMargin, Me.ReportHeader, Me.Detail, Me.ReportFooter, Me.PageFooter, Me.BottomMargin})
         Me.Font = New DevExpress.Drawing.DXFont("Segoe UI", 9.0!)
-        Me.Landscape = True
+        Me.Landscape = False
         Me.Margins = New DevExpress.Drawing.DXMargins(20.0!, 20.0!, 20.0!, 20.0!)
         Me.PageHeight = 827
-        Me.PageWidth = 1169
-        Me.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A4
+        Me.PageWidth = 583
+        Me.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A5
         Me.PaperName = "Custom"
         Me.Parameters.AddRange(New DevExpress.XtraReports.Parameters.Parameter() {Me.name1, Me.name2, Me.address, Me.UserName, Me.HajezNo, Me.age, Me.Prescription})
         Me.RightToLeft = DevExpress.XtraReports.UI.RightToLeft.Yes
