@@ -236,7 +236,7 @@ Partial Public Class FrmTreeMelsavel
                 Dim ClaimInputs As New List(Of SilaWhatsAppDebtClaimInput)
                 Dim ResolvedNumbersByAccount As New Dictionary(Of Long, String)
                 Dim RowPosition As Integer = 0
-                For GridRowHandle As Integer = 0 To GridView1.RowCount - 1
+                For GridRowHandle As Integer = 0 To GridView1.DataRowCount - 1
                     If Not GridView1.IsDataRow(GridRowHandle) Then Continue For
                     ' Grid data rows and MelsavelRows are paired by position, and group rows do not
                     ' advance RowPosition. Data rows beyond MelsavelRows.Count are not claimed.

@@ -21,7 +21,7 @@ Module SMS_Sender
 
         If GV Is Nothing Then Return Rows
 
-        For RowHandle As Integer = 0 To GV.RowCount - 1
+        For RowHandle As Integer = 0 To GV.DataRowCount - 1
             If Not GV.IsDataRow(RowHandle) Then Continue For
 
             Dim TreeName As String = GetGridCellText(GV, RowHandle, "colTreeName")
