@@ -30,8 +30,7 @@ Friend NotInheritable Class SilaAccountCardsSchemaCapabilitiesCache
             If Not Tasks.TryGetValue(sessionKey.DatabaseIdentity, loadTask) Then
                 ' The task is stored before it is awaited, so concurrent callers for the same
                 ' database share one query. LoadCoreAsync catches every exception, so the cached
-                ' task never faults, but an Empty result stays cached until InvalidateAll is
-                ' called.
+                ' task never faults; after a failure it drops its entry so the next call retries.
                 loadTask = LoadCoreAsync(sessionKey)
                 Tasks(sessionKey.DatabaseIdentity) = loadTask
             End If
@@ -46,6 +45,8 @@ Friend NotInheritable Class SilaAccountCardsSchemaCapabilitiesCache
 
     Private Shared Async Function LoadCoreAsync(sessionKey As VelratoWorkspaceShortcutSessionKey) As Task(Of SilaAccountCardsSchemaCapabilities)
         Try
+            ' Run the rest after GetAsync has stored this task, so a failure can drop that entry.
+            Await Task.Yield()
             Dim columNames As New List(Of String)()
             Dim membershipViewExists As Boolean = False
             Using connection As New SqlConnection(sessionKey.ConnectionStringValue)
@@ -82,7 +83,10 @@ Friend NotInheritable Class SilaAccountCardsSchemaCapabilitiesCache
                                                           membershipViewExists)
         Catch ex As Exception
             ' Any failure (connection, timeout, permissions) is reported as "nothing exists" for
-            ' this database and is cached like a real result.
+            ' this database, but is not kept in the cache.
+            SyncLock Gate
+                Tasks.Remove(sessionKey.DatabaseIdentity)
+            End SyncLock
             Return SilaAccountCardsSchemaCapabilities.Empty(sessionKey.DatabaseIdentity)
         End Try
     End Function
