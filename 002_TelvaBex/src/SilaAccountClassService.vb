@@ -296,12 +296,14 @@ Public NotInheritable Class SilaAccountClassService
         If treeId <= 0 OrElse String.IsNullOrWhiteSpace(cs) Then Return ""
         ' The cache belongs to one connection string. Switching to another connection string drops
         ' all cached results first.
+        Dim cache As Dictionary(Of Long, String)
         SyncLock CacheSync
             If Not String.Equals(_cacheConnection, cs, StringComparison.Ordinal) Then
                 _resolved = New Dictionary(Of Long, String)
                 _suggested = Nothing
                 _cacheConnection = cs
             End If
+            cache = _resolved
             Dim value As String = Nothing
             If _resolved.TryGetValue(treeId, value) Then Return value
         End SyncLock
@@ -327,21 +329,23 @@ Public NotInheritable Class SilaAccountClassService
                 If result.Length = 0 Then result = SuggestedFor(c, cs, treeId)
             End Using
         Catch
-            result = ""
+            Return ""
         End Try
 
         SyncLock CacheSync
             ' Stores the result only if the cache was not cleared or switched meanwhile, so a
             ' stale value cannot enter a fresh cache.
-            If String.Equals(_cacheConnection, cs, StringComparison.Ordinal) Then _resolved(treeId) = result
+            If String.Equals(_cacheConnection, cs, StringComparison.Ordinal) AndAlso cache Is _resolved Then _resolved(treeId) = result
         End SyncLock
         Return result
     End Function
 
     Private Shared Function SuggestedFor(connection As SqlConnection, cs As String, treeId As Long) As String
         Dim map As Dictionary(Of Long, String) = Nothing
+        Dim cache As Dictionary(Of Long, String)
         SyncLock CacheSync
             If String.Equals(_cacheConnection, cs, StringComparison.Ordinal) Then map = _suggested
+            cache = _resolved
         End SyncLock
         ' The full suggestion set is computed once per connection string and reused for every
         ' account. Two threads may both build it; the one that finishes last is kept.
@@ -349,7 +353,7 @@ Public NotInheritable Class SilaAccountClassService
             map = SuggestCore(connection).ToDictionary(Function(row) row.TreeID, Function(row) row.SuggestedClass)
             SyncLock CacheSync
                 ' The same stale-write check as in ResolveClassFor.
-                If String.Equals(_cacheConnection, cs, StringComparison.Ordinal) Then _suggested = map
+                If String.Equals(_cacheConnection, cs, StringComparison.Ordinal) AndAlso cache Is _resolved Then _suggested = map
             End SyncLock
         End If
         Dim value As String = Nothing
