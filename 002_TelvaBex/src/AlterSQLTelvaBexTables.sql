@@ -704,6 +704,9 @@ IF OBJECT_ID(N'dbo.TblDoctorEncounterDiagnosis', N'U') IS NULL CREATE TABLE [dbo
     [CodeDisplay] nvarchar(250) NULL,
     [CodeSystem] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
     [DiagnosisCode] nvarchar(250) NULL,
     [DiagnosisText] nvarchar(max) NULL,
     [DiagnosisType] bigint NULL DEFAULT 0,
@@ -724,6 +727,9 @@ IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'ClinicalStatus') IS NULL ALT
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeDisplay') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeDisplay] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'CodeSystem') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [CodeSystem] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'Del') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DeleteDate] date NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DeleteTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DeleteUser] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisCode') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisCode] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisText') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblDoctorEncounterDiagnosis', N'DiagnosisType') IS NULL ALTER TABLE [dbo].[TblDoctorEncounterDiagnosis] ADD [DiagnosisType] bigint NULL DEFAULT 0
@@ -4500,6 +4506,10 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [CurrentTreatment] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
+    [DeleteDate] date NULL,
+    [DeleteTime] time(7) NULL,
+    [DeleteUser] bigint NULL DEFAULT 0,
+    [LastReviewDate] datetime NULL,
     [Notes] nvarchar(max) NULL,
     [OnsetDate] datetime NULL,
     [ProblemName] nvarchar(250) NULL,
@@ -4511,6 +4521,10 @@ IF OBJECT_ID(N'dbo.TblPatientProblemList', N'U') IS NULL CREATE TABLE [dbo].[Tbl
     [Status] nvarchar(250) NULL)
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'CurrentTreatment') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [CurrentTreatment] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Del') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'DeleteDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [DeleteDate] date NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'DeleteTime') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [DeleteTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'DeleteUser') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [DeleteUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblPatientProblemList', N'LastReviewDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [LastReviewDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'Notes') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [Notes] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'OnsetDate') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [OnsetDate] datetime NULL
 IF COL_LENGTH(N'dbo.TblPatientProblemList', N'ProblemName') IS NULL ALTER TABLE [dbo].[TblPatientProblemList] ADD [ProblemName] nvarchar(250) NULL
