@@ -47,7 +47,7 @@ Public Class FrmSearchReport
         ' Passes the chosen cost centre so the account search can take it into account.
         FrmSearchC.SelectedTreeCostID = OBJ.ToDec(TreeCostID.Text, Nothing)
         FrmSearchC.TxtSearch.Text = TreeName.Text.Trim
-        If ProgDr("TreeType") = 1 Then
+        If ProgDr("TreeType") = 1 AndAlso SelectedTreeParentID = 0 Then
             FrmSearchC.GridView1.Columns.ColumnByName("colTreeType").GroupIndex = 0
         End If
 
@@ -59,6 +59,7 @@ Public Class FrmSearchReport
             TreeID.Text = FrmSearchC.TreeID
             TreeName.Text = FrmSearchC.TreeName
         End If
+        FrmSearchC.Dispose()
     End Sub
 
     Private Sub TreeName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeName.KeyDown
