@@ -187,6 +187,7 @@ Public Class FrmSearchQaid
             TreeCostName.Text = Fr.ReturnedName
             TreeCostName.Text.Trim()
         End If
+        Fr.Dispose()
     End Sub
 
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown
