@@ -173,11 +173,12 @@ Partial Public Class FrmSheet
     End Sub
 
     ''' <summary>
-    ''' SheetID_KeyDown never reads sender or e, so other handlers call it with Nothing to load the
-    ''' book whose ID is in SheetID. The ID goes through CLng before being joined into the query, so
-    ''' the WHERE clause only ever receives a whole number.
+    ''' SheetID_KeyDown loads only on Enter, or when e is Nothing: other handlers call it with
+    ''' Nothing to load the book whose ID is in SheetID. The ID goes through CLng before being
+    ''' joined into the query, so the WHERE clause only ever receives a whole number.
     ''' </summary>
     Private Sub SheetID_KeyDown(sender As Object, e As KeyEventArgs) Handles SheetID.KeyDown
+        If e IsNot Nothing AndAlso e.KeyCode <> Keys.Enter Then Exit Sub
         ' BranchNameSelectSql is spliced in after FatoraTreeName_Mandob, which has no trailing
         ' comma, and right before "FROM". Whatever it returns must be empty or start with a comma
         ' and end with a space.
@@ -250,7 +251,7 @@ Partial Public Class FrmSheet
         End If
         If DocumentTypeName.ReadOnly Then Exit Sub
 
-        Dim frm As New FrmSearch
+        Using frm As New FrmSearch
         Dim SqlText As String = "SELECT DocumentType AS i, DocumentType AS no, " &
                                 "DocumentTypeName AS name " &
                                 "FROM TblDocumentType " &
@@ -288,6 +289,7 @@ Partial Public Class FrmSheet
         OBJ.ClearControls(Me, "CLEAR")
         SheetID.Text = v
         SheetID_KeyDown(Nothing, Nothing)
+        End Using
     End Sub
     Private Sub DocumentTypeName_KeyDown(sender As Object, e As KeyEventArgs) Handles DocumentTypeName.KeyDown
         If ((e.KeyCode = Keys.Enter) And (DocumentTypeName.Text.Trim = "")) Or
@@ -349,7 +351,7 @@ Partial Public Class FrmSheet
         If CC.Length > 0 AndAlso TypeOf CC(0) Is DevExpress.XtraEditors.TextEdit Then temp = CC(0)
         If IsNothing(temp) Then Exit Sub
 
-        Dim frm As New FrmSearchTree
+        Using frm As New FrmSearchTree
         ' The condition is always true, so every account is listed.
         frm.SQLQuery = "SELECT *, " &
             "ISNULL( (SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeParentID), TreeName) AS TreeParentName " &
@@ -369,6 +371,7 @@ Partial Public Class FrmSheet
         ' name up, and the picker's name written next is the one that stays.
         temp.Text = frm.TreeID
         cmb.Text = frm.TreeName
+        End Using
     End Sub
     Private Sub TreeName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeName_AlKhasmAlMasmoh.KeyDown, TreeName_AlKhasmAlMoktasab.KeyDown,
                                                                                TreeName_Customer.KeyDown, TreeName_CostSale.KeyDown, TreeName_Customer2.KeyDown, TreeName_AlKhasmAlMoktasab1.KeyDown,
