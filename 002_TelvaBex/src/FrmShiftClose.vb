@@ -9,7 +9,6 @@ Public Class FrmShiftClose
     Private CurrentShiftID As Long
     Private AccountCloseRows As DataTable
     Private _isClosing As Boolean
-    Private _differenceBoldFont As Font
     Public Property SelectedShiftID As Long
 
     Public Sub New()
@@ -396,11 +395,11 @@ Public Class FrmShiftClose
                 If isShortage Then
                     e.Appearance.BackColor = Color.FromArgb(255, 205, 210)
                     e.Appearance.ForeColor = Color.FromArgb(183, 28, 28)
-                    e.Appearance.Font = GetDifferenceBoldFont(e.Appearance.Font)
+                    e.Appearance.FontStyleDelta = FontStyle.Bold
                 ElseIf isSurplus Then
                     e.Appearance.BackColor = Color.FromArgb(187, 222, 251)
                     e.Appearance.ForeColor = Color.FromArgb(13, 71, 161)
-                    e.Appearance.Font = GetDifferenceBoldFont(e.Appearance.Font)
+                    e.Appearance.FontStyleDelta = FontStyle.Bold
                 End If
         End Select
 
@@ -572,19 +571,6 @@ Public Class FrmShiftClose
 
         MyBase.OnFormClosing(e)
     End Sub
-
-    Protected Overrides Sub OnFormClosed(e As System.Windows.Forms.FormClosedEventArgs)
-        MyBase.OnFormClosed(e)
-        If _differenceBoldFont IsNot Nothing Then
-            _differenceBoldFont.Dispose()
-            _differenceBoldFont = Nothing
-        End If
-    End Sub
-
-    Private Function GetDifferenceBoldFont(baseFont As Font) As Font
-        If _differenceBoldFont Is Nothing Then _differenceBoldFont = New Font(baseFont, FontStyle.Bold)
-        Return _differenceBoldFont
-    End Function
 
     Private Sub FrmShiftClose_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None Then
