@@ -109,6 +109,17 @@ Module MedicalClinicalSql
         Return "N'" & SafeSql(textValue) & "'"
     End Function
 
+    ''' <summary>
+    ''' A date held as text, as a quoted yyyy-MM-dd literal; empty or unreadable text gives NULL.
+    ''' </summary>
+    Public Function DateSqlOrNull(ByVal value As Object) As String
+        Dim s As String = If(value Is Nothing OrElse IsDBNull(value), "", value.ToString().Trim())
+        If s = "" Then Return "NULL"
+        Dim d As Date
+        If Date.TryParseExact(s, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, d) OrElse Date.TryParse(s, d) Then Return "'" & d.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture) & "'"
+        Return "NULL"
+    End Function
+
     Public Sub Exec(ByVal sql As String)
         Dim result = OBJ.SqlCommand(sql, False)
         If result.Trim() <> "" Then

@@ -88,7 +88,7 @@ Public Class MedicalDiagnosisService
                 MedicalClinicalSql.SafeSql(row("VerificationStatus").ToString()) & "',N'" & _
                 MedicalClinicalSql.SafeSql(row("Laterality").ToString()) & "',N'" & _
                 MedicalClinicalSql.SafeSql(row("BodySite").ToString()) & "',N'" & _
-                MedicalClinicalSql.SafeSql(row("Severity").ToString()) & "'," & DateSqlOrNull(row("OnsetDate")) & ",N'" & _
+                MedicalClinicalSql.SafeSql(row("Severity").ToString()) & "'," & MedicalClinicalSql.DateSqlOrNull(row("OnsetDate")) & ",N'" & _
                 MedicalClinicalSql.SafeSql(row("DiagnosisCode").ToString()) & "',N'" & _
                 MedicalClinicalSql.SafeSql(row("CodeSystem").ToString()) & "',N'" & _
                 MedicalClinicalSql.SafeSql(row("CodeDisplay").ToString()) & "',N'" & _
@@ -101,14 +101,6 @@ Public Class MedicalDiagnosisService
             End If
         Next
     End Sub
-
-    Private Shared Function DateSqlOrNull(ByVal value As Object) As String
-        Dim s As String = If(value Is Nothing OrElse IsDBNull(value), "", value.ToString().Trim())
-        If s = "" Then Return "NULL"
-        Dim d As Date
-        If Date.TryParseExact(s, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, d) OrElse Date.TryParse(s, d) Then Return "'" & d.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture) & "'"
-        Return "NULL"
-    End Function
 End Class
 
 ''' <summary>
@@ -160,21 +152,13 @@ Public Class MedicalHistoryService
             Dim name As String = row("ProblemName").ToString().Trim()
             If name = "" Then Continue For
             MedicalClinicalSql.Exec("INSERT INTO TblPatientProblemList (SickNo,ProblemName,OnsetDate,Status,Severity,CurrentTreatment,LastReviewDate,Notes,SaveUser,SaveDate,SaveTime,Del) VALUES (" & _
-                sickNo & ",N'" & MedicalClinicalSql.SafeSql(name) & "'," & DateSqlOrNull(row("OnsetDate")) & ",N'" & _
+                sickNo & ",N'" & MedicalClinicalSql.SafeSql(name) & "'," & MedicalClinicalSql.DateSqlOrNull(row("OnsetDate")) & ",N'" & _
                 MedicalClinicalSql.SafeSql(row("Status").ToString()) & "',N'" & _
                 MedicalClinicalSql.SafeSql(row("Severity").ToString()) & "',N'" & _
-                MedicalClinicalSql.SafeSql(row("CurrentTreatment").ToString()) & "'," & DateSqlOrNull(row("LastReviewDate")) & ",N'" & _
+                MedicalClinicalSql.SafeSql(row("CurrentTreatment").ToString()) & "'," & MedicalClinicalSql.DateSqlOrNull(row("LastReviewDate")) & ",N'" & _
                 MedicalClinicalSql.SafeSql(row("Notes").ToString()) & "'," & MedicalClinicalSql.UserNo() & ",'" & dateSql & "','" & timeSql & "',0)")
         Next
     End Sub
-
-    Private Shared Function DateSqlOrNull(ByVal value As Object) As String
-        Dim s As String = If(value Is Nothing OrElse IsDBNull(value), "", value.ToString().Trim())
-        If s = "" Then Return "NULL"
-        Dim d As Date
-        If Date.TryParseExact(s, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, d) OrElse Date.TryParse(s, d) Then Return "'" & d.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture) & "'"
-        Return "NULL"
-    End Function
 
     ''' <summary>
     ''' Adds a problem only when no undeleted row for this patient has exactly the same name. New
