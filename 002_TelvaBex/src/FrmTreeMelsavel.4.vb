@@ -237,9 +237,8 @@ Partial Public Class FrmTreeMelsavel
                 Dim ResolvedNumbersByAccount As New Dictionary(Of Long, String)
                 Dim RowPosition As Integer = 0
                 For GridRowHandle As Integer = 0 To GridView1.DataRowCount - 1
-                    If Not GridView1.IsDataRow(GridRowHandle) Then Continue For
-                    ' Grid data rows and MelsavelRows are paired by position, and group rows do not
-                    ' advance RowPosition. Data rows beyond MelsavelRows.Count are not claimed.
+                    ' Grid data rows and MelsavelRows are paired by position, as the sender walks the
+                    ' same data rows. Data rows beyond MelsavelRows.Count are not claimed.
                     If RowPosition >= MelsavelRows.Count Then Exit For
 
                     Dim DebtRow As VelratoSmsDebtRow = MelsavelRows(RowPosition)

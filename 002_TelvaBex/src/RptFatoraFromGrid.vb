@@ -624,11 +624,9 @@ Public Module RptFatoraFromGrid
         Dim maxR As Integer = Math.Min(30, view.DataRowCount) - 1
 
         For r As Integer = 0 To maxR
-            If view.IsDataRow(r) Then
-                For Each c As GridColumn In cols
-                    If IsImageValue(view.GetRowCellValue(r, c)) Then imgs.Add(SafeColumnName(c))
-                Next
-            End If
+            For Each c As GridColumn In cols
+                If IsImageValue(view.GetRowCellValue(r, c)) Then imgs.Add(SafeColumnName(c))
+            Next
         Next
         Return imgs
     End Function
@@ -658,9 +656,8 @@ Public Module RptFatoraFromGrid
             End If
         Next
 
+        ' Data row handles run from 0 to DataRowCount - 1, so only data rows become report rows.
         For r As Integer = 0 To view.DataRowCount - 1
-            ' Group rows are skipped; only data rows become report rows.
-            If Not view.IsDataRow(r) Then Continue For
             Dim row As DataRow = dt.NewRow()
             If addGroupKey Then row(GroupKeyField) = 1
 

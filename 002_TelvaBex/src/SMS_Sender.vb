@@ -21,9 +21,8 @@ Module SMS_Sender
 
         If GV Is Nothing Then Return Rows
 
+        ' Data row handles run from 0 to DataRowCount - 1; group rows are not among them.
         For RowHandle As Integer = 0 To GV.DataRowCount - 1
-            If Not GV.IsDataRow(RowHandle) Then Continue For
-
             Dim TreeName As String = GetGridCellText(GV, RowHandle, "colTreeName")
             Dim TreeMelsavel As Decimal = 0D
             ' If the balance text doesn't parse, the balance stays 0 and the row is still added,
