@@ -22,16 +22,10 @@ Partial Public Class FrmSilaSyncCenter
         Try
             'The connection and the user number are read here and handed to
             'the import.
-            Dim connectionString As String = String.Empty
             ' When the connection or the user cannot be read, the import does not run and the
             ' import_failed line is shown.
-            Dim userNumber As Long = -1
-            Try
-                connectionString = OBJ.SQLconn.ConnectionString
-                userNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
-            Catch
-                Throw
-            End Try
+            Dim connectionString As String = OBJ.SQLconn.ConnectionString
+            Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             Dim outcome = Await SilaOfflineDeskSync.ImportAsync(connectionString, path, userNumber)
             line = outcome.Line
         Catch
