@@ -71,6 +71,7 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
         Dim filePath As String = Path.Combine(SilaPdfResultExporter.PdfFolderPath, fileName)
 
         Dim report As New RptTreeHaraka()
+        Try
         Dim exportRows As DataTable = BuildReportDataTable(statementRows, plan, logContext)
         ApplyReportParameters(report, exportRows, plan, title, logContext)
         ApplyReportImages(report, logContext)
@@ -107,7 +108,25 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
             .DocumentCaption = SilaResultFormatter.BuildTelegramReportCaption(plan, title),
             .Title = title
         }
+        Finally
+            Try
+                DisposeReportImages(report)
+            Finally
+                report.Dispose()
+            End Try
+        End Try
     End Function
+
+    Private Shared Sub DisposeReportImages(report As XtraReport)
+        For Each controlName As String In New String() {"Logo", "UserSingImage"}
+            Dim pictureBox = TryCast(report.FindControl(controlName, True), XRPictureBox)
+            If pictureBox IsNot Nothing AndAlso pictureBox.Image IsNot Nothing Then
+                Dim loadedImage As Image = pictureBox.Image
+                pictureBox.Image = Nothing
+                loadedImage.Dispose()
+            End If
+        Next
+    End Sub
 
     Private Shared Sub AppendNativeStatementDisplayAliases(table As DataTable)
         Dim statementValueColumns() As String = {"ma", "da", "Melsavel"}
