@@ -543,11 +543,11 @@ Friend NotInheritable Class SilaAccountTransactionService
         ' by zero.
         If ceiling = 0 OrElse plan.Rate = 0 Then Return ""
         Dim balance = AccountBalance(c, tx, ordinary.TreeID, plan.CurrID, plan.BaseCurrID)
-        ' Example: a ceiling of 1000 at rate 4 gives 250. A receipt is refused when the balance
-        ' minus the amount falls below that figure, and a payment when the balance plus the amount
-        ' goes above it.
+        ' Example: a ceiling of 1000 at rate 4 gives 250. A payment is refused when the balance
+        ' plus the amount goes above it. Only a negative ceiling is a floor: a receipt is refused
+        ' when the balance minus the amount falls below it.
         Dim ceilingSar = ceiling / plan.Rate
-        If (plan.Kind = KindReceipt AndAlso (balance - plan.Magnitude) < ceilingSar) OrElse
+        If (plan.Kind = KindReceipt AndAlso ceilingSar < 0 AndAlso (balance - plan.Magnitude) < ceilingSar) OrElse
            (plan.Kind = KindPayment AndAlso (balance + plan.Magnitude) > ceilingSar) _
             Then Return "السطر يتجاوز سقف التعامل المسموح لمجموعة «" & ordinary.Name & "»."
         Return ""
@@ -575,8 +575,8 @@ Friend NotInheritable Class SilaAccountTransactionService
         Dim symbol = If(plan.Kind = KindReceipt, "سالبًا", "موجبًا")
         ' Example: a balance of 50 and a receipt of 80 give -30, which is refused. A balance of
         ' -50 and a payment of 80 give 30, which is also refused.
-        Dim newBalance = If(plan.Kind = KindReceipt, Dec(q.Rows(0)("Melsavel")) - plan.Magnitude,
-                                                     Dec(q.Rows(0)("Melsavel")) + plan.Magnitude)
+        Dim newBalance = If(plan.Kind = KindReceipt, Dec(q.Rows(0)("Melsavel")) - plan.Magnitude * plan.Rate,
+                                                     Dec(q.Rows(0)("Melsavel")) + plan.Magnitude * plan.Rate)
         If (plan.Kind = KindReceipt AndAlso newBalance < 0) OrElse
             (plan.Kind = KindPayment AndAlso newBalance > 0) _
             Then Return "السطر يجعل رصيد «" & ordinary.Name & "» " & symbol & " وهذا غير مسموح لك."
