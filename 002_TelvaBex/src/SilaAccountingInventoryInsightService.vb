@@ -105,10 +105,10 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         Dim qSoft = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")
         Dim nSoft = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaidNo", "n", "Del")
         Dim periodPredicate = BuildPeriodPredicate("n.DocumentDate", range)
-        ' The opening balance sums every line dated before @from_date. When the range has no From,
+        ' The opening balance sums every line dated before @from_date. When the range lacks either end,
         ' this becomes 1 = 0, so the opening is zero. The period predicate then matches all dates,
         ' so the whole history counts as period movement.
-        Dim openingPredicate = If(range IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(range.From), "CONVERT(date, n.DocumentDate) < @from_date", "1 = 0")
+        Dim openingPredicate = If(range IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(range.From) AndAlso Not String.IsNullOrWhiteSpace(range.To), "CONVERT(date, n.DocumentDate) < @from_date", "1 = 0")
 
         ' Amounts are signed as debit minus credit (ma - da). With opening 500, debit 1,200 and
         ' credit 700, the period net is 500 and the closing balance is 1,000. Lines flagged
@@ -199,8 +199,9 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         ' journal, so "unbalanced" refers to the whole journal, not only the analysed account. If
         ' a journal is both unbalanced and missing a note, only the unbalanced label is shown. The
         ' HAVING clause repeats both tests so that only flagged journals are returned. The qx./nx.
-        ' aliases are produced by plain text replacement of "q." and "n.", so the scope condition
-        ' and the period predicate must not contain those character pairs anywhere else.
+        ' aliases are produced by plain text replacement of "q." and "n.", so the scope condition,
+        ' the soft-delete predicates and the period predicate must not contain those character
+        ' pairs anywhere else.
         Dim warningSql = scope.Cte & vbLf & _
                          "SELECT TOP 20" & vbLf & _
                          "  q.QaidID," & vbCrLf & _
@@ -220,8 +221,16 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
                          "    FROM TblQaid qx WITH (NOLOCK)" & vbCrLf & _
                          "    JOIN TblQaidNo nx WITH (NOLOCK) ON nx.QaidID = qx.QaidID" & vbCrLf & _
                          "    WHERE " & scope.Condition.Replace("q.", "qx.").Replace("n.", "nx.") & vbCrLf & _
+                         "      AND " & qSoft.Replace("q.", "qx.") & vbCrLf & _
+                         "      AND " & nSoft.Replace("n.", "nx.") & vbCrLf & _
+                         "      AND ISNULL(qx.DocumentWait,0) <> 1" & vbCrLf & _
+                         "      AND ISNULL(nx.DocumentWait,0) <> 1" & vbCrLf & _
                          "      AND " & periodPredicate.Replace("n.", "nx.") & vbCrLf & _
                          ")" & vbCrLf & _
+                         "  AND " & qSoft & vbCrLf & _
+                         "  AND " & nSoft & vbCrLf & _
+                         "  AND ISNULL(q.DocumentWait,0) <> 1" & vbCrLf & _
+                         "  AND ISNULL(n.DocumentWait,0) <> 1" & vbCrLf & _
                          "GROUP BY q.QaidID, n.DocumentNo, n.DocumentDate" & vbCrLf & _
                          "HAVING ABS(SUM(ISNULL(q.ma,0)-ISNULL(q.da,0))) > 0.001" & vbCrLf & _
                          "    OR MAX(CASE WHEN LTRIM(RTRIM(ISNULL(q.Note,N''))) = N'' AND LTRIM(RTRIM(ISNULL(n.QaidNote,N''))) = N'' THEN 1 ELSE 0 END) = 1" & vbCrLf & _
