@@ -408,9 +408,9 @@ Public Class AdRepository
         ' When the column is null, both AdImage and AdImagePath stay Nothing.
         If Not IsDBNull(reader("AdImage")) Then
             Dim bytes As Byte() = CType(reader("AdImage"), Byte())
-            Using ms As New MemoryStream(bytes)
-                ad.AdImage = Image.FromStream(ms)
-            End Using
+            ' The stream stays open for the lifetime of the image, which reads from it on demand.
+            Dim ms As New MemoryStream(bytes)
+            ad.AdImage = Image.FromStream(ms)
             ' The image bytes are written to local storage on every read of an ad that has an
             ' image.
             ad.AdImagePath = AdStorageHelper.SaveImageToLocal(bytes)
