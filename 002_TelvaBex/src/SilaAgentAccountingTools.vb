@@ -87,12 +87,12 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim cn As String = ctx.ConnectionString
         Dim fromDate As Date, toDate As Date
         SilaAgentText.PeriodDates(SilaAgentText.ResolvePeriod(args, "this_year"), fromDate, toDate, True)
-        ' When none of period, from or period_text is given, the dates are computed again from a
-        ' Nothing period. This replaces the "this_year" result of the line above. A lone "to" does
-        ' not count as a period input here.
+        ' When none of period, from or period_text is given, the dates are computed again from the
+        ' default span. This replaces the "this_year" result of the line above. A lone "to" then
+        ' ends that span.
         If SilaAgentText.Str(args, "period") = "" AndAlso
            SilaAgentText.Str(args, "from") = "" AndAlso SilaAgentText.Str(args, "period_text") = "" Then
-            SilaAgentText.PeriodDates(Nothing, fromDate, toDate, True)
+            SilaAgentText.PeriodDates(New VelratoPlanDateRange() With {.To = SilaAgentText.Str(args, "to")}, fromDate, toDate, True)
         End If
 
         Dim treeId As Long = 0
@@ -118,10 +118,9 @@ Public NotInheritable Class SilaAgentAccountingTools
             End If
             treeCostId = costRes.ResolvedEntity.Id.Value
         End If
-        ' This runs only when no cost_center argument was given and the session's ChangeTreeCost
-        ' security value is 0. The session's own cost center then scopes the balance. An explicit
-        ' cost_center that resolves skips this step.
-        If treeCostId = 0 AndAlso SilaTelegramAuthService.GetSecurityValue(ctx.Session, "ChangeTreeCost", 1) = 0 AndAlso ctx.Session.TreeCostID > 0 Then
+        ' This runs when the session's ChangeTreeCost security value is 0. The session's own cost
+        ' center then scopes the balance. An explicit cost_center does not skip this step.
+        If SilaTelegramAuthService.GetSecurityValue(ctx.Session, "ChangeTreeCost", 1) = 0 AndAlso ctx.Session.TreeCostID > 0 Then
             treeCostId = ctx.Session.TreeCostID
         End If
 
