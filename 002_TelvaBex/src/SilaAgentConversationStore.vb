@@ -165,10 +165,11 @@ Public NotInheritable Class SilaAgentConversationStore
                         ' assistant rows of a turn with the same RequestId. Tool rows saved with
                         ' empty content are skipped.
                         Dim evidence As DataTable = SilaSqlExecutor.ExecuteLookup(
-                            "SELECT TOP 12 m.Content FROM dbo.TblTelegramMessage m" & vbCrLf &
+                            "SELECT e.Content FROM (SELECT TOP 12 m.MessageID, m.Content FROM dbo.TblTelegramMessage m" & vbCrLf &
                             "WHERE m.ConversationID = @conv AND ISNULL(m.Del,0) = 0 AND m.Role = N'tool' AND ISNULL(m.Content,N'') <> N''" & vbCrLf &
                             "  AND m.RequestId IN (SELECT TOP 3 u.RequestId FROM dbo.TblTelegramMessage u WHERE u.ConversationID = @conv AND u.Role = N'user' AND ISNULL(u.Del,0) = 0 ORDER BY u.MessageID DESC)" & vbCrLf &
-                            "ORDER BY m.MessageID",
+                            "ORDER BY m.MessageID DESC) e" & vbCrLf &
+                            "ORDER BY e.MessageID",
                             New SqlParameter() {
                                 New SqlParameter("@conv", SqlDbType.BigInt) With {.Value = context.ConversationId}
                             }, Nothing)
@@ -179,10 +180,11 @@ Public NotInheritable Class SilaAgentConversationStore
                         ' Chronological scan of the last few turns: tool rows carry entity
                         ' tokens, user rows may carry a picked choice label.
                         Dim entities As DataTable = SilaSqlExecutor.ExecuteLookup(
-                            "SELECT TOP 80 m.Role, m.Content FROM dbo.TblTelegramMessage m" & vbCrLf &
+                            "SELECT e.Role, e.Content FROM (SELECT TOP 80 m.MessageID, m.Role, m.Content FROM dbo.TblTelegramMessage m" & vbCrLf &
                             "WHERE m.ConversationID = @conv AND ISNULL(m.Del,0) = 0 AND m.Role IN (N'user', N'tool') AND ISNULL(m.Content,N'') <> N''" & vbCrLf &
                             "  AND m.RequestId IN (SELECT TOP (@turns) u.RequestId FROM dbo.TblTelegramMessage u WHERE u.ConversationID = @conv AND u.Role = N'user' AND ISNULL(u.Del,0) = 0 ORDER BY u.MessageID DESC)" & vbCrLf &
-                            "ORDER BY m.MessageID",
+                            "ORDER BY m.MessageID DESC) e" & vbCrLf &
+                            "ORDER BY e.MessageID",
                             New SqlParameter() {
                                 New SqlParameter("@conv", SqlDbType.BigInt) With {.Value = context.ConversationId},
                                 New SqlParameter("@turns", SqlDbType.Int) With {.Value = EntityMemoryTurns}
