@@ -160,8 +160,8 @@ Public NotInheritable Class SilaAgentKnowledgeTools
     ''' normalized form, with a bare alef and a final ه instead of ة.
     ''' </summary>
     Private Shared Readonly StopWords As New HashSet(Of String)(StringComparer.Ordinal) From {
-        "في", "من", "على", "الى", "عن", "او", "و", "وين", "اين", "كيف", "اجد", "الاقي", "القى",
-        "شاشه", "ابغى", "اريد", "ابي", "سيلا", "النظام", "لي", "ممكن"
+        "في", "من", "علي", "الي", "عن", "او", "و", "وين", "اين", "كيف", "اجد", "اقي", "القي",
+        "شاشه", "ابغي", "اريد", "ابي", "سيلا", "نظام", "لي", "ممكن"
     }
 
     Private Shared Function AccessText(ByVal ctx As SilaAgentToolContext, ByVal definition As VelratoPermissionDefinition) As String
