@@ -171,11 +171,13 @@ Public NotInheritable Class SilaAgentReportTools
         ' short labels, lowercased.
         Dim cat As String = If(category, "").Trim().ToLowerInvariant()
         Dim sb As New StringBuilder()
+        Dim listed As Integer = 0
         For Each grp In ReportCatalog.GroupBy(Function(e) e(1))
             ' A group with no short label in the map is shown under its raw category key.
             Dim catKey As String = If(categoryLabels.ContainsKey(grp.Key), categoryLabels(grp.Key), grp.Key)
             If cat = "" OrElse cat = catKey Then
                 sb.AppendLine(catKey & ":")
+                listed += grp.Count()
                 For Each r As String() In grp
                     sb.AppendLine("  " & r(0) & " = " & r(2))
                 Next
@@ -183,7 +185,7 @@ Public NotInheritable Class SilaAgentReportTools
         Next
         ' An empty result can only mean the category matched no group.
         If sb.Length = 0 Then Return SilaAgentToolResult.Fail("فئة غير معروفة.")
-        Return SilaAgentToolResult.Text(sb.ToString().Trim(), ReportCatalog.Count)
+        Return SilaAgentToolResult.Text(sb.ToString().Trim(), listed)
     End Function
 
     ' ══ تقارير سيلا الجاهزة ════════════════════════════════════════════════
