@@ -550,9 +550,10 @@ Public NotInheritable Class SilaAiAnalytics
                     table.Columns(c).ColumnName, points.Select(Function(r) If(IsDBNull(r(c)), 0D, Convert.ToDecimal(r(c), Globalization.CultureInfo.InvariantCulture))).ToList())).ToList()
                 Dim firstSeries = If(itemSeries.Count > 0, itemSeries(0).Key, "")
                 ' The value format is guessed from the first series name. A name containing count,
-                ' quantity, days or percent words shows as a plain number, and anything else as
-                ' money.
-                Dim valueFormat = If(firstSeries.Contains("عدد") OrElse firstSeries.Contains("كمية") OrElse firstSeries.Contains("الكمية") OrElse firstSeries.Contains("أيام") OrElse firstSeries.Contains("نسبة"), "number", "money")
+                ' quantity, days or percent words, or in a ready analysis a stock balance word (not a
+                ' balance value), shows as a plain number, and anything else as money.
+                Dim valueFormat = If(firstSeries.Contains("عدد") OrElse firstSeries.Contains("كمية") OrElse firstSeries.Contains("الكمية") OrElse firstSeries.Contains("أيام") OrElse firstSeries.Contains("نسبة") OrElse
+                    (classification = "silaai_analyze" AndAlso firstSeries.Contains("الرصيد") AndAlso Not firstSeries.Contains("قيمة")), "number", "money")
                 commitments.AddChartCard(title, subtitle, spec.Kind, valueFormat, categories, itemSeries)
             Catch
             End Try
