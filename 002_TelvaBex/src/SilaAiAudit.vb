@@ -96,7 +96,7 @@ Public NotInheritable Class SilaAiAudit
         "WHERE s.DocumentType IN (1,2) AND f.TreeID>0 AND ISNULL(f.FatoraAlsafy,0)>0 AND ISNULL(f.Del,0)<>1 " &
         "AND ISNULL(f.DocumentWait,0)<>1 AND f.DocumentDate BETWEEN @from AND @to" & invScope &
         " UNION ALL " &
-        "SELECT TOP (40) s.SheetName + N' ' + CONVERT(nvarchar(30),e.DocumentNo) + N' و' + CONVERT(nvarchar(30),x.DocumentNo), " &
+        "SELECT TOP (60) s.SheetName + N' ' + CONVERT(nvarchar(30),e.DocumentNo) + N' و' + CONVERT(nvarchar(30),x.DocumentNo), " &
         "ISNULL(t.TreeName,N''), e.EsalAlQema, " &
         "N'الطرف والمبلغ نفساهما خلال ' + CONVERT(nvarchar(10),ABS(DATEDIFF(day,e.DocumentDate,x.DocumentDate))) + N' يوم' " &
         "FROM dbo.TblEsal e JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType " &
