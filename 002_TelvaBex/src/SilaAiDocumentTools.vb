@@ -562,7 +562,7 @@ Public NotInheritable Class SilaAiDocumentTools
             ' note fields are checked and the latest match is returned.
             Dim seen As DataTable = SilaSqlExecutor.ExecuteLookup(
                 "SELECT TOP(1) f.DocumentNo FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
-                "WHERE s.DocumentType=2 AND ISNULL(f.Del,0)<>1 AND f.TreeID=@a AND (ISNULL(f.FatoraNote,N'') LIKE N'%فاتورة المورد رقم ' + @n + N'%' OR ISNULL(f.Note,N'') LIKE N'%فاتورة المورد رقم ' + @n + N'%') ORDER BY f.FatoraID DESC",
+                "WHERE s.DocumentType=2 AND ISNULL(f.Del,0)<>1 AND f.TreeID=@a AND (ISNULL(f.FatoraNote,N'') + N' ' LIKE N'%فاتورة المورد رقم ' + @n + N' %' OR ISNULL(f.Note,N'') + N' ' LIKE N'%فاتورة المورد رقم ' + @n + N' %') ORDER BY f.FatoraID DESC",
                 New SqlParameter() {New SqlParameter("@a", SqlDbType.BigInt) With {.Value = account}, New SqlParameter("@n", SqlDbType.NVarChar, 40) With {.Value = supplierNo}}, Nothing)
             Return If(seen.Rows.Count = 1, Convert.ToString(seen.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture), "")
         Catch
@@ -830,8 +830,8 @@ Public NotInheritable Class SilaAiDocumentTools
         If entry Is Nothing Then Return SilaProcessResult.CreateFailure("انتهت هذه المسودة أو نُفذت من قبل. اطلب المستندات من جديد إن لزم.", "")
         If Not TypeOf entry.Batch("documents") Is JArray Then Return SilaProcessResult.CreateFailure("هذه ليست دفعة مستندات؛ استعمل أزرار بطاقتها.", "")
         ' الإلغاء غير مسموح بعد حفظ الدفعة أو اعتمادها
-        If action = "cancel" AndAlso (entry.State = "saved" OrElse entry.State = "approved") Then
-            Return SilaProcessResult.CreateFailure("هذه المستندات حُفظت بالفعل؛ لا يمكن إلغاء المسودة بعد التنفيذ.", "")
+        If action = "cancel" AndAlso (entry.State = "saved" OrElse entry.State = "approved" OrElse entry.State = "partial") Then
+            Return SilaProcessResult.CreateFailure("حُفظت هذه المستندات أو بعضها بالفعل؛ لا يمكن إلغاء المسودة بعد التنفيذ.", "")
         End If
         If action = "cancel" Then
             SilaAiPendingDraftStore.Update(entry, "cancelled", Nothing)
