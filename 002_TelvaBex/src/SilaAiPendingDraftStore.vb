@@ -44,7 +44,7 @@ Friend NotInheritable Class SilaAiPendingDraftStore
                 _memory(entry.DraftId) = entry
                 ' Replacement is honoured only inside the same chat, matching the chat filter
                 ' in the SQL below.
-                If replaces <> Nothing AndAlso _memory.ContainsKey(replaces) AndAlso _memory(replaces).ChatId = entry.ChatId Then _memory(replaces).State = "replaced"
+                If replaces <> Nothing AndAlso _memory.ContainsKey(replaces) AndAlso _memory(replaces).ChatId = entry.ChatId AndAlso _memory(replaces).State = "pending" Then _memory(replaces).State = "replaced"
                 Return
             End If
             Dim n As Date = Date.Now
