@@ -187,7 +187,7 @@ Public NotInheritable Class SilaAiSchedules
         ' Last month's range is taken from this month's first day. For any day of a month,
         ' last_month_end is the day before the 1st.
         Dim ms As New Date(today.Year, today.Month, 1)
-        Dim ws As Date = today.AddDays(-CInt(today.DayOfWeek) + If(today.DayOfWeek = DayOfWeek.Saturday, 0, -1))
+        Dim ws As Date = today.AddDays(-((CInt(today.DayOfWeek) + 1) Mod 7))
         If ws > today Then ws = ws.AddDays(-7)
         Return text.Replace("{today}", fmt(today)) _
                    .Replace("{yesterday}", fmt(today.AddDays(-1))) _
