@@ -60,7 +60,7 @@ Public NotInheritable Class SilaArchiveAudioLauncher
                                                                                                                        SilaArchiveAudioStore.Ensure(source.ConnectionString)
                                                                                                                        Return SilaArchiveAudioStore.SaveRecording(store, recording, currentService)
                                                                                                                    End Function)
-        Dim main = Application.OpenForms.OfType(Of FrmMain).FirstOrDefault
+        Dim main As Form = If(owner, Application.OpenForms.OfType(Of FrmMain).FirstOrDefault)
         If main Is Nothing Then form.Show() Else form.Show(main)
         Return form
     End Function
