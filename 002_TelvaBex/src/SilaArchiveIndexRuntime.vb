@@ -277,6 +277,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                     ' Any input within the last second aborts the part as a cancellation, which
                     ' requeues the job.
                     If requireIdle AndAlso IdleMilliseconds() < 1000 Then Throw New OperationCanceledException("استؤنف نشاط المستخدم.")
+                    workerProcess.Refresh()
                     If watch.Elapsed.TotalSeconds > 95 OrElse workerProcess.PrivateMemorySize64 > 768 * 1024 * 1024 Then Throw New IOException("تجاوزت الصفحة حد الوقت أو الذاكرة؛ يمكن إعادة المحاولة.")
                     Await Task.Delay(400, cancel).ConfigureAwait(False)
                 Loop
