@@ -29,7 +29,7 @@ Public NotInheritable Class SilaArchivePreparePolicy
             cn.Open()
             ' The COL_LENGTH guard plus EXEC keeps the batch compilable on databases without the
             ' column. There it is a no-op.
-            Using cmd As New SqlCommand("IF COL_LENGTH(N'dbo.TblProgSetting',N'ArchivePrepareMode') IS NOT NULL EXEC(N'UPDATE dbo.TblProgSetting SET ArchivePrepareMode=@m WHERE ISNULL(ProgGroupNo,0)=0')", cn)
+            Using cmd As New SqlCommand("IF COL_LENGTH(N'dbo.TblProgSetting',N'ArchivePrepareMode') IS NOT NULL EXEC sp_executesql N'UPDATE dbo.TblProgSetting SET ArchivePrepareMode=@m WHERE ISNULL(ProgGroupNo,0)=0',N'@m int',@m", cn)
                 cmd.Parameters.AddWithValue("@m", If(automaticMode, 1, 0))
                 cmd.ExecuteNonQuery()
             End Using

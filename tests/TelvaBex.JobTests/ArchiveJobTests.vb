@@ -446,6 +446,39 @@ Public Class ArchiveJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AutomaticSearchPreparationTickedInTheArchiveCentreIsSaved()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) If(tag = "الأرشيف الالكتروني", True, CType(Nothing, Boolean?)))
+        Dim main As New FrmMain(), context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Dim Stored = Function() As Integer
+                         Using connection As New Data.SqlClient.SqlConnection(Session("OBJ").SQLconn.ConnectionString), read As New Data.SqlClient.SqlCommand("SELECT TOP(1) ISNULL(ArchivePrepareMode,0) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0", connection)
+                             connection.Open() : Return Convert.ToInt32(read.ExecuteScalar())
+                         End Using
+                     End Function
+        Try
+            Dim centre = OpenCentre(main)
+            Dim prepare = CType(Member(centre, "PrepareAuto"), ToolStripMenuItem), status = CType(Member(centre, "StatusLabel"), Control)
+            Assert.True(prepare.Available)
+            ' Ticked in the centre's menu, automatic preparation is said on and saved in the company's settings; unticked, off.
+            For Each turnOn In {Not prepare.Checked, prepare.Checked}
+                status.Text = ""
+                Dim seen = Windows(Sub()
+                                       prepare.PerformClick()
+                                       WaitFor(Function() status.Text <> "")
+                                   End Sub)
+                Assert.True(status.Text.StartsWith(If(turnOn, "التجهيز التلقائي للبحث مفعّل", "التجهيز التلقائي للبحث متوقف")), status.Text & " | " & String.Join(" | ", seen))
+                Assert.Equal(If(turnOn, 1, 0), Stored())
+            Next
+        Finally
+            For Each f In Application.OpenForms.OfType(Of FrmArchiveCenter)().ToList() : f.Close() : Next
+            main.Dispose()
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Two more branches saved on the branch card (BarBranch) unless saved before; the offer to set up their books is declined.</summary>
     Private Shared Sub EnsureBranches(main As FrmMain)
         Windows(AddressOf CType(Member(main, "BarBranch"), DevExpress.XtraBars.BarItem).PerformClick)
