@@ -885,11 +885,12 @@ Public NotInheritable Class SilaBackdatedCostReplay
                 .ResultText = ex.Message,
                 .PreviewOnly = previewOnly
             }
-            ' Once a reason is set, the notice was already being written inside the transaction,
-            ' so the catch adds no second one. Previews never record notices.
-            If noticeReason Is Nothing AndAlso Not previewOnly Then
+            ' Once a reason is set, the notice was being written inside the rolled-back
+            ' transaction, so the catch writes it on its own transaction unless a deadlock retry
+            ' follows. Previews never record notices.
+            If (noticeReason Is Nothing OrElse result.SqlErrorNumber <> 1205) AndAlso Not previewOnly Then
                 Try
-                    If RecordNoticeOnOwnTransaction(connectionString, invoice, sheet, userID, ex.Message) Then
+                    If RecordNoticeOnOwnTransaction(connectionString, invoice, sheet, userID, If(noticeReason, ex.Message)) Then
                         result.RecordedNotice = True
                         Threading.Interlocked.Increment(NoticeCount)
                     End If
