@@ -125,10 +125,11 @@ Public NotInheritable Class SilaBookService
             Dim k = 0
             For Each pair In columnValues
                 ' Caller keys become SQL text only through the matching sys.columns name, and
-                ' unknown keys are dropped. SheetID and DocumentType cannot be overridden, so the
-                ' copy always keeps the source type.
+                ' unknown keys are dropped. SheetID, DocumentType and SheetName cannot be overridden,
+                ' so the copy always keeps the source type and the checked new name.
                 If real.Contains(pair.Key) AndAlso Not String.Equals(pair.Key, "SheetID", StringComparison.OrdinalIgnoreCase) AndAlso
-                   Not String.Equals(pair.Key, "DocumentType", StringComparison.OrdinalIgnoreCase) Then
+                   Not String.Equals(pair.Key, "DocumentType", StringComparison.OrdinalIgnoreCase) AndAlso
+                   Not String.Equals(pair.Key, "SheetName", StringComparison.OrdinalIgnoreCase) Then
                     Dim p = "@o" & k.ToString(CultureInfo.InvariantCulture)
                     ' An accepted key replaces the default expression for that column. Parameters
                     ' are numbered only for accepted keys, e.g. @o0, @o1.
