@@ -31,7 +31,7 @@ Friend NotInheritable Class SilaBranchDocCompareRows
     ''' <summary>
     ''' Maps incoming captions back to field keys so that rows labelled by caption or by key
     ''' compare as the same field. Several captions share one key: both number captions map to
-    ''' "number", and both note captions map to "note".
+    ''' "number", and all note captions map to "note".
     ''' </summary>
     Private Shared ReadOnly FromCaption As New Dictionary(Of String, String)(StringComparer.Ordinal) From {
         {"التاريخ", "date"},
@@ -44,6 +44,7 @@ Friend NotInheritable Class SilaBranchDocCompareRows
         {"الخصم", "discount"},
         {"ملاحظة", "note"},
         {"البيان", "note"},
+        {"ملاحظة السطر", "note"},
         {"الإجمالي", "total"},
         {"محذوف", "deleted"},
         {"اسم أمر العمل", "name"},
