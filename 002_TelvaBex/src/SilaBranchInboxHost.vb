@@ -128,7 +128,10 @@ connection)
             ' Same database with a live loop: nothing to do. Otherwise the old loop is cancelled
             ' and replaced.
             If scope = companyConnectionString AndAlso running IsNot Nothing AndAlso Not running.IsCompleted Then Return
-            If cancellation IsNot Nothing Then cancellation.Cancel()
+            If cancellation IsNot Nothing Then
+                cancellation.Cancel()
+                cancellation.Dispose()
+            End If
             scope = companyConnectionString
             LastState = "started"
             cancellation = New Threading.CancellationTokenSource()
@@ -145,6 +148,10 @@ connection)
                                                     Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                                                         LastState = "cycle failed: " & ex.GetType().Name
                                                     End Try
+                                                    SyncLock gate
+                                                        ' A stop during the cycle keeps the stopped state.
+                                                        If token.IsCancellationRequested AndAlso scope = "" Then LastState = "stopped"
+                                                    End SyncLock
                                                     Try
                                                         ' Returns true on cancellation, so stopping does not
                                                         ' wait out the full minute.
@@ -220,7 +227,7 @@ sqlConnection)
             End Using
 
         Catch ex As SqlException
-            Return False
+            Throw
         Catch ex As InvalidOperationException
             Return False
         End Try
