@@ -110,14 +110,14 @@ Public NotInheritable Class SilaBranchNumbering
         End If
 
         ' The year is taken only from four digits directly before "-D" that start the text or
-        ' follow a non-alphanumeric character. IV-2024-D35-00034 gives year 2024, branch 35
+        ' follow a character that is not a digit. IV-2024-D35-00034 gives year 2024, branch 35
         ' and counter 34. FL12-D35-00034 gives year 0.
         If m.Index >= 5 AndAlso clean(m.Index - 1) = "-"c Then
             Dim candidate As String = clean.Substring(m.Index - 5, 4)
             Dim yr As Integer
             If candidate.All(Function(ch As Char) ch >= "0"c AndAlso ch <= "9"c) AndAlso
                     Integer.TryParse(candidate, NumberStyles.None, Inv, yr) AndAlso
-                    (m.Index = 5 OrElse Not Char.IsLetterOrDigit(clean(m.Index - 6))) Then
+                    (m.Index = 5 OrElse Not Char.IsDigit(clean(m.Index - 6))) Then
                 year = yr
             End If
         End If
@@ -254,7 +254,7 @@ Public NotInheritable Class SilaBranchNumbering
         Dim branchId As Long : Dim counter As Long : Dim year As Integer
         Try
             ' Storing counter + 1 makes later local reservations for this key start past the
-            ' arrived number. Only SqlException is caught and traced; other exceptions reach
+            ' arrived number. SqlException is traced and then rethrown; all exceptions reach
             ' the caller.
             If Not TryParse(documentNo, branchId, counter, year) Then Return
             ' Sheets without yearly numbering, and scope counters, are keyed under year 0,
@@ -266,6 +266,7 @@ Public NotInheritable Class SilaBranchNumbering
             Raise(connection, transaction, branchId, sheetId, scope, nextYear, counter + 1)
         Catch ex As SqlException
             Trace.WriteLine("Offline number memory: " & ex.Number.ToString(Inv))
+            Throw
         End Try
     End Sub
 
