@@ -160,7 +160,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         sb.Append("  IF EXISTS (SELECT 1 FROM deleted d LEFT JOIN inserted i ON i.").Append(gk).Append(" = d.").Append(gk).Append(vbLf)
         sb.Append("             WHERE d.").Append(gk).Append(" <= @w AND (i.").Append(gk).Append(" IS NULL OR ").Append(isRefused).Append("))").Append(vbLf)
         sb.Append("    THROW ").Append(50741.ToString(Inv)).Append(", N'").Append("هذه البطاقة جاءت من الشركة، وتعديلها يكون مع الاتصال بالشركة.".Replace("'", "''")).Append("', 1;").Append(vbLf)
-        ' Saves a card's values only on its first local edit: once any row for the card is in the
+        ' Saves a card's values only on its first local edit: once any row of its values is in the
         ' before table, later edits add nothing. Deletes of head-office cards were refused above,
         ' so only updates reach here.
         If entries.Length > 0 Then
@@ -171,13 +171,13 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' doubled.
             sb.Append("  CROSS APPLY (VALUES ").Append(String.Join(", ", entries.Select(Function(e) "(N'" & e.Key.Replace("'", "''") & "', " & e.Value & ")"))).Append(") v(n, val)").Append(vbLf)
             sb.Append("  WHERE d.").Append(gk).Append(" <= @w AND ").Append(isChanged).Append(vbLf)
-            sb.Append("    AND NOT EXISTS (SELECT 1 FROM dbo.").Append(CardBeforeTable).Append(" b WHERE b.Family = '").Append(spec.Family).Append("' AND b.CardId = d.").Append(gk).Append(");").Append(vbLf)
-            If spec.BinaryColumn IsNot Nothing AndAlso columns.ContainsKey(spec.BinaryColumn) AndAlso exists(spec.BinaryColumn) Then
+            sb.Append("    AND NOT EXISTS (SELECT 1 FROM dbo.").Append(CardBeforeTable).Append(" b WHERE b.Family = '").Append(spec.Family).Append("' AND b.CardId = d.").Append(gk).Append(" AND b.Name NOT IN (N'units', N'barcodes'));").Append(vbLf)
+            If spec.BinaryColumn IsNot Nothing AndAlso columns.ContainsKey(spec.BinaryColumn) AndAlso exists(spec.BinaryColumn) AndAlso Not imageBinary Then
                 sb.Append("  INSERT dbo.").Append(CardBeforeTable).Append(" (Family, CardId, Name, ValueBin)").Append(vbLf)
                 sb.Append("  SELECT '").Append(spec.Family).Append("', d.").Append(gk).Append(", N'image', d.[").Append(spec.BinaryColumn).Append("] FROM deleted d").Append(vbLf)
                 sb.Append("  LEFT JOIN inserted i ON i.").Append(gk).Append(" = d.").Append(gk).Append(vbLf)
                 sb.Append("  WHERE d.").Append(gk).Append(" <= @w AND ").Append(isChanged).Append(vbLf)
-                sb.Append("    AND NOT EXISTS (SELECT 1 FROM dbo.").Append(CardBeforeTable).Append(" b WHERE b.Family = '").Append(spec.Family).Append("' AND b.CardId = d.").Append(gk).Append(");").Append(vbLf)
+                sb.Append("    AND NOT EXISTS (SELECT 1 FROM dbo.").Append(CardBeforeTable).Append(" b WHERE b.Family = '").Append(spec.Family).Append("' AND b.CardId = d.").Append(gk).Append(" AND b.Name = N'image');").Append(vbLf)
             ElseIf spec.BinaryColumn IsNot Nothing Then
                 If imageBinary Then
                     sb.Append("  INSERT dbo.").Append(CardBeforeTable).Append(" (Family, CardId, Name, ValueBin)").Append(vbLf)
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     sb.Append("    CASE WHEN UPDATE([").Append(spec.BinaryColumn).Append("]) THEN NULL ELSE (SELECT TOP(1) t.[").Append(spec.BinaryColumn).Append("] FROM dbo.").Append(spec.Table).Append(" t WHERE t.").Append(gk).Append(" = d.").Append(gk).Append(") END").Append(vbLf)
                     sb.Append("  FROM deleted d LEFT JOIN inserted i ON i.").Append(gk).Append(" = d.").Append(gk).Append(vbLf)
                     sb.Append("  WHERE d.").Append(gk).Append(" <= @w AND ").Append(isChanged).Append(vbLf)
-                    sb.Append("    AND NOT EXISTS (SELECT 1 FROM dbo.").Append(CardBeforeTable).Append(" b WHERE b.Family = '").Append(spec.Family).Append("' AND b.CardId = d.").Append(gk).Append(");").Append(vbLf)
+                    sb.Append("    AND NOT EXISTS (SELECT 1 FROM dbo.").Append(CardBeforeTable).Append(" b WHERE b.Family = '").Append(spec.Family).Append("' AND b.CardId = d.").Append(gk).Append(" AND b.Name = N'image');").Append(vbLf)
                 End If
             End If
         End If
@@ -237,13 +237,13 @@ Partial Public NotInheritable Class SilaBranchOutbox
         sb.Append("        CONVERT(nvarchar(40), CONVERT(decimal(19,3), ISNULL(u.UnitKmia, 0))) f, CONVERT(nvarchar(40), CONVERT(decimal(19,3), ISNULL(u.UnitSar, 0))) p,").Append(vbLf)
         sb.Append("        CONVERT(nvarchar(1), ISNULL(u.UnitDefult, 0)) d").Append(vbLf)
         ' The list joins units still in the table that this statement did not insert or update
-        ' with units it deleted.
+        ' with the old values of units it updated or deleted.
         sb.Append("        FROM dbo.TblUnity u WHERE u.ItemID = x.ItemID AND NOT EXISTS (SELECT 1 FROM inserted i2 WHERE i2.UnitID = u.UnitID)").Append(vbLf)
         sb.Append("        UNION ALL").Append(vbLf)
         sb.Append("        SELECT CONVERT(nvarchar(20), d2.UnitID) s, RTRIM(CONVERT(nvarchar(max), ISNULL(d2.UnitName, N''))) n,").Append(vbLf)
         sb.Append("        CONVERT(nvarchar(40), CONVERT(decimal(19,3), ISNULL(d2.UnitKmia, 0))) f, CONVERT(nvarchar(40), CONVERT(decimal(19,3), ISNULL(d2.UnitSar, 0))) p,").Append(vbLf)
         sb.Append("        CONVERT(nvarchar(1), ISNULL(d2.UnitDefult, 0)) d").Append(vbLf)
-        sb.Append("        FROM deleted d2 WHERE d2.ItemID = x.ItemID AND NOT EXISTS (SELECT 1 FROM inserted i3 WHERE i3.UnitID = d2.UnitID)) q").Append(vbLf)
+        sb.Append("        FROM deleted d2 WHERE d2.ItemID = x.ItemID) q").Append(vbLf)
         ' Ordering is by the ID as text, so unit 10 comes before unit 9. TYPE with value() returns
         ' plain text rather than XML-escaped entities.
         sb.Append("        ORDER BY q.s FOR XML PATH(''), TYPE) doc").Append(vbLf)
