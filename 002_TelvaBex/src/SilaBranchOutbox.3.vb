@@ -281,8 +281,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             "SELECT COUNT_BIG(*) FROM dbo.TblSilaBranchOutbox o " &
             "WHERE o.Family <> '#' AND NOT (" &
             "(o.BuiltChangeNo = o.ChangeNo AND (o.State IN (2, 4, 5) OR " &
-            "(o.State = 1 AND o.SendState IN ('done', 'waiting')) OR " &
-            "(o.State = 3 AND o.Reason = 'NOT_AT_COMPANY' AND ISNULL(o.Seq, 0) > 0))) OR " &
+            "(o.State = 1 AND ISNULL(o.SendState, '') IN ('done', 'waiting')) OR " &
+            "(o.State = 3 AND ISNULL(o.Reason, '') = 'NOT_AT_COMPANY' AND ISNULL(o.Seq, 0) > 0))) OR " &
             "(o.Family = 'Q' AND o.State IN (0, 2) AND NOT EXISTS (SELECT 1 FROM dbo.TblQaidNo jq " &
             "JOIN dbo.TblSheet js ON js.SheetID = jq.DocumentType " &
             "WHERE jq.QaidID = o.KeyId AND js.DocumentType = 11)))", connection) With {.CommandTimeout = 60}
