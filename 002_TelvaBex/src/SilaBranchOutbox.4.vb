@@ -59,7 +59,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If identity Is Nothing Then Return "not_held"
             Dim dt As DataTable = Nothing
             Using cmd As New SqlCommand("SELECT TOP(1) ISNULL(o.Seq,0) Seq, ISNULL(o.Ref,'') Ref, ISNULL(o.RequestId, CAST(CAST(0 AS binary(16)) AS uniqueidentifier)) RequestId, " &
-                                       "ISNULL(o.SendState,'') SendState, o.ChangeNo, ISNULL(o.Reason,'') Reason " &
+                                       "ISNULL(o.SendState,'') SendState, o.ChangeNo, ISNULL(o.Reason,'') Reason, " &
+                                       "CASE WHEN o.State = " & CInt(LedgerState.Held).ToString(Inv) & " THEN 1 ELSE 0 END IsHeld " &
                                        "FROM dbo.TblSilaBranchOutbox o WHERE o.Family = @f AND o.KeyId = @k", conn)
                 cmd.Parameters.Add("@f", SqlDbType.VarChar, 1).Value = family
                 cmd.Parameters.Add("@k", SqlDbType.BigInt).Value = keyId
@@ -75,6 +76,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             End If
             If dt.Rows.Count = 0 OrElse Convert.ToInt64(dt.Rows(0)("Seq"), Inv) <= 0 Then Return If(dt.Rows.Count = 0, "not_held", "never_reached")
             If String.Equals(CStr(dt.Rows(0)("SendState")), "pending", StringComparison.Ordinal) Then Return "never_reached"
+            If Convert.ToInt32(dt.Rows(0)("IsHeld"), Inv) <> 1 Then Return "not_held"
             Dim seq As Long = Convert.ToInt64(dt.Rows(0)("Seq"), Inv)
             Dim ref As String = CStr(dt.Rows(0)("Ref"))
             Dim requestId As String = ReleaseRequestIdFor(identity.SeedStamp, family, keyId)
