@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 watermarkChildren.Add(id)
             End If
         Next
-        Dim childList As String = String.Join(",", watermarkChildren.Select(Function(k) k.ToString(Inv)))
+        Dim childList As String = If(watermarkChildren.Count = 0, "NULL", String.Join(",", watermarkChildren.Select(Function(k) k.ToString(Inv))))
         ' UPDLOCK with HOLDLOCK keeps these rows locked until the caller's transaction ends, so a
         ' concurrent pricing waits here.
         Dim queue = TableIn(connection, transaction,
