@@ -93,7 +93,6 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
         'Reads every unbuilt document with the items it carries.
         Private Sub LoadHold()
-            _holdLoaded = True
             ' DISTINCT keeps one row per document and item. Deleted and waiting documents are left
             ' out, and so are lines with no item or an item id of 0.
             Dim rows = Table(
@@ -127,6 +126,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     holders.Add(keyId)
                 End If
             Next
+            _holdLoaded = True
         End Sub
 
         'True when an earlier document still holds one of this document's items.
