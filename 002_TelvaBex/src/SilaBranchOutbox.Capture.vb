@@ -244,7 +244,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
                              "FROM dbo." & born.Table & " t " &
                              "CROSS JOIN dbo.TblSilaBranchGuard g " &
                              "WHERE g.Id = 1 AND g." & born.MarkColumn & " IS NOT NULL " &
-                             "AND t." & born.Key & " > g." & born.MarkColumn & "');")
+                             "AND t." & born.Key & " > g." & born.MarkColumn & " " &
+                             "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = ''" & born.Family & "'' AND o.KeyId = t." & born.Key & ")');")
                     End If
                 Next
 
@@ -264,16 +265,22 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' with a positive ID is added. The 300-second timeout allows for the full-table
                 ' scans in these backfills.
                 Using command = New SqlClient.SqlCommand(
-                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'F', IDNumber FROM dbo.TblFatora WHERE @f >= 0 AND IDNumber > @f; " &
-                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'E', IDNumber FROM dbo.TblEsal WHERE @e >= 0 AND IDNumber > @e; " &
-                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'Q', QaidID FROM dbo.TblQaidNo WHERE @q >= 0 AND QaidID > @q; " &
+                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'F', x.IDNumber FROM dbo.TblFatora x WHERE @f >= 0 AND x.IDNumber > @f " &
+                    "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = 'F' AND o.KeyId = x.IDNumber); " &
+                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'E', x.IDNumber FROM dbo.TblEsal x WHERE @e >= 0 AND x.IDNumber > @e " &
+                    "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = 'E' AND o.KeyId = x.IDNumber); " &
+                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'Q', x.QaidID FROM dbo.TblQaidNo x WHERE @q >= 0 AND x.QaidID > @q " &
+                    "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = 'Q' AND o.KeyId = x.QaidID); " &
                     "IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NOT NULL " &
-                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'T', IDNumber FROM dbo.TblFinancialTxn " &
-                    "WHERE @t >= 0 AND IDNumber > @t; " &
+                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'T', x.IDNumber FROM dbo.TblFinancialTxn x " &
+                    "WHERE @t >= 0 AND x.IDNumber > @t " &
+                    "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = 'T' AND o.KeyId = x.IDNumber); " &
                     "IF OBJECT_ID(N'dbo.TblSilaBranchGuard', N'U') IS NOT NULL BEGIN " &
                     "SELECT @a = TreeWatermark, @i = ItemWatermark FROM dbo.TblSilaBranchGuard WHERE Id = 1; " &
-                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'A', TreeID FROM dbo.TblTree WHERE @a >= 0 AND TreeID > @a; " &
-                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'I', ItemID FROM dbo.TblItem WHERE @i >= 0 AND ItemID > @i; " &
+                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'A', x.TreeID FROM dbo.TblTree x WHERE @a >= 0 AND x.TreeID > @a " &
+                    "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = 'A' AND o.KeyId = x.TreeID); " &
+                    "INSERT dbo.TblSilaBranchOutbox (Family, KeyId) SELECT 'I', x.ItemID FROM dbo.TblItem x WHERE @i >= 0 AND x.ItemID > @i " &
+                    "AND NOT EXISTS (SELECT 1 FROM dbo.TblSilaBranchOutbox o WHERE o.Family = 'I' AND o.KeyId = x.ItemID); " &
                     "END; " &
                     "IF OBJECT_ID(N'dbo.TblItemJardMemo', N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblSilaBranchGuard', N'U') IS NOT NULL " &
                     "INSERT dbo.TblSilaBranchOutbox (Family, KeyId, ReadyUtc) SELECT 'J', m.JardSessionID, " &
