@@ -1150,9 +1150,12 @@ Public NotInheritable Class SilaBranchReset
                     write("backup " & IO.Path.GetFileName(file))
                 End If
             Next
+            Dim storeNumber = 0
             For Each folder In ctx.StoreFolders
-                ' Each store is copied into store\<folder name>.
-                Dim target = IO.Path.Combine(ctx.BackupFolder, "store", IO.Path.GetFileName(folder.TrimEnd("\"c)))
+                storeNumber += 1
+                ' Each store is copied into store\<n>\<folder name>, so a current and a legacy
+                ' store with the same leaf name do not merge.
+                Dim target = IO.Path.Combine(ctx.BackupFolder, "store", storeNumber.ToString(Globalization.CultureInfo.InvariantCulture), IO.Path.GetFileName(folder.TrimEnd("\"c)))
                 Dim problem = CopyTree(folder, target)
                 If problem.Length > 0 Then Return "store copy: " & problem
                 write("backup store " & IO.Path.GetFileName(folder.TrimEnd("\"c)))
