@@ -229,7 +229,7 @@ Public NotInheritable Class SilaBranchSession
     ''' <summary>Cost-centre filter after branch: branch defaults override TblUser.TreeCostID; otherwise the card value only.</summary>
     Public Shared Function UserCostCentreFilter() As Long
         Dim cardTreeCost As Long = 0
-        If TelvaBexModule.UserDr IsNot Nothing Then
+        If TelvaBexModule.UserDr IsNot Nothing AndAlso TelvaBexModule.UserDr.Table IsNot Nothing AndAlso TelvaBexModule.UserDr.Table.Columns.Contains("TreeCostID") Then
             cardTreeCost = CLng(CDec(TelvaBexModule.OBJ.ToDec(TelvaBexModule.UserDr("TreeCostID"), Nothing)))
         End If
         Try
@@ -256,8 +256,9 @@ Public NotInheritable Class SilaBranchSession
                 _cardValues = {TelvaBexModule.UserDr("TreeCostID"), If(userTable.Columns.Contains("StoreID"), TelvaBexModule.UserDr("StoreID"), Nothing)}
 
                 Dim branchDefaults As New HashSet(Of Long)
-                If row.Table.Columns.Contains("DefaultTreeCostID") Then
-                    For Each branchRow As DataRow In row.Table.Rows
+                Dim allBranches = VelratoBranchService.ReadBranches(Cs(), True)
+                If allBranches.Columns.Contains("DefaultTreeCostID") Then
+                    For Each branchRow As DataRow In allBranches.Rows
                         Dim defaultCost = CLng(CDec(TelvaBexModule.OBJ.ToDec(branchRow("DefaultTreeCostID"), Nothing)))
                         If defaultCost > 0 Then branchDefaults.Add(defaultCost)
                     Next
