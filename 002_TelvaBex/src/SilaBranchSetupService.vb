@@ -62,7 +62,7 @@ Public NotInheritable Class SilaBranchSetupService
             End If
             Dim prefix = BranchPrefixCode(plan.BranchNo, branchId)
             ' خط الفرع المقترح لكل نوع قالب (S-C492): قالب الفرع نفسه إن وُجد وإلا قالب الرئيسي.
-            Dim mainBranch = Scalar(cn, Nothing, "SELECT TOP(1) BranchID FROM dbo.TblBranch WHERE Del=0 AND ISNULL(IsMainBranch,0)<>0 ORDER BY BranchID")
+            Dim mainBranch = Scalar(cn, Nothing, "SELECT TOP(1) BranchID FROM dbo.TblBranch WHERE ISNULL(Del,0)=0 AND ISNULL(IsMainBranch,0)<>0 ORDER BY BranchID")
             ' With no main branch this is 0, and the @m>0 guard keeps the main-branch filter from
             ' adding rows.
             Dim mainBranchId = If(Information.IsDBNull(mainBranch), 0L, Convert.ToInt64(mainBranch, CultureInfo.InvariantCulture))
