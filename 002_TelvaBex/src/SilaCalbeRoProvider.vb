@@ -205,7 +205,7 @@ Public NotInheritable Class SilaCalbeRoProvider
                                         Return New SilaWhatsAppQrCodeResult With {
                                             .QrPayload = qrPayload.Trim()
                                         }
-                                    End Function, cancellationToken, "WA_SESSION_RESPONSE_INVALID", "تعذر الحصول على رمز ربط واتساب.")
+                                    End Function, cancellationToken, "WA_SESSION_REQUEST_FAILED", "تعذر الحصول على رمز ربط واتساب.")
     End Function
 
     Public Function GetSessionStatusAsync(sessionApiKey As String,
