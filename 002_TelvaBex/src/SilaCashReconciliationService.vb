@@ -253,6 +253,8 @@ Public NotInheritable Class SilaCashReconciliationService
                 ' A zero id makes ContinueDraft run the adjustment account search again.
                 draft.AdjustmentAccountId = 0
                 draft.AdjustmentAccountName = CleanAccountText(userText)
+                Dim typedAdjustment = FindAdjustmentAccounts(logContext).Find(Function(a) SameText(a.TreeName, draft.AdjustmentAccountName) OrElse SameText(a.TreeNum, draft.AdjustmentAccountName))
+                If typedAdjustment IsNot Nothing Then ApplyAdjustmentAccount(draft, typedAdjustment)
             ' At the confirm stage, only a cancel word ends the draft. Any other text re-runs
             ' ContinueDraft, which reaches the account creation step again.
             Case PendingAccountCreateConfirm
@@ -333,6 +335,7 @@ Public NotInheritable Class SilaCashReconciliationService
         Next
 
         If Not anyDifference Then
+            If If(draft.SessionId, "") <> "" Then SilaAiSessionStore.RemovePendingPlan(draft.SessionId)
             Return SilaProcessResult.CreateSuccess(BuildComparisonMessage(draft) & vbCrLf & vbCrLf & "لا يوجد فرق يحتاج تسوية.", "", 0, "", "", "", "", "application/pdf")
         End If
 
