@@ -226,11 +226,11 @@ Public NotInheritable Class SilaChartAccountPlacementService
         ' is collapsed to "A > B > X" later by NormalizePath.
         Dim pathExpression As String = "LTRIM(RTRIM(ISNULL(v.TreeName_1,N'') + N' > ' + ISNULL(v.TreeName_2,N'') + N' > ' + ISNULL(v.TreeName_3,N'') + N' > ' + ISNULL(v.TreeName_4,N'') + N' > ' + ISNULL(v.TreeName_5,N'') + N' > ' + t.TreeName))"
 
-        ' Only the first 800 accounts by TreeNum are considered, and nodes later in the
-        ' numbering are never candidates. NOLOCK lets the query read uncommitted rows.
+        ' Every account is considered, ordered by TreeNum. NOLOCK lets the query read
+        ' uncommitted rows.
         ' HasMovement is set when any non-deleted TblQaid row points at the account. Hidden
         ' and unnamed accounts are excluded.
-        Dim query As String = "SELECT TOP 800" & vbLf &
+        Dim query As String = "SELECT" & vbLf &
 "       t.TreeID," & vbLf &
 "       t.TreeParentID," & vbLf &
 "       t.TreeNum," & vbLf &
@@ -286,15 +286,16 @@ Public NotInheritable Class SilaChartAccountPlacementService
 
     ''' <summary>
     ''' Order matters. The first list is checked before the expense list, which shares one of
-    ''' its words, so those names classify as fixed_asset. A fixed-asset match also wins over
-    ''' every later class.
+    ''' its words, so those names classify as fixed_asset. The general fixed-asset list follows
+    ''' the expense list, so an expense naming an asset stays an expense, and a fixed-asset
+    ''' match wins over every later class.
     ''' </summary>
     Private Shared Function Classify(normalized As String) As String
         Dim n As String = If(normalized, "")
 
         If ContainsAny(n, {"مجمع اهلاك", "مخصص اهلاك"}) Then Return "fixed_asset"
-        If ContainsAny(n, {"اصل", "اصول", "سيارة", "سيارات", "مركبة", "مركبات", "معدات", "اثاث", "اجهزة"}) Then Return "fixed_asset"
         If ContainsAny(n, {"مصروف", "اهلاك", "كهرباء", "ايجار", "رواتب"}) Then Return "expense"
+        If ContainsAny(n, {"اصل", "اصول", "سيارة", "سيارات", "مركبة", "مركبات", "معدات", "اثاث", "اجهزة"}) Then Return "fixed_asset"
         If ContainsAny(n, {"ايراد", "دخل", "مبيعات"}) Then Return "revenue"
         If ContainsAny(n, {"مورد", "دائن"}) Then Return "supplier"
         If ContainsAny(n, {"عميل", "مدين"}) Then Return "customer"
