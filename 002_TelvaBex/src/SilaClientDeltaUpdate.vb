@@ -181,7 +181,7 @@ Friend NotInheritable Class SilaClientDeltaUpdate
                 ' Protected and noBody files do not take part in the swap, so
                 ' they are left out of the comparison set.
                 If manifest.IsProtected(relative) OrElse manifest.HasNoBody(relative) Then Continue For
-                result(relative) = SilaClientUpdateChannel.ComputeFileSha256(filePath)
+                Try : result(relative) = SilaClientUpdateChannel.ComputeFileSha256(filePath) : Catch : End Try
             Next
         Catch
         End Try
