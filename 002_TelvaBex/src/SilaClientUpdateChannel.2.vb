@@ -307,7 +307,7 @@ Friend NotInheritable Class SilaClientUpdateChannel
                 .Product = DesktopProduct,
                 .Version = CStr(root("version")),
                 .FilesBase = CStr(root("filesBase")),
-                .RequiresFullSetup = False,
+                .RequiresFullSetup = Convert.ToBoolean(root("requiresFullSetup")),
                 .MinimumClientVersion = CStr(root("minimumClientVersion"))
             }
 
