@@ -36,11 +36,11 @@ Public NotInheritable Class SilaCompanyNavigation
                 If documentNo.Length > 0 AndAlso documentNo <> "0" Then title &= " رقم " & documentNo
                 ' Keeps the title without the journal note for the user's message.
                 Dim sourceTitle = title
-                If journal IsNot Nothing Then title &= ". بقيت البنود المحفوظة في الشركة."
+                Dim note = If(journal IsNot Nothing, title & ". بقيت البنود المحفوظة في الشركة.", title)
                 If journal IsNot Nothing OrElse rent IsNot Nothing Then
                     ' A failed record is only traced, so it never stops the window from closing.
                     Try
-                        SilaOutageDocuments.Remember(company, source, New SilaOutageDocument With {.Note = title, .CutUtcTicks = DateTime.UtcNow.Ticks})
+                        SilaOutageDocuments.Remember(company, source, New SilaOutageDocument With {.Note = note, .CutUtcTicks = DateTime.UtcNow.Ticks})
                     Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                         Diagnostics.Trace.TraceWarning("SILA_OUTAGE_NOTE_FAILED " & ex.GetType().Name)
                     End Try
