@@ -223,14 +223,6 @@ Public NotInheritable Class SilaCompanySeedService
                             ' insert below, which removes that row.
                             Continue For
                         End If
-                        ' لا يُنشأ الدفتر مرتين.
-                        Using command As New SqlCommand("IF EXISTS (SELECT 1 FROM dbo.TblSheet WHERE DocumentType=@Type AND ISNULL(Del,0)<>1) SELECT 1 ELSE SELECT 0", connection, transaction)
-                            command.Parameters.Add("@Type", SqlDbType.Int).Value = documentType
-                            If Convert.ToInt32(command.ExecuteScalar(), Globalization.CultureInfo.InvariantCulture) = 1 Then
-                                If notes IsNot Nothing Then notes.Add("دفتر إضافي متخطى (" & documentType.ToString(Globalization.CultureInfo.InvariantCulture) & "): للنوع دفتر بالفعل")
-                                Continue For
-                            End If
-                        End Using
                         ' The applock is owned by the transaction and released on commit or
                         ' rollback. A negative result means the lock could not be taken, for
                         ' example after the 15-second timeout.
@@ -239,6 +231,14 @@ Public NotInheritable Class SilaCompanySeedService
                             ' This is not a SqlException, so it escapes the Catch below unwrapped
                             ' and ends the loop.
                             If Convert.ToInt32(command.ExecuteScalar(), Globalization.CultureInfo.InvariantCulture) < 0 Then Throw New InvalidOperationException("SILA_BOOK_SEED_LOCK_FAILED")
+                        End Using
+                        ' لا يُنشأ الدفتر مرتين.
+                        Using command As New SqlCommand("IF EXISTS (SELECT 1 FROM dbo.TblSheet WHERE DocumentType=@Type AND ISNULL(Del,0)<>1) SELECT 1 ELSE SELECT 0", connection, transaction)
+                            command.Parameters.Add("@Type", SqlDbType.Int).Value = documentType
+                            If Convert.ToInt32(command.ExecuteScalar(), Globalization.CultureInfo.InvariantCulture) = 1 Then
+                                If notes IsNot Nothing Then notes.Add("دفتر إضافي متخطى (" & documentType.ToString(Globalization.CultureInfo.InvariantCulture) & "): للنوع دفتر بالفعل")
+                                Continue For
+                            End If
                         End Using
                         Dim sheetId As Long
                         ' TblNoName starts as NULL because the numbering table name needs the new
