@@ -97,6 +97,10 @@ Public NotInheritable Class SilaCompanyTemplate
         If Not [String].Equals(builder.InitialCatalog, createdDatabase, StringComparison.OrdinalIgnoreCase) OrElse {"master", "model", "msdb", "tempdb"}.Contains(createdDatabase.ToLowerInvariant()) Then Throw New InvalidOperationException("Invalid new-company cleanup target")
         ' Connects to master because SQL Server cannot drop the database the session is using.
         builder.InitialCatalog = "master"
+        ' Idle pooled connections from the earlier steps would keep the database in use.
+        Using pooled As New SqlConnection(connectionString)
+            SqlConnection.ClearPool(pooled)
+        End Using
         Using connection As New SqlConnection(builder.ConnectionString)
             connection.Open()
             ' Closing brackets are doubled so the name stays one quoted identifier, e.g. a]b
