@@ -502,10 +502,12 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
     Private Shared Function ExtractWorkOrderId(text As String) As Integer
         If Not ContainsAnyTerm(Normalize(text), "kwWorkOrder", "kwWorkOrderDef", "kwProject") Then Return 0
 
-        ' Takes the first run of digits anywhere in the text, so a number written before the id,
-        ' such as the year of a date, is taken instead. Digits beyond Integer range fail TryParse
+        ' Date expressions are stripped first, then the first run of digits left in the text is
+        ' taken. Digits beyond Integer range fail TryParse
         ' and give 0, which leaves the mode unchanged.
-        Dim match = Regex.Match(If(text, ""), "(\d+)", RegexOptions.CultureInvariant)
+        Dim textPart = SilaDateRangeResolver.StripDateExpressions(If(text, ""))
+        textPart = Regex.Replace(textPart, "\d{1,4}[\/\-\.]\d{1,2}[\/\-\.]\d{1,4}", " ")
+        Dim match = Regex.Match(textPart, "(\d+)", RegexOptions.CultureInvariant)
         If Not match.Success Then Return 0
 
         Dim id As Integer = 0
