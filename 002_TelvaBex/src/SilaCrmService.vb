@@ -1359,7 +1359,7 @@ Public NotInheritable Class SilaCrmService
             Dim userAccess = Me.Access(c, Nothing, False)
             ' Leaders see their team and themselves, and employees only themselves.
             Dim operationScope = If(userAccess.IsManager, "1=1",
-                If(userAccess.RoleCode = "Leader", "x.UserNo=@u OR x.TeamId=@t", "x.UserNo=@u"))
+                If(userAccess.RoleCode = "Leader", "(x.UserNo=@u OR x.TeamId=@t)", "x.UserNo=@u"))
             Dim today = DateTime.Today.ToUniversalTime()
             ' Older databases may not have the visit table yet.
             Dim visitCount = If(VisitsSchemaCached(c), "OUTER APPLY(SELECT COUNT(*) AS VisitsToday FROM dbo.TblCrmVisit v WHERE v.UserNo=x.UserNo AND v.CheckInUtc>=@f AND v.CheckInUtc<@to) vis", "OUTER APPLY(SELECT 0 AS VisitsToday) vis")
