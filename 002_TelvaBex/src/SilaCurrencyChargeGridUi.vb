@@ -308,6 +308,8 @@ Public Class SilaCurrencyChargeGridUi
         _view.RowHeight = 24
 
         BuildColumns()
+        ' the grid lists the rows in Seq order
+        _table.DefaultView.Sort = "Seq ASC"
         _grid.DataSource = _table
         ' The grid, added first, stays at the front of the z-order and is laid out last, so its
         ' Fill takes only the space the bottom bars leave.
