@@ -308,7 +308,16 @@ Partial Public Class FrmCurrencyEsal
 
     Private Sub ChargesBindLoaded()
         If _chargeGrid Is Nothing Then Exit Sub
-        Dim lines = SilaCurrencyEsalChargeService.Load(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)))
+        Dim lines As List(Of SilaCurrencyEsalChargeLine)
+        Try
+            lines = SilaCurrencyEsalChargeService.Load(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)))
+        Catch
+            ' A failed read keeps neither the previous receipt's lines nor room for new ones, so
+            ' a save cannot replace the stored lines.
+            ChargesBindNew()
+            _chargeGrid.ReadOnlyMode = True
+            Throw
+        End Try
         ' The number of lines read from storage is kept for later comparison with the edited
         ' lines.
         _chargeLoadedCount = lines.Count

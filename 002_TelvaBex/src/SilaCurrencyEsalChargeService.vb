@@ -42,7 +42,7 @@ Public NotInheritable Class SilaCurrencyEsalChargeService
                 End Using
             End Using
         Catch
-            ok = False
+            Return False
         End Try
 
         SyncLock _tableExistsLock
@@ -53,8 +53,8 @@ Public NotInheritable Class SilaCurrencyEsalChargeService
     End Function
 
     ''' <summary>
-    ''' Returns an empty list for non-positive ids, a missing table or any read error, so callers
-    ''' cannot tell a failure from a voucher with no lines.
+    ''' Returns an empty list for non-positive ids or a missing table. A read error is passed on to
+    ''' the caller.
     ''' </summary>
     Public Shared Function Load(connectionString As String, esalID As Long, sheetID As Long) As List(Of SilaCurrencyEsalChargeLine)
         Dim result As New List(Of SilaCurrencyEsalChargeLine)()
@@ -97,7 +97,7 @@ Public NotInheritable Class SilaCurrencyEsalChargeService
                 End Using
             End Using
         Catch
-            Return New List(Of SilaCurrencyEsalChargeLine)()
+            Throw
         End Try
 
         Return result
