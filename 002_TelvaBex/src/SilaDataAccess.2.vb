@@ -52,18 +52,27 @@ Partial Public Class SilaDataAccess
         Dim connectionString As String = SQLconn.ConnectionString
         Try
             Using connection As New SqlConnection(connectionString)
-                Using command As New SqlCommand()
-                    command.Connection = connection
-                    Dim sql As New StringBuilder()
-                    AppendUserHistoryInserts(command, sql, captured)
-                    sql.Append(" SELECT @SilaHistoryErrors;")
-                    command.CommandText = sql.ToString()
-                    connection.Open()
-                    ' Returns an empty string when every row was written. Otherwise it returns the
-                    ' failed rows' messages joined by CR LF, while the successful rows stay
-                    ' inserted.
-                    Return Convert.ToString(command.ExecuteScalar(), CultureInfo.CurrentCulture)
-                End Using
+                ' Rows are sent in chunks so each request stays under the server's parameter limit.
+                Const rowsPerChunk As Integer = 200
+                Dim errors As New List(Of String)()
+                connection.Open()
+                For start As Integer = 0 To captured.Count - 1 Step rowsPerChunk
+                    Using command As New SqlCommand()
+                        command.Connection = connection
+                        Dim sql As New StringBuilder()
+                        AppendUserHistoryInserts(command, sql, captured.GetRange(start, Math.Min(rowsPerChunk, captured.Count - start)))
+                        sql.Append(" SELECT @SilaHistoryErrors;")
+                        command.CommandText = sql.ToString()
+                        Dim message As String = Convert.ToString(command.ExecuteScalar(), CultureInfo.CurrentCulture)
+                        If message.Length > 0 Then
+                            errors.Add(message)
+                        End If
+                    End Using
+                Next
+                ' Returns an empty string when every row was written. Otherwise it returns the
+                ' failed rows' messages joined by CR LF, while the successful rows stay
+                ' inserted.
+                Return String.Join(vbCrLf, errors)
             End Using
         Catch ex As Exception
             Return ex.Message
