@@ -680,7 +680,7 @@ Partial Public Class SilaDataAccess
 
                             Thread.CurrentThread.CurrentCulture = currentCulture
                             Thread.CurrentThread.CurrentUICulture = currentUICulture
-                            ApplyLegacyControlValues(row, container, Nothing)
+                            syncContext.Send(Sub(state) ApplyLegacyControlValues(row, container, Nothing), Nothing)
 
                             If invoiceLease IsNot Nothing Then
                                 SilaCompanyLinkState.GuardOperation(companyToken)
