@@ -383,7 +383,7 @@ Partial Public Class SilaDataAccess
                 Finally
                     PrivaFen.MainLibalary.OsamaLibalary.Dispose(commands)
                 End Try
-                If update IsNot Nothing AndAlso targetTable = "TblFatorat" AndAlso
+                If update IsNot Nothing AndAlso targetTable = "TblFatora" AndAlso
                    success Then
                     ReloadCommandDeclaredBatchVersionColumns(
                         original, connectionString)
