@@ -566,14 +566,17 @@ Partial Public Class SilaDataAccess
         Dim result As String = ""
         Dim sg1 As New EvnolorLibalary
         Dim currentCulture = System.Threading.Thread.CurrentThread.CurrentCulture
+        Dim currentUiCulture = System.Threading.Thread.CurrentThread.CurrentUICulture
 
         Try
             System.Threading.Thread.CurrentThread.CurrentCulture = CulterInfo
+            System.Threading.Thread.CurrentThread.CurrentUICulture = CulterUIInfo
             sg1.SQLconn.ConnectionString = SQLconn.ConnectionString
             result = sg1.UpdateRow(sql, TableName, IDColumn, data, False, 0)
         Finally
             sg1.SQLconn.Dispose()
             System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
+            System.Threading.Thread.CurrentThread.CurrentUICulture = currentUiCulture
         End Try
 
         Return result
