@@ -256,8 +256,13 @@ Partial Public Class SilaDataAccess
                                 lease.Confirm()
                             End If
                             If onSaved IsNot Nothing Then
-                                ' Runs on the pool thread, not the UI thread.
-                                onSaved.Invoke(committedHeader)
+                                ' Runs on the pool thread, not the UI thread. The invoice is
+                                ' already committed, so a callback error does not make the save
+                                ' report failure.
+                                Try
+                                    onSaved.Invoke(committedHeader)
+                                Catch
+                                End Try
                             End If
                             Return ""
                         Finally
