@@ -219,10 +219,11 @@ Partial Public Class SilaDataAccess
                             command.Parameters.AddWithValue(parameter, If(field.Value, DBNull.Value))
                         End If
                     Next
-                    ' History inserts go first in the same batch and transaction. If the update
-                    ' does not hit exactly one row, error 51000 aborts the batch. The header is
-                    ' then read back under HOLDLOCK.
-                    command.CommandText = sql.ToString() + "UPDATE dbo.TblFatora SET " + String.Join(",", assignments) + " WHERE FatoraID=@invoice AND DocumentType=@sheet; IF @@ROWCOUNT<>1 THROW 51000,N'تغير المستند قبل الحفظ.',1; SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet;"
+                    ' History inserts go first in the same batch and transaction. If the update,
+                    ' or the row check when no field is writable, does not hit exactly one row,
+                    ' error 51000 aborts the batch. The header is then read back under HOLDLOCK.
+                    Dim updateSql = If(assignments.Count = 0, "IF (SELECT COUNT(*) FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet)<>1 THROW 51000,N'تغير المستند قبل الحفظ.',1; ", "UPDATE dbo.TblFatora SET " + String.Join(",", assignments) + " WHERE FatoraID=@invoice AND DocumentType=@sheet; IF @@ROWCOUNT<>1 THROW 51000,N'تغير المستند قبل الحفظ.',1; ")
+                    command.CommandText = sql.ToString() + updateSql + "SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet;"
                     command.Parameters.Add("@invoice", SqlDbType.BigInt).Value = acfk.Request.Invoice
                     command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = acfk.Request.Sheet
                     SilaCompanyLinkState.GuardOperation(acfk.LossToken)
