@@ -322,7 +322,7 @@ Partial Public Class SilaDataAccess
                             ' the header are removed, and the invoice is detached by setting
                             ' QaidID to 0.
                             Using clearCommand As New SqlCommand(
-                                "DELETE dbo.TblInvoiceJournalCostLeg WHERE FatoraID=@invoice AND DocumentType=@sheet; " &
+                                "IF OBJECT_ID(N'dbo.TblInvoiceJournalCostLeg',N'U') IS NOT NULL DELETE dbo.TblInvoiceJournalCostLeg WHERE FatoraID=@invoice AND DocumentType=@sheet; " &
                                 "DELETE dbo.TblQaid WHERE DocumentID=@invoice AND DocumentType=@sheet; " &
                                 "DELETE dbo.TblQaidNo WHERE DocumentID=@invoice AND DocumentType=@sheet; " &
                                 "UPDATE dbo.TblFatora SET QaidID=0 WHERE FatoraID=@invoice AND DocumentType=@sheet",
