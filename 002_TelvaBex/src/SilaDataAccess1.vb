@@ -167,7 +167,7 @@ Partial Public Class SilaDataAccess
                 ' NotifySaved runs only after a successful commit. Any error it raises is
                 ' swallowed, so it cannot fail an invoice that is already posted.
                 Exit Do
-            Catch journalException As Exception When flushStarted AndAlso SilaPostingLocks.IsSnapshotUnavailable(journalException)
+            Catch journalException As Exception When flushStarted AndAlso attempt < 4 AndAlso SilaPostingLocks.IsSnapshotUnavailable(journalException)
                 SilaPostingLocks.ForgetAvailability()
                 snapshotUnavailable = True
                 Exit Try
