@@ -174,7 +174,7 @@ Public Module SilaDatabaseSchemaUpdateService
       Dim rawMessage As String = "فشل إيقاف IDENTITY_CACHE." & Environment.NewLine & ex.Message
       ' A permission error that concerns this setting counts as success with no message, so work
       ' continues on servers where the login cannot change it.
-      If IsIgnorableIdentityCacheError(rawMessage) Then
+      If IsIgnorableIdentityCacheError(ex.Message) Then
         resultMessage = ""
         Return True
       End If
