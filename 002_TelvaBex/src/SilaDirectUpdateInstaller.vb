@@ -312,10 +312,11 @@ Friend NotInheritable Class SilaDirectUpdateInstaller
                     Continue For
                 End If
 
-                ' Directories are deleted recursively, but reparse points are left alone. The
-                ' removal is logged even when nothing existed.
+                ' Directories are deleted recursively unless they hold shipped, protected or floor
+                ' files; reparse points are left alone. The removal is logged even when nothing existed.
                 If Directory.Exists(targetPath) Then
-                    If Not IsReparsePoint(targetPath) Then
+                    If Not IsReparsePoint(targetPath) AndAlso
+                       Not DirectoryHoldsKeptFiles(applicationRoot, targetPath, plan, replaced) Then
                         Directory.Delete(targetPath, True)
                     End If
                 ElseIf File.Exists(targetPath) AndAlso Not IsReparsePoint(targetPath) Then
@@ -328,6 +329,24 @@ Friend NotInheritable Class SilaDirectUpdateInstaller
             End Try
         Next
     End Sub
+
+    Private Shared Function DirectoryHoldsKeptFiles(applicationRoot As String,
+                                                    directoryPath As String,
+                                                    plan As SilaClientUpdateManifest,
+                                                    replaced As HashSet(Of String)) As Boolean
+        Dim prefix As String = applicationRoot & Path.DirectorySeparatorChar
+        For Each filePath As String In Directory.GetFiles(directoryPath, "*", SearchOption.AllDirectories)
+            Dim relativePath As String = filePath.Substring(prefix.Length)
+            If replaced.Contains(relativePath) OrElse
+               replaced.Contains(relativePath.Replace(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)) OrElse
+               plan.IsProtected(relativePath) OrElse
+               plan.HasNoBody(relativePath) OrElse
+               IsIgnoredPlanFloorFile(relativePath) Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
 
     ''' <summary>
     ''' A failed manifest write is logged and doesn't fail the update.
