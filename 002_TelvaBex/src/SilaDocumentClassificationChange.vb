@@ -144,10 +144,11 @@ Public NotInheritable Class SilaDocumentClassificationChange
                     cmd.Parameters.Add("@clear", SqlDbType.TinyInt).Value = CByte(clearance)
                     cmd.Parameters.Add("@user", SqlDbType.BigInt).Value = actor
                     cmd.Parameters.Add("@pc", SqlDbType.NVarChar, 128).Value = If(String.IsNullOrWhiteSpace(computerName), Environment.MachineName, computerName)
-                    cmd.Parameters.Add("@date", SqlDbType.DateTime).Value = Date.Now.Date
+                    Dim stamp As Date = Date.Now
+                    cmd.Parameters.Add("@date", SqlDbType.DateTime).Value = stamp.Date
                     ' The date and the time go in as separate parameters, matching the
                     ' EventDate and EventTime columns of the history table.
-                    cmd.Parameters.Add("@time", SqlDbType.Time).Value = Date.Now.TimeOfDay
+                    cmd.Parameters.Add("@time", SqlDbType.Time).Value = stamp.TimeOfDay
                     Using reader As SqlDataReader = cmd.ExecuteReader()
                         Do
                             ' Result sets are scanned until the OldLevel row appears. If it
@@ -373,7 +374,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
         End If
         If schema.Contains("TblGarmetraAmal.DocumentClassification") AndAlso schema.Contains("TblEsal.GarmetraAmalID") Then
             ' Only work orders whose DocumentType is 7777 act as a source here.
-            parts.Add("SELECT ISNULL(a.DocumentClassification,0) FROM dbo.TblGarmetraAmal a WHERE a.GarmetraAmalID=" & rowAlias & ".GarmetraAmalID AND " & rowAlias & ".GarmetraAmalID>0 AND a.DocumentType=7777")
+            parts.Add("SELECT ISNULL(a.DocumentClassification,0) L FROM dbo.TblGarmetraAmal a WHERE a.GarmetraAmalID=" & rowAlias & ".GarmetraAmalID AND " & rowAlias & ".GarmetraAmalID>0 AND a.DocumentType=7777")
         End If
         If parts.Count = 0 Then Return ""
         ' MAX over the union is NULL when no source row matches. Callers wrap the expression
