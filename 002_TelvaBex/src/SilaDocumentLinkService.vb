@@ -317,14 +317,20 @@ Public NotInheritable Class SilaDocumentLinkService
         If Not SchemaReady(connection, transaction) Then
             Return result
         End If
-        ' The live links are read with UPDLOCK,HOLDLOCK. The sources come back sorted, which
-        ' matches the lock order used by RecordLinks.
+        ' The sources come back sorted and are locked before the live links are read with
+        ' UPDLOCK,HOLDLOCK, which matches the lock order used by RecordLinks.
         Dim sources = SilaOrderWorkflowSql.Query(connection, transaction,
-            "SELECT DISTINCT SourceDocType,SourceFatoraID FROM dbo.TblDocumentLink WITH(UPDLOCK,HOLDLOCK) WHERE TargetDocType=@d AND TargetFatoraID=@f AND Del=0 ORDER BY SourceDocType,SourceFatoraID",
+            "SELECT DISTINCT SourceDocType,SourceFatoraID FROM dbo.TblDocumentLink WHERE TargetDocType=@d AND TargetFatoraID=@f AND Del=0 ORDER BY SourceDocType,SourceFatoraID",
             "@d", targetDocType, "@f", targetFatoraId)
         If sources.Rows.Count = 0 Then
             Return result
         End If
+        For Each row As DataRow In sources.Rows
+            SilaOrderWorkflowSql.LockDocument(connection, transaction, SilaOrderWorkflowSql.ToLong(row(0)), SilaOrderWorkflowSql.ToLong(row(1)))
+        Next
+        sources = SilaOrderWorkflowSql.Query(connection, transaction,
+            "SELECT DISTINCT SourceDocType,SourceFatoraID FROM dbo.TblDocumentLink WITH(UPDLOCK,HOLDLOCK) WHERE TargetDocType=@d AND TargetFatoraID=@f AND Del=0 ORDER BY SourceDocType,SourceFatoraID",
+            "@d", targetDocType, "@f", targetFatoraId)
         For Each row As DataRow In sources.Rows
             SilaOrderWorkflowSql.LockDocument(connection, transaction, SilaOrderWorkflowSql.ToLong(row(0)), SilaOrderWorkflowSql.ToLong(row(1)))
         Next
