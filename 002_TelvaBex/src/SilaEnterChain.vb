@@ -261,7 +261,7 @@ Public NotInheritable Class SilaEnterChain
         If _disposed Then Return
         Dim field = Control.FromChildHandle(handle) : If field Is Nothing Then Return
         ' Only fields on this chain's own form count.
-        If Not ReferenceEquals(field.FindForm(), _owner) Then Return
+        If Not ReferenceEquals(field.FindForm(), _owner.FindForm()) Then Return
 
         Dim popupField = TryCast(field, PopupBaseEdit)
         ' The handle may belong to an inner editor whose parent is the PopupBaseEdit.
