@@ -82,6 +82,9 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
         ''' <summary>Cached natural side for each root account so the sign map is determined once.</summary>
         Private ReadOnly _rootSides As New Dictionary(Of Long, SilaFinalAccountsSide)
 
+        ''' <summary>Grouped accounts whose balance rows have already been distributed to descendants.</summary>
+        Private ReadOnly _distributedGroups As New HashSet(Of Long)
+
         ''' <summary>
         ''' Raw signed balance accumulated per top-level root before natural side signs are applied. Used
         ''' to infer a root's natural side from its actual balance when no nature code or keyword exists.
@@ -264,6 +267,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
                     .Amount = directAmount
                 })
             ElseIf _statement <> SilaFinalAccountsStatement.BalanceSheet OrElse
+                    Not _distributedGroups.Add(accountId) OrElse
                     Not TryAddBalanceChildren(accountId, account, directAmount) Then
                 account.Amount = directAmount
             End If
@@ -659,10 +663,11 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
         ''' <returns>Root lines that belong to the requested debit or credit side.</returns>
         Private Iterator Function EmittableRoots() As IEnumerable(Of DraftLine)
             For Each root In SortByTreeNumber(_roots)
-                ' Only Account-kind roots with an id are filtered by natural side. Special and
+                ' Only Account-kind roots with a catalog id are filtered by natural side. Special and
                 ' balance lines were already filtered by side when they were added.
                 If root.Kind = SilaFinalAccountsLineKind.Account AndAlso
                    root.AccountId.HasValue AndAlso
+                   _catalog.ContainsKey(root.AccountId.Value) AndAlso
                    NaturalSide(root.AccountId.Value) <> _side Then
                     Continue For
                 End If
