@@ -55,12 +55,6 @@ Public NotInheritable Class SilaFinalReportService
         End If
 
         Dim draft = BuildDraft(text, logContext)
-        ' No recognised report type leads to a picker, with the draft saved so that the chosen
-        ' button can finish the request.
-        If String.IsNullOrWhiteSpace(draft.ReportType) Then
-            result = BuildReportTypePicker(chatId, draft, logContext)
-            Return True
-        End If
 
         ' A cost-center phrase that has not yet been resolved is matched here. A single match is
         ' used directly, candidates produce a picker, and no match ends the request with a message
@@ -78,6 +72,13 @@ Public NotInheritable Class SilaFinalReportService
                                                         "اكتب اسم مركز التكلفة بشكل أوضح أو أعد الطلب بدون مركز تكلفة.", "")
                 Return True
             End If
+        End If
+
+        ' No recognised report type leads to a picker, with the draft saved so that the chosen
+        ' button can finish the request.
+        If String.IsNullOrWhiteSpace(draft.ReportType) Then
+            result = BuildReportTypePicker(chatId, draft, logContext)
+            Return True
         End If
 
         result = BuildAndExport(chatId, draft, logContext)
@@ -176,6 +177,7 @@ Public NotInheritable Class SilaFinalReportService
             draft.CostCenterId = entity.Id.Value
             draft.CostCenterName = If(entity.Name, "")
             SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
+            If String.IsNullOrWhiteSpace(draft.ReportType) Then Return BuildReportTypePicker(chatId, draft, logContext)
             Return BuildAndExport(chatId, draft, logContext)
         End If
 
@@ -793,7 +795,7 @@ Public NotInheritable Class SilaFinalReportService
         End If
 
         Dim lastBalance = ExecuteDecimal("SELECT SUM(ISNULL(b.ma, 0) - ISNULL(b.da, 0)) AS Amount FROM TblQaidNo a JOIN TblQaid b ON a.QaidID = b.QaidID " &
-                                         "WHERE ISNULL(b.Del, 0) <> 1 AND b.TreeID = @tree_id AND ISNULL(b.DocumentWait, 0) <> 1 " & periodPredicate,
+                                         "WHERE ISNULL(b.Del, 0) <> 1 AND b.TreeID = @tree_id AND ISNULL(b.DocumentWait, 0) <> 1 " & BuildJournalPeriodPredicate("a", draft, True),
                                          AddTreeIdParam(BuildDateCostParams(draft, True, True), wipTreeId), logContext)
         ' The closing balance is negated so that a positive work-in-progress balance lands on the
         ' credit side. Type -1 selects the closing-balance label.
@@ -1049,7 +1051,7 @@ Public NotInheritable Class SilaFinalReportService
         Dim result = ""
 
         If draft IsNot Nothing AndAlso draft.CostCenterId > 0 Then
-            result &= " AND a.TreeCostID = @tree_cost_id"
+            result &= " AND " & If([alias] = "a", "b", "a") & ".TreeCostID = @tree_cost_id"
         End If
 
         If draft IsNot Nothing Then
