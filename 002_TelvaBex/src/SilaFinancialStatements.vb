@@ -86,7 +86,7 @@ Public NotInheritable Class SilaFinancialStatementsPrintService
       Next
       ' With no matching diagnostic rows, the note is empty and no warning prints.
       If parts.Count = 0 Then Return ""
-      Return "مسودة غير معتمدة - " & String.Join(" ، ", parts.ToArray())
+      Return If(isDraft, "مسودة غير معتمدة - ", "") & String.Join(" ، ", parts.ToArray())
    End Function
 
    Private Shared Function BuildPrintTable(package As SilaFinancialStatementPackageResult, includeDiagnostics As Boolean) As DataTable
