@@ -107,7 +107,10 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
 
             ' Runs after the commit, outside the transaction. Resume repeats this call for a
             ' Completed run, so the registry can be updated again later.
-            UpdateActiveRegistry(connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+            Try
+                UpdateActiveRegistry(connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+            Catch
+            End Try
             ' Zero-only mode posts no closing journal, so ClosingQaidID is 0 and OpeningQaidID
             ' carries the id returned by ApplySelectedOpening. BackupOverrideUsed comes from the
             ' backup errors, not from the request flag.
@@ -260,8 +263,12 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                     If request.PeriodID <> 0 Then MarkPeriodCompleted(connection, transaction, request.PeriodID, runId, request.OldPeriodName)
                     UpdateRun(connection, transaction, runId, SilaFiscalYearClosingRunStatus.Completed, 0, newPeriodId, Nothing, annualNextPeriodId, "")
                     transaction.Commit()
-                    ' Runs after the commit. Any exception from here goes to the catch below.
-                    UpdateActiveRegistry(connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+                    ' Runs after the commit. A registry error is ignored, since a later resume of
+                    ' the Completed run updates the registry again.
+                    Try
+                        UpdateActiveRegistry(connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+                    Catch
+                    End Try
                     Return New VelratoFiscalYearClosingResult() With {
                         .Success = True,
                         .RunID = runId,
@@ -342,12 +349,14 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                         End Using
                     End Using
                 Catch
-                    ' A failure while writing the archive closing journal is swallowed. The run
-                    ' goes on and completes with ClosingQaidID 0.
+                    ' A failure while writing the archive closing journal sets the archive's
+                    ' updateability back and is raised, so the run is marked failed and can resume.
                     closingId = 0
+                    SetDatabaseUpdateability(connectionString, archiveName, True)
+                    Throw
                 End Try
-                ' Runs after the try block whether the write succeeded or not, so the archive's
-                ' updateability is always set back.
+                ' Runs after a successful write; the catch above sets the archive's
+                ' updateability back on failure.
                 SetDatabaseUpdateability(connectionString, archiveName, True)
             End If
             ' Registered outside the active database transaction below, so the registration stays
