@@ -236,8 +236,13 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                               closingId, 0, Nothing, openingId, "")
                     MarkPeriodCompleted(cn, tx, request.PeriodID, runId, request.OldPeriodName)
                     tx.Commit()
-                    UpdateActiveRegistry(
-                        connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+                    Dim registryWarning = ""
+                    Try
+                        UpdateActiveRegistry(
+                            connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+                    Catch regEx As Exception
+                        registryWarning = "اكتمل الإقفال، لكن تعذر تحديث سجل السنة النشطة: " & regEx.Message
+                    End Try
                     ' No opening journal is created in this mode, so OpeningQaidID is always 0.
                     Return New VelratoFiscalYearClosingResult() With {
                         .Success = True,
@@ -253,7 +258,8 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                         .NewPeriodFromDate = analysis.NewPeriodFromDate,
                         .NewPeriodToDate = analysis.NewPeriodToDate,
                         .AccountingOverrideUsed = request.AllowAccountingOverride AndAlso analysis.HasAccountingWarnings,
-                        .Message = "تم إنشاء قيد إقفال الحسابات المؤقتة وإنشاء الفترة التالية دون إنشاء قيد افتتاحي."
+                        .Message = "تم إنشاء قيد إقفال الحسابات المؤقتة وإنشاء الفترة التالية دون إنشاء قيد افتتاحي." &
+                                   If(registryWarning = "", "", Environment.NewLine & registryWarning)
                     }
                 End Using
             End Using
@@ -427,8 +433,13 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Catch regEx As Exception
                 registrationWarning = "اكتمل الترحيل، لكن تعذر إضافة الأرشيف إلى قائمة الشركات: " & regEx.Message
             End Try
-            UpdateActiveRegistry(
-                primaryConnectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+            Try
+                UpdateActiveRegistry(
+                    primaryConnectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
+            Catch regEx As Exception
+                registrationWarning &= If(registrationWarning = "", "", Environment.NewLine) &
+                    "اكتمل الترحيل، لكن تعذر تحديث سجل السنة النشطة: " & regEx.Message
+            End Try
             Return New VelratoFiscalYearClosingResult() With {
                 .Success = True,
                 .RunID = runId,
