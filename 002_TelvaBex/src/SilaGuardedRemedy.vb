@@ -74,7 +74,8 @@ Public NotInheritable Class SilaGuardedRemedy
     ''' The dotted prefix is captured so schema and database qualifiers can be refused.
     ''' </summary>
     Private Shared ReadOnly OtherTables As New Regex(
-    "\b(?:FROM|JOIN|INTO|UPDATE)\s+(?<t>(?:\[?\w+\]?\.)*\[?[A-Za-z_][A-Za-z0-9_]*\]?)",
+    "\b(?:FROM|JOIN|INTO|UPDATE)\s+(?<t>(?:\[?\w+\]?\.)*\[?[A-Za-z_][A-Za-z0-9_]*\]?)" &
+    "(?:(?:\s+(?:AS\s+)?\[?\w+\]?)?\s*,\s*(?<t>(?:\[?\w+\]?\.)*\[?[A-Za-z_][A-Za-z0-9_]*\]?))*",
     RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant,
     TimeSpan.FromMilliseconds(200))
 
@@ -211,9 +212,10 @@ Public NotInheritable Class SilaGuardedRemedy
     Private Shared Function TablesViolation(text As String) As String
         Dim flat As String = Regex.Replace(text, "N?'(?:[^']|'')*'", "0",
             RegexOptions.CultureInvariant, TimeSpan.FromMilliseconds(200))
-        For Each match As Match In OtherTables.Matches(flat)
+        For Each target As Capture In OtherTables.Matches(flat).Cast(Of Match)() _
+            .SelectMany(Function(m) m.Groups("t").Captures.Cast(Of Capture)())
             Dim parts As String() =
-                match.Groups("t").Value.Replace("[", "").Replace("]", "").Split("."c)
+                target.Value.Replace("[", "").Replace("]", "").Split("."c)
             If parts.Length > 2 OrElse
                (parts.Length = 2 AndAlso Not String.Equals(parts(0), "dbo",
                                                            StringComparison.OrdinalIgnoreCase)) Then
@@ -248,8 +250,9 @@ Public NotInheritable Class SilaGuardedRemedy
         Dim flat As String = Regex.Replace(text, "N?'(?:[^']|'')*'", "0",
             RegexOptions.CultureInvariant, TimeSpan.FromMilliseconds(200))
         Dim result As New List(Of String)
-        For Each match As Match In OtherTables.Matches(flat)
-            Dim tableName As String = SilaGuardedRemedy.TableName(match.Groups("t").Value)
+        For Each target As Capture In OtherTables.Matches(flat).Cast(Of Match)() _
+            .SelectMany(Function(m) m.Groups("t").Captures.Cast(Of Capture)())
+            Dim tableName As String = SilaGuardedRemedy.TableName(target.Value)
             If Not result.Contains(tableName, StringComparer.OrdinalIgnoreCase) Then
                 result.Add(tableName)
             End If
