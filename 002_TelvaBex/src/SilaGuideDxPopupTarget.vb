@@ -137,7 +137,7 @@ Friend NotInheritable Class SilaGuideDxPopupTarget
         End If
         Dim bars = SilaGuideTourTargets.NamedBars(_root, _bar.Name)
         If bars.Count <> 1 OrElse Not ReferenceEquals(bars(0), _bar) Then
-            Status = "AmbiguousTarget"
+            Status = If(bars.Count > 1, "AmbiguousTarget", "UnresolvedTarget")
             Return Rectangle.Empty
         End If
         ' A hidden item or a closed menu returns Empty, and Status stays "WaitingForState".
