@@ -30,7 +30,7 @@ Public NotInheritable Class SilaGuideMarkdown
     ''' The lookarounds stop matches inside longer words. "Table" gives no Tab badge, and "F13" is
     ''' not split into F1.
     ''' </summary>
-    Private Shared ReadOnly KeyRegex As New Regex("(?<![A-Za-z0-9])(?<k>Ctrl\s?\+\s?F1|Ctrl\s?\+\s?[A-Z]|Shift\s?\+\s?[A-Z0-9]+|F1[0-2]|F[1-9]|Enter|Esc|Insert|Delete|Tab)(?![A-Za-z0-9])", RegexOptions.Compiled)
+    Private Shared ReadOnly KeyRegex As New Regex("(?<![A-Za-z0-9])(?<k>Ctrl\s?\+\s?F(?:1[0-2]|[1-9])|Ctrl\s?\+\s?[A-Z]|Shift\s?\+\s?[A-Z0-9]+|F1[0-2]|F[1-9]|Enter|Esc|Insert|Delete|Tab)(?![A-Za-z0-9])", RegexOptions.Compiled)
     Private Shared ReadOnly TagSplit As New Regex("(<[^>]+>)", RegexOptions.Compiled)
     ''' <summary>
     ''' One to four hashes, with trailing hashes dropped. Five or more hashes stay plain text.
@@ -500,7 +500,7 @@ var fs=document.getElementsByTagName('figure');for(var j=0;j<fs.length;j++){fs[j
         If Not File.Exists(full) Then
             Return "<div class=""missing"">" & WebUtility.HtmlEncode(alt) & "</div>"
         End If
-        Dim uri As String = New Uri(full).AbsoluteUri
+        Dim uri As String = New Uri(Path.GetFullPath(full)).AbsoluteUri
         Return "<figure><div class=""frame""><img src=""" & uri & """ alt=""" & WebUtility.HtmlEncode(alt) & """ /></div><figcaption>" & WebUtility.HtmlEncode(alt) & "</figcaption></figure>"
     End Function
 
