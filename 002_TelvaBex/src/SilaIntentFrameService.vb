@@ -112,8 +112,8 @@ Public NotInheritable Class SilaIntentFrameService
         ' Everything after the first occurrence of the cue is taken as the item, and trailing
         ' date, store and balance words are then cut. For example, "حركة صنف laptop شهر 3" gives
         ' "laptop".
-        Dim itemText As String = ExtractTextAfterCue(normalizedText, "حركة صنف")
-        If itemText = "" Then itemText = ExtractTextAfterCue(normalizedText, "حركة الصنف")
+        Dim itemText As String = ExtractTextAfterCue(normalizedText, "حركه صنف")
+        If itemText = "" Then itemText = ExtractTextAfterCue(normalizedText, "حركه الصنف")
 
         If itemText <> "" Then
             itemText = CleanTrailingReportTerms(itemText)
@@ -134,7 +134,7 @@ Public NotInheritable Class SilaIntentFrameService
         Dim itemId As Integer = 0
         ' The number must follow the cue directly after optional spaces. If parsing fails, for
         ' example when a value overflows Int32, itemId stays 0.
-        Dim match As Match = Regex.Match(normalizedText, "(?:رقم الصنف|الصنف رقم|item\s*id|item)\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
+        Dim match As Match = Regex.Match(normalizedText, "(?:رقم الصنف|(?:ال)?صنف(?:\s*رقم)?|item\s*id|item)\s*(\d+)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If match.Success Then Integer.TryParse(match.Groups(1).Value, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, itemId)
 
         ' This reuses the list intent key and is told apart from a list only by the "lookup"
@@ -323,7 +323,8 @@ Public NotInheritable Class SilaIntentFrameService
         match = Regex.Match(text, "(?:اصناف|الأصناف|الاصناف|صنف)\s+(.+?)(?:\s+رصيد|\s+وصيد|\s+و\s+رصيد|$)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If match.Success Then
             Dim value As String = CleanTrailingReportTerms(match.Groups(1).Value)
-            value = Regex.Replace(value, "^(التي|التى|تحتوي|تحتوى|اسمها)\s+", "", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant).Trim()
+            value = Regex.Replace(value, "^(التي|التى|تحتوي|تحتوى|اسمها)(\s+|$)", "", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant).Trim()
+            If Regex.IsMatch(value, "^(رصيد|وصيد|و\s+رصيد)", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then value = ""
             If value <> "" AndAlso value.Length <= 80 Then Return value
         End If
 
