@@ -494,7 +494,7 @@ Public NotInheritable Class SilaInventoryAtomicOperations
             Using command As New SqlCommand("SELECT s.DocumentType,Currma,Currda,CurrCost,CurrSarf FROM dbo.TblQaidNo a " &
                                             "JOIN dbo.TblQaid b ON a.QaidID=b.QaidID JOIN dbo.TblTree c ON b.TreeID=c.TreeID " &
                                             "JOIN dbo.TblSheet s ON a.DocumentType=s.SheetID " &
-                                            "WHERE b.CurrID=@currency AND c.TreeCurrID=@currency AND b.DocumentWait<>1 AND b.Del<>1 ORDER BY a.DocumentDate ASC", connection, transaction)
+                                            "WHERE b.CurrID=@currency AND c.TreeCurrID=@currency AND b.DocumentWait<>1 AND ISNULL(b.Del,0)<>1 ORDER BY a.DocumentDate ASC", connection, transaction)
                 command.Parameters.Add("@currency", SqlDbType.BigInt).Value = currID
                 Using reader As SqlDataReader = command.ExecuteReader()
                     rowsTable.Load(reader)
