@@ -513,7 +513,7 @@ Public NotInheritable Class SilaInventoryCountService
         Dim text = VelratoCanonicalTerms.NormalizeDigitsToWestern((rawLine & "").Trim())
         ' Leading list numbering such as "1. " or "2)" is removed first so it is not taken as a
         ' quantity.
-        text = Regex.Replace(text, "^\s*\d+\s*[\.\-\)]\s*", "").Trim()
+        text = Regex.Replace(text, "^\s*\d+\s*(?:\.(?!\d)|[\-\)])\s*", "").Trim()
         text = RemoveInventoryIntentWords(text)
         text = Regex.Replace(text, "\s+", " ").Trim()
         If text = "" Then Return Nothing
