@@ -69,7 +69,10 @@ Public NotInheritable Class SilaInventoryMovementPdfExporter
         ' before it.
         thread.Join()
 
-        If captured IsNot Nothing Then Return Nothing
+        If captured IsNot Nothing Then
+            System.Diagnostics.Trace.TraceError("Inventory movement PDF export failed: {0}", captured)
+            Return Nothing
+        End If
         Return result
     End Function
 
