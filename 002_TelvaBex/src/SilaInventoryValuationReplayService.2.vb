@@ -153,7 +153,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                                 Dim materialUnitCost = UnitCost(materialNet / N(materialRow, "KmiaPay"))
                                 avgCostTotals(materialId) = materialNet
                                 unitCosts(materialId) = materialUnitCost
-                                RememberChange(result, materialRow, materialUnitCost, materialNet, If(avgMaterialIssueUnitCosts.ContainsKey(materialId), CType(avgMaterialIssueUnitCosts(materialId), Decimal?), Nothing), CType(avgMaterialIssueCost(materialId), Decimal?))
+                                RememberChange(result, materialRow, materialUnitCost, materialNet, If(avgMaterialIssueUnitCosts.ContainsKey(materialId), CType(avgMaterialIssueUnitCosts(materialId), Decimal?), Nothing), If(avgMaterialIssueCost.ContainsKey(materialId), CType(avgMaterialIssueCost(materialId), Decimal?), Nothing))
                             Next
                         Catch ex As Exception
                             AddCalculationBlocker(result, "تعذر إعادة تكلفة التصنيع " & manufacturingKey & ": " & ex.Message)
@@ -231,7 +231,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                         Dim hasBrokenReference = False
                         For Each mapRow In demandRows
                             Dim parentAddition = ledger.Rows.Cast(Of DataRow)().SingleOrDefault(Function(candidate) L(candidate, "FatoraID") = L(mapRow, "DemandFatoraID") AndAlso L(candidate, "SheetID") = L(mapRow, "DemandSheetID") AndAlso L(candidate, "IDNumber") = L(mapRow, "DemandMovementID"))
-                            If parentAddition Is Nothing OrElse Not unitCosts.ContainsKey(L(mapRow, "SourceMovementID")) OrElse N(mapRow, "Quantity") <= 0D Then
+                            If parentAddition Is Nothing OrElse Not unitCosts.ContainsKey(L(parentAddition, "IDNumber")) OrElse N(mapRow, "Quantity") <= 0D Then
                                 result.Warnings.Add("مرجع مردود تغير أو يسبق البيع الأصلي في الحركة " & oldIdNumber.ToString(Globalization.CultureInfo.InvariantCulture) & "؛ بقيت تكلفتها المحفوظة كما هي.")
                                 hasBrokenReference = True
                             Else
