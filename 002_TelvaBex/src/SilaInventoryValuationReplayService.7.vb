@@ -59,10 +59,10 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 ' The count time must fall within one day. A count tied to an invoice may not be
                 ' dated after that document.
                 If countTime < TimeSpan.Zero OrElse countTime >= TimeSpan.FromDays(1) OrElse
-                   (L(row, "__CountInvoice") <> 0 AndAlso countDate > CDate(row("__CountDocumentDate")).Date) OrElse
+                   (L(row, "__CountInvoice") <> 0 AndAlso (row.IsNull("__CountDocumentDate") OrElse countDate > CDate(row("__CountDocumentDate")).Date)) OrElse
                    movementID < 0 OrElse N(row, "UnitKmia") <= 0 Then
                     reason = "ترتيب أو وحدة العد المحفوظ غير صالح."
-                ElseIf changes.Where(Function(change) change.IsEffectiveOn(countDate, movementID)).Sum(Function(change) change.Difference) = 0D AndAlso
+                ElseIf changes.Where(Function(change) SameReplayStockScope(row, change.Row) AndAlso change.IsEffectiveOn(countDate, movementID)).Sum(Function(change) change.Difference) = 0D AndAlso
                        Not replayedZeroLines.Contains(lineID) Then
                     Continue For
                 Else
@@ -112,7 +112,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                 countTime = CType(row("CountTime"), TimeSpan),
                 countMovementID = L(row, "CountMovementID")
             If countTime < TimeSpan.Zero OrElse countTime >= TimeSpan.FromDays(1) OrElse countMovementID < 0 Then Continue For
-            Dim dayDifference = changes.Where(Function(change) change.IsEffectiveOn(countDate, countMovementID)).Sum(Function(change) change.Difference)
+            Dim dayDifference = changes.Where(Function(change) SameReplayStockScope(row, change.Row) AndAlso change.IsEffectiveOn(countDate, countMovementID)).Sum(Function(change) change.Difference)
             If dayDifference = 0D AndAlso Not acceptedZeroLines.Contains(lineID) Then Continue For
             Dim binding As DataTable
             Try
