@@ -233,6 +233,22 @@ Friend NotInheritable Class SilaInvoiceDraftTools
                     header, cgRows.Rows(0), bookRows, FormType) Then _
                 Throw New UnauthorizedAccessException(DraftEditDeniedMessage(header))
         RequireFreshLegacyEdit(connection, transaction, header)
+        ' When this is set, store-change permission is required even if the header stores do not
+        ' change.
+        If RequireLineStoreChangePermission AndAlso _authority.Actor <> 0 Then
+            Dim group As New DataTable()
+            Using command = New SqlCommand(
+                "SELECT s.* FROM dbo.TblUser u WITH(HOLDLOCK) JOIN " &
+                "dbo.TblSecurity s WITH(HOLDLOCK) ON s.GroupNo=u.GroupNo WHERE " &
+                "u.UserNo=@actor", connection, transaction)
+                Using adapter As New SqlDataAdapter(command)
+                    command.Parameters.Add(
+                        "@actor", SqlDbType.BigInt).Value = _authority.Actor
+                    adapter.Fill(group)
+                End Using
+            End Using
+            RequireStoreChangePermissionFromRows(header, group)
+        End If
         If desired Is Nothing Then Return
         ' Store-change permission is checked before the move is simulated.
         RequireStoreChange(connection, transaction, header, desired)
