@@ -556,7 +556,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             Else
                 Dim leadingQuantityMatch As Match = Regex.Match(value, "^(?<qty>" & qtyPattern & ")\s+(.+)$", RegexOptions.IgnoreCase)
                 If leadingQuantityMatch.Success AndAlso TryParseQuantityValue(leadingQuantityMatch.Groups("qty").Value, detectedQuantity, logContext) Then
-                    value = leadingQuantityMatch.Groups(2).Value
+                    value = leadingQuantityMatch.Groups(1).Value
                     LogInvoiceItemQuantityPattern(logContext, "leading_qty", originalItemValue, detectedQuantity)
                 Else
                     Dim trailingQuantityMatch As Match = Regex.Match(value, "(.+?)\s+(?<qty>" & qtyPattern & ")$", RegexOptions.IgnoreCase)
