@@ -46,6 +46,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 Dim found As Match = Regex.Match(NormalizeDigits(text), "(?:الصنف|سطر)\s*([0-9]+)", RegexOptions.IgnoreCase)
                 If found.Success Then
                     Int32.TryParse(found.Groups(1).Value, index) : index -= 1
+                    If Not TryParseFirstDecimal(NormalizeDigits(text).Remove(found.Index, found.Length), value) Then index = -1
                 End If
                 If index >= 0 AndAlso index < draft.Items.Count Then draft.Items(index).Price = Decimal.Round(value, 3)
             End If
