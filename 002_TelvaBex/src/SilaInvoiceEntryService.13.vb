@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         fields("QaidID") = 0
         fields("SaveUser") = actor
         fields("SaveDate") = now.Date
-        fields("SaveTime") = now.ToString("HH:mm:ss")
+        fields("SaveTime") = now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
         fields("FatoraBusy") = 0
         fields("ShiftID") = shift
         fields("Del") = 0
@@ -99,23 +99,23 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         InsertWebStockLines(c, tx, draft, result, now, toStoreId, isTransfer)
         SaveWebExpenses(c, tx, result, expenses)
         Call SilaWebRequests.DesktopDocumentWritten(c, tx, result)
+        Dim diffCash As Integer = 0
+        ' These kinds never take a cash box.
+        Dim noCash As Boolean = draft.MainFormType = 5 OrElse draft.MainFormType = 13 OrElse draft.MainFormType = 17 OrElse draft.MainFormType = 18
+        ' The cash box comes from the stored header first, then from the approver. If
+        ' neither gives one, the totals are compared as if the kind used no cash.
+        If Not noCash AndAlso draft.MainFormType <> 10 AndAlso draft.AccountId <= 0 Then
+            Dim chosen = ExecuteDataTable(c, tx, "SELECT ISNULL(TreeID_Khazena,0) TreeID_Khazena FROM TblFatora WHERE FatoraID=@f AND DocumentType=@s", New SqlClient.SqlParameter("@f", result.FatoraID), New SqlClient.SqlParameter("@s", result.DocumentType))
+            If chosen.Rows.Count = 1 Then diffCash = ReadInt(chosen.Rows(0), "TreeID_Khazena")
+            If diffCash <= 0 Then diffCash = approverCashBoxId
+            If diffCash <= 0 Then noCash = True
+        End If
         If asserted IsNot Nothing Then
-            Dim diffCash As Integer = 0
-            ' These kinds never take a cash box.
-            Dim noCash As Boolean = draft.MainFormType = 5 OrElse draft.MainFormType = 13 OrElse draft.MainFormType = 17 OrElse draft.MainFormType = 18
-            ' The cash box comes from the stored header first, then from the approver. If
-            ' neither gives one, the totals are compared as if the kind used no cash.
-            If Not noCash AndAlso draft.MainFormType <> 10 AndAlso draft.AccountId <= 0 Then
-                Dim chosen = ExecuteDataTable(c, tx, "SELECT ISNULL(TreeID_Khazena,0) TreeID_Khazena FROM TblFatora WHERE FatoraID=@f AND DocumentType=@s", New SqlClient.SqlParameter("@f", result.FatoraID), New SqlClient.SqlParameter("@s", result.DocumentType))
-                If chosen.Rows.Count = 1 Then diffCash = ReadInt(chosen.Rows(0), "TreeID_Khazena")
-                If diffCash <= 0 Then diffCash = approverCashBoxId
-                If diffCash <= 0 Then noCash = True
-            End If
             CompareWebAssertedTotals(c, tx, result, actor, diffCash, asserted, True, True, noCash)
         End If
         ' Posting happens only when it was requested and the asserted totals matched.
         ' Otherwise the document stays a draft with DocumentWait=1.
-        If approveOrder AndAlso result.TotalsDiffer Is Nothing Then PostOrHoldDesktop(c, tx, result, Sub() PostWebDraft(c, tx, result, actor, approverCashBoxId))
+        If approveOrder AndAlso result.TotalsDiffer Is Nothing Then PostOrHoldDesktop(c, tx, result, Sub() PostWebDraft(c, tx, result, actor, diffCash))
         Return result
     End Function
     Private Shared Function WebStockHeaderValues(draft As VelratoInvoiceEntryDraft, toStoreId As Integer, transfer As Boolean, Optional inTransit As Boolean = False) As Dictionary(Of String, Object)
@@ -262,9 +262,9 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return False
     End Function
     Private Shared Function SameStoredLine(row As DataRow, line As VelratoInvoiceEntryLineDraft) As Boolean
-        ' Lines match on item, unit, FatoraKmia and a price rounded to 3 places. A null price
+        ' Lines match on item, unit, FatoraKmia and a price rounded as it is stored. A null price
         ' counts as 0.
-        Return ReadInt(row, "ItemID") = line.ItemId AndAlso ReadInt(row, "UnitID") = line.UnitID AndAlso ToDecimal(row("FatoraKmia")) = line.FatoraKmia AndAlso ToDecimal(row("CurrSar")) = Decimal.Round(If(line.Price, 0D), 3)
+        Return ReadInt(row, "ItemID") = line.ItemId AndAlso ReadInt(row, "UnitID") = line.UnitID AndAlso ToDecimal(row("FatoraKmia")) = line.FatoraKmia AndAlso ToDecimal(row("CurrSar")) = Decimal.Round(If(line.Price, 0D), If(line.ExactPrice, 6, 3))
     End Function
     Private Shared Sub UpdateWebLineRow(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, idNumber As Long, values As Dictionary(Of String, Object), saveResult As VelratoInvoiceEntrySaveResult)
         Dim filtered = FilterValuesForTable(c, tx, "TblFatoraHaraka", values)
