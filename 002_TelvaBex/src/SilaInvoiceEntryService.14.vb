@@ -77,7 +77,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 If ProtectedWebLine(before) AndAlso line.BarcodeId = 0 Then
                     If Not SameStoredLine(before, line) Then Throw New SilaWebRejection("WEB_LINE_EDIT_IN_DESKTOP", linePtr)
                 Else
-                    UpdateWebLineRow(c, tx, nativeId, WebLineUpdateValues(draft, line, draft.StoreId, line.Kmia, 0D), result)
+                    UpdateWebLineRow(c, tx, nativeId, WebLineUpdateValues(draft, line, If(line.StoreId > 0, line.StoreId, draft.StoreId), line.Kmia, 0D), result)
                     ' Relies on the N/N+1 pairing from InsertWebTransferPair. Quantity moves to
                     ' the second slot at the destination store.
                     UpdateWebLineRow(c, tx, nativeId + 1L, WebLineUpdateValues(draft, line, toStoreId, 0D, line.Kmia), result)
