@@ -71,9 +71,9 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             AddQaidLine(lines, ctx.TreeID_MardodPay, totalLocal, 0D, ctx.Total, 0D, note)
             ' The cost reversal has no positive-cost check and uses KeepZero, so zero-cost lines
             ' are still written.
-            If Not ctx.FatoraMasrof AndAlso ctx.TreeJardType = 1 Then
-                ' When StopFatoraCostSale is set, costTreeId is 0 and the RequireTree below
-                ' throws, so this branch needs a configured cost account.
+            If Not ctx.FatoraMasrof AndAlso Not ctx.StopFatoraCostSale AndAlso ctx.TreeJardType = 1 Then
+                ' As in the sale branch, this is skipped when StopFatoraCostSale is set; otherwise
+                ' it needs a configured cost account.
                 Dim costTreeId As Integer = If(ctx.StopFatoraCostSale, 0, ctx.TreeID_CostSale)
                 RequireTree(ctx.StoreTreeID, "حساب المخزن غير مضبوط.")
                 RequireTree(costTreeId, "حساب تكلفة المبيعات غير مضبوط في إعدادات الدفتر.")
