@@ -112,6 +112,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim result = SaveDraft(draft, logContext)
         SilaUserHistoryService.WriteInvoiceSaved(draft, result, logContext)
         If result Is Nothing Then
+            Return SilaProcessResult.CreateFailure("تعذر حفظ الفاتورة. أرسل الطلب مرة أخرى.", "")
             Dim pdfError = ""
             Dim savedPdf = GenerateInvoicePdfAfterSave(result, logContext, pdfError)
             Dim savedMessage = "تم حفظ الفاتورة بنجاح." & Environment.NewLine &
