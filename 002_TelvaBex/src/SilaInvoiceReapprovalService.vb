@@ -428,9 +428,9 @@ Public NotInheritable Class SilaInvoiceReapprovalService
         Dim normalized As String = VelratoCanonicalTerms.NormalizeArabic(raw).ToLowerInvariant()
         draft.UseDocumentNo = Regex.IsMatch(raw, "(رقم\s+المستند|رقم\s+الوثيقة|document\s*no|documentno)", RegexOptions.IgnoreCase)
         Dim rangeMatch As Match = Regex.Match(raw, "من\s+رقم\s+(\d+)\s+(?:الى|إلى|الي|حتى|لغاية)\s+(?:رقم\s*)?(\d+)", RegexOptions.IgnoreCase)
-        ' The dash range is tried only when no yyyy-M-d style date is present. Otherwise the year
-        ' and month of a typed date would be read as a number range.
-        If Not rangeMatch.Success AndAlso Not Regex.IsMatch(raw, "\d{4}\s*[-/]\s*\d{1,2}\s*[-/]\s*\d{1,2}") Then
+        ' The dash range is tried only when no yyyy-M-d or d-M-yyyy style date is present.
+        ' Otherwise two parts of a typed date would be read as a number range.
+        If Not rangeMatch.Success AndAlso Not Regex.IsMatch(raw, "\d{4}\s*[-/]\s*\d{1,2}\s*[-/]\s*\d{1,2}|\d{1,2}\s*[-/]\s*\d{1,2}\s*[-/]\s*\d{4}") Then
             ' The lookarounds stop a match from starting or ending inside a longer digit run.
             ' "10-25" becomes 10 to 25, and the en dash is accepted too.
             rangeMatch = Regex.Match(raw, "(?<!\d)(\d+)\s*[-–]\s*(\d+)(?!\d)", RegexOptions.IgnoreCase)
@@ -458,9 +458,10 @@ Public NotInheritable Class SilaInvoiceReapprovalService
         End If
 
         Dim allIds As New List(Of Integer)()
-        ' Every distinct positive digit run in the text is collected in order of appearance,
-        ' wherever it occurs.
-        For Each m As Match In Regex.Matches(raw, "\d+")
+        ' Every distinct positive digit run outside typed dates and a "دفتر N" sheet reference is
+        ' collected in order of appearance.
+        Dim idText As String = Regex.Replace(raw, "\d{4}\s*[-/]\s*\d{1,2}\s*[-/]\s*\d{1,2}|\d{1,2}\s*[-/]\s*\d{1,2}\s*[-/]\s*\d{4}|دفتر\s+\d+", " ")
+        For Each m As Match In Regex.Matches(idText, "\d+")
             Dim value As Integer = 0
             If Integer.TryParse(m.Value, NumberStyles.Integer, CultureInfo.InvariantCulture, value) AndAlso value > 0 AndAlso Not allIds.Contains(value) Then
                 allIds.Add(value)
@@ -474,10 +475,12 @@ Public NotInheritable Class SilaInvoiceReapprovalService
             Return
         End If
 
-        Dim singleMatch As Match = Regex.Match(raw, "رقم\s+(\d+)", RegexOptions.IgnoreCase)
+        Dim singleMatch As Match = Regex.Match(raw, "رقم\s+(?:(?:المستند|الوثيقة)\s+)?(\d+)", RegexOptions.IgnoreCase)
         If singleMatch.Success Then
             draft.ScopeType = "single"
-            draft.FatoraID = Integer.Parse(singleMatch.Groups(1).Value, CultureInfo.InvariantCulture)
+            Dim singleId As Integer = 0
+            Integer.TryParse(singleMatch.Groups(1).Value, NumberStyles.Integer, CultureInfo.InvariantCulture, singleId)
+            draft.FatoraID = singleId
             ' The digits are kept as typed, so DocumentNo matching compares text. "007" does not
             ' equal "7", while the FatoraID path parses it to 7.
             draft.DocumentNoText = singleMatch.Groups(1).Value
@@ -628,7 +631,7 @@ Public NotInheritable Class SilaInvoiceReapprovalService
                     parameters.Add(New SqlParameter("@fatora_id", SqlDbType.Int) With {.Value = draft.FatoraID})
                 End If
             Case "multi_ids"
-                AddIntegerListCondition(whereParts, parameters, "f.FatoraID", draft.InvoiceIds, "invoice_id")
+                AddIntegerListCondition(whereParts, parameters, If(draft.UseDocumentNo, "TRY_CONVERT(INT, f.DocumentNo)", "f.FatoraID"), draft.InvoiceIds, "invoice_id")
             Case "number_range"
                 If draft.UseDocumentNo Then
                     ' TRY_CONVERT yields NULL for a non-numeric DocumentNo, and BETWEEN excludes
@@ -822,7 +825,7 @@ ORDER BY b.FatoraID"
         Dim found As New List(Of Integer)()
         If rows IsNot Nothing Then
             For Each row As DataRow In rows.Rows
-                Dim fatoraId As Integer = ReadInt(row, "FatoraID")
+                Dim fatoraId As Integer = ReadInt(row, If(draft.UseDocumentNo, "DocumentNo", "FatoraID"))
                 If fatoraId > 0 AndAlso Not found.Contains(fatoraId) Then found.Add(fatoraId)
             Next
         End If
