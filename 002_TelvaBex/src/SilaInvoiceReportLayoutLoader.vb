@@ -122,9 +122,10 @@ Public NotInheritable Class SilaInvoiceReportLayoutLoader
             Return Nothing
         End If
 
+        Dim report As XtraReport = Nothing
         Try
             ' Unknown names fall back to RptFatora.
-            Dim report As XtraReport = CreateTypedInvoiceReport(reportName)
+            report = CreateTypedInvoiceReport(reportName)
             FrmReportsDesigner.ApplyLayoutFromXmlPreservingDataMember(report, layoutBytes)
 
             Return New LoadedInvoiceReportLayout() With {
@@ -136,6 +137,9 @@ Public NotInheritable Class SilaInvoiceReportLayoutLoader
         Catch ex As Exception
             ' Any failure while building or applying the layout yields Nothing, the same as no
             ' stored layout.
+            If report IsNot Nothing Then
+                report.Dispose()
+            End If
             Return Nothing
         End Try
     End Function
