@@ -1006,7 +1006,7 @@ Public NotInheritable Class SilaItemCostService
         Dim parsed As Decimal
         ' The invariant culture is tried first, then the current culture. A value that neither can
         ' parse becomes 0 without raising an error.
-        If Decimal.TryParse(value.ToString(), NumberStyles.Any, CultureInfo.InvariantCulture, parsed) Then Return parsed
+        If Decimal.TryParse(Convert.ToString(value, CultureInfo.InvariantCulture), NumberStyles.Any, CultureInfo.InvariantCulture, parsed) Then Return parsed
         If Decimal.TryParse(value.ToString(), NumberStyles.Any, CultureInfo.CurrentCulture, parsed) Then Return parsed
         Return 0D
     End Function
