@@ -288,7 +288,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
         ' requires that group to be active. This applies even when the group itself was accepted
         ' as inactive above. With no group, classifications are ungrouped and this check is
         ' skipped.
-        If Not filterClassificationID.HasValue AndAlso groupID.HasValue Then
+        If Not (filterClassificationID.HasValue AndAlso filterClassificationID.Value > 0) AndAlso groupID.HasValue Then
             Using command As New SqlCommand(
                 "SELECT IsActive FROM dbo.TblItemFilterGroup WHERE FilterGroupID=@ID",
                 connection, transaction)
@@ -470,7 +470,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                     ' A name lookup matches under the column's collation, which may ignore case or
                     ' accents. An exact ordinal comparison rejects a row that matched only that
                     ' way, instead of silently attaching to a differently spelled name.
-                    If Not requestedID.HasValue AndAlso Not String.Equals(existingName, name, StringComparison.Ordinal) Then
+                    If Not (requestedID.HasValue AndAlso requestedID.Value > 0) AndAlso Not String.Equals(existingName, name, StringComparison.Ordinal) Then
                         Throw New InvalidOperationException(
                             "ITEM_FILTER_NAME_COLLATION_CONFLICT: TblItemFilterGroup.GroupName")
                     End If
@@ -541,7 +541,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                     If Convert.ToInt64(reader.GetValue(4), CultureInfo.InvariantCulture) <> 0 Then
                         Throw New InvalidOperationException("ITEM_FILTER_CLASSIFICATION_DELETED")
                     End If
-                    If Not requestedID.HasValue AndAlso Not String.Equals(existingName, name, StringComparison.Ordinal) Then
+                    If Not (requestedID.HasValue AndAlso requestedID.Value > 0) AndAlso Not String.Equals(existingName, name, StringComparison.Ordinal) Then
                         Throw New InvalidOperationException(
                             "ITEM_FILTER_NAME_COLLATION_CONFLICT: TblItemFilterClassification.ClassificationName")
                     End If
