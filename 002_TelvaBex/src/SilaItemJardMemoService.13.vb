@@ -127,8 +127,9 @@ WHERE h.ItemID=@item_id
     ''' </summary>
     Private Shared Sub UpdateSlahiaBalancesBatched(con As SqlConnection, tx As SqlTransaction, lines As DataTable, storeId As Long)
         Dim slahiaRows As New List(Of DataRow)()
+        Dim seenKeys As New HashSet(Of String)()
         For Each row As DataRow In lines.Rows
-            If row("SlahiaDate") IsNot DBNull.Value Then slahiaRows.Add(row)
+            If row("SlahiaDate") IsNot DBNull.Value AndAlso seenKeys.Add(Convert.ToInt64(SafeDec(row("ItemID"))).ToString(CultureInfo.InvariantCulture) & "|" & CDate(row("SlahiaDate")).Date.ToString("yyyyMMdd", CultureInfo.InvariantCulture)) Then slahiaRows.Add(row)
         Next
         If slahiaRows.Count = 0 Then Return
 
