@@ -167,11 +167,44 @@ Partial Public NotInheritable Class SilaItemJardMemoService
        ISNULL(ApprovalWarningText,N'') AS ApprovalWarningText,
        Note
 FROM dbo.TblItemJardMemo WITH (NOLOCK)
-WHERE ISNULL(Del,0)<>1"
+WHERE ISNULL(Del,0)<>1
+  AND (@assigned_store=0 OR @can_change_store=1 OR StoreID=@assigned_store)
+  AND (@assigned_tree_cost=0 OR @can_change_tree_cost=1 OR TreeCostID=@assigned_tree_cost)"
         ' Without includeClosed, only drafts are listed, and a NULL status counts as Draft.
         If Not includeClosed Then sql &= " AND ISNULL(SessionStatus,N'Draft')=N'Draft'"
         sql &= " ORDER BY JardSessionID DESC"
-        Return ExecuteDataTable(sql)
+        Using cn As New SqlConnection(VelratoDocumentClassificationRuntime.DisplaySource(GetConnectionString()))
+            cn.Open()
+            Using tx = cn.BeginTransaction(System.Data.IsolationLevel.ReadCommitted)
+                Dim assignedStoreId As Long = If(UserDr Is Nothing, 0L, SafeDataRowLong(UserDr, "StoreID", 0L))
+                Dim canChangeStore As Long = If(UserDr Is Nothing, 1L, SafeDataRowLong(UserDr, "ChangeStore", 1L))
+                Dim assignedTreeCostId As Long = If(UserDr Is Nothing, 0L, SafeDataRowLong(UserDr, "TreeCostID", 0L))
+                Dim canChangeTreeCost As Long = If(UserDr Is Nothing, 1L, SafeDataRowLong(UserDr, "ChangeTreeCost", 1L))
+                Dim result = ExecuteDataTable(cn, tx, sql,
+                    New SqlParameter("@assigned_store", SqlDbType.BigInt) With {.Value = assignedStoreId},
+                    New SqlParameter("@can_change_store", SqlDbType.BigInt) With {.Value = canChangeStore},
+                    New SqlParameter("@assigned_tree_cost", SqlDbType.BigInt) With {.Value = assignedTreeCostId},
+                    New SqlParameter("@can_change_tree_cost", SqlDbType.BigInt) With {.Value = canChangeTreeCost})
+                ' Rows whose sheet the current user may not use are removed from the list.
+                Dim allowedSheets As New Dictionary(Of Long, Boolean)()
+                For i As Integer = result.Rows.Count - 1 To 0 Step -1
+                    Dim rowSheetId As Long = Convert.ToInt64(SafeDec(result.Rows(i)("SheetID")))
+                    Dim allowed As Boolean
+                    If Not allowedSheets.TryGetValue(rowSheetId, allowed) Then
+                        Try
+                            EnsureSheetAllowedForCurrentUser(cn, tx, rowSheetId)
+                            allowed = True
+                        Catch ex As Exception
+                            allowed = False
+                        End Try
+                        allowedSheets(rowSheetId) = allowed
+                    End If
+                    If Not allowed Then result.Rows.RemoveAt(i)
+                Next
+                tx.Commit()
+                Return result
+            End Using
+        End Using
     End Function
 
     Public Shared Function LoadSessionSearch(
