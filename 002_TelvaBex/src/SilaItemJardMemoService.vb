@@ -154,7 +154,7 @@ END")
             ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','LastBalanceCheckUser') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD LastBalanceCheckUser bigint NULL CONSTRAINT DF_TblItemJardMemoLine_LastBalanceCheckUser DEFAULT 0 WITH VALUES")
             ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','LastBalanceCheckDate') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD LastBalanceCheckDate date NULL")
             ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','LastBalanceCheckTime') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD LastBalanceCheckTime time(0) NULL")
-            ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','CalcVersion') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD CalcVersion bigint NULL CONSTRAINT DF_TblItemJardMemoLine_CalcVersion DEFAULT 3 WITH VALUES")
+            ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','CalcVersion') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD CalcVersion bigint NULL CONSTRAINT DF_TblItemJardMemoLine_CalcVersion DEFAULT 3")
             ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','LedgerKmiaAtCount') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD LedgerKmiaAtCount decimal(18,3) NULL CONSTRAINT DF_TblItemJardMemoLine_LedgerKmiaAtCount DEFAULT 0 WITH VALUES")
             ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','CountMovementID') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD CountMovementID bigint NULL CONSTRAINT DF_TblItemJardMemoLine_CountMovementID DEFAULT 0 WITH VALUES")
             ExecuteSchemaNonQuery(canonCon, "IF OBJECT_ID('dbo.TblItemJardMemoLine','U') IS NOT NULL AND COL_LENGTH('dbo.TblItemJardMemoLine','CountUser') IS NULL ALTER TABLE dbo.TblItemJardMemoLine ADD CountUser bigint NULL CONSTRAINT DF_TblItemJardMemoLine_CountUser DEFAULT 0 WITH VALUES")
@@ -230,7 +230,7 @@ BEGIN
         CountTime=ISNULL(l.CountTime,CONVERT(time(7),l.SaveTime)),
         CountRevision=CASE WHEN ISNULL(l.CountRevision,0)<1 THEN 1 ELSE l.CountRevision END,
         MovementAfterCount=ISNULL(l.MovementAfterCount,0),
-        RolledPhysicalKmia=ISNULL(l.RolledPhysicalKmia,l.KmiaJard),
+        RolledPhysicalKmia=ISNULL(NULLIF(l.RolledPhysicalKmia,0),l.KmiaJard),
         CalcVersion=CASE WHEN ISNULL(l.CalcVersion,0)<2 THEN 2 ELSE l.CalcVersion END
     FROM dbo.TblItemJardMemoLine l
     OUTER APPLY (
