@@ -486,7 +486,9 @@ WHERE i.ItemID=@item_id AND ISNULL(i.Del,0)<>1",
 SELECT COUNT(1)
 FROM dbo.TblFatoraHaraka mh
 INNER JOIN dbo.TblFatora mf ON mf.FatoraID=mh.FatoraID AND mf.DocumentType=mh.DocumentType
+INNER JOIN dbo.TblSheet s ON s.SheetID=mh.DocumentType
 WHERE mh.ItemID=@item_id AND mh.StoreID=@store_id AND ISNULL(mf.Del,0)<>1 AND ISNULL(mf.DocumentWait,0)<>1
+  AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(s.DocumentType,0) NOT IN(5,13,17,18)
   AND NOT(mf.FatoraID=@fatora_id AND mf.DocumentType=@sheet_id)
   AND (mf.DocumentDate>@document_date OR (mf.DocumentDate=@document_date AND ISNULL(TRY_CONVERT(time(0),mf.SaveTime),'00:00:00')>ISNULL(TRY_CONVERT(time(0),@save_time),'00:00:00')))"
         ' Without a batch date, movements of every batch of the item in this store count.
@@ -758,7 +760,7 @@ SELECT COUNT(1)
 FROM dbo.TblFatoraHaraka mh
 INNER JOIN dbo.TblFatora mf ON mf.FatoraID=mh.FatoraID AND mf.DocumentType=mh.DocumentType
 INNER JOIN dbo.TblSheet s ON s.SheetID=mh.DocumentType
-WHERE mh.ItemID=@item_id AND mh.StoreID=@store_id AND ISNULL(mf.Del,0)<>1 AND ISNULL(mf.DocumentWait,0)<>1 AND ISNULL(s.StopFatoraHaraka,0)<>1
+WHERE mh.ItemID=@item_id AND mh.StoreID=@store_id AND ISNULL(mf.Del,0)<>1 AND ISNULL(mf.DocumentWait,0)<>1 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(s.DocumentType,0) NOT IN(5,13,17,18)
   AND NOT(mf.FatoraID=@x_id AND mf.DocumentType=@x_sheet)
   AND CONVERT(date,mf.DocumentDate)>@as_of"
             If slahia.HasValue Then sql &= " AND mh.SlahiaDate=@date"
