@@ -153,10 +153,12 @@ UPDATE dbo.TblItemCodeSeries
             command.Parameters.Add("@SaveUser", SqlDbType.BigInt).Value = appliedUser
             command.ExecuteNonQuery()
         End Using
-        ' The unspecified group is created only when a staged item has a classification but no
-        ' group. The temp table must already exist in this session, or the step is skipped.
+        ' The unspecified group is created only when a staged item or memo line has a classification
+        ' but no group. The temp table must already exist in this session, or the step is skipped.
         If TempTableExists(connection, transaction, "#SilaLegacyItemStage") AndAlso
-           ToInteger(ExecuteScalar(connection, transaction, "SELECT COUNT(*) FROM #SilaLegacyItemStage WHERE NormalizedGroup=N'' AND NormalizedClassification<>N''")) > 0 Then
+           (ToInteger(ExecuteScalar(connection, transaction, "SELECT COUNT(*) FROM #SilaLegacyItemStage WHERE NormalizedGroup=N'' AND NormalizedClassification<>N''")) > 0 OrElse
+            (TempTableExists(connection, transaction, "#SilaLegacyMemoLineStage") AndAlso
+             ToInteger(ExecuteScalar(connection, transaction, "SELECT COUNT(*) FROM #SilaLegacyMemoLineStage WHERE NormalizedGroup=N'' AND NormalizedClassification<>N''")) > 0)) Then
             Using command As New SqlCommand("IF NOT EXISTS(SELECT 1 FROM dbo.TblItemGroup WHERE GroupCode=@GroupCode)
  INSERT INTO dbo.TblItemGroup(GroupCode,GroupName,IsActive,IsSystem,SaveUser,SaveDate,SaveTime,Del)
  VALUES(@GroupCode,@GroupName,1,1,@SaveUser,CONVERT(date,SYSDATETIME()),CONVERT(time(7),SYSDATETIME()),0);
@@ -200,8 +202,10 @@ UPDATE dbo.TblItemGroup
     GROUP BY d.GroupName,d.FirstSourceOrder
 ), NumberedGroups AS(
     SELECT GroupName,FirstSourceOrder,FirstEntityID,
+           ISNULL((SELECT MAX(TRY_CONVERT(bigint,SUBSTRING(eg.GroupCode,5,30))) FROM dbo.TblItemGroup eg WHERE eg.GroupCode LIKE N'GRP-%'),0)+
            ROW_NUMBER() OVER(ORDER BY FirstSourceOrder,FirstEntityID,GroupName) AS CodeNumber
-    FROM OrderedGroups
+    FROM OrderedGroups o
+    WHERE NOT EXISTS(SELECT 1 FROM dbo.TblItemGroup xg WHERE xg.GroupName=o.GroupName)
 )
 INSERT INTO dbo.TblItemGroup(GroupCode,GroupName,IsActive,IsSystem,SaveUser,SaveDate,SaveTime,Del)
 SELECT N'GRP-'+RIGHT(N'000000'+CONVERT(nvarchar(20),CodeNumber),6),
@@ -242,6 +246,7 @@ ORDER BY FirstSourceOrder,FirstEntityID,GroupName;", connection, transaction)
     GROUP BY p.GroupName,p.ClassificationName,p.FirstSourceOrder
 ), NumberedPairs AS(
     SELECT GroupName,ClassificationName,FirstSourceOrder,FirstEntityID,
+           ISNULL((SELECT MAX(TRY_CONVERT(bigint,SUBSTRING(ec.ClassificationCode,5,30))) FROM dbo.TblItemClassification ec WHERE ec.ClassificationCode LIKE N'CLS-%'),0)+
            ROW_NUMBER() OVER(ORDER BY FirstSourceOrder,FirstEntityID,GroupName,ClassificationName) AS CodeNumber
     FROM OrderedPairs
 )
@@ -353,7 +358,10 @@ JOIN AvailableCodes a ON a.AvailableOrder=n.ItemOrder;
 IF EXISTS(SELECT 1 FROM #SilaLegacyItemStage WHERE ItemCode IS NULL)
     THROW 51000,'ITEM_MASTER_CODE_ALLOCATION_INCOMPLETE',1;
 
-DECLARE @NextNumber bigint=1;
+DECLARE @NextNumber bigint=1+ISNULL((SELECT MAX(TRY_CONVERT(bigint,SUBSTRING(u.ItemCode,5,30))) FROM(
+    SELECT ItemCode FROM #SilaLegacyItemStage
+    UNION ALL
+    SELECT ItemCode FROM dbo.TblItem WHERE ItemCode LIKE N'ITM-%') u),0);
 WHILE EXISTS(
     SELECT 1 FROM #SilaLegacyItemStage
     WHERE ItemCode=N'ITM-'+CASE WHEN LEN(CONVERT(nvarchar(30),@NextNumber))>=6
@@ -361,7 +369,7 @@ WHILE EXISTS(
                                ELSE RIGHT(N'000000'+CONVERT(nvarchar(30),@NextNumber),6) END)
     SET @NextNumber=@NextNumber+1;
 UPDATE dbo.TblItemCodeSeries
- SET NextNumber=@NextNumber
+ SET NextNumber=CASE WHEN NextNumber<@NextNumber THEN @NextNumber ELSE NextNumber END
  WHERE SeriesCode=N'SRS-000001';")
     End Sub
 
