@@ -301,7 +301,7 @@ WHERE m.object_id=OBJECT_ID(N'dbo.ViewFatora');")
             Throw New InvalidOperationException("VIEWFATORA_REWRITE_UNSUPPORTED_UNQUALIFIED_STAR")
         End If
 
-        Dim sourceMatch = Regex.Match(body, "(?is)\b(?:FROM|JOIN)\s+(?:\[?dbo\]?\s*\.\s*)?\[?TblItem\]?(?:\s+(?:AS\s+)?(?<alias>\[[^\]]+\]|[A-Za-z_][A-Za-z0-9_]*))?")
+        Dim sourceMatch = Regex.Match(body, "(?is)\b(?:FROM|JOIN)\s+(?:\[?dbo\]?\s*\.\s*)?\[?TblItem\]?(?![A-Za-z0-9_])(?:\s+(?:AS\s+)?(?<alias>\[[^\]]+\]|[A-Za-z_][A-Za-z0-9_]*))?")
         If Not sourceMatch.Success Then
             Throw New InvalidOperationException("VIEWFATORA_REWRITE_TBLITEM_SOURCE_NOT_FOUND")
         End If
