@@ -167,7 +167,8 @@ Public NotInheritable Class SilaItemShortcutService
         Dim orderBy = If(sortByName, "i.ItemName, i.ItemID", "i.ItemID")
         ' Items of subcategories come through the closure view. The direct match on
         ' ItemCategoryID does not depend on it.
-        Using command As New SqlCommand("SELECT i.ItemID FROM dbo.TblItem i WHERE ISNULL(i.Del,0)<>1 AND (i.ItemCategoryID=@cat OR (OBJECT_ID(N'dbo.ViewItemCategoryClosure',N'V') IS NOT NULL AND i.ItemCategoryID IN (SELECT cc.DescendantCategoryID FROM dbo.ViewItemCategoryClosure cc WHERE cc.AncestorCategoryID=@cat))) ORDER BY " & orderBy, connection, transaction)
+        Dim closureFilter = If(IsDBNull(ScalarObject(connection, transaction, "SELECT OBJECT_ID(N'dbo.ViewItemCategoryClosure',N'V')")), "", " OR i.ItemCategoryID IN (SELECT cc.DescendantCategoryID FROM dbo.ViewItemCategoryClosure cc WHERE cc.AncestorCategoryID=@cat)")
+        Using command As New SqlCommand("SELECT i.ItemID FROM dbo.TblItem i WHERE ISNULL(i.Del,0)<>1 AND (i.ItemCategoryID=@cat" & closureFilter & ") ORDER BY " & orderBy, connection, transaction)
             command.Parameters.Add("@cat", SqlDbType.BigInt).Value = categoryId
             Dim ids As New List(Of Long)()
             Using reader As SqlDataReader = command.ExecuteReader()
@@ -400,11 +401,11 @@ Public NotInheritable Class SilaItemShortcutService
 
     Public Shared Sub ReorderButtons(connectionString As String, pageId As Long, orderedIds As IReadOnlyList(Of Long), user As Long)
         If pageId <= 0L Then Throw New ArgumentException("اختر الصفحة أولًا.")
-        ReorderRows(connectionString, orderedIds, "dbo.TblItemShortcutButton", user, "الأزرار")
+        ReorderRows(connectionString, orderedIds, "dbo.TblItemShortcutButton", user, "الأزرار", pageId)
         Invalidate()
     End Sub
 
-    Private Shared Sub ReorderRows(connectionString As String, orderedIds As IReadOnlyList(Of Long), tableName As String, user As Long, what As String)
+    Private Shared Sub ReorderRows(connectionString As String, orderedIds As IReadOnlyList(Of Long), tableName As String, user As Long, what As String, Optional pageId As Long = 0L)
         ' tableName only ever comes from the two fixed literals passed by ReorderPages and
         ' ReorderButtons.
         Dim ids = (If(orderedIds, CType(New Long() {}, IReadOnlyList(Of Long)))).Where(Function(id) id > 0L).Distinct().ToArray()
@@ -417,8 +418,8 @@ Public NotInheritable Class SilaItemShortcutService
                     ' negatives and repeats are removed. For example, {5,0,9,5} sets 5 to 1
                     ' and 9 to 2. Rows not listed keep their old order. One missing row rolls
                     ' back the whole reorder.
-                    If Execute(connection, transaction, "UPDATE " & tableName & " SET DisplayOrder=@order,EditUser=@user,EditDate=GETDATE(),EditTime=CONVERT(nvarchar(20),GETDATE(),108) WHERE IDNumber=@id AND Del=0",
-                               Param("@order", SqlDbType.Int, index + 1), Param("@user", SqlDbType.BigInt, user), Param("@id", SqlDbType.BigInt, ids(index))) = 0 Then
+                    If Execute(connection, transaction, "UPDATE " & tableName & " SET DisplayOrder=@order,EditUser=@user,EditDate=GETDATE(),EditTime=CONVERT(nvarchar(20),GETDATE(),108) WHERE IDNumber=@id AND Del=0" & If(pageId > 0L, " AND PageID=@page", ""),
+                               Param("@order", SqlDbType.Int, index + 1), Param("@user", SqlDbType.BigInt, user), Param("@id", SqlDbType.BigInt, ids(index)), Param("@page", SqlDbType.BigInt, pageId)) = 0 Then
                         Throw New DBConcurrencyException(what & " لم تعد متاحة؛ أعد تحميل القائمة.")
                     End If
                 Next
