@@ -98,8 +98,9 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
             Return emptyRows
         End If
         Return Query(connection, transaction,
-            "SELECT s.IDNumber,s.SheetID,ISNULL(g.GroupName,N'') AS LegacyGroupName,ISNULL(g.IsActive,1) AS GroupActive " &
-            "FROM dbo.TblItemGroupAndSheet s LEFT JOIN dbo.TblItemGroup g ON g.ItemGroupID=s.ItemGroupID AND g.Del=0 ORDER BY s.IDNumber")
+            "SELECT s.IDNumber,s.SheetID,CASE WHEN g.GroupCode=@UnspecifiedCode THEN N'' ELSE ISNULL(g.GroupName,N'') END AS LegacyGroupName,ISNULL(g.IsActive,1) AS GroupActive " &
+            "FROM dbo.TblItemGroupAndSheet s LEFT JOIN dbo.TblItemGroup g ON g.ItemGroupID=s.ItemGroupID AND g.Del=0 ORDER BY s.IDNumber",
+            New SqlParameter("@UnspecifiedCode", SqlDbType.NVarChar, 30) With {.Value = V1UnspecifiedGroupCode})
     End Function
 
     Private Shared Function LoadMemoRows(connection As SqlConnection, transaction As SqlTransaction) As DataTable
