@@ -729,7 +729,7 @@ ORDER BY q.IDNumber",
         Dim parsedDate As DateTime
         ' Parsed dates are printed as yyyy/MM/dd, for example 2024-3-5 gives "2024/03/05". Text
         ' that does not parse is returned trimmed as it was stored.
-        If DateTime.TryParse(Convert.ToString(row(columnName), Globalization.CultureInfo.InvariantCulture), parsedDate) Then
+        If DateTime.TryParse(Convert.ToString(row(columnName), Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, parsedDate) Then
             Return parsedDate.ToString("yyyy/MM/dd", Globalization.CultureInfo.InvariantCulture)
         End If
 
