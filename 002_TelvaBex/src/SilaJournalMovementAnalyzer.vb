@@ -150,8 +150,8 @@ WHERE " & String.Join(" AND ", where.ToArray())
 
         Dim openingSql = "CAST(0 AS decimal(18,3))"
         ' The opening balance is the net (debit minus credit) of this account's lines dated before
-        ' the range start. It stays 0 when no start date is set.
-        If range IsNot Nothing AndAlso range.From <> "" Then
+        ' the range start. It stays 0 unless both ends are set, as the period then covers all dates.
+        If dateSql <> "" Then
             openingSql = "CAST(ISNULL(SUM(CASE WHEN CONVERT(date, n.DocumentDate) < @from_date THEN ISNULL(q.ma,0)-ISNULL(q.da,0) ELSE 0 END), 0) AS decimal(18,3))"
         End If
 
