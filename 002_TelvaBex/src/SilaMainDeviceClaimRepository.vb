@@ -153,8 +153,9 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                 '   the yield path; 1 = the row no longer names this role,
                 '   the stop path; -1 = the table is missing, Unavailable.
                 '   The first UPDATE renews only the own row without a
-                '   foreign takeover request; the second UPDATE touches
-                '   only the own row as well.
+                '   foreign takeover request younger than @reserved
+                '   seconds; the second UPDATE touches only the own row
+                '   as well.
                 Using command As New SqlCommand(
                     "IF OBJECT_ID(N'dbo.TblMainDeviceClaim',N'U') IS NULL " &
                     "BEGIN SELECT -1; RETURN; END " &
@@ -163,7 +164,8 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                     " LastHeartbeatUtc=@now, LeaseUntilUtc=DATEADD(second,@lease,@now)," &
                     " WorkersJson=ISNULL(@workers,WorkersJson), LicenseKind=ISNULL(@license,LicenseKind) " &
                     "WHERE Id=1 AND DeviceFingerprint=@fp AND HostMode=@mode" &
-                    " AND (ISNULL(TakeoverRequestedBy,N'')=N'' OR TakeoverRequestedBy=@fp); " &
+                    " AND (ISNULL(TakeoverRequestedBy,N'')=N'' OR TakeoverRequestedBy=@fp" &
+                    "      OR ISNULL(TakeoverRequestedUtc,'19000101')<DATEADD(second,-@reserved,@now)); " &
                     "IF @@ROWCOUNT=1 BEGIN SELECT 0; RETURN; END " &
                     "UPDATE dbo.TblMainDeviceClaim SET LeaseUntilUtc=DATEADD(second,-1,@now) " &
                     "WHERE Id=1 AND DeviceFingerprint=@fp AND HostMode=@mode" &
@@ -173,6 +175,7 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                     command.Parameters.Add("@fp", SqlDbType.NVarChar, 128).Value = fingerprint
                     command.Parameters.Add("@mode", SqlDbType.VarChar, 16).Value = mode
                     command.Parameters.Add("@lease", SqlDbType.Int).Value = CInt(SilaMainDeviceClaimPolicy.LeaseLength.TotalSeconds)
+                    command.Parameters.Add("@reserved", SqlDbType.Int).Value = CInt(SilaMainDeviceClaimPolicy.TakeoverReservedFor.TotalSeconds)
                     ' Nothing keeps the stored workers JSON through ISNULL; an empty string is
                     ' written as it stands.
                     command.Parameters.Add("@workers", SqlDbType.NVarChar, -1).Value =
