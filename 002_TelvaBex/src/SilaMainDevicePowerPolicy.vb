@@ -49,15 +49,21 @@ Public NotInheritable Class SilaMainDevicePowerPolicy
 
     ''' <summary>
     ''' Reads the hex index after the English label; e.g. "Current AC Power Setting Index:
-    ''' 0x00000384" gives 900. Output without that label, as from another display language, gives
-    ''' Nothing.
+    ''' 0x00000384" gives 900. Output without that label, as from another display language, is read
+    ''' by position: the last two hex values are AC then DC; fewer than two gives Nothing.
     ''' </summary>
     Public Shared Function ParseSettingIndex(queryOutput As String, ac As Boolean) As Integer?
         If String.IsNullOrEmpty(queryOutput) Then Return Nothing
         Dim label As String = If(ac, "Current AC Power Setting Index", "Current DC Power Setting Index")
         Dim match As Match = Regex.Match(queryOutput,
             Regex.Escape(label) & "\s*:\s*0x([0-9a-fA-F]+)")
-        If Not match.Success Then Return Nothing
+        If Not match.Success Then
+            ' Translated labels: the AC and DC indices are the last two hex values, in that order.
+            Dim values As MatchCollection = Regex.Matches(queryOutput,
+                ":\s*0x([0-9a-fA-F]+)\s*$", RegexOptions.Multiline)
+            If values.Count < 2 Then Return Nothing
+            match = values(If(ac, values.Count - 2, values.Count - 1))
+        End If
         Try
             ' Digits that Convert.ToInt32 cannot take give Nothing instead of an exception.
             Return Convert.ToInt32(match.Groups(1).Value, 16)
