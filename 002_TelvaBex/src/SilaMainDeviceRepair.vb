@@ -439,7 +439,7 @@ Friend NotInheritable Class SilaWebSlug
     End Function
 
     Private Shared Function StripDiacritics(text As String) As String
-        Return System.Text.RegularExpressions.Regex.Replace(If(text, ""), "[ً-ٰٟـ]", "")
+        Return System.Text.RegularExpressions.Regex.Replace(If(text, ""), "[\u064B-\u065F\u0670\u0640]", "")
     End Function
 
     ''' <summary>نقل الحروف العربية إلى اللاتينية حرفًا بحرف؛ «و» و«ي» في أول الكلمة تصيران w وy.</summary>
