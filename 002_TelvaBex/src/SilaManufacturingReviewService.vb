@@ -407,7 +407,13 @@ Public NotInheritable Class SilaManufacturingReviewService
                         "@kind", ReminderKind, "@user", userNo, "@until", dueLimit.Date)
                     For Each row As DataRow In rows.Rows
                         Dim id = Number(row, "ReminderID")
-                        If ReadAuthorized(con, tx, id, userNo) Is Nothing Then Continue For
+                        Dim authorized As SilaManufacturingReviewSource = Nothing
+                        Try
+                            authorized = ReadAuthorized(con, tx, id, userNo)
+                        Catch ex As UnauthorizedAccessException
+                            ' A deleted or unavailable draft only hides its own reminder.
+                        End Try
+                        If authorized Is Nothing Then Continue For
                         Dim alert = alerts.NewRow()
                         ' String columns default to "" and numeric columns to 0, so columns not
                         ' set below are never DBNull.
