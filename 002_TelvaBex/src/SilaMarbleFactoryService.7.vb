@@ -271,9 +271,9 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             If N(daily, "Del") <> 0D OrElse L(daily, "TechnicianTreeID") <> draft.TechnicianTreeID OrElse Convert.ToDateTime(daily("WorkDate"), CultureInfo.InvariantCulture).Date <> draft.WorkDate.Date OrElse N(daily, "DayCount") <> draft.DayCount OrElse N(daily, "DayRate") <> draft.DayRate OrElse T(daily, "Note") <> If(draft.Note, String.Empty).Trim() OrElse L(daily, "CurrID") <> baseCurrencyID Then
                 Throw New Data.DBConcurrencyException("هذه اليومية محفوظة بمعلومات أخرى؛ لم يُنشأ قيد إضافي.")
             End If
-            ' A replay also confirms that the stored journal is still present, approved and
-            ' matching.
-            VerifyDailyJournal(con, tx, daily)
+            ' A replay also confirms that the stored journal is still present, approved (or
+            ' waiting when saved so) and matching.
+            VerifyDailyJournal(con, tx, daily, waiting)
             Return New SilaMarbleAccrualResult With {.QaidID = L(daily, "QaidID"), .TotalCurrency = N(daily, "AmountCurrency"), .TotalBase = N(daily, "AmountBase"), .WasUnchanged = True}
         End If
         ValidateAccount(con, tx, draft.TechnicianTreeID)
@@ -322,11 +322,18 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' lines must match the technician amounts, the expense account, the currency and the rate.
     ''' </summary>
     Private Shared Sub VerifyDailyJournal(con As SqlConnection, tx As SqlTransaction, saved As DataRow)
+        VerifyDailyJournal(con, tx, saved, False)
+    End Sub
+
+    ''' <summary>
+    ''' Same checks as above. When allowWaiting is True, a waiting header and its waiting lines are also accepted.
+    ''' </summary>
+    Private Shared Sub VerifyDailyJournal(con As SqlConnection, tx As SqlTransaction, saved As DataRow, allowWaiting As Boolean)
         Dim qaid As Long = L(saved, "QaidID")
-        If Query(con, tx, "SELECT QaidID FROM dbo.TblQaidNo WITH(HOLDLOCK) WHERE QaidID=@qaid AND DocumentType=@book AND DocumentID=@document AND ISNULL(Del,0)=0 AND ISNULL(DocumentWait,1)=0", "@qaid", qaid, "@book", L(saved, "JournalSheetID"), "@document", L(saved, "JournalDocumentID")).Rows.Count <> 1 Then Throw New InvalidOperationException("قيد اليومية مفقود أو غير معتمد؛ راجع اليومية المحفوظة.")
+        If Query(con, tx, "SELECT QaidID FROM dbo.TblQaidNo WITH(HOLDLOCK) WHERE QaidID=@qaid AND DocumentType=@book AND DocumentID=@document AND ISNULL(Del,0)=0 AND (ISNULL(DocumentWait,1)=0 OR @allowWaiting=1)", "@qaid", qaid, "@book", L(saved, "JournalSheetID"), "@document", L(saved, "JournalDocumentID"), "@allowWaiting", If(allowWaiting, 1, 0)).Rows.Count <> 1 Then Throw New InvalidOperationException("قيد اليومية مفقود أو غير معتمد؛ راجع اليومية المحفوظة.")
         Dim currency As New SortedDictionary(Of Long, Decimal) From {{L(saved, "TechnicianTreeID"), N(saved, "AmountCurrency")}}
         Dim baseAmounts As New SortedDictionary(Of Long, Decimal) From {{L(saved, "TechnicianTreeID"), N(saved, "AmountBase")}}
-        If Not JournalMatches(con, tx, qaid, currency, baseAmounts, L(saved, "ExpenseTreeID"), L(saved, "CurrID"), N(saved, "CurrSarf"), N(saved, "AmountCurrency"), N(saved, "AmountBase")) Then Throw New InvalidOperationException("قيد اليومية لا يطابق مبلغها أو حساب الفني.")
+        If Not JournalMatches(con, tx, qaid, currency, baseAmounts, L(saved, "ExpenseTreeID"), L(saved, "CurrID"), N(saved, "CurrSarf"), N(saved, "AmountCurrency"), N(saved, "AmountBase"), allowWaiting) Then Throw New InvalidOperationException("قيد اليومية لا يطابق مبلغها أو حساب الفني.")
     End Sub
 #End Region
 #Region "تغيير العملة"
