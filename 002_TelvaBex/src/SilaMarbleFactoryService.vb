@@ -166,8 +166,8 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                     "UPDATE dbo.TblMarbleTechnicianRate SET Enabled=0,Del=1,DeleteUser=@user,DeleteDate=CONVERT(date,GETDATE()),DeleteTime=CONVERT(time,GETDATE()) WHERE ServiceItemID=@item;",
                     "@item", definition.ServiceItemID, "@unit", CInt(definition.SalesUnit), "@enabled", definition.Enabled, "@user", _actorID)
                 For Each r In ratesList
-                    ' This checks only that the tree row exists and is not deleted.
-                    If CInt(Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@tree AND ISNULL(Del,0)<>1", "@tree", r.TechnicianTreeID)) <> 1 Then Throw New InvalidOperationException("حساب الفني غير موجود.")
+                    ' This checks that the tree row exists, is not deleted and has no live children.
+                    If CInt(Scalar(c, tx, "SELECT COUNT(*) FROM (" & CatalogLeafAccountSql & ") leaf", "@tree", r.TechnicianTreeID)) <> 1 Then Throw New InvalidOperationException("حساب الفني غير موجود.")
                     Execute(c, tx, "IF EXISTS(SELECT 1 FROM dbo.TblMarbleTechnicianRate WITH(UPDLOCK,HOLDLOCK) WHERE ServiceItemID=@item AND TechnicianTreeID=@tree) " &
                         "UPDATE dbo.TblMarbleTechnicianRate SET WageUnit=@unit,WageKind=@kind,WageRate=@rate,Enabled=@enabled,Del=0,EditUser=@user,EditDate=CONVERT(date,GETDATE()),EditTime=CONVERT(time,GETDATE()) WHERE ServiceItemID=@item AND TechnicianTreeID=@tree; " &
                         "ELSE INSERT dbo.TblMarbleTechnicianRate(ServiceItemID,TechnicianTreeID,WageUnit,WageKind,WageRate,Enabled,SaveUser,SaveDate,SaveTime,Del) VALUES(@item,@tree,@unit,@kind,@rate,@enabled,@user,CONVERT(date,GETDATE()),CONVERT(time,GETDATE()),0)",
