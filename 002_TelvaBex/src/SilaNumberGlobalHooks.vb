@@ -97,7 +97,9 @@ Public NotInheritable Class SilaNumberGlobalHooks
         For Each form In Application.OpenForms.Cast(Of Form)().ToList()
             Try
                 AttachForm(form, source, passSnapshot)
-            Catch
+            Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+                Trace.TraceWarning("SILA_NUMBER_ATTACH " & ex.GetType().Name)
+                Seen.Remove(form)
             End Try
         Next
     End Sub
@@ -122,7 +124,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
         If Not ReferenceEquals(form.GetType().Assembly, GetType(SilaNumberGlobalHooks).Assembly) Then Return
         Dim attached As Object = Nothing
         ' The form is marked before the snapshot check. Each form is therefore visited at most
-        ' once, even when no readable snapshot is available for it.
+        ' once unless its attach throws, even when no readable snapshot is available for it.
         If Seen.TryGetValue(form, attached) Then Return
         Seen.Add(form, "1")
 
@@ -408,6 +410,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
                     AttachForm(form, source, snapshot)
                 Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                     Trace.TraceWarning("SILA_BRANCH_NUMBER_ATTACH " & ex.GetType().Name)
+                    Seen.Remove(form)
                 End Try
             Next
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
