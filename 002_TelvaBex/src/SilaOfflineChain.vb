@@ -118,13 +118,13 @@ Public NotInheritable Class SilaOfflineSeal
     ''' <summary>
     ''' Leading zeros count, so 07 and 007 are different codes and give different references.
     ''' </summary>
-    Private Shared ReadOnly DeviceCodeRule As New System.Text.RegularExpressions.Regex("^[0-9]{2,3}$", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
+    Private Shared ReadOnly DeviceCodeRule As New System.Text.RegularExpressions.Regex("^[0-9]{2,3}\z", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
 
     ''' <summary>A lower-case identifier of a letter then letters, digits, underscores, or dots, at most sixty-four characters.</summary>
     Public Shared Function IsValidKind(kind As String) As Boolean
         Return kind IsNot Nothing AndAlso KindRule.IsMatch(kind)
     End Function
-    Private Shared ReadOnly KindRule As New System.Text.RegularExpressions.Regex("^[a-z][a-z0-9_.]{0,63}$", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
+    Private Shared ReadOnly KindRule As New System.Text.RegularExpressions.Regex("^[a-z][a-z0-9_.]{0,63}\z", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
 
     ''' <summary>A canonical hyphenated lower-case UUID.</summary>
     Public Shared Function IsValidRequestId(requestId As String) As Boolean
@@ -147,7 +147,7 @@ Public NotInheritable Class SilaOfflineSeal
     ''' <summary>
     ''' An empty app value is allowed.
     ''' </summary>
-    Private Shared ReadOnly AppRule As New System.Text.RegularExpressions.Regex("^[0-9A-Za-z._+\- ]{0,32}$", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
+    Private Shared ReadOnly AppRule As New System.Text.RegularExpressions.Regex("^[0-9A-Za-z._+\- ]{0,32}\z", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
 
     ''' <summary>
     ''' The seal of one entry: SHA-256 of a fixed field sequence. The previous seal and the payload
