@@ -328,7 +328,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         ' The original's amounts are taken out and the new event's added, so the day totals count
         ' the edited document only once.
         If prior IsNot Nothing AndAlso prior.Entry IsNot Nothing Then AddToDay(prior.Entry, -1)
-        AddToDay(entry, 1)
+        If replaced.Status <> VelratoOfflineReplaceStatus.AlreadyVoided Then AddToDay(entry, 1)
         _snapshot.RefreshCaptured(store, 0)
         ' Reloading picks up the edited card under its new content.
         If IsCardMode(doc.Mode) Then LoadPendingCards(store)
