@@ -88,9 +88,9 @@ Partial Public NotInheritable Class SilaOfflineDeskController
                 Continue For
             End If
             n += 1
-            ' Return ends the whole scan, not just summaries, so no later state of any kind is
-            ' counted once the cap is passed.
-            If n > MaxDaySummaries Then Return
+            ' Past the cap only summaries are skipped, so later other-kind states are still
+            ' counted.
+            If n > MaxDaySummaries Then Continue For
             Dim sp = store.ReadEntry(st.Seq)
             If sp IsNot Nothing AndAlso sp.Entry IsNot Nothing Then AddToDay(sp.Entry)
         Next
