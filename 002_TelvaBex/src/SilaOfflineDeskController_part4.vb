@@ -463,7 +463,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         ' Quantity is only raised, never lowered, to cover the serials. For example, 5 serials
         ' with factor 2 give 2.5.
         If line.Unit.Factor > 0 AndAlso list.Count > line.Quantity * line.Unit.Factor Then
-            line.Quantity = RoundQuantity(CDec(list.Count) / line.Unit.Factor)
+            line.Quantity = Decimal.Ceiling(CDec(list.Count) * 1000D / line.Unit.Factor) / 1000D
         End If
         Return String.Empty
     End Function
