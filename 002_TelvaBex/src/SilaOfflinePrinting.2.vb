@@ -340,6 +340,7 @@ Public NotInheritable Class SilaOfflinePrinting
                                                    ' Kitchen tickets print only for sale.invoice, even
                                                    ' when the Kitchen option is set for other kinds.
                                                    If printOptions.Kitchen AndAlso entry.Kind = "sale.invoice" Then
+                                                       Try
                                                        Dim plan = SilaCashierAgentHost.BuildOfflineKitchen(item, payload, agentSnapshot)
                                                        OrderTicketsLikeProduct(plan, payload, agentSnapshot)
                                                        outcome.SkippedKitchen = plan.Skipped
@@ -357,7 +358,14 @@ Public NotInheritable Class SilaOfflinePrinting
                                                            For Each slip In plan.Slips
                                                                outcome.Jobs.Add(PrintSlip(slip, If(printOptions.Reprint, "طلبية مـكررة", String.Empty), copies))
                                                            Next
+                                                       Else
+                                                           For Each slip In plan.Slips
+                                                               slip.Report.Dispose()
+                                                           Next
                                                        End If
+                                                       Catch ex As Exception
+                                                           outcome.Jobs.Add(New SilaOfflinePrintJob With {.Kind = "kitchen", .Code = FailureCode(ex)})
+                                                       End Try
                                                    End If
                                                Finally
                                                    DeleteLogo(logoFile)
@@ -401,7 +409,7 @@ Public NotInheritable Class SilaOfflinePrinting
         ' pass each printer gets one repeat slip. For example, kitchen printers A, A, B on
         ' three lines give slips for A and then B.
         For pass = 0 To 1
-            Dim seen = String.Empty
+            Dim seen = New HashSet(Of String)(StringComparer.Ordinal)
             For index = 0 To printers.Count - 1
                 Dim printer = If(pass = 0, printers(index).Item1, printers(index).Item2)
                 If Not SilaTalabyaPrintPlanner.ShouldPrintTicket(printer) Then Continue For
@@ -410,11 +418,11 @@ Public NotInheritable Class SilaOfflinePrinting
                 ' without bar labels.
                 If index = 0 Then
                     messages.Add(MessageSlip(printer, pass = 1, "طلبية مـكررة", numberText))
-                    seen &= " " & printer
+                    seen.Add(printer)
                 End If
                 If Not seen.Contains(printer) Then
                     messages.Add(MessageSlip(printer, False, "طلبية مـكررة", numberText))
-                    seen &= " " & printer
+                    seen.Add(printer)
                 End If
             Next
         Next
