@@ -18,6 +18,8 @@ Friend NotInheritable Class SilaOfflineSecondCopy
     Private Shared _busySinceTicks As Long
     Private Shared _breakerUntilTicks As Long
     Private Shared _asyncFailures As Integer
+    Private Shared _inFlight As Integer
+    Private Shared _busyCounted As Integer
 
     Private Sub New()
     End Sub
@@ -76,11 +78,14 @@ Friend NotInheritable Class SilaOfflineSecondCopy
         If busySince > 0L AndAlso
            (now - busySince) > TimeSpan.FromMilliseconds(LimitMs).Ticks Then
             Interlocked.Exchange(_breakerUntilTicks, now + TimeSpan.FromSeconds(BreakerSeconds).Ticks)
-            Interlocked.Increment(_asyncFailures)
+            If Interlocked.Exchange(_busyCounted, 1) = 0 Then Interlocked.Increment(_asyncFailures)
             Return False
         End If
         EnsureWorker()
-        Return Queue.TryAdd(New String() {source, target})
+        Interlocked.Increment(_inFlight)
+        If Queue.TryAdd(New String() {source, target}) Then Return True
+        Interlocked.Decrement(_inFlight)
+        Return False
     End Function
 
     Private Shared Sub EnsureWorker()
@@ -96,6 +101,7 @@ Friend NotInheritable Class SilaOfflineSecondCopy
 
     Private Shared Sub Run()
         For Each item In Queue.GetConsumingEnumerable
+            Interlocked.Exchange(_busyCounted, 0)
             Interlocked.Exchange(_busySinceTicks, DateTime.UtcNow.Ticks)
             Dim t0 As Long = Environment.TickCount
             Try
@@ -107,22 +113,23 @@ Friend NotInheritable Class SilaOfflineSecondCopy
                                        TypeOf ex Is ArgumentException OrElse
                                        TypeOf ex Is NotSupportedException
                 Interlocked.Exchange(_breakerUntilTicks, DateTime.UtcNow.Ticks + TimeSpan.FromSeconds(BreakerSeconds).Ticks)
-                Interlocked.Increment(_asyncFailures)
+                If Interlocked.Exchange(_busyCounted, 1) = 0 Then Interlocked.Increment(_asyncFailures)
             Finally
                 Interlocked.Exchange(_busySinceTicks, 0L)
+                Interlocked.Decrement(_inFlight)
             End Try
             ' A slow copy opens the breaker even if it succeeded. With the defaults, a 4001 ms
             ' copy blocks new items for 60 seconds.
             If Environment.TickCount - t0 > LimitMs Then
                 Interlocked.Exchange(_breakerUntilTicks, DateTime.UtcNow.Ticks + TimeSpan.FromSeconds(BreakerSeconds).Ticks)
-                Interlocked.Increment(_asyncFailures)
+                If Interlocked.Exchange(_busyCounted, 1) = 0 Then Interlocked.Increment(_asyncFailures)
             End If
         Next
     End Sub
 
     Public Shared ReadOnly Property Pending As Boolean
         Get
-            Return Queue.Count > 0 OrElse Interlocked.Read(_busySinceTicks) > 0L
+            Return Interlocked.CompareExchange(_inFlight, 0, 0) > 0
         End Get
     End Property
 End Class
