@@ -194,8 +194,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             Dim doRead As Boolean = Not String.Equals(options.Mode, "send", StringComparison.Ordinal)
 
             ' Count the actionable states once.
-            Dim actionable As List(Of SilaOfflineStateInfo) =
-                If(doDeposit, store.ListStates(), New List(Of SilaOfflineStateInfo)())
+            Dim actionable As List(Of SilaOfflineStateInfo) = store.ListStates()
             Dim pending As Integer = 0
             Dim deposited As Integer = 0
             Dim readable As Integer = 0
@@ -213,7 +212,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             Next
 
             ' 1) Deposit ("refresh" mode reads without depositing).
-            If pending > 0 Then
+            If doDeposit AndAlso pending > 0 Then
                 BeginStep(status, options, token, "deposit")
                 Dim depositResult As VelratoOfflineDepositResult = VelratoOfflineSync.DepositAll(ConnectionOf(options, "deposit"), store)
                 status.Deposited = depositResult.Deposited
