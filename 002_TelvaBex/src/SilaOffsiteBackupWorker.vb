@@ -163,7 +163,7 @@ Public NotInheritable Class SilaOffsiteBackupWorker
                                             If IsDue(OffsiteState.Load(), DateTime.Now) Then
                                                 Await RunCycleAsync(context, token).ConfigureAwait(False)
                                             End If
-                                        Catch ex As OperationCanceledException
+                                        Catch ex As OperationCanceledException When token.IsCancellationRequested
                                             Exit Do
                                         Catch ex As Exception
                                             ' Unexpected errors keep the loop alive, and the next
@@ -436,7 +436,7 @@ Public NotInheritable Class SilaOffsiteBackupWorker
             Catch ex As OperationCanceledException
                 _lastState = "توقف الرفع."
                 If supportResult IsNot Nothing Then supportResult.StateText = "انتهت مهلة رفع النسخة."
-                ' Cancellation is rethrown so the nightly loop exits and RunNowAsync sees it. Any
+                ' Cancellation is rethrown so the nightly loop exits when stopped and RunNowAsync sees it. Any
                 ' other error is swallowed here, so the loop simply retries once IsDue allows it.
                 Throw
             Catch ex As Exception
