@@ -160,6 +160,7 @@ Public NotInheritable Class SilaOrderWorkOrderService
             Case SilaOrderState.Cancelled : newState = 3 : closeDate = Date.Now.Date
             Case Else : newState = If(hasOutput, 1, 0)
         End Select
+        If newState >= 2 AndAlso Not IsDBNull(workOrders.Rows(0)("GarmetraAmalDateClose")) Then closeDate = Convert.ToDateTime(workOrders.Rows(0)("GarmetraAmalDateClose"), CultureInfo.InvariantCulture).Date
         Dim needsUpdate = SilaOrderWorkflowSql.ToInt(workOrders.Rows(0)("GarmetraAmalState")) <> newState
         If newState >= 2 Then
             If IsDBNull(workOrders.Rows(0)("GarmetraAmalDateClose")) Then
