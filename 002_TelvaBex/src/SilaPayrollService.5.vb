@@ -84,6 +84,7 @@ Partial Public Module SilaPayrollService
         ' A new run starts as Draft with no journal (QaidID 0) and DocumentWait 1. PostRun later
         ' clears DocumentWait.
         If payrollRunId = 0 Then
+            Dim saveMarker As String = Guid.NewGuid().ToString("N")
             Dim insertSql As String =
                 "INSERT INTO TblPayrollRun(" &
                 "RunNo, PayrollYear, PayrollMonth, PeriodStart, PeriodEnd, RunStatus, SourceMode, PayrollGroup, QaidID, " &
@@ -106,7 +107,7 @@ Partial Public Module SilaPayrollService
                 finalSql & ", " &
                 employeeCount & ", " &
                 problemCount & ", " &
-                noteSql & ", " &
+                SqlText(saveMarker) & ", " &
                 "1, " &
                 userId & ", " &
                 nowDateSql & ", " &
@@ -117,9 +118,16 @@ Partial Public Module SilaPayrollService
                 result.ErrorMessage = insertError
                 Return result
             End If
-            ' The new ID is taken as the highest PayrollRunID saved by this user.
-            Dim findSql As String = "SELECT TOP(1) PayrollRunID FROM TblPayrollRun WHERE SaveUser=" & userId & " ORDER BY PayrollRunID DESC"
+            ' The new ID is read back by the one-time marker held in RunNote, then the real note is written.
+            Dim findSql As String = "SELECT TOP(1) PayrollRunID FROM TblPayrollRun WHERE SaveUser=" & userId & " AND RunNote=" & SqlText(saveMarker) & " ORDER BY PayrollRunID DESC"
             payrollRunId = ToLong(OBJ.GetValue(findSql, "PayrollRunID"))
+            If payrollRunId <> 0 Then
+                Dim noteError As String = OBJ.SqlCommand("UPDATE TblPayrollRun SET RunNote=" & noteSql & " WHERE PayrollRunID=" & payrollRunId, False)
+                If noteError.Trim() <> "" Then
+                    result.ErrorMessage = noteError
+                    Return result
+                End If
+            End If
         Else
             ' Saving always sets the status back to Draft. A Reviewed run that is edited must be
             ' approved again before it can post.
