@@ -99,7 +99,7 @@ Partial Public Module SilaPayrollService
         Report.AppendLine("صفوف الحضور المحسوب: " & AttendanceDt.Rows.Count)
         ' Decimal values are formatted with the invariant culture and up to three decimals, so
         ' 12.5 prints as "12.5" and 12 as "12".
-        Report.AppendLine("صفوف أكواد الحضور الرسمية: " & PayCodePunchCount.ToString("0.###", CultureInfo.InvariantCulture))
+        Report.AppendLine("صفوف أكواد الحضور الرسمية: " & PayCodeAttendanceDt.Rows.Count)
         Report.AppendLine("البصمات الخام للفحص فقط: " & RawPunchCount.ToString("0.###", CultureInfo.InvariantCulture))
         Report.AppendLine("موظفو البصمات الخام: " & RawEmployeeCount)
         ' This only warns; the period is still checked as given.
