@@ -188,9 +188,13 @@ Public NotInheritable Class SilaPdfResultExporter
     ''' </summary>
     Private Shared Function BuildExportTable(report As SilaGenericTableReport) As DataTable
         Dim table As New DataTable("SilaGenericTableReport")
+        Dim cellIndexes As New List(Of Integer)()
+        Dim columnIndex = -1
         For Each column In report.Columns
+            columnIndex += 1
             If column Is Nothing OrElse String.IsNullOrWhiteSpace(column.FieldName) Then Continue For
             table.Columns.Add(column.FieldName, GetType(String))
+            cellIndexes.Add(columnIndex)
         Next
 
         Dim visibleColumnCount = table.Columns.Count
@@ -203,8 +207,9 @@ Public NotInheritable Class SilaPdfResultExporter
             For i = 0 To visibleColumnCount - 1
                 ' Short or missing cell lists are padded with "-" instead of failing the row.
                 ' Extra cells beyond the defined columns are dropped.
-                If rowDefinition.Cells IsNot Nothing AndAlso i < rowDefinition.Cells.Count Then
-                    values(i) = SilaResultFormatter.NormalizeOutgoingText(rowDefinition.Cells(i))
+                Dim cellIndex = cellIndexes(i)
+                If rowDefinition.Cells IsNot Nothing AndAlso cellIndex < rowDefinition.Cells.Count Then
+                    values(i) = SilaResultFormatter.NormalizeOutgoingText(rowDefinition.Cells(cellIndex))
                 Else
                     values(i) = "-"
                 End If
@@ -546,13 +551,12 @@ Public NotInheritable Class SilaPdfResultExporter
         Dim adjustments As New List(Of Object)()
         For index = 0 To columns.Count - 1
             Dim definition = columns(index)
-            ' The data column is taken by position. This relies on BuildExportTable having added
-            ' the columns in report order.
-            If definition Is Nothing OrElse String.IsNullOrWhiteSpace(definition.FieldName) OrElse index >= dt.Columns.Count Then
+            ' The data column is looked up by the definition's field name.
+            If definition Is Nothing OrElse String.IsNullOrWhiteSpace(definition.FieldName) OrElse Not dt.Columns.Contains(definition.FieldName) Then
                 Continue For
             End If
 
-            Dim dataColumn = dt.Columns(index)
+            Dim dataColumn = dt.Columns(definition.FieldName)
             If dataColumn Is Nothing Then
                 Continue For
             End If
