@@ -33,9 +33,9 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             ' profiled, which is version 0.
             If expectedProfiles Is Nothing OrElse Not expectedProfiles.TryGetValue(resource, expectedProfile) Then expectedProfile = 0
             If expectedProfile <> intent.ExpectedProfileVersion Then Throw Invalid("STALE_ACTION_CONTRACT_PROFILE")
-            ' SingleOrDefault throws if two rows map to the same canonical key under
-            ' case-insensitive comparison.
-            Dim profileRow = seeded.AsEnumerable().SingleOrDefault(Function(row) String.Equals(SilaPermissionCatalog.ResourceKey(SilaPermissionCatalog.CanonicalComponent(Convert.ToString(row("Category"), CultureInfo.InvariantCulture)), Convert.ToString(row("PageName"), CultureInfo.InvariantCulture)), resource, StringComparison.OrdinalIgnoreCase))
+            ' The profile row is this group's data-scope row for the resource, the same row that
+            ' CommitActionContractReview locks and reads.
+            Dim profileRow = seeded.AsEnumerable().SingleOrDefault(Function(row) Convert.ToInt32(row("PrincipalType"), CultureInfo.InvariantCulture) = 1 AndAlso Convert.ToInt64(row("PrincipalID"), CultureInfo.InvariantCulture) = groupNo AndAlso String.Equals(Convert.ToString(row("ResourceKey"), CultureInfo.InvariantCulture), resource, StringComparison.OrdinalIgnoreCase))
             ' A missing profile row counts as version 0, so a first review passes only when both
             ' the caller and the table say 0.
             If If(profileRow Is Nothing, 0, Convert.ToInt32(profileRow("ProfileVersion"), CultureInfo.InvariantCulture)) <> expectedProfile Then Throw Invalid("STALE_ACTION_CONTRACT_PROFILE")
