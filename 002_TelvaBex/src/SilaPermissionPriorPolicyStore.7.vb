@@ -73,7 +73,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                  connection, transaction)
                 command.Parameters.Add("@group", SqlDbType.BigInt).Value = groupNo
                 command.Parameters.Add("@key", SqlDbType.NVarChar, 180).Value =
-                    SilaPermissionPriorPolicy.StorageKey("RK", old.Fields("key"), roleInstance)
+                    SilaPermissionPriorPolicy.StorageKey("RK", old.Fields("key"), old.Fields("g"))
                 command.ExecuteNonQuery()
             End Using
         Next
