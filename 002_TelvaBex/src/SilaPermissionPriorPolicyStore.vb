@@ -99,7 +99,8 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         End If
         Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         Dim session = VelratoSessionContext.Current
-        AssertCurrentIntentEditorSession(actor, session, session.CacheKey)
+        Dim sessionKey = session.CacheKey
+        AssertCurrentIntentEditorSession(actor, session, sessionKey)
         Dim source = SilaPermissionV2SchemaService.ResolveConnectionString(Nothing)
         Dim observed = CurrentNativeGeneration(source, actor)
         ' Security-manager rights are required before any locked read.
@@ -119,7 +120,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             Next
             ' The session and the command are checked again after the locked reads, so a change
             ' made while they ran is caught before the context is returned.
-            AssertCurrentIntentEditorSession(actor, session, session.CacheKey)
+            AssertCurrentIntentEditorSession(actor, session, sessionKey)
             If command IsNot Nothing Then AssertFullGrantCommand(command, expected, versions)
             Dim context = New SilaPermissionCurrentIntentWriteContext(expected, versions, actor, session, observed, command)
             ' Committing releases the locks. BindRoleCurrentIntentWrite takes them again and
