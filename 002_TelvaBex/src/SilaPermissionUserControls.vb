@@ -215,12 +215,14 @@ Public NotInheritable Class SilaPartyFilterUi
                     nameEdit.Text = ""
                 Else
                     openLookup()
+                    ' Marked after the dialog closes, so the Click of the same press still finds it.
+                    VelratoComboBoxEditDeleteSupport.MarkEditorButtonClick(sender)
                 End If
             End Sub
         AddHandler nameEdit.Click,
             Sub(sender, e)
-                ' The delete button marks its press in ButtonClick. This consumes the mark, so
-                ' clearing the field does not also open the lookup.
+                ' Each button marks its press in ButtonClick. This consumes the mark, so
+                ' a button press does not also open the lookup.
                 If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
                 openLookup()
             End Sub
