@@ -825,6 +825,7 @@ Public NotInheritable Class SilaPermissionV2Repository
                 End Using
             End Using
         Catch
+            Throw
         End Try
         Return result
     End Function
