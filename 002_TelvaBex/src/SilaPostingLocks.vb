@@ -114,11 +114,11 @@ Public NotInheritable Class SilaPostingLocks
     ''' WITH(READCOMMITTED) WHERE". Unaliased tables, "AS" aliases and lower-case keywords are left
     ''' unchanged.
     ''' </summary>
-    Private Shared ReadOnly AliasedTable As New System.Text.RegularExpressions.Regex("\bdbo\.(Tbl[A-Za-z0-9_]+) (?!WITH\b)([A-Za-z_][A-Za-z0-9_]*)(?=(\)| (ON|WHERE|LEFT|JOIN|INNER|CROSS|GROUP|ORDER|UNION)\b))", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
+    Private Shared ReadOnly AliasedTable As New System.Text.RegularExpressions.Regex("\bdbo\.(Tbl[A-Za-z0-9_]+) (?!(WITH|ON|WHERE|LEFT|JOIN|INNER|CROSS|GROUP|ORDER|UNION)\b)([A-Za-z_][A-Za-z0-9_]*)(?=(\)| (ON|WHERE|LEFT|JOIN|INNER|CROSS|GROUP|ORDER|UNION)\b))", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
 
     Friend Shared Function ReadOnlySql(transaction As SqlTransaction, sql As String) As String
         If Not UseVersionHints(transaction) Then Return sql
-        Return AliasedTable.Replace(sql, "dbo.$1 $2 WITH(READCOMMITTED)")
+        Return AliasedTable.Replace(sql, "dbo.$1 $3 WITH(READCOMMITTED)")
     End Function
 
     ''' <summary>
@@ -233,6 +233,7 @@ Public NotInheritable Class SilaPostingLocks
             Next
         End If
         If keyed Then resources = resources.Where(Function(n) Not existingScope.Held.Contains(n)).ToList()
+        If keyed AndAlso resources.Count > 0 Then sql.Append("DECLARE @r int; ")
         For Each resource In resources
             sql.Append("EXEC @r=sys.sp_getapplock @Resource=N'").Append(resource).Append("',@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=").Append(KeyTimeoutMilliseconds.ToString(System.Globalization.CultureInfo.InvariantCulture)).Append("; IF @r<0 THROW 51000,N'").Append(BusyMessage).Append("',1; ")
         Next
