@@ -1243,7 +1243,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Dim left As String = If(stage = "Known", viewKey, SilaPermissionCatalog.DocumentPermissionKey(14, If(approving, "Approve", "Cancel")))
             Dim targetType As Long = Convert.ToInt64(targetBook("DocumentType"))
             Dim targetSheet As Long = Convert.ToInt64(targetBook("SheetID"))
-            If Not New Long() {10, 15, 16}.Contains(targetType) OrElse sourceHeader.IsNull("SaveUser") Then Return False
+            If Not New Long() {10, 15, 16}.Contains(targetType) OrElse sourceHeader.IsNull("SaveUser") OrElse sourceHeader.IsNull("StoreID") Then Return False
             Dim source As New VelratoPermissionContext() With {.ResourceKey = "workorders.production",
                 .OwnerUserNo = Convert.ToInt64(sourceHeader("SaveUser")),
                 .SheetID = Convert.ToInt64(sourceHeader("DocumentType")),
@@ -1415,7 +1415,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             ' allowEmptyDraft.
             If ScopedInvoiceEditAllowed(connection, transaction, header, lines, definition, key, viewKey, action) Then Return True
             ' A newly generated draft has no persisted line yet; validate creation authority.
-            If allowEmptyDraft AndAlso wait = 1 AndAlso Convert.ToInt64(header("SaveUser")) = Actor Then
+            If allowEmptyDraft AndAlso wait = 1 AndAlso lines.Rows.Count = 0 AndAlso Convert.ToInt64(header("SaveUser")) = Actor Then
                 ' An unprinted draft of the actor's own may fall back to document-level create
                 ' permission.
                 If Not header.Table.Columns.Contains("FatoraPrinted") OrElse header.IsNull("FatoraPrinted") OrElse Convert.ToInt32(header("FatoraPrinted")) = 0 Then
@@ -1424,7 +1424,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             End If
             ' The last fallback uses document-level edit and view permission without store or
             ' branch scope.
-            Return allowEmptyDraft AndAlso SilaPermissionEvaluator.CanExecuteDocument(formType, action, False) AndAlso SilaPermissionEvaluator.CanExecuteDocument(formType, "View", False)
+            Return allowEmptyDraft AndAlso lines.Rows.Count = 0 AndAlso SilaPermissionEvaluator.CanExecuteDocument(formType, action, False) AndAlso SilaPermissionEvaluator.CanExecuteDocument(formType, "View", False)
         End Function
 
         ''' <summary>
