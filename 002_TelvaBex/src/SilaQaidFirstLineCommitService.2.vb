@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         Dim sourceNumberTable = ReadNativeNumberTable(connection, transaction, sourceSheet)
         ' Numbering is locked before any source row is read. Both the target and the source number
         ' table must resolve to a non-empty name.
-        If numberTable = "" OrElse sourceNumberTable = "" OrElse Not LockCopyNativeSequences(connection, transaction, request.DocumentType, numberTable, request.DocumentType, numberTable) Then Return SilaQaidBatchCommitResult.Failure(-1, "COPY_SEQUENCE_LOCK", "", "")
+        If numberTable = "" OrElse sourceNumberTable = "" OrElse Not LockCopyNativeSequences(connection, transaction, request.DocumentType, numberTable, sourceSheet, sourceNumberTable) Then Return SilaQaidBatchCommitResult.Failure(-1, "COPY_SEQUENCE_LOCK", "", "")
         Dim copyType = ReadAutomaticCopySheetType(connection, transaction, sourceSheet)
         If Not AutomaticJournalCopyType(copyType) Then Return SilaQaidBatchCommitResult.Failure(-1, "COPY_SOURCE_FAMILY", "", "")
         Dim number = ReadReceiptCopyNumber(connection, transaction, sourceNumberTable, sourceDocument, copyType)
