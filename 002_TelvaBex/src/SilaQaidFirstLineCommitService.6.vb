@@ -370,11 +370,11 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 .TreeCostID = If(currencyMode, 0L, defaultCost),
                 .CurrID = If(currencyMode, baseCurrency, defaultCurrency),
                 .Currma = Math.Abs(total),
-                .Currda = If(currencyMode AndAlso total < 0D, Math.Abs(total), 0D)
+                .Currda = If(total < 0D, Math.Abs(total), 0D)
             })
-            ' In currency mode a negative stock total ends up on Currda alone. Both sides were
+            ' A negative stock total ends up on Currda alone. Both sides were
             ' first set to its absolute value, and here Currma is cleared.
-            If currencyMode AndAlso total < 0D Then result(result.Count - 1).Currma = 0D
+            If total < 0D Then result(result.Count - 1).Currma = 0D
         End If
         For Each line In result
             If line.TreeID = customerCostCenter Then line.GarmetraAmalHarakaType = 1
