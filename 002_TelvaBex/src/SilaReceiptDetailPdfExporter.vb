@@ -103,7 +103,9 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         If layout Is Nothing OrElse layout.Report Is Nothing Then Return Nothing
 
         Try
-            ExportDevExpressReceiptReport(layout.Report, receiptRows, logContext, firstRow, fullPath, "TblReports", layout.ReportName, numberFormats)
+            Using report = layout.Report
+                ExportDevExpressReceiptReport(report, receiptRows, logContext, firstRow, fullPath, "TblReports", layout.ReportName, numberFormats)
+            End Using
             Return New SilaPdfExportResult With {
                 .DocumentPath = fullPath,
                 .DocumentFileName = fileName,
@@ -119,7 +121,9 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         Dim documentTypeId = ReadInteger(firstRow, "DocumentTypeId")
 
         Try
-            ExportDevExpressReceiptReport(New RptEsal(), receiptRows, logContext, firstRow, fullPath, "ReportClass", "RptEsal", numberFormats)
+            Using report As New RptEsal()
+                ExportDevExpressReceiptReport(report, receiptRows, logContext, firstRow, fullPath, "ReportClass", "RptEsal", numberFormats)
+            End Using
             Return New SilaPdfExportResult With {
                 .DocumentPath = fullPath,
                 .DocumentFileName = fileName,
@@ -350,8 +354,10 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         Try
             Dim pictureBox = TryCast(report.FindControl(controlName, True), XRPictureBox)
             If pictureBox Is Nothing Then Return False
-            ' Image.FromFile keeps the file open for as long as the image is alive.
-            pictureBox.Image = Image.FromFile(imagePath)
+            ' The image is copied into memory so the file is not kept open.
+            Using loadedImage = Image.FromFile(imagePath)
+                pictureBox.Image = New Bitmap(loadedImage)
+            End Using
             pictureBox.Sizing = ImageSizeMode.ZoomImage
             Return True
         Catch
