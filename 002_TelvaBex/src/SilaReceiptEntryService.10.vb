@@ -102,8 +102,9 @@ Public NotInheritable Class SilaReceiptReportLayoutLoader
             Return Nothing
         End If
 
+        Dim report As DevExpress.XtraReports.UI.XtraReport = Nothing
         Try
-            Dim report As DevExpress.XtraReports.UI.XtraReport = New RptEsal
+            report = New RptEsal
             Using layoutStream As New IO.MemoryStream(layoutBytes)
                 layoutStream.Position = 0
                 report.LoadLayoutFromXml(layoutStream, False)
@@ -117,7 +118,7 @@ Public NotInheritable Class SilaReceiptReportLayoutLoader
                 .Report = report
             }
         Catch ex As Exception
-
+            If report IsNot Nothing Then report.Dispose()
             Return Nothing
         End Try
     End Function
