@@ -101,8 +101,8 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     Dim chars = value.ToCharArray()
     For i = chars.Length - 1 To 0 Step -1
       If Char.IsDigit(chars(i)) Then
-        If chars(i) = "9"c Then
-          chars(i) = "0"c
+        If CharUnicodeInfo.GetDecimalDigitValue(chars(i)) = 9 Then
+          chars(i) = ChrW(AscW(chars(i)) - 9)
         Else
           chars(i) = ChrW(AscW(chars(i)) + 1)
           Return New String(chars)
