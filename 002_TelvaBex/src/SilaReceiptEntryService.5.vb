@@ -178,7 +178,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' The order matters. The cost centre is removed before the amount keywords so its
         ' lookahead can still stop at them. A numeric amount is removed before the worded amount,
         ' which is removed before a bare keyword.
-        result = Regex.Replace(result, "(?:أنشئ|انشئ|إنشاء|انشاء|سجل|اعمل|إدخال|ادخال|دخل|أضف|اضف|ضيف|استلم|استلام)\s*", " ", RegexOptions.IgnoreCase)
+        result = Regex.Replace(result, "(^|\s)(?:أنشئ|انشئ|إنشاء|انشاء|سجل|اعمل|إدخال|ادخال|دخل|أضف|اضف|ضيف|استلم|استلام)(?=\s|$)", " ", RegexOptions.IgnoreCase)
         result = Regex.Replace(result, "(?:إيصال|ايصال|سند)\s*", " ", RegexOptions.IgnoreCase)
         ' Voucher verbs are removed only as whole words so they do not cut into account names that
         ' contain them.
