@@ -106,6 +106,14 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                     " FROM dbo.TblQaid n JOIN dbo.TblQaid f ON f.IDNumber=@first WHERE n.QaidID=@q AND n.IDNumber>@last",
                     "@first", oldLegs(0), "@q", qaidId, "@last", oldLegs(oldLegs.Count - 1))
             End If
+            ' Charge legs must stay the last rows, so the new leg's content is rotated ahead of them.
+            If chargeLegCount > 0 Then
+                Dim moveColumns = tableColumns.Where(Function(n) Not String.Equals(n, "IDNumber", StringComparison.OrdinalIgnoreCase)).ToList()
+                VelratoStoreRepository.Exec(c, tx, ";WITH o AS (SELECT *,ROW_NUMBER() OVER(ORDER BY IDNumber) rn,COUNT(*) OVER() cnt FROM dbo.TblQaid WHERE QaidID=@q AND IDNumber>=@firstCharge) UPDATE t SET " &
+                    String.Join(",", moveColumns.Select(Function(n) "t.[" & n & "]=s.[" & n & "]")) &
+                    " FROM dbo.TblQaid t JOIN o d ON d.IDNumber=t.IDNumber JOIN o s ON s.rn=CASE WHEN d.rn=1 THEN d.cnt ELSE d.rn-1 END",
+                    "@q", qaidId, "@firstCharge", oldLegs(legsWithoutCharge.Count))
+            End If
         End If
     End Sub
 
