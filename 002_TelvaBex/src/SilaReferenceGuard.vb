@@ -144,7 +144,8 @@ Public NotInheritable Class SilaReferenceGuard
             Dim existing As String = Nothing
             If current.TryGetValue(key2, existing) Then
                 ' An identical definition is left alone, so repeating Apply changes nothing.
-                If String.Equals(existing, Norm(definition), StringComparison.Ordinal) Then
+                If String.Equals(existing, Norm(definition), StringComparison.Ordinal) AndAlso
+                   String.Equals(owner(key2), tbl, StringComparison.Ordinal) Then
                     Continue For
                 End If
                 ' CREATE TRIGGER fails when the name already exists, so the old trigger is
