@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Linq
 
 ''' <summary>
@@ -80,28 +81,28 @@ Public NotInheritable Class SilaReligiousCalendarValidator
         ' validated per day.
         For Each expected In expectedDates
             If Not byDate.ContainsKey(expected) Then
-                errors.Add("Missing Gregorian date " & expected.ToString("yyyy-MM-dd") & ".")
+                errors.Add("Missing Gregorian date " & expected.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & ".")
             End If
         Next
 
         For Each pair In byDate
             Dim dateValue = pair.Key
             If dateValue.Year <> calendarYear Then
-                errors.Add("Date outside calendar year " & dateValue.ToString("yyyy-MM-dd") & ".")
+                errors.Add("Date outside calendar year " & dateValue.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & ".")
             End If
 
             If pair.Value.Count > 1 Then
-                errors.Add("Duplicate Gregorian date " & dateValue.ToString("yyyy-MM-dd") & ".")
+                errors.Add("Duplicate Gregorian date " & dateValue.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & ".")
             End If
         Next
 
         For Each day In list
             If Not String.Equals(day.CityCode, cityCode, StringComparison.OrdinalIgnoreCase) Then
-                errors.Add("Unexpected CityCode on " & day.GregorianDate.ToString("yyyy-MM-dd") & ".")
+                errors.Add("Unexpected CityCode on " & day.GregorianDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & ".")
             End If
 
             For Each ruleError In ValidateDay(day)
-                errors.Add(day.GregorianDate.ToString("yyyy-MM-dd") & ": " & ruleError)
+                errors.Add(day.GregorianDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & ": " & ruleError)
             Next
         Next
 
