@@ -50,15 +50,15 @@ Public NotInheritable Class SilaReligiousPackageValidator
             Dim cursor As Date = package.Manifest.ValidFrom.Date
             ' Both ends are inclusive, and each missing date gives its own error.
             Do While cursor <= package.Manifest.ValidTo.Date
-                If Not daySet.Contains(cursor) Then errors.Add("Missing prayer day " & code & " " & cursor.ToString("yyyy-MM-dd") & ".")
+                If Not daySet.Contains(cursor) Then errors.Add("Missing prayer day " & code & " " & cursor.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ".")
                 cursor = cursor.AddDays(1)
             Loop
             For Each day As SilaReligiousCalendarDay In days
                 If day.GregorianDate.Date < package.Manifest.ValidFrom.Date OrElse day.GregorianDate.Date > package.Manifest.ValidTo.Date Then
-                    errors.Add("Prayer day outside package coverage " & code & " " & day.GregorianDate.ToString("yyyy-MM-dd") & ".")
+                    errors.Add("Prayer day outside package coverage " & code & " " & day.GregorianDate.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ".")
                 End If
                 For Each err As String In SilaReligiousCalendarValidator.ValidateDay(day)
-                    errors.Add(code & " " & day.GregorianDate.ToString("yyyy-MM-dd") & ": " & err)
+                    errors.Add(code & " " & day.GregorianDate.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ": " & err)
                 Next
             Next
         Next
@@ -204,9 +204,9 @@ Public NotInheritable Class SilaReligiousPackageValidator
                 If rule.DaysBefore < 1 OrElse rule.DaysBefore > 30 Then errors.Add("Advance reminder rule " & rule.Id & " lead days are invalid.")
                 If rule.OffsetMinutes < -720 OrElse rule.OffsetMinutes > 720 Then errors.Add("Advance reminder rule " & rule.Id & " offset is invalid.")
                 Dim parsedAnchor As SilaReligiousPrayerName
-                ' The anchor is trimmed and parsed ignoring case. Only parse success matters, so
-                ' the parsed value is discarded.
-                If String.IsNullOrWhiteSpace(rule.AnchorPrayer) OrElse Not [Enum].TryParse(Of SilaReligiousPrayerName)(rule.AnchorPrayer.Trim(), True, parsedAnchor) Then
+                ' The anchor is trimmed and parsed ignoring case. The parsed value must also be a
+                ' declared prayer, and is otherwise discarded.
+                If String.IsNullOrWhiteSpace(rule.AnchorPrayer) OrElse Not [Enum].TryParse(Of SilaReligiousPrayerName)(rule.AnchorPrayer.Trim(), True, parsedAnchor) OrElse Not [Enum].IsDefined(GetType(SilaReligiousPrayerName), parsedAnchor) Then
                     errors.Add("Advance reminder rule " & rule.Id & " anchor prayer is invalid.")
                 End If
                 If String.Equals(rule.Kind, "Weekday", StringComparison.OrdinalIgnoreCase) Then
