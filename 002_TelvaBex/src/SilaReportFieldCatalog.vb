@@ -197,9 +197,9 @@ Public NotInheritable Class SilaReportFieldCatalog
                 .Caption = Text(report, "ar"),
                 .QueryKind = Text(report, "query")
             }
-            ' The id check is case-sensitive, while alias checks compare against earlier report
-            ' ids ignoring case.
-            If info.Id = "" OrElse catalog.Reports.Any(Function(existing) existing.Id = info.Id) Then
+            ' The id check compares against earlier report ids ignoring case and against earlier
+            ' aliases, as do the alias checks.
+            If info.Id = "" OrElse catalog.Reports.Any(Function(existing) String.Equals(existing.Id, info.Id, StringComparison.OrdinalIgnoreCase) OrElse existing.Aliases.Contains(info.Id)) Then
                 Throw New InvalidOperationException("تقرير مكرر أو بلا معرّف: " & info.Id)
             End If
             Dim aliases = TryCast(report("aliases"), JArray)
