@@ -284,9 +284,11 @@ Friend NotInheritable Class SilaAiAdminCredential
             Dim path As String = CredentialPath
             If IO.File.Exists(path) Then IO.File.Delete(path)
         Catch
+            cachedUntilUtc = Date.MinValue
+            Throw
         End Try
         cachedDecision = False
-        ' The cache is set to False even when the delete failed and was swallowed.
+        ' The cache is set to False only after the delete succeeded.
         cachedUntilUtc = Date.UtcNow.AddSeconds(60)
     End Sub
 
