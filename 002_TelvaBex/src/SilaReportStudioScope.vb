@@ -124,7 +124,7 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
             ' A foreign currency needs CurrencyAccess. The exception is turned into a Denied
             ' result below.
             If currency <> baseCurrency AndAlso Not context.CurrencyAccess Then
-                Throw New UnauthorizedAccessException()
+                Throw New UnauthorizedAccessException("لا تملك صلاحية عرض الأرصدة بالعملات الأجنبية.")
             End If
             Dim currencyName As String
             Using connection As New SqlConnection(context.Source)
@@ -206,7 +206,9 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
                 End Using
             End Using
         Catch ex As UnauthorizedAccessException
-            Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "تغيرت صلاحيات الحساب.")
+            Dim defaultMessage = New UnauthorizedAccessException().Message
+            Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied,
+                If(String.IsNullOrEmpty(ex.Message) OrElse ex.Message = defaultMessage, "تغيرت صلاحيات الحساب.", ex.Message))
         Catch ex As ArgumentException
             ' ArgumentException comes from Demand, for example a missing or deleted cost center or
             ' project, and its message is shown as is.
