@@ -574,11 +574,12 @@ Friend NotInheritable Class SilaReportStudioService
                         reader.MaxDepth = 16
                         reader.FloatParseHandling = FloatParseHandling.Decimal
                         reader.DateParseHandling = DateParseHandling.None
-                        payload = JObject.Load(reader)
+                        Dim loaded = JObject.Load(reader)
                         ' Any token after the first object counts as extra content. This
                         ' InvalidOperationException is caught below and retried like a parse
                         ' failure.
                         If reader.Read() Then Throw New InvalidOperationException("الرد يحتوي بيانات إضافية غير معتمدة.")
+                        payload = loaded
                     End Using
                 Catch ex As JsonException
                     rejectionReason = "رد النموذج ليس JSON صالحًا."
