@@ -109,7 +109,11 @@ Public NotInheritable Class SilaResolverEngine
         Select Case normalizedEntityType
             Case "item"
                 selectedEntity = SilaItemResolver.LookupById(entityId)
-                If selectedEntity IsNot Nothing Then plan.Entities.Item = selectedEntity
+                If selectedEntity IsNot Nothing Then
+                    plan.Entities.Item = selectedEntity
+                    ClearEntity(plan.Entities.Barcode)
+                    RemoveNeedResolution(plan, "barcode")
+                End If
             Case "customer"
                 selectedEntity = SilaTreeResolver.LookupById(entityId, "customer", logContext)
                 If selectedEntity IsNot Nothing Then plan.Entities.Customer = selectedEntity
