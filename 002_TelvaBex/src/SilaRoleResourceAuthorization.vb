@@ -70,7 +70,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
 
         Dim bookBacked As Boolean = SilaPermissionCatalog.IsBookBackedResource(resource)
         Dim orderedRoles As List(Of SilaRoleResourceInput) =
-            If(roles, Enumerable.Empty(Of SilaRoleResourceInput)()).
+            If(roles, Enumerable.Empty(Of SilaRoleResourceInput)()).Where(Function(role) role IsNot Nothing).
             OrderBy(Function(role) If(role.IsPrimary, 0, 1)).
             ThenBy(Function(role) role.GroupNo).ToList()
         Dim anyQualified As Boolean = False
@@ -365,7 +365,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
         End If
 
         Dim orderedRoles As List(Of SilaRoleResourceInput) =
-            If(roles, Enumerable.Empty(Of SilaRoleResourceInput)()).
+            If(roles, Enumerable.Empty(Of SilaRoleResourceInput)()).Where(Function(role) role IsNot Nothing).
             OrderBy(Function(role) If(role.IsPrimary, 0, 1)).
             ThenBy(Function(role) role.GroupNo).ToList()
 
