@@ -43,7 +43,7 @@ Friend NotInheritable Class SilaRtlTablePrint
         Next
 
         ' Collect the cell text as the user sees it, skipping group rows.
-        For row = 0 To view.RowCount - 1
+        For row = 0 To view.DataRowCount - 1
             If view.IsGroupRow(row) Then Continue For
             ' Each row array has exactly one entry per visible column, matching Headers.
             Dim cells = New String(visibleColumns.Count - 1) {}
