@@ -51,8 +51,9 @@ Public NotInheritable Class SilaRuntimeSchemaInspector
                     End Using
                 End Using
             Catch
-                ' Any failure, and an empty connection string, is cached as False for ten minutes.
-                exists = False
+                ' A failure is not cached; it is passed to the caller. An empty connection string
+                ' is cached as False for ten minutes.
+                Throw
             End Try
         End If
 
