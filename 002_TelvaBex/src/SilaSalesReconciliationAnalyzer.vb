@@ -470,6 +470,13 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
                     "application/pdf")
             End If
         Catch ex As Exception
+            SilaAiRuntimeLogger.WriteRuntimeEvent(
+                "SALES_RECON_PDF_FAILED",
+                "تعذر توليد PDF لمطابقة الفواتير مع الحساب.",
+                New Dictionary(Of String, Object) From {
+                    {"chat_id", chatId},
+                    {"error", ex.ToString()}
+                })
         End Try
 
         ' With no document, the path, caption and file name are empty, while the MIME type is
@@ -692,6 +699,9 @@ WHERE {String.Join(vbCrLf & "  AND ", conditions)}"
         Dim accountMovementExpression As String = BuildAccountMovementExpression("q", draft)
         Dim fatoraBaseMatchExpression As String = BuildFatoraBaseMatchExpression("f", draft)
         Dim lineBaseTotalExpression As String = BuildLineBaseTotalExpression("SUM(CASE WHEN ISNULL(h.HideRow, 0) = 0 THEN ISNULL(h.[Sum], 0) ELSE 0 END)", "f")
+        Dim hasInvoiceWaitColumn As Boolean = SilaRuntimeSchemaInspector.HasDatabaseColumn("TblFatora", "DocumentWait")
+        Dim invoiceWaitExpr As String = If(hasInvoiceWaitColumn, "ISNULL(f.DocumentWait, 0)", "0")
+        Dim invoiceWaitGroupBy As String = If(hasInvoiceWaitColumn, "f.DocumentWait,", "")
 
         ' The audit query has one row per invoice, keyed by FatoraID and DocumentType. Deleted and
         ' waiting invoices stay in because the filters were turned off above. QaidRevenue looks at
@@ -709,7 +719,7 @@ $"WITH Invoices AS (
         CONVERT(NVARCHAR(100), f.DocumentNo) AS DocumentNo,
         f.DocumentDate,
         ISNULL(f.QaidID, 0) AS QaidID,
-        ISNULL(f.DocumentWait, 0) AS InvoiceWait,
+        {invoiceWaitExpr} AS InvoiceWait,
         ISNULL(f.Del, 0) AS InvoiceDel,
         ISNULL(s.SheetName, N'') AS SheetName,
         LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(100), t.TreeNum), N'') + N' - ' + ISNULL(t.TreeName, N''))) AS CustomerName,
@@ -735,7 +745,7 @@ $"WITH Invoices AS (
         f.DocumentNo,
         f.DocumentDate,
         f.QaidID,
-        f.DocumentWait,
+        {invoiceWaitGroupBy}
         f.Del,
         s.SheetName,
         t.TreeNum,
@@ -1441,12 +1451,14 @@ QaidInventory AS (
         CAST(ISNULL(SUM(ISNULL(q.ma, 0)), 0) AS decimal(18,3)) AS TotalDebit,
         CAST(ISNULL(SUM(ISNULL(q.da, 0)), 0) AS decimal(18,3)) AS TotalCredit,
         CAST(ISNULL(SUM(CASE
-            WHEN EXISTS (SELECT 1 FROM AccountScope scope WHERE scope.TreeID = q.TreeID)
+            WHEN scope.TreeID IS NOT NULL
             THEN {accountMovementExpression}
             ELSE 0
         END), 0) AS decimal(18,3)) AS InventoryAmount,
-        SUM(CASE WHEN EXISTS (SELECT 1 FROM AccountScope scope WHERE scope.TreeID = q.TreeID) THEN 1 ELSE 0 END) AS InventoryLineCount
+        SUM(CASE WHEN scope.TreeID IS NOT NULL THEN 1 ELSE 0 END) AS InventoryLineCount
     FROM TblQaid q WITH (NOLOCK)
+    LEFT JOIN (SELECT DISTINCT TreeID FROM AccountScope) scope ON scope.TreeID = q.TreeID
+    WHERE {SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblQaid", "q", "Del")}
     GROUP BY q.QaidID
 ),
 QaidHeader AS (
