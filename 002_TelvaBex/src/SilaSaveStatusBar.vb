@@ -231,6 +231,7 @@ Public Partial Class SilaSaveStatusBar
 
     Private Sub GridValueChanged(sender As Object, e As CellValueChangedEventArgs)
         If _loadingDepth > 0 Then Return
+        If _ready Then RefreshRecord()
         Dim gridView = TryCast(sender, ColumnView)
         ' A cell edit counts only when the grid has focus, the view is editable and an in-cell
         ' editor is open. A refresh is queued either way, and QueueRefresh itself returns until
