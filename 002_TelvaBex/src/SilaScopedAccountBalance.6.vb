@@ -226,7 +226,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                                 ' at this point, so only parameters added earlier are forwarded.
                                 sources.Add("IF COL_LENGTH(N'dbo.TblQaid',N'ProjectID') IS NOT NULL EXEC sys.sp_executesql N'" &
                                     "SELECT DISTINCT x.TreeID FROM (SELECT q.TreeID FROM dbo.TblQaid q WHERE q.ProjectID IS NOT NULL AND q.ProjectID<>0 AND " & (
-                                    sourceFilter & branchFilter & projectBalanceFilter & " GROUP BY q.TreeID,q.ProjectID HAVING SUM(" & amountExpression & ")<>0) x").Replace("'", "''") & "',N'@accountIDs xml" & ScopeParameterList(command, "@markProject") & "',@accountIDs=@accountIDs" & ScopeParameterArguments(command, "@markProject") & " ELSE SELECT CAST(NULL AS bigint) AS TreeID WHERE 1=0") : labels.Add("مشروع")
+                                    sourceFilter & branchFilter & projectBalanceFilter & " GROUP BY q.TreeID,q.ProjectID HAVING SUM(" & amountExpression & ")<>0) x").Replace("'", "''") & "',N'@accountIDs xml" & ScopeParameterList(command, "@accountIDs") & "',@accountIDs=@accountIDs" & ScopeParameterArguments(command, "@accountIDs") & " ELSE SELECT CAST(NULL AS bigint) AS TreeID WHERE 1=0") : labels.Add("مشروع")
                             End If
                             If costMode Then
                                 Dim costCenterBalanceFilter = ""
