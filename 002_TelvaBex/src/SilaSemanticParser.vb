@@ -435,14 +435,14 @@ Public NotInheritable Class SilaSemanticParser
             "اليوان", "يوان", "الدينار الليبي", "دينار ليبي", "اليوان الصيني", "يوان صيني"
         }
             result = Regex.Replace(result,
-                                   "(?:^|\s)?(?:بعملة|بالعملة|عملة|بال|ب)?\s*" & Regex.Escape(alias_text) & "(?=\s|$|[،,.:؛])",
+                                   "(?:^|\s)(?:بعملة|بالعملة|عملة|بال|ب)?\s*" & Regex.Escape(alias_text) & "(?=\s|$|[،,.:؛])",
                                    " ",
                                    RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         Next
         ' Removes a currency prefix or a nationality adjective left dangling at the end once the
         ' name itself is gone.
         result = Regex.Replace(result, "(?:بعملة|بالعملة|عملة)\s*$", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
-        result = Regex.Replace(result, "(?:امريكي|أمريكي|ليبي|صيني)\s*$", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
+        result = Regex.Replace(result, "(?:^|\s)(?:امريكي|أمريكي|ليبي|صيني)\s*$", " ", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         Return result
     End Function
 
