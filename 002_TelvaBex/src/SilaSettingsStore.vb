@@ -36,11 +36,17 @@ Public Module SilaSettingsStore
             Return ""
         End If
         Dim builder As New StringBuilder(value.Length)
-        For Each c As Char In value
+        Dim i As Integer = 0
+        While i < value.Length
+            Dim c As Char = value(i)
             If XmlConvert.IsXmlChar(c) Then
                 builder.Append(c)
+            ElseIf i + 1 < value.Length AndAlso XmlConvert.IsXmlSurrogatePair(value(i + 1), c) Then
+                builder.Append(c).Append(value(i + 1))
+                i += 1
             End If
-        Next
+            i += 1
+        End While
         Return builder.ToString().Trim()
     End Function
 
