@@ -330,6 +330,7 @@ WHERE a.Del<>1 AND ISNULL(a.ShiftID,0)=" & OBJ.ToDec(shiftID)
             End If
 
         Catch
+            Throw
         End Try
 
         Return T
