@@ -229,7 +229,7 @@ OPTION (MAXRECURSION 32767)"
         sql.AppendLine("DECLARE @" & prefix & "DocumentNo nvarchar(50)")
         If useSharedNumbering = False Then
             sql.AppendLine("DECLARE @" & prefix & "QaidSheetID bigint")
-            sql.AppendLine("SELECT TOP(1) @" & prefix & "QaidSheetID=SheetID FROM TblSheet WHERE Del<>1 AND DocumentType=11 ORDER BY SheetID")
+            sql.AppendLine("SELECT TOP(1) @" & prefix & "QaidSheetID=SheetID FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=11 ORDER BY SheetID")
             sql.AppendLine("IF ISNULL(@" & prefix & "QaidSheetID,0)=0 RAISERROR(N'لا يوجد دفتر قيد مالي لإنشاء تسوية الوردية.', 16, 1)")
         End If
         ' The identity of this row is the DocumentID shared by the header and all its lines.
@@ -246,11 +246,11 @@ OPTION (MAXRECURSION 32767)"
             ' This runs only without shared numbering. It takes the highest numeric DocumentNo in
             ' this sheet plus one, and non-numeric numbers count as 0. For example, "7", "12" and
             ' "A3" give "13".
-            Dim allocateSql As String = "SELECT @" & prefix & "DocumentNo=CONVERT(nvarchar(50), ISNULL(MAX(CASE WHEN ISNUMERIC(DocumentNo)=1 THEN CONVERT(bigint, DocumentNo) ELSE 0 END),0)+1) FROM TblQaidNo WHERE DocumentType=@" & prefix & "QaidSheetID"
+            Dim allocateSql As String = "SELECT @" & prefix & "DocumentNo=CONVERT(nvarchar(50), ISNULL(MAX(CASE WHEN LTRIM(RTRIM(DocumentNo))<>'' AND LTRIM(RTRIM(DocumentNo)) NOT LIKE '%[^0-9]%' THEN CONVERT(bigint, LTRIM(RTRIM(DocumentNo))) ELSE 0 END),0)+1) FROM TblQaidNo WHERE DocumentType=@" & prefix & "QaidSheetID"
             sql.AppendLine(allocateSql)
         End If
 
-        Dim qaidNumberSql As String = "INSERT INTO TblQaidNo (DocumentNo, DocumentType, DocumentID, DocumentDate, SaveUser, QaidNote, SaveDate, SaveTime, Del, DocumentWait, QaidDon, IsQaidFirst, ShiftID) VALUES (@" & prefix & "DocumentNo, " & qaidSheetVariable & ", @" & prefix & "QaidMalyID, '" & Format(Now, "yyyy-MM-dd") & "', " & SqlNumber(User) & ", N'" & note & "', '" & Format(Now, "yyyy-MM-dd") & "', '" & Format(Now, "HH:mm:ss") & "', 0, 0, 0, 0, " & SqlNumber(shiftID) & ")"
+        Dim qaidNumberSql As String = "INSERT INTO TblQaidNo (DocumentNo, DocumentType, DocumentID, DocumentDate, SaveUser, QaidNote, SaveDate, SaveTime, Del, DocumentWait, QaidDon, IsQaidFirst, ShiftID) VALUES (@" & prefix & "DocumentNo, " & qaidSheetVariable & ", @" & prefix & "QaidMalyID, '" & Now.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & "', " & SqlNumber(User) & ", N'" & note & "', '" & Now.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & "', '" & Now.ToString("HH:mm:ss", CultureInfo.InvariantCulture) & "', 0, 0, 0, 0, " & SqlNumber(shiftID) & ")"
         sql.AppendLine(qaidNumberSql)
         ' Lines reference this header ID, so it must be captured right after the TblQaidNo insert.
         sql.AppendLine("SET @" & prefix & "SettlementQaidID=SCOPE_IDENTITY()")
