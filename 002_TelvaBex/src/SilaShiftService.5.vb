@@ -13,10 +13,10 @@ Partial Public Module SilaShiftService
             Dim pendingDocsTable As DataTable = Await ExecuteShiftDataTableAsync(BuildShiftPendingDocumentsSql("@ShiftID"), shiftID).ConfigureAwait(False)
             Return FormatShiftPendingDocumentsMessage(pendingDocsTable)
         Catch ex As Exception
-            ' Any failure returns an empty string, just as a zero shift does, so callers cannot
-            ' tell an error from having no pending documents.
+            ' Any failure is logged and passed on to the caller, so it is not mistaken for
+            ' having no pending documents.
             Trace.WriteLine("Shift pending audit failed. ShiftID=" & shiftID.ToString() & "; " & ex.ToString())
-            Return ""
+            Throw
         End Try
     End Function
 
