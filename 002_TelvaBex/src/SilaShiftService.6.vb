@@ -126,9 +126,9 @@ Partial Public Module SilaShiftService
         End If
 
         Dim ajezTreeID = CLng(OBJ.ToDec(GetAjezFaiedTreeID()))
-        ' The Ajez/Faied account is checked against per-type totals. Row differences of +10 and
-        ' -10 on the same type sum to zero and skip this check.
-        If differenceCash <> 0D OrElse differenceBank <> 0D Then
+        ' The Ajez/Faied account is checked whenever any row has a difference, even when the
+        ' row differences of one type sum to zero.
+        If hasSettlement Then
             If ajezTreeID = 0 Then
                 err = "حساب العجز والزيادة غير محدد في شجرة الحسابات"
                 Return SilaShiftCloseResult.Failure(realShiftID, err)
@@ -189,16 +189,16 @@ Partial Public Module SilaShiftService
             sql.AppendLine("DECLARE @ShiftQaidSheetID bigint")
             sql.AppendLine("DECLARE @ShiftNextDocumentNo bigint")
             If journalSheetId > 0 Then
-                sql.AppendLine("SELECT TOP(1) @ShiftQaidSheetID=SheetID FROM TblSheet WHERE Del<>1 AND DocumentType=11 AND SheetID=" & SqlNumber(journalSheetId))
+                sql.AppendLine("SELECT TOP(1) @ShiftQaidSheetID=SheetID FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=11 AND SheetID=" & SqlNumber(journalSheetId))
             Else
                 ' With no sheet given, the lowest non-deleted SheetID of DocumentType 11 is used.
-                sql.AppendLine("SELECT TOP(1) @ShiftQaidSheetID=SheetID FROM TblSheet WHERE Del<>1 AND DocumentType=11 ORDER BY SheetID")
+                sql.AppendLine("SELECT TOP(1) @ShiftQaidSheetID=SheetID FROM TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=11 ORDER BY SheetID")
             End If
             sql.AppendLine("IF ISNULL(@ShiftQaidSheetID,0)=0 RAISERROR(N'لا يوجد دفتر قيد مالي لإنشاء تسوية الوردية.', 16, 1)")
             ' The next number is the highest numeric DocumentNo plus one. For example, "7", "12"
             ' and "X" give 13, and no rows give 1. The lock keeps concurrent closes from taking
             ' the same number.
-            sql.AppendLine("SELECT @ShiftNextDocumentNo=ISNULL(MAX(CASE WHEN ISNUMERIC(DocumentNo)=1 THEN CONVERT(bigint, DocumentNo) ELSE 0 END),0)+1 FROM TblQaidNo WITH (UPDLOCK, HOLDLOCK) WHERE DocumentType=@ShiftQaidSheetID")
+            sql.AppendLine("SELECT @ShiftNextDocumentNo=ISNULL(MAX(CASE WHEN LTRIM(RTRIM(DocumentNo))<>'' AND LTRIM(RTRIM(DocumentNo)) NOT LIKE '%[^0-9]%' THEN CONVERT(bigint, LTRIM(RTRIM(DocumentNo))) ELSE 0 END),0)+1 FROM TblQaidNo WITH (UPDLOCK, HOLDLOCK) WHERE DocumentType=@ShiftQaidSheetID")
         End If
 
         Dim accountIndex As Integer = 0
@@ -249,8 +249,8 @@ Partial Public Module SilaShiftService
                     ", AccountNote=N'" & SqlText(row("AccountNote")) & "'" &
                     ", CloseStatus=1" &
                     ", EditUser=" & SqlNumber(TelvaBexModule.User) &
-                    ", EditDate='" & Format(Now, "yyyy-MM-dd") & "'" &
-                    ", EditTime='" & Format(Now, "HH:mm:ss") & "'" &
+                    ", EditDate='" & Now.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & "'" &
+                    ", EditTime='" & Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'" &
                     " WHERE " & closePredicate
             sql.AppendLine(updateClause)
             sql.AppendLine("ELSE")
@@ -259,7 +259,7 @@ Partial Public Module SilaShiftService
                     SqlNumber(settlementTreeID) & ", N'" & SqlText(settlementTreeName) & "', " &
                     SqlNumber(row("OpeningBalance")) & ", " & SqlNumber(row("OperatingDebit")) & ", " & SqlNumber(row("OperatingCredit")) & ", " & SqlNumber(row("BookBalance")) & ", " &
                     SqlNumber(row("ActualAmount")) & ", " & SqlNumber(row("RemainingAmount")) & ", " & SqlNumber(row("DifferenceAmount")) & ", " & SqlNumber(row("AjezAmount")) & ", " & SqlNumber(row("FaiedAmount")) & ", " &
-                    "ISNULL(@" & alias_ & "SettlementQaidID,0), N'" & SqlText(row("AccountNote")) & "', 1, " & SqlNumber(TelvaBexModule.User) & ", '" & Format(Now, "yyyy-MM-dd") & "', '" & Format(Now, "HH:mm:ss") & "')"
+                    "ISNULL(@" & alias_ & "SettlementQaidID,0), N'" & SqlText(row("AccountNote")) & "', 1, " & SqlNumber(TelvaBexModule.User) & ", '" & Now.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & "', '" & Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "')"
             sql.AppendLine(insertClause)
         Next
 
@@ -272,7 +272,7 @@ Partial Public Module SilaShiftService
         ' this batch.
         Dim updateShiftSql As String =
                 "UPDATE TblUserShift SET" &
-                " CloseDate='" & Format(Now, "yyyy-MM-dd") & "', CloseTime='" & Format(Now, "HH:mm:ss") & "'" &
+                " CloseDate='" & Now.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & "', CloseTime='" & Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'" &
                 ", OpeningCash=" & SqlNumber(openingCash) &
                 ", OpeningBank=" & SqlNumber(openingBank) &
                 ", ExpectedBeforeSettlement=" & SqlNumber(expectedCash) &
@@ -295,8 +295,8 @@ Partial Public Module SilaShiftService
                 ", ShiftStatus=1" &
                 ", CloseNote=N'" & SqlText(closeNote) & "'" &
                 ", EditUser=" & SqlNumber(TelvaBexModule.User) &
-                ", EditDate='" & Format(Now, "yyyy-MM-dd") & "'" &
-                ", EditTime='" & Format(Now, "HH:mm:ss") & "'" &
+                ", EditDate='" & Now.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & "'" &
+                ", EditTime='" & Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'" &
                 " WHERE ShiftID=" & SqlNumber(realShiftID) & " AND ISNULL(ShiftStatus,0)=0"
         sql.AppendLine(updateShiftSql)
         ' @@ROWCOUNT must directly follow the shift update, because any statement in between would
@@ -305,11 +305,11 @@ Partial Public Module SilaShiftService
         Dim updateMemberSql As String =
                 "UPDATE TblUserShiftMember SET" &
                 " MemberStatus=1" &
-                ", LeaveDate='" & Format(Now, "yyyy-MM-dd") & "'" &
-                ", LeaveTime='" & Format(Now, "HH:mm:ss") & "'" &
+                ", LeaveDate='" & Now.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & "'" &
+                ", LeaveTime='" & Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'" &
                 ", EditUser=" & SqlNumber(TelvaBexModule.User) &
-                ", EditDate='" & Format(Now, "yyyy-MM-dd") & "'" &
-                ", EditTime='" & Format(Now, "HH:mm:ss") & "'" &
+                ", EditDate='" & Now.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & "'" &
+                ", EditTime='" & Now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'" &
                 " WHERE ShiftID=" & SqlNumber(realShiftID) & " AND ISNULL(MemberStatus,0)=0"
         sql.AppendLine(updateMemberSql)
         ' COMMIT is placed before the appended CATCH so that only the success path commits.
