@@ -105,9 +105,9 @@ Partial Public Class FrmEsal
                     ' The limit is converted into the receipt currency by dividing by the rate.
                     ' For example, a limit of 150000 at rate 1500 gives 100.
                     Dim Dolar_CustomerMaxMelsavel As Object = OBJ.ToDec(CustomerMaxMelsavel.Text, Nothing) / OBJ.ToDec(CurrSarf.Text, Nothing)
-                    ' For type 8 the amount is taken off the balance, and the limit is exceeded
-                    ' when the result falls below the converted limit.
-                    If (ReceiptBusinessBalance(False) - OBJ.ToDec(CurrEsalAlQema.Text, Nothing)) < Dolar_CustomerMaxMelsavel Then
+                    ' For type 8 the amount is taken off the balance; only a negative limit is a
+                    ' floor, exceeded when the result falls below the converted limit.
+                    If Dolar_CustomerMaxMelsavel < 0 AndAlso (ReceiptBusinessBalance(False) - OBJ.ToDec(CurrEsalAlQema.Text, Nothing)) < Dolar_CustomerMaxMelsavel Then
                         ' SkipMaxMelsavel = 0 refuses outright. No user row, or a nonzero flag, only
                         ' asks for confirmation.
                         If Not IsNothing(UserDr) AndAlso OBJ.ToDec(UserDr("SkipMaxMelsavel"), Nothing) = 0 Then
