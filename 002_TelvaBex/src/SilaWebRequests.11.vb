@@ -353,11 +353,11 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The ceiling is divided by the rate to put it in the account's currency. Example:
         ' ceiling 1000 at rate 4 gives a capacity of 250.
         Dim capacity As Decimal = ceiling / rate
-        ' AndAlso binds tighter than OrElse. Kind 8 fails when the balance after subtracting
-        ' falls below capacity; kind 9 fails when the balance after adding exceeds it.
-        ' Example: balance 300, amount 100, capacity 250 gives 200 for kind 8, which is below
-        ' 250, so the limit is hit.
-        If kind = 8 AndAlso balance - amount < capacity OrElse
+        ' AndAlso binds tighter than OrElse. Kind 8 fails when a negative capacity is a floor
+        ' and the balance after subtracting falls below it; kind 9 fails when the balance after
+        ' adding exceeds capacity. Example: balance -200, amount 100, capacity -250 gives -300
+        ' for kind 8, which is below -250, so the limit is hit.
+        If kind = 8 AndAlso capacity < 0D AndAlso balance - amount < capacity OrElse
            kind = 9 AndAlso balance + amount > capacity Then
             ' With a review list, failures are collected and the caller decides. Without one,
             ' the first failure throws.
