@@ -443,7 +443,8 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
                     ' example, a ceiling of 5000 at rate 1 stays 5000, so a payment that takes the
                     ' balance from 4800 to 5100 exceeds it.
                     Dim ceilingInCurrency As Decimal = ceiling / rate
-                    If (PartyIsCredit AndAlso newBalance < ceilingInCurrency) OrElse
+                    ' A receipt is held only to a negative ceiling, which is a floor.
+                    If (PartyIsCredit AndAlso ceilingInCurrency < 0D AndAlso newBalance < ceilingInCurrency) OrElse
                        (Not PartyIsCredit AndAlso newBalance > ceilingInCurrency) Then
                         ' المستخدم المخوَّل يمر بتحذير.
                         If _settings.UserCanSkipMaxMelsavel Then
