@@ -305,6 +305,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Dim companyInfo = LoadCompanyInfo(logContext)
         Dim userInfo = LoadUserInfo(ReadInteger(firstRow, "SaveUser"), logContext)
         ApplyReportParameters(report, firstRow, uniqueRows, companyInfo, userInfo, logContext, numberFormats)
+        Try
         ApplyReportImages(report, companyInfo, userInfo, logContext)
         ' Only paper type 1 changes the paper, to A5. Any other value keeps the paper size
         ' saved in the layout or report class.
@@ -320,6 +321,18 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Catch
         End Try
         report.ExportToPdf(fullPath)
+        Finally
+            ' Image.FromFile keeps each picture's file open until the image is disposed.
+            For Each controlName As String In New String() {"Logo", "UserSingImage", "UserSing"}
+                Dim picture As XRPictureBox = TryCast(report.FindControl(controlName, True), XRPictureBox)
+                If picture IsNot Nothing AndAlso picture.Image IsNot Nothing Then
+                    Dim loadedImage As System.Drawing.Image = picture.Image
+                    picture.Image = Nothing
+                    loadedImage.Dispose()
+                End If
+            Next
+            report.Dispose()
+        End Try
     End Sub
 
     Private Shared Sub ApplyReportParameters(report As XtraReport, invoiceRow As DataRow, detailRows As DataTable, companyInfo As DataRow, userInfo As DataRow, logContext As SilaAiLogContext, numberFormats As VelratoNumberFormat.Snapshot)
