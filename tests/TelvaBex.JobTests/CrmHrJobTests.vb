@@ -663,6 +663,30 @@ Public Class CrmHrJobTests
     End Sub
 
     <Fact>
+    Public Sub CrmTeamBoardOfALeaderLeavesOutATeamMemberWhoseCrmIsTurnedOff()
+        SignedInCompany.Ensure()
+        Dim cs = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Dim manager As New SilaCrmService(cs, CLng(SignedInCompany.Session("User")), Nothing, AddressOf VelratoWorkspaceAuthorizationService.CanCurrentUserViewAmounts, Nothing, Nothing, AddressOf SilaCrmDesktop.CanManageSetup)
+        manager.EnsureReadyForUse()
+        ' Two users of one team: its leader, and a rep whose CRM access the manager turned off.
+        Dim users As New List(Of Long), team As Long
+        Using connection As New SqlClient.SqlConnection(cs)
+            connection.Open()
+            team = CLng(New SqlClient.SqlCommand("SELECT MIN(ID) FROM dbo.TblCrmLookup WHERE Kind='Team' AND Archived=0", connection).ExecuteScalar())
+            For Each name In {"قائد فريق المعارض", "مندوب المعارض الموقوف"}
+                Dim add As New SqlClient.SqlCommand("INSERT dbo.TblUser(UserName,UserPassword,GroupNo,EndSession) VALUES(@name,N'5',1,0); SELECT CONVERT(bigint,SCOPE_IDENTITY());", connection)
+                add.Parameters.AddWithValue("@name", name)
+                users.Add(CLng(add.ExecuteScalar()))
+            Next
+        End Using
+        manager.SaveUser(users(0), Nothing, New SilaCrmAccess With {.TeamId = team, .RoleCode = "Leader", .Enabled = True})
+        manager.SaveUser(users(1), Nothing, New SilaCrmAccess With {.TeamId = team, .RoleCode = "Employee", .Enabled = False})
+        ' The leader's board lists himself and not the rep who is off.
+        Dim board = New SilaCrmService(cs, users(0)).TeamBoard()
+        Assert.Equal({users(0)}, board.Rows.Cast(Of DataRow)().Select(Function(r) CLng(r("UserNo"))).Where(Function(u) users.Contains(u)).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub CrmFollowUpOpenedFromMyDayIsMarkedDoneWithItsResult()
         Dim mistakes As New List(Of String), id = 0L, listed = True, kept As DataRow = Nothing
         OnMyDay(Sub(today)
