@@ -216,6 +216,26 @@ Public Class LedgerJobTests
         End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ChargeLineMovedDownOnAPurchaseShowsBelowTheLineAfterIt()
+        SignedInCompany.Ensure()
+        Behind({"تعدد العملات", "المحاسبة المالية", "الحسابات"}, Sub()
+            Dim bought = Open(Of FrmCurrencyEsal)("BarCurrencyEsalShra")
+            Try
+                ' Two charge lines as the voucher lists them, the first moved down one place (what Alt+Down does).
+                Dim charges = bought.Controls.Find("ChargeGrid", True).OfType(Of SilaCurrencyChargeGridUi)().Single()
+                charges.BindLines({New SilaCurrencyEsalChargeLine With {.Amount = 5D, .Note = "Transfer fee"},
+                                   New SilaCurrencyEsalChargeLine With {.Amount = 3D, .Note = "Courier fee"}}, True, 0, "", 0)
+                Dim view = CType(charges.Controls.OfType(Of DevExpress.XtraGrid.GridControl)().Single().MainView, GridView)
+                view.FocusedRowHandle = 0
+                Assert.True(charges.MoveFocusedLine(1))
+                Assert.Equal({"Courier fee", "Transfer fee"}, {CStr(view.GetRowCellValue(0, "Note")), CStr(view.GetRowCellValue(1, "Note"))})
+            Finally
+                Boxes(AddressOf bought.Close)
+            End Try
+        End Sub)
+    End Sub
+
     ''' <summary>A receipt into the main cash box from other income, approved; its number.</summary>
     Friend Shared Function Receipt(amount As String, note As String) As String
         Dim esal = Open(Of FrmEsal)("BarEsalQabd")
