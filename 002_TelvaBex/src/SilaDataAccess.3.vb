@@ -295,7 +295,12 @@ Partial Public Class SilaDataAccess
                         invoiceLease.Confirm()
                     End If
                     If committedHeader IsNot Nothing Then
-                        committedHeader(committedWitness)
+                        ' The header is already committed, so a callback error does not make the
+                        ' save report failure.
+                        Try
+                            committedHeader(committedWitness)
+                        Catch
+                        End Try
                     End If
                     Return ""
                 Catch ex As Exception
