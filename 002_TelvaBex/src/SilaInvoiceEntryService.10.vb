@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Removes list numbering such as "1.", "2-" or "3)". Only ASCII digits 0-9 are recognised.
     ''' </summary>
     Private Shared Function StripListPrefix(ByVal value As String) As String
-        Return Regex.Replace((If(value, "")).Trim(), "^\s*[0-9]+[\.\-\)]\s*", "").Trim()
+        Return Regex.Replace((If(value, "")).Trim(), "^\s*[0-9]+(?:\.(?![0-9])|[\-\)])\s*", "").Trim()
     End Function
 
     ''' <summary>
