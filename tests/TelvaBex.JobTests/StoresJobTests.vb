@@ -191,6 +191,49 @@ Public Class StoresJobTests
     End Sub
 
     <Fact>
+    Public Sub StockCountOfYesterdayIsDeletedWithoutALaterMovementWarningWhenOnlyASalesOrderFollowsIt()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True) ' (the order screen asks the licence by its own tag)
+        Try
+            SaveItem(main, "Marble slab 5cm", "250", "6221000000915", price:="300")
+            Dim screen = Open(Of FrmItemJard)(main, "BarItemJard")
+            Try
+                CType(Field(screen, "DocumentDate"), DevExpress.XtraEditors.DateEdit).EditValue = Now.Date.AddDays(-1)
+                Assert.Equal("زيـادة 0.000 40.000 10000.000", Count(screen, "6221000000915", "40"))
+            Finally
+                screen.Close()
+            End Try
+            ' A sales order today names the item in the store; it moves no stock.
+            Document(main, "BarFatoraGarmetraPayNo", {"6221000000915", "3"})
+            screen = Open(Of FrmItemJard)(main, "BarItemJard")
+            Try
+                CType(Field(screen, "FromDate"), DevExpress.XtraEditors.DateEdit).EditValue = Now.Date.AddDays(-2)
+                Dim list = CType(Member(screen, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Dim row = Function() Enumerable.Range(0, list.RowCount).Where(Function(r) Convert.ToString(list.GetRowCellValue(r, "ItemName")) = "Marble slab 5cm").DefaultIfEmpty(-1).First()
+                screen.GetType().GetMethod("FillGrid").Invoke(screen, {0L})
+                Dim until = Now.AddSeconds(20)
+                While row() < 0 AndAlso Now < until : Application.DoEvents() : End While
+                ' The count deleted with a double-click on its row: the confirmation only, no warning of later movements.
+                Dim grid = CType(Member(list.GridControl, "grid"), DataGridView)
+                Dim said = Boxes(Sub()
+                                     list.FocusedRowHandle = row()
+                                     Application.DoEvents()
+                                     Dim r = grid.GetRowDisplayRectangle(row(), True)
+                                     Cursor.Position = grid.PointToScreen(New Drawing.Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2))
+                                     GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, {EventArgs.Empty})
+                                 End Sub, done:=Function() row() < 0)
+                Assert.Contains("هـل تريد تأكيد حذف الـبيانات", said)
+                Assert.DoesNotContain("بعد هذا الجرد حركات على الصنف", said)
+                Assert.Equal(-1, row())
+            Finally
+                screen.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ItemMovementShowsTheCountsInAndOutWithTheRunningBalance()
         Dim main = SignedInMain()
         Try
