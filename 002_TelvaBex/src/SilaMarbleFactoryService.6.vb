@@ -9,7 +9,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' example, workers at 30 and 20 with totals of 50 expect 3 rows: the expense row nets +50, the
     ''' worker rows net -30 and -20, and the sum is zero.
     ''' </summary>
-    Private Shared Function JournalMatches(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal qaidID As Long, ByVal workersCurrency As SortedDictionary(Of Long, Decimal), ByVal workersBase As SortedDictionary(Of Long, Decimal), ByVal expense As Long, ByVal currency As Long, ByVal exchangeRate As Decimal, ByVal totalCurrency As Decimal, ByVal totalBase As Decimal) As Boolean
+    Private Shared Function JournalMatches(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal qaidID As Long, ByVal workersCurrency As SortedDictionary(Of Long, Decimal), ByVal workersBase As SortedDictionary(Of Long, Decimal), ByVal expense As Long, ByVal currency As Long, ByVal exchangeRate As Decimal, ByVal totalCurrency As Decimal, ByVal totalBase As Decimal, Optional ByVal allowWaiting As Boolean = False) As Boolean
         Dim rows = Query(con, tx, "SELECT TreeID,CurrID,CurrSarf,Currma,Currda,ma,da,Del,DocumentWait FROM dbo.TblQaid WITH(HOLDLOCK) WHERE QaidID=@qaid", "@qaid", qaidID)
         ' Every key of workersCurrency must also be in workersBase, or the lookup throws.
         Dim expectedRows = workersCurrency.Keys.Where(Function(id) workersCurrency(id) <> 0D OrElse workersBase(id) <> 0D).Count + If(totalCurrency = 0D AndAlso totalBase = 0D, 0, 1)
@@ -19,8 +19,8 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         For Each row As DataRow In rows.Rows
             Dim treeID = L(row, "TreeID")
             ' A repeated TreeID, a different currency or exchange rate, or a deleted or waiting
-            ' row fails the match.
-            If Not seen.Add(treeID) OrElse L(row, "CurrID") <> currency OrElse N(row, "CurrSarf") <> exchangeRate OrElse N(row, "Del") <> 0D OrElse N(row, "DocumentWait") <> 0D Then Return False
+            ' row fails the match; a waiting row passes only when allowWaiting is set.
+            If Not seen.Add(treeID) OrElse L(row, "CurrID") <> currency OrElse N(row, "CurrSarf") <> exchangeRate OrElse N(row, "Del") <> 0D OrElse (N(row, "DocumentWait") <> 0D AndAlso Not allowWaiting) Then Return False
             Dim currencyAmount As Decimal, baseAmount As Decimal
             ' The expense account is checked before the worker lookup, so an expense TreeID is
             ' never read as a worker.
