@@ -420,7 +420,8 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                     " WorkersJson=ISNULL(@workers,WorkersJson)," &
                     " LicenseKind=ISNULL(@license,LicenseKind)" &
                     " WHERE Id=1 AND DeviceFingerprint=@fp AND HostMode=@mode" &
-                    " AND (ISNULL(TakeoverRequestedBy,N'')=N'' OR TakeoverRequestedBy=@fp);" &
+                    " AND (ISNULL(TakeoverRequestedBy,N'')=N'' OR TakeoverRequestedBy=@fp" &
+                    " OR ISNULL(TakeoverRequestedUtc,'19000101')<DATEADD(second,-@reserved,@now));" &
                     " IF @@ROWCOUNT=1 BEGIN SELECT 0; RETURN; END" &
                     " UPDATE dbo.TblMainDeviceClaim SET LeaseUntilUtc=DATEADD(second,-1,@now)" &
                     " WHERE Id=1 AND DeviceFingerprint=@fp AND HostMode=@mode" &
@@ -432,6 +433,8 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                     command.Parameters.Add("@mode", SqlDbType.VarChar, 16).Value = mode
                     command.Parameters.Add("@lease", SqlDbType.Int).Value =
                         CInt(SilaMainDeviceClaimPolicy.LeaseLength.TotalSeconds)
+                    command.Parameters.Add("@reserved", SqlDbType.Int).Value =
+                        CInt(SilaMainDeviceClaimPolicy.TakeoverReservedFor.TotalSeconds)
                     ' Nothing keeps the stored WorkersJson. An empty string is not Nothing and
                     ' overwrites it.
                     command.Parameters.Add("@workers", SqlDbType.NVarChar, -1).Value =
