@@ -58,7 +58,12 @@ Public NotInheritable Class VelratoMainDevicePowerPolicy
         ' The label is escaped so it is matched literally. For example, "Current AC Power Setting
         ' Index: 0x00000708" gives 1800.
         Dim indexMatch As Match = Regex.Match(queryOutput, Regex.Escape(label) & "\s*:\s*0x([0-9a-fA-F]+)")
-        If Not indexMatch.Success Then Return Nothing
+        If Not indexMatch.Success Then
+            ' Translated labels: the AC and DC indices are the last two hex values, in that order.
+            Dim values As MatchCollection = Regex.Matches(queryOutput, ":\s*0x([0-9a-fA-F]+)\s*$", RegexOptions.Multiline)
+            If values.Count < 2 Then Return Nothing
+            indexMatch = values(If(ac, values.Count - 2, values.Count - 1))
+        End If
         Try
             ' More than eight hex digits overflows and returns Nothing. Values from 0x80000000 up
             ' come back negative (0xFFFFFFFF gives -1), and the snapshot then treats them like an
