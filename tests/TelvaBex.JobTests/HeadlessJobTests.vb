@@ -99,6 +99,28 @@ Public Class HeadlessJobTests
     End Sub
 
     <Fact>
+    Public Sub MainDeviceHeartbeat_KeepsTheRoleWhenAnotherMachinesOldTakeoverRequestWasNeverClaimed()
+        Dim database = SignedInCompany.Ensure()
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Dim company = "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";User ID=sa;Password=Telva.Local1;Initial Catalog=" & database
+        Dim fingerprint = SilaMainDeviceIdentity.Fingerprint
+        ' This machine holds the main device role as the service.
+        Assert.True(SilaMainDeviceClaimRepository.TryClaim(company, fingerprint, Environment.MachineName, "service", "1.0"))
+        Using connection As New SqlClient.SqlConnection(company)
+            connection.Open()
+            ' Another machine asked to take the role over ten minutes ago, then stopped before claiming it.
+            Call New SqlClient.SqlCommand("UPDATE dbo.TblMainDeviceClaim SET TakeoverRequestedBy=N'another-machine', TakeoverRequestedUtc=DATEADD(minute,-10,SYSUTCDATETIME()) WHERE Id=1", connection).ExecuteNonQuery()
+            Try
+                ' The request's reservation is long over: the holder's heartbeat renews its lease instead of yielding.
+                Assert.Equal(SilaMainDeviceHeartbeatResult.Renewed, SilaMainDeviceClaimRepository.Heartbeat(company, fingerprint, "service"))
+            Finally
+                ' The request taken away and the lease ended, so the later tests claim as before.
+                Call New SqlClient.SqlCommand("UPDATE dbo.TblMainDeviceClaim SET TakeoverRequestedBy=NULL, TakeoverRequestedUtc=NULL, LeaseUntilUtc=DATEADD(second,-1,SYSUTCDATETIME()) WHERE Id=1", connection).ExecuteNonQuery()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UninstallService_EndsInTheInstallersFailureWhereNoServiceManagerIs()
         Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "installer-" & Guid.NewGuid().ToString("N"))
         Environment.SetEnvironmentVariable("VELRATO_SERVICE_ROOT", root)
