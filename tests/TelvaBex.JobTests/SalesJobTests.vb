@@ -1556,4 +1556,46 @@ Public Class SalesOrderJobTests
                 End Try
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ClosedOrdersWorkOrderKeepsTheDayItWasClosedWhenItsStateIsSyncedLater()
+        Industrial(
+            Sub(main, saved)
+                ' A made product on a confirmed sales order of 4, with its work order.
+                StoresJobTests.SaveItem(main, "Cedar shelf", "0", "6221000000561", 3)
+                Dim sheet, document As Long
+                Try
+                    Dim order = ConfirmedOrder(main, {"6221000000561", "4", "60"})(1)
+                    sheet = CLng(Member(order, "OrderWfSheet")) : document = CLng(Member(order, "OrderWfDocument"))
+                Finally
+                    For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
+                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                    Next
+                End Try
+                Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+                Dim inTransaction = Sub(work As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction))
+                                        Using c As New SqlClient.SqlConnection(company)
+                                            c.Open()
+                                            Using tx = c.BeginTransaction()
+                                                work(c, tx)
+                                                tx.Commit()
+                                            End Using
+                                        End Using
+                                    End Sub
+                Dim workOrder As Long
+                Dim stateAndDay = Function() CInt(SalesJobTests.Scalar("SELECT GarmetraAmalState FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@p0", workOrder)) & " " &
+                                             CDate(SalesJobTests.Scalar("SELECT GarmetraAmalDateClose FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@p0", workOrder)).ToString("yyyy-MM-dd")
+                ' The order closed short: its work order closes with it, dated today.
+                inTransaction(Sub(c, tx)
+                                  workOrder = SilaOrderWorkOrderService.EnsureForOrder(c, tx, sheet, document, 1)
+                                  Dim closed = SilaOrderStateService.Close(c, tx, sheet, document, 1, Function(key) True)
+                                  Assert.True(closed.Outcome = SilaOrderCommandOutcome.Done, closed.Message)
+                              End Sub)
+                Assert.Equal("3 " & Date.Today.ToString("yyyy-MM-dd"), stateAndDay())
+                ' As if that was three days ago, the state synced again today keeps the day it was closed.
+                SalesJobTests.Scalar("UPDATE dbo.TblGarmetraAmal SET GarmetraAmalDateClose=@p1 WHERE GarmetraAmalID=@p0", workOrder, Date.Today.AddDays(-3))
+                inTransaction(Sub(c, tx) SilaOrderWorkOrderService.SyncState(c, tx, sheet, document, 1))
+                Assert.Equal("3 " & Date.Today.AddDays(-3).ToString("yyyy-MM-dd"), stateAndDay())
+            End Sub)
+    End Sub
 End Class
