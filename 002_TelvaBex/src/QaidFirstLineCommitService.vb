@@ -93,8 +93,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         Dim chars = serial.ToCharArray()
         For index = chars.Length - 1 To 0 Step -1
             If Char.IsDigit(chars(index)) Then
-                If chars(index) = "9"c Then
-                    chars(index) = "0"c
+                If Globalization.CharUnicodeInfo.GetDecimalDigitValue(chars(index)) = 9 Then
+                    chars(index) = ChrW(AscW(chars(index)) - 9)
                 Else
                     chars(index) = ChrW(AscW(chars(index)) + 1)
                     Return New String(chars)
