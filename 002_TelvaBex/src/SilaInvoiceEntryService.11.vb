@@ -152,8 +152,8 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim chars() As Char = safe.ToCharArray
         For i As Integer = chars.Length - 1 To 0 Step -1
             If Char.IsDigit(chars(i)) Then
-                If chars(i) = "9"c Then
-                    chars(i) = "0"c
+                If Globalization.CharUnicodeInfo.GetDecimalDigitValue(chars(i)) = 9 Then
+                    chars(i) = ChrW(AscW(chars(i)) - 9)
                 Else
                     chars(i) = ChrW(AscW(chars(i)) + 1)
                     Return New String(chars)
