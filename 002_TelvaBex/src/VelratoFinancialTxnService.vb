@@ -157,8 +157,8 @@ Public NotInheritable Class VelratoFinancialTxnService
         Dim chars = text.ToCharArray()
         For i = chars.Length - 1 To 0 Step -1
             If Char.IsDigit(chars(i)) Then
-                If chars(i) = "9"c Then
-                    chars(i) = "0"c
+                If Globalization.CharUnicodeInfo.GetDecimalDigitValue(chars(i)) = 9 Then
+                    chars(i) = ChrW(AscW(chars(i)) - 9)
                 Else
                     chars(i) = ChrW(AscW(chars(i)) + 1)
                     Return New String(chars)
