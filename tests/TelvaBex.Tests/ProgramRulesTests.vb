@@ -42,4 +42,23 @@ Public Class ProgramRulesTests
         Dim gifts = GetType(FrmFatora).GetMethod("GiftQuantity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         Assert.Equal(4, CInt(gifts.Invoke(Nothing, New Object() {7D, 3D, 2D})))
     End Sub
+
+    <Fact>
+    Public Sub OpeningEntryBooksAStockValueBelowZeroOnTheCreditSide()
+        ' One account opens with a debit of 100; the stock (account 50) is worth -250 at cost, sold beyond what came in.
+        Dim source As New DataSet()
+        Dim prog = source.Tables.Add("Prog") : prog.Columns.Add("CurrID") : prog.Columns.Add("TreeType") : prog.Rows.Add(1, 1)
+        Dim settings = source.Tables.Add("Static") : settings.Columns.Add("TreeID_TahtAltashgelCost") : settings.Columns.Add("TreeID_MakhzonLast") : settings.Rows.Add(0, 50)
+        Dim accounts = source.Tables.Add("Accounts")
+        For Each name In {"TreeID", "MelsavelFirstMa", "MelsavelFirstDa", "TreeCostID", "TreeCurrID"} : accounts.Columns.Add(name) : Next
+        accounts.Rows.Add(10, 100, 0, 0, 1)
+        Dim currencies = source.Tables.Add("Currency") : currencies.Columns.Add("CurrID") : currencies.Columns.Add("CurrSarf") : currencies.Rows.Add(1, 1)
+        Dim stock = source.Tables.Add("StockTotal") : stock.Columns.Add("Amount") : stock.Rows.Add("-250.000")
+        Dim build = GetType(FrmFatora).Assembly.GetType("TelvaBex.SilaQaidFirstLineCommitService", True).GetMethod("BuildOpeningLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+        Dim lines = CType(build.Invoke(Nothing, New Object() {source, False, 1L, 0L}), IEnumerable).Cast(Of Object)()
+        Dim side = Function(line As Object, name As String) CDec(line.GetType().GetProperty(name).GetValue(line))
+        Dim stockLine = lines.Single(Function(line) CLng(line.GetType().GetProperty("TreeID").GetValue(line)) = 50)
+        Assert.Equal(0D, side(stockLine, "Currma"))
+        Assert.Equal(250D, side(stockLine, "Currda"))
+    End Sub
 End Class
