@@ -61,4 +61,11 @@ Public Class ProgramRulesTests
         Assert.Equal(0D, side(stockLine, "Currma"))
         Assert.Equal(250D, side(stockLine, "Currda"))
     End Sub
+
+    <Fact>
+    Public Sub ReceiptNumberAfterOneEndingInAnArabicNineCarries()
+        ' The last receipt is numbered in Arabic-Indic digits, 19: the next is 20, written the same way.
+        Dim nextSerial = GetType(SilaReceiptEntryService).GetMethod("GetNextSerial", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Assert.Equal("R-٢٠", CStr(nextSerial.Invoke(Nothing, New Object() {"R-١٩"})))
+    End Sub
 End Class
