@@ -594,12 +594,12 @@ Public Class FrmShiftClose
         Dim pendingDocumentsMessage As String = ""
         SetCloseBusy(True, "جاري فحص حركات الوردية...")
         Try
-            ' If the pending-documents check throws, the message is treated as empty and closing
-            ' goes ahead without the confirmation prompt.
+            ' If the pending-documents check throws, the user is warned with the same Yes/No
+            ' prompt, so a failed check is not taken for having no pending documents.
             pendingDocumentsMessage = Await SilaShiftService.BuildShiftPendingDocumentsMessageAsync(closingShiftID)
         Catch ex As Exception
             Trace.WriteLine("Shift pending audit UI failed. ShiftID=" & closingShiftID.ToString() & "; " & ex.ToString())
-            pendingDocumentsMessage = ""
+            pendingDocumentsMessage = "تعذر فحص الحركات المعلقة داخل الوردية." & vbCrLf & "نعم = التحقق وعرض الحركات المعلقة بدون قفل الوردية." & vbCrLf & "لا = تخطي التحذير وإكمال قفل الوردية."
         Finally
             ' The busy state is cleared before the confirmation dialog, so the wait form is gone
             ' and the grid is enabled while the user answers.
