@@ -26,6 +26,27 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub ConnectServerSavesAPasswordWithAnEmojiWhole()
+        Dim settings = CType(GetType(FrmConnectServer).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        Dim before = {"pas_sa", "serverCn", "CnServer"}.ToDictionary(Function(name) name, Function(name) settings(name))
+        Using form As New FrmConnectServer()
+            form.Show()
+            Application.DoEvents()
+            form.Controls.Find("LoginPassword", True).Single().Text = "Sila😀2026"
+            Try
+                CType(form.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick()
+                Assert.Equal(DialogResult.OK, form.DialogResult)
+                Assert.Equal("Sila😀2026", settings("pas_sa"))
+            Finally
+                For Each pair In before
+                    settings(pair.Key) = pair.Value
+                Next
+                settings.Save()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SplashClosesByItselfSoTheLoginGoesOn()
         Using splash As New frmSplashScreen()
             Dim shown = Diagnostics.Stopwatch.StartNew()
