@@ -109,24 +109,9 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
             .Title = title
         }
         Finally
-            Try
-                DisposeReportImages(report)
-            Finally
-                report.Dispose()
-            End Try
+            report.Dispose()
         End Try
     End Function
-
-    Private Shared Sub DisposeReportImages(report As XtraReport)
-        For Each controlName As String In New String() {"Logo", "UserSingImage"}
-            Dim pictureBox = TryCast(report.FindControl(controlName, True), XRPictureBox)
-            If pictureBox IsNot Nothing AndAlso pictureBox.Image IsNot Nothing Then
-                Dim loadedImage As Image = pictureBox.Image
-                pictureBox.Image = Nothing
-                loadedImage.Dispose()
-            End If
-        Next
-    End Sub
 
     Private Shared Sub AppendNativeStatementDisplayAliases(table As DataTable)
         Dim statementValueColumns() As String = {"ma", "da", "Melsavel"}
@@ -573,8 +558,10 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
                 Return False
             End If
 
-            ' Image.FromFile keeps the file open for as long as the image is alive.
-            pictureBox.Image = Image.FromFile(imagePath)
+            ' The image is copied into memory so the file is not kept open.
+            Using loadedImage = Image.FromFile(imagePath)
+                pictureBox.Image = New Bitmap(loadedImage)
+            End Using
             pictureBox.Sizing = ImageSizeMode.ZoomImage
             Return True
         Catch

@@ -322,15 +322,6 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         End Try
         report.ExportToPdf(fullPath)
         Finally
-            ' Image.FromFile keeps each picture's file open until the image is disposed.
-            For Each controlName As String In New String() {"Logo", "UserSingImage", "UserSing"}
-                Dim picture As XRPictureBox = TryCast(report.FindControl(controlName, True), XRPictureBox)
-                If picture IsNot Nothing AndAlso picture.Image IsNot Nothing Then
-                    Dim loadedImage As System.Drawing.Image = picture.Image
-                    picture.Image = Nothing
-                    loadedImage.Dispose()
-                End If
-            Next
             report.Dispose()
         End Try
     End Sub
@@ -1046,7 +1037,10 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
             Dim picture As XRPictureBox = TryCast(report.FindControl(controlName, True), XRPictureBox)
             If picture Is Nothing Then Return False
 
-            picture.Image = Image.FromFile(imagePath)
+            ' The image is copied into memory so the file is not kept open.
+            Using loadedImage = Image.FromFile(imagePath)
+                picture.Image = New Bitmap(loadedImage)
+            End Using
             picture.Sizing = ImageSizeMode.ZoomImage
             Return True
         Catch
