@@ -114,6 +114,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         ' The typed text becomes a new account search term, while the original request (and its
         ' allowance choice) comes from the saved draft.
         result = PromptBadDebtAccountChoice(chatId, If(draft.OriginalText, text), draft.UseAllowance, text, logContext)
+        If result IsNot Nothing AndAlso (result.Succeeded OrElse result.NeedsUserPick) Then SilaAiSessionStore.RemovePendingPlan(pending.SessionId)
         Return True
     End Function
 
@@ -237,7 +238,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Dim debitAccountText = If(useAllowance, "مخصص ديون مشكوك في تحصيلها", "مصروف ديون معدومة")
         Dim groupHint = If(useAllowance, "مخصصات", "مصروفات")
         Dim debitLine = CreateLine("debit", debitAccountText, totalAmount, "إعدام ديون عملاء", groupHint)
-        Dim preferred = FindPreferredAccount(New String() {debitAccountText, "ديون معدومة", "مصروف ديون"}, New String() {groupHint, "مصروف", "مصروفات"}, logContext)
+        Dim preferred = FindPreferredAccount(If(useAllowance, New String() {debitAccountText}, New String() {debitAccountText, "ديون معدومة", "مصروف ديون"}), New String() {groupHint, "مصروف", "مصروفات"}, logContext)
         If preferred IsNot Nothing AndAlso preferred.TreeId > 0 Then
             ApplyAccount(debitLine, preferred)
         Else
@@ -431,7 +432,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Dim treeScope = SilaPermissionService.BuildCurrentTreeVisibilityCondition("t", logContext)
         Dim sql As New StringBuilder()
         sql.AppendLine("SELECT TOP 1 t.TreeID, t.TreeNum, t.TreeName,")
-        sql.AppendLine("       COALESCE(NULLIF(v.TreeName_4,N''), NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS ParentName,")
+        sql.AppendLine("       COALESCE(CASE WHEN t.TreeLevel>=5 THEN NULLIF(v.TreeName_5,N'') END, NULLIF(v.TreeName_4,N''), NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS ParentName,")
         sql.AppendLine(HierarchyPathSelectSql)
         ' This is a placeholder column so ReadCandidate can be shared. The real balance is loaded
         ' separately.
@@ -489,7 +490,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         ' account names.
         cleaned = Regex.Replace(cleaned, "\d+(?:[,.]\d+)?", " ")
         cleaned = Regex.Replace(cleaned, "[\.\،\,\:\؛\(\)\[\]""']", " ")
-        Dim removeWords As String() = {"اعدمنا", "اعدم", "إعدام", "اعدام", "اشطب", "شطب", "قيمة", "قيمه", "دين", "ديون", "ديّن", "الديون", "مديونية", "ذمم", "الحساب", "حساب", "اثبت", "إثبت", "ثبت", "ذلك", "هذا", "هدا", "انشي", "انشئ", "أنشئ", "اعمل", "سوي", "قيد", "مالي", "د ل", "دينار", "ليبي"}
+        Dim removeWords As String() = {"اعدمنا", "اعدم", "إعدام", "اعدام", "اشطب", "شطب", "قيمة", "قيمه", "دين", "ديون", "ديّن", "الديون", "مديونية", "ذمم", "الحساب", "حساب", "اثبت", "إثبت", "ثبت", "سجل", "سجلها", "ذلك", "هذا", "هدا", "انشي", "انشئ", "أنشئ", "اعمل", "سوي", "قيد", "مالي", "د ل", "دينار", "ليبي"}
         For Each word In removeWords
             ' Command words are removed only as whole space-delimited tokens, so a name that
             ' contains one of them is left intact.
@@ -517,7 +518,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Dim treeScope = SilaPermissionService.BuildCurrentTreeVisibilityCondition("t", logContext)
         Dim sql As New StringBuilder()
         sql.AppendLine("SELECT TOP " & Math.Max(1, takeCount).ToString(CultureInfo.InvariantCulture) & " t.TreeID, t.TreeNum, t.TreeName,")
-        sql.AppendLine("       COALESCE(NULLIF(v.TreeName_4,N''), NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS ParentName,")
+        sql.AppendLine("       COALESCE(CASE WHEN t.TreeLevel>=5 THEN NULLIF(v.TreeName_5,N'') END, NULLIF(v.TreeName_4,N''), NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS ParentName,")
         sql.AppendLine(HierarchyPathSelectSql)
         sql.AppendLine("       CAST(ISNULL(SUM(ISNULL(q.ma,0)-ISNULL(q.da,0)),0) AS decimal(18,3)) AS Balance")
         sql.AppendLine("FROM TblTree t WITH (NOLOCK)")
@@ -593,7 +594,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         ' re-ranked by ScoreAccount and cut to 10, so the SQL order only decides which 80 reach
         ' scoring.
         sql.AppendLine("SELECT TOP 80 t.TreeID, t.TreeNum, t.TreeName,")
-        sql.AppendLine("       COALESCE(NULLIF(v.TreeName_4,N''), NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS ParentName,")
+        sql.AppendLine("       COALESCE(CASE WHEN t.TreeLevel>=5 THEN NULLIF(v.TreeName_5,N'') END, NULLIF(v.TreeName_4,N''), NULLIF(v.TreeName_3,N''), NULLIF(v.TreeName_2,N''), NULLIF(v.TreeName_1,N''), N'') AS ParentName,")
         sql.AppendLine(HierarchyPathSelectSql)
         sql.AppendLine("       CAST(0 AS decimal(18,3)) AS Balance")
         sql.AppendLine("FROM TblTree t WITH (NOLOCK)")
