@@ -751,11 +751,11 @@ Public NotInheritable Class SilaSqlFilterBuilder
 
     ''' <summary>
     ''' Returns a canonical operator token, or "" when the operator is not recognised, which makes
-    ''' callers skip the filter. Symbol forms are returned trimmed, exactly as given.
+    ''' callers skip the filter. Symbol forms and between are returned trimmed and in lower case.
     ''' </summary>
     Private Shared Function NormalizeComparisonOperator(operatorValue As String) As String
         Select Case (If(operatorValue, "")).Trim().ToLowerInvariant()
-            Case ">", ">=", "<", "<=", "=", "<>", "between" : Return operatorValue.Trim()
+            Case ">", ">=", "<", "<=", "=", "<>", "between" : Return operatorValue.Trim().ToLowerInvariant()
             Case "equals", "equal", "eq", "is" : Return "="
             Case "not_equals", "not equals", "not_equal", "not equal", "neq", "ne", "is_not", "is not", "!=" : Return "<>"
             Case "contains", "like" : Return "contains"
@@ -774,7 +774,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
     Private Shared Sub AppendNumericFilter(conditions As List(Of String), columnExpression As String, filterItem As VelratoPlanFilter)
         If conditions Is Nothing OrElse filterItem Is Nothing OrElse String.IsNullOrWhiteSpace(columnExpression) Then Exit Sub
         Dim safeOperator = NormalizeComparisonOperator(filterItem.Operator)
-        If safeOperator = "" Then Exit Sub
+        If safeOperator = "" OrElse safeOperator = "contains" OrElse safeOperator = "not_contains" OrElse safeOperator = "starts_with" OrElse safeOperator = "ends_with" Then Exit Sub
         Dim leftNumber As Decimal = 0D
         If Not Decimal.TryParse((If(filterItem.Value, "")).Trim(), NumberStyles.Any, CultureInfo.InvariantCulture, leftNumber) Then Exit Sub
         If safeOperator = "between" Then
