@@ -35,15 +35,16 @@ Public NotInheritable Class SilaStoreResolver
   StoreName,
   CASE
     WHEN StoreName = @term THEN 1.0
-    WHEN StoreName LIKE @term + N'%' THEN 0.95
-    WHEN StoreName LIKE N'%' + @term + N'%' THEN 0.75
+    WHEN StoreName LIKE @likeTerm + N'%' THEN 0.95
+    WHEN StoreName LIKE N'%' + @likeTerm + N'%' THEN 0.75
     ELSE 0.25
   END AS MatchScore
 FROM TblStore
-WHERE StoreName LIKE N'%' + @term + N'%'
+WHERE StoreName LIKE N'%' + @likeTerm + N'%'
 ORDER BY MatchScore DESC, StoreName",
             New SqlParameter() {
-                New SqlParameter("@term", SqlDbType.NVarChar, 200) With {.Value = storeLookupText.Trim()}
+                New SqlParameter("@term", SqlDbType.NVarChar, 200) With {.Value = storeLookupText.Trim()},
+                New SqlParameter("@likeTerm", SqlDbType.NVarChar) With {.Value = storeLookupText.Trim().Replace("[", "[[]").Replace("%", "[%]").Replace("_", "[_]")}
             },
             logContext)
 
