@@ -109,6 +109,7 @@ Public NotInheritable Class SilaSubLedgerControlService
             If Not String.Equals(connectionString, _lastObjConnection, StringComparison.Ordinal) Then
                 _lastObjConnection = connectionString
                 _customTypes = Nothing
+                _primedFor = Nothing
             End If
             If _customTypes IsNot Nothing Then
                 ' A good list is kept until the connection changes or ResetCustomTypes runs. A
@@ -123,6 +124,7 @@ Public NotInheritable Class SilaSubLedgerControlService
                 Return _customTypes
             End If
 
+            _primedFor = Nothing
             Try
                 _customTypes = LoadCustomTypes(connectionString)
                 _customFailed = False
@@ -147,6 +149,7 @@ Public NotInheritable Class SilaSubLedgerControlService
             ' belonging to another connection.
             _lastObjConnection = ObjConnectionString()
             _customTypes = loaded
+            _primedFor = Nothing
             _customFailed = False
             _customLoadedAt = Date.UtcNow
         End SyncLock
@@ -181,6 +184,7 @@ Public NotInheritable Class SilaSubLedgerControlService
     Public Shared Sub ResetCustomTypes()
         SyncLock CustomLock
             _customTypes = Nothing
+            _primedFor = Nothing
         End SyncLock
     End Sub
 
