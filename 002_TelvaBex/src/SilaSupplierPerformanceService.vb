@@ -126,7 +126,7 @@ Public NotInheritable Class SilaSupplierPerformanceService
             ' Up to five latest invoice prices for the item, newest first; STUFF strips the
             ' leading three-character separator.
             sql.Append("ISNULL(STUFF((SELECT TOP(5) N' ، '+CONVERT(nvarchar(40),CONVERT(decimal(18,3),").Append(priceSql).Append(")) FROM dbo.TblFatoraHaraka h ")
-            sql.Append("JOIN dbo.TblFatora f ON f.DocumentType=h.DocumentType AND f.FatoraID=h.FatoraID JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType AND s.DocumentType=2 ")
+            sql.Append("JOIN dbo.TblFatora f ON f.DocumentType=h.DocumentType AND f.FatoraID=h.FatoraID JOIN pbooks s ON s.SheetID=f.DocumentType AND s.BookType=2 ")
             sql.Append("WHERE f.TreeID=k.TreeID AND h.ItemID=@item AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,0)<>1 AND ISNULL(h.IsEntajRow,0)=0 ")
             sql.Append("ORDER BY f.DocumentDate DESC,h.IDNumber DESC FOR XML PATH(''),TYPE).value('.','nvarchar(max)'),1,3,N''),N'') AS LastPrices ")
         Else
