@@ -33,16 +33,16 @@ Public NotInheritable Class SilaTalabyaPrintPlanner
         Return value <> "" AndAlso value <> DisabledPrinterName AndAlso value <> NoPrintPrinterName
     End Function
     Public Shared Function FetchGroupBuckets(sourceConnection As SqlConnection, fatoraID As Decimal, documentType As Decimal, Optional transaction As SqlTransaction = Nothing) As DataTable
-        ' The GroupID and GroupName subqueries are scalar, so the query fails if
-        ' dbo.ViewItemEffectivePrintGroup returns more than one row for an item. DISTINCT yields
+        ' Each row of dbo.ViewItemEffectivePrintGroup for an item gives its own bucket, and an
+        ' item with no effective group gives a NULL group. DISTINCT yields
         ' one row per (group, printer) pair. A missing printer becomes N'' so it can be matched by
         ' the details query.
-        Return Query(sourceConnection, "SELECT DISTINCT (SELECT GroupID " &
-                     "FROM dbo.ViewItemEffectivePrintGroup pg WHERE pg.ItemID=c.ItemID) AS ItemCategoryID," &
-                     "(SELECT GroupName " &
-                     "FROM dbo.ViewItemEffectivePrintGroup pg WHERE pg.ItemID=c.ItemID) AS ItemAltasnef," &
+        Return Query(sourceConnection, "SELECT DISTINCT pg.GroupID " &
+                     "AS ItemCategoryID," &
+                     "pg.GroupName " &
+                     "AS ItemAltasnef," &
                      "ISNULL((SELECT ep.TalabyaPrinter FROM dbo.ViewItemEffectivePrinter ep WHERE ep.ItemID=c.ItemID),N'') AS ItemPrinter " &
-                     "FROM TblFatora a JOIN TblFatoraHaraka b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType ) JOIN TblItem c ON b.ItemID=c.ItemID LEFT JOIN TblItemCategory cat ON cat.CategoryID=c.ItemCategoryID LEFT JOIN ViewItemCategoryPath categoryPath ON categoryPath.CategoryID=c.ItemCategoryID LEFT JOIN TblItemLegacyTaxonomy legacy ON legacy.ItemID=c.ItemID WHERE a.Del<>1 AND a.FatoraID=@FatoraID AND a.DocumentType=@DocumentType OPTION(MAXRECURSION 32767)",
+                     "FROM TblFatora a JOIN TblFatoraHaraka b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType ) JOIN TblItem c ON b.ItemID=c.ItemID LEFT JOIN TblItemCategory cat ON cat.CategoryID=c.ItemCategoryID LEFT JOIN ViewItemCategoryPath categoryPath ON categoryPath.CategoryID=c.ItemCategoryID LEFT JOIN TblItemLegacyTaxonomy legacy ON legacy.ItemID=c.ItemID LEFT JOIN dbo.ViewItemEffectivePrintGroup pg ON pg.ItemID=c.ItemID WHERE a.Del<>1 AND a.FatoraID=@FatoraID AND a.DocumentType=@DocumentType OPTION(MAXRECURSION 32767)",
                      transaction, New SqlParameter("@FatoraID", SqlDbType.BigInt) With {.Value = IDValue(fatoraID)},
                      New SqlParameter("@DocumentType", SqlDbType.BigInt) With {.Value = IDValue(documentType)})
     End Function
