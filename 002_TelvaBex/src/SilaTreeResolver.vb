@@ -296,10 +296,10 @@ Public NotInheritable Class SilaTreeResolver
                 VelratoCanonicalTerms.SimilarityScore(normalizedTerm, normalizedName),
                 CharacterSimilarity(normalizedTerm, normalizedName))
 
-            ' Any shared word scores 1 here. For example, "petty cash" against "cash box" matches
-            ' on "cash", so a single candidate sharing one word with the term clears the 0.96
+            ' A shared word counts at most as much as a substring match. For example, "petty cash"
+            ' against "cash box" matches on "cash" and is offered, but stays below the 0.96
             ' auto-pick bar.
-            score = Math.Max(score, BestTokenSimilarity(normalizedTerm, normalizedName))
+            score = Math.Max(score, Math.Min(0.9D, BestTokenSimilarity(normalizedTerm, normalizedName)))
 
             If normalizedCode <> "" Then
                 score = Math.Max(score, VelratoCanonicalTerms.SimilarityScore(normalizedTerm, normalizedCode))
