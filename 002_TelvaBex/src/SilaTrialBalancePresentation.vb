@@ -447,6 +447,8 @@ Friend NotInheritable Class SilaTrialBalanceDetailsService
                      "SELECT q.IDNumber,q.QaidID,n.DocumentNo,n.DocumentDate,n.DocumentType,n.DocumentID, " &
                      "ISNULL(q.ma,0) ma,ISNULL(q.da,0) da,ISNULL(q.Note,N'') Note " &
                      "FROM dbo.TblQaid q JOIN dbo.TblQaidNo n ON n.QaidID=q.QaidID" & radCondition &
+                     If(radVisibility, " AND NOT EXISTS (SELECT 1 FROM dbo.TblQaidNo rn WHERE rn.QaidID=n.QaidID" &
+                        SilaClassifiedStatementRows.RestrictedJournalCondition("rn") & ")", "") &
                      " ORDER BY n.DocumentDate,q.QaidID,q.IDNumber" & If(radRequest.TreeID <> 0, " OPTION(MAXRECURSION 100)", "")
         Dim radRows = New DataTable("TrialBalanceDetails")
         Dim radReadMa As Decimal
