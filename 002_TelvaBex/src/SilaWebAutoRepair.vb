@@ -324,7 +324,7 @@ Public NotInheritable Class SilaWebAutoRepair
         If TestRestartService IsNot Nothing Then Return If(TestRestartService(serviceName), "", "تعذرت إعادة تشغيل خدمة SQL (اختبار).")
 
         Try
-            Dim arguments = "-NoProfile -ExecutionPolicy Bypass -Command """ & "Restart-Service -Name '" & serviceName & "' -Force; exit $LASTEXITCODE"""
+            Dim arguments = "-NoProfile -ExecutionPolicy Bypass -Command """ & "try { Restart-Service -Name '" & serviceName & "' -Force -ErrorAction Stop; exit 0 } catch { exit 1 }"""
             Using proc = SilaWebLocalServer.StartElevated(
                 SilaWebLocalServer.ElevatedStartInfo(SilaWebLocalServer.PowerShellPath(), arguments))
                 ' The restart may wait up to 180 seconds, since stopping the service waits on
@@ -427,10 +427,10 @@ Public NotInheritable Class SilaWebAutoRepair
             If progress IsNot Nothing Then progress("يصلح صلاحية «خدمات سيلا» على قواعد البيانات…")
             Dim accessFaults = False
             For Each database In ListDatabases(companyConnection, registryConnection)
-                ' The state is checked over the company link for every database, because a
+                ' The state is checked over the company link, opened on master, for every database, because a
                 ' missing, restoring or single-user database cannot be fixed by granting
                 ' access.
-                Dim stateDetail = DescribeDatabaseState(companyConnection, database)
+                Dim stateDetail = DescribeDatabaseState(CompanyConnectionString(companyConnection, "master"), database)
                 If stateDetail.Length > 0 Then
                     accessFaults = True
                     report.AddStep("صلاحية خدمات سيلا على «" & database & "»", "failed", stateDetail)
