@@ -131,7 +131,7 @@ Partial Public NotInheritable Class SilaWebPrints
             "CurrSarf|سعر الصرف|75",
             "ma|مدين - " & user.SysCurrName & "|95",
             "da|دائن - " & user.SysCurrName & "|95",
-            "TreeParentName|" & If(sub_settings.Enabled, "الحساب الإجمالي", "الحساب الرئيسي") & "|150",
+            "TreeParentName|" & If(sub_settings.SchemaReady AndAlso sub_settings.Enabled, "الحساب الإجمالي", "الحساب الرئيسي") & "|150",
             "TreeCostName|مركز التكلفة|110",
             "ProjectName|المشروع|110",
             "GarmetraAmalName|أمر العمل|110",
