@@ -300,7 +300,7 @@ Friend NotInheritable Class SilaWebAutoUpkeep
                 LastDecision = decision.ToString()
             End If
         Catch ex As Exception
-            SilaWebProvisionMarker.WriteFailedAttempt(database, dataSource, ex.GetType().Name)
+            If decision = SilaWebAutoProvisionDecision.Provision Then SilaWebProvisionMarker.WriteFailedAttempt(database, dataSource, ex.GetType().Name)
             LastDecision = "failed " & ex.GetType().Name
         End Try
         ' سجل تشخيص الشركة فى الخدمة المساعدة.
