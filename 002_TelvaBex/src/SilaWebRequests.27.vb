@@ -378,8 +378,8 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not user.Dims.ProjectsOn Then Throw New SilaWebRejection("WEB_PROJECTS_OFF", path & "project_id")
         If Not user.Can("projects.changeproject.access") AndAlso DesktopWaits(DesktopProjectRightCode, path & "project_id") Then
             ' Without the change-project right, when DesktopWaits returns true the project and
-            ' item are cleared to zero, not kept at the original values.
-            d.ProjectID = 0 : d.ProjectItemID = 0 : Return
+            ' item are kept at the original values.
+            d.ProjectID = cProject : d.ProjectItemID = cItem : Return
         End If
         Demand(user, "projects.changeproject.access", path & "project_id")
         ' Clearing the project skips this lookup. Hidden projects need the show-hidden right, and
