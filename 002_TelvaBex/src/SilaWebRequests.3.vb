@@ -373,6 +373,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     SilaBackdatedCostReplay.DeferUntilCommit()
                     Try
                         Using t As SqlTransaction = c.BeginTransaction(If(manufacturingNext, IsolationLevel.Serializable, IsolationLevel.ReadCommitted))
+                            serializable = manufacturingNext
                             Dim claimVisible As Boolean = False
                             Dim claimRows As DataTable =
                                 If(desktopDevice Is Nothing,
