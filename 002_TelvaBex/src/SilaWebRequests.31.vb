@@ -392,11 +392,12 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             Dim parentNum As String = If(parent Is Nothing, "", parent.TreeNum)
             ' The card keeps the number the sheet had when the file carries
-            ' one and that number is still unused; otherwise it takes the
+            ' one under the parent's number and that number is still unused; otherwise it takes the
             ' next free number of the mode.
             Dim number As SilaTreeNumbering.Result
             Dim fileNumber As String = VelratoImportValueParser.NormalizeDigits(row.GetText("TreeNum"))
             If row.GetResolvedId("KeepNumber") = 1 AndAlso fileNumber <> "" AndAlso
+               (parentNum = "" OrElse (fileNumber.StartsWith(parentNum, StringComparison.Ordinal) AndAlso fileNumber.Length > parentNum.Length)) AndAlso
                Not VelratoTreeImportProfile.NumberExists(c, tx, fileNumber) Then
                 ' The file's own number, with the parent's prefix as the
                 ' file shows it.
