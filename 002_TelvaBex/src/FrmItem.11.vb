@@ -95,9 +95,9 @@ Partial Public Class FrmItem
                     FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم حفظ السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnSaveBarcode_Click", Me, MessageBoxIcon.Error) : Exit Sub
                 End If
                 ' The item's default barcode is reset to a barcode of this item with no pack
-                ' value. If there is none, the subquery yields NULL. TOP(1) has no ORDER BY, so
-                ' the server decides which qualifying barcode is used.
-                Dim SqlUpdateNewDefaultBarcode As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=" & OBJ.ToDec(ItemID.Text, Nothing) & " "
+                ' value. If there is none, the subquery yields NULL. The first such barcode by
+                ' BarcodeID is used.
+                Dim SqlUpdateNewDefaultBarcode As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='') ORDER BY BarcodeID) WHERE ItemID=" & OBJ.ToDec(ItemID.Text, Nothing) & " "
                 ' The insert has already succeeded by this point. This update's message is only
                 ' appended to ERR, and the flow goes on to history and refresh.
                 ERR &= vbNewLine & OBJ.SqlCommand(SqlUpdateNewDefaultBarcode, False)
@@ -132,7 +132,7 @@ Partial Public Class FrmItem
         End If
         ' The deleted barcode may have been the default, so the default is recomputed the same way
         ' as after an insert.
-        Dim SqlUpdateNewDefaultBarcode As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=" & OBJ.ToDec(ItemID.Text, Nothing) & " "
+        Dim SqlUpdateNewDefaultBarcode As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='') ORDER BY BarcodeID) WHERE ItemID=" & OBJ.ToDec(ItemID.Text, Nothing) & " "
         ERR = OBJ.SqlCommand(SqlUpdateNewDefaultBarcode, False)
         If ERR.Trim <> "" Then
             FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbNewLine & ERR.Trim, "FrmItem.BtnDeleteBarcode_Click", Me, MessageBoxIcon.Error)

@@ -330,7 +330,7 @@ Partial Public Class FrmItem
                     If ERR.Trim = "" Then
                         ' DefultItemBarcode is recomputed from the item's barcodes that have no
                         ' Alhozma value.
-                        Dim cmd1 As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " "
+                        Dim cmd1 As String = "UPDATE TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='') ORDER BY BarcodeID) WHERE ItemID=" & OBJ.ToDec(ItemID.Text) & " "
                         ERR = ERR & vbCrLf & OBJ.SqlCommand(cmd1)
                         Dim saveTitel = "إضافة الباركود: [ " & txt & " ]  إلى الصنف: [ " & OBJ.ToDec(ItemID.Text) & " - " & ItemName.Text.Trim & " ]  عند الساعة: " & Now & " "
                         SetUserHistory(0, 0, "إضافة باركود", saveTitel)

@@ -428,7 +428,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' subquery gives NULL and the default barcode is cleared.
         If barcodesTouched Then
             VelratoStoreRepository.Exec(c, tx,
-                "UPDATE dbo.TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM dbo.TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=@i",
+                "UPDATE dbo.TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM dbo.TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='') ORDER BY BarcodeID) WHERE ItemID=@i",
                 "@i", itemId)
         End If
 
