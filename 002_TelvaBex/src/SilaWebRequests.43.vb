@@ -225,7 +225,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim reviewNow = TryCast(resultObject("review"), JArray)
             ' An empty or unparseable held result, or new result, raises a JsonException. The
             ' handler below then stores the new result unmerged.
-            Dim reviewHeld = TryCast(JObject.Parse(Convert.ToString(request("ResultJson"), CultureInfo.InvariantCulture))("review"), JArray)
+            Dim reviewHeld = TryCast(JObject.Parse(Convert.ToString(If(request.Table.Columns.Contains("ResultJson"), request("ResultJson"), Nothing), CultureInfo.InvariantCulture))("review"), JArray)
             If reviewNow IsNot Nothing AndAlso reviewHeld IsNot Nothing Then
                 Dim withCode As New HashSet(Of String)(reviewNow.OfType(Of JObject)().Select(Function(finding) If(finding("code") Is Nothing, "", CStr(finding("code")))), StringComparer.Ordinal)
                 For Each entry In reviewHeld.OfType(Of JObject)()
