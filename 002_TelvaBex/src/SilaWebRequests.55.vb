@@ -268,7 +268,9 @@ Partial Public NotInheritable Class SilaWebRequests
             If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s", "@s", storeId) = 1 Then
                 patch.Columns("StoreID") = storeId
             Else
-                DesktopWaits("WEB_STORE_NOT_ALLOWED", "header_store_id")
+                If Not DesktopWaits("WEB_STORE_NOT_ALLOWED", "header_store_id") Then
+                    Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", "header_store_id")
+                End If
             End If
         End If
         If body("rep_account_id") IsNot Nothing Then patch.Columns("TreeID_Mandob") = BranchAccount(c, tx, body, "rep_account_id", "rep_account_id")
