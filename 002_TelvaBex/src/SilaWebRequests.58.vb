@@ -68,7 +68,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 .Sketch = ReadDesktopSketch(group, prefix)}
             If group("material_line_id") IsNot Nothing AndAlso group("material_line_id").Type <> JTokenType.Null Then
                 item.MaterialLine = line(group("material_line_id"))
-                If item.MaterialLine <= 0 OrElse (lineItems(item.MaterialLine).Item2 = 1 AndAlso Not item.FreeBase) Then
+                If item.MaterialLine <= 0 OrElse Not lineItems.ContainsKey(item.MaterialLine) OrElse (lineItems(item.MaterialLine).Item2 = 1 AndAlso Not item.FreeBase) Then
                     fail(prefix & "material_line_id")
                     Return
                 End If
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class SilaWebRequests
             item.Line = line(operation("line_id"))
             ' Each operation line must be on this invoice, have item type 1, and be used by no
             ' other operation.
-            If item.Line <= 0 OrElse lineItems(item.Line).Item2 <> 1 OrElse operations.Any(Function(existing As DesktopMarbleOperation) existing.Line = item.Line) Then
+            If item.Line <= 0 OrElse Not lineItems.ContainsKey(item.Line) OrElse lineItems(item.Line).Item2 <> 1 OrElse operations.Any(Function(existing As DesktopMarbleOperation) existing.Line = item.Line) Then
                 fail(prefix & "line_id")
                 Return
             End If
