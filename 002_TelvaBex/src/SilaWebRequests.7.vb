@@ -323,7 +323,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' " becomes 12.500, and anything unconvertible becomes 0. A missing security group also
         ' yields 0.
         Dim d As DataTable = VelratoStoreRepository.Table(c, tx,
-            "SELECT u.UserNo,u.GroupNo,ISNULL(u.StoreID,0) StoreID,ISNULL(u.KhazenaID,0) KhazenaID," &
+            "SELECT u.UserNo,ISNULL(u.GroupNo,0) GroupNo,ISNULL(u.StoreID,0) StoreID,ISNULL(u.KhazenaID,0) KhazenaID," &
             "ISNULL(u.TreeCostID,0) TreeCostID,ISNULL(u.IsShiftEmployee,0) IsShiftEmployee," &
             "ISNULL(g.UserSarType,0) UserSarType," &
             "ISNULL(TRY_CONVERT(decimal(9,3),LTRIM(RTRIM(REPLACE(CONVERT(nvarchar(50),g.CurrAlkhasmNisba),N'%',N''))))," &
