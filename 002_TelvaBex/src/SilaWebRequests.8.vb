@@ -101,7 +101,7 @@ Private Shared Sub RequireLeafUnderBookRoots(c As SqlConnection, tx As SqlTransa
     End If
     ' Kinds 2 and 4 use the supplier root and all others the customer root. The book's column of
     ' that name limits the tree further.
-    Dim root = If(profileRoot, If(kind = 2 OrElse kind = 4, "TreeID_Supplier", "TreeID_Customer"))
+    Dim root = If(String.IsNullOrEmpty(profileRoot), If(kind = 2 OrElse kind = 4, "TreeID_Supplier", "TreeID_Customer"), profileRoot)
     RequireDocumentCardUnderRoot(c, tx, account, root, field, showHidden, CInt(NumberOf(sh, root)))
 End Sub
 
