@@ -255,9 +255,9 @@ Partial Public Class SilaWebSettingsControl
             ' succeeds.
             If userNotes.TryGetValue(Convert.ToInt64(row("UserNo")), note) Then tips.Add(note)
             If CBool(row("WebOverflow")) OrElse CBool(row("AiOverflow")) Then
-                ' This counts seat slots, not users. A user over the limit on both web and AI adds
-                ' 2.
-                overflow += If(CBool(row("WebOverflow")), 1, 0) + If(CBool(row("AiOverflow")), 1, 0)
+                ' This counts users, not seat slots. A user over the limit on both web and AI adds
+                ' 1.
+                overflow += 1
                 tips.Add("بلا مقعد: موقوف حتى يُضاف مقعد من مركز التفعيل")
             End If
             If CBool(row("AiEnabled")) AndAlso Not CBool(row("GroupAi")) Then tips.Add("مجموعته بلا صلاحية «سيلا AI»")
