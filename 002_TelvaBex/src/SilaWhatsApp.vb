@@ -75,7 +75,7 @@ Public NotInheritable Class SilaWhatsAppWorkerLifecycle
         _isEntitled = isEntitled
         _processOne = processOne
         _idleDelay = If(idleDelay, TimeSpan.FromSeconds(2))
-        _maxIdleDelay = If(maxIdleDelay, _idleDelay)
+        _maxIdleDelay = If(maxIdleDelay, If(DefaultMaxIdleDelay, _idleDelay))
         _registryKey = registryKey.Trim()
     End Sub
 
