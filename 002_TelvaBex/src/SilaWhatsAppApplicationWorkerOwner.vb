@@ -100,7 +100,12 @@ Friend NotInheritable Class SilaWhatsAppApplicationWorkerOwner
                 End If
                 ' published is set only after StartWorker returns. If StartWorker throws, the
                 ' Finally disposes the candidate and nothing stays owned.
-                candidate.StartWorker()
+                Dim toStart = candidate
+                If Not SilaWhatsAppWorkerSuspensionRegistry.TryStart(toStart.OwnerKey,
+                                                                     Function()
+                                                                         toStart.StartWorker()
+                                                                         Return True
+                                                                     End Function) Then Return False
                 _ownedRuntime = candidate
                 published = True
                 Return _ownedRuntime.IsWorkerRunning
