@@ -20,6 +20,18 @@ Public NotInheritable Class SilaWhatsAppAuthorizationMonitor
 
     Private ReadOnly _cadence As TimeSpan
 
+    <ThreadStatic>
+    Private Shared t_revokingSource As CancellationTokenSource
+
+    Private Shared Sub Revoke(cts As CancellationTokenSource, onRevoked As Action)
+        t_revokingSource = cts
+        Try
+            onRevoked()
+        Finally
+            t_revokingSource = Nothing
+        End Try
+    End Sub
+
     Public Sub New(Optional cadence As TimeSpan? = Nothing)
         _cadence = If(cadence, TimeSpan.FromMilliseconds(100))
     End Sub
@@ -33,6 +45,7 @@ Public NotInheritable Class SilaWhatsAppAuthorizationMonitor
         Dim cts = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
         Dim worker = Task.Run(
             Async Function()
+                Dim fired As Boolean = False
                 Try
                     While Not cts.Token.IsCancellationRequested
                         ' The delay comes before the check, so the first check runs one cadence
@@ -41,13 +54,14 @@ Public NotInheritable Class SilaWhatsAppAuthorizationMonitor
                         ' An exception from the check lands in the general catch below and is
                         ' treated as revoked.
                         If Not isAuthorized() Then
-                            onRevoked()
+                            fired = True
+                            Revoke(cts, onRevoked)
                             Exit While
                         End If
                     End While
                 Catch ex As OperationCanceledException
                 Catch ex As Exception
-                    onRevoked()
+                    If Not fired Then Revoke(cts, onRevoked)
                 End Try
             End Function, cts.Token)
         Return New MonitorHandle(cts, worker)
@@ -67,9 +81,9 @@ Public NotInheritable Class SilaWhatsAppAuthorizationMonitor
         Public Sub Dispose() Implements IDisposable.Dispose
             _cts.Cancel()
             Try
-                ' Waiting is skipped when Dispose runs on the worker task itself, as from inside
-                ' onRevoked, because the task would then wait on itself.
-                If Task.CurrentId <> _task.Id Then _task.GetAwaiter().GetResult()
+                ' Waiting is skipped when Dispose runs from inside this monitor's onRevoked on the
+                ' worker, because the task would then wait on itself.
+                If t_revokingSource IsNot _cts Then _task.GetAwaiter().GetResult()
             Catch ex As OperationCanceledException
                 ' Intentional cancellation — swallow.
             Finally
