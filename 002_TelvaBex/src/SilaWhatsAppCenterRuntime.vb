@@ -263,7 +263,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
                 .SourceId = If(sourceId, String.Empty),
                 .CreatingDeviceFingerprint = _deviceFingerprint,
                 .UserId = _authenticatedUserNumber,
-                .ConsentAccountId = Nothing,
+                .ConsentAccountId = consentAccountId,
                 .AccountPhoneToSaveId = accountPhoneToSaveId,
                 .Attachment = attachment
             })
