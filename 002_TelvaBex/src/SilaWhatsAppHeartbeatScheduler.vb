@@ -18,6 +18,8 @@ Public NotInheritable Class SilaWhatsAppHeartbeatScheduler
     Implements ISilaWhatsAppHeartbeatScheduler
 
     Private ReadOnly _cadence As TimeSpan
+    ' Holds the loop's token source while code runs inside that loop.
+    Private Shared ReadOnly CurrentLoop As New AsyncLocal(Of CancellationTokenSource)()
 
     Public Sub New(Optional cadence As TimeSpan? = Nothing)
         _cadence = If(cadence.HasValue, cadence.Value, TimeSpan.FromSeconds(20))
@@ -29,6 +31,7 @@ Public NotInheritable Class SilaWhatsAppHeartbeatScheduler
                    Implements ISilaWhatsAppHeartbeatScheduler.Start
         Dim cts = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
         Dim worker = Task.Run(Async Function()
+                                  CurrentLoop.Value = cts
                                   Try
                                       While Not cts.Token.IsCancellationRequested
                                           ' The first heartbeat is sent one full cadence after
@@ -79,9 +82,9 @@ Public NotInheritable Class SilaWhatsAppHeartbeatScheduler
             If Interlocked.Exchange(_disposed, 1) <> 0 Then Return
             _cts.Cancel()
             Try
-                ' CurrentId is Nothing off any task, and then the caller waits for the loop to
-                ' end; on the worker itself, as from onLeaseLost, waiting would deadlock.
-                If Task.CurrentId Is Nothing OrElse Task.CurrentId.Value <> _task.Id Then
+                ' Off the worker the caller waits for the loop to end; on the worker itself,
+                ' as from onLeaseLost, waiting would deadlock.
+                If Not Object.ReferenceEquals(CurrentLoop.Value, _cts) Then
                     _task.GetAwaiter().GetResult()
                 End If
             Catch ex As OperationCanceledException
