@@ -101,6 +101,7 @@ Public NotInheritable Class SilaWhatsAppMigrationService
         EnsureColumn(connection, transaction, "TblWhatsAppDeviceConfig", "SessionId", "nvarchar(200) NULL")
         EnsureColumn(connection, transaction, "TblWhatsAppDeviceConfig", "ConnectedNumber", "nvarchar(32) NULL")
         EnsureColumn(connection, transaction, "TblWhatsAppDeviceConfig", "SessionStatus", "int NOT NULL CONSTRAINT DF_TblWhatsAppDeviceConfig_SessionStatus DEFAULT(0)")
+        Dim isEnabledAdded As Boolean = Not ColumnExists(connection, transaction, "TblWhatsAppDeviceConfig", "IsEnabled")
         EnsureColumn(connection, transaction, "TblWhatsAppDeviceConfig", "IsEnabled", "bit NOT NULL CONSTRAINT DF_TblWhatsAppDeviceConfig_IsEnabled DEFAULT(0)")
         EnsureColumn(connection, transaction, "TblWhatsAppDeviceConfig", "WorkerLeaseOwner", "nvarchar(200) NULL")
         EnsureColumn(connection, transaction, "TblWhatsAppDeviceConfig", "WorkerLeaseToken", "uniqueidentifier NULL")
@@ -120,9 +121,9 @@ Public NotInheritable Class SilaWhatsAppMigrationService
         EnsureUniqueFilteredIndex(connection, transaction, "TblWhatsAppDeviceConfig", "UX_TblWhatsAppDeviceConfig_ActiveSession", "SessionId", "WorkerLeaseActive=1 AND SessionId IS NOT NULL")
         EnsureCheck(connection, transaction, "TblWhatsAppDeviceConfig", "CK_TblWhatsAppDeviceConfig_DeviceMode", "DeviceMode IN (0,1,2)")
         ' Disabled devices in mode 0 or 1 are enabled when they have no session, no pending
-        ' cleanup, and both audit users set. Every run repeats this for any row that still
-        ' matches.
-        Execute(connection, transaction, "UPDATE dbo.TblWhatsAppDeviceConfig SET IsEnabled=1,UpdatedAtUtc=SYSUTCDATETIME() WHERE IsEnabled=0 AND DeviceMode IN (0,1) AND SessionId IS NULL AND PendingRemoteCleanupSessionId IS NULL AND PendingLocalCleanupSessionId IS NULL AND CreatedByUser IS NOT NULL AND UpdatedByUser IS NOT NULL")
+        ' cleanup, and both audit users set. This runs only in the run that adds IsEnabled, so a
+        ' device disabled later stays disabled.
+        If isEnabledAdded Then Execute(connection, transaction, "UPDATE dbo.TblWhatsAppDeviceConfig SET IsEnabled=1,UpdatedAtUtc=SYSUTCDATETIME() WHERE IsEnabled=0 AND DeviceMode IN (0,1) AND SessionId IS NULL AND PendingRemoteCleanupSessionId IS NULL AND PendingLocalCleanupSessionId IS NULL AND CreatedByUser IS NOT NULL AND UpdatedByUser IS NOT NULL")
     End Sub
 
     Private Shared Sub EnsureOutbox(connection As SqlConnection, transaction As SqlTransaction)
@@ -245,8 +246,9 @@ Public NotInheritable Class SilaWhatsAppMigrationService
         EnsureColumn(connection, transaction, "TblWhatsAppOutboxEvent", "DeviceFingerprint", "nvarchar(200) NULL")
         EnsureColumn(connection, transaction, "TblWhatsAppOutboxEvent", "UserId", "bigint NULL")
         EnsureColumn(connection, transaction, "TblWhatsAppOutboxEvent", "CreatedUtc", "datetime2(7) NOT NULL CONSTRAINT DF_TblWhatsAppOutboxEvent_CreatedUtc DEFAULT(SYSUTCDATETIME())")
-        ' There is no backfill, so OutboxId stays nullable while any event row has NULL.
-        MakeNotNullWhenSafe(connection, transaction, "TblWhatsAppOutboxEvent", "OutboxId", "bigint")
+        ' There is no backfill, so OutboxId stays nullable while any event row has NULL. Once the
+        ' OutboxId index or foreign key exists, ALTER COLUMN would fail, so it then stays nullable.
+        If GetIndexSiblingNames(connection, transaction, "TblWhatsAppOutboxEvent", "IX_TblWhatsAppOutboxEvent_Outbox").Count = 0 AndAlso GetConstraintSiblingNames(connection, transaction, "TblWhatsAppOutboxEvent", "FK_TblWhatsAppOutboxEvent_Outbox", "F").Count = 0 Then MakeNotNullWhenSafe(connection, transaction, "TblWhatsAppOutboxEvent", "OutboxId", "bigint")
         EnsureIndex(connection, transaction, "TblWhatsAppOutboxEvent", "IX_TblWhatsAppOutboxEvent_Outbox", "OutboxId,EventId")
         EnsureCheck(connection, transaction, "TblWhatsAppOutboxEvent", "CK_TblWhatsAppOutboxEvent_PreviousStatus", "PreviousStatus IS NULL OR PreviousStatus IN (0,1,2,3,4,5,6,7)")
         EnsureCheck(connection, transaction, "TblWhatsAppOutboxEvent", "CK_TblWhatsAppOutboxEvent_NextStatus", "NextStatus IN (0,1,2,3,4,5,6,7)")
