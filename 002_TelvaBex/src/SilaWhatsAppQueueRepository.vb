@@ -216,7 +216,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                     If onCommitted IsNot Nothing Then onCommitted()
                     Return job
                 Catch
-                    transaction.Rollback()
+                    If transaction.Connection IsNot Nothing Then transaction.Rollback()
                     Throw
                 End Try
             End Using
