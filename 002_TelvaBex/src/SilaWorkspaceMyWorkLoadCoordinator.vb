@@ -78,7 +78,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkLoadCoordinator
                 _view.HideKpis()
             End If
             _loadedAtUtc = DateTime.UtcNow
-        Catch ex As OperationCanceledException
+        Catch ex As OperationCanceledException When ownerToken.IsCancellationRequested
         Catch ex As Exception
             ' The error notice is shown only for the current, uncancelled load.
             If Not IsCurrent(ownerVersion) OrElse ownerToken.IsCancellationRequested Then Return
