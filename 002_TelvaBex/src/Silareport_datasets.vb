@@ -30,8 +30,12 @@ Friend NotInheritable Class VelratoReportValueComparer
         If bv Then Return -1
         Try
             If TypeOf a Is Decimal AndAlso TypeOf b Is Decimal Then Return Decimal.Compare(CDec(a), CDec(b))
-            ' Long and Integer are widened to Decimal, so Integer 3 and Long 3 compare equal.
-            If (TypeOf a Is Long OrElse TypeOf a Is Integer) AndAlso (TypeOf b Is Long OrElse TypeOf b Is Integer) Then Return CDec(a).CompareTo(CDec(b))
+            ' Whole numbers and Decimal are widened to Decimal, so Integer 3 and Long 3 compare equal;
+            ' a pair with a Double or Single is compared as Double.
+            If IsNumberValue(a) AndAlso IsNumberValue(b) Then
+                If TypeOf a Is Double OrElse TypeOf a Is Single OrElse TypeOf b Is Double OrElse TypeOf b Is Single Then Return CDbl(a).CompareTo(CDbl(b))
+                Return CDec(a).CompareTo(CDec(b))
+            End If
             If TypeOf a Is Date AndAlso TypeOf b Is Date Then Return Date.Compare(CDate(a), CDate(b))
             If TypeOf a Is Boolean AndAlso TypeOf b Is Boolean Then Return CBool(a).CompareTo(CBool(b))
         Catch
@@ -39,6 +43,10 @@ Friend NotInheritable Class VelratoReportValueComparer
         ' Any pair not handled above, including a failed typed comparison, is compared as
         ' invariant-culture text ignoring case.
         Return String.Compare(Convert.ToString(a, CultureInfo.InvariantCulture), Convert.ToString(b, CultureInfo.InvariantCulture), StringComparison.OrdinalIgnoreCase)
+    End Function
+
+    Private Shared Function IsNumberValue(v As Object) As Boolean
+        Return TypeOf v Is Short OrElse TypeOf v Is Integer OrElse TypeOf v Is Long OrElse TypeOf v Is Decimal OrElse TypeOf v Is Single OrElse TypeOf v Is Double
     End Function
 End Class
 
