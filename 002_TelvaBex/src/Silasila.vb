@@ -612,9 +612,9 @@ Friend NotInheritable Class VelratoQaidLineValidator
 
         Dim debitFilled = draft.Currma > 0D
         Dim creditFilled = draft.Currda > 0D
-        ' This rejects both sides filled and neither side filled. A negative amount does not count
+        ' This rejects both sides non-zero and neither side filled. A negative amount does not count
         ' as filled, so Currma of -5 with Currda of 0 fails here.
-        If debitFilled = creditFilled Then
+        If debitFilled = creditFilled OrElse (draft.Currma <> 0D AndAlso draft.Currda <> 0D) Then
             Return VelratoQaidLineValidationResult.IncompleteResult(
                 "AMOUNT_SIDE", "Enter either debit or credit, not both.", "Currma")
         End If
