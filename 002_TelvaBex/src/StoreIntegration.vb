@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoStoreHttp
                 ' reported as "redirect" rather than being re-sent somewhere else.
                 owned = New HttpClientHandler() With {.AllowAutoRedirect = False}
             End If
-            Using owned
+            Using ownedScope As IDisposable = If(transport Is Nothing, owned, Nothing)
                 ' The 25-second timeout must stay in step with the timeout message in Describe.
                 Using client As New HttpClient(owned, disposeHandler:=transport Is Nothing) With {.Timeout = TimeSpan.FromSeconds(25)}
                     Using request As New HttpRequestMessage(HttpMethod.Post, endpoint)
