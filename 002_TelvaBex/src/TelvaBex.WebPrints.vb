@@ -175,7 +175,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim selection = New SilaAccountBalanceReportSelection(
             If(debt, 0, treeId), If(debt, 0, minimumLevel), If(debt, 0, maximumLevel), hideGroups,
             context.ReportAllowed("ShowHideTree"), CompatText(shown, "group"), "", days > 0,
-            asOf.AddDays(-days), asOf, If(debt, 1, CInt(CompatLong(shown, "side"))), Not debt AndAlso Not CompatBool(shown, "hide_zero"))
+            asOf.AddDays(-Math.Max(days, 0L)), asOf, If(debt, 1, CInt(CompatLong(shown, "side"))), Not debt AndAlso Not CompatBool(shown, "hide_zero"))
         ' Debts have no start date and run up to as_of. Balances use from/to.
         Dim fromDate = If(debt, Nothing, CompatDate(shown, "from")),
             theAsOf = If(debt, CompatDate(shown, "as_of"), CompatDate(shown, "to"))
@@ -244,7 +244,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     Throw New InvalidOperationException("حقل تقرير أصيل غير موجود: " & sourceName)
                 ' Overdue columns stay null when there is no aging window. The source column
                 ' must still exist.
-                If (column.ColumnName = "OverdueDebit" OrElse column.ColumnName = "OverdueCredit") AndAlso days = 0 Then Continue For
+                If (column.ColumnName = "OverdueDebit" OrElse column.ColumnName = "OverdueCredit") AndAlso days <= 0 Then Continue For
                 out(column) = sourceRow(sourceName)
             Next
             table.Rows.Add(out)
