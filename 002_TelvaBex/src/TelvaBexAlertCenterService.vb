@@ -39,6 +39,7 @@ Public Module TelvaBexAlertCenterService
     Private ReadOnly TableCache As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly ColumnCache As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
     Private AssignedSheetIdsLoaded As Boolean = False
+    Private ReadOnly RuntimeCacheLock As New Object()
     ''' <summary>
     ''' Must stay in step with the table list in PrefillSchemaProbeCaches; listed names that the
     ''' query does not return are cached as absent.
@@ -90,6 +91,7 @@ Public Module TelvaBexAlertCenterService
             .Add("ActionCaption", GetType(String))
             .Add("ActionKey", GetType(String))
             .Add("ReviewReminderID", GetType(Long))
+            .Add("BackdatedReminderID", GetType(Long))
             .Add("PersonalReminderID", GetType(Long))
             .Add("PersonalContextKey", GetType(String))
             .Add("PersonalSourceKind", GetType(String))
@@ -119,6 +121,7 @@ Public Module TelvaBexAlertCenterService
             toDate = temp
         End If
 
+        SyncLock RuntimeCacheLock
         ' Schema and group-sheet caches are rebuilt on every load, so a column added since the
         ' last load is seen.
         ClearRuntimeCaches()
@@ -144,6 +147,7 @@ Public Module TelvaBexAlertCenterService
         ' Every add step only appends rows; the final order and IDNumber come from here.
         NumberAndSort(alerts)
         Return alerts
+        End SyncLock
     End Function
 
     Public Function LoadBadgeCounts(Optional daysAhead As Integer = 0) As DataTable
