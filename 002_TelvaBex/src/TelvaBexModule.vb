@@ -595,7 +595,7 @@ Module TelvaBexModule
         End If
 
         '=======================================هذا الكود هو الذي يحسب رصيد الحساب عند اظهار شاشة الفواتير وما سواه من باقي الشاشات فقط
-        Dim SqlCommand As String = "Select SUM(ma - da) As TreeMelsavel FROM TblQaid a JOIN TblQaidNo b On a.QaidID=b.QaidID WHERE TreeID=" & SelectedTreeID & " ) " & Query + _CostQuery & " AND a.DocumentWait<>1 AND a.Del<>1 "
+        Dim SqlCommand As String = "Select SUM(ma - da) As TreeMelsavel FROM TblQaid a JOIN TblQaidNo b On a.QaidID=b.QaidID WHERE TreeID=" & SelectedTreeID & " " & Query + _CostQuery & " AND a.DocumentWait<>1 AND a.Del<>1 "
 
         Dim ProjectedTreeMelsavel = OBJ.GetValue(SqlCommand, "TreeMelsavel")
         Return OBJ.ToDec(ProjectedTreeMelsavel, "n3")
