@@ -364,6 +364,8 @@ Public Class UcArchivePreview
             ' A failure from a superseded load is dropped without showing anything.
             If version <> previewVersion OrElse IsDisposed Then Return
             ResetPreview()
+            previewFileName = request.FileName
+            UpdatePreviewCommands()
             Dim limitException = TryCast(ex, ArchivePreviewLimitException)
             ' Limit refusals show their own message. Any other exception goes through
             ' SilaFailureDiagnostics.
