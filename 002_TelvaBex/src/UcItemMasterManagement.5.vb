@@ -351,7 +351,7 @@ Partial Public Class UcItemMasterManagement
     End Sub
 
     Private Sub SelectStoreAccount()
-        Dim frm As New FrmSearchTree
+        Using frm As New FrmSearchTree
         ' The search is limited to accounts whose parent is StoreAccountParentTreeID.
         frm.SQLConditional = "WHERE TreeParentID=" & StoreAccountParentTreeID.ToString
         frm.ChildOnly = False
@@ -373,6 +373,7 @@ Partial Public Class UcItemMasterManagement
             TxtStoreTreeID.Text = frm.TreeID.ToString
             CboStoreTree.Text = frm.TreeName
         End If
+        End Using
     End Sub
 
     ''' <summary>
