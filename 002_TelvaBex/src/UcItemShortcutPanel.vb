@@ -323,9 +323,9 @@ Public Class UcItemShortcutPanel
     End Sub
 
     Private Shared Function EscapeLike(value As String) As String
-        ' "[" is escaped first so the brackets added for "%" and "_" are not escaped again. Quotes
-        ' are doubled for the filter string literal.
-        Return value.Replace("[", "[[]").Replace("%", "[%]") _
+        ' "[" is escaped first so the brackets added for "%", "*" and "_" are not escaped again.
+        ' Quotes are doubled for the filter string literal.
+        Return value.Replace("[", "[[]").Replace("%", "[%]").Replace("*", "[*]") _
                     .Replace("_", "[_]").Replace("'", "''")
     End Function
 
