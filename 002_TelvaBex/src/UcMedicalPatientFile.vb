@@ -20,6 +20,7 @@ Public Class UcMedicalPatientFile
     ''' </summary>
     Private ReadOnly pages(4) As DataTable
     Private ReadOnly nextIds(4) As Long
+    Private ReadOnly olderPages(4) As Boolean
     Private Const AllKinds As Integer = -1
     Public Event OpenRecord(ByVal row As DataRow)
     Public Property SessionDoctorNo As Long = 0
@@ -167,7 +168,12 @@ Public Class UcMedicalPatientFile
             Dim oldTable As DataTable
             If kind = AllKinds Then
                 For index = 0 To pages.Length - 1
-                    If pages(index) Is Nothing Then pages(index) = ReadKind(index, 0)
+                    If pages(index) Is Nothing OrElse olderPages(index) Then
+                        Dim stale = pages(index)
+                        pages(index) = ReadKind(index, 0)
+                        olderPages(index) = False
+                        If stale IsNot Nothing AndAlso stale IsNot FileGrid.DataSource Then stale.Dispose()
+                    End If
                 Next
                 ' The All view is rebuilt from the cached pages on every load into a fresh sorted
                 ' copy. The unsorted merge is disposed straight away, and only the sorted copy is
@@ -183,6 +189,7 @@ Public Class UcMedicalPatientFile
                     Dim loaded = ReadKind(kind, beforeId)
                     If pages(kind) IsNot Nothing Then pages(kind).Dispose()
                     pages(kind) = loaded
+                    olderPages(kind) = beforeId > 0
                 End If
                 shown = pages(kind)
             End If
