@@ -17,6 +17,7 @@ Public Class UcMedicalServiceInbox
     Private binding As Boolean
     Private busy As Boolean
     Private pagingCursor As Long
+    Private pagedSearch As String = String.Empty
     Private patientOrdersMode As Boolean
     Private selectedClinicNumber As Long
     Private selectedPatientNumber As Long
@@ -132,6 +133,7 @@ Public Class UcMedicalServiceInbox
             End If
             If Not append Then
                 pagingCursor = 0
+                pagedSearch = SearchText.Text.Trim()
                 InboxGrid.DataSource = Nothing
                 rows = Nothing
             End If
@@ -142,10 +144,10 @@ Public Class UcMedicalServiceInbox
             Dim statusIndex = Math.Max(0, StatusFilter.SelectedIndex)
             Dim page = If(patientOrdersMode,
                 MedicalServiceExecutionService.ReadPatientOrders(connectionString, clinicNumber, MedicalClinicalSql.UserNo(), patientNumber,
-                                                                 statusValues(statusIndex), OptionalDate(FromDate), OptionalDate(ToDate), SearchText.Text.Trim(),
+                                                                 statusValues(statusIndex), OptionalDate(FromDate), OptionalDate(ToDate), pagedSearch,
                                                                  If(append, pagingCursor, 0L)),
                 MedicalServiceExecutionService.ReadInbox(connectionString, clinicNumber, MedicalClinicalSql.UserNo(), patientNumber,
-                                                         statusValues(statusIndex), OptionalDate(FromDate), OptionalDate(ToDate), SearchText.Text.Trim(),
+                                                         statusValues(statusIndex), OptionalDate(FromDate), OptionalDate(ToDate), pagedSearch,
                                                          If(append, pagingCursor, 0L)))
             ' The first page becomes the bound table itself; later pages are copied into it.
             If rows Is Nothing Then
