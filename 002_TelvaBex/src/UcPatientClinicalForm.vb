@@ -492,6 +492,12 @@ Public Class UcPatientClinicalForm
     End Sub
 
     Private Sub TabChanged(ByVal sender As Object, ByVal e As DevExpress.XtraTab.TabPageChangedEventArgs) Handles FormsTabs.SelectedPageChanged
+        ' Roles are added only while the list is empty, so repeated tab changes add no duplicates.
+        If RoleCombo.Properties.Items.Count = 0 Then
+            For Each role As String In PatientClinicalFormService.MdtApprovalRoles
+                RoleCombo.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(role, role))
+            Next
+        End If
         If patientNo <= 0 Then Return
         EnsureEditors(CurrentKind())
         ' Switching tabs drops the open record and blanks that tab's editors, so a record of one
@@ -499,12 +505,6 @@ Public Class UcPatientClinicalForm
         loadedRecord = Nothing
         ClearEditors(CurrentKind())
         ApprovalsGrid.DataSource = Nothing
-        ' Roles are added only while the list is empty, so repeated tab changes add no duplicates.
-        If RoleCombo.Properties.Items.Count = 0 Then
-            For Each role As String In PatientClinicalFormService.MdtApprovalRoles
-                RoleCombo.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(role, role))
-            Next
-        End If
         LoadInstances()
         UpdateAvailability()
     End Sub
