@@ -423,11 +423,11 @@ Partial Public Class UcSilaReligiousPanelHorizontal
             Return
         End If
 
-        ' A click moves one item further in the same list. It uses the last rendered time so the
-        ' slot stays the same, and only the offset changes.
+        ' A click moves one item further in the same list. It reuses the slot of the item on
+        ' display so the slot stays the same, and only the offset changes.
         _manualContentOffset += 1
         Dim manualTime = If(_lastRenderedLibyaTime, DateTimeOffset.Now.ToOffset(TimeSpan.FromHours(2)))
-        SelectSmartContentForMinute(GetMinuteSlot(manualTime), manualTime)
+        SelectSmartContentForMinute(If(_lastContentMinuteSlot = Long.MinValue, GetMinuteSlot(manualTime), _lastContentMinuteSlot), manualTime)
     End Sub
 
     Private Sub AdvanceActiveNotice(sender As Object, e As EventArgs) Handles pnlActiveNotice.Click, lblActiveNotice.Click
