@@ -194,9 +194,9 @@ Public Class UcSilaWorkspaceRibbonSurface
         item.Tag = command
         item.Hint = command.Description
 
-        ' The module image fills in only when the command has none. Any SVG wins over any raster
-        ' image, so a module SVG is shown in place of a command's own raster image.
-        Dim commandSvgImage = If(command.SvgImage, If(_moduleDefinition Is Nothing, Nothing, _moduleDefinition.SvgImage))
+        ' The module image fills in only when the command has none. A command's own raster image
+        ' wins over a module SVG.
+        Dim commandSvgImage = If(command.SvgImage, If(_moduleDefinition Is Nothing OrElse command.RasterImage IsNot Nothing, Nothing, _moduleDefinition.SvgImage))
         Dim commandRasterImage = If(command.RasterImage, If(_moduleDefinition Is Nothing, Nothing, _moduleDefinition.RasterImage))
 
         If commandSvgImage IsNot Nothing Then
