@@ -155,6 +155,7 @@ Public Class UcVelratoAttachments
         ' Owned thumbnails are freed before the list is cleared, while shared type icons are kept.
         DisposeItemThumbnails()
         loadingThumbnails.Clear()
+        loadVersion += 1
         thumbnailCache.Clear()
         ' List events are paused so the grid rebinds once, not once per row.
         items.RaiseListChangedEvents = False
@@ -357,6 +358,7 @@ Public Class UcVelratoAttachments
             Await SaveEntryCoreAsync(entry)
         Finally
             busy = False
+            ApplyAvailability(Nothing)
         End Try
         ApplyAvailability("حُفظ الملف «" & entry.FileName & "».")
         ReloadAsync()
