@@ -289,7 +289,7 @@ Public Class UcWorkspaceInventoryDashboard
         ' This counts only metrics that are present and flagged visible, so bound cards do not
         ' count as data. Together with the trend rows and low-stock rows, it decides whether the
         ' whole snapshot is empty.
-        Dim hasPrimaryMetric = snapshot.Metrics.Any(Function(metric) metric IsNot Nothing AndAlso metric.IsVisible)
+        Dim hasPrimaryMetric = metrics.Any(Function(metric) metric IsNot Nothing AndAlso metric.IsVisible)
         Dim hasPrimaryData = hasPrimaryMetric OrElse ((snapshot.Trend IsNot Nothing AndAlso snapshot.Trend.Rows.Count > 0) OrElse (snapshot.LowStockItems IsNot Nothing AndAlso snapshot.LowStockItems.Rows.Count > 0))
         Dim hasSectionError = Not String.IsNullOrWhiteSpace(snapshot.MetricsErrorMessage) OrElse Not String.IsNullOrWhiteSpace(snapshot.TrendErrorMessage) OrElse Not String.IsNullOrWhiteSpace(snapshot.LowStockErrorMessage)
         ' The generic "no data" banner is used only when nothing came back and no section failed.
