@@ -179,7 +179,8 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
         Catch ex As Exception
-            schemaCapabilities?.Describe()
+            VelratoFailureDiagnostics.Capture(ex, "AccountCardsDashboard." & stageName,
+                If(schemaCapabilities?.Describe(), String.Empty), Nothing)
             Return New AccountCardsSectionResult With {
                 .Succeeded = False,
                 .Table = New DataTable,
@@ -589,6 +590,9 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
            multiCurrency <> CBool(TelvaBexModule.IsSysMultiCurr) OrElse
            permissionIdentity <> VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity() OrElse
            sourceCompany <> VelratoReadOnlyDataLoader.CaptureCompanySource() Then
+            If page.Rows.Columns.Contains("BalanceAccountID") Then
+                page.Rows.Columns.Remove("BalanceAccountID")
+            End If
             Return page
         End If
 
