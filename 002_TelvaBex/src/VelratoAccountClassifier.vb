@@ -311,7 +311,7 @@ Public NotInheritable Class VelratoAccountClassifier
                 ' anything else gives cash.
                 Return If(
                     StartsAnyWord(NormalizeText(accountName),
-                                  {"مصرف", "مصارف", "بنك", "بطاقه"}),
+                                  {"مصرف", "مصارف", "بنك", "بنوك", "بطاقه"}),
                     Bank, Cash)
             Case "TRADE_RECEIVABLES" : Return Receivable
             Case "INVENTORY" : Return Inventory
