@@ -1770,7 +1770,7 @@ Friend Class VelratoAccountEditorForm
         Using dialog As New SaveFileDialog With {
             .Filter = "مصنف إكسل (*.xlsx)|*.xlsx",
             .DefaultExt = "xlsx",
-            .FileName = Text & ".xlsx"
+            .FileName = String.Join("_", Text.Split(System.IO.Path.GetInvalidFileNameChars())) & ".xlsx"
         }
             If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
             If Not SameEditorContext() Then Return
