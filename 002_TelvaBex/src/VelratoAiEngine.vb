@@ -546,7 +546,7 @@ Public NotInheritable Class VelratoAiEngine
         Dim seenCalls As New HashSet(Of String)(StringComparer.Ordinal)
         Dim inTokens As Long = 0, outTokens As Long = 0, cost As Decimal = 0
         Dim representation = "", sqlText = ""
-        Dim retried = False, failClosed = False
+        Dim retried = False, failClosed = False, retryAt = -1
         Dim failure As SilaProcessResult = Nothing
         ' The rounds add 2 to the provider's tool-call limit. For example, MaxToolCalls 6 gives 8
         ' rounds, and round 8 is text-only.
@@ -638,12 +638,16 @@ Public NotInheritable Class VelratoAiEngine
                             If Not retried AndAlso Not lastCall Then
                                 retried = True
                                 partialWriter.Clear()
+                                retryAt = messages.Count
                                 messages.Add(assistant)
                                 messages.Add(UserNote(SilaAgentCommitments.ReminderText(validation)))
                                 Continue For
                             End If
                             reply = ledger.FailClosedReply(validation)
                             failClosed = True
+                            ' The rejected first try and its reminder leave the history too.
+                            If retryAt >= 0 Then messages.RemoveAt(retryAt) : messages.RemoveAt(retryAt)
+                            assistant = New JObject(New JProperty("role", "assistant"), New JProperty("content", New JArray(TextBlock(reply))))
                         End If
                     End If
                     messages.Add(assistant)
