@@ -107,9 +107,9 @@ Public NotInheritable Class VelratoBranchCloudDevice
             Throw New ArgumentException("device")
         End If
         SyncLock Gate
-            ' An unreadable file reads as an empty list here, so this write keeps only the grant
-            ' being saved.
-            Dim rows = ReadFileForWrite()
+            ' A missing file reads as an empty list here; an unreadable file throws, so this write
+            ' never drops other companies' grants.
+            Dim rows = If(IO.File.Exists(FilePath), ReadFile(), New List(Of VelratoBranchCloudDeviceData))
             rows.RemoveAll(Function(r) String.Equals(r.CompanyDatabase, data.CompanyDatabase.Trim(), StringComparison.OrdinalIgnoreCase))
             ' Stores a trimmed copy and leaves the caller's object unchanged.
             Dim row = data.Copy()
