@@ -596,8 +596,10 @@ Public NotInheritable Class VelratoBranchMachineStore
             If Not armed AndAlso targets.Count = 0 Then Return 0
             If targets.Count = 0 AndAlso Not Directory.Exists(main) Then Return 0
 
-            If armed AndAlso RetryAfter.ContainsKey(storeKey) AndAlso
-               RetryAfter(storeKey) > DateTime.UtcNow Then Return 0
+            SyncLock MirrorGate
+                If armed AndAlso RetryAfter.ContainsKey(storeKey) AndAlso
+                   RetryAfter(storeKey) > DateTime.UtcNow Then Return 0
+            End SyncLock
 
             ' Fast path, taken only when the store is provisioned, every mirror holds device.dat,
             ' the last full pass is under FullCheckHours old and the newest five documents match.
@@ -1112,6 +1114,7 @@ Public NotInheritable Class VelratoBranchMachineStore
         If previous.Length = 0 Then Return
         SyncLock MirrorGate
             If RetryAfter.ContainsKey(storeKey) AndAlso RetryAfter(storeKey) > DateTime.UtcNow Then Return
+            CleanKeys.Remove(storeKey)
         End SyncLock
         ForgetFullCheck(storeKey)
         EnsureMirror(storeKey)
