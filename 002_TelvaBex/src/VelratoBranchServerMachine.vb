@@ -376,9 +376,8 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
                 Throw New ArgumentException("installerFile")
             End If
             lines.Add("""" + plan.InstallerFile + """ " + BuildExpressInstallArguments(instance, saPassword, plan.WindowsAdministrator))
-            ' errorlevel 1 is true for any exit code of 1 or more, so every nonzero installer
-            ' result stops the script with 11.
-            lines.Add("if errorlevel 1 exit /b 11")
+            ' Any nonzero installer result, negative codes included, stops the script with 11.
+            lines.Add("if %errorlevel% neq 0 exit /b 11")
         End If
 
         ' معرّف النسخة (مثل MSSQL16.SILABRANCH) يُقرأ من السجل
@@ -469,7 +468,8 @@ Partial Public NotInheritable Class VelratoBranchServerMachine
             result.Message = PrepareFailureText(-1)
         Finally
             Try
-                If File.Exists(script) Then File.Delete(script)
+                ' After a timeout (-2) cmd may still be reading the script, so it is kept.
+                If result.ExitCode <> -2 AndAlso File.Exists(script) Then File.Delete(script)
                 ' The non-recursive delete removes the folder only when empty. Cleanup errors
                 ' are swallowed so the result is still returned.
                 If Directory.Exists(workDir) Then Directory.Delete(workDir, False)
