@@ -282,20 +282,23 @@ Public NotInheritable Class VelratoBranchService
     End Function
 
     Public Shared Function IsUsed(cs As String, branchId As Long) As Boolean
-        Using connection As New SqlConnection(cs) : connection.Open()
-            For Each table In TaggedTables
-                ' Tables without a BranchID column are skipped. Names come only from the fixed
-                ' TaggedTables list.
-                If Scalar(connection, Nothing, "SELECT CASE WHEN COL_LENGTH(N'dbo." & table & "',N'BranchID') IS NULL THEN 0 ELSE 1 END") = 0 Then Continue For
-                ' Any row counts, including rows that are themselves soft-deleted, because these
-                ' tables are queried without a Del filter.
-                If Scalar(connection, Nothing, "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo." & table & " WHERE BranchID=@id) THEN 1 ELSE 0 END",
-                          Param("@id", SqlDbType.BigInt, branchId)) = 1 Then Return True
-            Next
-            ' Only live user-branch links count here.
-            Return Scalar(connection, Nothing, "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblUserBranch WHERE BranchID=@id AND Del=0) THEN 1 ELSE 0 END",
-                          Param("@id", SqlDbType.BigInt, branchId)) = 1
-        End Using
+        Using connection As New SqlConnection(cs) : connection.Open() : Return IsUsedWithin(connection, Nothing, branchId) : End Using
+    End Function
+
+    ' HOLDLOCK keeps the checked ranges locked until the surrounding transaction ends.
+    Private Shared Function IsUsedWithin(connection As SqlConnection, tx As SqlTransaction, branchId As Long) As Boolean
+        For Each table In TaggedTables
+            ' Tables without a BranchID column are skipped. Names come only from the fixed
+            ' TaggedTables list.
+            If Scalar(connection, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo." & table & "',N'BranchID') IS NULL THEN 0 ELSE 1 END") = 0 Then Continue For
+            ' Any row counts, including rows that are themselves soft-deleted, because these
+            ' tables are queried without a Del filter.
+            If Scalar(connection, tx, "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo." & table & " WITH(HOLDLOCK) WHERE BranchID=@id) THEN 1 ELSE 0 END",
+                      Param("@id", SqlDbType.BigInt, branchId)) = 1 Then Return True
+        Next
+        ' Only live user-branch links count here.
+        Return Scalar(connection, tx, "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblUserBranch WITH(HOLDLOCK) WHERE BranchID=@id AND Del=0) THEN 1 ELSE 0 END",
+                      Param("@id", SqlDbType.BigInt, branchId)) = 1
     End Function
 
     Public Shared Sub DeleteBranch(cs As String, branchId As Long, user As Long)
@@ -307,14 +310,21 @@ Public NotInheritable Class VelratoBranchService
                 Throw New InvalidOperationException("الفرع الرئيسي لا يُحذف.")
             End If
         End Using
-        ' Main and usage checks run on separate connections, before the deleting transaction
-        ' starts.
+        ' Main and usage checks run first on separate connections, and again inside the
+        ' deleting transaction.
         If IsUsed(cs, branchId) Then
             Throw New InvalidOperationException("لا يمكن حذف فرع عليه مستندات أو مستخدمون أو دفاتر أو مخازن؛ فعّل «مخفي» بدل الحذف.")
         End If
         Using connection As New SqlConnection(cs)
             connection.Open()
             Using tx = connection.BeginTransaction(IsolationLevel.ReadCommitted)
+                If Scalar(connection, tx, "SELECT COUNT(*) FROM dbo.TblBranch WITH(UPDLOCK,HOLDLOCK) WHERE BranchID=@id AND Del=0 AND ISNULL(IsMainBranch,0)<>0",
+                          Param("@id", SqlDbType.BigInt, branchId)) > 0 Then
+                    Throw New InvalidOperationException("الفرع الرئيسي لا يُحذف.")
+                End If
+                If IsUsedWithin(connection, tx, branchId) Then
+                    Throw New InvalidOperationException("لا يمكن حذف فرع عليه مستندات أو مستخدمون أو دفاتر أو مخازن؛ فعّل «مخفي» بدل الحذف.")
+                End If
                 ' Zero rows means the branch is already deleted or never existed.
                 If Execute(connection, tx, "UPDATE dbo.TblBranch SET Del=1,DeleteUser=@user,DeleteDate=CONVERT(date,GETDATE()),DeleteTime=CONVERT(time(7),GETDATE()) WHERE BranchID=@id AND Del=0",
                            Param("@user", SqlDbType.BigInt, user), Param("@id", SqlDbType.BigInt, branchId)) = 0 Then
