@@ -39,6 +39,7 @@ Partial Public NotInheritable Class VelratoCanonicalTerms
         {"ثلاثه عشر", 13D},
         {"أربعة عشر", 14D},
         {"اربعة عشر", 14D},
+        {"اربعه عشر", 14D},
         {"خمسة عشر", 15D},
         {"خمسه عشر", 15D},
         {"ستة عشر", 16D},
@@ -138,16 +139,20 @@ Partial Public NotInheritable Class VelratoCanonicalTerms
         Dim bestIndex As Integer = Integer.MaxValue
         For Each keyword In keywords
             Dim index As Integer = cleanText.IndexOf(keyword, StringComparison.OrdinalIgnoreCase)
+            Dim sourceText As String = cleanText
+            Dim keywordLength As Integer = keyword.Length
             If index < 0 Then
                 Dim cleanSource As String = NormalizeArabic(cleanText).ToLowerInvariant()
                 Dim cleanKeyword As String = NormalizeArabic(keyword).ToLowerInvariant()
                 index = cleanSource.IndexOf(cleanKeyword, StringComparison.OrdinalIgnoreCase)
+                sourceText = NormalizeArabic(cleanText)
+                keywordLength = cleanKeyword.Length
             End If
             ' Keeps the keyword found earliest in the text. On equal positions the keyword listed
             ' first wins, because ">=" skips later ties.
             If index < 0 OrElse index >= bestIndex Then Continue For
-            Dim startIndex As Integer = Math.Min(cleanText.Length, index + keyword.Length)
-            bestValue = Regex.Replace(cleanText.Substring(startIndex).Trim().TrimStart(":"c, "،"c, "-"c), "\s+", " ").Trim()
+            Dim startIndex As Integer = Math.Min(sourceText.Length, index + keywordLength)
+            bestValue = Regex.Replace(sourceText.Substring(startIndex).Trim().TrimStart(":"c, "،"c, "-"c), "\s+", " ").Trim()
             bestIndex = index
         Next
 
