@@ -320,12 +320,21 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
         End If
     End Function
 
+    ' The print job that outlived its caller's wait, until it is seen to have ended.
+    Private Shared _stalledPrint As Thread
+
     ''' <summary>
     ''' _printGate serialises all print work. Each job runs on its own STA thread, and the
-    ''' caller waits at most 120 seconds.
+    ''' caller waits at most 120 seconds. A job still running then is kept as the stalled job,
+    ''' and the next job waits for it (again at most 120 seconds) instead of printing alongside.
     ''' </summary>
     Friend Shared Sub OnPrintThread(work As Action)
         SyncLock _printGate
+            If _stalledPrint IsNot Nothing AndAlso Not _stalledPrint.Join(TimeSpan.FromSeconds(120)) Then
+                Log("PRINT_TIMEOUT")
+                Throw New AgentFailure(500, "AGENT_PRINT_FAILED")
+            End If
+            _stalledPrint = Nothing
             Dim failure As Exception = Nothing
             Dim worker As New Thread(New ThreadStart(Sub()
                                                          Try
@@ -338,6 +347,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
             worker.Start()
             If Not worker.Join(TimeSpan.FromSeconds(120)) Then
                 Log("PRINT_TIMEOUT")
+                _stalledPrint = worker
                 Throw New AgentFailure(500, "AGENT_PRINT_FAILED")
             End If
             If failure IsNot Nothing Then
