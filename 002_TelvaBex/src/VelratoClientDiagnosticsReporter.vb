@@ -345,8 +345,16 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         Catch
             Return
         End Try
-        ImportPreviousDiagnostics()
-        TryFlushOutbox()
+        ' The same flag as QueueSend keeps this flush from running beside a sender thread.
+        While Threading.Interlocked.CompareExchange(_sendBusy, 1, 0) <> 0
+            Threading.Thread.Sleep(100)
+        End While
+        Try
+            ImportPreviousDiagnostics()
+            TryFlushOutbox()
+        Finally
+            Threading.Interlocked.Exchange(_sendBusy, 0)
+        End Try
         RunDailyInventory()
     End Sub
 
