@@ -451,7 +451,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
             Await CallAsync(HttpMethod.Delete, route, Nothing, cancellationToken).ConfigureAwait(False)
         Finally
             ' The memo is dropped even when the delete fails. The key-to-session link is kept.
-            Forget(sessionId)
+            Forget(RequireSessionId(sessionId).ToString(CultureInfo.InvariantCulture))
         End Try
     End Function
 
@@ -486,7 +486,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         End If
         ' The new key replaces the memo. The old key still maps to this session, so a
         ' rejection of it can refresh to the new one.
-        Remember(sessionId, key)
+        Remember(RequireSessionId(sessionId).ToString(CultureInfo.InvariantCulture), key)
         Return key
     End Function
 
