@@ -75,7 +75,7 @@ Partial Public Class SilaDataAccess
     End Function
 
     Private Function FlushBalanceSqlBatch(ByVal batch As System.Text.StringBuilder) As String
-        batch.AppendLine("IF LEN(@velratoBalanceErrors)>0 RAISERROR(N'%s',16,1,@velratoBalanceErrors);")
+        batch.AppendLine("IF LEN(@velratoBalanceErrors)>0 BEGIN DECLARE @velratoBalanceMessage nvarchar(2047)=LEFT(@velratoBalanceErrors,2047); RAISERROR(N'%s',16,1,@velratoBalanceMessage); END;")
         Return SqlCommand(batch.ToString(), False)
     End Function
 
@@ -129,7 +129,7 @@ Partial Public Class SilaDataAccess
         End If
         ' Every captured error is raised together at severity 16, after the last statement has had
         ' its chance to run.
-        batch.AppendLine("IF LEN(@velratoBalanceErrors)>0 RAISERROR(N'%s',16,1,@velratoBalanceErrors);")
+        batch.AppendLine("IF LEN(@velratoBalanceErrors)>0 BEGIN DECLARE @velratoBalanceMessage nvarchar(2047)=LEFT(@velratoBalanceErrors,2047); RAISERROR(N'%s',16,1,@velratoBalanceMessage); END;")
         If batch.Length > 65536 Then Throw New ArgumentException("Dependent SQL batch exceeds the guarded text limit.")
         Return SqlCommand(batch.ToString(), False)
     End Function
@@ -228,7 +228,12 @@ Partial Public Class SilaDataAccess
                             Catch
                                 ' Rollback runs before the exception propagates, so a failed
                                 ' mutation never leaves partial row changes behind.
-                                transaction.Rollback() : Throw
+                                Try
+                                    If transaction.Connection IsNot Nothing Then transaction.Rollback()
+                                Catch ex As InvalidOperationException
+                                    ' The transaction has already completed on the server.
+                                End Try
+                                Throw
                             Finally
                                 transaction.Dispose() : connection.Dispose()
                             End Try
