@@ -160,10 +160,10 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
                 pendingIdentity = Nothing
                 Dim now As VelratoDocumentClassificationIdentity = liveIdentity()
                 Dim sameRow As Boolean = stored IsNot Nothing AndAlso stored.SameDocument(now)
-                ' A new or absent document is not written here. Its pending mark is dropped only
-                ' while the picker still shows that row.
+                ' A new or absent document is not written here, and its pending mark is dropped
+                ' whichever row the picker now shows.
                 If stored Is Nothing OrElse stored.IsNew Then
-                    If sameRow Then editor.DropPending()
+                    editor.DropPending()
                     Exit Sub
                 End If
                 ' The write happens before the row comparison, so a level picked on a row that has
