@@ -178,6 +178,11 @@ Public NotInheritable Class VelratoDocumentEditState
             OrElse (key >= Keys.OemSemicolon AndAlso key <= Keys.OemBackslash)
     End Function
 
+    Private Shared Function IsCurrent(owner As Form, info As EditInfo) As Boolean
+        Dim current As EditInfo = Nothing
+        Return Infos.TryGetValue(owner, current) AndAlso current Is info
+    End Function
+
     Public Shared Sub Attach(owner As Form,
                              readOnlyState As Func(Of Boolean),
                              ParamArray watched As Control())
@@ -205,7 +210,7 @@ Public NotInheritable Class VelratoDocumentEditState
                 ' applying stops the reentry caused by setting ReadOnly below, which raises
                 ' PropertiesChanged again.
                 If applying OrElse Not lastLocked OrElse editor.IsDisposed _
-                   OrElse Not editeds.ContainsKey(editor) Then Return
+                   OrElse Not editeds.ContainsKey(editor) OrElse Not IsCurrent(owner, info) Then Return
                 If editor.Properties.ReadOnly Then Return
                 ' Something switched this editor to editable while locked, so unlock must restore
                 ' it as editable.
@@ -252,7 +257,7 @@ Public NotInheritable Class VelratoDocumentEditState
                                    ' Checks readOnlyState directly, so cell editing is refused
                                    ' even before the first reevaluate.
                                    AddHandler gv.ShowingEditor, Sub(se, ce)
-                                                                    If readOnlyState() Then
+                                                                    If IsCurrent(owner, info) AndAlso readOnlyState() Then
                                                                         ce.Cancel = True
                                                                         NotifyAttempt(owner)
                                                                     End If
@@ -272,7 +277,7 @@ Public NotInheritable Class VelratoDocumentEditState
 
         Dim reevaluate As Action =
             Sub()
-                If owner.IsDisposed Then Return
+                If owner.IsDisposed OrElse Not IsCurrent(owner, info) Then Return
                 Dim locked As Boolean = readOnlyState()
                 ' Acts only on a change; a second lock pass would overwrite the saved states with
                 ' True.
