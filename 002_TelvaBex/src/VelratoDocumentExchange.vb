@@ -331,7 +331,7 @@ Public NotInheritable Class VelratoDocumentExchange
             Dim lastColumn = info.Captions.Count - 1
             ' lastRow bounds the formatted and bordered range. Math.Max keeps that range at least
             ' one line deep when the document has no lines.
-            Dim lastRow = 6 + Math.Max(info.Rows.Count, 1)
+            Dim lastRow = 5 + Math.Max(info.Rows.Count, 1)
             With sheet.Range.FromLTRB(0, 0, lastColumn, lastRow)
                 .Font.Name = "Segoe UI"
                 .Font.Size = 11
