@@ -19,14 +19,14 @@ Partial Public Class FrmSheet
         If Not _numberingReady Then Return ""
         ' Mirrors CurrentNumbering and the preview for each grid row. An empty prefix gives an
         ' empty preview. A yearly book inserts the current year and "-". If its stored NumberYear
-        ' is not this year, the number restarts at 1. Padding of 0 or NULL means 5. A number
+        ' is before this year, the number restarts at 1. Padding of 0 or NULL means 5. A number
         ' longer than the padding is shown whole, not cut. For example, prefix INV, not yearly,
         ' NextNumber 42, padding 5 gives INV00042.
         Return ", CASE WHEN LEN(LTRIM(RTRIM(ISNULL(a.NumberPrefix,N''))))=0 THEN N'' " &
                "ELSE LTRIM(RTRIM(a.NumberPrefix)) + CASE WHEN ISNULL(a.NumberYearly,0)=1 THEN CAST(YEAR(GETDATE()) AS nvarchar(4)) + N'-' ELSE N'' END + " &
-               "CASE WHEN LEN(CAST(CASE WHEN ISNULL(a.NumberYearly,0)=1 AND ISNULL(a.NumberYear,YEAR(GETDATE()))<>YEAR(GETDATE()) THEN 1 ELSE ISNULL(a.NextNumber,1) END AS nvarchar(20)))>=ISNULL(NULLIF(a.NumberPadding,0),5) " &
-               "THEN CAST(CASE WHEN ISNULL(a.NumberYearly,0)=1 AND ISNULL(a.NumberYear,YEAR(GETDATE()))<>YEAR(GETDATE()) THEN 1 ELSE ISNULL(a.NextNumber,1) END AS nvarchar(20)) " &
-               "ELSE RIGHT(REPLICATE(N'0',12) + CAST(CASE WHEN ISNULL(a.NumberYearly,0)=1 AND ISNULL(a.NumberYear,YEAR(GETDATE()))<>YEAR(GETDATE()) THEN 1 ELSE ISNULL(a.NextNumber,1) END AS nvarchar(20)), ISNULL(NULLIF(a.NumberPadding,0),5)) END END AS NextPreview "
+               "CASE WHEN LEN(CAST(CASE WHEN ISNULL(a.NumberYearly,0)=1 AND ISNULL(a.NumberYear,YEAR(GETDATE()))<YEAR(GETDATE()) THEN 1 ELSE ISNULL(a.NextNumber,1) END AS nvarchar(20)))>=ISNULL(NULLIF(a.NumberPadding,0),5) " &
+               "THEN CAST(CASE WHEN ISNULL(a.NumberYearly,0)=1 AND ISNULL(a.NumberYear,YEAR(GETDATE()))<YEAR(GETDATE()) THEN 1 ELSE ISNULL(a.NextNumber,1) END AS nvarchar(20)) " &
+               "ELSE RIGHT(REPLICATE(N'0',12) + CAST(CASE WHEN ISNULL(a.NumberYearly,0)=1 AND ISNULL(a.NumberYear,YEAR(GETDATE()))<YEAR(GETDATE()) THEN 1 ELSE ISNULL(a.NextNumber,1) END AS nvarchar(20)), ISNULL(NULLIF(a.NumberPadding,0),5)) END END AS NextPreview "
     End Function
 
     Private Sub GridView1_CustomColumnDisplayText(sender As Object, e As CustomColumnDisplayTextEventArgs) Handles GridView1.CustomColumnDisplayText

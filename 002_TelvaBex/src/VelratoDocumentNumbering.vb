@@ -30,10 +30,10 @@ Public NotInheritable Class VelratoDocumentNumbering
     Private Const AllocateParameters As String = "N'@SheetID bigint, @Year int', @SheetID=@SheetID, @Year=@Year"
     Private Const AllocateUpdate As String =
         "DECLARE @r TABLE(Prefix nvarchar(30), Padding int, Yearly bit, YearNo int, Number bigint); " &
-        "UPDATE dbo.TblSheet SET NumberYear = CASE WHEN ISNULL(NumberYearly,0)=1 THEN @Year ELSE NumberYear END, " &
-        "NextNumber = CASE WHEN ISNULL(NumberYearly,0)=1 AND ISNULL(NumberYear,@Year)<>@Year THEN 2 ELSE ISNULL(NextNumber,1)+1 END " &
+        "UPDATE dbo.TblSheet SET NumberYear = CASE WHEN ISNULL(NumberYearly,0)=1 AND ISNULL(NumberYear,0)<@Year THEN @Year ELSE NumberYear END, " &
+        "NextNumber = CASE WHEN ISNULL(NumberYearly,0)=1 AND ISNULL(NumberYear,@Year)<@Year THEN 2 ELSE ISNULL(NextNumber,1)+1 END " &
         "OUTPUT inserted.NumberPrefix, inserted.NumberPadding, inserted.NumberYearly, inserted.NumberYear, " &
-        "CASE WHEN ISNULL(deleted.NumberYearly,0)=1 AND ISNULL(deleted.NumberYear,@Year)<>@Year THEN 1 ELSE ISNULL(deleted.NextNumber,1) END INTO @r " &
+        "CASE WHEN ISNULL(deleted.NumberYearly,0)=1 AND ISNULL(deleted.NumberYear,@Year)<@Year THEN 1 ELSE ISNULL(deleted.NextNumber,1) END INTO @r " &
         "WHERE SheetID=@SheetID AND LEN(LTRIM(RTRIM(ISNULL(NumberPrefix,N''''))))>0"
     ''' <summary>
     ''' The column checks come first, and the statements that use the columns run through
@@ -157,7 +157,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         Using command As New SqlClient.SqlCommand(AllocateSql, connection, transaction)
             command.Parameters.Add("@SheetID", SqlDbType.BigInt).Value = sheetId
             ' The year comes from the document date, or today when none is given. The yearly
-            ' reset fires whenever it differs from the stored year.
+            ' reset fires only when it is later than the stored year.
             command.Parameters.Add("@Year", SqlDbType.Int).Value = If(documentDate.HasValue, documentDate.Value.Year, Date.Today.Year)
             Using reader As SqlClient.SqlDataReader = command.ExecuteReader()
                 If Not reader.Read() Then Return Nothing
@@ -563,7 +563,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         If settings Is Nothing OrElse Not settings.Enabled Then Return ""
         ' Mirrors the reset rule of AllocateUpdate, but uses today's year instead of a
         ' document date.
-        Dim year = Date.Today.Year, nextValue = If(settings.Yearly AndAlso settings.Year <> year, 1L, Math.Max(settings.NextNumber, 1L))
+        Dim year = Date.Today.Year, nextValue = If(settings.Yearly AndAlso settings.Year < year, 1L, Math.Max(settings.NextNumber, 1L))
         Return FormatNumber(settings.Prefix, settings.Padding, settings.Yearly, year, nextValue)
     End Function
 
@@ -796,14 +796,14 @@ Public NotInheritable Class VelratoDocumentNumbering
 
         Dim query =
             "SELECT a.SheetID, a.SheetName, a.DocumentType, " & branchField & " " &
-            "FROM dbo.TblSheet a WHERE a.Del<>1 AND LEN(LTRIM(RTRIM(ISNULL(a.NumberPrefix,N''))))=0 " &
+            "FROM dbo.TblSheet a WHERE ISNULL(a.Del,0)<>1 AND LEN(LTRIM(RTRIM(ISNULL(a.NumberPrefix,N''))))=0 " &
             "ORDER BY a.DocumentType, a.SheetID"
 
         ' Prefixes already in use must not be suggested again.
         Dim takenPrefixes As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         ' Only live sheets reserve their prefix. A deleted sheet's prefix can be suggested
         ' again.
-        Using command As New SqlClient.SqlCommand("SELECT NumberPrefix FROM dbo.TblSheet WHERE Del<>1 AND LEN(LTRIM(RTRIM(ISNULL(NumberPrefix,N''))))>0", connection, transaction)
+        Using command As New SqlClient.SqlCommand("SELECT NumberPrefix FROM dbo.TblSheet WHERE ISNULL(Del,0)<>1 AND LEN(LTRIM(RTRIM(ISNULL(NumberPrefix,N''))))>0", connection, transaction)
             Using reader As SqlClient.SqlDataReader = command.ExecuteReader()
                 Do While reader.Read()
                     takenPrefixes.Add(Convert.ToString(reader.GetValue(0), CultureInfo.InvariantCulture).Trim())
