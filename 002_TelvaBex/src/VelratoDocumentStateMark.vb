@@ -257,6 +257,7 @@ Public NotInheritable Class VelratoDocumentStateMark
         ' the carriers for as long as those live.
         AddHandler info.Badge.Click, Sub() ActivateCarrier(info)
         AddHandler target.Paint, Sub(sender, e) PaintMark(info, e)
+        AddHandler form.Disposed, Sub() info.Tip.Dispose()
 
         For Each carrier In carrierList
             AddHandler carrier.VisibleChanged, Sub() Refresh(info)
