@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoFatoraOrderPathSchema
         "BEGIN" & vbCrLf &
         " IF EXISTS(SELECT 1 FROM dbo.TblFatoraOrderPathHistory) THROW 51021, N'لا يمكن إصلاح وقت أرشيف مسار الطلب تلقائياً مع وجود سجلات', 1;" & vbCrLf &
         " ALTER TABLE dbo.TblFatoraOrderPathHistory ADD ChangedAt datetime2(7) NOT NULL CONSTRAINT DF_TblFatoraOrderPathHistory_ChangedAt DEFAULT(SYSDATETIME()) WITH VALUES;" & vbCrLf &
-        "END;" & vbCrLf &
+        "END" & vbCrLf &
         "ELSE IF NOT EXISTS(SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblFatoraOrderPathHistory') AND name=N'ChangedAt' AND system_type_id=42 AND is_nullable=0)" & vbCrLf &
         "BEGIN" & vbCrLf &
         " IF NOT EXISTS(SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo.TblFatoraOrderPathHistory') AND name=N'ChangedAt' AND system_type_id IN(42,58,61)) THROW 51022, N'نوع وقت أرشيف مسار الطلب غير متوافق', 1;" & vbCrLf &
