@@ -64,7 +64,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
             If rows.ContainsKey(SilaFinalAccountsRead.OpeningInventoryBooked) Then
                 Dim openingBooked = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OpeningInventoryBooked, "Almakhzon"), "n3")
                 Dim openingDocs = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OpeningInventoryDocs, "Almakhzon"), "n3")
-                openGoodInv += If(openingBooked <> 0, openingBooked, openingDocs)
+                openGoodInv = _OBJ.ToDec(_OBJ.ToDec(openGoodInv, Nothing) + If(_OBJ.ToDec(openingBooked, Nothing) <> 0, _OBJ.ToDec(openingBooked, Nothing), _OBJ.ToDec(openingDocs, Nothing)), "n3")
             End If
             ' Last fallback for the filtered case: if every earlier source gave zero, the
             ' opening inventory comes from the journal "ma" value.
@@ -113,7 +113,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
 
         Next
 
-        If includeInventory Then AddFinalNumberRow(dtMotajara, "Motajara", {999999999, "", "", _OBJ.ToDec(endGoodInv, "n3"), "مخزون أخر المدة"}, DBNull.Value, endGoodInv) : TotalDa += endGoodInv
+        If includeInventory Then AddFinalNumberRow(dtMotajara, "Motajara", {999999999, "", "", _OBJ.ToDec(endGoodInv, "n3"), "مخزون أخر المدة"}, DBNull.Value, _OBJ.ToDec(endGoodInv, Nothing)) : TotalDa += endGoodInv
 
         ' The sort runs over the String display columns, so rows are ordered by text, not by
         ' amount. ToTable returns a new table, and rows added afterwards stay at the end.
@@ -212,7 +212,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         ' Closing inventory appears as a debit-side asset here, matching the credit it
         ' received in the trading table.
         If includeInventory Then
-            AddFinalNumberRow(dtMezania, "Mezania", {999999999, _OBJ.ToDec(endGoodInv, "n3"), "مخزون أخر المدة", "", ""}, endGoodInv, DBNull.Value)
+            AddFinalNumberRow(dtMezania, "Mezania", {999999999, _OBJ.ToDec(endGoodInv, "n3"), "مخزون أخر المدة", "", ""}, _OBJ.ToDec(endGoodInv, Nothing), DBNull.Value)
             modarateMa += endGoodInv
         End If
         Dim stashgeel As Object
