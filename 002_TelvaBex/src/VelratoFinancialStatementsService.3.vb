@@ -86,7 +86,8 @@ Partial Public NotInheritable Class SilaFinancialStatementsService
                   "WHERE ISNULL(m.Del,0)<>1 AND m.MovementCode IN ('PROFIT_TRANSFER','OCI_TRANSFER') " & ActiveJournalFilter("q", "n") & transferBranchFilter
         Dim rows = ExecuteAccountingTable(connectionString, sql, If(transferParameters Is Nothing, Nothing, transferParameters.ToArray()))
         For Each row As DataRow In rows.Rows
-            ResolveMap(SafeLong(row("TreeID")), accounts, mappings, resolvedCache)
+            Dim resolved = ResolveMap(SafeLong(row("TreeID")), accounts, mappings, resolvedCache)
+            If resolved.EquityComponentCode = "" Then Continue For
             Dim amount = SafeDecimal(row("da")) - SafeDecimal(row("ma"))
             Dim period As String = Nothing
             Dim documentDate = SafeDate(row("DocumentDate"))
