@@ -712,6 +712,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' The default note keeps the stored document number.
         Dim qaidNote = If(plan.Note = "", plan.SheetName & " رقم: " & Txt(header("DocumentNo")), plan.Note)
         Run(c, tx, "UPDATE dbo.TblQaidNo SET DocumentDate=@d,QaidNote=@note,EditUser=@u,EditDate=@ed,EditTime=@et WHERE QaidID=@q", "@d", plan.DocumentDate, "@note", qaidNote, "@u", userNo, "@ed", nowDate.Date, "@et", nowTime, "@q", qaidId)
+        If ColumnExists(c, tx, "TblQaidNo", "QaidDate") Then Run(c, tx, "UPDATE dbo.TblQaidNo SET QaidDate=@d WHERE QaidID=@q", "@d", plan.DocumentDate, "@q", qaidId)
         If ColumnExists(c, tx, "TblQaidNo", "BranchID") Then
             Run(c, tx, "UPDATE dbo.TblQaidNo SET BranchID=NULLIF(@b,0) WHERE QaidID=@q", "@b", Math.Max(0, draft.BranchID), "@q", qaidId)
         End If
