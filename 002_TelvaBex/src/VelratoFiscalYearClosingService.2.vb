@@ -307,7 +307,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
 
     ''' <summary>
     ''' Posts a new journal built from the non-deleted lines of the given journal. Amounts are
-    ''' read as debit minus credit, and the journal is dated today, not the closed year's end.
+    ''' read as credit minus debit, and the journal is dated today, not the closed year's end.
     ''' </summary>
     Private Shared Function ReverseJournal(
                 connection As SqlConnection,
