@@ -107,7 +107,6 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     End Sub
 
     Private Shared Sub SetDatabaseUpdateability(ByVal connectionString As String, ByVal databaseName As String, ByVal makeReadOnly As Boolean)
-        If makeReadOnly Then Return
         Using cn As New SqlConnection(BuildMasterConnectionString(connectionString))
             cn.Open()
             ' The name is validated before quoting; ROLLBACK IMMEDIATE rolls back other sessions'
