@@ -69,7 +69,7 @@ Public NotInheritable Class VelratoGridFillWidthHelper
         End If
 
         ' Example: ClientSize 820 with a 30-wide indicator gives 820 - 30 - 2 = 788.
-        Return Math.Max(0, view.GridControl.ClientSize.Width - If(view.OptionsView.ShowIndicator, view.IndicatorWidth, 0) - 2)
+        Return Math.Max(0, view.GridControl.ClientSize.Width - If(view.OptionsView.ShowIndicator, Math.Max(0, view.IndicatorWidth), 0) - 2)
     End Function
 
 End Class
