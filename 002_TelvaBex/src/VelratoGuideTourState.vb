@@ -233,7 +233,7 @@ Friend NotInheritable Class VelratoGuideTourState
                     ' Without a bound data source the tile state is unreadable.
                     If tile Is Nothing OrElse tile.GridControl Is Nothing OrElse tile.GridControl.DataSource Is Nothing Then Return False
                     Dim rows As New List(Of Integer)()
-                    For i = 0 To tile.DataRowCount - 1
+                    For i = 0 To tile.RowCount - 1
                         Dim handle = tile.GetVisibleRowHandle(i)
                         ' Negative handles are skipped. Cell values are compared as
                         ' invariant-culture strings against Key. Two or more matching rows make
