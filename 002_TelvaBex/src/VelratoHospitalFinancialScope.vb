@@ -187,7 +187,7 @@ Public NotInheritable Class VelratoHospitalFinancialScope
                 End Using
                 ' 1 becomes 0; 0, NULL or any other value becomes 1.
                 Dim nextState As Integer = If(currentState = 1, 0, 1)
-                Using uq = New SqlCommand("UPDATE TblQaidNo SET QaidDon=@new WHERE QaidID=@q AND ISNULL(DocumentType,-1)=@dt AND ISNULL(DocumentID,-1)=@doc", connection, tx)
+                Using uq = New SqlCommand("UPDATE TblQaidNo SET QaidDon=@new WHERE QaidID=@q AND ISNULL(DocumentType,0)=@dt AND ISNULL(DocumentID,0)=@doc", connection, tx)
                     uq.Parameters.AddWithValue("@new", nextState)
                     uq.Parameters.AddWithValue("@q", qaidID)
                     uq.Parameters.AddWithValue("@dt", documentType)
@@ -369,7 +369,7 @@ Public NotInheritable Class VelratoHospitalFinancialScope
                 ' The IN list is never empty here, because an empty sheet set already returned
                 ' above. Its values are Long numbers formatted with the invariant culture.
                 Using sweepCmd = New SqlCommand("UPDATE TblQaidNo SET QaidDon=1 " &
-                                                "WHERE ISNULL(QaidDon,0)<>1 AND (ISNULL(DocumentID,0)<=0 OR DocumentType NOT IN (" & String.Join(",", hospitalSheetsText.ToArray()) & "))", connection, tx)
+                                                "WHERE ISNULL(QaidDon,0)<>1 AND (ISNULL(DocumentID,0)<=0 OR ISNULL(DocumentType,0) NOT IN (" & String.Join(",", hospitalSheetsText.ToArray()) & "))", connection, tx)
                     corrected += sweepCmd.ExecuteNonQuery()
                 End Using
                 For start As Integer = 0 To removable.Count - 1 Step 400
