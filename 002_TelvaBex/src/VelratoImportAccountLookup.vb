@@ -450,7 +450,7 @@ Public NotInheritable Class VelratoImportAccountLookup
                Not VelratoTreeImportProfile.NumberExists(connection, transaction, typedNum) Then
                 number = New SilaTreeNumbering.Result() With {
                     .TreeNum = typedNum,
-                    .TreeNumDoted = parent.TreeNum + "-" + typedNum.Substring(parent.TreeNum.Length)
+                    .TreeNumDoted = If(parent.TreeNum = "", typedNum, parent.TreeNum + "-" + typedNum.Substring(parent.TreeNum.Length))
                 }
             Else
                 number = VelratoTreeImportProfile.NextNumberFor(connection, transaction, parent.TreeID, parent.TreeNum, context.TreeNumberingMode)
