@@ -19,7 +19,7 @@ Public NotInheritable Class VelratoInventoryCountCalculator
             Throw New ArgumentOutOfRangeException(NameOf(physicalQuantity), "كمية الجرد الفعلية لا يمكن أن تكون سالبة.")
         End If
 
-        If unitFactor <= 0D Then
+        If RoundQuantity(unitFactor) <= 0D Then
             Throw New ArgumentOutOfRangeException(NameOf(unitFactor), "معامل تحويل الوحدة يجب أن يكون أكبر من صفر.")
         End If
 
