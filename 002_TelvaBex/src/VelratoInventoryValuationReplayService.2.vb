@@ -106,12 +106,12 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                         Dim staticRow As DataTable = Query(con, tx, "SELECT TOP(1) ISNULL(TreeID_CostSale,0) AS TreeID_CostSale FROM dbo.TblTreeStatic")
                         If staticRow.Rows.Count = 1 Then costTree = L(staticRow.Rows(0), "TreeID_CostSale")
                     End If
-                    Dim costByTree As List(Of DataRow) = legs.Rows.Cast(Of DataRow)().Where(Function(r) L(r, costField) <> 0 AndAlso L(r, "TreeID") = costTree).ToList()
+                    Dim costByTree As List(Of DataRow) = legs.Rows.Cast(Of DataRow)().Where(Function(r) N(r, costField) <> 0D AndAlso L(r, "TreeID") = costTree).ToList()
                     Dim storeTrees As New HashSet(Of Long)(Query(con, tx, "SELECT DISTINCT StoreTreeID FROM dbo.TblStore").Rows.Cast(Of DataRow)().Select(Function(r) L(r, "StoreTreeID")))
-                    Dim stockByTree As List(Of DataRow) = legs.Rows.Cast(Of DataRow)().Where(Function(r) L(r, otherCostField) <> 0 AndAlso storeTrees.Contains(L(r, "TreeID"))).ToList()
+                    Dim stockByTree As List(Of DataRow) = legs.Rows.Cast(Of DataRow)().Where(Function(r) N(r, otherCostField) <> 0D AndAlso storeTrees.Contains(L(r, "TreeID"))).ToList()
                     ' With no cost or stock amounts at all and perpetual inventory off, the
                     ' journal has nothing to revalue.
-                    If costByTree.Count = 0 AndAlso stockByTree.Count = 0 AndAlso Not legs.Rows.Cast(Of DataRow)().Any(Function(r) L(r, costField) <> 0 OrElse L(r, otherCostField) <> 0) AndAlso Not PerpetualInventoryWithin(con, tx) Then
+                    If costByTree.Count = 0 AndAlso stockByTree.Count = 0 AndAlso Not legs.Rows.Cast(Of DataRow)().Any(Function(r) N(r, costField) <> 0D OrElse N(r, otherCostField) <> 0D) AndAlso Not PerpetualInventoryWithin(con, tx) Then
                         plan.Legs = New DataTable()
                         Return
                     End If
@@ -122,8 +122,8 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                     If plan.OldCost <= 0D OrElse costByTree.Count <> 1 OrElse Money(stockByTree.Sum(Function(r) N(r, otherCostField))) <> plan.OldCost Then
                         Dim costFromTreeCost As Long = If(entry.Columns.Contains("TreeCostID"), L(entry.Rows(0), "TreeCostID"), 0L)
                         Dim isStoreLeg = Function(r As DataRow) storeTrees.Contains(L(r, "TreeID"))
-                        costByTree = legs.Rows.Cast(Of DataRow)().Where(Function(r) L(r, costField) <> 0 AndAlso L(r, "TreeID") = costFromTreeCost).ToList()
-                        stockByTree = legs.Rows.Cast(Of DataRow)().Where(Function(r) L(r, otherCostField) <> 0 AndAlso L(r, "TreeID") <> costFromTreeCost AndAlso Not isStoreLeg(r)).ToList()
+                        costByTree = legs.Rows.Cast(Of DataRow)().Where(Function(r) N(r, costField) <> 0D AndAlso L(r, "TreeID") = costFromTreeCost).ToList()
+                        stockByTree = legs.Rows.Cast(Of DataRow)().Where(Function(r) N(r, otherCostField) <> 0D AndAlso L(r, "TreeID") <> costFromTreeCost AndAlso Not isStoreLeg(r)).ToList()
                         If costByTree.Count <> 1 OrElse Not stockByTree.Any() OrElse Money(stockByTree.Sum(Function(r) N(r, otherCostField))) <> Money(N(costByTree(0), costField)) Then
                             Dim hasMixedStockLines As Boolean = legs.Rows.Count > 0 AndAlso costTree > 0 AndAlso Not legs.Rows.Cast(Of DataRow)().Any(Function(r) L(r, "TreeID") = costTree)
                             If hasMixedStockLines AndAlso SheetWritesNoCostLegs(con, tx, plan.Sheet) Then
