@@ -371,6 +371,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Sub
 
     Public Shared Sub SaveAllocationInputs(connectionString As String, invoice As Long, sheet As Long, inputs As IDictionary(Of Long, VelratoInvoiceExpenseAllocationInput))
+        SilaBranchMode.RequireCompanionWrite(SilaBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Using tx = con.BeginTransaction(IsolationLevel.Serializable)
