@@ -137,6 +137,9 @@ Public NotInheritable Class VelratoInvoiceSidePanelPreferences
     ' every write.
     Private Shared ReadOnly DbValues As New ConcurrentDictionary(Of String, Boolean)(StringComparer.Ordinal)
 
+    ' Serializes the background saves so they reach the database in order.
+    Private Shared ReadOnly SaveLock As New Object()
+
     ' One warm-up per connection string + user per process life.
     Private Shared ReadOnly DbWarmed As New ConcurrentDictionary(Of String, Boolean)(StringComparer.Ordinal)
 
@@ -222,15 +225,22 @@ Public NotInheritable Class VelratoInvoiceSidePanelPreferences
     Public Shared Sub WriteFold(connectionString As String, userNo As Long, sheet As Long, localKey As String, folded As Boolean)
         ' The cache is updated synchronously first, so a read right after this sees the new
         ' value before the database save completes.
-        DbValues(DbKey(connectionString, userNo, sheet)) = folded
+        Dim cacheKey = DbKey(connectionString, userNo, sheet)
+        DbValues(cacheKey) = folded
 
         ' The save runs on a pool thread and its errors are dropped. The cache and the local
         ' blob still hold the value.
         Threading.Tasks.Task.Run(Sub()
                                      Try
-                                         VelratoUserScreenOptionService.Save(connectionString, userNo, FoldScreenKey,
-                                                                          FoldOptionPrefix & sheet.ToString(CultureInfo.InvariantCulture),
-                                                                          If(folded, "1", "0"))
+                                         SyncLock SaveLock
+                                             ' The latest cached value is saved, so the last save to run
+                                             ' always writes the newest state.
+                                             Dim current As Boolean
+                                             If Not DbValues.TryGetValue(cacheKey, current) Then current = folded
+                                             VelratoUserScreenOptionService.Save(connectionString, userNo, FoldScreenKey,
+                                                                              FoldOptionPrefix & sheet.ToString(CultureInfo.InvariantCulture),
+                                                                              If(current, "1", "0"))
+                                         End SyncLock
                                      Catch
                                          ' Ignore database failures.
                                      End Try
