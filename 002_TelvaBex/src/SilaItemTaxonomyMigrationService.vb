@@ -526,6 +526,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
 
     Private Shared Function Scalar(connection As SqlConnection, transaction As SqlTransaction, sql As String, ParamArray parameters() As SqlParameter) As Object
         Using command As New SqlCommand(sql, connection, transaction)
+            command.CommandTimeout = 120
             If parameters IsNot Nothing Then command.Parameters.AddRange(parameters)
             Return command.ExecuteScalar()
         End Using

@@ -523,6 +523,7 @@ Public NotInheritable Class VelratoItemCategoryNumericCodeMigrationService
 
     Private Shared Sub AcquireLock(connection As SqlConnection, transaction As SqlTransaction)
         Using command As New SqlCommand("DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@Resource,@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=60000; SELECT @r;", connection, transaction)
+            command.CommandTimeout = 0
             command.Parameters.Add("@Resource", SqlDbType.NVarChar, 255).Value = MigrationLockResource
             If Convert.ToInt32(command.ExecuteScalar(), CultureInfo.InvariantCulture) < 0 Then Throw New InvalidOperationException("ITEM_CATEGORY_NUMERIC_CODE_MIGRATION_LOCK_FAILED")
         End Using
