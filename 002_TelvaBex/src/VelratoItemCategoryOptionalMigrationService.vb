@@ -245,7 +245,7 @@ Public NotInheritable Class VelratoItemCategoryOptionalMigrationService
 
     ''' <summary>
     ''' Removes the single undeleted system root with the legacy ungrouped name. No such root:
-    ''' no-op. More than one: throws. Each undeleted child either becomes a root or is merged into
+    ''' no-op. More than one: throws. Each child, deleted or not, either becomes a root or is merged into
     ''' an existing root with the same name.
     ''' </summary>
     Private Shared Sub RemoveLegacyUngroupedRoot(
@@ -280,11 +280,11 @@ Public NotInheritable Class VelratoItemCategoryOptionalMigrationService
                 "ITEM_CATEGORY_OPTIONAL_LEGACY_UNGROUPED_ROOT_REFERENCED")
         End If
 
-        ' Children marked Del=1 are not selected and are neither moved nor merged.
+        ' Children marked Del=1 are selected too, so no child keeps a reference to the root.
         Dim children As New DataTable()
         Using command As New SqlCommand(
             "SELECT CategoryID,CategoryName FROM dbo.TblItemCategory " &
-            "WHERE ParentCategoryID=@RootID AND Del=0 ORDER BY CategoryID",
+            "WHERE ParentCategoryID=@RootID ORDER BY CategoryID",
             connection, transaction)
             command.Parameters.Add("@RootID", SqlDbType.BigInt).Value = rootID
             Using adapter As New SqlDataAdapter(command)
@@ -1106,6 +1106,7 @@ Public NotInheritable Class VelratoItemCategoryOptionalMigrationService
             "@Resource=@Resource,@LockMode=N'Exclusive',@LockOwner=N'Transaction'," &
             "@LockTimeout=60000; SELECT @r;",
             connection, transaction)
+            command.CommandTimeout = 120
             command.Parameters.Add("@Resource", SqlDbType.NVarChar, 255).Value =
                 MigrationLockResource
             ' sp_getapplock returns 0 or 1 when granted and a negative value on timeout after
