@@ -113,7 +113,11 @@ Public NotInheritable Class VelratoItemCreationService
         values("Del") = 0
         ' Throws ITEM_UPDATE_ROW_NOT_FOUND unless exactly one row changes, and UpdateItem turns
         ' that into the generic update failure.
-        UpdateRow(connection, transaction, "TblItem", values, "ItemID", request.ItemID)
+        Try
+            UpdateRow(connection, transaction, "TblItem", values, "ItemID", request.ItemID)
+        Catch ex As SqlException When ex.Number = 2601 OrElse ex.Number = 2627
+            Return UpdateFailure("كود الصنف مستخدم مسبقاً.", ex.Message)
+        End Try
         ' The hook runs inside the open transaction, before commit. If it throws, the whole update
         ' is rolled back.
         If request.BeforeCommit IsNot Nothing Then request.BeforeCommit.Invoke(connection, transaction, request.ItemID)
@@ -609,8 +613,8 @@ Public NotInheritable Class VelratoItemCreationService
     Private Shared Function MapUpdateFailure(ByVal ex As Exception) As VelratoItemUpdateResult
         Dim sqlException As SqlException = TryCast(ex, SqlException)
         If sqlException IsNot Nothing AndAlso (sqlException.Number = 2601 OrElse sqlException.Number = 2627) Then
-            ' On update, every unique-key violation is reported as a group or classification name
-            ' already in use.
+            ' On update, a unique-key violation outside the item row write is reported as a group
+            ' or classification name already in use.
             Return UpdateFailure("اسم المجموعة أو التصنيف مستخدم مسبقاً.", ex.Message)
         End If
 
