@@ -246,6 +246,9 @@ Friend NotInheritable Class VelratoItemImageViewLoader
             ' Results are dropped if the data source changed while the read was pending.
             If Not disposed AndAlso Not ViewUnavailable() AndAlso version = dataVersion Then
                 If table IsNot Nothing Then
+                    ' Exceeding 500 entries drops the whole cache rather than evicting single
+                    ' entries; it is emptied before a batch that would pass the limit is stored.
+                    If imageCache.Count + table.Rows.Count > CacheLimit Then imageCache.Clear()
                     For Each row As DataRow In table.Rows
                         If table.Columns.Contains("ItemID") Then
                             Dim itemID As Long = TelvaBexModule.OBJ.ToDec(row("ItemID"))
@@ -255,9 +258,6 @@ Friend NotInheritable Class VelratoItemImageViewLoader
                             inFlightIDs.Remove(itemID)
                         End If
                     Next
-                    ' Exceeding 500 entries drops the whole cache rather than evicting single
-                    ' entries.
-                    If imageCache.Count > CacheLimit Then imageCache.Clear()
                 Else
                     ' After a failed read, every in-flight id is released so the visible rows can
                     ' be requested again.
