@@ -317,7 +317,7 @@ WHERE m.object_id=OBJECT_ID(N'dbo.ViewFatora');")
         End If
         ' A TblItem wildcard would expand to the legacy columns, so it is rejected rather than
         ' frozen.
-        If Regex.IsMatch(body, "(?i)(?:\[" & Regex.Escape(itemAlias) & "\]|" & Regex.Escape(itemAlias) & ")\s*\.\s*\*") Then
+        If Regex.IsMatch(body, "(?i)(?<![A-Za-z0-9_])(?:\[" & Regex.Escape(itemAlias) & "\]|" & Regex.Escape(itemAlias) & ")\s*\.\s*\*") Then
             Throw New InvalidOperationException("VIEWFATORA_REWRITE_UNSUPPORTED_TBLITEM_STAR")
         End If
 

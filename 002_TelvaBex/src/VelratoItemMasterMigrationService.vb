@@ -293,7 +293,7 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
         End If
         ' The lookahead stops a prefix match: alias "i" with column "ItemGroup" matches
         ' "i.ItemGroup" or "[i] . [ItemGroup]" but not "i.ItemGroupId".
-        Return "(?i)" & qualifierPattern & "\s*\.\s*(?:\[" & columnPattern & "\]|" & columnPattern & ")(?![A-Za-z0-9_])"
+        Return "(?i)(?<![A-Za-z0-9_])" & qualifierPattern & "\s*\.\s*(?:\[" & columnPattern & "\]|" & columnPattern & ")(?![A-Za-z0-9_])"
     End Function
 
     Private Shared Function StripIdentifierBrackets(value As String) As String
