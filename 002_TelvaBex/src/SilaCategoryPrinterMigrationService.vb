@@ -125,7 +125,8 @@ Public NotInheritable Class SilaCategoryPrinterMigrationService
             Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
         End If
         Dim readiness = ReadinessFailure(connection, transaction)
-        If readiness <> "" Then Throw New InvalidOperationException(readiness)
+        ' An outdated printer view layout is what the rebuild replaces, so it does not block it.
+        If readiness <> "" AndAlso Not readiness.StartsWith("ITEM_SCHEMA_VIEW_CONTRACT_INVALID: ", StringComparison.Ordinal) Then Throw New InvalidOperationException(readiness)
         EnsurePrinterColumns(connection, transaction)
         ReplaceView(connection, transaction, EffectivePrinterViewName, EffectivePrinterViewBody)
         ' Inserted only once, so a repeat run after drift keeps the existing row. BackupPath is

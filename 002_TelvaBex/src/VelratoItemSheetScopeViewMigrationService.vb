@@ -114,7 +114,8 @@ Public NotInheritable Class VelratoItemSheetScopeViewMigrationService
         If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
 
         Dim failure As String = ReadinessFailure(connection, transaction)
-        If failure <> "" Then Throw New InvalidOperationException(failure)
+        ' An outdated sheet view layout is what the rebuild replaces, so it does not block it.
+        If failure <> "" AndAlso Not failure.StartsWith("ITEM_SCHEMA_VIEW_CONTRACT_INVALID: ", StringComparison.Ordinal) Then Throw New InvalidOperationException(failure)
         ReplaceView(connection, transaction, SheetDefinitionsViewName, SheetDefinitionsViewBody)
         ReplaceView(connection, transaction, SheetScopeViewName, SheetScopeViewBody)
         ' The marker row is written only once, so a rerun after the views were dropped rebuilds

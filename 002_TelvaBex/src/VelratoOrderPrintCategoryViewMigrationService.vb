@@ -79,7 +79,8 @@ Public NotInheritable Class VelratoOrderPrintCategoryViewMigrationService
         ' twice.
         If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Skipped}
         Dim failure As String = ReadinessFailure(connection, transaction)
-        If failure <> "" Then Throw New InvalidOperationException(failure)
+        ' An outdated print group view layout is what the rebuild replaces, so it does not block it.
+        If failure <> "" AndAlso Not failure.StartsWith("ITEM_SCHEMA_VIEW_CONTRACT_INVALID: ", StringComparison.Ordinal) Then Throw New InvalidOperationException(failure)
         ReplaceView(connection, transaction, PrintGroupViewName, PrintGroupViewBody)
         ' The marker is inserted only when absent. A rerun that only repairs a drifted view adds
         ' no second row for the same key.
