@@ -806,6 +806,8 @@ Public NotInheritable Class VelratoJournalEntryService
                       "FROM TblTree a WITH (NOLOCK) " &
                       "LEFT JOIN ViewTree v WITH (NOLOCK) ON v.TreeID=a.TreeID " &
                       "WHERE " & aDeletePredicate & " AND a.TreeID=@tree_id"
+            Dim visibilityCondition = SilaPermissionService.BuildCurrentTreeVisibilityCondition("a", logContext)
+            If visibilityCondition <> "" Then sql &= " AND " & visibilityCondition
             Using cmd As New SqlCommand(sql, con)
                 cmd.Parameters.Add(New SqlParameter("@tree_id", SqlDbType.Int) With {.Value = treeId})
                 Using dr = cmd.ExecuteReader()
@@ -920,6 +922,12 @@ Public NotInheritable Class VelratoJournalEntryService
                 Try
                     Dim tableName = SafeSqlTableName(draft.SheetTblNoName)
                     If Not IsSafeJournalNoTable(tableName) Then Throw New Exception("جدول أرقام القيود غير صالح.")
+
+                    ' Same sheet numbering lock as the web save path, held until commit or rollback.
+                    Using q = New SqlCommand("DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=20000; IF @r<0 THROW 51420,'WEB_DOCUMENT_NUMBER_BUSY',1;", con, tx)
+                        q.Parameters.AddWithValue("@res", "Velrato:WebDocNo:" & draft.SheetId.ToString(CultureInfo.InvariantCulture))
+                        q.ExecuteNonQuery()
+                    End Using
 
                     ' The numbering-table row comes first. Its QaidMalyID becomes DocumentID
                     ' on the header and on each line.
@@ -1879,7 +1887,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' </summary>
     Private Shared Function ExtractAmount(text As String) As Decimal
         Dim normalized = NormalizeDigits(If(text, ""))
-        Dim matches = Regex.Matches(normalized, "(?<![A-Za-z0-9])\d+(?:[,.]\d+)?")
+        Dim matches = Regex.Matches(normalized, "(?<![A-Za-z0-9])\d+(?:,\d{3})*(?:[,.]\d+)?")
         If matches.Count > 0 Then
             Dim raw = matches(matches.Count - 1).Value.Replace(",", "")
             Dim parsed As Decimal = 0D
@@ -2026,8 +2034,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' <summary>
     ''' Checks run in order and the first match wins: bad-debt write-off, cash shortage or
     ''' surplus, salaries, settlement, compound entry, expense debit, payment, collection, two
-    ''' named accounts, then the text itself. Any text containing one of the treasury words
-    ''' listed there gets the cash-shortage title before the expense rule is reached. Results
+    ''' named accounts, then the text itself. Any text containing a shortage, surplus or
+    ''' cash-difference word gets the cash-shortage title before the expense rule is reached. Results
     ''' are capped at 120 characters.
     ''' </summary>
     Private Shared Function BuildJournalEntrySummary(draft As SilaJournalEntryDraft, originalText As String) As String
@@ -2042,7 +2050,7 @@ Public NotInheritable Class VelratoJournalEntryService
             Return If(hasCompoundLines, "إعدام ديون عملاء", "إعدام دين عميل")
         End If
 
-        If ContainsAnyText(normalizedOriginal, {"عجز", "فائض", "الخزينة", "الخزائن", "فروقات نقدية"}) Then
+        If ContainsAnyText(normalizedOriginal, {"عجز", "فائض", "فروقات نقدية"}) Then
             Return "قيد تسوية عجز وفائض الخزائن"
         End If
 
@@ -2489,9 +2497,9 @@ Public NotInheritable Class VelratoJournalEntryService
         If dt.Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
         Dim nowTime = DateTime.Now : Dim cleanNote = CleanJournalNote(draft.Note)
         VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET QaidNote=@note,EditUser=@u,EditDate=@date,EditTime=@time WHERE QaidID=@q", New Object() {"@note", cleanNote, "@u", userId, "@date", nowTime.Date, "@time", nowTime.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "@q", qaidId})
-        ' DocumentDate changes only when the draft carries one; QaidDate is not touched here.
+        ' DocumentDate changes only when the draft carries one; QaidDate follows it, as on a fresh save.
         If draft.DocumentDate.HasValue Then
-            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q", New Object() {"@d", draft.DocumentDate.Value.Date, "@q", qaidId})
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentDate=@d,QaidDate=@d WHERE QaidID=@q", New Object() {"@d", draft.DocumentDate.Value.Date, "@q", qaidId})
         End If
         ' The reminder columns are optional. When the draft has no ReminderDate, both
         ' ReminderDate and ReminderNote are set to NULL, which clears any earlier reminder.
