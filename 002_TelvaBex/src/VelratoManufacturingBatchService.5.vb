@@ -146,6 +146,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                            ' Planned and actual quantities both start at the requested amount, and
                            ' the row is flagged manual.
                            InsertContribution(con, tx, invoiceID, sheetType, New VelratoManufacturingBatchContribution With {.OutputLineID = outputLineID, .RawLineID = rawLineID, .RawItemID = Convert.ToInt64(N(row, "ItemID", 0D)), .RawUnitID = Convert.ToInt64(N(row, "UnitID", 0D)), .RawUnitFactor = N(row, "UnitKmia", 1D), .RawStoreID = Convert.ToInt64(N(row, "StoreID", 0D)), .SlahiaDate = D(row, "SlahiaDate"), .PlannedBaseQuantity = baseQuantity, .ActualBaseQuantity = baseQuantity, .IsManual = True})
+                           RefreshDraftCosts(con, tx, invoiceID, sheetType, document.AllocationMode)
     End Sub
 
     Public Shared Sub ResyncRawContributionsAndCosts(con As SqlConnection, tx As SqlTransaction, invoiceID As Long, sheetType As Long, rawLineID As Long)
