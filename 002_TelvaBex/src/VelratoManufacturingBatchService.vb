@@ -78,7 +78,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             ' The contribution is moved only when an identity field differs. Its current line is
             ' passed as exceptLine so the search cannot return it. The line it leaves is still
             ' recomputed through affectedRaw.
-            If contribution.RawItemID <> rawItem OrElse contribution.RawUnitID <> rawUnit OrElse contribution.RawUnitFactor <> rawFactor OrElse contribution.RawStoreID <> rawStore Then
+            If contribution.RawItemID <> rawItem OrElse contribution.RawUnitID <> rawUnit OrElse contribution.RawUnitFactor <> rawFactor OrElse contribution.RawStoreID <> rawStore OrElse contribution.SlahiaDate IsNot Nothing Then
                 ' Reuse a target line compatible with every identity field of the raw row (including expiry date).
                 rawMutation = FindOrCreateCompatibleRawLine(con, tx, invoice, sheet, component, rawItem, rawUnit, rawFactor, rawStore, header, currency, currencyRate, rawMutation)
                 affectedRaw.Add(contribution.RawLineID)
