@@ -57,6 +57,10 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
     Private _quantityAdvancePendingLineID As Long
     Private _quantityAdvanceFromKey As Boolean
     Private _presentationKey As String
+    ''' <summary>
+    ''' Last accepted mode index, restored when a user change is not permitted.
+    ''' </summary>
+    Private _modeIndex As Integer
 
     Public Property MutationAllowed As Func(Of Boolean)
     Public Property MutationDeniedReason As Func(Of String)
@@ -133,9 +137,21 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
             Sub()
                 ' Only user-made changes on a visible, enabled choice notify the screen, and only
                 ' after mutation is permitted.
-                If Not _binding AndAlso _mode.Enabled AndAlso _mode.Visible AndAlso _mode.SelectedIndex >= 0 AndAlso PermitMutation() Then
+                ' A change that is not permitted returns the choice to the last accepted index.
+                If _binding OrElse Not _mode.Enabled OrElse Not _mode.Visible OrElse _mode.SelectedIndex < 0 Then
+                    _modeIndex = _mode.SelectedIndex
+                ElseIf PermitMutation() Then
+                    _modeIndex = _mode.SelectedIndex
                     ApplyPresentation()
                     RaiseEvent AllocationModeChanged(Me, EventArgs.Empty)
+                Else
+                    _binding = True
+
+                    Try
+                        _mode.SelectedIndex = _modeIndex
+                    Finally
+                        _binding = False
+                    End Try
                 End If
             End Sub
         AddHandler _view.PopupMenuShowing,
