@@ -255,8 +255,8 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         ' makes a missing link table count as "no accepted correction" instead of failing the
         ' query.
         Using effectiveCommand = New SqlCommand(
-            "SELECT CASE WHEN OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink',N'U') IS NOT NULL AND " &
-            "EXISTS(SELECT 1 FROM dbo.TblInventoryEffectiveMovementLink WITH(HOLDLOCK) " &
+            "IF OBJECT_ID(N'dbo.TblInventoryEffectiveMovementLink',N'U') IS NULL SELECT 0 ELSE " &
+            "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblInventoryEffectiveMovementLink WITH(HOLDLOCK) " &
             "WHERE OriginFatoraID=@id AND OriginDocumentType=@sheet AND Accepted=1) THEN 1 ELSE 0 END",
             con, tx)
             effectiveCommand.Parameters.AddWithValue("@id", invoice)
