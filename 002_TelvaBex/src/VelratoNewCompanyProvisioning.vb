@@ -239,7 +239,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
             ' and only on rows whose ProgGroupNo is NULL or 0. An explicit 0 set by the
             ' company screens is kept. ValueSql is added as raw SQL text, so "1" sets the
             ' column to 1.
-            statements.Add("IF COL_LENGTH(N'dbo.TblProgSetting', N'" + item.Column + "') IS NOT NULL UPDATE dbo.TblProgSetting SET [" + item.Column + "]=" + item.ValueSql + " WHERE ISNULL(ProgGroupNo,0)=0 AND [" + item.Column + "] IS NULL")
+            statements.Add("IF COL_LENGTH(N'dbo.TblProgSetting', N'" + item.Column + "') IS NOT NULL EXEC(N'UPDATE dbo.TblProgSetting SET [" + item.Column.Replace("'", "''") + "]=" + item.ValueSql.Replace("'", "''") + " WHERE ISNULL(ProgGroupNo,0)=0 AND [" + item.Column.Replace("'", "''") + "] IS NULL')")
         Next
         Try
             Using connection As New SqlConnection(connectionString)
