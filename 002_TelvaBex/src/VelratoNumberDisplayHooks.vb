@@ -346,7 +346,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
                 Dim field As String = Nothing
                 Dim parameter As String = Nothing
 
-                ' Summary functions outside Avg, Sum, Min and Median keep the authored format. The
+                ' Summary functions outside Avg, Sum, Min, Max and Median keep the authored format. The
                 ' skip is reported only when an override is active.
                 If Not NativeValueSummaryAllowed(label.Label) Then
                     If reportHasOverrides Then
@@ -716,7 +716,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
         ' Labels without a running summary always pass.
         If label.Summary Is Nothing OrElse label.Summary.Running = SummaryRunning.None Then Return True
         Select Case label.Summary.Func
-            Case SummaryFunc.Avg, SummaryFunc.Sum, SummaryFunc.Min, SummaryFunc.Median
+            Case SummaryFunc.Avg, SummaryFunc.Sum, SummaryFunc.Min, SummaryFunc.Max, SummaryFunc.Median
                 Return True
             Case Else
                 Return False
