@@ -12,11 +12,13 @@ Public NotInheritable Class VelratoNursingNoteService
     ''' </summary>
     Private Shared ReadOnly TableAnswerLock As New Object()
     Private Shared ReadOnly TableAnswerCache As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+    <System.ThreadStatic> Private Shared lastCheckFailed As Boolean
 
     Private Sub New()
     End Sub
 
     Public Shared Function TableExists() As Boolean
+        lastCheckFailed = False
         Dim connStr = MedicalClinicalSql.ConnectionString()
         If String.IsNullOrWhiteSpace(connStr) Then
             Return False
@@ -46,6 +48,7 @@ Public NotInheritable Class VelratoNursingNoteService
             End Using
         Catch
             ' A failed check reports False and is not cached, so the next call tries again.
+            lastCheckFailed = True
             Return False
         End Try
     End Function
@@ -108,6 +111,9 @@ ORDER BY n.NoteAt DESC,n.NoteID DESC"
             Return "حدد المريض من قائمة المرضى أولًا."
         End If
         If Not TableExists() Then
+            If lastCheckFailed Then
+                Return "تعذر حفظ الملاحظة؛ حاول مرة أخرى."
+            End If
             Return "جدول ملاحظات التمريض غير جاهز؛ أغلق البرنامج وأعد تسجيل الدخول ليُطبَّق التحديث تلقائيًا."
         End If
         ' Limits match the parameter sizes below. A 35-character pulse keeps its first 30
