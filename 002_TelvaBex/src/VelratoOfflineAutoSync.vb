@@ -128,8 +128,14 @@ Public NotInheritable Class VelratoOfflineAutoSync
         ' Not-allowed calls finish synchronously: "off" when the switch is off or missing,
         ' otherwise "not_provisioned". This also applies after Dispose.
         If _disposed OrElse Not IsEligible() Then
+            Dim switchOn As Boolean
+            Try
+                switchOn = _env.SwitchOn IsNot Nothing AndAlso _env.SwitchOn.Invoke()
+            Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+                switchOn = False
+            End Try
             Return Task.FromResult(New VelratoOfflineRunnerStatus() With
-                {.Result = If(_env.SwitchOn IsNot Nothing AndAlso _env.SwitchOn.Invoke(), "not_provisioned", "off")})
+                {.Result = If(switchOn, "not_provisioned", "off")})
         End If
         ' Manual always wins: while one is running the automatic pass starts
         ' nothing and reports busy at once (skips are not queued).
