@@ -90,7 +90,12 @@ Public NotInheritable Class VelratoOfflineCanonicalJson
                 ' Sorting is by code point rather than by UTF-16 unit, and the two orders differ
                 ' above the surrogate range. For example, U+FFFF sorts before U+1F600 here, but
                 ' ordinal UTF-16 comparison puts U+1F600 (lead unit D83D) first.
-                names.Sort(AddressOf CompareCodePoints)
+                Try
+                    names.Sort(AddressOf CompareCodePoints)
+                Catch ex As InvalidOperationException When TypeOf ex.InnerException Is ArgumentException
+                    ' A lone surrogate in a name makes the comparer throw while sorting.
+                    Throw New VelratoOfflineCanonicalException("surrogate")
+                End Try
 
                 sb.Append("{"c)
                 For i = 0 To names.Count - 1
