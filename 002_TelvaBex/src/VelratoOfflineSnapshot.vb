@@ -1725,16 +1725,20 @@ Public NotInheritable Class VelratoOfflineSnapshot
         Next
         w.WriteEndArray()
 
-        w.WritePropertyName("shift")
-        w.WriteStartArray()
-        ' An empty array means the shift record was carried but no shift was open.
-        If OpenShift IsNot Nothing Then
-            w.WriteValue(OpenShift.ShiftId)
-            w.WriteValue(OpenShift.ShiftNo)
-            ' Written without a zone, so it is read back with Unspecified kind.
-            w.WriteValue(OpenShift.OpenLocal.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture))
+        ' The property is omitted when the shift record was not carried. ReadJson sets
+        ' ShiftCarried from its presence.
+        If ShiftCarried Then
+            w.WritePropertyName("shift")
+            w.WriteStartArray()
+            ' An empty array means the shift record was carried but no shift was open.
+            If OpenShift IsNot Nothing Then
+                w.WriteValue(OpenShift.ShiftId)
+                w.WriteValue(OpenShift.ShiftNo)
+                ' Written without a zone, so it is read back with Unspecified kind.
+                w.WriteValue(OpenShift.OpenLocal.ToString("yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture))
+            End If
+            w.WriteEndArray()
         End If
-        w.WriteEndArray()
 
         w.WritePropertyName("expiry_flags")
         w.WriteStartArray()
