@@ -992,7 +992,8 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 "prog AS (SELECT k.SourceDocType,k.SourceFatoraID,k.SourceLineID," &
                 "SUM(CASE WHEN t.Est<>1 THEN k.Qty*t.Sg ELSE 0 END) AS Prod,SUM(k.Qty*t.Sg) AS Registered " &
                 "FROM dbo.TblDocumentLink k JOIN ord o ON o.SheetID=k.SourceDocType AND o.FatoraID=k.SourceFatoraID " &
-                "CROSS APPLY (SELECT TOP(1) CASE WHEN s.DocumentType IN (3,4) THEN -1 ELSE 1 END AS Sg, CONVERT(int,ISNULL(f.EstelamType,0)) AS Est " &
+                "CROSS APPLY (SELECT TOP(1) CASE WHEN s.DocumentType IN (3,4) THEN -1 ELSE 1 END AS Sg, " &
+                If(TrackingColumnProbe(cn).HasEstelamType, "CONVERT(int,ISNULL(f.EstelamType,0))", "CONVERT(int,0)") & " AS Est " &
                 "FROM dbo.TblFatora f LEFT JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
                 "WHERE f.DocumentType=k.TargetDocType AND f.FatoraID=k.TargetFatoraID AND ISNULL(f.Del,0)<>1 ORDER BY f.IDNumber) t " &
                 "WHERE k.LinkKind=4 AND k.Del=0 GROUP BY k.SourceDocType,k.SourceFatoraID,k.SourceLineID) " &
