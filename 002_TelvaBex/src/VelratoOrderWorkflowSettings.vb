@@ -121,8 +121,8 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
                 End Using
             End Using
             Return offState
-        Catch ex As SqlClient.SqlException
-            ' Only SqlException is swallowed; any other exception reaches the caller.
+        Catch ex As SqlClient.SqlException When transaction Is Nothing
+            ' Only SqlException outside a transaction is swallowed; any other exception reaches the caller.
             Return SilaOrderWorkflowSettingsSnapshot.Off()
         End Try
     End Function
