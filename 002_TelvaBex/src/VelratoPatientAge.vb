@@ -220,14 +220,14 @@ Public NotInheritable Class VelratoPatientAge
     ''' قيمة العمر للطباعة.
     ''' </summary>
     Public Shared Function PrintParameter(ByVal birth As Object, ByVal ageMonths As Object, ByVal at As Date) As Object
-        ' مريض بلا عمر مسجّل: نعتمد فرق السنوات من تاريخ الميلاد.
+        ' مريض بلا عمر مسجّل: نحسب العمر من تاريخ الميلاد.
         If ageMonths Is Nothing OrElse TypeOf ageMonths Is DBNull OrElse Not IsNumericCompat(ageMonths) Then
 
-            ' This branch returns an Integer, a plain year difference that ignores month and day.
-            ' The other branches return a String. CDate throws if birth is not convertible to a
+            ' With a birth date this branch returns the Y/M text from full months. Without one it
+            ' returns the Integer 0. CDate throws if birth is not convertible to a
             ' date.
             If birth Is Nothing OrElse TypeOf birth Is DBNull Then Return 0
-            Return at.Year - CDate(birth).Year
+            Return PrintTextFromMonths(MonthsBetween(CDate(birth), at))
         End If
 
         ' A recorded birth date always wins over the stored month count.
