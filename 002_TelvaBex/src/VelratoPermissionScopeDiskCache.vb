@@ -139,9 +139,13 @@ Friend NotInheritable Class VelratoPermissionScopeDiskCache
             ' file at the final path. File.Move does not overwrite an existing file, hence the
             ' delete first; a load between the two steps is simply a miss.
             Dim temp = filePath & "." & Guid.NewGuid().ToString("N") & ".tmp"
-            File.WriteAllBytes(temp, protectedBytes)
-            If File.Exists(filePath) Then File.Delete(filePath)
-            File.Move(temp, filePath)
+            Try
+                File.WriteAllBytes(temp, protectedBytes)
+                If File.Exists(filePath) Then File.Delete(filePath)
+                File.Move(temp, filePath)
+            Catch
+                File.Delete(temp)
+            End Try
         Catch ' a cache that cannot be written is simply a cache that is not used
         End Try
     End Sub
