@@ -327,6 +327,7 @@ Public NotInheritable Class VelratoPortableRestoreService
                 moves.AddRange({"@l" & i, Convert.ToString(f("LogicalName")), "@f" & i, destination})
             Next
             authorization?.AssertAuthorized(connectionString, registry)
+            Dim created = False
             Try
                 ' All of this runs as one batch. Existing sessions are rolled back, the file is
                 ' restored with every file moved, and the result is multi-user with TRUSTWORTHY
@@ -347,6 +348,7 @@ Public NotInheritable Class VelratoPortableRestoreService
                         Threading.Thread.Sleep(500 * boundedAttempt)
                     End Try
                 Next
+                created = Not exists
                 ' CHECKDB errors throw, which sends a replaced database back to its safeguard.
                 Execute(c, "DBCC CHECKDB(" & Q(target) & ") WITH NO_INFOMSGS,ALL_ERRORMSGS")
                 ' Pooled connections opened before the restore are discarded.
@@ -387,6 +389,13 @@ Public NotInheritable Class VelratoPortableRestoreService
                 If exists AndAlso safeguard IsNot Nothing Then
                     Try
                         Execute(c, "USE master; ALTER DATABASE " & Q(target) & " SET OFFLINE WITH ROLLBACK IMMEDIATE; RESTORE DATABASE " & Q(target) & " FROM DISK=@p WITH REPLACE,RECOVERY,CHECKSUM; ALTER DATABASE " & Q(target) & " SET MULTI_USER WITH ROLLBACK IMMEDIATE;", "@p", safeguard)
+                    Catch
+                    End Try
+                End If
+                ' A database newly created by this restore is dropped so the name stays free.
+                If created Then
+                    Try
+                        Execute(c, "USE master; IF DB_ID(@d) IS NOT NULL BEGIN ALTER DATABASE " & Q(target) & " SET SINGLE_USER WITH ROLLBACK IMMEDIATE; DROP DATABASE " & Q(target) & "; END", "@d", target)
                     Catch
                     End Try
                 End If
