@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoProjectStatement
     Public Function TimeProgress(today As Date) As Decimal?
         If Not DateStart.HasValue OrElse Not DateFinish.HasValue Then Return Nothing
         ' A missing date, or a finish not after the start, gives Nothing instead of a percentage.
-        If DateFinish.Value <= DateStart.Value Then Return Nothing
+        If DateFinish.Value.Date <= DateStart.Value.Date Then Return Nothing
         Dim total As Double = (DateFinish.Value.Date - DateStart.Value.Date).TotalDays
         Dim elapsed As Double = (today.Date - DateStart.Value.Date).TotalDays
         Dim pct As Double = elapsed / total * 100.0
