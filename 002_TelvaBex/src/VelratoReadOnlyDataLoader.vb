@@ -1167,8 +1167,8 @@ Public Module VelratoReadOnlyDataLoader
         ' The guard must be a read that yields one column of names up to 128 characters. The
         ' primary key makes duplicate names fail the insert. The final query runs only when the
         ' guard produced no rows, and the guard and the query share the same parameters.
-        Dim batchSql = "DECLARE @VelratoReadPreflight TABLE(ObjectName nvarchar(128) NOT NULL PRIMARY KEY); INSERT INTO @VelratoReadPreflight(ObjectName) " &
-            preflightSql & "; SELECT ObjectName FROM @VelratoReadPreflight ORDER BY ObjectName; IF NOT EXISTS(SELECT 1 FROM @VelratoReadPreflight) BEGIN " &
+        Dim batchSql = "DECLARE @VelratoReadPreflight TABLE(ObjectName nvarchar(128) NOT NULL PRIMARY KEY); " &
+            PlacePreflightInsert(preflightSql, "INSERT INTO @VelratoReadPreflight(ObjectName) ") & "; SELECT ObjectName FROM @VelratoReadPreflight ORDER BY ObjectName; IF NOT EXISTS(SELECT 1 FROM @VelratoReadPreflight) BEGIN " &
             sql & " END"
         Using connection As New SqlConnection(connectionString)
             Await connection.OpenAsync(cancellationToken)
@@ -1201,6 +1201,42 @@ Public Module VelratoReadOnlyDataLoader
                 End Using
             End Using
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Puts the insert before the guard. A guard that starts with WITH keeps its table expressions
+    ''' first, and the insert goes before its first top-level SELECT.
+    ''' </summary>
+    Private Function PlacePreflightInsert(preflightSql As String, insertSql As String) As String
+        If String.Equals(GetFirstSqlToken(preflightSql), "WITH", StringComparison.OrdinalIgnoreCase) Then
+            Dim isWordChar = Function(c As Char) Char.IsLetterOrDigit(c) OrElse c = "_"c OrElse c = "@"c OrElse c = "#"c OrElse c = "$"c
+            Dim depth = 0
+            Dim index = 0
+            While index >= 0 AndAlso index < preflightSql.Length
+                Dim current = preflightSql(index)
+                If current = "'"c OrElse current = """"c OrElse current = "["c Then
+                    index = preflightSql.IndexOf(If(current = "["c, "]"c, current), index + 1)
+                    If index < 0 Then Exit While
+                ElseIf String.CompareOrdinal(preflightSql, index, "--", 0, 2) = 0 Then
+                    index = preflightSql.IndexOf(ChrW(10), index)
+                    If index < 0 Then Exit While
+                ElseIf String.CompareOrdinal(preflightSql, index, "/*", 0, 2) = 0 Then
+                    index = preflightSql.IndexOf("*/", index + 2, StringComparison.Ordinal)
+                    If index < 0 Then Exit While
+                    index += 1
+                ElseIf current = "("c Then
+                    depth += 1
+                ElseIf current = ")"c Then
+                    depth -= 1
+                ElseIf depth = 0 AndAlso String.Compare(preflightSql, index, "SELECT", 0, 6, StringComparison.OrdinalIgnoreCase) = 0 AndAlso
+                       (index = 0 OrElse Not isWordChar(preflightSql(index - 1))) AndAlso
+                       (index + 6 >= preflightSql.Length OrElse Not isWordChar(preflightSql(index + 6))) Then
+                    Return preflightSql.Substring(0, index) & insertSql & preflightSql.Substring(index)
+                End If
+                index += 1
+            End While
+        End If
+        Return insertSql & preflightSql
     End Function
 
     Private Async Function ExecuteDataTableCoreAsync(sql As String, commandTimeoutSeconds As Integer, connectionString As String,
