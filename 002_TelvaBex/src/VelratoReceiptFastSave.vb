@@ -401,22 +401,22 @@ Public NotInheritable Class VelratoReceiptFastSave
         ElseIf request.FormType = 9 Then
             lines.Add("QaidID=" & qaidNo & ", DocumentType=" & request.SheetID & ", DocumentID=" & esalText &
                       ", TreeID=" & request.DebitTreeText & ", TreeCostID=" & request.DebitCostCenterID & projectTag &
-                      ", GarmetraAmalID=" & request.GarmetraAmalID & ", Currma=" & amount & ", Currda=0, ma=" & request.LocalAmount &
+                      ", GarmetraAmalID=" & request.GarmetraAmalID & enterNo & ", Currma=" & amount & ", Currda=0, ma=" & request.LocalAmount &
                       ", da=0, DocumentWait=0, Note=" & request.Note & ", CurrID=" & request.CurrencyID & ", CurrSarf=" & request.CurrencyRate & ", Del=" & request.DelValue & " ")
             If discount <> 0D Then
                 lines.Add("QaidID=" & qaidNo & ", DocumentType=" & request.SheetID & ", DocumentID=" & esalText &
                           ", TreeID=" & request.DebitTreeText & ", TreeCostID=" & request.DebitCostCenterID & projectTag &
-                          ", GarmetraAmalID=" & request.GarmetraAmalID & ", Currma=" & discount & ", Currda=0, ma=" & request.LocalDiscount &
+                          ", GarmetraAmalID=" & request.GarmetraAmalID & enterNo & ", Currma=" & discount & ", Currda=0, ma=" & request.LocalDiscount &
                           ", da=0, DocumentWait=0, Note=" & discountNote & ", CurrID=" & request.CurrencyID & ", CurrSarf=" & request.CurrencyRate & ", Del=" & request.DelValue & " ")
             End If
             lines.Add("QaidID=" & qaidNo & ", DocumentType=" & request.SheetID & ", DocumentID=" & esalText &
                       ", TreeID=" & request.CreditTreeText & ", TreeCostID=" & request.CreditCostCenterID & projectTag &
-                      ", GarmetraAmalID=" & request.GarmetraAmalID & ", Currma=0, Currda=" & amount & ", ma=0, da=" & request.LocalAmount &
+                      ", GarmetraAmalID=" & request.GarmetraAmalID & enterNo & ", Currma=0, Currda=" & amount & ", ma=0, da=" & request.LocalAmount &
                       ", DocumentWait=0, Note=" & request.Note & ", CurrID=" & request.CurrencyID & ", CurrSarf=" & request.CurrencyRate & ", Del=" & request.DelValue & " ")
             If discount <> 0D Then
                 lines.Add("QaidID=" & qaidNo & ", DocumentType=" & request.SheetID & ", DocumentID=" & esalText &
                           ", TreeID=" & Convert.ToString(request.EarnedDiscountCreditTree) & ", TreeCostID=" & request.CreditCostCenterID & projectTag &
-                          ", GarmetraAmalID=" & request.GarmetraAmalID & ", Currma=0, Currda=" & discount & ", ma=0, da=" & request.LocalDiscount &
+                          ", GarmetraAmalID=" & request.GarmetraAmalID & enterNo & ", Currma=0, Currda=" & discount & ", ma=0, da=" & request.LocalDiscount &
                           ", DocumentWait=0, Note=" & discountNote & ", CurrID=" & request.CurrencyID & ", CurrSarf=" & request.CurrencyRate & ", Del=" & request.DelValue & " ")
             End If
         Else
@@ -528,9 +528,10 @@ Public NotInheritable Class VelratoReceiptFastSave
                 sql.Parameters.Add("@esal", SqlDbType.BigInt).Value = esalId
                 sql.Parameters.Add("@sheet", SqlDbType.BigInt).Value = request.SheetID
                 sql.Parameters.Add("@qaid", SqlDbType.BigInt).Value = qaidId
-                batch.Append("UPDATE TblEsal SET ").Append(SetList(sql, "@e", esalSchema, request.EsalRow, receiptColumns))
+                Dim esalSet = SetList(sql, "@e", esalSchema, request.EsalRow, receiptColumns)
+                batch.Append("UPDATE TblEsal SET ").Append(If(esalSet = "", "", esalSet & ", "))
                 ' Saving an edit also clears any delete markers on the receipt.
-                batch.Append(", EditUser=" & request.UserNo.ToString(CultureInfo.InvariantCulture) &
+                batch.Append("EditUser=" & request.UserNo.ToString(CultureInfo.InvariantCulture) &
                              ", EditDate=CONVERT(date,SYSDATETIME()), EditTime=CONVERT(time(0),SYSDATETIME()), " &
                              "DeleteUser=NULL, DeleteDate=NULL, DeleteTime=NULL WHERE EsalID=@esal AND DocumentType=@sheet; ")
                 ' The print lock set at save time must not survive an actual edit.
