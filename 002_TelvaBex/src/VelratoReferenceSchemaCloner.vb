@@ -406,6 +406,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
         Public Opt As SilaReferenceOptions
         Public TargetCollation As String
         Public Critical As Boolean
+        Public BatchFailed As New List(Of Integer)()
     End Class
 
     ''' <summary>
@@ -467,10 +468,10 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
                     mismatch = True
                 End If
             Next
-            ' Extra target columns and tables are never dropped; they are only reported as
-            ' kept.
+            ' Extra target columns of tables that are not rebuilt, and extra tables, are never
+            ' dropped; they are only reported as kept.
             For Each tc As RefColumn In tt.Columns
-                If t.FindColumn(tc.Name) Is Nothing Then res.KeptColumns.Add(t.Key & "." & tc.Name)
+                If Not mismatch AndAlso t.FindColumn(tc.Name) Is Nothing Then res.KeptColumns.Add(t.Key & "." & tc.Name)
             Next
             If mismatch Then toRebuild.Add(t.Key)
         Next
@@ -479,12 +480,18 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
         Next
         ' A rebuilt table is recreated only if its drop succeeded. It is counted under
         ' TablesRebuilt, not TablesCreated, and its row in velrato_ref.TableState is deleted.
-        For Each k As String In toRebuild
+        For Each k As String In toRebuild.ToList()
             Dim tt As RefTable = tm.TableMap(k)
             If Exec(cx, "DROP TABLE " & VelratoReferenceSql.Q(tt.Schema, tt.Name), "drop table " & k, True) Then
                 res.TablesRebuilt.Add(k)
                 toCreate.Add(sm.TableMap(k))
+                addColumns.RemoveAll(Function(p) p.Key Is sm.TableMap(k))
                 ForgetTableState(tgt, tt.Schema, tt.Name)
+            Else
+                toRebuild.Remove(k)
+                For Each tc As RefColumn In tt.Columns
+                    If sm.TableMap(k).FindColumn(tc.Name) Is Nothing Then res.KeptColumns.Add(k & "." & tc.Name)
+                Next
             End If
         Next
 
@@ -572,6 +579,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
             tm.TableMap.TryGetValue(t.Key, tt)
             If tt IsNot Nothing AndAlso toRebuild.Contains(t.Key) Then tt = Nothing
             Dim ddl As New List(Of String)()
+            Dim names As New List(Of String)()
             Dim fqn As String = VelratoReferenceSql.Q(t.Schema, t.Name)
             ' Rebuilt and new tables get every computed column here, because CreateTableSql
             ' leaves them out. Definitions may call functions that were only just created.
@@ -579,25 +587,32 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
                 If c.IsComputed Then
                     If tt Is Nothing OrElse tt.FindColumn(c.Name) Is Nothing Then
                         ddl.Add("ALTER TABLE " & fqn & " ADD " & VelratoReferenceSql.Q(c.Name) & " AS " & c.ComputedDef & (If(c.ComputedPersisted, " PERSISTED", String.Empty)))
-                        res.ComputedColumnsAdded.Add(t.Key & "." & c.Name)
+                        names.Add(t.Key & "." & c.Name)
                     End If
                 End If
             Next
             If ddl.Count > 0 Then
                 ExecBatch(cx, ddl, "computed columns of " & t.Key)
+                For i As Integer = 0 To names.Count - 1
+                    If Not cx.BatchFailed.Contains(i) Then res.ComputedColumnsAdded.Add(names(i))
+                Next
             End If
 
             ddl.Clear()
+            names.Clear()
             For Each c As RefColumn In t.Columns
                 If c.IsComputed OrElse c.DefaultName.Length = 0 Then Continue For
                 Dim tc As RefColumn = If(tt Is Nothing, Nothing, tt.FindColumn(c.Name))
                 If tc Is Nothing OrElse tc.DefaultName.Length = 0 OrElse Not String.Equals(tc.DefaultName, c.DefaultName, StringComparison.OrdinalIgnoreCase) OrElse Not String.Equals(Norm(tc.DefaultDef), Norm(c.DefaultDef), StringComparison.Ordinal) Then
                     ddl.Add("ALTER TABLE " & fqn & " ADD CONSTRAINT " & VelratoReferenceSql.Q(c.DefaultName) & " DEFAULT " & c.DefaultDef & " FOR " & VelratoReferenceSql.Q(c.Name))
-                    res.ConstraintsCreated.Add(t.Key & "." & c.DefaultName)
+                    names.Add(t.Key & "." & c.DefaultName)
                 End If
             Next
             If ddl.Count > 0 Then
                 ExecBatch(cx, ddl, "defaults of " & t.Key)
+                For i As Integer = 0 To names.Count - 1
+                    If Not cx.BatchFailed.Contains(i) Then res.ConstraintsCreated.Add(names(i))
+                Next
             End If
         Next
 
@@ -625,6 +640,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
                 Next
             End If
             Dim ddl As New List(Of String)()
+            Dim names As New List(Of String)()
             ' The clustered index comes first, then source index-id order. Creating it after
             ' the nonclustered ones would make the server rebuild them.
             For Each ix As RefIndex In t.Indexes.OrderBy(Function(x) If(x.IndexType = 1, 0, 1)).ThenBy(Function(x) x.IndexId)
@@ -637,10 +653,13 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
                 ' tt is Nothing, so every index is created.
                 If existing.TryGetValue(ix.Name, tix) AndAlso String.Equals(tix.Signature(), ix.Signature(), StringComparison.Ordinal) Then Continue For
                 ddl.Add(IndexSql(t, ix))
-                res.IndexesCreated.Add(t.Key & "." & ix.Name)
+                names.Add(t.Key & "." & ix.Name)
             Next
             If ddl.Count > 0 Then
                 ExecBatch(cx, ddl, "indexes of " & t.Key)
+                For i As Integer = 0 To names.Count - 1
+                    If Not cx.BatchFailed.Contains(i) Then res.IndexesCreated.Add(names(i))
+                Next
             End If
         Next
 
@@ -842,6 +861,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
     ''' 1 error row adds 4 to Statements and one NotApplied entry naming the failed statement.
     ''' </summary>
     Private Shared Sub ExecBatch(cx As Ctx, statements As List(Of String), what As String)
+        cx.BatchFailed.Clear()
         If statements.Count = 0 Then Return
         Dim sb As New StringBuilder()
         sb.Append(BatchErrorsTable).Append(vbLf)
@@ -854,11 +874,15 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
             cx.Res.Statements += statements.Count - t.Rows.Count
             For Each e As DataRow In t.Rows
                 Dim sql As String = statements(Convert.ToInt32(e("i"), System.Globalization.CultureInfo.InvariantCulture))
+                cx.BatchFailed.Add(Convert.ToInt32(e("i"), System.Globalization.CultureInfo.InvariantCulture))
                 cx.Res.NotApplied.Add(what & " [" & VelratoReferenceSql.FirstLine(sql) & "]: " & VelratoReferenceSql.FirstLine(Convert.ToString(e("m"), System.Globalization.CultureInfo.InvariantCulture)))
             Next
         Catch ex As SqlException When Not cx.Opt.Token.IsCancellationRequested
             If VelratoReferenceSql.IsConnectionLost(ex, cx.Tgt) Then Throw
             cx.Res.NotApplied.Add(what & ": " & VelratoReferenceSql.FirstLine(ex.Message))
+            For i As Integer = 0 To statements.Count - 1
+                cx.BatchFailed.Add(i)
+            Next
         End Try
     End Sub
 
