@@ -473,7 +473,11 @@ Public NotInheritable Class VelratoReligiousRuntimeService
             ' previous check finishes.
             Await Task.Delay(TimeSpan.FromSeconds(30), cancellationToken).ConfigureAwait(False)
             Do Until cancellationToken.IsCancellationRequested
-                Await CheckForUpdatesAsync(False).ConfigureAwait(False)
+                Try
+                    Await CheckForUpdatesAsync(False).ConfigureAwait(False)
+                Catch checkException As Exception When Not TypeOf checkException Is OperationCanceledException
+                    Trace.WriteLine("Religious update check failed: " & checkException.ToString())
+                End Try
                 Await Task.Delay(TimeSpan.FromHours(24), cancellationToken).ConfigureAwait(False)
             Loop
         Catch ex As OperationCanceledException
