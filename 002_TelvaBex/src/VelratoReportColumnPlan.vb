@@ -29,6 +29,7 @@ Public NotInheritable Class VelratoReportColumnPlan
     Private _printColumnAutoWidth As Boolean
     Private _printOptionsAutoWidth As Boolean
     Private _printApplied As Boolean
+    Private ReadOnly _printWidths As New Dictionary(Of GridColumn, Integer())()
 
     Private Sub New(form As Form, view As GridView, version As String,
                     order As Func(Of GridColumn()), defaultsForOldLayout As Action,
@@ -189,7 +190,9 @@ Public NotInheritable Class VelratoReportColumnPlan
             ' Auto width is turned off first so the assigned widths are kept rather than
             ' recalculated.
             _view.OptionsView.ColumnAutoWidth = False
+            _printWidths.Clear()
             For Each column In _view.VisibleColumns.Cast(Of GridColumn)().ToList()
+                _printWidths(column) = New Integer() {column.MinWidth, column.Width}
                 column.MinWidth = 30
                 column.Width = Weight(column)
             Next
@@ -209,6 +212,11 @@ Public NotInheritable Class VelratoReportColumnPlan
         _fitting = True
         Try
             ' Restored inside _fitting so Fit does not override it during the change.
+            For Each pair In _printWidths
+                pair.Key.MinWidth = pair.Value(0)
+                pair.Key.Width = pair.Value(1)
+            Next
+            _printWidths.Clear()
             _view.OptionsView.ColumnAutoWidth = _printColumnAutoWidth
         Finally
             _fitting = False
