@@ -125,8 +125,8 @@ Public NotInheritable Class VelratoReportFrame
         ConfigurePage(link)
 
         ' Repeated calls still refresh the info, company, stamp and page setup above, but the
-        ' event handlers are only attached once.
-        If state.Hooked Then Return
+        ' link's event handlers are only attached once.
+        If Not state.Hooked Then
         state.Hooked = True
 
         AddHandler link.BeforeCreateAreas, Sub(sender As Object, e As EventArgs) ApplyLook(state, link)
@@ -135,6 +135,7 @@ Public NotInheritable Class VelratoReportFrame
         AddHandler link.CreateReportFooterArea, Sub(sender As Object, e As CreateAreaEventArgs) DrawReportFooter(e.Graph, link, state)
         AddHandler link.CreateMarginalHeaderArea, Sub(sender As Object, e As CreateAreaEventArgs) DrawMarginalHeader(e.Graph, link, state)
         AddHandler link.CreateMarginalFooterArea, Sub(sender As Object, e As CreateAreaEventArgs) DrawMarginalFooter(e.Graph, link, state)
+        End If
 
         Dim system = link.PrintingSystemBase
         ' The printing-system handlers are attached only when the system differs from the one
