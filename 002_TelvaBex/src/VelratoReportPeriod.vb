@@ -83,6 +83,7 @@ Public NotInheritable Class VelratoReportPeriod
         If candidate <= businessToday Then Return candidate
         ' Example: a start of 1 July with today 10 March gives 1 July of the previous year.
         year -= 1
+        day = fiscalYearStart.Day
         If month = 2 AndAlso day = 29 AndAlso Not Date.IsLeapYear(year) Then day = 28
         Return New Date(year, month, day)
     End Function
