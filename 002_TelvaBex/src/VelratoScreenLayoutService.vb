@@ -530,6 +530,18 @@ END", conn, tx)
                 If IsDefaultLayoutName(oldName) OrElse IsDefaultLayoutName(newName) Then
                     NormalizeDefaultLayoutRows(conn, tx, context)
                 End If
+                Using purgeCmd As New SqlCommand("DELETE FROM dbo.TblScreenLayouts
+  WHERE FormName=@FormName
+    AND ControlName=@ControlName
+    AND ViewName=@ViewName
+    AND ViewType=@ViewType
+    AND DocumentType=@DocumentType
+    AND LayoutName=@NewName
+    AND Del=1", conn, tx)
+                    AddContextParameters(purgeCmd, context)
+                    purgeCmd.Parameters.Add("@NewName", SqlDbType.NVarChar, 200).Value = newName.Trim()
+                    purgeCmd.ExecuteNonQuery()
+                End Using
                 Using cmd As New SqlCommand("UPDATE dbo.TblScreenLayouts
     SET LayoutName=@NewName, UpdatedBy=@UpdatedBy, UpdatedOn=SYSUTCDATETIME()
   WHERE FormName=@FormName
