@@ -111,8 +111,8 @@ Public NotInheritable Class SilaOffsiteBackupWorker
             End If
 
             Dim sharing = Convert.ToString(SharingPath)
-            ' Every "\DATA" is removed, case-sensitively, to reach the install root.
-            Dim rootFolder = If(String.IsNullOrWhiteSpace(sharing), Application.StartupPath, sharing.Replace("\DATA", ""))
+            ' Every "\DATA" folder is removed, case-sensitively, to reach the install root.
+            Dim rootFolder = If(String.IsNullOrWhiteSpace(sharing), Application.StartupPath, System.Text.RegularExpressions.Regex.Replace(sharing, "\\DATA(?=\\|$)", ""))
 
             Return New OffsiteContext() With {
                 .ActivationCode = activationCode,

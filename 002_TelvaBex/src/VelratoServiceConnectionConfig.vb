@@ -4,6 +4,7 @@ Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Json
 Imports System.Security.Cryptography
 Imports System.Text
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' إعدادات اتصال الخدمة بقاعدة بيانات سيلا، محفوظة في ملف مشفّر يكتبه البرنامج.
@@ -131,9 +132,9 @@ Public NotInheritable Class VelratoServiceConnectionConfig
 
     Public Function BackupFolder(installRoot As String) As String
         If String.IsNullOrWhiteSpace(SharingPath) Then Return Path.Combine(installRoot, "BakUps")
-        ' Every case-sensitive "\DATA" is removed, so "\\srv\Share\DATA" gives
+        ' Every case-sensitive "\DATA" folder is removed, so "\\srv\Share\DATA" gives
         ' "\\srv\Share\BakUps".
-        Return Path.Combine(SharingPath.Replace("\DATA", String.Empty), "BakUps")
+        Return Path.Combine(Regex.Replace(SharingPath, "\\DATA(?=\\|$)", String.Empty), "BakUps")
     End Function
 
 End Class
