@@ -127,13 +127,15 @@ Public NotInheritable Class VelratoServiceInstaller
     ''' non-matching controller is disposed during the scan.
     ''' </summary>
     Private Shared Function FindService() As ServiceController
+        Dim match As ServiceController = Nothing
         For Each candidate As ServiceController In ServiceController.GetServices()
-            If String.Equals(candidate.ServiceName, "VelratoService", StringComparison.OrdinalIgnoreCase) Then
-                Return candidate
+            If match Is Nothing AndAlso String.Equals(candidate.ServiceName, "VelratoService", StringComparison.OrdinalIgnoreCase) Then
+                match = candidate
+            Else
+                candidate.Dispose()
             End If
-            candidate.Dispose()
         Next
-        Return Nothing
+        Return match
     End Function
 
     ''' <summary>
@@ -282,7 +284,7 @@ Public NotInheritable Class VelratoServiceInstaller
             ' An option such as --config-port 1433 is forwarded as ` --config-port "1433"`. A
             ' value containing a quote would break that quoting, so it is not forwarded at all.
             If value IsNot Nothing AndAlso Not value.Contains("""") Then
-                builder.Append(" " & optionName & " """ & value & """")
+                builder.Append(" " & optionName & " """ & value & New String("\"c, value.Length - value.TrimEnd("\"c).Length) & """")
             End If
         Next
         If HasOption("--no-offsite") Then
