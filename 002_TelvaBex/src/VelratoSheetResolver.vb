@@ -270,7 +270,14 @@ ORDER BY s.SheetName, s.SheetID",
   s.TblNoName
 FROM TblSheet s
 WHERE ISNULL(s.Del, 0) <> 1
-  AND (s.TblNoName LIKE N'%Fatora%' OR s.SheetName IS NOT NULL)
+  AND (
+      s.TblNoName LIKE N'%Fatora%'
+      OR s.DocumentType IN (
+          SELECT dt.DocumentType
+          FROM TblDocumentType dt
+          WHERE dt.TblNoName LIKE N'%Fatora%'
+      )
+  )
 ORDER BY s.SheetName, s.SheetID",
                 New SqlParameter() {},
                 logContext
