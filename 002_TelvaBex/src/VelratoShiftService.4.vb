@@ -35,8 +35,8 @@ Partial Public Module SilaShiftService
         rowsTable.Columns.Add("AccountNote", GetType(String))
         rowsTable.Columns.Add("HasSavedClose", GetType(Integer))
 
-        ' Any exception is swallowed here. The caller then gets whatever rows were added before
-        ' the failure, with no error raised.
+        ' Any exception is passed on to the caller, so a partly filled table is never returned
+        ' as if it were complete.
         Try
             ' A shift of 0 returns the empty table without touching the database.
             If OBJ.ToDec(shiftID, Nothing) = 0 Then Return rowsTable
@@ -380,6 +380,7 @@ Partial Public Module SilaShiftService
                 rowsTable.Rows.Add(rowOut)
             Next
         Catch
+            Throw
         End Try
         Return rowsTable
     End Function
