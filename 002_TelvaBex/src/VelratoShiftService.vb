@@ -4,10 +4,11 @@ Partial Public Module SilaShiftService
 
 
     ''' <summary>
-    ''' This is one flag for the whole module, not one per connection string. It becomes True only
+    ''' This is one flag for the whole module, cleared when the connection string changes. It becomes True only
     ''' after the last step succeeds (348) or when the gate reports success (373).
     ''' </summary>
     Private _schemaEnsured As Boolean = False
+    Private _schemaEnsuredFor As String = Nothing
 
     ''' <summary>
     ''' Brings the shift tables, columns, permissions and indexes up to date through a startup gate.
@@ -17,11 +18,12 @@ Partial Public Module SilaShiftService
         Dim cs As String = ""
         ' With no open connection the key uses an empty connection string.
         If OBJ IsNot Nothing AndAlso OBJ.SQLconn IsNot Nothing Then cs = OBJ.SQLconn.ConnectionString
+        If Not String.Equals(_schemaEnsuredFor, cs) Then _schemaEnsured = False
         ' The gate is keyed by this name plus the connection string. If it reports success, the
         ' flag is set and the method returns without reaching the retry step.
         If Not VelratoStartupSchemaGate.EnsureOnce("VelratoShiftService.EnsureShiftSchema", cs, Sub()
-            ' Once the chain has fully succeeded in this process, later gate runs do no database
-            ' work.
+            ' Once the chain has fully succeeded in this process for this connection string, later
+            ' gate runs do no database work.
             If Not _schemaEnsured Then
              ' Each batch runs only if the one before it returned True. The first failure ends the
              ' chain with _schemaEnsured still False. WITH VALUES writes the default into existing
@@ -395,6 +397,7 @@ END
                                    ' This is the only place inside the chain that marks the schema
                                    ' as done, and it is reached only when every batch succeeded.
                                    _schemaEnsured = True
+                                   _schemaEnsuredFor = cs
                                   End If
                                  End If
                                 End If
@@ -422,6 +425,7 @@ END
             ' This also covers runs where the lambda did no work because the flag was already
             ' True.
             _schemaEnsured = True
+            _schemaEnsuredFor = cs
             Exit Sub
         End If
         ' Reached only when the gate did not report success. If the chain stopped early, the flag
