@@ -22,11 +22,11 @@ Public NotInheritable Class VelratoSqlPipeline
         RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
 
     Private Shared ReadOnly SystemReferencePattern As New Regex(
-        "(@@|\binformation_schema\b|\bsys\b\.|\bsysobjects\b|\bsyscolumns\b|\bmaster\b\.|\bmsdb\b\.|\bmodel\b\.|\btempdb\b\.)",
+        "(@@|\binformation_schema\b|\bsys\b\]?\s*\.|\bsysobjects\b|\bsyscolumns\b|\bmaster\b\.|\bmsdb\b\.|\bmodel\b\.|\btempdb\b\.)",
         RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
 
     Private Shared ReadOnly ObjectReferencePattern As New Regex(
-        "(?:from|join)\s+(?!\()((?:\[[^\]]+\]|\w+)(?:\.(?:\[[^\]]+\]|\w+)){0,2})",
+        "\b(?:from|join)\s+(?!\()(?<obj>(?:\[[^\]]+\]|\w+)(?:\.(?:\[[^\]]+\]|\w+)){0,2})(?:(?:\s+(?:as\s+)?\w+)?\s*,\s*(?!\()(?<obj>(?:\[[^\]]+\]|\w+)(?:\.(?:\[[^\]]+\]|\w+)){0,2}))*",
         RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
 
     Private Shared ReadOnly CteNamePattern As New Regex(
@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoSqlPipeline
         RegexOptions.IgnoreCase Or RegexOptions.Multiline Or RegexOptions.CultureInvariant)
 
     Private Shared ReadOnly TopPattern As New Regex(
-        "^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s+",
+        "^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s+(percent\s+)?",
         RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
 
     Private Shared ReadOnly DistinctSelectPattern As New Regex(
@@ -100,7 +100,8 @@ Public NotInheritable Class VelratoSqlPipeline
             Next
         End If
 
-        Dim referencedObjects As List(Of String) = ExtractSqlObjects(normalized)
+        Dim literalFree As String = MaskStringLiterals(normalized)
+        Dim referencedObjects As List(Of String) = ExtractSqlObjects(literalFree)
         If referencedObjects.Count = 0 Then Throw New Exception("تعذر تحديد الجدول أو العرض المستهدف في الاستعلام.")
 
         Dim cteNames As HashSet(Of String) = ExtractCteNames(normalized)
@@ -109,7 +110,7 @@ Public NotInheritable Class VelratoSqlPipeline
         For Each objectName In referencedObjects
             If objectName = "" Then Continue For
 
-            If cteNames.Contains(objectName) Then Continue For
+            If cteNames.Contains(objectName) AndAlso Not IsReferencedBeforeCteDeclaration(literalFree, objectName) Then Continue For
 
             If objectName.StartsWith("sys", StringComparison.OrdinalIgnoreCase) OrElse
                     objectName.StartsWith("information_schema", StringComparison.OrdinalIgnoreCase) Then
@@ -169,7 +170,7 @@ Public NotInheritable Class VelratoSqlPipeline
         Dim topMatch As Match = TopPattern.Match(normalized)
         If topMatch.Success Then
             Dim existingTop As Integer = 0
-            If Integer.TryParse(topMatch.Groups(2).Value, existingTop) AndAlso existingTop > 0 AndAlso existingTop <= limit Then
+            If Not topMatch.Groups(3).Success AndAlso Integer.TryParse(topMatch.Groups(2).Value, existingTop) AndAlso existingTop > 0 AndAlso existingTop <= limit Then
                 Return normalized
             End If
 
@@ -235,17 +236,19 @@ Public NotInheritable Class VelratoSqlPipeline
         If String.IsNullOrWhiteSpace(query) Then Return result
 
         For Each m As Match In ObjectReferencePattern.Matches(query)
-            Dim name As String = NormalizeSqlObjectName(m.Groups(1).Value)
-            If Not String.IsNullOrWhiteSpace(name) Then
-                Dim exists As Boolean = False
-                For Each item In result
-                    If String.Equals(item, name, StringComparison.OrdinalIgnoreCase) Then
-                        exists = True
-                        Exit For
-                    End If
-                Next
-                If Not exists Then result.Add(name)
-            End If
+            For Each c As Capture In m.Groups("obj").Captures
+                Dim name As String = NormalizeSqlObjectName(c.Value)
+                If Not String.IsNullOrWhiteSpace(name) Then
+                    Dim exists As Boolean = False
+                    For Each item In result
+                        If String.Equals(item, name, StringComparison.OrdinalIgnoreCase) Then
+                            exists = True
+                            Exit For
+                        End If
+                    Next
+                    If Not exists Then result.Add(name)
+                End If
+            Next
         Next
 
         Return result
@@ -261,6 +264,30 @@ Public NotInheritable Class VelratoSqlPipeline
             value = parts(parts.Length - 1)
         End If
         Return value.Trim()
+    End Function
+
+    Private Shared Function MaskStringLiterals(query As String) As String
+        Return Regex.Replace(If(query, ""), "(\[[^\]]*\])|'(?:[^']|'')*'",
+            Function(m As Match) If(m.Groups(1).Success, m.Value, " "))
+    End Function
+
+    Private Shared Function IsReferencedBeforeCteDeclaration(query As String, cteName As String) As Boolean
+        Dim declarationIndex As Integer = -1
+        For Each m As Match In CteNamePattern.Matches(query)
+            If String.Equals(NormalizeSqlObjectName(m.Groups(1).Value), cteName, StringComparison.OrdinalIgnoreCase) Then
+                declarationIndex = m.Groups(1).Index
+                Exit For
+            End If
+        Next
+        If declarationIndex < 0 Then Return False
+
+        For Each m As Match In ObjectReferencePattern.Matches(query)
+            For Each c As Capture In m.Groups("obj").Captures
+                If c.Index < declarationIndex AndAlso
+                        String.Equals(NormalizeSqlObjectName(c.Value), cteName, StringComparison.OrdinalIgnoreCase) Then Return True
+            Next
+        Next
+        Return False
     End Function
 
     Private Shared Function ExtractCteNames(query As String) As HashSet(Of String)
