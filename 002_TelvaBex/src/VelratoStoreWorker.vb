@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoStoreWorker
                                    Do While Not token.IsCancellationRequested AndAlso VelratoStoreAvailability.IsAvailable
                                        Try
                                            Await Tick(connection, token).ConfigureAwait(False)
-                                       Catch ex As OperationCanceledException
+                                       Catch ex As OperationCanceledException When token.IsCancellationRequested
                                            Exit Do
                                        Catch ex As Exception
                                            ' Other failures record only the exception type name.
