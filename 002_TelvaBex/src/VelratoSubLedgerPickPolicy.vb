@@ -42,7 +42,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
                                   ByVal controls As IList(Of SilaSubLedgerControl),
                                   ByVal callerConditional As String,
                                   ByVal canPick As Func(Of String, Boolean)) As VelratoSubLedgerPickScope
-        Dim scope As New VelratoSubLedgerPickScope()
+        Dim scope As New VelratoSubLedgerPickScope() With {.Enabled = enabled}
         If Not enabled OrElse controls Is Nothing OrElse controls.Count = 0 Then
             Return scope
         End If
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
                     Function(c) referencedIds.Contains(c.TreeID) AndAlso Not controls.Any(Function(r) r.TreeID = c.TreeID)).ToList()
             End If
             If eligibleImplicitControls.Count = 0 Then
-                ' Decide never sets Role or Enabled on the scope it returns, and Explain reads
+                ' Decide never sets Role on the scope it returns, and Explain reads
                 ' Enabled.
                 Return Decide(enabled, companyMode, groupMode, controls, callerConditional, canPick)
             End If
@@ -307,11 +307,12 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
                                                   ByVal role As VelratoSubLedgerPickRole,
                                                   ByVal typeHint As String,
                                                   ByVal callerConditional As String) As Task(Of VelratoSubLedgerPickScope)
-        ' Unlike ResolveForCached, this path does not check AccountSearchScopeMemo, so it
-        ' reads and stores memo entries whatever that switch says.
+        ' As in ResolveForCached, with AccountSearchScopeMemo off nothing is read from or
+        ' stored in the memo.
+        Dim useMemo = VelratoStartupPerformanceSwitches.AccountSearchScopeMemo
         Dim key = ResolvedCacheKey(connectionString, role, typeHint, callerConditional)
         Dim cached As VelratoSubLedgerPickScope = Nothing
-        If TryGetResolved(key, cached) Then Return cached
+        If useMemo AndAlso TryGetResolved(key, cached) Then Return cached
 
         ' Only the database reads run on the thread pool. CurrentGroupMode, CanPickType and
         ' Explain run after the await, on the caller's context.
@@ -324,7 +325,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
             scope.Notice = Explain(scope, inputs.Controls.Count)
         End If
         ' Remember only while the permission context is still the one the key was built for.
-        If String.Equals(key, ResolvedCacheKey(connectionString, role, typeHint, callerConditional), StringComparison.Ordinal) Then
+        If useMemo AndAlso String.Equals(key, ResolvedCacheKey(connectionString, role, typeHint, callerConditional), StringComparison.Ordinal) Then
             RememberResolved(key, scope)
         End If
         Return scope
