@@ -244,10 +244,11 @@ Public NotInheritable Class VelratoSupplierPriceListService
                 End If
                 ' التنافس بين الاتفاقيات المنطبقة يكون بعملة المستند نفسها، حتى عند اختلاف عملاتها الأساسية.
                 inDoc = Decimal.Round(inDoc, 6)
-                ' The highest reached MinQty wins, and a tie goes to the lower price. bestQty
-                ' starts at -1 so a MinQty of 0 can qualify.
-                If minQty > bestQty OrElse (minQty = bestQty AndAlso (Not result.HasValue OrElse inDoc < result.Value)) Then
-                    result = inDoc : bestQty = minQty
+                ' The highest reached MinQty, measured in base units, wins, and a tie goes to the
+                ' lower price. bestQty starts at -1 so a MinQty of 0 can qualify.
+                Dim minBase As Decimal = minQty * convFactor
+                If minBase > bestQty OrElse (minBase = bestQty AndAlso (Not result.HasValue OrElse inDoc < result.Value)) Then
+                    result = inDoc : bestQty = minBase
                 End If
             End If
         Next
