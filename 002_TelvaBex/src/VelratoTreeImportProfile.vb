@@ -294,7 +294,7 @@ Public NotInheritable Class VelratoTreeImportProfile
                         ' stops the batch.
                         If context.UseStoredParentDetails AndAlso String.IsNullOrWhiteSpace(treeType) Then Throw New InvalidOperationException("نوع الحساب الرئيسي غير محدد.")
                         Dim costCenterId As Long = current.GetResolvedId("TreeCostID")
-                        If context.UseStoredParentDetails AndAlso Not current.HasValue("TreeCost") Then
+                        If (context.UseStoredParentDetails OrElse context.AccountCostCenterLocked) AndAlso Not current.HasValue("TreeCost") Then
                             costCenterId = context.TreeCostID
                         End If
                         ' The cost-centre lock is enforced again at save. A TreeCost cell that
