@@ -146,8 +146,8 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
         WriteMergedText(sheet, 1, Convert.ToString(output.ScopeText))
         sheet.Rows(1).Height = 40
         Dim period As String =
-            "الفترة من " & request.FromDate.ToString("yyyy-MM-dd") &
-            " إلى " & request.ToDate.ToString("yyyy-MM-dd") &
+            "الفترة من " & request.FromDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) &
+            " إلى " & request.ToDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) &
             "  |  طريقة العرض: " & ModeCaption(output.Mode)
         WriteMergedText(sheet, 2, period)
         sheet.Rows(2).Height = 27
