@@ -34,11 +34,10 @@ Public NotInheritable Class VelratoWebEvents
         SyncLock Gate
             ' The first 16 characters are the "yyyy-MM-dd HH:mm" timestamp. A repeat of the newest
             ' text is skipped within the same minute and logged again in the next one.
-            If Memory.Count > 0 AndAlso Memory(0).EndsWith(v, StringComparison.Ordinal) AndAlso Memory(0).StartsWith(entry.Substring(0, 16), StringComparison.Ordinal) Then Return
+            If Memory.Count > 0 AndAlso String.Equals(Memory(0), entry, StringComparison.Ordinal) Then Return
             Memory.Insert(0, entry)
             If Memory.Count > MemoryLines Then Memory.RemoveRange(MemoryLines, Memory.Count - MemoryLines)
             _version += 1
-        End SyncLock
         Try
             Dim folder = SilaWebSecureLink.TlsFolder()
             Directory.CreateDirectory(folder)
@@ -58,6 +57,7 @@ Public NotInheritable Class VelratoWebEvents
         Catch ex As IOException
         Catch ex As UnauthorizedAccessException
         End Try
+        End SyncLock
     End Sub
 
     ''' <summary>أحدث <paramref name="count"/> خبر بترتيب «الأحدث أولاً»: من الملف عند وجوده،
