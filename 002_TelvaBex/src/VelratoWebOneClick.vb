@@ -409,7 +409,7 @@ Public NotInheritable Class VelratoWebOneClick
                 ' The countdown is reset so the dialog stops showing seconds once the wait ends,
                 ' whether it joined, timed out or was cancelled.
                 result.Countdown = 0
-                If Not joined Then setStep(itemTunnel, "warning", "يكمله سيلا في الخلفية")
+                setStep(itemTunnel, If(joined, "done", "warning"), If(joined, "", "يكمله سيلا في الخلفية"))
                 secure = host.SecureLink()
             End If
             ' A configured secure link that does not answer yet gets one bounded wait; what lags is told plainly.
