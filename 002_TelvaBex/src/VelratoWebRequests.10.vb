@@ -100,12 +100,13 @@ Partial Public NotInheritable Class SilaWebRequests
 
         Dim rows As New JArray()
         Dim exported As Integer = 0
+        Dim truncated As Boolean = False
         For Each rowIndex As Integer In rowIndexes
             ' Blank and out-of-range rows are not exported, but they still count in total_rows,
             ' which is rowIndexes.Count.
             If rowIndex < 0 OrElse rowIndex >= sheet.Cells.Count OrElse VelratoImportClipboardParser.IsBlankRow(sheet.Cells(rowIndex)) Then Continue For
             ' At most 2000 rows are returned per sheet, the same as the largest ImportRowCap.
-            If exported >= 2000 Then Exit For
+            If exported >= 2000 Then truncated = True : Exit For
             rows.Add(ImportCellsJson(sheet.Cells(rowIndex)))
             exported += 1
         Next
@@ -115,7 +116,7 @@ Partial Public NotInheritable Class SilaWebRequests
             New JProperty("headers", If(headerIndex >= 0 AndAlso headerIndex < sheet.Cells.Count, ImportCellsJson(sheet.Cells(headerIndex)), New JArray())),
             New JProperty("rows", rows),
             New JProperty("total_rows", totalRows),
-            New JProperty("truncated", totalRows > exported),
+            New JProperty("truncated", truncated),
             New JProperty("velrato_document", fingerprint IsNot Nothing AndAlso fingerprint.IsResolved))
     End Function
 
