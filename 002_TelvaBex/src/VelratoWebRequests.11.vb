@@ -181,7 +181,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim offline = OfflineOf(body)
         If offline Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "offline")
         StampOffline(c, tx, request, offline)
-        Dim replay = OfflineDuplicate(c, tx, request, offline, "account", 0)
+        Dim replay = OfflineDuplicate(c, tx, request, offline, "item", 0)
         If replay IsNot Nothing Then Return replay
         ' This runs before the edit is applied, so the category change already carries the
         ' resolved id.
