@@ -84,14 +84,10 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
                 If updateProcess Is Nothing Then Return Failed("تعذر بدء أداة تحديث الخادم.")
 
                 Dim outputText As String = ""
-                Try
-                    ' ReadToEnd returns only when the child closes its output, so the timeout
-                    ' below starts counting after that. Reading before waiting stops a full
-                    ' output pipe from blocking the child. A failed read leaves the text
-                    ' empty.
-                    outputText = updateProcess.StandardOutput.ReadToEnd()
-                Catch
-                End Try
+                ' The output is read in the background, so the timeout below counts from the
+                ' start. Reading while waiting stops a full output pipe from blocking the
+                ' child. A failed read leaves the text empty.
+                Dim readTask = updateProcess.StandardOutput.ReadToEndAsync()
 
                 If Not updateProcess.WaitForExit(DirectTimeoutMilliseconds) Then
                     Try
@@ -100,6 +96,11 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
                     End Try
                     Return Failed("استغرقت أداة تحديث الخادم أكثر من نصف ساعة وأُوقفت؛ راجع سجلات الخادم في ProgramData\VelratoWeb\logs.")
                 End If
+
+                Try
+                    If readTask.Wait(DirectTimeoutMilliseconds) Then outputText = readTask.Result
+                Catch
+                End Try
 
                 output = FindLastUpdateLine(outputText)
 
