@@ -247,7 +247,8 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' The order of the checks decides the outcome. A rejected credential waits a fixed five
     ''' minutes. A rate limit waits for the provider's Retry-After or one minute. Neither consults
     ''' the batch policy or the attempt limit. Only after those does a batch that does not retry
-    ''' definite failures fail the job, then exhausted attempts, then exponential backoff.
+    ''' definite failures fail the job for a non-transient code, then exhausted attempts, then
+    ''' exponential backoff.
     ''' </summary>
     Private Sub SchedulePreDispatchRetry(job As SilaWhatsAppOutboxJob,
                                          currentStatus As VelratoWhatsAppJobStatus,
@@ -271,7 +272,8 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
         End If
         Dim batchPolicy As SilaWhatsAppBatchExecutionPolicy = _store.GetBatchExecutionPolicy(job.BatchId)
         If Not rateLimited AndAlso batchPolicy IsNot Nothing AndAlso
-           batchPolicy.BatchId.HasValue AndAlso Not batchPolicy.RetryDefiniteFailures Then
+           batchPolicy.BatchId.HasValue AndAlso Not batchPolicy.RetryDefiniteFailures AndAlso
+           Not IsSafePreDispatchTransient(diagnosticCode) Then
             _store.Transition(job.OutboxId, currentStatus, job.LeaseToken,
                               VelratoWhatsAppJobStatus.Failed, _clock.UtcNow(), diagnosticCode,
                               Nothing, Nothing, Nothing, userMessage)
