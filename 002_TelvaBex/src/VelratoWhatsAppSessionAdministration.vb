@@ -986,6 +986,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
                     End If
                 End If
 
+                If status Is Nothing Then Throw New InvalidOperationException("WA_SESSION_RESPONSE_INVALID")
                 Dim current = RequireNormalState(expectedUser)
                 RequireSameSecurityBinding(expected, current)
                 WriteMetadataWithSemanticCas(
