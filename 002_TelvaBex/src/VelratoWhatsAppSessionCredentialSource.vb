@@ -91,9 +91,14 @@ Friend NotInheritable Class VelratoWhatsAppSessionCredentialSource
     Friend Shared Sub Replace(store As VelratoWhatsAppSessionKeyStore, sessionId As String, key As String)
         If store Is Nothing OrElse String.IsNullOrWhiteSpace(sessionId) OrElse String.IsNullOrWhiteSpace(key) Then Return
         Try
-            ' Store write failures are ignored. The process cache is updated regardless.
+            ' When the store write fails, the older stored key is cleared so later loads use the
+            ' process cache instead. A failed clear is ignored too.
             store.Save(sessionId.Trim(), key)
         Catch
+            Try
+                store.Clear(sessionId.Trim())
+            Catch
+            End Try
         End Try
         SyncLock HealedSync
             Healed(store.ProtectedDirectoryPath & "|" & sessionId.Trim()) = key.Trim()
