@@ -385,7 +385,7 @@ Public NotInheritable Class VelratoWorkOrderCardService
 
     Public Shared Function DeleteSql(userText As String, at As Date, workOrderId As Long) As String
         ' userText is placed unquoted into the SQL, so it must be a numeric literal.
-        Return "UPDATE TblGarmetraAmal SET Del=1, DeleteUser=" & userText & ", DeleteDate='" & Format(at, "yyyy-MM-dd") & "', DeleteTime='" & Format(at, "HH:mm:ss") & "' WHERE GarmetraAmalID=" & workOrderId.ToString(Inv) & " AND DocumentType=7777"
+        Return "UPDATE TblGarmetraAmal SET Del=1, DeleteUser=" & userText & ", DeleteDate='" & at.ToString("yyyy-MM-dd", Inv) & "', DeleteTime='" & at.ToString("HH:mm:ss", Inv) & "' WHERE GarmetraAmalID=" & workOrderId.ToString(Inv) & " AND DocumentType=7777"
     End Function
 
     ''' <summary>
