@@ -224,6 +224,7 @@ Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
 
         ' The lock is not held during the query, so two callers with a cold cache may both
         ' query. The later one to finish overwrites the cache.
+        Dim version = Threading.Interlocked.Read(_permissionPresentationVersion)
         Dim scope = CaptureDataScopeUncached()
         SyncLock DataScopeSync
             ' A failed read is never stored as the cached scope. Callers still get the last
@@ -240,6 +241,9 @@ Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
             End If
 
             _failedDataScope = Nothing
+            If Threading.Interlocked.Read(_permissionPresentationVersion) <> version Then
+                Return scope
+            End If
             _cachedDataScopeKey = key
             _cachedDataScope = scope.Clone()
             _lastGoodDataScopeKey = key
