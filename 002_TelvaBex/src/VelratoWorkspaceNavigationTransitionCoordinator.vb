@@ -90,8 +90,8 @@ Public NotInheritable Class VelratoWorkspaceNavigationTransitionCoordinator
         _depth -= 1
         If _depth <= 0 AndAlso _owner IsNot Nothing AndAlso Not _owner.IsDisposed Then
             Try
-                ' Layout is performed immediately only when redraw suppression was requested.
-                _owner.ResumeLayout(_suppressRedraw)
+                ' Layout is performed immediately, so content changed during the transition is arranged.
+                _owner.ResumeLayout(True)
             Finally
                 If _redrawSuppressed Then
                     Try
