@@ -201,7 +201,7 @@ Public NotInheritable Class VelratoWorkspacePeriodService
         ' Tests whether the anchor falls in the period that contains today (or the given date).
         Dim currentDate = If(today.HasValue, today.Value.Date, Date.Today)
         Return anchorDate.Date >= GetPeriodStart(currentDate, periodMode) AndAlso
-               anchorDate.Date <= GetPeriodStart(currentDate, periodMode).AddDays(GetDaySpan(periodMode) - 1)
+               anchorDate.Date <= GetPeriodEnd(GetPeriodStart(currentDate, periodMode), periodMode)
     End Function
 
     Public Shared Function GetYearWeekMonth(anchorDate As Date) As VelratoWorkspaceYearWeekMonth
@@ -243,8 +243,19 @@ Public NotInheritable Class VelratoWorkspacePeriodService
         Dim start = GetPeriodStart(anchorDate, periodMode)
         Return New VelratoWorkspaceDateRange() With {
             .StartDate = start,
-            .EndDate = start.AddDays(GetDaySpan(periodMode) - 1)
+            .EndDate = GetPeriodEnd(start, periodMode)
         }
+    End Function
+
+    Private Shared Function GetPeriodEnd(start As Date, periodMode As VelratoWorkspacePeriodMode) As Date
+        Select Case periodMode
+            Case VelratoWorkspacePeriodMode.Month
+                Return start.AddMonths(1).AddDays(-1)
+            Case VelratoWorkspacePeriodMode.Year
+                Return start.AddYears(1).AddDays(-1)
+            Case Else
+                Return start.AddDays(GetDaySpan(periodMode) - 1)
+        End Select
     End Function
 
     ''' <summary>
@@ -995,6 +1006,8 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End If
 
         Dim dateValue As Date
+        Dim drilldownNumber As Integer
+        Dim drilldownId As Long
         ' The filter is emitted only when the value parses. QueryParameters uses the same parse to
         ' decide whether to add the matching drilldown date parameters.
         If String.Equals(context.DrilldownKey, "DocumentDate", StringComparison.OrdinalIgnoreCase) AndAlso
@@ -1008,31 +1021,41 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
 
         ' Expects the bare hour number (0 to 23) produced by the hourly trend. The expression must
         ' stay identical to the one in BuildInvoiceTrendQuery.
-        If String.Equals(context.DrilldownKey, "InvoiceHour", StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(context.DrilldownKey, "InvoiceHour", StringComparison.OrdinalIgnoreCase) AndAlso
+           Integer.TryParse(context.DrilldownValue, NumberStyles.Integer,
+                            CultureInfo.InvariantCulture, drilldownNumber) Then
             Return " AND DATEPART(HOUR,ISNULL(TRY_CONVERT(time(0)," & invoiceAlias &
                    ".SaveTime),CONVERT(time(0),'00:00:00')))=@WorkspaceDrilldownNumber"
         End If
 
         ' Expects 0 (Monday) to 6 (Sunday), using the same 1900-01-01 arithmetic as the weekday
         ' trend.
-        If String.Equals(context.DrilldownKey, "InvoiceWeekday", StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(context.DrilldownKey, "InvoiceWeekday", StringComparison.OrdinalIgnoreCase) AndAlso
+           Integer.TryParse(context.DrilldownValue, NumberStyles.Integer,
+                            CultureInfo.InvariantCulture, drilldownNumber) Then
             Return " AND (((DATEDIFF(day,'19000101',CAST(" & invoiceAlias &
                    ".DocumentDate AS date))%7)+7)%7)=@WorkspaceDrilldownNumber"
         End If
 
         ' SheetID, PartyAccountID and PaymentAccountID all bind to the single
         ' @WorkspaceDrilldownID parameter. Only one drilldown is active at a time.
-        If String.Equals(context.DrilldownKey, "SheetID", StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(context.DrilldownKey, "SheetID", StringComparison.OrdinalIgnoreCase) AndAlso
+           Long.TryParse(context.DrilldownValue, NumberStyles.Integer,
+                         CultureInfo.InvariantCulture, drilldownId) Then
             Return " AND " & invoiceAlias & ".DocumentType=@WorkspaceDrilldownID"
         End If
 
-        If String.Equals(context.DrilldownKey, "PartyAccountID", StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(context.DrilldownKey, "PartyAccountID", StringComparison.OrdinalIgnoreCase) AndAlso
+           Long.TryParse(context.DrilldownValue, NumberStyles.Integer,
+                         CultureInfo.InvariantCulture, drilldownId) Then
             Return " AND " & invoiceAlias & ".TreeID=@WorkspaceDrilldownID"
         End If
 
         ' A payment-account drilldown matches the account on either the cash side or the card side
         ' of the document.
-        If String.Equals(context.DrilldownKey, "PaymentAccountID", StringComparison.OrdinalIgnoreCase) Then
+        If String.Equals(context.DrilldownKey, "PaymentAccountID", StringComparison.OrdinalIgnoreCase) AndAlso
+           Long.TryParse(context.DrilldownValue, NumberStyles.Integer,
+                         CultureInfo.InvariantCulture, drilldownId) Then
             Return " AND (" & invoiceAlias & ".TreeID_Khazena=@WorkspaceDrilldownID OR " &
                    invoiceAlias & ".TreeID_Card=@WorkspaceDrilldownID)"
         End If
