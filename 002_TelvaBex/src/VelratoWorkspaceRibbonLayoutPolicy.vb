@@ -43,9 +43,9 @@ Public NotInheritable Class VelratoWorkspaceRibbonLayoutPolicy
         ' Example: 128 at 144 DPI gives 128 × 1.5 = 192.
         Dim scaledMinimum As Integer = CInt(Math.Ceiling(logicalMinimum * (dpi / 96.0R)))
         Dim preferredHeight As Integer = logicalMinimum
-        ' Measuring needs a handle and happens only above 96 DPI. Otherwise the logical minimum is
+        ' Measuring needs a handle. Without one the logical minimum is
         ' never above scaledMinimum, so scaledMinimum wins.
-        If host.IsHandleCreated AndAlso dpi > 96 Then
+        If host.IsHandleCreated Then
             Dim measured As Size = ribbon.GetPreferredSize(New Size(hostWidth, 0))
             If measured.Height > 0 Then preferredHeight = measured.Height
         End If
