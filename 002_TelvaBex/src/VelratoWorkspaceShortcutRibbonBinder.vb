@@ -225,7 +225,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
                 Dim firstCandidate = documentTypeGroup.First()
                 ' Submenu caption falls back from ParentCaption to Description, then to a literal
                 ' label when both are blank.
-                Dim documentTypeCaption = (If(String.IsNullOrWhiteSpace(firstCandidate.ParentCaption), firstCandidate.Description, firstCandidate.ParentCaption)).Trim()
+                Dim documentTypeCaption = If(If(String.IsNullOrWhiteSpace(firstCandidate.ParentCaption), firstCandidate.Description, firstCandidate.ParentCaption), String.Empty).Trim()
                 If documentTypeCaption.Length = 0 Then documentTypeCaption = "نوع المستند"
 
                 Dim documentTypeMenu = CreateSubMenu(documentTypeCaption, "documentType" & SafeName(documentTypeGroup.Key), SilaWorkspaceShortcutIcons.Books)
@@ -805,7 +805,12 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         ' No optimistic update here. The candidate object is the one tagged on its menu item, so
         ' UpdateMenuAppearance brings the drop-down in line after a success.
         Dim requestedPinned = Not candidate.IsPinned
-        Dim result = Await _setPinned.Invoke(candidate, requestedPinned)
+        Dim result As VelratoWorkspaceShortcutOperationResult = Nothing
+        Try
+            result = Await _setPinned.Invoke(candidate, requestedPinned)
+        Catch ex As Exception
+            result = VelratoWorkspaceShortcutOperationResult.Failed(ex.Message)
+        End Try
         If result IsNot Nothing AndAlso result.Success Then
             candidate.IsPinned = requestedPinned
             ShowOperationSuccess(candidate, requestedPinned)
