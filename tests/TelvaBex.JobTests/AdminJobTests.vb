@@ -1334,4 +1334,13 @@ Public Class AdminJobTests
             HospitalCompany.Dropped(database)
         End Try
     End Sub
+    <Fact>
+    Public Sub AssistantItemFilterTakesARangeInCapitalsAndSkipsATextOperatorOnANumber()
+        ' The assistant's filters as the model writes them: a range with BETWEEN in capitals, and "contains" on the item number.
+        Dim where As New List(Of String)
+        Dim append = GetType(SilaSqlFilterBuilder).GetMethod("AppendNumericFilter", BindingFlags.Static Or BindingFlags.NonPublic)
+        append.Invoke(Nothing, {where, "i.ItemID", New VelratoPlanFilter With {.Field = "item_id", .Operator = "BETWEEN", .Value = "1", .ValueTo = "9"}})
+        append.Invoke(Nothing, {where, "i.ItemID", New VelratoPlanFilter With {.Field = "item_id", .Operator = "contains", .Value = "5"}})
+        Assert.Equal({"i.ItemID BETWEEN 1 AND 9"}, where)
+    End Sub
 End Class
