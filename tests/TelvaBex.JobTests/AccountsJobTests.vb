@@ -178,6 +178,14 @@ Public Class AccountsJobTests
                                      End Sub)
     End Sub
     <Fact>
+    Public Sub JournalLineWithANegativeDebitBesideItsCreditIsRefused()
+        ' A line of -5 debit and 10 credit has both sides filled: the line check refuses it.
+        Dim program = GetType(FrmLogin).Assembly, line = Activator.CreateInstance(program.GetType("TelvaBex.VelratoQaidLineDraft", True), True)
+        line.Currma = -5D : line.Currda = 10D
+        Assert.Equal("AMOUNT_SIDE", program.GetType("TelvaBex.VelratoQaidLineValidator", True).GetMethod("Validate").Invoke(Nothing, {line, Nothing}).ErrorCode)
+    End Sub
+
+    <Fact>
     Public Sub JournalNewRecordAfterPostingTakesTheNextEntry()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية"}, Sub()
