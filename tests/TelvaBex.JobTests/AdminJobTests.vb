@@ -244,6 +244,13 @@ Public Class AdminJobTests
     End Sub
 
     <Fact>
+    Public Sub ReportSortPutsNineBeforeTenForFractionalAndMixedNumbers()
+        ' The report's sort compares numbers by value, whatever their type: 9 before 10.
+        Dim order = CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.VelratoReportValueComparer", True).GetField("Instance").GetValue(Nothing), IComparer(Of Object))
+        Assert.True(order.Compare(9.5R, 10.0R) < 0 AndAlso order.Compare(9D, 10) < 0)
+    End Sub
+
+    <Fact>
     Public Sub AssistantRequestGoesToTheCloudServiceTheSettingNames()
         SignedInCompany.Ensure()
         Dim program = GetType(FrmLogin).Assembly
