@@ -1586,4 +1586,9 @@ Public Class AccountsJobTests
         Dim rows = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetDataTable("SELECT TreeID, TreeLevel FROM TblTree WHERE TreeParentID=76 ORDER BY TreeID").Rows.Cast(Of DataRow)()
         Assert.Equal("77:1 78:1 79:1 80:1 81:1 84:1", String.Join(" ", rows.Select(Function(r) CLng(r("TreeID")) & ":" & CLng(r("TreeLevel")))))
     End Sub
+
+    <Fact>
+    Public Sub CashEquivalentNamedWithThePluralBankWordIsClassedAsBank()
+        Assert.Equal(VelratoAccountClassifier.Bank, VelratoAccountClassifier.FinancialMapCode("CASH_EQUIVALENTS", "", "بنوك محلية"))
+    End Sub
 End Class
