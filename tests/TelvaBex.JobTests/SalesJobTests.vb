@@ -1052,6 +1052,17 @@ Public Class SalesJobTests
         End Try
     End Sub
 
+    ''' <summary>A yearly prefixed book of its own (deleted, so no screen lists it): a document dated the year before the
+    ''' book's year, between two of this year, never takes a number already given.</summary>
+    <Fact>
+    Public Sub YearlyBookGivesADocumentOfAnEarlierYearANumberOfItsOwn()
+        SignedInCompany.Ensure()
+        Dim sheet = CLng(Scalar("INSERT INTO dbo.TblSheet(SheetName,DocumentType,Del,NumberPrefix,NumberPadding,NumberYearly,NumberYear,NextNumber) OUTPUT inserted.SheetID VALUES(N'Yearly book',1,1,N'YB-',5,1,0,1)"))
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Dim numbers = {Date.Today, Date.Today.AddYears(-1), Date.Today}.Select(Function(d) VelratoDocumentNumbering.TryAllocate(company, sheet, d)).ToList()
+        Assert.True(numbers.Distinct().Count() = 3, String.Join(", ", numbers))
+    End Sub
+
     ''' <summary>One value from the company's tables; the arguments are @p0, @p1, ….</summary>
     Friend Shared Function Scalar(sql As String, ParamArray values() As Object) As Object
         Using c As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString), cmd As New SqlClient.SqlCommand(sql, c)
