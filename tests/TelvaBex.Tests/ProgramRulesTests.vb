@@ -30,6 +30,12 @@ Public Class ProgramRulesTests
     End Sub
 
     <Fact>
+    Public Sub PatientAgePrintedFromTheBirthDateAloneCountsFullMonths()
+        ' No stored month count; the birthday is still ahead in the print year.
+        Assert.Equal(CObj("19Y 8M"), VelratoPatientAge.PrintParameter(New Date(2000, 6, 15), DBNull.Value, New Date(2020, 3, 1)))
+    End Sub
+
+    <Fact>
     Public Sub LabSampleScannedWithLeadingZerosIsItsFiveDigitAccession()
         Dim key = LabResultService.ParseSampleKey("0000015")
         Assert.Equal(LabSampleKeyKind.Legacy, key.Kind)
