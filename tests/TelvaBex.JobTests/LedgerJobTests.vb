@@ -592,6 +592,13 @@ Public Class LedgerJobTests
     End Sub
 
     <Fact>
+    Public Sub ProjectOfOneDayHasNoTimeProgress()
+        ' Started at 9 and due at 17 on the same day: no whole days to measure, so no percentage.
+        Dim project As New VelratoProjectStatement With {.DateStart = #3/1/2026 9:00:00 AM#, .DateFinish = #3/1/2026 5:00:00 PM#}
+        Assert.Null(project.TimeProgress(#3/1/2026#))
+    End Sub
+
+    <Fact>
     Public Sub ProjectStatementListsThePostedAmountAndTheBalance()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات", "المشاريع"}, Sub()
