@@ -903,6 +903,12 @@ Public Class AdminJobTests
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
     End Function
     <Fact>
+    Public Sub AssistantQueryNamingAnotherTableAfterACommaIsRefused()
+        ' Only TblTree is allowed; TblCurrency, the second table of the FROM list, refuses the query.
+        Assert.ThrowsAny(Of Exception)(Function() VelratoSqlPipeline.PrepareSafeSelectQuery("SELECT t.TreeName, c.CurrName FROM TblTree t, TblCurrency c", {"TblTree"}, 10))
+    End Sub
+
+    <Fact>
     Public Sub ReportScheduledThroughTheAssistantIsDeliveredToTheUsersConversationByTheJob()
         SignedInCompany.Ensure()
         Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
