@@ -953,6 +953,14 @@ Public Class LedgerJobTests
     End Function
 
     <Fact>
+    Public Sub WorkspaceMonthAndYearRangesEndOnTheirOwnLastDay()
+        ' A February, a January and a leap year: each ends on its own last day, whatever today's month and year are.
+        Assert.Equal(#2/28/2026#, VelratoWorkspacePeriodService.GetDateRange(#2/9/2026#, VelratoWorkspacePeriodMode.Month).EndDate)
+        Assert.Equal(#1/31/2026#, VelratoWorkspacePeriodService.GetDateRange(#1/9/2026#, VelratoWorkspacePeriodMode.Month).EndDate)
+        Assert.Equal(#12/31/2028#, VelratoWorkspacePeriodService.GetDateRange(#6/9/2028#, VelratoWorkspacePeriodMode.Year).EndDate)
+    End Sub
+
+    <Fact>
     Public Sub AccountingDashboardCountsAPostedJournalEntry()
         SignedInCompany.Ensure()
         Behind({"المحاسبة المالية", "الحسابات"}, Sub()
