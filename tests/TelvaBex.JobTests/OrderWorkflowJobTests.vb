@@ -355,6 +355,19 @@ Public Class OrderCycleJobTests
             SalesJobTests.Licence(Nothing)
         End Try
     End Sub
+    <Fact>
+    Public Sub AgreedPriceTakesTheHighestTierCountedInBaseUnits()
+        ' For one item, 2 dozens (of 12) at 60 a dozen and 10 pieces at 6 each; 30 pieces reach both, and the dozens' tier
+        ' (24 pieces) is the higher one: 5 a piece. Nothing is kept.
+        Using connection As New SqlClient.SqlConnection(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString)
+            connection.Open()
+            Using tx = connection.BeginTransaction(), made As New SqlClient.SqlCommand("INSERT dbo.TblUnity(ItemID,UnitKmia) VALUES(987654321,12);" &
+                    "INSERT dbo.TblSupplierPriceList(ItemID,UnitID,SupplierTreeID,Price,MinQty,Del) VALUES(987654321,SCOPE_IDENTITY(),987654321,60,2,0),(987654321,NULL,987654321,6,10,0)", connection, tx)
+                made.ExecuteNonQuery()
+                Assert.Equal(5D, VelratoSupplierPriceListService.AgreedPrice(connection, tx, 987654321, 987654321, 1D, 30D, 0, 1D, Date.Today).Value)
+            End Using
+        End Using
+    End Sub
     ''' <summary>On the comparison dialog: two suppliers added from its picker, cheapest asked for before any price (the
     ''' screen's message), each supplier's prices and lead days typed, the bids saved, the cheapest chosen per line and the
     ''' orders generated; the boxes it showed and the status lines met on the way.</summary>
