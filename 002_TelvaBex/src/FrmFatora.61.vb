@@ -102,7 +102,7 @@ Partial Public Class FrmFatora
                 DataSourcePath = OBJ.GetValue(DataSourcePath, "physical_name")
             Else
                 DataSourcePath = SharingPath
-                DataSourcePath = System.Text.RegularExpressions.Regex.Replace(DataSourcePath, "\\DATA(?=\\|$)", "")
+                DataSourcePath = VelratoServiceConnectionConfig.WithoutDataFolder(DataSourcePath)
             End If
 
             ' A local database file path that this machine cannot see is rewritten as a UNC path

@@ -163,9 +163,9 @@ Partial Public Class FrmItem
                 SQLconStr = OBJ.GetValue("SELECT physical_name FROM sys.database_files", "physical_name")
             Else
                 SQLconStr = CStr(SharingPath)
-                ' A sharing path is expected to point at the DATA folder, so "\DATA" is removed to
+                ' A sharing path is expected to point at the DATA folder, so that folder is removed to
                 ' reach its parent.
-                SQLconStr = SQLconStr.Replace("\DATA", "")
+                SQLconStr = VelratoServiceConnectionConfig.WithoutDataFolder(SQLconStr)
             End If
             If Not IO.File.Exists(SQLconStr) Then
                 If SharingPath = "" Then

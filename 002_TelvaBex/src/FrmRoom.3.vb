@@ -231,7 +231,7 @@ Partial Public Class FrmRoom
                 DBPath = OBJ.GetValue("SELECT physical_name FROM sys.database_files", "physical_name")
             Else
                 DBPath = SharingPath
-                DBPath = DBPath.Replace("\DATA", "")
+                DBPath = VelratoServiceConnectionConfig.WithoutDataFolder(DBPath)
             End If
             ' When the server's file path doesn't exist from this machine, it becomes a share
             ' path. For "D:\SQL\DATA\Hotel.mdf" on server SRV, this gives

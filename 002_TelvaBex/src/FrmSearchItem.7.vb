@@ -89,7 +89,7 @@ Partial Public Class FrmSearchItem
                 FilePath = OBJ.GetValue("SELECT physical_name FROM sys.database_files", "physical_name")
             Else
                 FilePath = SharingPath
-                FilePath = FilePath.Replace("\DATA", "")
+                FilePath = VelratoServiceConnectionConfig.WithoutDataFolder(FilePath)
             End If
             ' When the database file path is not visible from this machine, it is rewritten as a
             ' server share path.

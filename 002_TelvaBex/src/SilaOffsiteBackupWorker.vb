@@ -112,7 +112,7 @@ Public NotInheritable Class SilaOffsiteBackupWorker
 
             Dim sharing = Convert.ToString(SharingPath)
             ' Every "\DATA" folder is removed, case-sensitively, to reach the install root.
-            Dim rootFolder = If(String.IsNullOrWhiteSpace(sharing), Application.StartupPath, System.Text.RegularExpressions.Regex.Replace(sharing, "\\DATA(?=\\|$)", ""))
+            Dim rootFolder = If(String.IsNullOrWhiteSpace(sharing), Application.StartupPath, VelratoServiceConnectionConfig.WithoutDataFolder(sharing))
 
             Return New OffsiteContext() With {
                 .ActivationCode = activationCode,

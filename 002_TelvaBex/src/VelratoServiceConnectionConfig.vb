@@ -132,9 +132,16 @@ Public NotInheritable Class VelratoServiceConnectionConfig
 
     Public Function BackupFolder(installRoot As String) As String
         If String.IsNullOrWhiteSpace(SharingPath) Then Return Path.Combine(installRoot, "BakUps")
-        ' Every case-sensitive "\DATA" folder is removed, so "\\srv\Share\DATA" gives
-        ' "\\srv\Share\BakUps".
-        Return Path.Combine(Regex.Replace(SharingPath, "\\DATA(?=\\|$)", String.Empty), "BakUps")
+        ' "\\srv\Share\DATA" gives "\\srv\Share\BakUps".
+        Return Path.Combine(WithoutDataFolder(SharingPath), "BakUps")
+    End Function
+
+    ''' <summary>
+    ''' Every case-sensitive "\DATA" folder is removed from a sharing path to reach the install root;
+    ''' a folder whose name only begins with DATA stays whole.
+    ''' </summary>
+    Public Shared Function WithoutDataFolder(sharingPath As String) As String
+        Return Regex.Replace(sharingPath, "\\DATA(?=\\|$)", String.Empty)
     End Function
 
 End Class
