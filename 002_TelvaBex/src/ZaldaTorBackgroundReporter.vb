@@ -121,10 +121,10 @@ Friend NotInheritable Class ZaldaTorBackgroundReporter
 
         Dim ui = SynchronizationContext.Current
 
-        ' Completion is posted through this context. Without a WinForms one, a new context is
-        ' created on the calling thread.
+        ' Completion is posted through this context. Without a WinForms one, a default context is
+        ' used and completion runs on the thread pool.
         If TypeOf ui IsNot WindowsFormsSynchronizationContext Then
-            ui = New WindowsFormsSynchronizationContext()
+            ui = New SynchronizationContext()
         End If
 
         SyncLock Gate
