@@ -461,9 +461,9 @@ Public NotInheritable Class ZaldaTorClientPresenter
     Private Shared Function DateText(row As DataRow, columnName As String) As String
         Dim value As Date = DateValue(row, columnName)
         If value = Date.MinValue Then Return String.Empty
-        ' Only values marked Utc are converted to local time. Unspecified or Local values are
-        ' shown as read.
-        If value.Kind = DateTimeKind.Utc Then value = value.ToLocalTime()
+        ' Values marked Utc or Unspecified are taken as UTC and converted to local time. Local
+        ' values are shown as read.
+        If value.Kind <> DateTimeKind.Local Then value = Date.SpecifyKind(value, DateTimeKind.Utc).ToLocalTime()
         ' The invariant pattern yields the same text regardless of the UI culture.
         Return value.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture)
     End Function
