@@ -61,16 +61,19 @@ Public NotInheritable Class ZaldaTorConversationItemsViewAdapter
     End Function
 
     ''' <summary>
-    ''' The anchored item is scrolled into view before the saved pixel offset is applied, and focus
-    ''' is set last. Keys that no longer exist are skipped.
+    ''' The anchored item is scrolled into view. The saved pixel offset is applied only when that
+    ''' item no longer exists, and focus is set last. Keys that no longer exist are skipped.
     ''' </summary>
     Public Sub RestoreAnchor(anchor As SupportConversationScrollAnchor)
         If anchor Is Nothing OrElse _view.DataRowCount <= 0 Then Return
         EnsureInitialized()
 
         Dim handle = FindHandle(anchor.ItemKey)
-        If handle >= 0 Then _view.MakeRowVisible(handle)
-        _view.TopRowPixel = Math.Max(0, anchor.OffsetPixels)
+        If handle >= 0 Then
+            _view.MakeRowVisible(handle)
+        Else
+            _view.TopRowPixel = Math.Max(0, anchor.OffsetPixels)
+        End If
         handle = FindHandle(anchor.FocusedItemKey)
         If handle >= 0 Then _view.FocusedRowHandle = handle
     End Sub
