@@ -192,7 +192,7 @@ Public NotInheritable Class ZaldaTorEnvironmentSnapshot
                 text.AppendLine(title & ": لا يوجد")
                 Return
             End If
-            text.AppendLine(title & ": " & filePath)
+            text.AppendLine(title & ": " & Sanitize(filePath))
             Dim lines As IEnumerable(Of String) = SanitizedLines(IO.File.ReadAllText(filePath, Encoding.UTF8))
             ' Keeps the last TailLinesPerFile (120) non-empty lines. A shorter file is shown
             ' in full.
