@@ -60,7 +60,7 @@ Public NotInheritable Class ZaldaTorDeviceTokenStore
         If Not File.Exists(_filePath) Then Return Nothing
         Try
             Dim token = _protector.Unprotect(File.ReadAllBytes(_filePath))
-            If token Is Nothing OrElse token.Length <> 32 Then Return token
+            If token Is Nothing OrElse token.Length <> 32 Then Return Nothing
             Return CType(token.Clone(), Byte())
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is CryptographicException
             Return Nothing
@@ -101,6 +101,8 @@ Public NotInheritable Class ZaldaTorProcessRunner
 
         Using childProcess As Process = Process.Start(startInfo)
             If childProcess Is Nothing Then Return String.Empty
+            Dim outputTask = childProcess.StandardOutput.ReadToEndAsync()
+            Dim errorTask = childProcess.StandardError.ReadToEndAsync()
             ' A zero or negative timeout becomes a 1 ms wait. A timeout and a failed start both
             ' return an empty string.
             If Not childProcess.WaitForExit(Math.Max(1, CInt(timeout.TotalMilliseconds))) Then
@@ -112,7 +114,7 @@ Public NotInheritable Class ZaldaTorProcessRunner
                 End Try
                 Return String.Empty
             End If
-            Return childProcess.StandardOutput.ReadToEnd()
+            Return outputTask.Result
         End Using
     End Function
 End Class
