@@ -423,7 +423,11 @@ Public NotInheritable Class SilaReligiousScheduleService
                 Reschedule("duplicate-suppressed")
                 Return
             End If
-            _notificationHandler(scheduledEvent)
+            Try
+                _notificationHandler(scheduledEvent)
+            Catch ex As Exception
+                ' A failing handler must not escape a timer callback; the key is already recorded.
+            End Try
         Finally
             ' This runs even when the handler throws, so the timer chain continues. It can also
             ' pick the next older event still inside the grace window, so missed events are
