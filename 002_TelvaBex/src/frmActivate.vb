@@ -1065,7 +1065,9 @@ Public Class frmActivate
             .UseShellExecute = True,
             .WorkingDirectory = IO.Path.GetDirectoryName(resolved.ExecutablePath)
         })
-        Return started IsNot Nothing
+        Using started
+            Return started IsNot Nothing
+        End Using
     End Function
 
 
