@@ -61,11 +61,11 @@ Public Class frmAdImage
 
         ' Leaves a 10 px margin from the working area, which excludes the taskbar; e.g. 1920 - 623
         ' - 10 = 1287.
-        targetX = Screen.PrimaryScreen.WorkingArea.Width - Me.Width - 10
-        targetY = Screen.PrimaryScreen.WorkingArea.Height - Me.Height - 10
+        targetX = Screen.PrimaryScreen.WorkingArea.Right - Me.Width - 10
+        targetY = Screen.PrimaryScreen.WorkingArea.Bottom - Me.Height - 10
 
         ' Starts just below the working area and invisible.
-        Me.Location = New Point(targetX, Screen.PrimaryScreen.WorkingArea.Height)
+        Me.Location = New Point(targetX, Screen.PrimaryScreen.WorkingArea.Bottom)
         Me.Opacity = 0
 
         ' Overrides the designer's 300 ms interval.

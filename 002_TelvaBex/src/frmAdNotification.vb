@@ -69,11 +69,11 @@ Public Class frmAdNotification
 
         ' The position keeps a 10 px margin from the working area. Example: a 1920 px wide area
         ' and a 505 px form give targetX = 1405.
-        targetX = Screen.PrimaryScreen.WorkingArea.Width - Me.Width - 10
-        targetY = Screen.PrimaryScreen.WorkingArea.Height - Me.Height - 10
+        targetX = Screen.PrimaryScreen.WorkingArea.Right - Me.Width - 10
+        targetY = Screen.PrimaryScreen.WorkingArea.Bottom - Me.Height - 10
         ' The form starts just below the working area and fully transparent, so the slide-in
         ' begins off-screen.
-        Me.Location = New Drawing.Point(targetX, Screen.PrimaryScreen.WorkingArea.Height)
+        Me.Location = New Drawing.Point(targetX, Screen.PrimaryScreen.WorkingArea.Bottom)
         Me.Opacity = 0
         ' This overrides the designer's 300 ms interval.
         TimerAnimation.Interval = 10
