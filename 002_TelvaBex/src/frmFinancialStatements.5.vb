@@ -48,7 +48,15 @@ Partial Public Class FrmFinancialStatements
             PeriodLookup.Properties.ValueMember = "PeriodID"
             ' Zero means the caller asked for no particular period.
             If selectedPeriodID = 0 Then selectedPeriodID = FindInitialPeriod()
-            PeriodLookup.EditValue = selectedPeriodID
+            ' Setting the value under _loading stops PeriodLookup_EditValueChanged from starting a
+            ' second load. Finally restores the flag even if the assignment throws.
+            Dim wasLoading = _loading
+            _loading = True
+            Try
+                PeriodLookup.EditValue = selectedPeriodID
+            Finally
+                _loading = wasLoading
+            End Try
             ' The header and issue list must load first, because ShowSelectedPackageAsync reads
             ' the current issue.
             LoadSelectedPeriodHeader()
