@@ -204,7 +204,7 @@ Partial Public Class FrmMarbleEditor
             Dim technicianID As Long = If(row.IsNull("TechnicianTreeID"), 0L, CType(row("TechnicianTreeID"), Long))
             ApplyTechnicianToFocusedRow(technicianID)
         ElseIf e.Column Is colWageUnit Then
-            Dim unit As Integer = Convert.ToInt32(e.Value)
+            Dim unit As Integer = If(e.Value Is DBNull.Value, CInt(operation.WageUnit), Convert.ToInt32(e.Value))
             ' Undefined unit values are ignored. A real unit change drops the manual wage
             ' quantity.
             If System.Enum.IsDefined(GetType(SilaMarbleUnit), unit) AndAlso unit <> operation.WageUnit Then
