@@ -63,6 +63,9 @@ Partial Public Class FrmMain
                 Try
                     round.Delivered.Add(SilaReminderService.ReadPersonalItem(cs, item.ReminderID))
                 Catch
+                    ' A claimed reminder that cannot be read back is counted in the summary row,
+                    ' which points the user to the alerts centre.
+                    round.Remaining += 1
                 End Try
             End If
         Next
