@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoBranchLocalCopyRegistry
                     command.Parameters.Add("@d", SqlDbType.NVarChar, 128).Value = Cut(entry.DatabaseName, 128)
                     command.Parameters.Add("@m", SqlDbType.NVarChar, 128).Value = Cut(entry.MachineName, 128)
                     command.Parameters.Add("@l", SqlDbType.NVarChar, 128).Value = Cut(entry.LoginName, 128)
-                    command.Parameters.Add("@x", SqlDbType.NVarChar, 128).Value = Cut(entry.LoginSecret, 128)
+                    command.Parameters.Add("@x", SqlDbType.NVarChar, 128).Value = If(entry.LoginSecret.Length <= 128, entry.LoginSecret, entry.LoginSecret.Substring(0, 128))
                     command.Parameters.Add("@r", SqlDbType.DateTime2).Value = If(entry.LastRefreshUtc.HasValue, CType(entry.LastRefreshUtc.Value, Object), DBNull.Value)
                     command.Parameters.Add("@v", SqlDbType.NVarChar, 40).Value = Cut(entry.ProgramVersion, 40)
                     command.ExecuteNonQuery()
