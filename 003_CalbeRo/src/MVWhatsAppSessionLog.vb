@@ -1,16 +1,17 @@
 Imports System
+Imports Newtonsoft.Json
 
 ''' <summary>
-''' Without JsonProperty names, only keys matching these property names (any case) bind.
+''' JsonProperty names map the server's snake_case keys; the others bind by name (any case).
 ''' </summary>
 Public Class MVWhatsAppSessionLog
 	Public Property Id As Integer
 
-	Public Property WhatsAppSessionId As Integer
+	<JsonProperty("whatsapp_session_id")> Public Property WhatsAppSessionId As Integer
 
-	Public Property EventType As String
+	<JsonProperty("event_type")> Public Property EventType As String
 
 	Public Property Status As String
 
-	Public Property OccurredAt As DateTime?
+	<JsonProperty("occurred_at")> Public Property OccurredAt As DateTime?
 End Class

@@ -1,26 +1,28 @@
+Imports Newtonsoft.Json
+
 Public Class MVWhatsAppSessionLogsPage
-	Public Property CurrentPage As Integer
+	<JsonProperty("current_page")> Public Property CurrentPage As Integer
 
 	Public Property Data As List(Of MVWhatsAppSessionLog)
 
-	Public Property FirstPageUrl As String
+	<JsonProperty("first_page_url")> Public Property FirstPageUrl As String
 
 	''' <summary>
 	''' Nullable because Newtonsoft throws when a JSON null meets a non-nullable Integer.
 	''' </summary>
 	Public Property From As Integer?
 
-	Public Property LastPage As Integer
+	<JsonProperty("last_page")> Public Property LastPage As Integer
 
-	Public Property LastPageUrl As String
+	<JsonProperty("last_page_url")> Public Property LastPageUrl As String
 
-	Public Property NextPageUrl As String
+	<JsonProperty("next_page_url")> Public Property NextPageUrl As String
 
 	Public Property Path As String
 
-	Public Property PerPage As Integer
+	<JsonProperty("per_page")> Public Property PerPage As Integer
 
-	Public Property PrevPageUrl As String
+	<JsonProperty("prev_page_url")> Public Property PrevPageUrl As String
 
 	''' <summary>
 	''' The brackets escape the To keyword.
