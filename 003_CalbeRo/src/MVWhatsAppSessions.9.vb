@@ -15,7 +15,7 @@ Partial Public Class MVWhatsAppSessions
         ValidateSessionId(sessionId)
         Try
             Dim response As HttpResponseMessage = Await _wasenderClient.GetWithTokenAsync(
-                "v1/connect" & sessionId.ToString & "tenant_id", "&deep=""")
+                "v1/connect/" & sessionId.ToString & "/tenant_id", "&deep=""")
 
             ' The body is read before the status check so the API's reply text can go into the
             ' error.
@@ -56,7 +56,7 @@ Partial Public Class MVWhatsAppSessions
         ValidateSessionId(sessionId)
         Try
             Dim response As HttpResponseMessage = Await _wasenderClient.GetWithTokenAsync(
-                "v1/disconnect" & sessionId.ToString & "tenant_id", "&deep=""")
+                "v1/disconnect/" & sessionId.ToString & "/tenant_id", "&deep=""")
 
             ' On success the body is ignored.
             Dim responseJson As String = Await response.Content.ReadAsStringAsync
