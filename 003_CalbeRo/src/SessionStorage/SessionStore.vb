@@ -289,7 +289,7 @@ Friend Class SessionStore
             conn.Open()
 
             Using cmd = conn.CreateCommand()
-                cmd.CommandText = "DELETE FROM Sessions"
+                cmd.CommandText = "CREATE TABLE IF NOT EXISTS Sessions (Id INTEGER PRIMARY KEY AUTOINCREMENT, ApiKey TEXT NOT NULL, Name TEXT, PhoneNumber TEXT, Status TEXT);"
                 cmd.ExecuteNonQuery()
             End Using
         End Using
