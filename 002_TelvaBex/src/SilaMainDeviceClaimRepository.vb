@@ -113,7 +113,7 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                 " EditDate=CAST(GETDATE() AS date), EditTime=CAST(GETDATE() AS time(0)) " &
                 "WHERE Id=1 " &
                 " AND NOT (@mode=N'desktop' AND ISNULL(HostMode,N'')=N'service' AND ISNULL(LeaseUntilUtc,'19000101')>=@now) " &
-                " AND NOT (ISNULL(TakeoverRequestedBy,N'')<>N'' AND TakeoverRequestedBy<>@fp AND TakeoverRequestedUtc>=DATEADD(second,-@reserved,@now)) " &
+                " AND NOT (ISNULL(TakeoverRequestedBy,N'')<>N'' AND TakeoverRequestedBy<>@fp AND TakeoverRequestedUtc>DATEADD(second,-@reserved,@now)) " &
                 " AND (ISNULL(DeviceFingerprint,N'')=N'' OR DeviceFingerprint=@fp OR LeaseUntilUtc IS NULL OR LeaseUntilUtc<@now " &
                 "     OR (TakeoverRequestedBy=@fp AND TakeoverRequestedUtc<=DATEADD(second,-@forced,@now))); " &
                 "SELECT @@ROWCOUNT;", connection)

@@ -368,7 +368,7 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                 " ISNULL(LeaseUntilUtc,'19000101')>=@now) " &
                 " AND NOT (ISNULL(TakeoverRequestedBy,N'')<>N'' AND" &
                 " TakeoverRequestedBy<>@fp AND" &
-                " TakeoverRequestedUtc>=DATEADD(second,-@reserved,@now)) " &
+                " TakeoverRequestedUtc>DATEADD(second,-@reserved,@now)) " &
                 " AND (ISNULL(DeviceFingerprint,N'')=N'' OR DeviceFingerprint=@fp OR" &
                 " LeaseUntilUtc IS NULL OR LeaseUntilUtc<@now" &
                 "      OR (TakeoverRequestedBy=@fp" &
