@@ -77,10 +77,17 @@ Public NotInheritable Class SilaBranchLocalProfile
             .LastRefreshUtc = LastRefreshUtc,
             .LoginPassword = LoginPassword,
             .RestoreConnectionString = RestoreConnectionString,
-            .RememberedIdentity = RememberedIdentity,
+            .RememberedIdentity = CloneIdentity(RememberedIdentity),
             .CompanyMark = CompanyMark,
             .AlwaysLocal = AlwaysLocal,
             .LastSyncUtc = LastSyncUtc}
+    End Function
+
+    Private Shared Function CloneIdentity(ByVal source As SilaBranchRememberedIdentity) As SilaBranchRememberedIdentity
+        If source Is Nothing Then Return Nothing
+        Dim Result As New SilaBranchRememberedIdentity()
+        source.CopyIdentityTo(Result)
+        Return Result
     End Function
 
 End Class

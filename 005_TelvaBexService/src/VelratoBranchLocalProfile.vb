@@ -75,9 +75,9 @@ Public NotInheritable Class VelratoBranchLocalProfile
 
     ''' <summary>Defensive copy for boundary reads, callers, and test snapshots.</summary>
     Friend Function Copy() As VelratoBranchLocalProfile
-        ' The strings and values are duplicated, but RememberedIdentity is the same instance in
-        ' both profiles. A change through the copy shows in the original, and CopyIdentityTo gives
-        ' a separate one.
+        ' The strings and values are duplicated, and RememberedIdentity is copied through
+        ' CopyIdentityTo into a separate instance, so a change through the copy does not show in
+        ' the original.
         Return New VelratoBranchLocalProfile With {
             .CompanyDatabase = Me.CompanyDatabase,
             .CompanyName = Me.CompanyName,
@@ -90,11 +90,18 @@ Public NotInheritable Class VelratoBranchLocalProfile
             .LastRefreshUtc = Me.LastRefreshUtc,
             .LoginPassword = Me.LoginPassword,
             .RestoreConnectionString = Me.RestoreConnectionString,
-            .RememberedIdentity = Me.RememberedIdentity,
+            .RememberedIdentity = CloneIdentity(Me.RememberedIdentity),
             .CompanyMark = Me.CompanyMark,
             .AlwaysLocal = Me.AlwaysLocal,
             .LastSyncUtc = Me.LastSyncUtc
         }
+    End Function
+
+    Private Shared Function CloneIdentity(source As VelratoBranchRememberedIdentity) As VelratoBranchRememberedIdentity
+        If source Is Nothing Then Return Nothing
+        Dim Result As New VelratoBranchRememberedIdentity()
+        source.CopyIdentityTo(Result)
+        Return Result
     End Function
 
 End Class
