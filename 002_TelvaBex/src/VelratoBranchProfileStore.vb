@@ -273,7 +273,7 @@ Public NotInheritable Class VelratoBranchProfileStore
 
     Private Shared Sub EnsureLoaded()
         Dim path As String = FilePath
-        If _state = 1 AndAlso String.Equals(_stampPath, path, StringComparison.OrdinalIgnoreCase) Then Return
+        If _state = 1 AndAlso String.Equals(_stampPath, path, StringComparison.OrdinalIgnoreCase) AndAlso Not File.Exists(path) Then Return
 
         If _state = 2 AndAlso String.Equals(_stampPath, path, StringComparison.OrdinalIgnoreCase) Then
             Try
@@ -293,8 +293,9 @@ Public NotInheritable Class VelratoBranchProfileStore
         End If
 
         Try
+            Dim stamp As Date = File.GetLastWriteTimeUtc(path)
             _items = ReadFile(path)
-            _stamp = File.GetLastWriteTimeUtc(path)
+            _stamp = stamp
             _state = 2
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch profile unreadable: " & ex.GetType().Name)

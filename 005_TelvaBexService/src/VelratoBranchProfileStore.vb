@@ -335,9 +335,9 @@ Partial Public NotInheritable Class VelratoBranchProfileStore
     ''' </summary>
     Private Shared Sub EnsureLoaded()
         Dim target = FilePath
-        ' A missing or unreadable file is not probed again while the path stays the same. Only
-        ' a write in this process, Remove or ResetCache moves the state on from 1.
-        If _state = 1 AndAlso String.Equals(_stampPath, target, StringComparison.OrdinalIgnoreCase) Then Return
+        ' A missing file is not read again while the path stays the same. Once a file exists
+        ' at the path, state 1 reads it again.
+        If _state = 1 AndAlso String.Equals(_stampPath, target, StringComparison.OrdinalIgnoreCase) AndAlso Not File.Exists(target) Then Return
 
         If _state = 2 AndAlso String.Equals(_stampPath, target, StringComparison.OrdinalIgnoreCase) Then
             Try
@@ -360,8 +360,9 @@ Partial Public NotInheritable Class VelratoBranchProfileStore
             _items = New List(Of VelratoBranchProfileRecord)()
         Else
             Try
+                Dim stamp = File.GetLastWriteTimeUtc(target)
                 _items = ReadFile(target)
-                _stamp = File.GetLastWriteTimeUtc(target)
+                _stamp = stamp
                 _state = 2
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 _items = New List(Of VelratoBranchProfileRecord)()
