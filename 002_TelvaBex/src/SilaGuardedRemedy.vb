@@ -362,13 +362,13 @@ Public NotInheritable Class SilaGuardedRemedy
                                     If preimageRows > MaximumRows Then Exit While
                                     Dim values As New List(Of String)()
                                     For i As Integer = 0 To previewReader.FieldCount - 1
-                                        ' Commas become the Arabic comma and LF becomes a
+                                        ' Commas become the Arabic comma and line breaks become a
                                         ' space, so each row stays on one line with the
                                         ' header's column count. No CSV quoting is used.
                                         values.Add(If(previewReader.IsDBNull(i), "NULL",
                                                    Convert.ToString(previewReader.GetValue(i),
                                                        Globalization.CultureInfo.InvariantCulture) _
-                                                       .Replace(",", "،").Replace(vbLf, " ")))
+                                                       .Replace(",", "،").Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ")))
                                     Next
                                     preimage.AppendLine(String.Join(",", values))
                                     ' The row that crosses the limit has already been

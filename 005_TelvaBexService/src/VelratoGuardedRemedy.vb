@@ -301,11 +301,11 @@ Public NotInheritable Class VelratoGuardedRemedy
                                     Dim cells As New List(Of String)()
                                     For index = 0 To reader.FieldCount - 1
                                         ' Values are written unquoted. Commas become the
-                                        ' Arabic comma and line feeds become spaces, so each
+                                        ' Arabic comma and line breaks become spaces, so each
                                         ' record stays on one line with a fixed column count.
                                         ' NULL is written as the word NULL.
                                         cells.Add(If(reader.IsDBNull(index), "NULL",
-                                                     Convert.ToString(reader.GetValue(index), CultureInfo.InvariantCulture).Replace(",", "،").Replace(vbLf, " ")))
+                                                     Convert.ToString(reader.GetValue(index), CultureInfo.InvariantCulture).Replace(",", "،").Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ")))
                                     Next
                                     preimage.AppendLine(String.Join(",", cells))
                                     ' Caps the built CSV text. Once it passes the limit the
