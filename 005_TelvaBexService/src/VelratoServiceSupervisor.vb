@@ -62,9 +62,9 @@ Friend NotInheritable Class VelratoServiceSupervisor
     Public Sub [Stop]()
         Try
             If _cancellation IsNot Nothing Then _cancellation.Cancel()
-            ' Waits up to 20 seconds for the loop. Errors while cancelling or waiting are ignored,
-            ' so children are still stopped and claims released.
-            If _loop IsNot Nothing Then _loop.Wait(TimeSpan.FromSeconds(20))
+            ' Waits for the loop to finish its current tick. Errors while cancelling or waiting are
+            ' ignored, so children are still stopped and claims released.
+            If _loop IsNot Nothing Then _loop.Wait()
         Catch
         End Try
 
