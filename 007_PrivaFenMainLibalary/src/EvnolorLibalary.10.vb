@@ -45,14 +45,10 @@ Partial Public Class EvnolorLibalary
         ' This connection belongs to this call alone and is disposed in the Finally block.
         Dim Conn As New SqlConnection(Me.SQLconn.ConnectionString)
 
-        If Conn.State = ConnectionState.Closed Then
-            Conn.Open()
-        End If
-
         Dim SQLComm As New SqlCommand
-        ' Opening and BeginTransaction run before the Try, so a failure here is thrown to the
-        ' caller rather than returned as a message.
-        Dim transaction As SqlTransaction = Conn.BeginTransaction()
+        ' Opening and BeginTransaction run inside the Try, so a failure here is returned as a
+        ' message like any other.
+        Dim transaction As SqlTransaction = Nothing
 
         Dim CommBuild As New SqlCommandBuilder
 
@@ -60,6 +56,7 @@ Partial Public Class EvnolorLibalary
             If Conn.State = ConnectionState.Closed Then
                 Conn.Open()
             End If
+            transaction = Conn.BeginTransaction()
             '------------------------------Table1--------------------------------------'
             GetStr = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
 
@@ -250,6 +247,7 @@ Partial Public Class EvnolorLibalary
                     ' GridView is typed Object, so these member calls are late-bound and need
                     ' Option Strict Off.
                     For RowIndex As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(RowIndex).IsNewRow Then Continue For
                         Dr = DT.NewRow
                         For ColIndex As Integer = 0 To GridView.Columns.Count - 1
                             For Each DC As DataColumn In DT.Columns
@@ -277,9 +275,8 @@ Partial Public Class EvnolorLibalary
                         For ColIndex As Integer = 0 To GridView.Columns.Count - 1
                             For Each DC As DataColumn In DT.Columns
                                 If GridView.Columns(ColIndex).FieldName = DC.ColumnName Then
-                                    ' The XtraGrid branch stores display text, not raw values, so
-                                    ' formatted text must still convert to the column type.
-                                    Dr.SetField(DC.ColumnName, GridView.GetRowCellDisplayText(RowIndex, GridView.Columns(ColIndex)))
+                                    ' The XtraGrid branch stores raw cell values, not display text.
+                                    Dr.SetField(DC.ColumnName, GridView.GetRowCellValue(RowIndex, GridView.Columns(ColIndex)))
                                 End If
                             Next
                         Next
