@@ -31,18 +31,17 @@ Partial Public Class EvnolorLibalary
         Dim Dt As New DataTable
         ' A separate connection is built from the shared one's connection string, so the
         ' shared connection's state is left untouched and this one is disposed in Finally.
-        Dim sqlconn As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If sqlconn.State = ConnectionState.Closed Then sqlconn.Open()
+        Dim sqlconn As New SqlClient.SqlConnection(Me.SQLconn.ConnectionString)
         Dim sqlcomm As New SqlClient.SqlCommand
         ' Every command below must be given this transaction, because SqlClient rejects a
         ' command on a connection with a pending local transaction unless it is enlisted. Open
-        ' and BeginTransaction sit outside the Try, so a failure here throws to the caller
-        ' instead of returning a message.
-        Dim Tran As SqlClient.SqlTransaction = sqlconn.BeginTransaction
+        ' and BeginTransaction sit inside the Try, so a failure here is returned as a message.
+        Dim Tran As SqlClient.SqlTransaction = Nothing
         Dim sqlbuild As New SqlClient.SqlCommandBuilder
         Dim Message As String
         Try
             If sqlconn.State = ConnectionState.Closed Then sqlconn.Open()
+            Tran = sqlconn.BeginTransaction
             'First Table-----------------------------------------------------------------------------------
             Quer = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
             sqlcomm = New SqlClient.SqlCommand(Quer, sqlconn)
@@ -224,6 +223,7 @@ Partial Public Class EvnolorLibalary
                 ' table's matching rows are deleted and none are re-inserted.
                 If TypeOf GridView Is DataGridView Then
                     For i As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(i).IsNewRow Then Continue For
                         Dr = Dt.NewRow()
                         For ii As Integer = 0 To GridView.Columns.Count - 1
                             For Each Col As DataColumn In Dt.Columns
@@ -247,10 +247,10 @@ Partial Public Class EvnolorLibalary
                         For ii As Integer = 0 To GridView.Columns.Count - 1
                             For Each Col As DataColumn In Dt.Columns
                                 If GridView.Columns(ii).FieldName = Col.ColumnName Then
-                                    ' Display text is stored, so the formatted text must
-                                    ' convert to the DataColumn's type. Otherwise SetField
-                                    ' throws and every table rolls back.
-                                    Dr.SetField(Col.ColumnName, GridView.GetRowCellDisplayText(i, GridView.Columns(ii)))
+                                    ' The cell value is stored, so it must convert to the
+                                    ' DataColumn's type. Otherwise SetField throws and every
+                                    ' table rolls back.
+                                    Dr.SetField(Col.ColumnName, GridView.GetRowCellValue(i, GridView.Columns(ii)))
                                 End If
                             Next
                         Next
