@@ -56,22 +56,21 @@ Partial Public Class EvnolorLibalary
         Dim da As New SqlDataAdapter
         Dim dt As New DataTable
         Dim Conn As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If Conn.State = ConnectionState.Closed Then Conn.Open()
         Dim cmd As New SqlClient.SqlCommand
-        Dim trans As SqlTransaction
-        trans = Conn.BeginTransaction
+        Dim trans As SqlTransaction = Nothing
         Dim cmdb As New SqlCommandBuilder
         Try
 
             If Conn.State = ConnectionState.Closed Then Conn.Open()
-            If Field1_IS_String = True Then sql = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value" Else sql = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+            trans = Conn.BeginTransaction
+            If Field1_IS_String = True Then sql = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value" Else sql = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value1, ""))
             cmd.Transaction = trans
             da = New SqlDataAdapter(cmd)
             dt = New DataTable
             da.Fill(dt)
-            If Field1_IS_String = True Then sql = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value" Else sql = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+            If Field1_IS_String = True Then sql = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value" Else sql = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value1, ""))
             cmd.Transaction = trans
@@ -90,14 +89,14 @@ Partial Public Class EvnolorLibalary
             cmdb = New SqlClient.SqlCommandBuilder(da)
             da.Update(dt)
 
-            If Field2_IS_String = True Then sql = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value" Else sql = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+            If Field2_IS_String = True Then sql = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value" Else sql = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value2, ""))
             cmd.Transaction = trans
             da = New SqlDataAdapter(cmd)
             dt = New DataTable
             da.Fill(dt)
-            If Field2_IS_String = True Then sql = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value" Else sql = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+            If Field2_IS_String = True Then sql = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value" Else sql = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value2, ""))
             cmd.Transaction = trans
@@ -115,14 +114,14 @@ Partial Public Class EvnolorLibalary
             cmdb = New SqlClient.SqlCommandBuilder(da)
             da.Update(dt)
 
-            If Field3_IS_String = True Then sql = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value" Else sql = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+            If Field3_IS_String = True Then sql = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value" Else sql = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value3, ""))
             cmd.Transaction = trans
             da = New SqlDataAdapter(cmd)
             dt = New DataTable
             da.Fill(dt)
-            If Field3_IS_String = True Then sql = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value" Else sql = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+            If Field3_IS_String = True Then sql = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value" Else sql = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value3, ""))
             cmd.Transaction = trans
@@ -141,14 +140,14 @@ Partial Public Class EvnolorLibalary
             cmdb = New SqlClient.SqlCommandBuilder(da)
             da.Update(dt)
 
-            If Field4_IS_String = True Then sql = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value" Else sql = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = " & Value4
+            If Field4_IS_String = True Then sql = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value" Else sql = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value4, ""))
             cmd.Transaction = trans
             da = New SqlDataAdapter(cmd)
             dt = New DataTable
             da.Fill(dt)
-            If Field4_IS_String = True Then sql = "DELETE FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value" Else sql = "DELETE FROM " & Tbl4Name & " WHERE " & Field4 & " = " & Value4
+            If Field4_IS_String = True Then sql = "DELETE FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value" Else sql = "DELETE FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value4, ""))
             cmd.Transaction = trans
@@ -171,14 +170,14 @@ Partial Public Class EvnolorLibalary
             cmdb = New SqlClient.SqlCommandBuilder(da)
             da.Update(dt)
 
-            If Field5_IS_String = True Then sql = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value" Else sql = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = " & Value5
+            If Field5_IS_String = True Then sql = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value" Else sql = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value5, ""))
             cmd.Transaction = trans
             da = New SqlDataAdapter(cmd)
             dt = New DataTable
             da.Fill(dt)
-            If Field5_IS_String = True Then sql = "DELETE FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value" Else sql = "DELETE FROM " & Tbl5Name & " WHERE " & Field5 & " = " & Value5
+            If Field5_IS_String = True Then sql = "DELETE FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value" Else sql = "DELETE FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value5, ""))
             cmd.Transaction = trans
@@ -199,14 +198,14 @@ Partial Public Class EvnolorLibalary
             cmdb = New SqlClient.SqlCommandBuilder(da)
             da.Update(dt)
 
-            If Field6_IS_String = True Then sql = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value" Else sql = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = " & Value6
+            If Field6_IS_String = True Then sql = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value" Else sql = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value6, ""))
             cmd.Transaction = trans
             da = New SqlDataAdapter(cmd)
             dt = New DataTable
             da.Fill(dt)
-            If Field6_IS_String = True Then sql = "DELETE FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value" Else sql = "DELETE FROM " & Tbl6Name & " WHERE " & Field6 & " = " & Value6
+            If Field6_IS_String = True Then sql = "DELETE FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value" Else sql = "DELETE FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value"
             cmd = New SqlClient.SqlCommand(sql, Conn)
             cmd.Parameters.AddWithValue("@Value", If(Value6, ""))
             cmd.Transaction = trans
@@ -225,7 +224,7 @@ Partial Public Class EvnolorLibalary
             cmdb = New SqlClient.SqlCommandBuilder(da)
             da.Update(dt)
 
-            If Field7_IS_String = True Then sql = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value" Else sql = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = " & Value7
+            If Field7_IS_String = True Then sql = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value" Else sql = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value"
 
             If LastTable_IS_DGV = False Then
 
@@ -235,7 +234,7 @@ Partial Public Class EvnolorLibalary
                 da = New SqlDataAdapter(cmd)
                 dt = New DataTable
                 da.Fill(dt)
-                If Field7_IS_String = True Then sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value" Else sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = " & Value7
+                If Field7_IS_String = True Then sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value" Else sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value"
                 cmd = New SqlClient.SqlCommand(sql, Conn)
                 cmd.Parameters.AddWithValue("@Value", If(Value7, ""))
                 cmd.Transaction = trans
@@ -263,13 +262,14 @@ Partial Public Class EvnolorLibalary
                 da = New SqlDataAdapter(cmd)
                 dt = New DataTable
                 da.Fill(dt)
-                If Field7_IS_String = True Then sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value" Else sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = " & Value7
+                If Field7_IS_String = True Then sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value" Else sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value"
                 cmd = New SqlClient.SqlCommand(sql, Conn)
                 cmd.Parameters.AddWithValue("@Value", If(Value7, ""))
                 cmd.Transaction = trans
                 cmd.ExecuteNonQuery()
                 If TypeOf (GridView) Is DataGridView Then
                     For i As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(i).IsNewRow Then Continue For
                         Dr = dt.NewRow
 
                         For ii As Integer = 0 To GridView.Columns.Count - 1
@@ -291,7 +291,7 @@ Partial Public Class EvnolorLibalary
                         For ii As Integer = 0 To GridView.Columns.Count - 1
                             For Each Coloumn As DataColumn In dt.Columns
                                 If GridView.Columns(ii).FieldName = Coloumn.ColumnName Then
-                                    Dr.SetField(Coloumn.ColumnName, GridView.GetRowCellDisplayText(i, GridView.Columns(ii)))
+                                    Dr.SetField(Coloumn.ColumnName, GridView.GetRowCellValue(i, GridView.Columns(ii)))
                                 End If
                             Next
                         Next
