@@ -93,6 +93,7 @@ Partial Public Class EvnolorLibalary
                 If TypeOf GridView Is DataGridView Then
                     ColumnMap = BuildDataGridViewColumnMap(GridView, MydataTable.Columns)
                     For row_Index As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(row_Index).IsNewRow Then Continue For
                         Dr = MydataTable.NewRow()
                         ApplyDataGridViewRowValues(Dr, GridView, row_Index, ColumnMap)
                         MydataTable.Rows.Add(Dr)
@@ -176,12 +177,12 @@ Partial Public Class EvnolorLibalary
         Dim MydataTable As New DataTable
 
         Dim MyConnection As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
         Dim MyAdabterCommand As New SqlClient.SqlCommand
-        Dim Mytransaction As SqlClient.SqlTransaction = MyConnection.BeginTransaction()
+        Dim Mytransaction As SqlClient.SqlTransaction = Nothing
         Dim ComandBuilder As New SqlClient.SqlCommandBuilder
         Try
             If MyConnection.State = ConnectionState.Closed Then MyConnection.Open()
+            Mytransaction = MyConnection.BeginTransaction()
             MyCommand = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @CriteriaValue"
             MyAdabterCommand = New SqlClient.SqlCommand(MyCommand, MyConnection)
             AddCriteriaValue(MyAdabterCommand, Value1, Field1_IS_String)
@@ -258,6 +259,7 @@ Partial Public Class EvnolorLibalary
                 MyAdabterCommand.ExecuteNonQuery()
                 If TypeOf GridView Is DataGridView Then
                     For row_Index As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(row_Index).IsNewRow Then Continue For
                         Dr = MydataTable.NewRow()
                         For column_Index As Integer = 0 To GridView.Columns.Count - 1
                             For Each column As DataColumn In MydataTable.Columns
@@ -281,10 +283,10 @@ Partial Public Class EvnolorLibalary
                         For column_Index As Integer = 0 To GridView.Columns.Count - 1
                             For Each column As DataColumn In MydataTable.Columns
                                 If GridView.Columns(column_Index).FieldName = column.ColumnName Then
-                                    ' GetRowCellDisplayText returns the formatted text shown in
-                                    ' the cell, not the underlying value, so the displayed string
-                                    ' is what gets stored.
-                                    Dr.SetField(column.ColumnName, GridView.GetRowCellDisplayText(row_Index, GridView.Columns(column_Index)))
+                                    ' GetRowCellValue returns the underlying cell value, not the
+                                    ' formatted text shown in the cell, so the real value is
+                                    ' what gets stored.
+                                    Dr.SetField(column.ColumnName, GridView.GetRowCellValue(row_Index, GridView.Columns(column_Index)))
                                 End If
                             Next
                         Next
