@@ -17,13 +17,12 @@ Partial Public Class EvnolorLibalary
         ' Works on its own connection built from SQLconn's connection string, so SQLconn is never
         ' opened or used for the transaction.
         Dim Conn As New SqlConnection(SQLconn.ConnectionString)
-        If Conn.State = ConnectionState.Closed Then Conn.Open()
         Dim Cmd As New SqlCommand
-        Dim Tran As SqlTransaction
-        Tran = Conn.BeginTransaction
+        Dim Tran As SqlTransaction = Nothing
         Dim Builder As New SqlCommandBuilder
         Try
             If Conn.State = ConnectionState.Closed Then Conn.Open()
+            Tran = Conn.BeginTransaction
             '=====================================
             '=========== for first table ==========
             '=====================================
@@ -106,6 +105,7 @@ Partial Public Class EvnolorLibalary
                 Cmd = New SqlCommand(DelQry, Conn) : Cmd.Parameters.AddWithValue("@Value3", Value3) : Cmd.Transaction = Tran : Cmd.ExecuteNonQuery()
                 If TypeOf GridView Is DataGridView Then
                     For row As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(row).IsNewRow Then Continue For
                         Me.Dr = Dt.NewRow
                         For coll As Integer = 0 To GridView.Columns.Count - 1
                             For Each Col As DataColumn In Dt.Columns
@@ -130,9 +130,9 @@ Partial Public Class EvnolorLibalary
                             For Each Col As DataColumn In Dt.Columns
                                 Dim GVCol = GridView.Columns(coll)
                                 If GVCol.FieldName = Col.ColumnName Then
-                                    ' Stores the formatted display text, not the cell value, so
-                                    ' that text must convert to the column type.
-                                    Me.Dr.SetField(Col.ColumnName, GridView.GetRowCellDisplayText(row, GridView.Columns(coll)))
+                                    ' Stores the underlying cell value, not the formatted display
+                                    ' text.
+                                    Me.Dr.SetField(Col.ColumnName, GridView.GetRowCellValue(row, GridView.Columns(coll)))
                                 End If
                             Next
                         Next
