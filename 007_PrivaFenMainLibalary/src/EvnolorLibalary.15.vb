@@ -6,7 +6,7 @@ Imports PrivaFen.DGVLibalary
 Partial Public Class EvnolorLibalary
     ''' <summary>
     ''' Saves one form record across four tables in one transaction. Returns "" on success, an
-    ''' Arabic message when a row is missing or already exists, or the exception text otherwise. Any
+    ''' Arabic message when a row is missing, or the exception text otherwise. Any
     ''' non-empty result means nothing was committed.
     ''' </summary>
     Function UpdateRowMultiTable(ByVal Tbl1Name As String, ByVal Tbl2Name As String, ByVal Tbl3Name As String, ByVal Tbl4Name As String, ByVal Field1 As String, ByVal Field2 As String, ByVal Field3 As String, ByVal Field4 As String, ByVal Value1 As String, ByVal Value2 As String, ByVal Value3 As String, ByVal Value4 As String, ByVal Container As Control, Optional ByVal Field1_IS_String As Boolean = False, Optional ByVal Field2_IS_String As Boolean = False, Optional ByVal Field3_IS_String As Boolean = False, Optional ByVal Field4_IS_String As Boolean = False, Optional ByVal LastTable_IS_DGV As Boolean = False, Optional ByVal GridView As Object = Nothing) As String
@@ -16,14 +16,14 @@ Partial Public Class EvnolorLibalary
         ' A separate connection is opened from SQLconn's connection string, so SQLconn must
         ' already be set. The transaction does not touch the shared connection.
         Dim Conn As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If Conn.State = ConnectionState.Closed Then Conn.Open()
         Dim SqlCmd As New SqlClient.SqlCommand
         ' Every later command shares this transaction, so a failure at any table undoes the
         ' updates already made to the earlier ones.
-        Dim trn As SqlTransaction = Conn.BeginTransaction()
+        Dim trn As SqlTransaction = Nothing
         Dim Dtbuilder As New SqlClient.SqlCommandBuilder
         Try
             If Conn.State = ConnectionState.Closed Then Conn.Open()
+            trn = Conn.BeginTransaction()
             MySQLCmd = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
 
             SqlCmd = New SqlClient.SqlCommand(MySQLCmd, Conn)
@@ -149,16 +149,6 @@ Partial Public Class EvnolorLibalary
                 Dataada = New SqlClient.SqlDataAdapter(SqlCmd)
                 DT = New DataTable
                 Dataada.Fill(DT)
-                ' In grid mode, an existing row for Value4 is treated as a duplicate: the rollback
-                ' also undoes the updates to tables one to three.
-                If DT.Rows.Count > 0 Then
-                    Try
-                        trn.Rollback()
-                    Catch ex As Exception
-
-                    End Try
-                    Return "عذراً... هذا السجل موجود مسبقا"
-                End If
                 Dim msdacmd As String = ""
                 msdacmd = "DELETE FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value"
                 SqlCmd = New SqlClient.SqlCommand(msdacmd, Conn)
@@ -170,6 +160,7 @@ Partial Public Class EvnolorLibalary
                 If TypeOf (GridView) Is DataGridView Then
                     ' GridView is late-bound, so these member calls are resolved at run time.
                     For p As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(p).IsNewRow Then Continue For
                         Dr = DT.NewRow
                         For i As Integer = 0 To GridView.Columns.Count - 1
                             For Each clm As DataColumn In DT.Columns
@@ -193,9 +184,9 @@ Partial Public Class EvnolorLibalary
                         For i As Integer = 0 To GridView.Columns.Count - 1
                             For Each clm As DataColumn In DT.Columns
                                 If GridView.Columns(i).FieldName = clm.ColumnName Then
-                                    ' The XtraGrid branch stores the formatted display text, while
-                                    ' the DataGridView branch stores the raw cell value.
-                                    Dr.SetField(clm.ColumnName, GridView.GetRowCellDisplayText(p, GridView.Columns(i)))
+                                    ' Both the XtraGrid branch and the DataGridView branch store
+                                    ' the raw cell value.
+                                    Dr.SetField(clm.ColumnName, GridView.GetRowCellValue(p, GridView.Columns(i)))
                                 End If
                             Next
                         Next

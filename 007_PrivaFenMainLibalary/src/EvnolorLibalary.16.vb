@@ -307,6 +307,7 @@ Partial Public Class EvnolorLibalary
                 If TypeOf (GridView) Is DataGridView Then
 
                     For RowIndex = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(RowIndex).IsNewRow Then Continue For
                         Dr = DT.NewRow
 
                         For ColIndex = 0 To GridView.Columns.Count - 1
