@@ -24,18 +24,16 @@ Partial Public Class EvnolorLibalary
             ' Uses a separate connection built from SQLconn's connection string, so SQLconn's
             ' state is left alone. The Finally block disposes it.
             Dim subConn As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-            If subConn.State = ConnectionState.Closed Then
-                subConn.Open()
-            End If
             Dim cmd As New SqlClient.SqlCommand
             ' Every command below must set Transaction to Tr. SqlClient rejects a command on a
             ' connection with a pending transaction unless it is enlisted.
-            Dim Tr As SqlClient.SqlTransaction = subConn.BeginTransaction
+            Dim Tr As SqlClient.SqlTransaction = Nothing
             Dim cmdBuilder As New SqlClient.SqlCommandBuilder
             Try
                 If subConn.State = ConnectionState.Closed Then
                     subConn.Open()
                 End If
+                Tr = subConn.BeginTransaction
 
                 Cmd_Str = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
                 cmd = New SqlClient.SqlCommand(Cmd_Str, subConn)
@@ -212,13 +210,10 @@ Partial Public Class EvnolorLibalary
                         adp = New SqlClient.SqlDataAdapter(cmd)
                         dt = New DataTable
                         adp.Fill(dt)
-                        ' In grid mode, finding rows for Value6 ends the call with the "already
-                        ' exists" message, and the transaction rolls back.
+                        ' In grid mode, rows found for Value6 are dropped here and removed by the
+                        ' DELETE below, so the grid rows replace them.
                         If dt.Rows.Count > 0 Then
-                            Try
-                                Tr.Rollback()
-                            Catch : End Try
-                            Return "عذراً... هذا السجل موجود مسبقا"
+                            dt.Clear()
                         End If
 
                         Dim Cmd_Str1 As String = ""
@@ -233,6 +228,7 @@ Partial Public Class EvnolorLibalary
                         ' late-bound. Any other type inserts nothing.
                         If TypeOf (GridView) Is DataGridView Then
                             For r As Integer = 0 To GridView.Rows.Count - 1
+                                If GridView.Rows(r).IsNewRow Then Continue For
                                 Dr = dt.NewRow
                                 For c As Integer = 0 To GridView.Columns.Count - 1
                                     For Each Col As DataColumn In dt.Columns
@@ -256,10 +252,10 @@ Partial Public Class EvnolorLibalary
                                 For c As Integer = 0 To GridView.Columns.Count - 1
                                     For Each Col As DataColumn In dt.Columns
                                         If GridView.Columns(c).FieldName = Col.ColumnName Then
-                                            ' The displayed text is stored, not the underlying
-                                            ' cell value. It must convert to the column's type, or
+                                            ' The underlying cell value is stored, not the
+                                            ' displayed text. It must convert to the column's type, or
                                             ' SetField throws.
-                                            Dr.SetField(Col.ColumnName, GridView.GetRowCellDisplayText(r, GridView.Columns(c)))
+                                            Dr.SetField(Col.ColumnName, GridView.GetRowCellValue(r, GridView.Columns(c)))
                                         End If
                                     Next
                                 Next
