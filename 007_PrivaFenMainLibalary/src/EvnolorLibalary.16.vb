@@ -278,14 +278,10 @@ Partial Public Class EvnolorLibalary
                 ' Filling with no matching rows still loads the columns, which NewRow needs below.
                 Da.Fill(DT)
 
-                ' The grid path only continues when no row with Value5 exists yet. The DELETE
-                ' below then runs with the same key before the grid rows are inserted.
+                ' Rows already there with Value5 are replaced: the DELETE below runs with the
+                ' same key before the grid rows are inserted.
                 If DT.Rows.Count > 0 Then
-                    Try
-                        Trans.Rollback()
-                    Catch
-                    End Try
-                    Return "عذراً... هذا السجل موجود مسبقا"
+                    DT.Clear()
                 End If
 
                 Dim SQLstr_2 As String = ""
@@ -333,10 +329,8 @@ Partial Public Class EvnolorLibalary
                         For ColIndex = 0 To GridView.Columns.Count - 1
                             For Each Col As DataColumn In DT.Columns
                                 If GridView.Columns(ColIndex).FieldName = Col.ColumnName Then
-                                    ' The display text is stored, not the cell value, so each
-                                    ' DataColumn must accept the formatted string. Text that does
-                                    ' not convert throws, and everything is rolled back.
-                                    Dr.SetField(Col.ColumnName, GridView.GetRowCellDisplayText(RowIndex, GridView.Columns(ColIndex)))
+                                    ' The cell value is stored, not its formatted display text.
+                                    Dr.SetField(Col.ColumnName, GridView.GetRowCellValue(RowIndex, GridView.Columns(ColIndex)))
                                 End If
                             Next
                         Next

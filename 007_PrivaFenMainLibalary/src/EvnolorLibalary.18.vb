@@ -44,21 +44,22 @@ Partial Public Class EvnolorLibalary
         Dim Da As New SqlDataAdapter
         Dim Dt As New DataTable
         Dim SqlConnect As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If SqlConnect.State = ConnectionState.Closed Then SqlConnect.Open()
         Dim Com As New SqlClient.SqlCommand
-        Dim MyTrans As SqlTransaction = SqlConnect.BeginTransaction
+        Dim MyTrans As SqlTransaction = Nothing
         Dim Cb As New SqlCommandBuilder
 
         Try
             If SqlConnect.State = ConnectionState.Closed Then SqlConnect.Open()
+            MyTrans = SqlConnect.BeginTransaction
 
             '--- Table Number 1 ------
             If Field1_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = N'" & Value1 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                Sqlstr = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value1", If(Value1, ""))
             Com.Transaction = MyTrans
             Da = New SqlDataAdapter(Com)
             Dt = New DataTable
@@ -80,11 +81,12 @@ Partial Public Class EvnolorLibalary
 
             '--- Table Number 2 ------
             If Field2_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = N'" & Value2 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                Sqlstr = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value2", If(Value2, ""))
             Com.Transaction = MyTrans
             Da = New SqlDataAdapter(Com)
             Dt = New DataTable
@@ -106,11 +108,12 @@ Partial Public Class EvnolorLibalary
 
             '--- Table Number 3 ------
             If Field3_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = N'" & Value3 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value3"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                Sqlstr = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value3"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value3", If(Value3, ""))
             Com.Transaction = MyTrans
             Da = New SqlDataAdapter(Com)
             Dt = New DataTable
@@ -132,11 +135,12 @@ Partial Public Class EvnolorLibalary
 
             '--- Table Number 4 ------
             If Field4_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = N'" & Value4 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value4"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = " & Value4
+                Sqlstr = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value4"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value4", If(Value4, ""))
             Com.Transaction = MyTrans
             Da = New SqlDataAdapter(Com)
             Dt = New DataTable
@@ -158,11 +162,12 @@ Partial Public Class EvnolorLibalary
 
             '--- Table Number 5 ------
             If Field5_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = N'" & Value5 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value5"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = " & Value5
+                Sqlstr = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value5"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value5", If(Value5, ""))
             Com.Transaction = MyTrans
             Da = New SqlDataAdapter(Com)
             Dt = New DataTable
@@ -184,11 +189,12 @@ Partial Public Class EvnolorLibalary
 
             '--- Table Number 6 ------
             If Field6_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = N'" & Value6 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value6"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = " & Value6
+                Sqlstr = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value6"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value6", If(Value6, ""))
             Com.Transaction = MyTrans
             Da = New SqlDataAdapter(Com)
             Dt = New DataTable
@@ -210,13 +216,14 @@ Partial Public Class EvnolorLibalary
 
             '--- Table Number 7 ------
             If Field7_IS_String = True Then
-                Sqlstr = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = N'" & Value7 & "'"
+                Sqlstr = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value7"
             Else
-                Sqlstr = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = " & Value7
+                Sqlstr = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value7"
             End If
 
             If LastTable_IS_DGV = False Then
                 Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+                Com.Parameters.AddWithValue("@Value7", If(Value7, ""))
                 Com.Transaction = MyTrans
                 Da = New SqlDataAdapter(Com)
                 Dt = New DataTable
@@ -236,25 +243,26 @@ Partial Public Class EvnolorLibalary
                     Da.Update(Dt)
                 End If
 
-            ElseIf LastTable_IS_DGV = True Then '// firstly check if it is aleady exist
+            ElseIf LastTable_IS_DGV = True Then '// firstly load the rows that are there now (they are replaced below)
                 Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+                Com.Parameters.AddWithValue("@Value7", If(Value7, ""))
                 Com.Transaction = MyTrans
                 Da = New SqlDataAdapter(Com)
                 Dt = New DataTable
                 Da.Fill(Dt)
                 If Dt.Rows.Count > 0 Then
-                    Try : MyTrans.Rollback() : Catch : End Try
-                    Return "عذراً... هذا السجل موجود مسبقا"
+                    Dt.Clear()
                 End If
 
                 '// Delete it
                 Dim Sql As String = ""
                 If Field7_IS_String = True Then
-                    Sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = N'" & Value7 & "'"
+                    Sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value7"
                 Else
-                    Sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = " & Value7
+                    Sql = "DELETE FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value7"
                 End If
                 Com = New SqlClient.SqlCommand(Sql, SqlConnect)
+                Com.Parameters.AddWithValue("@Value7", If(Value7, ""))
                 Com.Transaction = MyTrans
                 Com.ExecuteNonQuery()
 
@@ -280,7 +288,7 @@ Partial Public Class EvnolorLibalary
                         For Column As Integer = 0 To GridView.Columns.Count - 1
                             For Each C As DataColumn In Dt.Columns
                                 If GridView.Columns(Column).FieldName = C.ColumnName Then
-                                    Dr.SetField(C.ColumnName, GridView.GetRowCellDisplayText(Row, GridView.Columns(Column)))
+                                    Dr.SetField(C.ColumnName, GridView.GetRowCellValue(Row, GridView.Columns(Column)))
                                 End If
                             Next
                         Next
@@ -318,12 +326,13 @@ Partial Public Class EvnolorLibalary
 
             Dim Sql As String = ""
             If Criteria_IS_String = True Then
-                Sql = "DELETE  FROM " & TableName & " WHERE " & CriteriaName & " = N'" & CriteriaValue & "'"
+                Sql = "DELETE  FROM " & TableName & " WHERE " & CriteriaName & " = @CriteriaValue"
             Else
-                Sql = "DELETE  FROM " & TableName & " WHERE " & CriteriaName & " = " & CriteriaValue
+                Sql = "DELETE  FROM " & TableName & " WHERE " & CriteriaName & " = @CriteriaValue"
             End If
 
             Dim Com As New SqlClient.SqlCommand(Sql, SqlConnect)
+            Com.Parameters.AddWithValue("@CriteriaValue", If(CriteriaValue, ""))
             Com.ExecuteNonQuery()
             Return ""
 
@@ -368,31 +377,33 @@ Partial Public Class EvnolorLibalary
         Dim Da As New SqlDataAdapter
         Dim Dt As New DataTable
         Dim SqlConnect As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If SqlConnect.State = ConnectionState.Closed Then SqlConnect.Open()
         Dim Com As New SqlClient.SqlCommand
-        Dim MyTrans As SqlTransaction = SqlConnect.BeginTransaction
+        Dim MyTrans As SqlTransaction = Nothing
         Dim Cb As New SqlCommandBuilder
 
         Try
             If SqlConnect.State = ConnectionState.Closed Then SqlConnect.Open()
+            MyTrans = SqlConnect.BeginTransaction
 
             '--- Table Number 1 ------
             If Field1_IS_String = True Then
-                Sqlstr = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = N'" & Value1 & "'"
+                Sqlstr = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             Else
-                Sqlstr = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                Sqlstr = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value1", If(Value1, ""))
             Com.Transaction = MyTrans
             Com.ExecuteNonQuery()
 
             '--- Table Number 2 ------
             If Field2_IS_String = True Then
-                Sqlstr = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = N'" & Value2 & "'"
+                Sqlstr = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             Else
-                Sqlstr = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                Sqlstr = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             End If
             Com = New SqlClient.SqlCommand(Sqlstr, SqlConnect)
+            Com.Parameters.AddWithValue("@Value2", If(Value2, ""))
             Com.Transaction = MyTrans
             Com.ExecuteNonQuery()
             MyTrans.Commit()
