@@ -555,7 +555,7 @@ Partial Public Class EvnolorLibalary
 
             Dim Command As New SqlCommand
 
-            Dim SQLConnTemp As New SqlConnection
+            Using SQLConnTemp As New SqlConnection
             SQLConnTemp.ConnectionString = "server= " & ServerName & ";database=master ;user id=" & UserID & ";password=" & UserPassword
             SQLConnTemp.Open()
 
@@ -564,6 +564,7 @@ Partial Public Class EvnolorLibalary
             SQLcmd.CommandTimeout = 300
             Dim SQLint As Integer = SQLcmd.ExecuteNonQuery()
             Return ""
+            End Using
         Catch ex As Exception
             Dim txt As String = ex.Message
             Return txt
@@ -577,7 +578,7 @@ Partial Public Class EvnolorLibalary
 
             Dim Command As New SqlCommand
 
-            Dim SQLConnTemp As New SqlConnection
+            Using SQLConnTemp As New SqlConnection
             SQLConnTemp.ConnectionString = "server=" & Server & "," & AccessPort & ";Network Library=DBMSSOCN;Initial Catalog=master ;User ID=" & UserID & ";Password=" & UserPassword & ";"
             SQLConnTemp.Open()
 
@@ -586,6 +587,7 @@ Partial Public Class EvnolorLibalary
             SQLcmd.CommandTimeout = 300
             Dim SQLint As Integer = SQLcmd.ExecuteNonQuery()
             Return ""
+            End Using
         Catch ex As Exception
             Dim txt As String = ex.Message
             Return txt
