@@ -11,7 +11,7 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String Then
                 S = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             Else
-                S = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                S = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             End If
             Dim Da As New SqlClient.SqlDataAdapter(S, Conn)
             Da.SelectCommand.Parameters.AddWithValue("@Value1", If(Value1, ""))
@@ -33,7 +33,7 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String Then
                 S = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             Else
-                S = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                S = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             End If
 
             If LastTable_IS_DGV = False Then
@@ -79,6 +79,8 @@ Partial Public Class EvnolorLibalary
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
         Return ""
     End Function
@@ -100,7 +102,7 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String Then
                 S = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             Else
-                S = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                S = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             End If
             Dim Da As New SqlClient.SqlDataAdapter(S, Conn)
             Da.SelectCommand.Parameters.AddWithValue("@Value1", If(Value1, ""))
@@ -122,7 +124,7 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String Then
                 S = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             Else
-                S = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                S = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             End If
             Da = New SqlClient.SqlDataAdapter(S, Conn)
             Da.SelectCommand.Parameters.AddWithValue("@Value2", If(Value2, ""))
@@ -143,7 +145,7 @@ Partial Public Class EvnolorLibalary
             If Field3_IS_String Then
                 S = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value3"
             Else
-                S = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                S = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value3"
             End If
 
             If LastTable_IS_DGV = False Then
@@ -189,6 +191,8 @@ Partial Public Class EvnolorLibalary
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
         Return ""
     End Function
