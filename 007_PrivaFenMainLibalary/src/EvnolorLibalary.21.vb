@@ -20,7 +20,7 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String Then
                 Sql = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             Else
-                Sql = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                Sql = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             End If
             Dim Ds As New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value1", If(Value1, ""))
@@ -43,7 +43,7 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String Then
                 Sql = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
             Else
-                Sql = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = " + Value2
+                Sql = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
             End If
             Ds = New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value2", If(Value2, ""))
@@ -64,7 +64,7 @@ Partial Public Class EvnolorLibalary
             If Field3_IS_String Then
                 Sql = "SELECT * FROM " + Tbl3Name + " WHERE " + Field3 + " = @Value3"
             Else
-                Sql = "SELECT * FROM " + Tbl3Name + " WHERE " + Field3 + " = " + Value3
+                Sql = "SELECT * FROM " + Tbl3Name + " WHERE " + Field3 + " = @Value3"
             End If
             Ds = New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value3", If(Value3, ""))
@@ -85,7 +85,7 @@ Partial Public Class EvnolorLibalary
             If Field4_IS_String Then
                 Sql = "SELECT * FROM " + Tbl4Name + " WHERE " + Field4 + " = @Value4"
             Else
-                Sql = "SELECT * FROM " + Tbl4Name + " WHERE " + Field4 + " = " + Value4
+                Sql = "SELECT * FROM " + Tbl4Name + " WHERE " + Field4 + " = @Value4"
             End If
             If Not LastTable_IS_DGV Then
                 Ds = New SqlDataAdapter(Sql, Conn)
@@ -130,6 +130,8 @@ Partial Public Class EvnolorLibalary
             Return ""
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
     End Function
     Public Function GetDataRowMultiTable(Tbl1Name As String, Tbl2Name As String, Tbl3Name As String, Tbl4Name As String, Tbl5Name As String,
@@ -146,7 +148,7 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String Then
                 Sql = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             Else
-                Sql = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                Sql = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             End If
             Dim Ds As New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value1", If(Value1, ""))
@@ -169,7 +171,7 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String Then
                 Sql = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
             Else
-                Sql = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = " + Value2
+                Sql = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
             End If
             Ds = New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value2", If(Value2, ""))
@@ -190,7 +192,7 @@ Partial Public Class EvnolorLibalary
             If Field3_IS_String Then
                 Sql = "SELECT * FROM " + Tbl3Name + " WHERE " + Field3 + " = @Value3"
             Else
-                Sql = "SELECT * FROM " + Tbl3Name + " WHERE " + Field3 + " = " + Value3
+                Sql = "SELECT * FROM " + Tbl3Name + " WHERE " + Field3 + " = @Value3"
             End If
             Ds = New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value3", If(Value3, ""))
@@ -211,7 +213,7 @@ Partial Public Class EvnolorLibalary
             If Field4_IS_String Then
                 Sql = "SELECT * FROM " + Tbl4Name + " WHERE " + Field4 + " = @Value4"
             Else
-                Sql = "SELECT * FROM " + Tbl4Name + " WHERE " + Field4 + " = " + Value4
+                Sql = "SELECT * FROM " + Tbl4Name + " WHERE " + Field4 + " = @Value4"
             End If
             Ds = New SqlDataAdapter(Sql, Conn)
             Ds.SelectCommand.Parameters.AddWithValue("@Value4", If(Value4, ""))
@@ -232,7 +234,7 @@ Partial Public Class EvnolorLibalary
             If Field5_IS_String Then
                 Sql = "SELECT * FROM " + Tbl5Name + " WHERE " + Field5 + " = @Value5"
             Else
-                Sql = "SELECT * FROM " + Tbl5Name + " WHERE " + Field5 + " = " + Value5
+                Sql = "SELECT * FROM " + Tbl5Name + " WHERE " + Field5 + " = @Value5"
             End If
             If Not LastTable_IS_DGV Then
                 Ds = New SqlDataAdapter(Sql, Conn)
@@ -277,6 +279,8 @@ Partial Public Class EvnolorLibalary
             Return ""
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
     End Function
 #End Region
