@@ -11,11 +11,11 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String Then
                 qry = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             Else
-                qry = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                qry = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             End If
 
             Dim Adapt As New SqlDataAdapter(qry, conSite)
-            If Field1_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value1", If(Value1, ""))
+            Adapt.SelectCommand.Parameters.AddWithValue("@Value1", If(Value1, ""))
             Dim DT As New DataTable
             Adapt.Fill(DT)
             If DT.Rows.Count = 0 Then Return "عذراً... هذا السجل غير موجود"
@@ -31,10 +31,10 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String Then
                 qry = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             Else
-                qry = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                qry = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value2"
             End If
             Adapt = New SqlDataAdapter(qry, conSite)
-            If Field2_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value2", If(Value2, ""))
+            Adapt.SelectCommand.Parameters.AddWithValue("@Value2", If(Value2, ""))
             DT = New DataTable
             Adapt.Fill(DT)
             If DT.Rows.Count > 0 Then
@@ -51,10 +51,10 @@ Partial Public Class EvnolorLibalary
             If Field3_IS_String Then
                 qry = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value3"
             Else
-                qry = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                qry = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value3"
             End If
             Adapt = New SqlDataAdapter(qry, conSite)
-            If Field3_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value3", If(Value3, ""))
+            Adapt.SelectCommand.Parameters.AddWithValue("@Value3", If(Value3, ""))
             DT = New DataTable
             Adapt.Fill(DT)
             If DT.Rows.Count > 0 Then
@@ -71,10 +71,10 @@ Partial Public Class EvnolorLibalary
             If Field4_IS_String Then
                 qry = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value4"
             Else
-                qry = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = " & Value4
+                qry = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value4"
             End If
             Adapt = New SqlDataAdapter(qry, conSite)
-            If Field4_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value4", If(Value4, ""))
+            Adapt.SelectCommand.Parameters.AddWithValue("@Value4", If(Value4, ""))
             DT = New DataTable
             Adapt.Fill(DT)
             If DT.Rows.Count > 0 Then
@@ -91,10 +91,10 @@ Partial Public Class EvnolorLibalary
             If Field5_IS_String Then
                 qry = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value5"
             Else
-                qry = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = " & Value5
+                qry = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value5"
             End If
             Adapt = New SqlDataAdapter(qry, conSite)
-            If Field5_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value5", If(Value5, ""))
+            Adapt.SelectCommand.Parameters.AddWithValue("@Value5", If(Value5, ""))
             DT = New DataTable
             Adapt.Fill(DT)
             If DT.Rows.Count > 0 Then
@@ -111,12 +111,12 @@ Partial Public Class EvnolorLibalary
             If Field6_IS_String Then
                 qry = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value6"
             Else
-                qry = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = " & Value6
+                qry = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value6"
             End If
 
             If LastTable_IS_DGV = False Then
                 Adapt = New SqlDataAdapter(qry, conSite)
-                If Field6_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value6", If(Value6, ""))
+                Adapt.SelectCommand.Parameters.AddWithValue("@Value6", If(Value6, ""))
                 DT = New DataTable
                 Adapt.Fill(DT)
                 If DT.Rows.Count > 0 Then
@@ -131,7 +131,7 @@ Partial Public Class EvnolorLibalary
                 End If
             ElseIf LastTable_IS_DGV = True Then
                 Adapt = New SqlDataAdapter(qry, conSite)
-                If Field6_IS_String Then Adapt.SelectCommand.Parameters.AddWithValue("@Value6", If(Value6, ""))
+                Adapt.SelectCommand.Parameters.AddWithValue("@Value6", If(Value6, ""))
                 DT = New DataTable
                 Adapt.Fill(DT)
                 If TypeOf (GridControl) Is DataGridView Then
@@ -157,6 +157,8 @@ Partial Public Class EvnolorLibalary
             Return ""
         Catch ex As Exception
             Return ex.Message()
+        Finally
+            conSite.Dispose()
         End Try
     End Function
 End Class
