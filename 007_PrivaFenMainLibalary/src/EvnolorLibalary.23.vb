@@ -53,7 +53,7 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                sqlCommandString = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
             End If
             '##################### تفقد اذا كان السجل موجود في الجدول الاساسي 
             Dim Command As SqlDataAdapter = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
@@ -77,7 +77,7 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                sqlCommandString = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = @Value"
             End If
             Command = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
             Command.SelectCommand.Parameters.AddWithValue("@Value", If(Value2, ""))
@@ -97,7 +97,7 @@ Partial Public Class EvnolorLibalary
             If Field3_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                sqlCommandString = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = @Value"
             End If
             Command = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
             Command.SelectCommand.Parameters.AddWithValue("@Value", If(Value3, ""))
@@ -117,7 +117,7 @@ Partial Public Class EvnolorLibalary
             If Field4_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = " & Value4
+                sqlCommandString = "SELECT * FROM " & Tbl4Name & " WHERE " & Field4 & " = @Value"
             End If
             Command = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
             Command.SelectCommand.Parameters.AddWithValue("@Value", If(Value4, ""))
@@ -137,7 +137,7 @@ Partial Public Class EvnolorLibalary
             If Field5_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = " & Value5
+                sqlCommandString = "SELECT * FROM " & Tbl5Name & " WHERE " & Field5 & " = @Value"
             End If
             Command = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
             Command.SelectCommand.Parameters.AddWithValue("@Value", If(Value5, ""))
@@ -157,7 +157,7 @@ Partial Public Class EvnolorLibalary
             If Field6_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = " & Value6
+                sqlCommandString = "SELECT * FROM " & Tbl6Name & " WHERE " & Field6 & " = @Value"
             End If
             Command = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
             Command.SelectCommand.Parameters.AddWithValue("@Value", If(Value6, ""))
@@ -177,7 +177,7 @@ Partial Public Class EvnolorLibalary
             If Field7_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value"
             Else
-                sqlCommandString = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = " & Value7
+                sqlCommandString = "SELECT * FROM " & Tbl7Name & " WHERE " & Field7 & " = @Value"
             End If
             If LastTable_IS_DGV = False Then
                 Command = New SqlDataAdapter(sqlCommandString, EvnolorConnection)
@@ -446,7 +446,7 @@ Partial Public Class EvnolorLibalary
             If Criteria_IS_String = True Then
                 sqlCommandString = "SELECT * FROM " & TableName & " WHERE " & CriteriaName & " = @CriteriaValue"
             Else
-                sqlCommandString = "SELECT * FROM " & TableName & " WHERE " & CriteriaName & " = " & CriteriaValue
+                sqlCommandString = "SELECT * FROM " & TableName & " WHERE " & CriteriaName & " = @CriteriaValue"
             End If
             Using Cmd As New SqlClient.SqlCommand(sqlCommandString, EvnolorConnection)
                 Cmd.Parameters.AddWithValue("@CriteriaValue", If(CriteriaValue, ""))
@@ -457,7 +457,7 @@ Partial Public Class EvnolorLibalary
             End Using
         Catch ex As Exception
             If EvnolorConnection.State = ConnectionState.Open Then EvnolorConnection.Close()
-            Return False
+            Throw
         Finally
             EvnolorConnection.Dispose()
         End Try
