@@ -36,9 +36,8 @@ Partial Public Class EvnolorLibalary
             If conn.State = ConnectionState.Open Then
                 conn.Close()
             End If
-            ' A failing query also returns False, so the caller sees the same result as for no
-            ' rows.
-            Return False
+            ' A failing query is passed on to the caller, so it is not confused with no rows.
+            Throw
         Finally
             ' Finally runs on every path, including the Return inside the Using blocks, so the
             ' connection is always disposed.
@@ -135,7 +134,7 @@ Partial Public Class EvnolorLibalary
             Dim adp As New SqlDataAdapter(QueryString, conn)
             Dim dt As New DataTable
             adp.Fill(dt)
-            ' With no rows the list keeps its previous DataSource and items.
+            ' With no rows the list is bound to the empty table, so no old items remain.
             If dt.Rows.Count > 0 Then
                 MyList.DataSource = dt
                 ' DisplayMember and ValueMember must name columns of the query result.
@@ -143,6 +142,10 @@ Partial Public Class EvnolorLibalary
                 MyList.ValueMember = ValueMember
                 ' Setting -1 leaves no item selected after binding.
                 MyList.SelectedIndex = -1
+            Else
+                MyList.DataSource = dt
+                MyList.DisplayMember = DisplayMember
+                MyList.ValueMember = ValueMember
             End If
             Return ""
         Catch ex As Exception
@@ -165,8 +168,9 @@ Partial Public Class EvnolorLibalary
             Dim adp As New SqlDataAdapter(QueryString, conn)
             Dim dt As New DataTable
             adp.Fill(dt)
-            ' Items are cleared only when rows come back, so an empty result keeps the old
-            ' items.
+            ' Items are cleared before the rows are added, so an empty result leaves the list
+            ' empty.
+            MyList.Items.Clear()
             If dt.Rows.Count > 0 Then
                 MyList.Items.Clear()
                 For Each Dr As DataRow In dt.Rows
@@ -230,10 +234,9 @@ Partial Public Class EvnolorLibalary
             If dt.Rows.Count > 0 Then
                 DxList.Properties.Items.Clear()
                 For Each Dr As DataRow In dt.Rows
-                    ' Each item gets the display and value columns converted with CStr. A
-                    ' DBNull in either column throws, which stops the loop, keeps the items
-                    ' added so far and returns the message.
-                    DxList.Properties.Items.Add(New MyList1(CStr(Dr.Item(DisplayMember)), CStr(Dr.Item(ValueMember1))))
+                    ' Each item gets the display and value columns as text. A DBNull in either
+                    ' column becomes an empty string.
+                    DxList.Properties.Items.Add(New MyList1(Dr.Item(DisplayMember) & "", Dr.Item(ValueMember1) & ""))
                 Next
             End If
             Return ""
@@ -263,7 +266,7 @@ Partial Public Class EvnolorLibalary
                 For Each Dr As DataRow In dt.Rows
                     ' This works like the two-column overload, with two value columns per
                     ' item.
-                    DxList.Properties.Items.Add(New MyList2(CStr(Dr.Item(DisplayMember)), CStr(Dr.Item(ValueMember1)), CStr(Dr.Item(ValueMember2))))
+                    DxList.Properties.Items.Add(New MyList2(Dr.Item(DisplayMember) & "", Dr.Item(ValueMember1) & "", Dr.Item(ValueMember2) & ""))
                 Next
             End If
             Return ""
@@ -293,7 +296,7 @@ Partial Public Class EvnolorLibalary
                 For Each Dr As DataRow In dt.Rows
                     ' This works like the two-column overload, with three value columns per
                     ' item.
-                    DxList.Properties.Items.Add(New MyList3(CStr(Dr.Item(DisplayMember)), CStr(Dr.Item(ValueMember1)), CStr(Dr.Item(ValueMember2)), CStr(Dr.Item(ValueMember3))))
+                    DxList.Properties.Items.Add(New MyList3(Dr.Item(DisplayMember) & "", Dr.Item(ValueMember1) & "", Dr.Item(ValueMember2) & "", Dr.Item(ValueMember3) & ""))
                 Next
             End If
             Return ""
@@ -323,7 +326,7 @@ Partial Public Class EvnolorLibalary
                 For Each Dr As DataRow In dt.Rows
                     ' This works like the two-column overload, with four value columns per
                     ' item.
-                    DxList.Properties.Items.Add(New MyList4(CStr(Dr.Item(DisplayMember)), CStr(Dr.Item(ValueMember1)), CStr(Dr.Item(ValueMember2)), CStr(Dr.Item(ValueMember3)), CStr(Dr.Item(ValueMember4))))
+                    DxList.Properties.Items.Add(New MyList4(Dr.Item(DisplayMember) & "", Dr.Item(ValueMember1) & "", Dr.Item(ValueMember2) & "", Dr.Item(ValueMember3) & "", Dr.Item(ValueMember4) & ""))
                 Next
             End If
             Return ""
@@ -353,7 +356,7 @@ Partial Public Class EvnolorLibalary
                 For Each Dr As DataRow In dt.Rows
                     ' This works like the two-column overload, with five value columns per
                     ' item.
-                    DxList.Properties.Items.Add(New MyList5(CStr(Dr.Item(DisplayMember)), CStr(Dr.Item(ValueMember1)), CStr(Dr.Item(ValueMember2)), CStr(Dr.Item(ValueMember3)), CStr(Dr.Item(ValueMember4)), CStr(Dr.Item(ValueMember5))))
+                    DxList.Properties.Items.Add(New MyList5(Dr.Item(DisplayMember) & "", Dr.Item(ValueMember1) & "", Dr.Item(ValueMember2) & "", Dr.Item(ValueMember3) & "", Dr.Item(ValueMember4) & "", Dr.Item(ValueMember5) & ""))
                 Next
             End If
             Return ""
