@@ -223,8 +223,11 @@ Partial Public Class EvnolorLibalary
             Dim SqlQuery As New SqlClient.SqlCommand("backup DATABASE [" & Replace(DatabaseName, "]", "]]") & "] To DISK = '" & Replace(SavePath, "'", "''") & "'", ConnectionOfBAckup)
             SqlQuery.CommandTimeout = 5 * 60
             ConnectionOfBAckup.Open()
-            SqlQuery.ExecuteNonQuery()
-            ConnectionOfBAckup.Close()
+            Try
+                SqlQuery.ExecuteNonQuery()
+            Finally
+                ConnectionOfBAckup.Close()
+            End Try
             Return "تمت عملية النسخ الإحتياطي بنجاح"
         Catch exBackup As Exception
             Return exBackup.Message
@@ -237,8 +240,11 @@ Partial Public Class EvnolorLibalary
             Dim SqlQuery As New SqlClient.SqlCommand("backup DATABASE [" & Replace(DatabaseName, "]", "]]") & "] To DISK = '" & Replace(SavePath, "'", "''") & "'", ConnectionOfBAckup)
             SqlQuery.CommandTimeout = 5 * 60
             ConnectionOfBAckup.Open()
-            SqlQuery.ExecuteNonQuery()
-            ConnectionOfBAckup.Close()
+            Try
+                SqlQuery.ExecuteNonQuery()
+            Finally
+                ConnectionOfBAckup.Close()
+            End Try
             Return "تمت عملية النسخ الإحتياطي بنجاح"
         Catch exBackup As Exception
             Return exBackup.Message
@@ -250,8 +256,11 @@ Partial Public Class EvnolorLibalary
             Dim SqlQuery As New SqlClient.SqlCommand("backup DATABASE [" & Replace(DatabaseName, "]", "]]") & "] To DISK = '" & Replace(SavePath, "'", "''") & "'", ConnectionOfBAckup)
             SqlQuery.CommandTimeout = 300
             ConnectionOfBAckup.Open()
-            SqlQuery.ExecuteNonQuery()
-            ConnectionOfBAckup.Close()
+            Try
+                SqlQuery.ExecuteNonQuery()
+            Finally
+                ConnectionOfBAckup.Close()
+            End Try
             Return "تمت عملية النسخ الإحتياطي بنجاح"
         Catch exBackup As Exception
             Return exBackup.Message
@@ -282,6 +291,7 @@ Partial Public Class EvnolorLibalary
                 RestoreConnection.Close()
                 Return exRestore.Message
             Catch ex As Exception
+                RestoreConnection.Close()
                 Return exRestore.Message
             End Try
         End Try
@@ -310,6 +320,7 @@ Partial Public Class EvnolorLibalary
                 RestoreConnection.Close()
                 Return exRestore.Message
             Catch ex As Exception
+                RestoreConnection.Close()
                 Return exRestore.Message
             End Try
         End Try
