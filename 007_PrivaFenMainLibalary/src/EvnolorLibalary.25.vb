@@ -236,7 +236,8 @@ Partial Public Class EvnolorLibalary
     Public Function BackupDataBase(ByVal ServerName As String, ByVal DatabaseName As String, ByVal UserID As String, ByVal UserPassword As String, ByVal SavePath As String) As String
         Try
             Dim ConnectionOfBAckup As New SqlClient.SqlConnection
-            ConnectionOfBAckup.ConnectionString = "server= " & ServerName & ";database= " & DatabaseName & ";user id=" & UserID & ";password=" & UserPassword
+            Dim csb As New SqlClient.SqlConnectionStringBuilder With {.DataSource = If(ServerName, ""), .InitialCatalog = If(DatabaseName, ""), .UserID = If(UserID, ""), .Password = If(UserPassword, "")}
+            ConnectionOfBAckup.ConnectionString = csb.ConnectionString
             Dim SqlQuery As New SqlClient.SqlCommand("backup DATABASE [" & Replace(DatabaseName, "]", "]]") & "] To DISK = '" & Replace(SavePath, "'", "''") & "'", ConnectionOfBAckup)
             SqlQuery.CommandTimeout = 5 * 60
             ConnectionOfBAckup.Open()
@@ -252,7 +253,10 @@ Partial Public Class EvnolorLibalary
     End Function
     Public Function BackupDataBase(ByVal Server As String, ByVal AccessPort As Integer, ByVal DatabaseName As String, ByVal UserID As String, ByVal UserPassword As String, ByVal SavePath As String) As String
         Try
-            Dim ConnectionOfBAckup As New SqlClient.SqlConnection("server=" & Server & "," & AccessPort & ";Network Library=DBMSSOCN;Initial Catalog=" & DatabaseName & ";User ID=" & UserID & ";Password=" & UserPassword & ";")
+            Dim csb As New SqlClient.SqlConnectionStringBuilder With {.DataSource = If(Server, "") & "," & AccessPort, .InitialCatalog = If(DatabaseName, ""), .UserID = If(UserID, ""), .Password = If(UserPassword, "")}
+            ' A client without the NetworkLibrary keyword throws NotImplementedException; it speaks TCP anyway.
+            Try : csb.NetworkLibrary = "DBMSSOCN" : Catch exLib As NotImplementedException : End Try
+            Dim ConnectionOfBAckup As New SqlClient.SqlConnection(csb.ConnectionString)
             Dim SqlQuery As New SqlClient.SqlCommand("backup DATABASE [" & Replace(DatabaseName, "]", "]]") & "] To DISK = '" & Replace(SavePath, "'", "''") & "'", ConnectionOfBAckup)
             SqlQuery.CommandTimeout = 300
             ConnectionOfBAckup.Open()
@@ -300,7 +304,8 @@ Partial Public Class EvnolorLibalary
         Dim RestoreCommand As New SqlClient.SqlCommand
         Dim RestoreConnection As New SqlClient.SqlConnection
         Try
-            RestoreConnection.ConnectionString = "server= " & ServerName & ";database=master ;user id=" & UserID & ";password=" & UserPassword
+            Dim csb As New SqlClient.SqlConnectionStringBuilder With {.DataSource = If(ServerName, ""), .InitialCatalog = "master", .UserID = If(UserID, ""), .Password = If(UserPassword, "")}
+            RestoreConnection.ConnectionString = csb.ConnectionString
             RestoreConnection.Open()
             RestoreCommand = New SqlClient.SqlCommand("ALTER DATABASE [" & Replace(DatabaseName, "]", "]]") & "] SET SINGLE_USER WITH ROLLBACK IMMEDIATE", RestoreConnection)
             RestoreCommand.CommandTimeout = 5 * 60

@@ -12,7 +12,14 @@ Partial Public Class EvnolorLibalary
         Dim cn As New SqlConnection()
         Dim SafeName As String = If(DatabaseName, "").Replace("]", "]]")
         Try
-            cn.ConnectionString = "server=" & Server & "," & AccessPort & ";Network Library=DBMSSOCN;Initial Catalog=master ;User ID=" & UserID & ";Password=" & UserPassword & ";"
+            Dim csb As New SqlConnectionStringBuilder()
+            csb.DataSource = If(Server, "") & "," & AccessPort
+            ' A client without the NetworkLibrary keyword throws NotImplementedException; it speaks TCP anyway.
+            Try : csb.NetworkLibrary = "DBMSSOCN" : Catch exLib As NotImplementedException : End Try
+            csb.InitialCatalog = "master"
+            csb.UserID = If(UserID, "")
+            csb.Password = If(UserPassword, "")
+            cn.ConnectionString = csb.ConnectionString
             cn.Open()
 
 
@@ -42,6 +49,7 @@ Partial Public Class EvnolorLibalary
                 cn.Close()
                 Return ex.Message
             Catch exx As Exception
+                cn.Close()
                 Return ex.Message
             End Try
         End Try
