@@ -12,6 +12,7 @@ Partial Public Class EvnolorLibalary
             If SQLconn.State = ConnectionState.Closed Then
                 LocalConnection(".", DatabaseName, UserID, UserPassword, False)
             End If
+            Return ex.Message
         End Try
     End Function
 
@@ -72,6 +73,7 @@ Partial Public Class EvnolorLibalary
                     If TypeOf GridView Is DataGridView Then
                         WinGridMap = BuildDataGridViewColumnMap(CType(GridView, DataGridView), DT.Columns)
                         For i As Integer = 0 To GridView.Rows.Count - 1
+                            If GridView.Rows(i).IsNewRow Then Continue For
                             Dr = DT.NewRow
                             ApplyDataGridViewRowValues(Dr, CType(GridView, DataGridView), i, WinGridMap)
                             Dim HasNullValue As Boolean = False
@@ -180,6 +182,7 @@ Partial Public Class EvnolorLibalary
                     If TypeOf GridView Is DataGridView Then
                         WinGridMap = BuildDataGridViewColumnMap(CType(GridView, DataGridView), DT.Columns)
                         For i As Integer = 0 To GridView.Rows.Count - 1
+                            If GridView.Rows(i).IsNewRow Then Continue For
                             Dr = DT.NewRow
                             ApplyDataGridViewRowValues(Dr, CType(GridView, DataGridView), i, WinGridMap)
                             Dim HasNullValue As Boolean = False
@@ -270,6 +273,7 @@ Partial Public Class EvnolorLibalary
                                 Dim Value As Object = CallByName(preEl, "Value", CallType.Get)
                                 Dr.Item(Column.ColumnName) = If(Value IsNot Nothing AndAlso Not IsDBNull(Value), Value, DBNull.Value)
                             Catch ex As Exception
+                                Throw
                             End Try
                         End If
                     Next
@@ -290,6 +294,7 @@ Partial Public Class EvnolorLibalary
                     If TypeOf GridView Is DataGridView Then
                         WinGridMap = BuildDataGridViewColumnMap(CType(GridView, DataGridView), DT.Columns)
                         For i As Integer = 0 To GridView.Rows.Count - 1
+                            If GridView.Rows(i).IsNewRow Then Continue For
                             Dr = DT.NewRow
                             ApplyDataGridViewRowValues(Dr, CType(GridView, DataGridView), i, WinGridMap)
                             DT.Rows.Add(Dr)
