@@ -39,16 +39,15 @@ Partial Public Class EvnolorLibalary
         ' opened or closed here.
         Dim Conn As New SqlConnection(SQLconn.ConnectionString)
 
-        If Conn.State = ConnectionState.Closed Then Conn.Open()
-
         Dim Cmd As New SqlCommand
         ' Every command below must have its Transaction set to this, since SqlClient will not run
         ' a command without it on a connection that has a pending local transaction.
-        Dim Trans = Conn.BeginTransaction
+        Dim Trans As SqlTransaction = Nothing
         Dim DrCmdBuilder As New SqlCommandBuilder
 
         Try
             If Conn.State = ConnectionState.Closed Then Conn.Open()
+            Trans = Conn.BeginTransaction
 
             'Update 1-----------------------------------------------------------------------
 

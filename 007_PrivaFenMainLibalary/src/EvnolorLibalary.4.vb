@@ -22,15 +22,15 @@ Partial Public Class EvnolorLibalary
         ' Works on its own connection built from SQLconn's connection string, so SQLconn itself is
         ' never opened or used here, and is disposed in Finally.
         Dim Con As New SqlConnection(SQLconn.ConnectionString)
-        If Con.State = ConnectionState.Closed Then Con.Open()
 
         Dim selectCommand As New SqlCommand
         ' Every command on Con must carry DBTrans, because SqlClient rejects commands without it
         ' while a local transaction is pending.
-        Dim DBTrans As SqlTransaction = Con.BeginTransaction
+        Dim DBTrans As SqlTransaction = Nothing
         Dim CMB As New SqlCommandBuilder
         Try
             If Con.State = ConnectionState.Closed Then Con.Open()
+            DBTrans = Con.BeginTransaction
             '======================================================================================1
             ComamndText = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
             selectCommand = New SqlCommand(ComamndText, Con)
@@ -112,6 +112,7 @@ Partial Public Class EvnolorLibalary
                 If TypeOf GridView Is Windows.Forms.DataGridView Then
                     Dim RowCout As Integer = GridView.Rows.Count - 1
                     For iRow As Integer = 0 To RowCout
+                        If GridView.Rows(iRow).IsNewRow Then Continue For
                         Dr = DT.NewRow()
                         Dim Count As Integer = GridView.Columns.Count - 1
                         For i As Integer = 0 To Count
@@ -137,9 +138,9 @@ Partial Public Class EvnolorLibalary
                         For i As Integer = 0 To Count
                             For Each clm As DataColumn In DT.Columns
                                 If GridView.Columns(i).FieldName = clm.ColumnName Then
-                                    ' Stores the formatted display text, not the underlying cell
-                                    ' value.
-                                    Dr.SetField(clm.ColumnName, GridView.GetRowCellDisplayText(iRow, GridView.Columns(i)))
+                                    ' Stores the underlying cell value, not the formatted display
+                                    ' text.
+                                    Dr.SetField(clm.ColumnName, GridView.GetRowCellValue(iRow, GridView.Columns(i)))
                                 End If
                             Next
                         Next
