@@ -13,13 +13,12 @@ Partial Public Class EvnolorLibalary
         Dim da As New SqlDataAdapter
         Dim dt As New DataTable
         Dim concn As New SqlConnection(SQLconn.ConnectionString)
-        If concn.State = ConnectionState.Closed Then concn.Open()
         Dim cmd As New SqlCommand
-        Dim trans As SqlTransaction
-        trans = concn.BeginTransaction
+        Dim trans As SqlTransaction = Nothing
         Dim builder As New SqlCommandBuilder
         Try
             If concn.State = ConnectionState.Closed Then concn.Open()
+            trans = concn.BeginTransaction
             'Start First Table ...
             'Check If Record Not Exist IN Table1
             BasicSql = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value"
@@ -172,6 +171,7 @@ Partial Public Class EvnolorLibalary
                 'Add New Records For Table4 From The Grid
                 If TypeOf GridView Is DataGridView Then
                     For i As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(i).IsNewRow Then Continue For
                         Dr = dt.NewRow
                         For j As Integer = 0 To GridView.Columns.Count - 1
                             For Each c As DataColumn In dt.Columns
@@ -190,7 +190,7 @@ Partial Public Class EvnolorLibalary
                         For j As Integer = 0 To CInt(GridView.Columns.Count - 1)
                             For Each c As DataColumn In dt.Columns
                                 If GridView.Columns(j).FieldName = c.ColumnName Then
-                                    Dr.SetField(c.ColumnName, GridView.GetRowCellDisplayText(i, GridView.Columns(j)))
+                                    Dr.SetField(c.ColumnName, GridView.GetRowCellValue(i, GridView.Columns(j)))
                                 End If
                             Next
                         Next
