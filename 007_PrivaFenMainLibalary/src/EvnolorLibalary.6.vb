@@ -19,14 +19,14 @@ Partial Public Class EvnolorLibalary
         ' Only the connection string is taken from SQLconn, which must be set before the call. All
         ' work runs on this private connection, which is disposed on every exit.
         Dim SQLconnection As New SqlConnection(SQLconn.ConnectionString)
-        If SQLconnection.State = ConnectionState.Closed Then SQLconnection.Open()
         Dim Cmd As New SqlCommand
         ' A later duplicate or failure rolls back the inserts already made into earlier tables in
         ' this same call.
-        Dim Tr As SqlTransaction = SQLconnection.BeginTransaction
+        Dim Tr As SqlTransaction = Nothing
         Dim DBC As New SqlCommandBuilder
         Try
             If SQLconnection.State = ConnectionState.Closed Then SQLconnection.Open()
+            Tr = SQLconnection.BeginTransaction
             'Table 1
             If Field1_IS_String Then
                 sqlQry = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
@@ -220,6 +220,7 @@ Partial Public Class EvnolorLibalary
                     ' the transaction still commits.
                     If TypeOf GridView Is DataGridView Then
                         For i As Integer = 0 To GridView.Rows.Count - 1
+                            If GridView.Rows(i).IsNewRow Then Continue For
                             Dr = Dt.NewRow
                             For j As Integer = 0 To GridView.Columns.Count - 1
                                 For Each DtCol As DataColumn In Dt.Columns
@@ -243,9 +244,9 @@ Partial Public Class EvnolorLibalary
                             For j As Integer = 0 To GridView.Columns.Count - 1
                                 For Each DtCol As DataColumn In Dt.Columns
                                     If GridView.Columns(j).FieldName = DtCol.ColumnName Then
-                                        ' The stored value is the cell's formatted display text,
-                                        ' not its underlying value.
-                                        Dr.SetField(DtCol.ColumnName, GridView.GetRowCellDisplayText(i, GridView.Columns(j)))
+                                        ' The stored value is the cell's underlying value, not
+                                        ' its formatted display text.
+                                        Dr.SetField(DtCol.ColumnName, GridView.GetRowCellValue(i, GridView.Columns(j)))
                                     End If
                                 Next
                             Next
