@@ -32,18 +32,15 @@ Partial Public Class EvnolorLibalary
         ' SQLconn itself is not opened or closed here.
         Dim SQLconn_AddNewRow As SqlConnection = New SqlConnection(SQLconn.ConnectionString)
 
-        If SQLconn_AddNewRow.State = ConnectionState.Closed Then SQLconn_AddNewRow.Open()
-
         Dim Cmd As SqlCommand = New SqlCommand
-        Dim tran As SqlTransaction
-
-        ' All inserts below share this transaction; nothing is saved until Commit.
-        tran = SQLconn_AddNewRow.BeginTransaction
+        Dim tran As SqlTransaction = Nothing
 
         Dim SQLcmd As SqlCommandBuilder = New SqlCommandBuilder
 
         Try
             If SQLconn_AddNewRow.State = ConnectionState.Closed Then SQLconn_AddNewRow.Open()
+            ' All inserts below share this transaction; nothing is saved until Commit.
+            tran = SQLconn_AddNewRow.BeginTransaction
 
             ' This SELECT is both the duplicate check on Field1 and the schema source for DT.
             ' SqlCommandBuilder later builds the INSERT from it, so DT's columns decide which
@@ -301,6 +298,7 @@ Partial Public Class EvnolorLibalary
                 ' still commits.
                 If TypeOf GridView Is DataGridView Then
                     For i As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(i).IsNewRow Then Continue For
                         Dr = DT.NewRow
                         For j As Integer = 0 To GridView.Columns.Count - 1
                             For Each column As DataColumn In DT.Columns
@@ -328,9 +326,9 @@ Partial Public Class EvnolorLibalary
                         For j As Integer = 0 To GridView.Columns.Count - 1
                             For Each column As DataColumn In DT.Columns
                                 If GridView.Columns(j).FieldName = column.ColumnName Then
-                                    ' Stores the cell's display text as formatted on screen, not
-                                    ' its underlying value.
-                                    Dr.SetField(column.ColumnName, GridView.GetRowCellDisplayText(i, GridView.Columns(j)))
+                                    ' Stores the cell's underlying value, not its display text
+                                    ' as formatted on screen.
+                                    Dr.SetField(column.ColumnName, GridView.GetRowCellValue(i, GridView.Columns(j)))
                                 End If
                             Next
                         Next
