@@ -12,25 +12,23 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
         Dim DataAD As New SqlDataAdapter
         Dim DataDT As New DataTable
         Dim CONN As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If CONN.State = ConnectionState.Closed Then
-            CONN.Open()
-        End If
         Dim Comm As New SqlClient.SqlCommand
-        Dim trans As SqlTransaction = CONN.BeginTransaction
+        Dim trans As SqlTransaction = Nothing
         Dim dbc As New SqlCommandBuilder
         Try
             If CONN.State = ConnectionState.Closed Then
                 CONN.Open()
             End If
+            trans = CONN.BeginTransaction
             If Field1_IS_String Then
                 SQLstr = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             Else
-                SQLstr = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                SQLstr = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             End If
             If Not Table_IS_DGV Then
                 '*******CHECK 
                 Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                If Field1_IS_String Then Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
+                Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
                 Comm.Transaction = trans
                 DataAD = New SqlDataAdapter(Comm)
                 DataDT = New DataTable
@@ -39,10 +37,10 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                 If Field1_IS_String Then
                     SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
                 Else
-                    SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                    SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
                 End If
                 Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                If Field1_IS_String Then Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
+                Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
                 Comm.Transaction = trans
                 Comm.ExecuteNonQuery()
                 'INSERT
@@ -62,7 +60,7 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                 If Table_IS_DGV Then
                     '*******CHECK 
                     Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                    If Field1_IS_String Then Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
+                    Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
                     Comm.Transaction = trans
                     DataAD = New SqlDataAdapter(Comm)
                     DataDT = New DataTable
@@ -71,15 +69,16 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                     If Field1_IS_String Then
                         SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
                     Else
-                        SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                        SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
                     End If
                     Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                    If Field1_IS_String Then Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
+                    Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
                     Comm.Transaction = trans
                     Comm.ExecuteNonQuery()
                     'INSERT
                     If TypeOf GridView Is DataGridView Then
                         For kk As Integer = 0 To GridView.Rows.Count - 1
+                            If GridView.Rows(kk).IsNewRow Then Continue For
                             Dr = DataDT.NewRow
                             For j As Integer = 0 To GridView.Columns.Count - 1
                                 For Each dataColumn As DataColumn In DataDT.Columns
@@ -98,7 +97,7 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                             For j As Integer = 0 To GridView.Columns.Count - 1
                                 For Each dataColumn As DataColumn In DataDT.Columns
                                     If GridView.Columns(j).FieldName = dataColumn.ColumnName Then
-                                        Dr.SetField(dataColumn.ColumnName, GridView.GetRowCellDisplayText(kk, GridView.Columns(j)))
+                                        Dr.SetField(dataColumn.ColumnName, GridView.GetRowCellValue(kk, GridView.Columns(j)))
                                     End If
                                 Next
                             Next
@@ -130,24 +129,22 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
         Dim DataAD As New SqlDataAdapter
         Dim DataDT As New DataTable
         Dim CONN As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If CONN.State = ConnectionState.Closed Then
-            CONN.Open()
-        End If
         Dim Comm As New SqlClient.SqlCommand
-        Dim trans As SqlTransaction = CONN.BeginTransaction
+        Dim trans As SqlTransaction = Nothing
         Dim dbc As New SqlCommandBuilder
         Try
             If CONN.State = ConnectionState.Closed Then
                 CONN.Open()
             End If
+            trans = CONN.BeginTransaction
             If Field1_IS_String Then
                 SQLstr = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             Else
-                SQLstr = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                SQLstr = "SELECT * FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             End If
             '*******CHECK  
             Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-            If Field1_IS_String Then Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
+            Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
             Comm.Transaction = trans
             DataAD = New SqlDataAdapter(Comm)
             DataDT = New DataTable
@@ -156,10 +153,10 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
             If Field1_IS_String Then
                 SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             Else
-                SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = " + Value1
+                SQLstr = "DELETE FROM " + Tbl1Name + " WHERE " + Field1 + " = @Value1"
             End If
             Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-            If Field1_IS_String Then Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
+            Comm.Parameters.AddWithValue("@Value1", If(Value1, ""))
             Comm.Transaction = trans
             Comm.ExecuteNonQuery()
             'INSERT1
@@ -179,12 +176,12 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
             If Field2_IS_String Then
                 SQLstr = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
             Else
-                SQLstr = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = " + Value2
+                SQLstr = "SELECT * FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
             End If
             If Not LastTable_IS_DGV Then
 
                 Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                If Field2_IS_String Then Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
+                Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
                 Comm.Transaction = trans
                 DataAD = New SqlDataAdapter(Comm)
                 DataDT = New DataTable
@@ -193,10 +190,10 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                 If Field2_IS_String Then
                     SQLstr = "DELETE FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
                 Else
-                    SQLstr = "DELETE FROM " + Tbl2Name + " WHERE " + Field2 + " = " + Value2
+                    SQLstr = "DELETE FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
                 End If
                 Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                If Field2_IS_String Then Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
+                Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
                 Comm.Transaction = trans
                 Comm.ExecuteNonQuery()
                 'INSERT2
@@ -216,7 +213,7 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                 If LastTable_IS_DGV Then
                     '*******CHECK 
                     Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                    If Field2_IS_String Then Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
+                    Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
                     Comm.Transaction = trans
                     DataAD = New SqlDataAdapter(Comm)
                     DataDT = New DataTable
@@ -225,15 +222,16 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                     If Field2_IS_String Then
                         SQLstr = "DELETE FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
                     Else
-                        SQLstr = "DELETE FROM " + Tbl2Name + " WHERE " + Field2 + " = " + Value2
+                        SQLstr = "DELETE FROM " + Tbl2Name + " WHERE " + Field2 + " = @Value2"
                     End If
                     Comm = New SqlClient.SqlCommand(SQLstr, CONN)
-                    If Field2_IS_String Then Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
+                    Comm.Parameters.AddWithValue("@Value2", If(Value2, ""))
                     Comm.Transaction = trans
                     Comm.ExecuteNonQuery()
                     'INSERT
                     If TypeOf GridView Is DataGridView Then
                         For kk As Integer = 0 To GridView.Rows.Count - 1
+                            If GridView.Rows(kk).IsNewRow Then Continue For
                             Dr = DataDT.NewRow
                             For j As Integer = 0 To GridView.Columns.Count - 1
                                 For Each dataColumn As DataColumn In DataDT.Columns
@@ -252,7 +250,7 @@ Optional Field1_IS_String As Boolean = False, Optional Table_IS_DGV As Boolean =
                             For j As Integer = 0 To GridView.Columns.Count - 1
                                 For Each dataColumn As DataColumn In DataDT.Columns
                                     If GridView.Columns(j).FieldName = dataColumn.ColumnName Then
-                                        Dr.SetField(dataColumn.ColumnName, GridView.GetRowCellDisplayText(kk, GridView.Columns(j)))
+                                        Dr.SetField(dataColumn.ColumnName, GridView.GetRowCellValue(kk, GridView.Columns(j)))
                                     End If
                                 Next
                             Next
