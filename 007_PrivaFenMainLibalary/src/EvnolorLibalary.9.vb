@@ -15,26 +15,24 @@ Partial Public Class EvnolorLibalary
         Dim DataTable As New DataTable
 
         Dim Sqlconn2 As New SqlClient.SqlConnection(SQLconn.ConnectionString)
-        If Sqlconn2.State = ConnectionState.Closed Then Sqlconn2.Open()
         Dim co As New SqlCommand
-        Dim Tran As SqlClient.SqlTransaction
+        Dim Tran As SqlClient.SqlTransaction = Nothing
         Dim cb As New SqlCommandBuilder
-
-        Tran = Sqlconn2.BeginTransaction()
 
         Try
 #Region "openning Sqlconnection"
 
             If Sqlconn2.State = ConnectionState.Closed Then Sqlconn2.Open()
 #End Region
+            Tran = Sqlconn2.BeginTransaction()
 
             If Field1_IS_String = True Then
                 SQL = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & "@Value1"
             Else
-                SQL = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                SQL = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = " & "@Value1"
             End If
             co = New SqlCommand(SQL, Sqlconn2)
-            If Field1_IS_String = True Then co.Parameters.AddWithValue("@Value1", If(Value1, ""))
+            co.Parameters.AddWithValue("@Value1", If(Field1_IS_String, If(Value1, ""), Value1))
             co.Transaction = Tran
             DataAdapter = New SqlDataAdapter(co)
             DataTable = New DataTable
@@ -43,10 +41,10 @@ Partial Public Class EvnolorLibalary
             If Field1_IS_String = True Then
                 SQL = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = " & "@Value1"
             Else
-                SQL = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = " & Value1
+                SQL = "DELETE FROM " & Tbl1Name & " WHERE " & Field1 & " = " & "@Value1"
             End If
             co = New SqlCommand(SQL, Sqlconn2)
-            If Field1_IS_String = True Then co.Parameters.AddWithValue("@Value1", If(Value1, ""))
+            co.Parameters.AddWithValue("@Value1", If(Field1_IS_String, If(Value1, ""), Value1))
             co.Transaction = Tran
             co.ExecuteNonQuery()
             Dr = DataTable.NewRow
@@ -67,10 +65,10 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String = True Then
                 SQL = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & "@Value2"
             Else
-                SQL = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                SQL = "SELECT * FROM " & Tbl2Name & " WHERE " & Field2 & " = " & "@Value2"
             End If
             co = New SqlCommand(SQL, Sqlconn2)
-            If Field2_IS_String = True Then co.Parameters.AddWithValue("@Value2", If(Value2, ""))
+            co.Parameters.AddWithValue("@Value2", If(Field2_IS_String, If(Value2, ""), Value2))
             co.Transaction = Tran
             DataAdapter = New SqlDataAdapter(co)
             DataTable = New DataTable
@@ -79,10 +77,10 @@ Partial Public Class EvnolorLibalary
             If Field2_IS_String = True Then
                 SQL = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = " & "@Value2"
             Else
-                SQL = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = " & Value2
+                SQL = "DELETE FROM " & Tbl2Name & " WHERE " & Field2 & " = " & "@Value2"
             End If
             co = New SqlCommand(SQL, Sqlconn2)
-            If Field2_IS_String = True Then co.Parameters.AddWithValue("@Value2", If(Value2, ""))
+            co.Parameters.AddWithValue("@Value2", If(Field2_IS_String, If(Value2, ""), Value2))
             co.Transaction = Tran
             co.ExecuteNonQuery()
             Dr = DataTable.NewRow
@@ -103,12 +101,12 @@ Partial Public Class EvnolorLibalary
             If Field3_IS_String = True Then
                 SQL = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & "@Value3"
             Else
-                SQL = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                SQL = "SELECT * FROM " & Tbl3Name & " WHERE " & Field3 & " = " & "@Value3"
             End If
             If LastTable_IS_DGV = False Then
 
                 co = New SqlCommand(SQL, Sqlconn2)
-                If Field3_IS_String = True Then co.Parameters.AddWithValue("@Value3", If(Value3, ""))
+                co.Parameters.AddWithValue("@Value3", If(Field3_IS_String, If(Value3, ""), Value3))
                 co.Transaction = Tran
                 DataAdapter = New SqlDataAdapter(co)
                 DataTable = New DataTable
@@ -117,10 +115,10 @@ Partial Public Class EvnolorLibalary
                 If Field3_IS_String = True Then
                     SQL = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & "@Value3"
                 Else
-                    SQL = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                    SQL = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & "@Value3"
                 End If
                 co = New SqlCommand(SQL, Sqlconn2)
-                If Field3_IS_String = True Then co.Parameters.AddWithValue("@Value3", If(Value3, ""))
+                co.Parameters.AddWithValue("@Value3", If(Field3_IS_String, If(Value3, ""), Value3))
                 co.Transaction = Tran
                 co.ExecuteNonQuery()
                 Dr = DataTable.NewRow
@@ -142,7 +140,7 @@ Partial Public Class EvnolorLibalary
 
 
                 co = New SqlCommand(SQL, Sqlconn2)
-                If Field3_IS_String = True Then co.Parameters.AddWithValue("@Value3", If(Value3, ""))
+                co.Parameters.AddWithValue("@Value3", If(Field3_IS_String, If(Value3, ""), Value3))
                 co.Transaction = Tran
                 DataAdapter = New SqlDataAdapter(co)
                 DataTable = New DataTable
@@ -151,14 +149,15 @@ Partial Public Class EvnolorLibalary
                 If Field3_IS_String = True Then
                     SQL = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & "@Value3"
                 Else
-                    SQL = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & Value3
+                    SQL = "DELETE FROM " & Tbl3Name & " WHERE " & Field3 & " = " & "@Value3"
                 End If
                 co = New SqlCommand(SQL, Sqlconn2)
-                If Field3_IS_String = True Then co.Parameters.AddWithValue("@Value3", If(Value3, ""))
+                co.Parameters.AddWithValue("@Value3", If(Field3_IS_String, If(Value3, ""), Value3))
                 co.Transaction = Tran
                 co.ExecuteNonQuery()
                 If TypeOf GridView Is DataGridView Then
                     For D As Integer = 0 To GridView.Rows.Count - 1
+                        If GridView.Rows(D).IsNewRow Then Continue For
                         Dr = DataTable.NewRow
 
                         For C0 As Integer = 0 To GridView.Columns.Count - 1
@@ -185,7 +184,7 @@ Partial Public Class EvnolorLibalary
 
 
                                 If GridView.Columns(C0).FieldName = CK.ColumnName Then
-                                    Dr.SetField(CK.ColumnName, GridView.GetRowCellDisplayText(D, GridView.Columns(C0)))
+                                    Dr.SetField(CK.ColumnName, GridView.GetRowCellValue(D, GridView.Columns(C0)))
                                 End If
 
                             Next
