@@ -15,15 +15,15 @@ Partial Public Class EvnolorLibalary
         ' A separate connection is built from SQLconn's connection string, so SQLconn must be
         ' set before the call, but its own open state is not used.
         Dim Con As New SqlConnection(SQLconn.ConnectionString)
-        If Con.State = ConnectionState.Closed Then Con.Open()
         Dim Command As SqlCommand = New SqlCommand()
-        ' BeginTransaction needs the open connection from the line above. Every command on
-        ' this connection must then carry Tr, or SqlClient refuses to run it.
-        Dim Tr As SqlTransaction = Con.BeginTransaction
+        ' BeginTransaction needs the open connection, so it runs inside the Try after the open.
+        ' Every command on this connection must then carry Tr, or SqlClient refuses to run it.
+        Dim Tr As SqlTransaction = Nothing
         Dim Bui As New SqlCommandBuilder
 
         Try
             If Con.State = ConnectionState.Closed Then Con.Open()
+            Tr = Con.BeginTransaction
             'First Table:=============================================
             If Field1_IS_String = True Then
                 Cmd = "SELECT * FROM " & Tbl1Name & " WHERE " & Field1 & " = @Value1"
@@ -265,6 +265,7 @@ Partial Public Class EvnolorLibalary
                 ' above still takes effect when the transaction commits.
                 If TypeOf GridView Is DataGridView Then
                     For RowNumber As Integer = 0 To (GridView.Rows.Count - 1)
+                        If GridView.Rows(RowNumber).IsNewRow Then Continue For
                         Dr = Dt.NewRow
                         For ColumnNum As Integer = 0 To (GridView.Columns.Count - 1)
                             For Each Column As DataColumn In Dt.Columns
@@ -285,7 +286,7 @@ Partial Public Class EvnolorLibalary
                         For ColumnNum As Integer = 0 To (GridView.Columns.Count - 1)
                             For Each Column As DataColumn In Dt.Columns
                                 If GridView.Columns(ColumnNum).FieldName = Column.ColumnName Then
-                                    Dr.SetField(Column.ColumnName, GridView.GetRowCellDisplayText(RowNumber, GridView.Columns(ColumnNum)))
+                                    Dr.SetField(Column.ColumnName, GridView.GetRowCellValue(RowNumber, GridView.Columns(ColumnNum)))
                                 End If
                             Next
                         Next
