@@ -319,9 +319,9 @@ Partial Public Class EvnolorLibalary
 
     Private Sub ApplyDxGridViewRowValues(ByVal Dr As DataRow, ByVal GridView As GridView, ByVal GridRow As Integer, ByVal ColumnMap As List(Of DxGridViewColumnMapItem), Optional ByVal SkipNothingDisplayText As Boolean = False)
         For Each item As DxGridViewColumnMapItem In ColumnMap
-            Dim ValueObject As String = GridView.GetRowCellDisplayText(GridRow, item.GridColumn)
+            Dim ValueObject As Object = GridView.GetRowCellValue(GridRow, item.GridColumn)
             If SkipNothingDisplayText Then
-                If ValueObject <> Nothing Then Dr.SetField(item.Column.ColumnName, ValueObject)
+                If Not IsNothing(ValueObject) AndAlso Not IsDBNull(ValueObject) AndAlso ValueObject.ToString() <> "" Then Dr.SetField(item.Column.ColumnName, ValueObject)
             Else
                 Dr.SetField(item.Column.ColumnName, ValueObject)
             End If
@@ -395,7 +395,10 @@ Partial Public Class EvnolorLibalary
             Dim Decryption_Bytes() As Byte = Nothing
             Decryption_Bytes = image_
             Dim MS As New MemoryStream(Decryption_Bytes)
-            Dim mimg As Image = Image.FromStream(MS)
+            Dim mimg As Image
+            Using Src As Image = Image.FromStream(MS)
+                mimg = New Bitmap(Src)
+            End Using
             MS.Close()
             Return mimg
         End If
@@ -410,7 +413,7 @@ Partial Public Class EvnolorLibalary
                 DataGridView.Rows.RemoveAt(Index)
             End While
         Catch ex As Exception
-
+            ReportUiFailure("تعذر مسح صفوف الجدول.", ex, "Grid.Clear", MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -421,7 +424,7 @@ Partial Public Class EvnolorLibalary
                 GridView.DeleteRow(Index)
             End While
         Catch ex As Exception
-
+            ReportUiFailure("تعذر مسح صفوف الجدول.", ex, "Grid.Clear", MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
