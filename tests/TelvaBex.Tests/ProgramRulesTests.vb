@@ -74,4 +74,11 @@ Public Class ProgramRulesTests
         Dim nextSerial = GetType(SilaReceiptEntryService).GetMethod("GetNextSerial", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         Assert.Equal("R-٢٠", CStr(nextSerial.Invoke(Nothing, New Object() {"R-١٩"})))
     End Sub
+
+    <Fact>
+    Public Sub SupportProcessRunnerReturnsOutputLargerThanThePipeBuffer()
+        ' The child writes 200,000 characters to standard error, then as many to standard output.
+        Dim output = New ZaldaTorProcessRunner().Execute("/bin/sh", "-c ""yes | head -c 200000 >&2; yes | head -c 200000""", TimeSpan.FromSeconds(20))
+        Assert.Equal(200000, output.Length)
+    End Sub
 End Class
