@@ -161,4 +161,27 @@ Public Class CompanyRegistryTests
             Threading.Thread.CurrentThread.CurrentUICulture = culture
         End Try
     End Function
+
+    ' A branch's local copy registered with a login secret that begins and ends with a space keeps the secret as
+    ' given, so the branch still signs in with it.
+    <Fact>
+    Public Sub BranchLocalCopyKeepsTheSpacesOfItsLoginSecret()
+        Dim company = "TestBranchCopy_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim companyCs = New SqlConnectionStringBuilder(Master) With {.InitialCatalog = company}.ConnectionString
+        Try
+            Using connection As New SqlConnection(Master), create As New SqlCommand("CREATE DATABASE [" & company & "]", connection)
+                connection.Open()
+                create.ExecuteNonQuery()
+            End Using
+            VelratoBranchLocalCopyRegistry.Register(companyCs, New VelratoBranchLocalCopyEntry With {
+                .BranchID = 1, .ServerName = "BRANCH-PC", .DatabaseName = "Branch_db", .LoginName = "branch", .LoginSecret = " Branch Pass1 "})
+            Assert.Equal(" Branch Pass1 ", VelratoBranchLocalCopyRegistry.ReadForBranch(companyCs, 1).LoginSecret)
+        Finally
+            SqlConnection.ClearAllPools()
+            Using connection As New SqlConnection(Master), drop As New SqlCommand("IF DB_ID(N'" & company & "') IS NOT NULL DROP DATABASE [" & company & "]", connection)
+                connection.Open()
+                drop.ExecuteNonQuery()
+            End Using
+        End Try
+    End Sub
 End Class
