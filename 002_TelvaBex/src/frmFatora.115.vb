@@ -41,7 +41,7 @@ Partial Public Class FrmFatora
                                                              savedPrintReadContext)
             End If
 
-            Dim rptFatora As RptFatora_Cysarex = New RptFatora_Cysarex()
+            Using rptFatora As RptFatora_Cysarex = New RptFatora_Cysarex()
             Dim queryValueSum As String = ""
             Dim queryRange As String = ""
             queryValueSum += " AND Z.FatoraID=" & TelvaBexModule.OBJ.ToDec(savedPrintReadContext.Journal.FatoraID.ToString(CultureInfo.InvariantCulture), Nothing) & "  AND  z.DocumentType=" & savedPrintReadContext.Journal.DocumentType
@@ -162,7 +162,7 @@ Partial Public Class FrmFatora
                 End If
 
                 Dim UserSingPath As String = GetUserSignPath(TelvaBexModule.OBJ.ToDec(User, Nothing), savedPrintReadContext.Journal.ConnectionString)
-                rptFatora.UserSingImage.ImageUrl = Application.StartupPath & "\rsc\" & UserSingPath
+                If Sheet_DocumentSing = "" Then rptFatora.UserSingImage.ImageUrl = Application.StartupPath & "\rsc\" & UserSingPath
                 ' The text label for the user's signature is hidden whenever a signature image
                 ' path exists.
                 If UserSingPath <> "" Then
@@ -283,6 +283,7 @@ Partial Public Class FrmFatora
                 End If
 
             End If
+            End Using
         Finally
             _isFatoraPrintRunning = False
         End Try
