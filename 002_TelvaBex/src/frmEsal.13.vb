@@ -124,7 +124,7 @@ Partial Public Class FrmEsal
 
         ' عند الاستعلام صراحةً عن بطاقة نأخذها كما اختارها، فإن تعذّر ذلك نرجع
         ' إلى البطاقة المتوقعة لدعم الاستعلام عن الحساب المالي.
-        If partyID <= 0 AndAlso side IsNot Nothing Then
+        If partyID <= 0 AndAlso side IsNot Nothing AndAlso side.ControlTreeID = picker.SelectedControlTreeID Then
             partyID = side.PartyID
             partyName = side.PartyName
         End If
