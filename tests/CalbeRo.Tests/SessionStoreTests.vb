@@ -47,4 +47,38 @@ Public Class SessionStoreTests
             If Directory.Exists(dataHome) Then Directory.Delete(dataHome, True)
         End Try
     End Sub
+
+    ''' <summary>Answers every request with one fixed JSON body, so no request leaves the machine.</summary>
+    Private Class FixedReply
+        Inherits Net.Http.HttpMessageHandler
+
+        Public Body As String
+
+        Protected Overrides Function SendAsync(request As Net.Http.HttpRequestMessage, cancellationToken As Threading.CancellationToken) As Task(Of Net.Http.HttpResponseMessage)
+            Return Task.FromResult(New Net.Http.HttpResponseMessage(Net.HttpStatusCode.OK) With {.Content = New Net.Http.StringContent(Body)})
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SessionLogsPageReadsThePagingAndEntryFields()
+        Dim dataHome = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", dataHome)
+        Try
+            Dim sessions = New MVWhatsAppClient("token").Sessions
+            Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+            Dim wasender = GetType(MVWhatsAppSessions).GetField("_wasenderClient", flags).GetValue(sessions)
+            Dim reply As New FixedReply With {.Body = "{""success"":true,""data"":{""current_page"":2,""data"":[{""id"":11,""whatsapp_session_id"":5,""event_type"":""connected"",""status"":""ok"",""occurred_at"":""2026-01-02T03:04:05Z""}],""last_page"":3,""per_page"":20,""total"":41}}"}
+            GetType(MVWasenderClient).GetField("_httpClient", flags).SetValue(wasender, New Net.Http.HttpClient(reply) With {.BaseAddress = New Uri("http://localhost/")})
+
+            Dim page = sessions.GetSessionLogsAsync(5, 2, 20).Result
+            Assert.Equal({2, 3, 20, 41}, {page.CurrentPage, page.LastPage, page.PerPage, page.Total})
+            Dim entry = page.Data.Single()
+            Assert.Equal(5, entry.WhatsAppSessionId)
+            Assert.Equal("connected", entry.EventType)
+            Assert.Equal(New Date(2026, 1, 2, 3, 4, 5), entry.OccurredAt.Value.ToUniversalTime())
+        Finally
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Nothing)
+            If Directory.Exists(dataHome) Then Directory.Delete(dataHome, True)
+        End Try
+    End Sub
 End Class
