@@ -62,4 +62,43 @@ Public Class ListTests
         Assert.Equal("y", kept.Text)
     End Sub
 
+    ' A new database on the SQL Server replacement (start.sh's SQLSERVER_PORT where one is set), made by the script.
+    Private Shared Function ScratchDatabase(name As String, script As String) As String
+        Dim server = "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";User ID=sa;Password=Telva.Local1;Pooling=false;"
+        Using c As New SqlClient.SqlConnection(server & "Initial Catalog=master"), cmd As New SqlClient.SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n),@s nvarchar(max); SET @s=CASE WHEN DB_ID(@n) IS NULL THEN N'' ELSE N'DROP DATABASE '+@q+N'; ' END+N'CREATE DATABASE '+@q; EXEC(@s);", c)
+            cmd.Parameters.AddWithValue("@n", name)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim cs = server & "Initial Catalog=" & name
+        Using c As New SqlClient.SqlConnection(cs), cmd As New SqlClient.SqlCommand(script, c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Return cs
+    End Function
+
+    Private Shared Function Read(cs As String, sql As String) As String
+        Using c As New SqlClient.SqlConnection(cs), cmd As New SqlClient.SqlCommand(sql, c)
+            c.Open()
+            Return Convert.ToString(cmd.ExecuteScalar())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub UpdateThroughTheGridReplacesTheLinesThatTheRecordAlreadyHas()
+        Dim cs = ScratchDatabase("dbPrivaFenUpdateLines", "CREATE TABLE TblOrder (OrderID int PRIMARY KEY, Note nvarchar(50)); CREATE TABLE TblOrderLine (OrderID int, Qty int); INSERT INTO TblOrder VALUES (7, N'x'); INSERT INTO TblOrderLine VALUES (7, 1);")
+        Dim library As New EvnolorLibalary With {.SQLconn = New SqlClient.SqlConnection(cs)}
+        Dim grid As New DataGridView With {.AllowUserToAddRows = False}
+        grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "ColOrder", .DataPropertyName = "OrderID"})
+        grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "ColQty", .DataPropertyName = "Qty"})
+        grid.Rows.Add(7, 4)
+        grid.Rows.Add(7, 5)
+        Dim order = "TblOrder"
+        Assert.Equal("", library.UpdateRowMultiTable(order, order, order, order, order, order, "TblOrderLine", "OrderID", "OrderID", "OrderID", "OrderID", "OrderID", "OrderID", "OrderID",
+                                                     "7", "7", "7", "7", "7", "7", "7", New Panel(), LastTable_IS_DGV:=True, GridView:=grid))
+        Assert.Equal("2", Read(cs, "SELECT COUNT(*) FROM TblOrderLine"))
+        Assert.Equal("9", Read(cs, "SELECT SUM(Qty) FROM TblOrderLine WHERE OrderID = 7"))
+    End Sub
+
 End Class
