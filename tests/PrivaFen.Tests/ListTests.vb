@@ -101,4 +101,13 @@ Public Class ListTests
         Assert.Equal("9", Read(cs, "SELECT SUM(Qty) FROM TblOrderLine WHERE OrderID = 7"))
     End Sub
 
+    <Fact>
+    Public Sub DeleteByANameWithAnApostropheDeletesThatRowOnly()
+        Dim cs = ScratchDatabase("dbPrivaFenDeleteName", "CREATE TABLE TblCustomer (Name nvarchar(50)); INSERT INTO TblCustomer VALUES (N'Dar Al-Ma''arif'); INSERT INTO TblCustomer VALUES (N'Other');")
+        Dim library As New EvnolorLibalary With {.SQLconn = New SqlClient.SqlConnection(cs)}
+        Assert.Equal("", library.DeleteRowByTableName("TblCustomer", "Name", "Dar Al-Ma'arif", Nothing, True))
+        Assert.Equal("1", Read(cs, "SELECT COUNT(*) FROM TblCustomer"))
+        Assert.Equal("Other", Read(cs, "SELECT Name FROM TblCustomer"))
+    End Sub
+
 End Class
