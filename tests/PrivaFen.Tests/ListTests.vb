@@ -110,4 +110,46 @@ Public Class ListTests
         Assert.Equal("Other", Read(cs, "SELECT Name FROM TblCustomer"))
     End Sub
 
+    Private Shared Function NewGridDatabase() As EvnolorLibalary
+        Dim server = "Data Source=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";User ID=sa;Password=Telva.Local1;Pooling=false;"
+        Dim database = "PrivaFenGrid" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Using master As New SqlClient.SqlConnection(server & "Initial Catalog=master")
+            master.Open()
+            Call New SqlClient.SqlCommand("CREATE DATABASE " & database, master).ExecuteNonQuery()
+        End Using
+        Dim library As New EvnolorLibalary()
+        library.SQLconn = New SqlClient.SqlConnection(server & "Initial Catalog=" & database)
+        Using conn As New SqlClient.SqlConnection(library.SQLconn.ConnectionString)
+            conn.Open()
+            Call New SqlClient.SqlCommand("CREATE TABLE Head (HeadId int NOT NULL PRIMARY KEY, HeadName nvarchar(50) NULL); " &
+                "CREATE TABLE Line (HeadId int NOT NULL, Qty int NOT NULL, PRIMARY KEY (HeadId, Qty)); " &
+                "INSERT INTO Head (HeadId, HeadName) VALUES (1, N'a'); INSERT INTO Line (HeadId, Qty) VALUES (1, 5)", conn).ExecuteNonQuery()
+        End Using
+        Return library
+    End Function
+
+    Private Shared Function StoredQuantities(ByVal library As EvnolorLibalary) As Integer()
+        Dim table As New DataTable()
+        Using adapter As New SqlClient.SqlDataAdapter("SELECT Qty FROM Line WHERE HeadId = 1 ORDER BY Qty", library.SQLconn.ConnectionString)
+            adapter.Fill(table)
+        End Using
+        Return table.Rows.Cast(Of DataRow).Select(Function(row) CInt(row("Qty"))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub GridModeUpdateReplacesTheStoredDetailLines()
+        Dim library = NewGridDatabase()
+        Dim panel As New Panel()
+        panel.Controls.Add(New TextBox With {.Name = "HeadName", .Text = "b"})
+        Dim grid As New DataGridView()
+        grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "colHead", .DataPropertyName = "HeadId"})
+        grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "colQty", .DataPropertyName = "Qty"})
+        grid.Rows.Add(1, 7)
+        grid.Rows.Add(1, 8)
+        Dim result = library.UpdateRowMultiTable("Head", "Head", "Head", "Line", "HeadId", "HeadId", "HeadId", "HeadId", "1", "1", "1", "1", panel,
+                                                 LastTable_IS_DGV:=True, GridView:=grid)
+        Assert.Equal("", result)
+        Assert.Equal({7, 8}, StoredQuantities(library))
+    End Sub
+
 End Class
