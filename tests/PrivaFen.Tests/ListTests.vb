@@ -152,4 +152,23 @@ Public Class ListTests
         Assert.Equal({7, 8}, StoredQuantities(library))
     End Sub
 
+    <Fact>
+    Public Sub GridModeUpdateStoresTheCellValueOfAFormattedColumn()
+        Dim library = NewGridDatabase()
+        Dim lines As New DataTable()
+        lines.Columns.Add("HeadId", GetType(Integer))
+        lines.Columns.Add("Qty", GetType(Integer))
+        lines.Rows.Add(1, 1500)
+        Dim view As New DevExpress.XtraGrid.Views.Grid.GridView()
+        view.Columns.AddField("HeadId")
+        Dim qty = view.Columns.AddField("Qty")
+        qty.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
+        qty.DisplayFormat.FormatString = "n0"
+        view.DataSource = lines
+        Dim result = library.UpdateRowMultiTable("Head", "Line", "HeadId", "HeadId", "1", "1", New Panel(),
+                                                 LastTable_IS_DGV:=True, GridView:=view)
+        Assert.Equal("", result)
+        Assert.Equal({1500}, StoredQuantities(library))
+    End Sub
+
 End Class
