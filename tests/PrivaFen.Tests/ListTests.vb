@@ -171,4 +171,12 @@ Public Class ListTests
         Assert.Equal({1500}, StoredQuantities(library))
     End Sub
 
+    <Fact>
+    Public Sub SaveOnAnUnreachableServerReturnsAMessage()
+        Dim library As New EvnolorLibalary()
+        library.SQLconn.ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=master;User ID=sa;Password=Telva.Local1;Connect Timeout=3"
+        Dim result = library.AddNewRowMultiTable("PfMaster", "PfDetail", "Id", "Id", "A1", "A1", New Panel())
+        Assert.NotEqual("", result)
+    End Sub
+
 End Class
