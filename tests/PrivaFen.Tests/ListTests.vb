@@ -171,12 +171,69 @@ Public Class ListTests
         Assert.Equal({1500}, StoredQuantities(library))
     End Sub
 
+    ' The save tests below need the SQL Server stand-in (stubs/SqlServer/start.sh; SQLSERVER_PORT names its port).
+    Private Shared Function StandInConnectionString() As String
+        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
+        Return "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"
+    End Function
+
+    Private Shared Sub RunSql(ByVal sql As String)
+        Using connection As New SqlClient.SqlConnection(StandInConnectionString())
+            connection.Open()
+            Using command As New SqlClient.SqlCommand(sql, connection)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Function DetailRows(ByVal table As String) As DataTable
+        Dim result As New DataTable()
+        Using adapter As New SqlClient.SqlDataAdapter("SELECT Id, Qty FROM " & table, StandInConnectionString())
+            adapter.Fill(result)
+        End Using
+        Return result
+    End Function
+
+    ' Saves a master row from a text box named Id and the detail rows from the given grid, then hands back the
+    ' result and the stored detail rows.
+    Private Shared Function SaveMasterAndGrid(ByVal key As String, ByVal grid As Object, ByRef stored As DataTable) As String
+        Dim suffix = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim master = "PfMaster" & suffix, detail = "PfDetail" & suffix
+        RunSql("CREATE TABLE " & master & " (Id nvarchar(20) NOT NULL)")
+        RunSql("CREATE TABLE " & detail & " (Id nvarchar(20) NOT NULL, Qty int NULL)")
+        Try
+            Dim panel As New Panel()
+            panel.Controls.Add(New TextBox With {.Name = "Id", .Text = key})
+            Dim library As New EvnolorLibalary()
+            library.SQLconn.ConnectionString = StandInConnectionString()
+            Dim result = library.AddNewRowMultiTable(master, detail, "Id", "Id", key, key, panel, True, True, True, grid)
+            stored = DetailRows(detail)
+            Return result
+        Finally
+            RunSql("DROP TABLE " & detail)
+            RunSql("DROP TABLE " & master)
+        End Try
+    End Function
+
     <Fact>
     Public Sub SaveOnAnUnreachableServerReturnsAMessage()
         Dim library As New EvnolorLibalary()
         library.SQLconn.ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=master;User ID=sa;Password=Telva.Local1;Connect Timeout=3"
         Dim result = library.AddNewRowMultiTable("PfMaster", "PfDetail", "Id", "Id", "A1", "A1", New Panel())
         Assert.NotEqual("", result)
+    End Sub
+
+    <Fact>
+    Public Sub GridSaveLeavesOutTheEmptyNewEntryRow()
+        Dim grid As New DataGridView()
+        grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "colId", .DataPropertyName = "Id"})
+        grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = "colQty", .DataPropertyName = "Qty"})
+        grid.Rows.Add("A1", 5)
+        Assert.True(grid.AllowUserToAddRows)
+        Dim stored As DataTable = Nothing
+        Assert.Equal("", SaveMasterAndGrid("A1", grid, stored))
+        Assert.Equal({"A1"}, stored.Rows.Cast(Of DataRow).Select(Function(row) CStr(row("Id"))))
+        Assert.Equal(5, stored.Rows(0)("Qty"))
     End Sub
 
 End Class
