@@ -236,4 +236,20 @@ Public Class ListTests
         Assert.Equal(5, stored.Rows(0)("Qty"))
     End Sub
 
+    <Fact>
+    Public Sub GridSaveStoresCellValuesAndEmptyCellsAsNull()
+        Dim lines As New DataTable()
+        lines.Columns.Add("Id", GetType(String))
+        lines.Columns.Add("Qty", GetType(Integer))
+        lines.Rows.Add("B1", 1500)
+        lines.Rows.Add("B1", DBNull.Value)
+        Dim view As New DevExpress.XtraGrid.Views.Grid.GridView()
+        view.DataSource = lines
+        Dim stored As DataTable = Nothing
+        Assert.Equal("", SaveMasterAndGrid("B1", view, stored))
+        Assert.Equal(2, stored.Rows.Count)
+        Assert.Single(stored.Select("Qty = 1500"))
+        Assert.Single(stored.Select("Qty IS NULL"))
+    End Sub
+
 End Class
