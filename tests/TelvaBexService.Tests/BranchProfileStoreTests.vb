@@ -30,4 +30,28 @@ Public Class BranchProfileStoreTests
             If Directory.Exists(root) Then Directory.Delete(root, True)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AFileSavedByAnotherProcessIsFoundAfterAProbeFoundNone()
+        Dim other = Path.Combine(Path.GetTempPath(), "svc-branch-" & Guid.NewGuid().ToString("N"))
+        Dim root = Path.Combine(Path.GetTempPath(), "svc-branch-" & Guid.NewGuid().ToString("N"))
+        Try
+            Environment.SetEnvironmentVariable("VELRATO_BRANCH_PROFILE_ROOT", other)
+            VelratoBranchProfileStore.Save(New VelratoBranchLocalProfile With {
+                .CompanyDatabase = "Shop", .CompanyName = "Shop Co", .Server = "srv", .Database = "ShopLocal", .Login = "branch"}, "s3cret")
+            Dim saved = File.ReadAllBytes(VelratoBranchProfileStore.FilePath)
+
+            Environment.SetEnvironmentVariable("VELRATO_BRANCH_PROFILE_ROOT", root)
+            Assert.Empty(VelratoBranchProfileStore.ListAll())
+            ' Another process now writes the file at this path.
+            Directory.CreateDirectory(root)
+            File.WriteAllBytes(VelratoBranchProfileStore.FilePath, saved)
+
+            Assert.Equal("Shop Co", VelratoBranchProfileStore.ListAll().Single().CompanyName)
+        Finally
+            Environment.SetEnvironmentVariable("VELRATO_BRANCH_PROFILE_ROOT", Nothing)
+            If Directory.Exists(other) Then Directory.Delete(other, True)
+            If Directory.Exists(root) Then Directory.Delete(root, True)
+        End Try
+    End Sub
 End Class
