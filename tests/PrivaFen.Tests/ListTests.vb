@@ -250,6 +250,19 @@ Public Class ListTests
         Assert.Equal(2, stored.Rows.Count)
         Assert.Single(stored.Select("Qty = 1500"))
         Assert.Single(stored.Select("Qty IS NULL"))
+    ' The library against the SQL Server stand-in's master database (start.sh's SQLSERVER_PORT where one is set).
+    Private Shared Function ConnectedLibrary() As EvnolorLibalary
+        Dim library As New EvnolorLibalary()
+        library.SQLconn.ConnectionString = "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1;Pooling=false;"
+        Return library
+    End Function
+
+    <Fact>
+    Public Sub FillDxListKeepsARowWithAnEmptyValue()
+        Dim combo As New DevExpress.XtraEditors.ComboBoxEdit()
+        Assert.Equal("", ConnectedLibrary().FillDxList(combo, "SELECT N'one' AS D, N'1' AS V UNION ALL SELECT N'two', NULL", "D", "V"))
+        Assert.Equal(2, combo.Properties.Items.Count)
+        Assert.Equal("", CType(combo.Properties.Items(1), EvnolorLibalary.MyList1).Value1)
     End Sub
 
 End Class
