@@ -265,4 +265,12 @@ Public Class ListTests
         Assert.Equal("", CType(combo.Properties.Items(1), EvnolorLibalary.MyList1).Value1)
     End Sub
 
+    <Fact>
+    Public Sub FillMyListEmptiesTheListWhenNoRowsComeBack()
+        Dim list As New ListBox()
+        list.Items.Add("old")
+        Assert.Equal("", ConnectedLibrary().FillMyList(list, "SELECT N'x' AS D WHERE 1 = 0", "D"))
+        Assert.Equal(0, list.Items.Count)
+    End Sub
+
 End Class
