@@ -273,4 +273,9 @@ Public Class ListTests
         Assert.Equal(0, list.Items.Count)
     End Sub
 
+    <Fact>
+    Public Sub CheckRecordExsistPassesOnAFailingQuery()
+        Assert.ThrowsAny(Of Exception)(Function() ConnectedLibrary().CheckRecordExsist("SELECT 1 FROM TblNoSuchTable"))
+    End Sub
+
 End Class
