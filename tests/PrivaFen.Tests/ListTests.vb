@@ -62,15 +62,19 @@ Public Class ListTests
         Assert.Equal("y", kept.Text)
     End Sub
 
-    ' A new database on the SQL Server replacement (start.sh's SQLSERVER_PORT where one is set), made by the script.
+    ' A database of the SQL Server replacement (start.sh's SQLSERVER_PORT where one is set).
+    Private Shared Function StandIn(database As String) As String
+        Return "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";Initial Catalog=" & database & ";User ID=sa;Password=Telva.Local1;Pooling=false;"
+    End Function
+
+    ' A new database on the SQL Server replacement, made by the script.
     Private Shared Function ScratchDatabase(name As String, script As String) As String
-        Dim server = "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";User ID=sa;Password=Telva.Local1;Pooling=false;"
-        Using c As New SqlClient.SqlConnection(server & "Initial Catalog=master"), cmd As New SqlClient.SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n),@s nvarchar(max); SET @s=CASE WHEN DB_ID(@n) IS NULL THEN N'' ELSE N'DROP DATABASE '+@q+N'; ' END+N'CREATE DATABASE '+@q; EXEC(@s);", c)
+        Using c As New SqlClient.SqlConnection(StandIn("master")), cmd As New SqlClient.SqlCommand("DECLARE @q nvarchar(300)=QUOTENAME(@n),@s nvarchar(max); SET @s=CASE WHEN DB_ID(@n) IS NULL THEN N'' ELSE N'DROP DATABASE '+@q+N'; ' END+N'CREATE DATABASE '+@q; EXEC(@s);", c)
             cmd.Parameters.AddWithValue("@n", name)
             c.Open()
             cmd.ExecuteNonQuery()
         End Using
-        Dim cs = server & "Initial Catalog=" & name
+        Dim cs = StandIn(name)
         Using c As New SqlClient.SqlConnection(cs), cmd As New SqlClient.SqlCommand(script, c)
             c.Open()
             cmd.ExecuteNonQuery()
@@ -111,21 +115,10 @@ Public Class ListTests
     End Sub
 
     Private Shared Function NewGridDatabase() As EvnolorLibalary
-        Dim server = "Data Source=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";User ID=sa;Password=Telva.Local1;Pooling=false;"
-        Dim database = "PrivaFenGrid" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Using master As New SqlClient.SqlConnection(server & "Initial Catalog=master")
-            master.Open()
-            Call New SqlClient.SqlCommand("CREATE DATABASE " & database, master).ExecuteNonQuery()
-        End Using
-        Dim library As New EvnolorLibalary()
-        library.SQLconn = New SqlClient.SqlConnection(server & "Initial Catalog=" & database)
-        Using conn As New SqlClient.SqlConnection(library.SQLconn.ConnectionString)
-            conn.Open()
-            Call New SqlClient.SqlCommand("CREATE TABLE Head (HeadId int NOT NULL PRIMARY KEY, HeadName nvarchar(50) NULL); " &
-                "CREATE TABLE Line (HeadId int NOT NULL, Qty int NOT NULL, PRIMARY KEY (HeadId, Qty)); " &
-                "INSERT INTO Head (HeadId, HeadName) VALUES (1, N'a'); INSERT INTO Line (HeadId, Qty) VALUES (1, 5)", conn).ExecuteNonQuery()
-        End Using
-        Return library
+        Dim cs = ScratchDatabase("dbPrivaFenGrid", "CREATE TABLE Head (HeadId int NOT NULL PRIMARY KEY, HeadName nvarchar(50) NULL); " &
+            "CREATE TABLE Line (HeadId int NOT NULL, Qty int NOT NULL, PRIMARY KEY (HeadId, Qty)); " &
+            "INSERT INTO Head (HeadId, HeadName) VALUES (1, N'a'); INSERT INTO Line (HeadId, Qty) VALUES (1, 5)")
+        Return New EvnolorLibalary With {.SQLconn = New SqlClient.SqlConnection(cs)}
     End Function
 
     Private Shared Function StoredQuantities(ByVal library As EvnolorLibalary) As Integer()
@@ -171,48 +164,19 @@ Public Class ListTests
         Assert.Equal({1500}, StoredQuantities(library))
     End Sub
 
-    ' The save tests below need the SQL Server stand-in (stubs/SqlServer/start.sh; SQLSERVER_PORT names its port).
-    Private Shared Function StandInConnectionString() As String
-        Dim port = Environment.GetEnvironmentVariable("SQLSERVER_PORT")
-        Return "Data Source=127.0.0.1" & If(port Is Nothing, "", "," & port) & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1"
-    End Function
-
-    Private Shared Sub RunSql(ByVal sql As String)
-        Using connection As New SqlClient.SqlConnection(StandInConnectionString())
-            connection.Open()
-            Using command As New SqlClient.SqlCommand(sql, connection)
-                command.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
-    Private Shared Function DetailRows(ByVal table As String) As DataTable
-        Dim result As New DataTable()
-        Using adapter As New SqlClient.SqlDataAdapter("SELECT Id, Qty FROM " & table, StandInConnectionString())
-            adapter.Fill(result)
-        End Using
-        Return result
-    End Function
-
     ' Saves a master row from a text box named Id and the detail rows from the given grid, then hands back the
     ' result and the stored detail rows.
     Private Shared Function SaveMasterAndGrid(ByVal key As String, ByVal grid As Object, ByRef stored As DataTable) As String
-        Dim suffix = Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim master = "PfMaster" & suffix, detail = "PfDetail" & suffix
-        RunSql("CREATE TABLE " & master & " (Id nvarchar(20) NOT NULL)")
-        RunSql("CREATE TABLE " & detail & " (Id nvarchar(20) NOT NULL, Qty int NULL)")
-        Try
-            Dim panel As New Panel()
-            panel.Controls.Add(New TextBox With {.Name = "Id", .Text = key})
-            Dim library As New EvnolorLibalary()
-            library.SQLconn.ConnectionString = StandInConnectionString()
-            Dim result = library.AddNewRowMultiTable(master, detail, "Id", "Id", key, key, panel, True, True, True, grid)
-            stored = DetailRows(detail)
-            Return result
-        Finally
-            RunSql("DROP TABLE " & detail)
-            RunSql("DROP TABLE " & master)
-        End Try
+        Dim cs = ScratchDatabase("dbPrivaFenSave", "CREATE TABLE PfMaster (Id nvarchar(20) NOT NULL); CREATE TABLE PfDetail (Id nvarchar(20) NOT NULL, Qty int NULL);")
+        Dim panel As New Panel()
+        panel.Controls.Add(New TextBox With {.Name = "Id", .Text = key})
+        Dim library As New EvnolorLibalary With {.SQLconn = New SqlClient.SqlConnection(cs)}
+        Dim result = library.AddNewRowMultiTable("PfMaster", "PfDetail", "Id", "Id", key, key, panel, True, True, True, grid)
+        stored = New DataTable()
+        Using adapter As New SqlClient.SqlDataAdapter("SELECT Id, Qty FROM PfDetail", cs)
+            adapter.Fill(stored)
+        End Using
+        Return result
     End Function
 
     <Fact>
@@ -250,11 +214,11 @@ Public Class ListTests
         Assert.Equal(2, stored.Rows.Count)
         Assert.Single(stored.Select("Qty = 1500"))
         Assert.Single(stored.Select("Qty IS NULL"))
-    ' The library against the SQL Server stand-in's master database (start.sh's SQLSERVER_PORT where one is set).
+    End Sub
+
+    ' The library against the SQL Server replacement's master database.
     Private Shared Function ConnectedLibrary() As EvnolorLibalary
-        Dim library As New EvnolorLibalary()
-        library.SQLconn.ConnectionString = "Data Source=127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT")) & ";Initial Catalog=master;User ID=sa;Password=Telva.Local1;Pooling=false;"
-        Return library
+        Return New EvnolorLibalary With {.SQLconn = New SqlClient.SqlConnection(StandIn("master"))}
     End Function
 
     <Fact>
