@@ -135,18 +135,12 @@ Partial Public Class EvnolorLibalary
             Dim dt As New DataTable
             adp.Fill(dt)
             ' With no rows the list is bound to the empty table, so no old items remain.
-            If dt.Rows.Count > 0 Then
-                MyList.DataSource = dt
-                ' DisplayMember and ValueMember must name columns of the query result.
-                MyList.DisplayMember = DisplayMember
-                MyList.ValueMember = ValueMember
-                ' Setting -1 leaves no item selected after binding.
-                MyList.SelectedIndex = -1
-            Else
-                MyList.DataSource = dt
-                MyList.DisplayMember = DisplayMember
-                MyList.ValueMember = ValueMember
-            End If
+            MyList.DataSource = dt
+            ' DisplayMember and ValueMember must name columns of the query result.
+            MyList.DisplayMember = DisplayMember
+            MyList.ValueMember = ValueMember
+            ' Setting -1 leaves no item selected after binding.
+            If dt.Rows.Count > 0 Then MyList.SelectedIndex = -1
             Return ""
         Catch ex As Exception
             If conn.State = ConnectionState.Open Then
@@ -172,7 +166,6 @@ Partial Public Class EvnolorLibalary
             ' empty.
             MyList.Items.Clear()
             If dt.Rows.Count > 0 Then
-                MyList.Items.Clear()
                 For Each Dr As DataRow In dt.Rows
                     ' The raw column value is added, not its text.
                     MyList.Items.Add(Dr(DisplayMember))
