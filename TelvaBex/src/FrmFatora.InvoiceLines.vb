@@ -26,7 +26,7 @@ Partial Public Class FrmFatora
                                 connection.Open()
                                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                                     If Not String.IsNullOrWhiteSpace(expectedSnapshot) AndAlso
-                                       Not String.Equals(expectedSnapshot, SilaInvoiceDocumentPostingService.CaptureSnapshot(connection, transaction, invoice, sheet, 14), StringComparison.Ordinal) Then
+                                       Not String.Equals(expectedSnapshot, SilaInvoiceDocumentPostingService.CaptureSnapshot(connection, transaction, invoice, sheet, SilaDocumentTypes.Manufacturing), StringComparison.Ordinal) Then
                                         Throw New DBConcurrencyException("تغير المستند في جلسة أخرى؛ أعد تحميله قبل تغيير مخزن الإنتاج.")
                                     End If
                                     Using command As New SqlCommand("UPDATE dbo.TblFatoraHaraka SET StoreID=@store WHERE FatoraID=@invoice AND DocumentType=@sheet AND ISNULL(IsEntajRow,0)=1", connection, transaction)

@@ -161,7 +161,7 @@ Partial Public Class FrmFatora
     ' refresh flag is cleared. A failed refresh keeps the cached answer.
     Private Sub RefreshManufacturingEditPermission(key As String, action As String)
         Try
-            Dim decision = SilaPermissionEvaluator.EvaluateDocumentDecision(14, action, True)
+            Dim decision = SilaPermissionEvaluator.EvaluateDocumentDecision(SilaDocumentTypes.Manufacturing, action, True)
             If decision.ExecuteAllowed OrElse Not decision.Transient Then
                 BeginInvoke(New Action(Sub()
                                            If Not String.Equals(_manufacturingEditPermissionKey, key, StringComparison.Ordinal) Then Return
