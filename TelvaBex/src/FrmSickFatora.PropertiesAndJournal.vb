@@ -195,7 +195,7 @@ Partial Public Class FrmSickFatora
             If qaid <= 0 OrElse fatora <= 0 Then Throw New InvalidOperationException("رقم القيد أو الفاتورة غير محدد")
             Dim invoiceTotal As Decimal = OBJ.ToDec(total.Text, Nothing)
             Dim discount As Decimal = OBJ.ToDec(alkhasm.Text, Nothing)
-            Dim paid As Decimal = If(CurrentPayMethodValue() = 1, 0D, CDec(OBJ.ToDec(total_almadfo.Text, Nothing)))
+            Dim paid As Decimal = If(CurrentPayMethodValue() = HospitalPayMethodDeferred, 0D, CDec(OBJ.ToDec(total_almadfo.Text, Nothing)))
             Dim insured As Boolean = ch_company.Checked AndAlso OBJ.ToDec(ComNo.Text, Nothing) <> 0
             ' The insurer owes what the patient's paid amounts (total_almadfo.Tag) leave of the total.
             Dim companyPart As Decimal = If(insured, Math.Max(invoiceTotal - CDec(OBJ.ToDec(total_almadfo.Tag, Nothing)), 0D), 0D)
@@ -215,7 +215,7 @@ Partial Public Class FrmSickFatora
                                    End Using
                                End Function
                 Dim collectionTree As Long
-                If CurrentPayMethodValue() = 2 AndAlso Not HospitalSettlementApplied Then
+                If CurrentPayMethodValue() = HospitalPayMethodLegacyCard AndAlso Not HospitalSettlementApplied Then
                     ' Same order as the settlement screen offers the card account.
                     If UserDr IsNot Nothing AndAlso OBJ.ToDec(UserDr("CardKhazenaID"), Nothing) <> 0 Then
                         collectionTree = CLng(OBJ.ToDec(UserDr("CardKhazenaID"), Nothing))
