@@ -12,7 +12,7 @@ Partial Public Class FrmFatora
     Private Const VK_RETURN As Integer = &HD
     Private Const VK_ESCAPE As Integer = &H1B
 
-    ' State of one journal posting run by azy.vnw, as its uses there show.
+    ' State of one journal posting run by azy.vnw.
     Partial Friend NotInheritable Class azy
         Public vlg As FatoraJournalContext
         Public vlh, vli, vlj, vlp As Object
