@@ -146,7 +146,7 @@ Partial Public Class FrmSickFatora
 
     ' Lookups repeated while the grid prices its lines are read once per query until the cache is cleared.
     Private Function GetHospitalValue(query As String, field As String) As String
-        Dim key As String = field & ChrW(0) & query
+        Dim key As String = field & ControlChars.NullChar & query
         Dim value As String = Nothing
         If HospitalScalarCache.TryGetValue(key, value) Then Return value
         value = OBJ.GetValue(query, field)
