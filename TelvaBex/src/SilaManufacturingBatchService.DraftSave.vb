@@ -31,7 +31,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
     ''' the batch tables hang on, so a legacy write to it meets the batch writer guard.
     ''' </summary>
     Friend Shared Function IsLegacyTable(baseType As Integer) As Boolean
-        Return baseType = 14
+        Return baseType = SilaDocumentTypes.Manufacturing
     End Function
 
     ''' <summary>
