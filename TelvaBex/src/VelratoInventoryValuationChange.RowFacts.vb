@@ -6,7 +6,7 @@ Partial Friend NotInheritable Class VelratoInventoryValuationChange
     ''' </summary>
     Public ReadOnly Property IsStockEntajLegacy As Boolean
         Get
-            Return RowLong("FormType") = 14L AndAlso RowLong("IsEntajRow") <> 1L AndAlso RowLong("TreeType") <> 4L
+            Return RowLong("FormType") = SilaDocumentTypes.Manufacturing AndAlso RowLong("IsEntajRow") <> 1L AndAlso RowLong("TreeType") <> 4L
         End Get
     End Property
 
