@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
-' Members callers read on the data access: the awaited forms of its reads and writes run the same
-' call on a pool thread, so the form stays responsive while the database answers.
+' The legacy row writes of the data access, and the awaited forms of its reads and writes: these run
+' the same call on a pool thread, so the form stays responsive while the database answers.
 Partial Public Class SilaDataAccess
 
     ' The cultures of the thread that made this data access; its writes build and parse their SQL
