@@ -125,7 +125,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim device As String = _store.Device.DeviceCode
             Dim payloadFor As Func(Of Long, Date, String) =
                 Function(refSeq As Long, capturedUtc As Date) _
-                    body(Telegraming(refSeq), device, capturedUtc)
+                    body(SealedEntryRef(refSeq), device, capturedUtc)
             If row.State = 1 OrElse row.State = 3 Then
                 If row.Seq > 0 Then
                     Dim old As SilaOfflineStateInfo = Nothing

@@ -90,7 +90,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     LoadStates()
                     Dim device = _store.Device.DeviceCode
                     CaptureNew(row, kindName, output,
-                               Function(newSeq As Long, stamp As Date) output(Telegraming(newSeq), device, stamp),
+                               Function(newSeq As Long, stamp As Date) output(SealedEntryRef(newSeq), device, stamp),
                                userNo, deviceNo, localDate, hash, row.Gen + 1)
                     Return
                 End If

@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
         ' The ref of a sealed entry: its number and this device's code, as the store writes it
         ' ("42-D1").
-        Private Function Telegraming(ByVal seq As Long) As String
+        Private Function SealedEntryRef(ByVal seq As Long) As String
             Return seq.ToString(Inv) & "-" & _store.Device.DeviceCode
         End Function
 

@@ -250,7 +250,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim branch As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), _contract.BranchID)))
             Dim deviceCode As String = _store.Device.DeviceCode
             Dim makeNew As Func(Of Long, Date, String) =
-                Function(messageId As Long, at As Date) makeBody(Telegraming(messageId), deviceCode, at)
+                Function(messageId As Long, at As Date) makeBody(SealedEntryRef(messageId), deviceCode, at)
             Dim user As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), VelratoBranchOutboxReader.Lng(invoice.Rows(0)("UserNo")))))
             CaptureNew(row, transition, makeBody, makeNew, user, branch, Date.Now.ToString("yyyy-MM-dd", Inv),
                        newOrderState.ToString(Inv), If(row.Seq > 0, row.Gen + 1, row.Gen))
@@ -318,7 +318,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim branch As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), _contract.BranchID)))
             Dim deviceCode As String = _store.Device.DeviceCode
             Dim makeNew As Func(Of Long, Date, String) =
-                Function(messageId As Long, at As Date) makeBody(Telegraming(messageId), deviceCode, at)
+                Function(messageId As Long, at As Date) makeBody(SealedEntryRef(messageId), deviceCode, at)
             Dim userToken As Newtonsoft.Json.Linq.JToken = o("user")
             Dim user As Integer = CInt(Math.Max(0L, Math.Min(CLng(Integer.MaxValue), If(userToken Is Nothing, 0L, userToken.Value(Of Long)()))))
             Dim dateToken As Newtonsoft.Json.Linq.JToken = o("date")
