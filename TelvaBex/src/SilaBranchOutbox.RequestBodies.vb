@@ -55,7 +55,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
         ' A work order deleted here: its id, its number and the print of the card before the
         ' delete, so the company deletes only the card the branch saw.
-        Private Shared Function CValue(ByVal documentNo As String, ByVal workOrderId As Long, ByVal beforePrint As String,
+        Private Shared Function WorkOrderDeleteBody(ByVal documentNo As String, ByVal workOrderId As Long, ByVal beforePrint As String,
                                        ByVal ref As String, ByVal device As String, ByVal at As Date) As String
             Dim body = OfflineRoot(ref, device, at)
             body("work_order_id") = workOrderId

@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
             Dim cardId As Long = row.KeyId
             Dim makeBody As Func(Of String, String, Date, String) =
-                Function(deviceCode As String, sequence As String, at As Date) CValue(documentNo, cardId, beforePrint, deviceCode, sequence, at)
+                Function(deviceCode As String, sequence As String, at As Date) WorkOrderDeleteBody(documentNo, cardId, beforePrint, deviceCode, sequence, at)
             ' Ref "0-00", device "00" and FixedStamp are fixed, so this hash depends only on
             ' document and card and stays the same across runs and devices.
             Dim bodyHash As String = VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(makeBody("0-00", "00", FixedStamp))))
