@@ -7,7 +7,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Public anse As String
         Public ansf As String
         Public ansg As Integer
-        Public ansh As SilaBranchOutbox.ecf
+        Public ansh As SilaBranchOutbox.ReleaseTarget
 
         ''' <summary>
         ''' The ref joins the number and the device code. For example, 42 and device "D1" give
