@@ -15,8 +15,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
         ''' </summary>
         Friend Function ansi(ByVal s As Long, ByVal stamp As Date) As String
             Dim o As New JObject() From {
-                    {"ref", New JValue(s.ToString(Inv) & "-" & Me.ansh.ansc.Device.DeviceCode)},
-                    {"device", New JValue(Me.ansh.ansc.Device.DeviceCode)},
+                    {"ref", New JValue(s.ToString(Inv) & "-" & Me.ansh.Store.Device.DeviceCode)},
+                    {"device", New JValue(Me.ansh.Store.Device.DeviceCode)},
                     {"captured_utc", New JValue(SilaOfflineSeal.FormatUtc(stamp))}}
             Dim root As New JObject() From {
                     {"offline", o},

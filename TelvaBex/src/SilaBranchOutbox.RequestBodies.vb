@@ -2,7 +2,7 @@
 Partial Public NotInheritable Class SilaBranchOutbox
 
     Friend NotInheritable Class ReleaseTarget
-        Public ansc As VelratoOfflineStore
+        Public Store As VelratoOfflineStore
         Public ansd As String
     End Class
 
