@@ -21,7 +21,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim root As New JObject() From {
                     {"offline", o},
                     {"note", New JValue("branch-release")},
-                    {"target_family", New JValue(Me.ansh.ansd)},
+                    {"target_family", New JValue(Me.ansh.Family)},
                     {"target_ref", New JValue(Me.anse)},
                     {"target_request_id", New JValue(Me.ansf)},
                     {"released_by", New JValue(CLng(Me.ansg))}}

@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Try
                 ' The note is recorded before the transaction. If the update below matches no row,
                 ' the note stays recorded and the result is "not_held".
-                Dim note As New ecg With {.anse = ref, .ansf = releasedRequestId, .ansg = custodianNo, .ansh = New ReleaseTarget With {.Store = store, .ansd = family}}
+                Dim note As New ecg With {.anse = ref, .ansf = releasedRequestId, .ansg = custodianNo, .ansh = New ReleaseTarget With {.Store = store, .Family = family}}
                 store.CaptureWith(ReleaseNoteKind,
                                   AddressOf note.ansi,
                                   requestId,

@@ -3,7 +3,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
     Friend NotInheritable Class ReleaseTarget
         Public Store As VelratoOfflineStore
-        Public ansd As String
+        Public Family As String
     End Class
 
 End Class
