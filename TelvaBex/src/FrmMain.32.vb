@@ -71,7 +71,7 @@ Partial Public Class FrmMain
             _branchReturnAsked = False
             SilaBranchFallback.ResetReturnCounter()
             ' Passes True with the branch profile; the return path passes False with Nothing.
-            opened = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, SilaBranchStartupIdentity.OnlineRegistryConnection(), lp.CompanyDatabase, Function() SilaBranchSession.LoadCenaAsync(branchConn, lp.CompanyDatabase), branchServer, True, lp)
+            opened = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, SilaBranchStartupIdentity.OnlineRegistryConnection(), lp.CompanyDatabase, Function() SilaBranchSession.BindOpenedConnectionAsync(branchConn, lp.CompanyDatabase), branchServer, True, lp)
             If Not opened AndAlso Not IsDisposed AndAlso Not VelratoStartupCoordinator.IsFinalExitRequested AndAlso Not VelratoStartupCoordinator.LastSwitchMissingIdentity Then
                 VelratoOfflineDialogs.NoticeOne(Me, "العمل على الفرع", "تعذر الانتقال إلى الفرع الآن. اضغط على سطر الحالة للمحاولة مرة أخرى.", VelratoOfflineDialogs.DialogIcon.Information)
             End If
@@ -228,7 +228,7 @@ Partial Public Class FrmMain
             _branchReturnAsked = False
             _branchPending = -1
             _branchPendingStamp = Date.MinValue
-            Dim switched As Boolean = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, registryConnectionString, companyDb, Function() SilaBranchSession.LoadCenaAsync(returnConn, companyDb), returnedServer, False, Nothing)
+            Dim switched As Boolean = Await VelratoStartupCoordinator.SwitchSessionConnection(Me, registryConnectionString, companyDb, Function() SilaBranchSession.BindOpenedConnectionAsync(returnConn, companyDb), returnedServer, False, Nothing)
             If switched Then
                 ReapplySessionBranchIndicator()
                 ReadAnswersAfterReturn(onlineTarget)

@@ -4,7 +4,7 @@ Partial Public NotInheritable Class SilaBranchSession
     ''' Installs an opened connection as the session's company connection: the device's branch copy
     ''' when it is the stored local profile of the company, else the online company database.
     ''' </summary>
-    Public Shared Function LoadCenaAsync(opened As SqlClient.SqlConnection, companyDatabase As String) As Task
+    Public Shared Function BindOpenedConnectionAsync(opened As SqlClient.SqlConnection, companyDatabase As String) As Task
         Dim profile = VelratoBranchProfileStore.TryLoad(companyDatabase)
         If profile IsNot Nothing AndAlso opened IsNot Nothing AndAlso
            String.Equals(opened.Database, profile.Database, StringComparison.OrdinalIgnoreCase) AndAlso
