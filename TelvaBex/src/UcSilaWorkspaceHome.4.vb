@@ -91,18 +91,18 @@ Partial Public Class UcSilaWorkspaceHome
             lblGroupShortcuts.Visible = groupShortcutVisible
             groupShortcutSurface.Visible = groupShortcutVisible AndAlso Not groupShortcutsHidden
             Dim groupShortcutRowHeight As Integer = If(groupShortcutVisible AndAlso Not groupShortcutsHidden, groupShortcutSurface.PreferredSurfaceHeight, 0)
-            tblHomeSections.RowStyles(0).Height = If(groupShortcutVisible, CInt(38), 0)
+            tblHomeSections.RowStyles(0).Height = If(groupShortcutVisible, 38, 0)
             tblHomeSections.RowStyles(1).Height = groupShortcutRowHeight
-            tblHomeSections.RowStyles(2).Height = If(shortcutGroupsVisible, CInt(14), 0)
-            tblHomeSections.RowStyles(3).Height = If(shortcutGroupsVisible, CInt(38), 0)
+            tblHomeSections.RowStyles(2).Height = If(shortcutGroupsVisible, 14, 0)
+            tblHomeSections.RowStyles(3).Height = If(shortcutGroupsVisible, 38, 0)
             tblHomeSections.RowStyles(4).Height = shortcutRowHeight
             tblHomeSections.RowStyles(5).Height = CInt(18 * WorkspaceScale())
-            tblHomeSections.RowStyles(6).Height = CInt(38)
+            tblHomeSections.RowStyles(6).Height = 38
             tblHomeSections.RowStyles(7).Height = appRowHeight
             tblHomeSections.RowStyles(8).Height = CInt(38 * WorkspaceScale())
             tblHomeSections.RowStyles(9).Height = utilityRowHeight
             ' حساب حدود الصفوف مباشرة بعد ضبطها لضمان ارتفاع لوحة المستخدم داخل المساحة القابلة للتمرير قبل تشغيل طبقة السكرول.
-            Dim totalRowsHeight As Integer = If(groupShortcutVisible, 38 + groupShortcutRowHeight, 0) + If(shortcutGroupsVisible, CInt(52) + shortcutRowHeight, 0) + CInt(18 * WorkspaceScale()) + CInt(38) + appRowHeight + CInt(38 * WorkspaceScale()) + utilityRowHeight + CInt(20)
+            Dim totalRowsHeight As Integer = If(groupShortcutVisible, 38 + groupShortcutRowHeight, 0) + If(shortcutGroupsVisible, 52 + shortcutRowHeight, 0) + CInt(18 * WorkspaceScale()) + 38 + appRowHeight + CInt(38 * WorkspaceScale()) + utilityRowHeight + 20
             tblHomeSections.Height = totalRowsHeight
             Dim centerWidth As Integer = preferredCenterWidth
             ' Panel padding is added on top of the rows.
@@ -243,7 +243,7 @@ Partial Public Class UcSilaWorkspaceHome
                                                 ByVal tileHeight As Integer, ByVal tileGap As Integer,
                                                 ByVal verticalPadding As Integer) As Integer
         ' With no items the area keeps a 40-pixel strip, and the padding is not added.
-        If itemCount <= 0 Then Return CInt(40)
+        If itemCount <= 0 Then Return 40
         ' Example: 10 items in 4 columns give 3 rows, so height = padding + 3 * tile + 2 * gap.
         Dim rowCount As Integer = CInt(Math.Ceiling(CDbl(itemCount) / CDbl(Math.Max(1, columnCount))))
         Return verticalPadding + rowCount * tileHeight + Math.Max(0, rowCount - 1) * tileGap
