@@ -1153,7 +1153,7 @@ Public NotInheritable Class VelratoFinancialTxnService
             If dt.Columns.Contains("ReminderDate") AndAlso Not IsDBNull(r("ReminderDate")) Then draft.ReminderDate = Convert.ToDateTime(r("ReminderDate"), Globalization.CultureInfo.InvariantCulture).Date
             If dt.Columns.Contains("ReminderTime") AndAlso Not IsDBNull(r("ReminderTime")) Then draft.ReminderTime = DirectCast(r("ReminderTime"), TimeSpan)
             If dt.Columns.Contains("ReminderNote") Then draft.ReminderNote = If(IsDBNull(r("ReminderNote")), "", Convert.ToString(r("ReminderNote"), Globalization.CultureInfo.InvariantCulture).Trim())
-            If dt.Columns.Contains("ReminderLeadMinutes") AndAlso Not IsDBNull(r("ReminderLeadMinutes")) Then draft.ReminderLeadMinutes = CInt(Convert.ToInt32(r("ReminderLeadMinutes"), Globalization.CultureInfo.InvariantCulture))
+            If dt.Columns.Contains("ReminderLeadMinutes") AndAlso Not IsDBNull(r("ReminderLeadMinutes")) Then draft.ReminderLeadMinutes = Convert.ToInt32(r("ReminderLeadMinutes"), Globalization.CultureInfo.InvariantCulture)
 
             Dim projectLines = ColumnExists(c, Nothing, "TblQaid", "ProjectID")
             Dim itemLines = ColumnExists(c, Nothing, "TblQaid", "ProjectItemID")

@@ -621,13 +621,13 @@ Public Class VelratoMarbleSketchCanvas
             yC = 0.0 : atYEdge = True
         End If
         If Math.Abs(px.Y - b.Bottom) <= 8.0F Then
-            yC = CDbl(wm) : atYEdge = True
+            yC = wm : atYEdge = True
         End If
         If Math.Abs(px.X - b.Left) <= 8.0F Then
             xC = 0.0 : atXEdge = True
         End If
         If Math.Abs(px.X - b.Right) <= 8.0F Then
-            xC = CDbl(lm) : atXEdge = True
+            xC = lm : atXEdge = True
         End If
         ' استخدم نقاط الشبكة العادية على المحور الذي لم يُلتقط على حافة
         If Not atXEdge Then xC = Math.Max(0.0, Math.Min(lm, Math.Round(xC / GridCm) * GridCm))

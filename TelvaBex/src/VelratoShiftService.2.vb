@@ -366,7 +366,7 @@ SELECT @NeedsUpdate AS NeedsUpdate
             ' A NULL ShiftStatus counts as 0, meaning open. ORDER BY ShiftID DESC picks the latest
             ' shift when several are open.
             Dim sql = "SELECT TOP(1) ShiftID FROM TblUserShift WHERE UserNo=" & OBJ.ToDec(userNo) & " AND ISNULL(ShiftStatus,0)=0 ORDER BY ShiftID DESC"
-            Dim shiftID As Long = OBJ.ToDec(OBJ.GetValue(CStr(sql), "ShiftID"))
+            Dim shiftID As Long = OBJ.ToDec(OBJ.GetValue(sql, "ShiftID"))
             ' The owned shift found here is passed to EnsureShiftMember with no drawer values.
             If shiftID <> 0 Then EnsureShiftMember(shiftID, userNo, Nothing, Nothing)
             Return shiftID
@@ -385,7 +385,7 @@ SELECT @NeedsUpdate AS NeedsUpdate
                 "SELECT TOP(1) m.ShiftID FROM TblUserShiftMember m JOIN TblUserShift s ON m.ShiftID=s.ShiftID " &
                 "WHERE m.UserNo=" & OBJ.ToDec(userNo) & " AND ISNULL(m.MemberStatus,0)=0 AND ISNULL(s.ShiftStatus,0)=0 " &
                 "ORDER BY m.MemberID DESC"
-            Return OBJ.ToDec(OBJ.GetValue(CStr(sql), "ShiftID"))
+            Return OBJ.ToDec(OBJ.GetValue(sql, "ShiftID"))
         Catch
             Return 0
         End Try
