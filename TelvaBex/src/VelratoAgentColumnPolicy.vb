@@ -72,7 +72,7 @@ Public NotInheritable Class VelratoAgentColumnPolicy
         If column Is Nothing OrElse Not IsNumeric(column) Then Return False
         ' A column is totalled only when its ExtendedProperties entry "VelratoAggregate" is
         ' exactly "sum" (ordinal, case-sensitive). Every later check can only refuse.
-        If Not CStr(If(TryCast(column.ExtendedProperties("VelratoAggregate"), String), "")).Equals("sum", StringComparison.Ordinal) Then Return False
+        If Not If(TryCast(column.ExtendedProperties("VelratoAggregate"), String), "").Equals("sum", StringComparison.Ordinal) Then Return False
         Dim n = Normalize(column.ColumnName)
         Dim en As String = column.ColumnName.ToLowerInvariant()
         ' This test uses the raw lowercased name, not Normalize, so separators still count here.

@@ -179,7 +179,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 c.Open()
                 ' A permission refusal is recorded as DesktopApproveRightCode. The field is the
                 ' outcome note only for a posting refusal that has a note, otherwise "kind".
-                KeepApprovedWaiting(c, requestId, CStr(If(String.Equals(outcomeApproved.Code, "WEB_PERMISSION_DENIED", StringComparison.Ordinal), DesktopApproveRightCode, outcomeApproved.Code)), CStr(If(String.Equals(outcomeApproved.Code, DesktopPostingRefusedCode, StringComparison.Ordinal) AndAlso outcomeApproved.Note <> "", outcomeApproved.Note, "kind")))
+                KeepApprovedWaiting(c, requestId, If(String.Equals(outcomeApproved.Code, "WEB_PERMISSION_DENIED", StringComparison.Ordinal), DesktopApproveRightCode, outcomeApproved.Code), If(String.Equals(outcomeApproved.Code, DesktopPostingRefusedCode, StringComparison.Ordinal) AndAlso outcomeApproved.Note <> "", outcomeApproved.Note, "kind"))
             End Using
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("VELRATO_DESKTOP_APPROVE_ON_ARRIVAL_SKIPPED " & ex.GetType().Name)
