@@ -377,8 +377,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
         ' categories.
         Dim canViewUserHistory = ModuleContainsCommand(_moduleDefinition, "BarUserHistory")
         Dim currentUserNo = CLng(OBJ.ToDec(User, Nothing))
-        Dim snapshot = Await BuildSnapshotAsync(canViewUserHistory, currentUserNo, cancellationToken).ConfigureAwait(False)
-        Return snapshot
+        Return Await BuildSnapshotAsync(canViewUserHistory, currentUserNo, cancellationToken).ConfigureAwait(False)
     End Function
 
     Private Shared Async Function BuildSnapshotAsync(canViewUserHistory As Boolean, userNo As Long, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)

@@ -800,8 +800,7 @@ Module TelvaBexModule
     Public Function SelectGridTreeMelsavelByCurrency(TreeID As Long, Optional Query As String = "") As DataTable
         Dim DT As New DataTable
         Dim SqlCommand = GridTreeMelsavelByCurrencySql(TreeID, Query)
-        Dim GridDT = OBJ.GetDataTable(SqlCommand)
-        Return GridDT
+        Return OBJ.GetDataTable(SqlCommand)
     End Function
     ''' <summary>
     ''' ترجع ارصدة الحساب بعملة معينة
@@ -809,8 +808,7 @@ Module TelvaBexModule
     Public Function SelectTreeMelsavelByCurrency(TreeID As Long, CurrID As Long, Optional Query As String = "") As Decimal
         Dim SqlCommand = TreeMelsavelByCurrencySql(TreeID, CurrID, Query)
 
-        Dim ProjectedTreeMelsavel = OBJ.ToDec(OBJ.GetValue(SqlCommand, "TreeCurrMelsavel"))
-        Return ProjectedTreeMelsavel
+        Return OBJ.ToDec(OBJ.GetValue(SqlCommand, "TreeCurrMelsavel"))
     End Function
 
 
@@ -1099,8 +1097,7 @@ Module TelvaBexModule
 
     Public Function NormalizeArabicText(input As String) As String
         If String.IsNullOrEmpty(input) Then Return input
-        Dim s = input
-        Return s
+        Return input
     End Function
 
     Public Function GetNextSerial(serial As String) As String

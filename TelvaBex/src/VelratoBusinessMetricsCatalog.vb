@@ -113,8 +113,7 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
         If clean = "" Then Return False
         Dim hasStatement = VelratoCanonicalTerms.ContainsAny(clean, New String() {"كشف حساب", "بيان حساب", "كشف", "statement"})
         If Not hasStatement Then Return False
-        Dim hasItems = VelratoCanonicalTerms.ContainsAny(clean, New String() {"ومعه اصنافه", "ومعه أصنافه", "مع الاصناف", "مع الأصناف", "بكل الاصناف", "بكل الأصناف", "with items"})
-        Return hasItems
+        Return VelratoCanonicalTerms.ContainsAny(clean, New String() {"ومعه اصنافه", "ومعه أصنافه", "مع الاصناف", "مع الأصناف", "بكل الاصناف", "بكل الأصناف", "with items"})
     End Function
 
     Public Shared Function BuildPromptBlock() As String

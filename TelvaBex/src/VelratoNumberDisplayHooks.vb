@@ -978,8 +978,7 @@ Public NotInheritable Class VelratoNumberDisplayHooks
                 result.Diagnostics.Add("InlineFormatUnregistered:" & control.Name & ":" & field)
                 Return expression
             End If
-            Dim replaced = Regex.Replace(expression, pattern, Function(m) replacement, RegexOptions.CultureInvariant)
-            Return replaced
+            Return Regex.Replace(expression, pattern, Function(m) replacement, RegexOptions.CultureInvariant)
         End If
         Dim legacyField = "[" & field & "]"
         ' With no FormatString call and exactly one bare field, the field is wrapped. For example,
