@@ -277,7 +277,7 @@ Public NotInheritable Class SilaWebWorker
         Dim r As New List(Of String)
         ' A null blob gives an empty list. CRLF is folded to LF first so either line ending splits
         ' the same way.
-        For Each line As String In (If(workersJson, "")).Replace(vbCrLf, vbLf).Split(ChrW(10))
+        For Each line As String In (If(workersJson, "")).Replace(vbCrLf, vbLf).Split(ControlChars.Lf)
             ' Ordinal prefix match. AI status lines are collected alongside the web lines.
             If line.StartsWith(ServiceLinePrefix, StringComparison.Ordinal) OrElse line.StartsWith("سيلا AI: ", StringComparison.Ordinal) Then r.Add(line.Trim())
         Next

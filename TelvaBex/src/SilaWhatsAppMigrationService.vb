@@ -699,7 +699,7 @@ Public NotInheritable Class SilaWhatsAppMigrationService
     ''' </summary>
     Private Shared Function NormalizeSqlPredicate(value As String) As String
         If String.IsNullOrWhiteSpace(value) Then Return String.Empty
-        Return value.ToLowerInvariant().Replace("[", String.Empty).Replace("]", String.Empty).Replace("(", String.Empty).Replace(")", String.Empty).Replace(" ", String.Empty).Replace(ChrW(9), String.Empty).Replace(ChrW(13), String.Empty).Replace(ChrW(10), String.Empty)
+        Return value.ToLowerInvariant().Replace("[", String.Empty).Replace("]", String.Empty).Replace("(", String.Empty).Replace(")", String.Empty).Replace(" ", String.Empty).Replace(ControlChars.Tab, String.Empty).Replace(ControlChars.Cr, String.Empty).Replace(ControlChars.Lf, String.Empty)
     End Function
 
     ''' <summary>
@@ -711,7 +711,7 @@ Public NotInheritable Class SilaWhatsAppMigrationService
     ''' </summary>
     Private Shared Function CanonicalizeCheckPredicate(value As String) As String
         If String.IsNullOrWhiteSpace(value) Then Return String.Empty
-        Dim result As String = value.ToLowerInvariant().Replace("[", String.Empty).Replace("]", String.Empty).Replace(" ", String.Empty).Replace(ChrW(9), String.Empty).Replace(ChrW(13), String.Empty).Replace(ChrW(10), String.Empty)
+        Dim result As String = value.ToLowerInvariant().Replace("[", String.Empty).Replace("]", String.Empty).Replace(" ", String.Empty).Replace(ControlChars.Tab, String.Empty).Replace(ControlChars.Cr, String.Empty).Replace(ControlChars.Lf, String.Empty)
         Dim index As Integer = result.Length - 1
         While index >= 0
             Dim open As Integer = result.LastIndexOf("("c, index)

@@ -544,7 +544,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
 
     Private Function FitsPreferredContentFontOnOneLine(label As LabelControl, value As String) As Boolean
         ' Text that contains a line break is never treated as one line.
-        If String.IsNullOrEmpty(value) OrElse _singleLineContentFont Is Nothing OrElse value.IndexOfAny({ChrW(13), ChrW(10)}) >= 0 Then Return False
+        If String.IsNullOrEmpty(value) OrElse _singleLineContentFont Is Nothing OrElse value.IndexOfAny({ControlChars.Cr, ControlChars.Lf}) >= 0 Then Return False
         Dim metrics = TextRenderer.MeasureText(
             value,
             _singleLineContentFont,

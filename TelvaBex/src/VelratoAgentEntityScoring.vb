@@ -171,7 +171,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
         If where Is Nothing OrElse Not where.ContainsKey(id) OrElse String.IsNullOrWhiteSpace(where(id)) Then Return ""
         ' The parent goes on its own line, so the first line keeps the agreed "FOUND id=..."
         ' form.
-        Return Chr(10) & "الحساب الأب: " & where(id)
+        Return ControlChars.Lf & "الحساب الأب: " & where(id)
     End Function
 
     ''' <summary>

@@ -141,15 +141,15 @@ Public NotInheritable Class VelratoAgentRuntime
     Friend Shared Function PlainTextKeepingLines(text As String) As String
         ' <br> must become a newline before all tags are stripped on the next line, or the line
         ' breaks would be lost.
-        Dim protectedText As String = System.Text.RegularExpressions.Regex.Replace(If(text, ""), "<br\s*/?>", ChrW(10), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Dim protectedText As String = System.Text.RegularExpressions.Regex.Replace(If(text, ""), "<br\s*/?>", ControlChars.Lf, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         protectedText = System.Text.RegularExpressions.Regex.Replace(protectedText, "<[^>]+>", "")
         ' Decoding after stripping keeps encoded text such as "&lt;b&gt;" as visible characters
         ' instead of removing it as a tag.
         protectedText = Net.WebUtility.HtmlDecode(protectedText)
-        Dim rows As IEnumerable(Of String) = protectedText.Replace(ChrW(13), "").Split(ChrW(10)).Select(
+        Dim rows As IEnumerable(Of String) = protectedText.Replace(ControlChars.Cr, "").Split(ControlChars.Lf).Select(
         Function(line) System.Text.RegularExpressions.Regex.Replace(line, "[ \t]+", " ").Trim())
         ' Runs of three or more newlines shrink to a single blank line.
-        Return System.Text.RegularExpressions.Regex.Replace(String.Join(ChrW(10), rows), "\n{3,}", ChrW(10) & ChrW(10)).Trim()
+        Return System.Text.RegularExpressions.Regex.Replace(String.Join(ControlChars.Lf, rows), "\n{3,}", ControlChars.Lf & ControlChars.Lf).Trim()
     End Function
     ''' <summary>
     ''' يكشف الرد المنطوق (الصادر عن النموذج المرفق بالأدوات) عن مبلغ ملفق: كل مبلغ في الرد يجب أن يطابق مبلغًا قريبًا منه في تفريغ الأدوات.
@@ -292,9 +292,9 @@ Public NotInheritable Class VelratoAgentRuntime
         Dim modeName As String = Choose(VelratoAiProviderSettings.RoutingMode + 1,
                                              "تلقائي حسب صعوبة السؤال", "Sonnet دائمًا", "Opus دائمًا").ToString()
         Return "المحرك: alronor AI (Claude " & If(VelratoAiProviderSettings.ProviderName = "claude", "بمفتاح الشركة", "عبر خدمة alronor السحابية") & ")" &
-            ChrW(10) & "اختيار النموذج: " & modeName &
-            ChrW(10) & "الاستعلام الحر: " & If(VelratoAiProviderSettings.FreeSqlDisabled, "مغلق", "للمدير ومن تملك مجموعته الصلاحية") &
-            ChrW(10) & "الذاكرة الدائمة: " & If(SilaAgentConversationStore.IsReady(), "جاهزة", "غير مثبتة (تحتاج تحديث قاعدة البيانات)")
+            ControlChars.Lf & "اختيار النموذج: " & modeName &
+            ControlChars.Lf & "الاستعلام الحر: " & If(VelratoAiProviderSettings.FreeSqlDisabled, "مغلق", "للمدير ومن تملك مجموعته الصلاحية") &
+            ControlChars.Lf & "الذاكرة الدائمة: " & If(SilaAgentConversationStore.IsReady(), "جاهزة", "غير مثبتة (تحتاج تحديث قاعدة البيانات)")
     End Function
 
     Private Shared Function DescribeBindings() As String

@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoArchiveAudioRecorder
             ' Removes a previous run's status so Poll cannot report it. Staleness is then timed
             ' from launchedAt.
             If File.Exists(statusPath) Then File.Delete(statusPath)
-            Dim start = New ProcessStartInfo(HelperPath(), mode & " " & Chr(34) & Path.Combine(draft.Root, "capture.xml") & Chr(34)) With {.UseShellExecute = False, .CreateNoWindow = True, .WindowStyle = ProcessWindowStyle.Hidden}
+            Dim start = New ProcessStartInfo(HelperPath(), mode & " " & ControlChars.Quote & Path.Combine(draft.Root, "capture.xml") & ControlChars.Quote) With {.UseShellExecute = False, .CreateNoWindow = True, .WindowStyle = ProcessWindowStyle.Hidden}
             launchedAt = Date.UtcNow
             worker = Diagnostics.Process.Start(start)
             lastStatus = New VelratoAudioStatus With {.State = "Starting"}

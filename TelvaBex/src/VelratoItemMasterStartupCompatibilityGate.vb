@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoItemMasterDiagnosticSanitizer
 
         ' Only the first line is matched, so anything after a CR or LF is dropped before any
         ' pattern runs.
-        Dim newlineIndex = normalized.IndexOfAny({ChrW(13), ChrW(10)})
+        Dim newlineIndex = normalized.IndexOfAny({ControlChars.Cr, ControlChars.Lf})
         If newlineIndex >= 0 Then
             normalized = normalized.Substring(0, newlineIndex)
         End If

@@ -170,15 +170,15 @@ Public NotInheritable Class VelratoOfflineCanonicalJson
                     sb.Append("\""")
                 Case "\"c
                     sb.Append("\\")
-                Case ChrW(8)
+                Case ControlChars.Back
                     sb.Append("\b")
-                Case ChrW(12)
+                Case ControlChars.FormFeed
                     sb.Append("\f")
-                Case ChrW(10)
+                Case ControlChars.Lf
                     sb.Append("\n")
-                Case ChrW(13)
+                Case ControlChars.Cr
                     sb.Append("\r")
-                Case ChrW(9)
+                Case ControlChars.Tab
                     sb.Append("\t")
                 Case Else
                     If ch < " "c Then

@@ -10,11 +10,11 @@ Public NotInheritable Class VelratoOfflineDialogs
     Public Const AcknowledgeCancel As String = "إلغاء"
     Public Const AcknowledgeAuditType As String = "تفعيل العمل دون اتصال"
     Public Const AcknowledgeText As String =
-        "العمل دون اتصال يجعل الفروع تسجّل المبيعات والمقبوضات على أجهزتها ثم ترسلها عند عودة الاتصال." & ChrW(10) &
-        "يجب أن تعلم:" & ChrW(10) &
-        "• تغيير الأسعار والصلاحيات والإعدادات يصل إلى الجهاز عند المزامنة فقط." & ChrW(10) &
-        "• الأرصدة والمخزون على الجهاز حسب آخر مزامنة، وليست لحظية." & ChrW(10) &
-        "• المستند الذي يخالف المخزون أو حد العميل أو السعر يُحفظ بانتظار مراجعتك." & ChrW(10) &
+        "العمل دون اتصال يجعل الفروع تسجّل المبيعات والمقبوضات على أجهزتها ثم ترسلها عند عودة الاتصال." & ControlChars.Lf &
+        "يجب أن تعلم:" & ControlChars.Lf &
+        "• تغيير الأسعار والصلاحيات والإعدادات يصل إلى الجهاز عند المزامنة فقط." & ControlChars.Lf &
+        "• الأرصدة والمخزون على الجهاز حسب آخر مزامنة، وليست لحظية." & ControlChars.Lf &
+        "• المستند الذي يخالف المخزون أو حد العميل أو السعر يُحفظ بانتظار مراجعتك." & ControlChars.Lf &
         "بتفعيلك هذه الميزة تقبل ذلك."
 
     ' Test hook: replaces the real acknowledge popup.
@@ -85,7 +85,7 @@ Public NotInheritable Class VelratoOfflineDialogs
         Const rlm As Char = ChrW(&H200F)
         ' CRLF is folded to LF first so no stray CR stays at line ends; the result is always
         ' joined with LF.
-        Dim lines As String() = text.Replace(vbCrLf, vbLf).Split(New Char() {ChrW(10)})
+        Dim lines As String() = text.Replace(vbCrLf, vbLf).Split(New Char() {ControlChars.Lf})
         For index As Integer = 0 To lines.Length - 1
             ' Blank or whitespace-only lines get no marks.
             If lines(index).Trim().Length > 0 Then lines(index) = rlm & lines(index) & rlm

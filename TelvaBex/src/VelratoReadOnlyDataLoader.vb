@@ -1055,7 +1055,7 @@ Public Module VelratoReadOnlyDataLoader
                 Continue While
             End If
             If text.StartsWith("--", StringComparison.Ordinal) Then
-                Dim lineBreak = text.IndexOfAny(New Char() {ChrW(13), ChrW(10)})
+                Dim lineBreak = text.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf})
                 If lineBreak < 0 Then Return String.Empty
                 text = text.Substring(lineBreak + 1).TrimStart()
                 Continue While
@@ -1218,7 +1218,7 @@ Public Module VelratoReadOnlyDataLoader
                     index = preflightSql.IndexOf(If(current = "["c, "]"c, current), index + 1)
                     If index < 0 Then Exit While
                 ElseIf String.CompareOrdinal(preflightSql, index, "--", 0, 2) = 0 Then
-                    index = preflightSql.IndexOf(ChrW(10), index)
+                    index = preflightSql.IndexOf(ControlChars.Lf, index)
                     If index < 0 Then Exit While
                 ElseIf String.CompareOrdinal(preflightSql, index, "/*", 0, 2) = 0 Then
                     index = preflightSql.IndexOf("*/", index + 2, StringComparison.Ordinal)

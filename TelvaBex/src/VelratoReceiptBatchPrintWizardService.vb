@@ -951,7 +951,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Function
 
     Private Shared Function U(hexText As String) As String
-        Dim tokens = (If(hexText, "")).Trim().Split(New Char() {" "c, ChrW(9)}, StringSplitOptions.RemoveEmptyEntries)
+        Dim tokens = (If(hexText, "")).Trim().Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
         Dim sb As New StringBuilder()
         For Each token In tokens
             Dim code As Integer

@@ -183,7 +183,7 @@ Public NotInheritable Class ZaldaTorEnvironmentSnapshot
     Private Shared Function SanitizedLines(raw As String) As IEnumerable(Of String)
         ' Splitting on both CR and LF with RemoveEmptyEntries keeps CRLF from producing blank
         ' lines. Genuinely blank lines are also dropped.
-        Return (If(raw, String.Empty)).Split({Chr(13), Chr(10)}, StringSplitOptions.RemoveEmptyEntries).Select(Function(line) Sanitize(line.TrimEnd))
+        Return (If(raw, String.Empty)).Split({ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(line) Sanitize(line.TrimEnd))
     End Function
 
     Private Shared Sub AppendFileTail(text As StringBuilder, title As String, filePath As String)
