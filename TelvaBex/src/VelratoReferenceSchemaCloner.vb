@@ -567,11 +567,11 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
             If added Then res.ColumnsAdded.Add(t.Key & "." & c.Name)
         Next
 
-        ' turk maps a module key to the last error from creating it. A key is removed once
+        ' moduleErrors maps a module key to the last error from creating it. A key is removed once
         ' that module compiles.
-        Dim turk As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim moduleErrors As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Dim ordered As List(Of RefModule) = PlanModules(sm, tm, scope, cx)
-        RunModules(cx, ordered, turk)
+        RunModules(cx, ordered, moduleErrors)
 
         For Each t As RefTable In sm.Tables
             If Not scope.Contains(t.Schema) Then Continue For
@@ -620,12 +620,12 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
         ' defaults existed. Anything still failing is reported as uncompiled.
         Dim deferredModules As New List(Of RefModule)()
         For Each m As RefModule In ordered
-            If turk.ContainsKey(m.Key) Then deferredModules.Add(m)
+            If moduleErrors.ContainsKey(m.Key) Then deferredModules.Add(m)
         Next
-        If deferredModules.Count > 0 Then RunModules(cx, deferredModules, turk)
+        If deferredModules.Count > 0 Then RunModules(cx, deferredModules, moduleErrors)
         For Each m As RefModule In ordered
             Dim msg As String = Nothing
-            If turk.TryGetValue(m.Key, msg) Then res.UncompiledObjects.Add(VelratoReferenceSql.Q(m.Schema, m.Name) & ": " & msg)
+            If moduleErrors.TryGetValue(m.Key, msg) Then res.UncompiledObjects.Add(VelratoReferenceSql.Q(m.Schema, m.Name) & ": " & msg)
         Next
 
         For Each t As RefTable In sm.Tables
