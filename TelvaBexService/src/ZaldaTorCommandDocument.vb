@@ -86,9 +86,9 @@ Public NotInheritable Class ZaldaTorCommandJson
             Select Case ch
                 Case """"c : sb.Append("\""")
                 Case "\"c : sb.Append("\\")
-                Case ChrW(13) : sb.Append("\r")
-                Case ChrW(10) : sb.Append("\n")
-                Case ChrW(9) : sb.Append("\t")
+                Case ControlChars.Cr : sb.Append("\r")
+                Case ControlChars.Lf : sb.Append("\n")
+                Case ControlChars.Tab : sb.Append("\t")
                 Case Else
                     If Char.IsControl(ch) Then
                         sb.Append("\u").Append(AscW(ch).ToString("x4", CultureInfo.InvariantCulture))
