@@ -46,7 +46,7 @@ Public NotInheritable Class SupportProblemBundlePolicy
                         ' that differ only by case are also rejected, because lookups ignore
                         ' case. In the external attributes, the high 16 bits hold the Unix
                         ' mode; type bits &HA000 mark a symbolic link.
-                        If String.IsNullOrEmpty(name) OrElse Not String.Equals(name, name.Normalize(NormalizationForm.FormC), StringComparison.Ordinal) OrElse name.Contains("\") OrElse name.IndexOf(ChrW(0)) >= 0 OrElse name.EndsWith("/", StringComparison.Ordinal) OrElse entries.ContainsKey(name) OrElse ((entry.ExternalAttributes >> 16) And &HF000) = 40960 Then Return Invalid()
+                        If String.IsNullOrEmpty(name) OrElse Not String.Equals(name, name.Normalize(NormalizationForm.FormC), StringComparison.Ordinal) OrElse name.Contains("\") OrElse name.IndexOf(ControlChars.NullChar) >= 0 OrElse name.EndsWith("/", StringComparison.Ordinal) OrElse entries.ContainsKey(name) OrElse ((entry.ExternalAttributes >> 16) And &HF000) = 40960 Then Return Invalid()
                         If name <> "problem.json" AndAlso Not Regex.IsMatch(name, "\Aattachments/[0-9]{3}-[^/]+\z", RegexOptions.CultureInvariant) Then Return Invalid()
                         Dim maximumBytes As Long = If(name = "problem.json", 131072L, 10485760L)
                         If entry.Length < 1 OrElse entry.Length > maximumBytes Then Return Invalid()
@@ -63,7 +63,7 @@ Public NotInheritable Class SupportProblemBundlePolicy
                     Dim manifestBytes = ReadBounded(manifestEntry, MaximumManifestBytes)
                     ' throwOnInvalidBytes makes malformed UTF-8 throw an ArgumentException,
                     ' which is mapped to Invalid below.
-                    If New UTF8Encoding(encoderShouldEmitUTF8Identifier:=False, throwOnInvalidBytes:=True).GetString(manifestBytes).IndexOf(ChrW(0)) >= 0 Then Return Invalid()
+                    If New UTF8Encoding(encoderShouldEmitUTF8Identifier:=False, throwOnInvalidBytes:=True).GetString(manifestBytes).IndexOf(ControlChars.NullChar) >= 0 Then Return Invalid()
                     Dim serializer As New DataContractJsonSerializer(GetType(ProblemManifest), New DataContractJsonSerializerSettings With {.MaxItemsInObjectGraph = 4096})
                     Dim manifest As ProblemManifest
                     Using manifestBuffer As New MemoryStream(manifestBytes, writable:=False)
@@ -130,7 +130,7 @@ Public NotInheritable Class SupportProblemBundlePolicy
     ''' in UTF-16 characters, not bytes.
     ''' </summary>
     Private Shared Function Bounded(value As String, maximum As Integer, Optional required As Boolean = False) As Boolean
-        Return value IsNot Nothing AndAlso value.Length <= maximum AndAlso value.IndexOf(ChrW(0)) < 0 AndAlso (Not required OrElse Not String.IsNullOrWhiteSpace(value))
+        Return value IsNot Nothing AndAlso value.Length <= maximum AndAlso value.IndexOf(ControlChars.NullChar) < 0 AndAlso (Not required OrElse Not String.IsNullOrWhiteSpace(value))
     End Function
 
     Private Shared Function ReadBounded(entry As ZipArchiveEntry, limit As Long) As Byte()
