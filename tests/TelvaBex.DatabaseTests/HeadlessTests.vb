@@ -5,7 +5,7 @@ Imports Xunit
 
 ' The headless company host (--sila-service-company) on a company made from the template, with the service's
 ' connection file written as the program writes it.
-Public Class HeadlessJobTests
+Public Class HeadlessTests
     <Fact>
     Public Sub ServiceCompany_EndsAtTheLicenceCheck_WorkersRunBehindIt()
         Dim database = SignedInCompany.Ensure()

@@ -2,8 +2,8 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' Administration jobs as a signed-in admin runs them, on a company made from the template on the SQL Server stand-in.
-Public Class AdminJobTests
+' Administration tasks as a signed-in admin runs them, on a company made from the template on the SQL Server stand-in.
+Public Class AdminTests
     ''' <summary>Runs act, closing and noting (caption: text) each window it opens, but the screens of the given types.</summary>
     Private Shared Function Boxes(act As Action, ParamArray screens As Type()) As List(Of String)
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
@@ -90,7 +90,7 @@ Public Class AdminJobTests
         user.SetValue(Nothing, "0")
         Try
             Using main As New FrmMain()
-                Dim query = SalesJobTests.Open(Of FrmQuery)(main, "BarQuery")
+                Dim query = SalesTests.Open(Of FrmQuery)(main, "BarQuery")
                 Assert.Contains(Boxes(Sub() Click(query, "btn_ok")), Function(b) b.StartsWith("Query"))
                 Find(Of Control)(query, "QueryText").Text = "UPDATE TblProgSetting SET AdminNote = N'from the query screen'"
                 Dim ran = Boxes(Sub() Click(query, "btn_ok"))
@@ -186,7 +186,7 @@ Public Class AdminJobTests
         Dim file = IO.Path.Combine(folder, "company.bak")
         ' The backup screen opened from the ribbon on the signed-in company: its backup button, then the copy restored as another company.
         Dim main As New FrmMain()
-        Dim backup = SalesJobTests.Open(Of FrmBackup)(main, "BarBackups")
+        Dim backup = SalesTests.Open(Of FrmBackup)(main, "BarBackups")
         ' The server's folder is asked for (the stand-in names no machine): the path is typed and OK pressed; other boxes are noted and closed.
         Dim shown As New List(Of String)
         Using filler As New Timer With {.Interval = 100}
@@ -449,8 +449,8 @@ Public Class AdminJobTests
             Dim esal = FromRibbon(Of FrmEsal)(main, "BarEsalQabd", shown)
             ' The design button asks for the account's password: a wrong one first (the screen's message), then the admin's.
             Dim design = Find(Of DevExpress.XtraEditors.SimpleButton)(esal, "BtnReportDesigner")
-            Assert.Contains("كلمة المرور غير صحيحة", SalesJobTests.Boxes(AddressOf design.PerformClick, typed:="wrong"))
-            Dim said = SalesJobTests.Boxes(AddressOf design.PerformClick, Function() Application.OpenForms.OfType(Of FrmReportsDesigner)().Any(), typed:=SignedInCompany.AdminPassword)
+            Assert.Contains("كلمة المرور غير صحيحة", SalesTests.Boxes(AddressOf design.PerformClick, typed:="wrong"))
+            Dim said = SalesTests.Boxes(AddressOf design.PerformClick, Function() Application.OpenForms.OfType(Of FrmReportsDesigner)().Any(), typed:=SignedInCompany.AdminPassword)
             Dim designer = Application.OpenForms.OfType(Of FrmReportsDesigner)().SingleOrDefault()
             Assert.True(designer IsNot Nothing, said)
             ' The designer's guide lists the receipt's print columns; a column found by its name is inserted, bound with
@@ -473,8 +473,8 @@ Public Class AdminJobTests
             Dim screen = Application.OpenForms.OfType(Of FrmReportFieldGuide)().Single()
             Assert.Equal("RptEsal", screen.GuideControl.ReportId)
             screen.Close()
-            ' Closed through the design's delete (its question answered Yes): nothing is kept, other jobs print the receipt as it was.
-            said = SalesJobTests.Boxes(AddressOf CType(Member(designer, "BarDeleteReport"), DevExpress.XtraBars.BarItem).PerformClick)
+            ' Closed through the design's delete (its question answered Yes): nothing is kept, other tests print the receipt as it was.
+            said = SalesTests.Boxes(AddressOf CType(Member(designer, "BarDeleteReport"), DevExpress.XtraBars.BarItem).PerformClick)
             Assert.True(designer.IsDisposed OrElse Not designer.Visible, said)
             Boxes(AddressOf esal.Close)
         End Using
@@ -647,7 +647,7 @@ Public Class AdminJobTests
             Dim names = If(TryCast(list, DataView)?.Table, TryCast(list, DataTable)).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("SheetName"))).ToList()
             Assert.True(names.Contains("Branch sales book"), String.Join(" | ", saved) & " / " & String.Join(", ", names))
             books.Close()
-            ' The book is taken off again, so the other jobs meet the company's books only.
+            ' The book is taken off again, so the other tests meet the company's books only.
             TakenOff(data.SQLconn.ConnectionString, "Branch sales book")
         End Using
     End Sub
@@ -872,7 +872,7 @@ Public Class AdminJobTests
         Dim qaid = CLng(journal.ExecuteScalar())
         Dim main As New FrmMain()
         ' Behind the licence (the journal's module), only inside the test.
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             ' The badge's refresh, as the main window runs it, gives the warnings button its count (the window is not shown here).
             Dim button = CType(Member(main, "BtnWarning"), DevExpress.XtraEditors.SimpleButton)
@@ -889,7 +889,7 @@ Public Class AdminJobTests
             Dim rows = Enumerable.Range(0, view.DataRowCount).Select(Function(r) view.GetDataRow(r)).ToList()
             Assert.Contains(rows, Function(r) CLng(r("DocumentID")) = qaid AndAlso CStr(r("AlertText")).Contains("معلق رقم PJ-77"))
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
             For Each f In Application.OpenForms.OfType(Of FrmSystemAlertsCenter)().ToList() : f.Close() : Next
             main.Dispose()
             journal.CommandText = "DELETE dbo.TblQaidNo WHERE QaidID = @q"
@@ -1195,7 +1195,7 @@ Public Class AdminJobTests
                             End If
                             Return True
                         End Function
-            Dim open = Function() SalesJobTests.Boxes(AddressOf Find(Of Button)(setting, "OrderLegacyLinkButton").PerformClick, Function() Not Application.OpenForms.OfType(Of FrmOrderLegacyLink)().Any(), pick:=drive)
+            Dim open = Function() SalesTests.Boxes(AddressOf Find(Of Button)(setting, "OrderLegacyLinkButton").PerformClick, Function() Not Application.OpenForms.OfType(Of FrmOrderLegacyLink)().Any(), pick:=drive)
             Dim said = open()
             applied = False
             said &= open()
@@ -1243,7 +1243,7 @@ Public Class AdminJobTests
                             Return seen
                         End Function
         Using main As New FrmMain()
-            Dim security = SalesJobTests.Open(Of FrmSecurity)(main, "BarSecurity")
+            Dim security = SalesTests.Open(Of FrmSecurity)(main, "BarSecurity")
             ' No group name yet: the screen's message, and no books window.
             Dim refused = openBooks(security, Nothing, False)
             Assert.True(refused.Count = 3 AndAlso refused(2).Contains("الرجاء اختيار مجموعة أو كتابة اسم مجموعة جديدة أولاً"), String.Join(" | ", refused))
@@ -1255,7 +1255,7 @@ Public Class AdminJobTests
             security.Close()
             Assert.True(group > 0, String.Join(" | ", saved))
             ' The group loaded again (as its search returns it): the function shows one book, the one ticked.
-            security = SalesJobTests.Open(Of FrmSecurity)(main, "BarSecurity")
+            security = SalesTests.Open(Of FrmSecurity)(main, "BarSecurity")
             Boxes(Sub() GetType(FrmSecurity).GetMethod("LoadSecurityGroup", flags).Invoke(security, {CDec(group)}))
             Dim again = openBooks(security, refused(0), False)
             security.Close()
@@ -1331,7 +1331,7 @@ Public Class AdminJobTests
                               f.DialogResult = DialogResult.Yes
                               Return True
                           End Function
-                Dim said = SalesJobTests.Boxes(AddressOf button.PerformClick, Function() finished, pick:=Function(f) TypeOf f Is FrmOrderWorkflowSetupWizard OrElse yes(f))
+                Dim said = SalesTests.Boxes(AddressOf button.PerformClick, Function() finished, pick:=Function(f) TypeOf f Is FrmOrderWorkflowSetupWizard OrElse yes(f))
                 Assert.True(failure Is Nothing AndAlso said.Contains("اختر نطاق الدورة.") AndAlso said.Contains("تم تشغيل دورة الأوامر."), said & " " & CStr(failure?.ToString()))
                 Assert.False(Application.OpenForms.OfType(Of FrmOrderWorkflowSetupWizard)().Any(), said)
             End Using

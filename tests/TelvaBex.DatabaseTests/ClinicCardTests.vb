@@ -2,9 +2,9 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' The doctor's clinic and the lab setup on the hospital company of ClinicJobTests
+' The doctor's clinic and the lab setup on the hospital company of ClinicTests
 ' (HospitalCompany), through its own helpers (patient card, doctor-department link, list pickers).
-Public Class ClinicCardJobTests
+Public Class ClinicCardTests
     Implements IClassFixture(Of HospitalCompany)
 
     Private Shared Db As String
@@ -13,28 +13,28 @@ Public Class ClinicCardJobTests
     End Sub
 
     Private Shared Function Click(form As Control, button As String) As String
-        Return ClinicJobTests.Boxes(AddressOf CType(Field(form, button), Button).PerformClick, Function(box) Busy.Contains(box))
+        Return ClinicTests.Boxes(AddressOf CType(Field(form, button), Button).PerformClick, Function(box) Busy.Contains(box))
     End Function
 
     ''' <summary>A patient's visit: he is registered, the doctor is carded with a price class and linked to a clinic, and the
     ''' reception's service invoice for him there is saved; returns the clinic's type and name.</summary>
     Private Shared Function Visited(main As FrmMain, doctor As String, names As String(), mobile As String, ByRef patient As String, ByRef visit As String) As String()
-        patient = ClinicJobTests.Registered(main, names, mobile)
-        ClinicJobTests.PricedDoctor(main, doctor, "Internal medicine", "Clinic visits", "5")
-        Dim unit = ClinicJobTests.Linked(main, doctor)
-        Dim bill = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+        patient = ClinicTests.Registered(main, names, mobile)
+        ClinicTests.PricedDoctor(main, doctor, "Internal medicine", "Clinic visits", "5")
+        Dim unit = ClinicTests.Linked(main, doctor)
+        Dim bill = SalesTests.Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
         Try
             Field(bill, "SickNo").Text = patient
-            ClinicJobTests.Key(bill, "SickNo_KeyDown")
+            ClinicTests.Key(bill, "SickNo_KeyDown")
             CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
-            ClinicJobTests.Picking(bill, "EiadaTypeName_ButtonClick", unit(0))
-            ClinicJobTests.Picking(bill, "EiadaName_ButtonClick", unit(1))
-            ClinicJobTests.Picking(bill, "DocName_ButtonClick", doctor)
+            ClinicTests.Picking(bill, "EiadaTypeName_ButtonClick", unit(0))
+            ClinicTests.Picking(bill, "EiadaName_ButtonClick", unit(1))
+            ClinicTests.Picking(bill, "DocName_ButtonClick", doctor)
             Dim quick = CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit)
             quick.EditValue = CType(quick.Properties.DataSource, DataTable).Rows(0)("ItemID")
-            ClinicJobTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
-            Assert.Equal("", ClinicJobTests.Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
-                                                  Function(box) TypeOf box Is FrmSadad AndAlso ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
+            ClinicTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
+            Assert.Equal("", ClinicTests.Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
+                                                  Function(box) TypeOf box Is FrmSadad AndAlso ClinicTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
             visit = Field(bill, "FatoraID").Text
         Finally
             bill.Close()
@@ -45,8 +45,8 @@ Public Class ClinicCardJobTests
     ''' <summary>Closes the card; its question about unsaved changes (the prescription read back is not in its baseline)
     ''' is answered «تجاهل».</summary>
     Private Shared Sub Leave(card As Form)
-        ClinicJobTests.Boxes(AddressOf card.Close, Function(box)
-                                                      Dim discard = ClinicJobTests.All(box).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "تجاهل")
+        ClinicTests.Boxes(AddressOf card.Close, Function(box)
+                                                      Dim discard = ClinicTests.All(box).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "تجاهل")
                                                       If discard Is Nothing Then Return Busy.Contains(box)
                                                       discard.PerformClick()
                                                       Return True
@@ -55,21 +55,21 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub DoctorsClinicOpensTheVisitByItsNumberAndSavesTheComplaint()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Try
             Dim doctor = "Dr. Nadia Saeed"
             Dim patient = "", visit = ""
             Dim unit = Visited(main, doctor, New String() {"Khaled", "Faraj", "Omar", "Misrati"}, "0926789012", patient, visit)
             ' My clinic (BarHospitalDoctorCard): the visits list before a doctor is chosen is refused.
-            Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim clinicCard = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Try
-                ClinicJobTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
                 ' A visit number that isn't one first: the screen's message.
                 Field(clinicCard, "FatoraID").Text = "987654"
-                Assert.Contains("المقابلة غير موجودة", ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                Assert.Contains("المقابلة غير موجودة", ClinicTests.Key(clinicCard, "FatoraID_KeyDown"))
                 Field(clinicCard, "FatoraID").Text = visit
-                Assert.Equal("", ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                Assert.Equal("", ClinicTests.Key(clinicCard, "FatoraID_KeyDown"))
                 Assert.Equal(CLng(patient), CType(Member(clinicCard, "CurrentVisit"), MedicalVisitContext).SickNo)
                 ' The complaint typed in and saved: the visit's encounter is stored.
                 Field(clinicCard, "MainComplain").Text = "Headache for three days"
@@ -79,21 +79,21 @@ Public Class ClinicCardJobTests
                 clinicCard.Close()
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
     <Fact>
     Public Sub DepartmentsServiceInboxOpensTheVisitsServiceWhichIsDocumentedAndCompleted()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Try
             Dim doctor = "Dr. Yusuf Inbox"
             Dim patient = "", visit = ""
             Dim unit = Visited(main, doctor, New String() {"Mona", "Fathi", "Saad", "Obeidi"}, "0923456780", patient, visit)
-            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim card = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Dim seen As New List(Of String)
             Try
-                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(card, "DocName_ButtonClick", doctor)
                 ' The department's workspace: its service inbox lists the visit's service, which «فتح» opens to be carried out.
                 Within(Of FrmMedicalDepartmentWorkspace)(AddressOf CType(Member(card, "BtnDepartmentWorkspace"), Button).PerformClick,
                     Sub(workspace)
@@ -115,7 +115,7 @@ Public Class ClinicCardJobTests
             End Try
             Assert.Equal({"True", "Completed|Examined; blood pressure normal", "False"}, seen)
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -129,26 +129,26 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub PatientPickerAndTheOpenAdmissionsListFindTheAdmittedPatient()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Try
             Dim doctor = "Dr. Tarek Ward"
             Dim unit As String() = Nothing
-            Dim file = ClinicJobTests.Admitted(main, "Ward room " & Guid.NewGuid().ToString("N").Substring(0, 4), "150", {"Rami", "Adel", "Salem", "Jadi"}, "0924567801", doctor, unit)
+            Dim file = ClinicTests.Admitted(main, "Ward room " & Guid.NewGuid().ToString("N").Substring(0, 4), "150", {"Rami", "Adel", "Salem", "Jadi"}, "0924567801", doctor, unit)
             Dim patient = Field(file, "SickNo").Text, admission = Field(file, "EnterNo").Text
             file.Close()
             Dim seen As New List(Of String)
             ' My clinic's patient search (FrmPatientPicker) lists the patients registered last; he is picked there.
-            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim card = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Try
-                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(card, "BtnSearchSick_Click", "Rami Adel Salem Jadi")
+                ClinicTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(card, "BtnSearchSick_Click", "Rami Adel Salem Jadi")
                 seen.Add(Field(card, "SickNo").Text)
             Finally
                 Leave(card)
             End Try
             ' The operation screen's patient search (BarHospitalAmalya → FrmMedicalAdmissions) lists the open admissions; his,
             ' opened there, loads his file on the screen.
-            Dim op = SalesJobTests.Open(Of FrmAlamalyat)(main, "BarHospitalAmalya")
+            Dim op = SalesTests.Open(Of FrmAlamalyat)(main, "BarHospitalAmalya")
             Try
                 seen.Add(Within(Of FrmMedicalAdmissions)(AddressOf CType(Field(op, "BtnSearchSick"), Button).PerformClick,
                     Sub(list)
@@ -162,23 +162,23 @@ Public Class ClinicCardJobTests
             End Try
             Assert.Equal({patient, "", admission & "/" & patient & "/Rami Adel Salem Jadi"}, seen)
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub DoctorsClinicOpenAdmissionsTabOpensTheAdmittedPatientsFile()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Try
             Dim unit As String() = Nothing
-            Dim file = ClinicJobTests.Admitted(main, "Tab room " & Guid.NewGuid().ToString("N").Substring(0, 4), "140", {"Huda", "Ali", "Omar", "Zawi"}, "0925678013", "Dr. Salwa Ward", unit)
+            Dim file = ClinicTests.Admitted(main, "Tab room " & Guid.NewGuid().ToString("N").Substring(0, 4), "140", {"Huda", "Ali", "Omar", "Zawi"}, "0925678013", "Dr. Salwa Ward", unit)
             Dim patient = Field(file, "SickNo").Text, admission = Field(file, "EnterNo").Text
             file.Close()
             Dim seen As New List(Of String)
             ' My clinic's worklist, its open-admissions tab in the department: his admission is listed, «فتح المريض» opens his file.
-            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim card = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Try
-                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(card, "EiadaName_ButtonClick", unit(1))
                 CType(Member(card, "WorklistTabs"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(card, "TabOpenAdmissions"), DevExpress.XtraTab.XtraTabPage)
                 Dim rows = Member(card, "AdmissionView")
                 CType(rows, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = Listed(rows, "EnterNo").IndexOf(admission)
@@ -190,22 +190,22 @@ Public Class ClinicCardJobTests
             End Try
             Assert.Equal({"", patient & "/" & admission & "/" & patient}, seen)
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub ServiceExecutionCancelsTheVisitsServiceOnlyWithATypedReason()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Try
             Dim doctor = "Dr. Hana Cancel"
             Dim patient = "", visit = ""
             Dim unit = Visited(main, doctor, New String() {"Laila", "Saleh", "Musa", "Fituri"}, "0923456781", patient, visit)
-            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim card = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Dim seen As New List(Of String)
             Try
-                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(card, "DocName_ButtonClick", doctor)
                 Within(Of FrmMedicalDepartmentWorkspace)(AddressOf CType(Member(card, "BtnDepartmentWorkspace"), Button).PerformClick,
                     Sub(workspace)
                         Dim inbox = Member(workspace, "ServiceInbox")
@@ -215,10 +215,10 @@ Public Class ClinicCardJobTests
                             Sub(execution)
                                 ' «إلغاء» asks for the reason: left blank, nothing is cancelled; typed, the service is cancelled.
                                 seen.Add(Click(execution, "BtnCancel").Contains("CancelReason") & "|" & Field(execution, "StatusLabel").Text)
-                                ClinicJobTests.Boxes(AddressOf CType(Field(execution, "BtnCancel"), Button).PerformClick,
+                                ClinicTests.Boxes(AddressOf CType(Field(execution, "BtnCancel"), Button).PerformClick,
                                     Function(box)
                                         If Busy.Contains(box) Then Return True
-                                        For Each reason In ClinicJobTests.All(box).OfType(Of TextBox)()
+                                        For Each reason In ClinicTests.All(box).OfType(Of TextBox)()
                                             reason.Text = "Patient left before the service"
                                         Next
                                         Return False
@@ -233,23 +233,23 @@ Public Class ClinicCardJobTests
             ' The box asks for the reason; blank, the service stays pending; with a reason it is cancelled and leaves the inbox.
             Assert.Equal({"True|Pending", "Cancelled", "False"}, seen)
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub DoctorsClinicWritesTwoMedicinesOnTheVisitsPrescriptionThatTheCardShows()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Try
             Dim doctor = "Dr. Hana Tarhouni"
             Dim patient = "", visit = ""
             Dim unit = Visited(main, doctor, New String() {"Salma", "Ali", "Hadi", "Zawi"}, "0927890123", patient, visit)
-            Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim clinicCard = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Try
-                ClinicJobTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
                 Field(clinicCard, "FatoraID").Text = visit
-                Assert.Equal("", ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                Assert.Equal("", ClinicTests.Key(clinicCard, "FatoraID_KeyDown"))
                 ' The visit's prescription (الوصفة): each medicine is added to the names list and picked there (adding
                 ' with no name first: the list's line), then its dose, route, frequency and duration are typed in.
                 Dim seen As New List(Of String)
@@ -287,13 +287,13 @@ Public Class ClinicCardJobTests
                 Leave(clinicCard)
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub DoctorsClinicLetsTheDoctorsOwnUserWriteADischargeSheetThatReadsBack()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim company = CStr(CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)("Database"))
         Dim seen As New List(Of String)
         Try
@@ -304,15 +304,15 @@ Public Class ClinicCardJobTests
             ' then linked to him.
             Dim userNo As String
             Using card As New FrmUser()
-                ClinicJobTests.Boxes(AddressOf card.Show)
+                ClinicTests.Boxes(AddressOf card.Show)
                 Field(card, "UserName").Text = "faten" & Guid.NewGuid().ToString("N").Substring(0, 4)
                 Field(card, "UserPassword").Text = "22"
-                ClinicJobTests.Picking(card, "GroupNo_ButtonClick", "1")
+                ClinicTests.Picking(card, "GroupNo_ButtonClick", "1")
                 ' The doctor fields sit on the defaults page.
                 CType(Member(card, "UserCardTabs"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(card, "UserDefaultsPage"), DevExpress.XtraTab.XtraTabPage)
                 CType(Field(card, "IsDoctor"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
                 seen.Add(Click(card, "BtnSave"))
-                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(card, "DocName_ButtonClick", doctor)
                 seen.Add(Click(card, "BtnSave"))
                 userNo = Field(card, "UserNo").Text
                 card.Close()
@@ -320,14 +320,14 @@ Public Class ClinicCardJobTests
             End Using
             ' Signed in as him: his clinic, the visit, the patient's file → clinical forms; a new discharge sheet filled and saved.
             HospitalCompany.SignIn(company, userNo, "22")
-            main = ClinicJobTests.SignedInMain()
+            main = ClinicTests.SignedInMain()
             Dim values = {("Diagnosis", "Community-acquired pneumonia"), ("Treatment", "Amoxicillin for seven days")}
-            Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim clinicCard = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Try
-                ClinicJobTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
                 Field(clinicCard, "FatoraID").Text = visit
-                seen.Add(ClinicJobTests.Key(clinicCard, "FatoraID_KeyDown"))
+                seen.Add(ClinicTests.Key(clinicCard, "FatoraID_KeyDown"))
                 CType(Member(clinicCard, "ViewHistoryButton"), DevExpress.XtraEditors.CheckButton).Checked = True
                 Dim file = Member(clinicCard, "PatientFile")
                 seen.Add(Within(Of FrmPatientClinicalForm)(AddressOf CType(Member(file, "BtnForms"), DevExpress.XtraEditors.SimpleButton).PerformClick,
@@ -335,11 +335,11 @@ Public Class ClinicCardJobTests
                         Dim host = Member(forms, "FormsHost")
                         Dim editors = CType(CType(Member(host, "editors"), System.Collections.IDictionary)(PatientClinicalFormKind.DischargeSheet), Dictionary(Of String, Control))
                         seen.Add(CType(Member(host, "BtnNew"), Control).Enabled.ToString())
-                        seen.Add(ClinicJobTests.Boxes(AddressOf CType(Member(host, "BtnNew"), DevExpress.XtraEditors.SimpleButton).PerformClick, Function(box) Busy.Contains(box)))
+                        seen.Add(ClinicTests.Boxes(AddressOf CType(Member(host, "BtnNew"), DevExpress.XtraEditors.SimpleButton).PerformClick, Function(box) Busy.Contains(box)))
                         For Each v In values
                             editors(v.Item1).Text = v.Item2
                         Next
-                        seen.Add(ClinicJobTests.Boxes(AddressOf CType(Member(host, "BtnSave"), DevExpress.XtraEditors.SimpleButton).PerformClick, Function(box) Busy.Contains(box)))
+                        seen.Add(ClinicTests.Boxes(AddressOf CType(Member(host, "BtnSave"), DevExpress.XtraEditors.SimpleButton).PerformClick, Function(box) Busy.Contains(box)))
                         ' Read back: the save reloads the sheet from the store into the editors; the patient's list holds it.
                         seen.Add(CType(Member(host, "InstancesView"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount.ToString())
                         editors(values(0).Item1).Text = ""
@@ -351,7 +351,7 @@ Public Class ClinicCardJobTests
             End Try
         Finally
             HospitalCompany.SignIn(company)
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         ' Marked a doctor without his doctor: the users screen's message; as him, «جديد» is open to him, the sheet saved and read back.
         Assert.True(seen.Count = 10 AndAlso seen(0).Contains("الـرجـاء الـتأكـد مـن إخـتـيـار اسم الـطبيـب"), String.Join(" ¦ ", seen))
@@ -360,8 +360,8 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub DoctorsClinicShowsTheMedicalDatabaseReadinessInItsDiagnostics()
-        Dim main = ClinicJobTests.SignedInMain()
-        Dim clinicCard = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+        Dim main = ClinicTests.SignedInMain()
+        Dim clinicCard = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
         Try
             ' The card's menu «تفاصيل جاهزية قاعدة البيانات» → FrmMedicalDiagnostics with the encounters' readiness.
             Dim summary = ""
@@ -371,25 +371,25 @@ Public Class ClinicCardJobTests
             Assert.False(CType(Member(clinicCard, "BtnSchemaDetails"), Control).Visible)
         Finally
             clinicCard.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub SettingsMedicalSetupFindsTheHospitalCompanySetUpAlready()
-        Dim main = ClinicJobTests.SignedInMain()
-        Dim screen = SalesJobTests.Open(Of FrmSetting)(main, "BarSetting")
+        Dim main = ClinicTests.SignedInMain()
+        Dim screen = SalesTests.Open(Of FrmSetting)(main, "BarSetting")
         Try
             ' «الدليل الطبي» on the shared settings of a hospital company: its check runs behind FrmHospitalBootstrapProgress and
             ' finds the full catalogue the company was made with.
             Dim button = CType(Member(screen, "BtnHospitalBootstrap"), DevExpress.XtraEditors.SimpleButton)
             Assert.True(button.Visible AndAlso button.Enabled)
-            Dim shown = ClinicJobTests.Boxes(AddressOf button.PerformClick)
+            Dim shown = ClinicTests.Boxes(AddressOf button.PerformClick)
             Assert.Contains("الإعداد المطلوب مطبق بالفعل.", shown)
             Assert.Contains("إجمالي الدليل الكامل: 36 قسماً و1640 بنداً.", shown)
         Finally
             screen.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -404,7 +404,7 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabDevicesCentreAddsAnAnalyserToTheServicesLabThatItsDeviceListShows()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim device = "Mindray BC-30s " & Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim seen As New List(Of String)
         Try
@@ -433,7 +433,7 @@ Public Class ClinicCardJobTests
                         End Sub))
                 End Sub))
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         ' Added without a name: the screen's line; added: its line, the device listed.
         Assert.Equal({"تعذر إضافة الجهاز: اكتب اسم الجهاز.", device, "", ""}, {seen(0), seen(2), seen(3), seen(4)})
@@ -442,11 +442,11 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabDeviceInboxOfTheLabDepartmentHasNothingWaitingWithoutADevice()
-        Dim main = ClinicJobTests.SignedInMain()
-        Dim worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+        Dim main = ClinicTests.SignedInMain()
+        Dim worklist = SalesTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
         Dim seen As New List(Of String)
         Try
-            ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+            ClinicTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
                   Function(box)
                       If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
                       Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
@@ -464,7 +464,7 @@ Public Class ClinicCardJobTests
                 End Sub))
         Finally
             worklist.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         Assert.True(seen(0).StartsWith("لا شيء"), String.Join(" | ", seen))
         Assert.Equal({"لا شيء ينتظرك من الأجهزة: كل الرسائل وصلت إلى مرضاها.", "0", ""}, seen)
@@ -472,7 +472,7 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabToLabSettingsSavedFromTheLabSetupReadBackWhenOpenedAgain()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim seen As New List(Of String)
         Try
             ' Lab setup (BarHospitalLabDevice) → Advanced → «إعدادات Lab to Lab»: billing on the second price saved (no journal,
@@ -494,7 +494,7 @@ Public Class ClinicCardJobTests
                     Next
                 End Sub))
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         Assert.Equal({"", "", "True 2 لا يُرحَّل أي قيد لحالات Lab to Lab (الوضع الافتراضي).", "", ""}, seen)
     End Sub
@@ -506,7 +506,7 @@ Public Class ClinicCardJobTests
     ''' (not the windows already in use further out).</summary>
     Private Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
         Dim used = False
-        Return ClinicJobTests.Boxes(act, Function(box)
+        Return ClinicTests.Boxes(act, Function(box)
                                              If Busy.Contains(box) Then Return True
                                              If Not TypeOf box Is T OrElse used Then Return False
                                              used = True
@@ -515,7 +515,7 @@ Public Class ClinicCardJobTests
                                                  use(CType(box, T))
                                              Finally
                                                  Busy.Remove(box)
-                                                 ClinicJobTests.Boxes(AddressOf box.Close, Function(other) Busy.Contains(other))
+                                                 ClinicTests.Boxes(AddressOf box.Close, Function(other) Busy.Contains(other))
                                              End Try
                                              Return True
                                          End Function)
@@ -528,7 +528,7 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabSetupSavesTubeTypesReportGroupsAndATwoFieldTemplateThatTheDirectoryShows()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim seen As New List(Of String)
         Try
@@ -579,7 +579,7 @@ Public Class ClinicCardJobTests
             ' A field without a name first: the screen's line; the template saved on the service; the directory shows it.
             Assert.Equal({"اكتب اسم الحقل الجديد أولًا.", "حُفظ التحليل ورُبط بالخدمة. النتائج السابقة لم تتغير.", "Complete blood count | Hemoglobin White cells | EDTA " & tag}, seen)
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -601,13 +601,13 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabWorklistTubesARequestAndAsksBeforeSavingABloodCountOutsideItsRange()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         ' The catalogue's complete blood count, whose adult white-cell range (3.4-9.6) the company is made with, in its lab.
         Dim item = Stored("SELECT TOP(1) m.ItemID FROM dbo.TblHospitalTemplateMap h JOIN dbo.TblLabServiceTemplateMap m ON m.TemplateID=h.TargetID AND ISNULL(m.Del,0)=0 WHERE h.EntityType=N'LabTemplate' AND h.SourceKey=@p0", "lab-r0009-v0-lab")
         Dim lab = CLng(Stored("SELECT EiadaNo FROM dbo.TblItem WHERE ItemID=@p0", CLng(item)))
         ' An adult patient: the ranges are for 18 and over.
         Dim patient As String
-        Dim card = SalesJobTests.Open(Of FrmSick)(main, "BarHospitalSick")
+        Dim card = SalesTests.Open(Of FrmSick)(main, "BarHospitalSick")
         Try
             For Each name In {"name_1", "name_2", "name_3", "name_4"}.Zip({"Yusuf", "Adel", "Omar", "Tajouri"}, Function(n, v) (n, v))
                 Field(card, name.Item1).Text = name.Item2
@@ -622,9 +622,9 @@ Public Class ClinicCardJobTests
             card.Close()
         End Try
         Dim seen As New List(Of String)
-        Dim worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+        Dim worklist = SalesTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
         Try
-            ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+            ClinicTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
                   Function(box)
                       If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
                       Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
@@ -638,12 +638,12 @@ Public Class ClinicCardJobTests
             Dim number As String
             Try
                 Field(bill, "SickNo").Text = patient
-                ClinicJobTests.Key(bill, "SickNo_KeyDown")
+                ClinicTests.Key(bill, "SickNo_KeyDown")
                 CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
                 CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit).EditValue = CLng(item)
-                ClinicJobTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
-                Assert.Equal("", ClinicJobTests.Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
-                                                      Function(box) TypeOf box Is FrmSadad AndAlso ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
+                ClinicTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
+                Assert.Equal("", ClinicTests.Boxes(AddressOf CType(Field(bill, "BtnSave"), Button).PerformClick,
+                                                      Function(box) TypeOf box Is FrmSadad AndAlso ClinicTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
                 number = Field(bill, "FatoraID").Text
             Finally
                 bill.Close()
@@ -667,20 +667,20 @@ Public Class ClinicCardJobTests
             seen.Add(view.GetRowCellDisplayText(view.FocusedRowHandle, "SpecimenStatus"))
             ' The results (BtnResult → FrmLabRequestEditor): white cells 25 asks first (answered No: not saved), then is saved.
             Dim asked = 0
-            seen.Add(ClinicJobTests.Boxes(AddressOf CType(Field(worklist, "BtnResult"), Button).PerformClick,
+            seen.Add(ClinicTests.Boxes(AddressOf CType(Field(worklist, "BtnResult"), Button).PerformClick,
                 Function(box)
                     If Not TypeOf box Is FrmLabRequestEditor OrElse Busy.Contains(box) Then Return Busy.Contains(box)
                     Busy.Add(box)
                     Dim lines = CType(CType(Member(box, "GroupedView"), DevExpress.XtraGrid.Views.Grid.GridView).DataSource, DataTable)
                     lines.Select("FieldKey='WBC'").Single()("ValueText") = "25"
                     For Each answer In {"No", "Yes"}
-                        seen.Add(ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnSave"), Button).PerformClick,
+                        seen.Add(ClinicTests.Boxes(AddressOf CType(Field(box, "BtnSave"), Button).PerformClick,
                             Function(question)
                                 If Busy.Contains(question) Then Return True
-                                Dim reply = ClinicJobTests.All(question).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = answer)
+                                Dim reply = ClinicTests.All(question).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = answer)
                                 If reply Is Nothing OrElse asked > 1 Then Return False
                                 asked += 1
-                                seen.Add(String.Join(" ", question.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) CStr(f.GetValue(question))).Concat(ClinicJobTests.All(question).Select(Function(c) c.Text)).Where(Function(t) t <> "")))
+                                seen.Add(String.Join(" ", question.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) CStr(f.GetValue(question))).Concat(ClinicTests.All(question).Select(Function(c) c.Text)).Where(Function(t) t <> "")))
                                 reply.PerformClick()
                                 Return True
                             End Function) & " " & Field(box, "StatusLabel").Text)
@@ -688,14 +688,14 @@ Public Class ClinicCardJobTests
                     Dim wbc = CType(CType(Member(box, "GroupedView"), DevExpress.XtraGrid.Views.Grid.GridView).DataSource, DataTable).Select("FieldKey='WBC'").Single()
                     seen.Add(wbc("ValueText") & " (" & wbc("ExpectedText") & ")")
                     Busy.Remove(box)
-                    ClinicJobTests.Boxes(AddressOf box.Close)
+                    ClinicTests.Boxes(AddressOf box.Close)
                     Return True
                 End Function))
             focus()
             seen.Add(view.GetRowCellDisplayText(view.FocusedRowHandle, "Status") & " ¦ " & Field(worklist, "StatusLabel").Text)
         Finally
             worklist.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         ' The tube registered and shown on the worklist; 25 asked about twice (No: not saved; Yes: saved), read back with
         ' its range; the request's results complete, waiting for approval.
@@ -708,23 +708,23 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabToLabRegistersACaseFromTheSendingLabThatItsCasesList()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim source = "Al Shifa Lab " & tag, patient = "Huda Karim " & tag
         Dim seen As New List(Of String)
         ' The sending lab: a supplier account saved on the supplier card (behind the «الحسابات» licence too).
-        SalesJobTests.Licence(Function(licence) If(licence = "إدارة المستشفيات" OrElse licence = "الحسابات", True, CType(Nothing, Boolean?)))
+        SalesTests.Licence(Function(licence) If(licence = "إدارة المستشفيات" OrElse licence = "الحسابات", True, CType(Nothing, Boolean?)))
         Dim worklist As FrmLabWorklist = Nothing
         Try
-            Dim card = SalesJobTests.AccountCard(main, "BarSupplier")
+            Dim card = SalesTests.AccountCard(main, "BarSupplier")
             Try
                 Field(card, "TreeName").Text = source
-                SalesJobTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                SalesTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
             Finally
                 card.Close()
             End Try
-            worklist = SalesJobTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
-            ClinicJobTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
+            worklist = SalesTests.Open(Of FrmLabWorklist)(main, "BarHospitalLabResult")
+            ClinicTests.Boxes(Sub() worklist.GetType().GetMethod("DepartmentKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(worklist, {Nothing, New KeyEventArgs(Keys.Enter)}),
                   Function(box)
                       If Not TypeOf box Is FrmMedicalDepartmentSearch Then Return False
                       Dim tree = CType(Member(box, "DepartmentTree"), DevExpress.XtraTreeList.TreeList)
@@ -738,7 +738,7 @@ Public Class ClinicCardJobTests
                 Sub(external)
                     Dim status = Field(external, "StatusLabel")
                     seen.Add(Click(external, "BtnSaveNew") & status.Text)
-                    GetType(ClinicJobTests).GetMethod("Picked", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {CType(Sub() external.GetType().GetMethod("PickSupplier", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(external, Nothing), Action), source})
+                    GetType(ClinicTests).GetMethod("Picked", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {CType(Sub() external.GetType().GetMethod("PickSupplier", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(external, Nothing), Action), source})
                     Field(external, "CaseEditor").Text = patient
                     Dim quick = CType(Member(external, "QuickLookup"), DevExpress.XtraEditors.LookUpEdit)
                     quick.EditValue = CType(quick.Properties.DataSource, DataTable).Rows(0)("ItemID")
@@ -753,7 +753,7 @@ Public Class ClinicCardJobTests
                 End Sub))
         Finally
             worklist?.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         ' No source: the screen's line; the case saved with its number and listed with its source and «0 من 1» analyses done.
         Assert.True(seen.Count = 5 AndAlso seen(1).EndsWith(" - " & source) AndAlso
@@ -764,7 +764,7 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabLabelSettingsSavedFromTheLabSetupReadBackWhenOpenedAgain()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim printer = "Zebra GK420t Lab " & Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim seen As New List(Of String)
         Try
@@ -797,7 +797,7 @@ Public Class ClinicCardJobTests
                 End Sub))
             seen.Add(Stored("SELECT ISNULL(LabLabelPrinter,N'-') + N' ' + CONVERT(nvarchar(5), ISNULL(LabLabelsAtReception,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0"))
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         Assert.True(seen.Count = 11 AndAlso seen(0).Contains("اسم الطابعة أطول من 100 حرف."), String.Join(" | ", seen))
         Assert.Equal({"", "الطابعة غير مثبتة على هذا الجهاز: تُعرض الملصقات في معاينة هنا.", "", "", printer & " True", "", "", "", "", "- 0"}, seen.Skip(1))
@@ -805,7 +805,7 @@ Public Class ClinicCardJobTests
 
     <Fact>
     Public Sub LabReferenceReviewShowsTheCalciumRangeTheCompanyIsMadeWithAndKeepsIt()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         ' Calcium, total: a catalogue analysis whose reviewed ranges (mg/dL and mmol/L) the company is made with.
         Dim item = Stored("SELECT TOP(1) m.ItemID FROM dbo.TblHospitalTemplateMap h JOIN dbo.TblLabServiceTemplateMap m ON m.TemplateID=h.TargetID AND ISNULL(m.Del,0)=0 WHERE h.EntityType=N'LabTemplate' AND h.SourceKey=@p0", "lab-r0031-v0-lab")
         Dim seen As New List(Of String)
@@ -826,10 +826,10 @@ Public Class ClinicCardJobTests
                             seen.Add(String.Join(", ", rows.Rows.Cast(Of DataRow)().Select(Function(r) r("FieldLabel") & ": " & r("Status"))))
                         End Sub))
                     ' Read back: Advanced → the field's reference lists the ranges it holds.
-                    seen.Add(ClinicJobTests.Boxes(AddressOf CType(Member(map, "MenuReference"), ToolStripMenuItem).PerformClick, Function(box) Busy.Contains(box)))
+                    seen.Add(ClinicTests.Boxes(AddressOf CType(Member(map, "MenuReference"), ToolStripMenuItem).PerformClick, Function(box) Busy.Contains(box)))
                 End Sub))
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
         ' None ready for review (the range is there); approving nothing, then the field with its range, refused with the
         ' screen's messages; the field lists both ranges.

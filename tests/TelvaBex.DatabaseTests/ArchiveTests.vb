@@ -2,10 +2,10 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' The archive, branch and support jobs as a signed-in user runs them, on a company made from the template on the SQL
+' The archive, branch and support tasks as a signed-in user runs them, on a company made from the template on the SQL
 ' Server stand-in. The licence check (which refuses here) stays in the program; a test begins behind it with the
 ' licence's answer for its own module, reset after.
-Public Class ArchiveJobTests
+Public Class ArchiveTests
     Private Shared Sub Licence(answer As Func(Of String, Boolean?))
         GetType(FrmMain).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
     End Sub
@@ -402,10 +402,10 @@ Public Class ArchiveJobTests
             Dim names = Function() tree.GetNodeList().Where(Function(n) n.ParentNode IsNot Nothing AndAlso CStr(n.GetValue(0)) <> "تحميل…").Select(Function(n) CStr(n.GetValue(0))).ToList()
             ' A folder name longer than 255 letters is refused with the store's message; two folders are made.
             Dim newFolder = CType(Member(centre, "NewFolder"), Button)
-            SalesJobTests.Boxes(AddressOf newFolder.PerformClick, Function() status.Text <> "", typed:=New String("x"c, 256))
+            SalesTests.Boxes(AddressOf newFolder.PerformClick, Function() status.Text <> "", typed:=New String("x"c, 256))
             Assert.Equal("أدخل اسم مجلد لا يتجاوز 255 حرفًا.", status.Text)
             For Each name In {"Contracts 2026", "Scanned letters"}
-                SalesJobTests.Boxes(AddressOf newFolder.PerformClick, Function() names().Contains(name), typed:=name)
+                SalesTests.Boxes(AddressOf newFolder.PerformClick, Function() names().Contains(name), typed:=name)
             Next
             Assert.Equal({"Contracts 2026", "Scanned letters"}, names().Where(Function(n) n.StartsWith("Contracts") OrElse n.StartsWith("Scanned")))
             ' Its access: renamed, and Delete and Export taken from the creator's group, which has every right on a new folder
@@ -615,22 +615,22 @@ Public Class ArchiveJobTests
         ' Two cost centres (BarTreeCost) and, before the company works in branches, a journal entry whose expense line
         ' carries each.
         Dim mark = Guid.NewGuid().ToString("N").Substring(0, 6), centres = {"Workshop " & mark, "Showroom " & mark}
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "مراكز التكلفة"}, Sub()
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "مراكز التكلفة"}, Sub()
             For Each centre In centres
-                Dim costCard = LedgerJobTests.Open(Of FrmTreeCost)("BarTreeCost")
-                LedgerJobTests.Type(costCard.Controls.Find("TreeCostName", True).Single(), centre)
-                Assert.Equal("", LedgerJobTests.Boxes(AddressOf CType(costCard.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick))
-                LedgerJobTests.Boxes(AddressOf costCard.Close)
-                Dim journal = LedgerJobTests.Open(Of FrmQaidMaly)("BarQaidMaly")
+                Dim costCard = LedgerTests.Open(Of FrmTreeCost)("BarTreeCost")
+                LedgerTests.Type(costCard.Controls.Find("TreeCostName", True).Single(), centre)
+                Assert.Equal("", LedgerTests.Boxes(AddressOf CType(costCard.Controls.Find("BtnSave", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick))
+                LedgerTests.Boxes(AddressOf costCard.Close)
+                Dim journal = LedgerTests.Open(Of FrmQaidMaly)("BarQaidMaly")
                 journal.Controls.Find("QaidNote", True).Single().Text = "Supplies for " & centre
-                AccountsJobTests.TypeLine(journal, "3112", "Currma", 90D)
+                AccountsTests.TypeLine(journal, "3112", "Currma", 90D)
                 Dim lines = CType(Member(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                 lines.FocusedRowHandle = 0
                 lines.FocusedColumn = lines.Columns("TreeCostName")
-                Assert.Equal("", LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(CType(Member(journal, "GridControl1"), Control), Keys.Down), centre))
-                AccountsJobTests.TypeLine(journal, "1111", "Currda", 90D)
-                LedgerJobTests.Click(journal, "BtnQaidDon")
-                LedgerJobTests.Boxes(AddressOf journal.Close)
+                Assert.Equal("", LedgerTests.Boxes(Sub() LedgerTests.Press(CType(Member(journal, "GridControl1"), Control), Keys.Down), centre))
+                AccountsTests.TypeLine(journal, "1111", "Currda", 90D)
+                LedgerTests.Click(journal, "BtnQaidDon")
+                LedgerTests.Boxes(AddressOf journal.Close)
             Next
         End Sub)
         OnBranches(Sub(main)
@@ -734,7 +734,7 @@ Public Class ArchiveJobTests
         Try
             Dim centre = OpenCentre(main)
             Dim tree = CType(Member(centre, "NavigationTree"), DevExpress.XtraTreeList.TreeList)
-            SalesJobTests.Boxes(AddressOf CType(Member(centre, "NewFolder"), Button).PerformClick, Function() tree.GetNodeList().Any(Function(n) CStr(n.GetValue(0)) = "Meeting notes"), typed:="Meeting notes")
+            SalesTests.Boxes(AddressOf CType(Member(centre, "NewFolder"), Button).PerformClick, Function() tree.GetNodeList().Any(Function(n) CStr(n.GetValue(0)) = "Meeting notes"), typed:="Meeting notes")
             ' On a folder the user may add to, the recorder is offered; it opens on the folder, and with no microphone
             ' here (no Windows audio devices) it says so and offers no recording.
             Dim record = CType(Member(centre, "RecordAudio"), Control)
@@ -759,10 +759,10 @@ Public Class ArchiveJobTests
 
     ''' <summary>A journal entry typed in on the journal screen (BarQaidMaly): a note and two lines, each saved as its account is picked.</summary>
     Private Shared Function SavedJournal(main As FrmMain, note As String) As FrmQaidMaly
-        Dim journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+        Dim journal = SalesTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
         Field(Of Control)(journal, "QaidNote").Text = note
-        Assert.Equal("", AccountsJobTests.TypeLine(journal, "3112", "Currma", 120D))
-        Assert.Equal("", AccountsJobTests.TypeLine(journal, "1111", "Currda", 120D))
+        Assert.Equal("", AccountsTests.TypeLine(journal, "3112", "Currma", 120D))
+        Assert.Equal("", AccountsTests.TypeLine(journal, "1111", "Currda", 120D))
         Return journal
     End Function
 
@@ -773,11 +773,11 @@ Public Class ArchiveJobTests
         Dim main As New FrmMain()
         Try
             Noting(main, AddressOf main.Show)
-            Dim journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+            Dim journal = SalesTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
             ' An entry not saved yet has no history: its button is off.
             Dim history = Field(Of DevExpress.XtraEditors.SimpleButton)(journal, VelratoDocumentHistory.ButtonName)
             Assert.False(history.Enabled)
-            SalesJobTests.Boxes(AddressOf journal.Close)
+            SalesTests.Boxes(AddressOf journal.Close)
             journal = SavedJournal(main, "Office rent history")
             history = Field(Of DevExpress.XtraEditors.SimpleButton)(journal, VelratoDocumentHistory.ButtonName)
             Assert.True(history.Enabled)
@@ -803,7 +803,7 @@ Public Class ArchiveJobTests
             Assert.Contains(events, Function(e) e.EndsWith(": إنشاء قيد"))
             Assert.Equal(2, events.Where(Function(e) e.EndsWith(": إضافة بند قيد")).Count())
         Finally
-            For Each f In Application.OpenForms.OfType(Of FrmQaidMaly)().ToList() : SalesJobTests.Boxes(AddressOf f.Close) : Next
+            For Each f In Application.OpenForms.OfType(Of FrmQaidMaly)().ToList() : SalesTests.Boxes(AddressOf f.Close) : Next
             main.Dispose()
             Licence(Nothing)
         End Try
@@ -825,15 +825,15 @@ Public Class ArchiveJobTests
             Assert.True(editor.HasPendingCommit)
             WaitFor(Function() Not editor.HasPendingCommit, 10)
             Assert.Equal(SilaDocumentClassificationLevel.Confidential, editor.CommittedLevel)
-            SalesJobTests.Boxes(AddressOf journal.Close)
+            SalesTests.Boxes(AddressOf journal.Close)
             ' Opened again by its number, the entry shows the level saved.
-            journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+            journal = SalesTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
             Field(Of Control)(journal, "QaidID").Text = id
-            SalesJobTests.Boxes(Sub() journal.GetType().GetMethod("QaidID_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(journal, {Nothing, Nothing, False}))
+            SalesTests.Boxes(Sub() journal.GetType().GetMethod("QaidID_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(journal, {Nothing, Nothing, False}))
             Assert.Equal("Board fees secrecy", Field(Of Control)(journal, "QaidNote").Text)
             Assert.Equal(SilaDocumentClassificationLevel.Confidential, Field(Of VelratoDocumentClassificationEditor)(journal, "ClassificationEditor").Level)
         Finally
-            For Each f In Application.OpenForms.OfType(Of FrmQaidMaly)().ToList() : SalesJobTests.Boxes(AddressOf f.Close) : Next
+            For Each f In Application.OpenForms.OfType(Of FrmQaidMaly)().ToList() : SalesTests.Boxes(AddressOf f.Close) : Next
             main.Dispose()
             Licence(Nothing)
         End Try
@@ -852,7 +852,7 @@ Public Class ArchiveJobTests
             ' Adding with no folder or file picked: the centre's message.
             Dim refused = Windows(Sub() Press(Member(centre, "AddFiles")))
             Assert.True(refused.Any(Function(b) b.Contains("حدد مجلدًا عامًا من القائمة")), String.Join(" | ", refused) & " / " & status.Text)
-            SalesJobTests.Boxes(AddressOf CType(Member(centre, "NewFolder"), Button).PerformClick, Function() tree.GetNodeList().Any(Function(n) CStr(n.GetValue(0)) = "Imported papers"), typed:="Imported papers")
+            SalesTests.Boxes(AddressOf CType(Member(centre, "NewFolder"), Button).PerformClick, Function() tree.GetNodeList().Any(Function(n) CStr(n.GetValue(0)) = "Imported papers"), typed:="Imported papers")
             Windows(Sub()
                         tree.FocusedNode = tree.GetNodeList().First(Function(n) CStr(n.GetValue(0)) = "Imported papers")
                         WaitFor(Function() CLng(Member(Member(centre, "currentFilter"), "FolderID")) > 0)

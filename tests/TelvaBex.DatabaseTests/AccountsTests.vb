@@ -2,10 +2,10 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' Accounts jobs on a company made from the template, its admin signed in (SignedInCompany), on the SQL Server
+' Accounts tests on a company made from the template, its admin signed in (SignedInCompany), on the SQL Server
 ' stand-in. The licence check refuses here (no activation), so the tests begin behind it: the licence's answer
 ' for the modules these screens name (their Tag) is what an activated licence gives.
-Public Class AccountsJobTests
+Public Class AccountsTests
 
     Private Shared Sub Behind(licensed As String(), act As Action)
         Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
@@ -633,7 +633,7 @@ Public Class AccountsJobTests
                                                              Assert.Equal("28", Field(screen, "TreeID_Masrof").Text)
                                                              Assert.Equal("12", Field(screen, "TreeID_Mandob").Text)
                                                              Assert.Equal(28D, CDec(SignedInCompany.Session("TreeDr")("TreeID_Masrof")))
-                                                             ' Put back for the other jobs.
+                                                             ' Put back for the other tests.
                                                              Pick(screen, "Masrof", "311")
                                                              Pick(screen, "Mandob", "117")
                                                              Assert.Equal("", Boxes(AddressOf CType(Field(screen, "BtnSave"), Button).PerformClick))
@@ -692,7 +692,7 @@ Public Class AccountsJobTests
             Field(box, "TreeName").Text = name
             ' Where other tests have posted on the root itself (the fixed asset tests post on other debtors), the card first asks
             ' to move those postings to the new account: yes.
-            Dim said = LedgerJobTests.Boxes(AddressOf CType(Field(box, "SaveAccount"), Button).PerformClick)
+            Dim said = LedgerTests.Boxes(AddressOf CType(Field(box, "SaveAccount"), Button).PerformClick)
             Assert.True(said = "" OrElse said.Contains("الحساب الرئيسي لديه حركة") AndAlso Not said.Contains(" | "), said)
             Return Field(box, "TreeNum").Text
         Finally
@@ -922,8 +922,8 @@ Public Class AccountsJobTests
             Using main As New FrmMain()
                 Noting(main, AddressOf main.Show)
                 ' Two copiers bought in at 900 on an approved purchase invoice.
-                StoresJobTests.SaveItem(main, "Copier XR-20", "900", "6221000000614")
-                SalesJobTests.Approved(main, "BarFatoraShra", {"6221000000614", "2", "900"})
+                StoresTests.SaveItem(main, "Copier XR-20", "900", "6221000000614")
+                SalesTests.Approved(main, "BarFatoraShra", {"6221000000614", "2", "900"})
                 ClosingBoxes(AddressOf Ribbon(main, "BarFixedAssetInventoryTransfer").PerformClick)
                 Dim screen = Application.OpenForms.OfType(Of FrmFixedAssetInventoryTransfer)().Single(), qaid As String
                 Dim T = Function(name As String) screen.Controls.Find(name, True).Single()
@@ -931,9 +931,9 @@ Public Class AccountsJobTests
                     ' The copier picked in the item search, the store in its list, the asset, stock and depreciation accounts in
                     ' the account search (other debtors stands for the asset account, as the chart has no fixed assets account;
                     ' provisions and bank charges for the depreciation ones, as in the depreciation test).
-                    SalesJobTests.Boxes(Sub() Press(T("ItemName"), Keys.Down), Function() T("ItemName").Text <> "", pick:=Function(box) StoresJobTests.Pick(box, "Copier XR-20"))
+                    SalesTests.Boxes(Sub() Press(T("ItemName"), Keys.Down), Function() T("ItemName").Text <> "", pick:=Function(box) StoresTests.Pick(box, "Copier XR-20"))
                     Assert.Equal("Copier XR-20", T("ItemName").Text)
-                    LedgerJobTests.Boxes(Sub() Press(T("StoreName"), Keys.Down), "1")
+                    LedgerTests.Boxes(Sub() Press(T("StoreName"), Keys.Down), "1")
                     Boxes(Sub() Press(T("AssetTreeName"), Keys.Down), "116")
                     Boxes(Sub() Press(T("InventoryTreeName"), Keys.Down), "1142")
                     Boxes(Sub() Press(T("AccumDepTreeName"), Keys.Down), "214")
@@ -972,13 +972,13 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub FixedAssetsDashboardCountsANewAssetAfterItsRefresh()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
-            LedgerJobTests.InModule("OpenWorkspaceFixedAssetsDashboard", Sub(workspace, board)
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
+            LedgerTests.InModule("OpenWorkspaceFixedAssetsDashboard", Sub(workspace, board)
                 ' Its assets and their capitalized cost, after its own refresh button (until they show what is expected).
                 Dim Indicators = Function() {"pnlMetric1", "pnlMetric3"}.Select(Function(metric) Decimal.Parse(CType(Member(Member(board, metric), "lblValue"), Control).Text, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)).ToArray()
                 Dim Refreshed = Function(expected As Decimal()) As Decimal()
                                     Dim giveUp = Now.AddSeconds(5)
-                                    LedgerJobTests.Boxes(Sub()
+                                    LedgerTests.Boxes(Sub()
                                                              CType(Member(Member(board, "workspaceFilterBar"), "btnRefresh"), DevExpress.XtraEditors.SimpleButton).PerformClick()
                                                              Do
                                                                  Application.DoEvents() : Threading.Thread.Sleep(20)
@@ -989,7 +989,7 @@ Public Class AccountsJobTests
                 Dim before = Refreshed(Nothing)
                 ' A generator of 7,500 over 60 months bought today, saved on the asset card with its depreciation accounts as
                 ' the depreciation test gives them: one asset more and 7,500 more cost.
-                Dim card = LedgerJobTests.Open(Of FrmFixedAssetCard)("BarFixedAssetCard")
+                Dim card = LedgerTests.Open(Of FrmFixedAssetCard)("BarFixedAssetCard")
                 Dim T = Function(name As String) card.Controls.Find(name, True).Single()
                 Try
                     T("AssetName").Text = "Standby generator"
@@ -1016,28 +1016,28 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub ReceiptsAndForeignCurrencyDashboardsShowApprovedVouchersAfterTheirRefresh()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"تعدد العملات", "المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+        LedgerTests.Behind({"تعدد العملات", "المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
             ' A Swiss franc at 3.9, saved on the exchange-rate screen.
-            Dim rates = LedgerJobTests.Open(Of FrmCurrencySarf)("BarCurrencySarf")
+            Dim rates = LedgerTests.Open(Of FrmCurrencySarf)("BarCurrencySarf")
             Try
                 rates.Controls.Find("CurrName", True).Single().Text = "Swiss franc"
                 rates.Controls.Find("CurrSarf", True).Single().Text = "3.9"
-                Assert.Equal("", LedgerJobTests.Click(rates, "BtnSave"))
+                Assert.Equal("", LedgerTests.Click(rates, "BtnSave"))
             Finally
-                LedgerJobTests.Boxes(AddressOf rates.Close)
+                LedgerTests.Boxes(AddressOf rates.Close)
             End Try
             ' The collections, payments and settlements modules, each opened from its home tile: a receipt of 263 for scrap into
             ' the main cash box, a payment of 74 for advertising from it, a settlement of 58 drawn from the bank into it (the
             ' voucher test's typing; approving before the amount is refused).
             For Each kind In {({"Collections", "BarEsalQabd", "1111", "4211", "263", "Pallets sold"}), ({"Payments", "BarEsalSarf", "3122", "1111", "74", "Posters printed"}), ({"Settlements", "BarEsalTahweel", "1111", "1122", "58", "Change drawn from the bank"})}
-                LedgerJobTests.InModule("workspaceHome_ModuleDefinitionRequested", Sub(workspace, board)
+                LedgerTests.InModule("workspaceHome_ModuleDefinitionRequested", Sub(workspace, board)
                     ' Its approved value and approved vouchers, after its own refresh button (until they show what is expected and its
                     ' movement list, loaded after them, the voucher).
                     Dim Indicators = Function() {"pnlMetric1", "pnlMetric2"}.Select(Function(metric) Decimal.Parse(CType(Member(Member(board, metric), "lblValue"), Control).Text, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)).ToArray()
                     Dim movements = CType(Member(board, "gvMovement"), DevExpress.XtraGrid.Views.Grid.GridView), document = ""
                     Dim Refreshed = Function(expected As Decimal()) As Decimal()
                                         Dim giveUp = Now.AddSeconds(5)
-                                        LedgerJobTests.Boxes(Sub()
+                                        LedgerTests.Boxes(Sub()
                                                                  CType(Member(Member(board, "workspaceFilterBar"), "btnRefresh"), DevExpress.XtraEditors.SimpleButton).PerformClick()
                                                                  Do
                                                                      Application.DoEvents() : Threading.Thread.Sleep(20)
@@ -1047,29 +1047,29 @@ Public Class AccountsJobTests
                                     End Function
                     Dim before = Refreshed(Nothing), amount = CDec(kind(4))
                     ' Approved: its amount more approved value and one voucher more, listed with its amount.
-                    document = Voucher(LedgerJobTests._main, kind(1), kind(2), kind(3), kind(4), kind(5))
+                    document = Voucher(LedgerTests._main, kind(1), kind(2), kind(3), kind(4), kind(5))
                     Assert.Equal({before(0) + amount, before(1) + 1D}, Refreshed({before(0) + amount, before(1) + 1D}))
                     Assert.Equal(amount, CDec(movements.GetRowCellValue(Rows(movements, "DocumentNo", document).Single(), "Amount")))
                 End Sub, kind(0))
             Next
             ' 50 francs bought into the main cash box from the bank (the foreign-currency test's typing): the foreign-currency
             ' module, refreshed, lists the purchase with its 50 francs and their 195.
-            Dim bought = LedgerJobTests.Open(Of FrmCurrencyEsal)("BarCurrencyEsalShra"), number = ""
+            Dim bought = LedgerTests.Open(Of FrmCurrencyEsal)("BarCurrencyEsalShra"), number = ""
             Dim F = Function(name As String) bought.Controls.Find(name, True).Single()
             Try
-                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(F("TreeName_ma"), Keys.Down), "1111")
-                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(F("TreeName_da"), Keys.Down), "1122")
-                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(F("CurrName_ma"), Keys.Enter), "Swiss franc")
-                LedgerJobTests.Type(F("CurrEsalAlQema_ma"), "50")
-                LedgerJobTests.Type(F("EsalNote"), "Francs bought")
-                Assert.Equal("", LedgerJobTests.Click(bought, "ReceiptPostingAction"))
+                LedgerTests.Boxes(Sub() LedgerTests.Press(F("TreeName_ma"), Keys.Down), "1111")
+                LedgerTests.Boxes(Sub() LedgerTests.Press(F("TreeName_da"), Keys.Down), "1122")
+                LedgerTests.Boxes(Sub() LedgerTests.Press(F("CurrName_ma"), Keys.Enter), "Swiss franc")
+                LedgerTests.Type(F("CurrEsalAlQema_ma"), "50")
+                LedgerTests.Type(F("EsalNote"), "Francs bought")
+                Assert.Equal("", LedgerTests.Click(bought, "ReceiptPostingAction"))
                 number = F("DocumentNo").Text
             Finally
-                LedgerJobTests.Boxes(AddressOf bought.Close)
+                LedgerTests.Boxes(AddressOf bought.Close)
             End Try
-            LedgerJobTests.InModule("OpenWorkspaceForeignCurrencyDashboard", Sub(workspace, board)
+            LedgerTests.InModule("OpenWorkspaceForeignCurrencyDashboard", Sub(workspace, board)
                 Dim list = CType(Member(board, "gvDetails"), DevExpress.XtraGrid.Views.Grid.GridView), giveUp = Now.AddSeconds(5)
-                LedgerJobTests.Boxes(Sub()
+                LedgerTests.Boxes(Sub()
                                          CType(Member(Member(board, "workspaceFilterBar"), "btnRefresh"), DevExpress.XtraEditors.SimpleButton).PerformClick()
                                          Do
                                              Application.DoEvents() : Threading.Thread.Sleep(20)
@@ -1097,14 +1097,14 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub TrialBalanceAccountDetailsListAPostedEntrysLine()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
             ' Window cleaning of 45 paid from the main cash box, typed in and posted, shows in the account's details by its number.
-            Dim number = LedgerJobTests.Posted("Shop windows cleaned", "3122", "1111", 45D)
-            Dim balance = LedgerJobTests.Open(Of FrmMezanAlmoraja)("BarMezanAlmoraja")
+            Dim number = LedgerTests.Posted("Shop windows cleaned", "3122", "1111", 45D)
+            Dim balance = LedgerTests.Open(Of FrmMezanAlmoraja)("BarMezanAlmoraja")
             Try
-                Dim accounts = LedgerJobTests.Shown(balance, "BtnSearch", "GridView1")
+                Dim accounts = LedgerTests.Shown(balance, "BtnSearch", "GridView1")
                 For Each reconciled In {"الحركة مطابقة لنتيجة الحساب المحمّلة", "تغيرت البيانات؛ يجب تحديث الميزان"}
-                    accounts.FocusedRowHandle = LedgerJobTests.Rows(accounts, "TreeNum", "3122").Single()
+                    accounts.FocusedRowHandle = LedgerTests.Rows(accounts, "TreeNum", "3122").Single()
                     Dim said = "", debit = 0D
                     Read(balance, "BtnDetails", "FrmTrialBalanceAccountDetails", Sub(box)
                                                                                      said = box.Controls.Find("LblReconciliation", True).Single().Text
@@ -1114,10 +1114,10 @@ Public Class AccountsJobTests
                     Assert.Equal(reconciled, said)
                     Assert.Equal(45D, debit)
                     ' Another entry posted while the balance is open: the details then say it is out of date (the screen's own check).
-                    If reconciled.StartsWith("الحركة") Then LedgerJobTests.Posted("Shop windows cleaned again", "3122", "1111", 15D)
+                    If reconciled.StartsWith("الحركة") Then LedgerTests.Posted("Shop windows cleaned again", "3122", "1111", 15D)
                 Next
             Finally
-                LedgerJobTests.Boxes(AddressOf balance.Close)
+                LedgerTests.Boxes(AddressOf balance.Close)
             End Try
         End Sub)
     End Sub
@@ -1125,14 +1125,14 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub JournalSearchFindsAPostedEntryAndItsLineOptionsShowItReadOnly()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
-            Dim number = LedgerJobTests.Posted("Courier for the bank papers", "3122", "1111", 35D)
-            Dim journal = LedgerJobTests.Open(Of FrmQaidMaly)("BarQaidMaly")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim number = LedgerTests.Posted("Courier for the bank papers", "3122", "1111", 35D)
+            Dim journal = LedgerTests.Open(Of FrmQaidMaly)("BarQaidMaly")
             Dim T = Function(name As String) journal.Controls.Find(name, True).Single()
             Try
                 ' An entry number that is not in the book: the screen's message.
                 T("QaidMalyID").Text = "987654"
-                Assert.Contains("تعذر العثور على القيد المطلوب", LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(T("QaidMalyID"), Keys.Enter)))
+                Assert.Contains("تعذر العثور على القيد المطلوب", LedgerTests.Boxes(Sub() LedgerTests.Press(T("QaidMalyID"), Keys.Enter)))
                 ' The search lists today's entries; the posted one picked by its number loads with its note and lines.
                 Dialog(AddressOf CType(T("BtnSearchQaid"), Button).PerformClick, "FrmSearchQaid", Sub(box)
                     Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), giveUp = Now.AddSeconds(30)
@@ -1153,7 +1153,7 @@ Public Class AccountsJobTests
                        End Sub, "FrmQaidLineOptions", Sub(box) status = box.Controls.Find("StatusLabel", True).Single().Text)
                 Assert.Equal("القيد غير قابل للتعديل؛ الخيارات للعرض فقط.", status)
             Finally
-                LedgerJobTests.Boxes(AddressOf journal.Close)
+                LedgerTests.Boxes(AddressOf journal.Close)
             End Try
         End Sub)
     End Sub
@@ -1161,19 +1161,19 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub JournalAccountSearchShowsAPostedAccountsBalance()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
             ' The account search as the journal opens it (Enter on a line's account cell), searched for the main cash box:
             ' the figure its balance column shows for it once read.
             Dim Searched = Function() As String
-                               Dim journal = LedgerJobTests.Open(Of FrmQaidMaly)("BarQaidMaly"), shown = ""
+                               Dim journal = LedgerTests.Open(Of FrmQaidMaly)("BarQaidMaly"), shown = ""
                                Dim lines = CType(Prop(journal, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                                Try
                                    lines.FocusedRowHandle = lines.RowCount - 1
                                    lines.FocusedColumn = lines.Columns("TreeName")
-                                   Dialog(Sub() LedgerJobTests.Press(CType(Prop(journal, "GridControl1"), Control), Keys.Enter), "FrmSearchTree", Sub(box)
+                                   Dialog(Sub() LedgerTests.Press(CType(Prop(journal, "GridControl1"), Control), Keys.Enter), "FrmSearchTree", Sub(box)
                                        Dim list = CType(Prop(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), search = box.Controls.Find("TxtSearch", True).Single(), giveUp = Now.AddSeconds(30)
                                        search.Text = "1111"
-                                       LedgerJobTests.Press(search, Keys.Enter)
+                                       LedgerTests.Press(search, Keys.Enter)
                                        Do
                                            Application.DoEvents() : Threading.Thread.Sleep(20)
                                            Dim row = Rows(list, "TreeNum", "1111")
@@ -1181,14 +1181,14 @@ Public Class AccountsJobTests
                                        Loop While {"", "…", "غير متاح"}.Contains(shown) AndAlso Now < giveUp
                                    End Sub)
                                Finally
-                                   LedgerJobTests.Boxes(AddressOf journal.Close)
+                                   LedgerTests.Boxes(AddressOf journal.Close)
                                End Try
                                Return shown
                            End Function
             Dim before = Searched()
             Assert.NotEqual("غير متاح", before)
             ' 50 drawn from the bank into the main cash box, posted: the search shows 50 more.
-            LedgerJobTests.Posted("Cash drawn from the bank", "1111", "1121", 50D)
+            LedgerTests.Posted("Cash drawn from the bank", "1111", "1121", 50D)
             Dim Figure = Function(text As String) Decimal.Parse(text.Split(" "c)(0), Globalization.NumberStyles.Number, Globalization.CultureInfo.CurrentCulture)
             Assert.Equal(Figure(before) + 50D, Figure(Searched()))
         End Sub)
@@ -1197,8 +1197,8 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub FinancialStatementsIssueIsPreparedOnceTheNotesAreFilled()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
-            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim screen = LedgerTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
             Dim F = Function(form As Form, name As String) form.Controls.Find(name, True).Single()
             Dim S = Function(form As Form, name As String) CType(Member(form, name), Control)
             ' The setup (its button) on its notes page: the text of each note the draft names incomplete written and marked complete, or
@@ -1225,15 +1225,15 @@ Public Class AccountsJobTests
             Dim issue = CType(F(screen, "IssueLookup"), DevExpress.XtraEditors.LookUpEdit)
             Try
                 ' The draft shown: its remarks name the notes not yet complete.
-                SalesJobTests.Click(screen, "BtnShow", Function() CType(Prop(screen, "ViewPosition"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount > 0)
+                SalesTests.Click(screen, "BtnShow", Function() CType(Prop(screen, "ViewPosition"), DevExpress.XtraGrid.Views.Grid.GridView).RowCount > 0)
                 Dim remarks = CType(Prop(screen, "ViewDiagnostics"), DevExpress.XtraGrid.Views.Grid.GridView)
                 incomplete.AddRange(Rows(remarks, "DiagnosticCode", "NOTES_INCOMPLETE").Select(Function(r) Text.RegularExpressions.Regex.Match(CStr(remarks.GetRowCellValue(r, "Message")), "\d+").Value))
                 Assert.NotEmpty(incomplete)
                 Assert.Contains("أدخل سبب عدم انطباق الإيضاح.", Notes(True))
                 ' With every note filled (the periods reloaded after the setup), the issue saves with no note left incomplete and the screen
                 ' shows it as the selected version.
-                SalesJobTests.Boxes(Sub() Application.DoEvents(), Function() CType(F(screen, "BtnPrepare"), Button).Enabled)
-                Dim said = LedgerJobTests.Boxes(Sub()
+                SalesTests.Boxes(Sub() Application.DoEvents(), Function() CType(F(screen, "BtnPrepare"), Button).Enabled)
+                Dim said = LedgerTests.Boxes(Sub()
                                                     CType(F(screen, "BtnPrepare"), Button).PerformClick()
                                                     Dim giveUp = Now.AddSeconds(30)
                                                     Do Until issue.EditValue IsNot Nothing AndAlso CType(F(screen, "BtnPrepare"), Button).Enabled OrElse Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
@@ -1244,7 +1244,7 @@ Public Class AccountsJobTests
             Finally
                 ' The first note is put back empty, as the company had it.
                 Notes(False)
-                LedgerJobTests.Boxes(AddressOf screen.Close)
+                LedgerTests.Boxes(AddressOf screen.Close)
             End Try
         End Sub)
     End Sub
@@ -1262,9 +1262,9 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub FinancialStatementAndCashFlowLinesListTheirEntriesOnADoubleClick()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
-            Dim number = LedgerJobTests.Receipt("310", "Stall let at the fair")
-            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            Dim number = LedgerTests.Receipt("310", "Stall let at the fair")
+            Dim screen = LedgerTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
             ' A line of a statement double-clicked: the details window it opens, its lines (the columns named joined) and the sum of its amounts.
             Dim Details = Function(view As DevExpress.XtraGrid.Views.Grid.GridView, line As Integer, name As String, columns As String(), amount As Func(Of DevExpress.XtraGrid.Views.Grid.GridView, Integer, Decimal))
                               Dim lines As New List(Of String), total = 0D
@@ -1279,20 +1279,20 @@ Public Class AccountsJobTests
                           End Function
             Try
                 ' The cash line of the financial position: its details list the receipt's cash line, and add up to the line's amount.
-                Dim position = LedgerJobTests.Shown(screen, "BtnShow", "ViewPosition")
-                Dim cash = LedgerJobTests.Rows(position, "StatementLine", "النقد وما في حكمه").Single()
+                Dim position = LedgerTests.Shown(screen, "BtnShow", "ViewPosition")
+                Dim cash = LedgerTests.Rows(position, "StatementLine", "النقد وما في حكمه").Single()
                 Dim shown = Details(position, cash, "FrmFinancialStatementDetails", {"DocumentNo", "ma", "da"}, Function(list, r) CDec(list.GetRowCellValue(r, "ma")) - CDec(list.GetRowCellValue(r, "da")))
                 Assert.Contains(number & " 310.000 0.000", shown.Item1)
                 Assert.Equal(CDec(position.GetRowCellValue(cash, "CurrentAmount")), shown.Item2)
                 ' The cash flow's line of other operating flows (the receipt's other income) lists the receipt the same way.
                 CType(Member(screen, "TabStatements"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(screen, "PageCash"), DevExpress.XtraTab.XtraTabPage)
                 Dim flows = CType(Member(screen, "ViewCash"), DevExpress.XtraGrid.Views.Grid.GridView)
-                Dim other = LedgerJobTests.Rows(flows, "StatementLine", "تدفقات تشغيلية أخرى").Single()
+                Dim other = LedgerTests.Rows(flows, "StatementLine", "تدفقات تشغيلية أخرى").Single()
                 shown = Details(flows, other, "FrmCashFlowDetails", {"DocumentNo", "NetAmount"}, Function(list, r) CDec(list.GetRowCellValue(r, "NetAmount")))
                 Assert.Contains(number & " 310.000", shown.Item1)
                 Assert.Equal(CDec(flows.GetRowCellValue(other, "CurrentAmount")), shown.Item2)
             Finally
-                LedgerJobTests.Boxes(AddressOf screen.Close)
+                LedgerTests.Boxes(AddressOf screen.Close)
             End Try
         End Sub)
     End Sub
@@ -1300,10 +1300,10 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub CashFlowSetupPutsAnAccountsFlowsOnALineOfTheirOwn()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
-            LedgerJobTests.Receipt("120", "Deposit on a hired stand")
-            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
-            Dim flows = LedgerJobTests.Shown(screen, "BtnShow", "ViewCash")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            LedgerTests.Receipt("120", "Deposit on a hired stand")
+            Dim screen = LedgerTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+            Dim flows = LedgerTests.Shown(screen, "BtnShow", "ViewCash")
             ' The cash-flow setup (its button), with the account of the number given focused in its tree.
             ' The statement is shown again after each setup (its buttons off meanwhile).
             Dim Opened = Function(account As String, use As Action(Of Form))
@@ -1332,14 +1332,14 @@ Public Class AccountsJobTests
                 Assert.StartsWith("التصنيف الفعلي: أنشطة استثمارية", effective)
                 ' The statement shown again on closing the setup: the receipt's flow on that line among the investing ones.
                 Dim giveUp = Now.AddSeconds(20)
-                Do While LedgerJobTests.Rows(flows, "StatementLine", "Stands and halls let").Count = 0 AndAlso Now < giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
-                Dim line = LedgerJobTests.Rows(flows, "StatementLine", "Stands and halls let").Single()
+                Do While LedgerTests.Rows(flows, "StatementLine", "Stands and halls let").Count = 0 AndAlso Now < giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
+                Dim line = LedgerTests.Rows(flows, "StatementLine", "Stands and halls let").Single()
                 Assert.StartsWith("3|", CStr(flows.GetRowCellValue(line, "LineKey")))
                 Assert.True(CDec(flows.GetRowCellValue(line, "CurrentAmount")) >= 120D)
             Finally
                 ' Other income's own classification cleared (asked first), as the company had it.
                 Opened("4211", Sub(box) CType(Member(box, "BtnClear"), Button).PerformClick())
-                LedgerJobTests.Boxes(AddressOf screen.Close)
+                LedgerTests.Boxes(AddressOf screen.Close)
             End Try
         End Sub)
     End Sub
@@ -1347,8 +1347,8 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub FinancialStatementsIssueWithAccountingRemarksIsApprovedWithAReason()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
-            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim screen = LedgerTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
             Dim F = Function(name As String) CType(screen.Controls.Find(name, True).Single(), Button)
             Dim issue = CType(screen.Controls.Find("IssueLookup", True).Single(), DevExpress.XtraEditors.LookUpEdit)
             ' Clicks a button whose work runs on after the click, until the buttons are back on with another version shown.
@@ -1359,8 +1359,8 @@ Public Class AccountsJobTests
                           End Sub
             Try
                 ' The draft, with notes not yet complete (accounting remarks), is prepared as it is.
-                LedgerJobTests.Shown(screen, "BtnShow", "ViewPosition")
-                Assert.Contains("تم إعداد الإصدار رقم", LedgerJobTests.Boxes(Sub() Clicked("BtnPrepare")))
+                LedgerTests.Shown(screen, "BtnShow", "ViewPosition")
+                Assert.Contains("تم إعداد الإصدار رقم", LedgerTests.Boxes(Sub() Clicked("BtnPrepare")))
                 ' Approving it asks the accountant's decision: confirming waits for the acknowledgement and a reason.
                 Dim offered As Boolean() = Nothing
                 Dim said = Dialog(Sub() Clicked("BtnApprove"), "FrmFinancialValidationOverride", Sub(box)
@@ -1374,7 +1374,7 @@ Public Class AccountsJobTests
                 Assert.Contains("تم اعتماد القوائم المالية بتجاوز محاسبي مسجل.", said)
                 Assert.EndsWith("معتمد بتجاوز محاسبي", issue.Text)
             Finally
-                LedgerJobTests.Boxes(AddressOf screen.Close)
+                LedgerTests.Boxes(AddressOf screen.Close)
             End Try
         End Sub)
     End Sub
@@ -1382,8 +1382,8 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub ComparativeImportSavesLastYearFromACompanysDatabase()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
-            Dim screen = LedgerJobTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim screen = LedgerTests.Open(Of FrmFinancialStatements)("BarFinancialStatements")
             Try
                 ' The import (its button) refuses to start without a database; the company's own database, listed among the
                 ' companies' databases, gives last year (its dates by default) as this year's comparative.
@@ -1403,7 +1403,7 @@ Public Class AccountsJobTests
                 Assert.True(listed)
                 Assert.Equal("تم استيراد فترة المقارنة وحفظ لقطة قراءة فقط.", status)
             Finally
-                LedgerJobTests.Boxes(AddressOf screen.Close)
+                LedgerTests.Boxes(AddressOf screen.Close)
             End Try
         End Sub)
     End Sub
@@ -1417,8 +1417,8 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub AccountTransactionCategoryIsSavedAndPicksALinesAccount()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
-            Dim screen = LedgerJobTests.Open(Of FrmFinancialVoucher)("BarAccountTransactions")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+            Dim screen = LedgerTests.Open(Of FrmFinancialVoucher)("BarAccountTransactions")
             Dim M = Function(form As Form, n As String) Member(form, n)
             Dim Pressed = Sub(form As Form, kind As DevExpress.XtraEditors.Controls.ButtonPredefines) form.GetType().GetMethod("RepoAccountButton", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {M(form, "RepoAccount"), New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(New DevExpress.XtraEditors.Controls.EditorButton(kind))})
             Try
@@ -1439,7 +1439,7 @@ Public Class AccountsJobTests
                                                                 list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van fuel")
                                                                 M(box, "BtnSave").PerformClick()
                                                                 status = M(box, "StatusLabel").Text
-                                                                LedgerJobTests.Boxes(Sub() Pressed(box, DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis), "3221")
+                                                                LedgerTests.Boxes(Sub() Pressed(box, DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis), "3221")
                                                                 M(box, "BtnSave").PerformClick()
                                                                 status &= " | " & M(box, "StatusLabel").Text
                                                                 account = Convert.ToString(list.GetRowCellValue(Rows(list, "CategoryName", "Van fuel").Single(), "TreeName"))
@@ -1463,8 +1463,8 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub SubLedgerTypeNewAddsAPartyTypeToTheSetup()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
-            Dim setup = LedgerJobTests.Open(Of FrmSubLedgerSetup)("BarSubLedgerSetup")
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            Dim setup = LedgerTests.Open(Of FrmSubLedgerSetup)("BarSubLedgerSetup")
             Try
                 ' The new type's dialog (its button) refuses a type without a name with its message, then saves one named.
                 Dim status = ""
@@ -1479,44 +1479,44 @@ Public Class AccountsJobTests
                 Assert.Equal("أُضيف النوع «Franchisees». اختره في «نوع الحسابات» ثم احفظ الإعداد.", CType(Member(setup, "StatusLabel"), Control).Text)
                 Assert.Contains("Franchisees", CType(Member(setup, "PartyTypeRepository"), DevExpress.XtraEditors.Repository.RepositoryItemComboBox).Items.Cast(Of Object)().Select(Function(i) CStr(i)))
             Finally
-                LedgerJobTests.Boxes(AddressOf setup.Close)
+                LedgerTests.Boxes(AddressOf setup.Close)
             End Try
         End Sub)
     End Sub
 
     ''' <summary>The sub-ledger setup (BarSubLedgerSetup) with act done on it, saved (the work of its save runs on after the click).</summary>
     Private Shared Sub SubLedgerSetup(act As Action(Of FrmSubLedgerSetup))
-        Dim setup = LedgerJobTests.Open(Of FrmSubLedgerSetup)("BarSubLedgerSetup")
+        Dim setup = LedgerTests.Open(Of FrmSubLedgerSetup)("BarSubLedgerSetup")
         Try
             act(setup)
-            LedgerJobTests.Boxes(Sub()
+            LedgerTests.Boxes(Sub()
                                      CType(Member(setup, "BtnSave"), Button).PerformClick()
                                      Dim giveUp = Now.AddSeconds(2)
                                      Do Until Now > giveUp : Application.DoEvents() : Threading.Thread.Sleep(20) : Loop
                                  End Sub)
         Finally
-            LedgerJobTests.Boxes(AddressOf setup.Close)
+            LedgerTests.Boxes(AddressOf setup.Close)
         End Try
     End Sub
 
     <Fact>
     Public Sub PartyCardAddsItsAccountUnderAControlAccountPickedFromTheList()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "الإيصالات"}, Sub()
             ' The sub-ledger switched on with the control accounts its setup suggests (the chart settings' customers and suppliers).
             SubLedgerSetup(Sub(setup)
                                CType(Member(setup, "UseSubLedgerToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
-                               LedgerJobTests.Click(setup, "BtnSuggest")
+                               LedgerTests.Click(setup, "BtnSuggest")
                            End Sub)
             Try
-                Dim card = LedgerJobTests.Open(Of FrmParty)("BarParty")
+                Dim card = LedgerTests.Open(Of FrmParty)("BarParty")
                 Dim C = Function(name As String) CType(Member(card, name), Control)
                 Try
-                    LedgerJobTests.Type(C("PartyName"), "Nour Catering")
+                    LedgerTests.Type(C("PartyName"), "Nour Catering")
                     ' Its account added before the card is saved: the screen's message.
-                    LedgerJobTests.Boxes(AddressOf CType(C("BtnAddAccount"), Button).PerformClick)
+                    LedgerTests.Boxes(AddressOf CType(C("BtnAddAccount"), Button).PerformClick)
                     Assert.Equal("خزّن بطاقة الأستاذ المساعد أولًا ثم أضف حسابها التحليلي.", C("StatusLabel").Text)
-                    Dim saved = LedgerJobTests.Click(card, "BtnSave")
+                    Dim saved = LedgerTests.Click(card, "BtnSave")
                     Assert.True(saved = "", saved)
                     ' Saved, the picker lists the control accounts; the first is picked, and the card's accounts show one under it.
                     Dim control = 0L
@@ -1530,7 +1530,7 @@ Public Class AccountsJobTests
                     Dim accounts = CType(Member(card, "AccountsView"), DevExpress.XtraGrid.Views.Grid.GridView)
                     Assert.Equal({control}, Enumerable.Range(0, accounts.RowCount).Select(Function(r) CLng(accounts.GetRowCellValue(r, "TreeParentID"))).ToArray())
                 Finally
-                    LedgerJobTests.Boxes(AddressOf card.Close)
+                    LedgerTests.Boxes(AddressOf card.Close)
                 End Try
             Finally
                 ' Put back: the sub-ledger off, no control accounts.
@@ -1539,7 +1539,7 @@ Public Class AccountsJobTests
                                    Dim controls = CType(Member(setup, "ControlsView"), DevExpress.XtraGrid.Views.Grid.GridView)
                                    For Each row In Enumerable.Range(0, controls.RowCount).Reverse()
                                        controls.FocusedRowHandle = row
-                                       LedgerJobTests.Click(setup, "BtnRemove")
+                                       LedgerTests.Click(setup, "BtnRemove")
                                    Next
                                End Sub)
             End Try
@@ -1549,8 +1549,8 @@ Public Class AccountsJobTests
     <Fact>
     Public Sub ChartRenumberPreviewListsTheChildrensNewNumbers()
         SignedInCompany.Ensure()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
-            LedgerJobTests.Boxes(AddressOf CType(Member(LedgerJobTests._main, "BarTree"), DevExpress.XtraBars.BarItem).PerformClick)
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+            LedgerTests.Boxes(AddressOf CType(Member(LedgerTests._main, "BarTree"), DevExpress.XtraBars.BarItem).PerformClick)
             Dim chart = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmChartOfAccounts")
             Try
                 ' The administrative expenses focused, its children's renumbering previewed (its menu item): a first number
@@ -1575,7 +1575,7 @@ Public Class AccountsJobTests
                 Assert.Equal(children.Select(Function(n, i) {n, "311" & (i + 1).ToString("00")}), numbers.OrderBy(Function(n) n(0)))
                 Assert.Equal("311", CStr(tree.FindNodeByFieldValue("TreeNum", "3111").ParentNode.GetValue("TreeNum")))
             Finally
-                LedgerJobTests.Boxes(AddressOf chart.Close)
+                LedgerTests.Boxes(AddressOf chart.Close)
             End Try
         End Sub)
     End Sub

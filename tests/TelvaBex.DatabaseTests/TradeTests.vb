@@ -4,15 +4,15 @@ Imports TelvaBex
 
 ' The trade screens (marble workshop, cement booking and transport, rooms) as a user runs them: signed in on a company
 ' made from the template (SignedInCompany), each screen opened from FrmMain's ribbon item, on the SQL Server stand-in.
-' The licence check (which refuses here) stays in the program; the tests begin behind it (SalesJobTests.Licence).
-Public Class TradeJobTests
+' The licence check (which refuses here) stays in the program; the tests begin behind it (SalesTests.Licence).
+Public Class TradeTests
 
     Private Shared Function Open(Of T As Form)(main As FrmMain, bar As String) As T
-        Return SalesJobTests.Open(Of T)(main, bar)
+        Return SalesTests.Open(Of T)(main, bar)
     End Function
 
     Private Shared Function Click(form As Control, button As String, Optional done As Func(Of Boolean) = Nothing) As String
-        Return SalesJobTests.Click(form, button, done)
+        Return SalesTests.Click(form, button, done)
     End Function
 
     ''' <summary>The values of a column of a grid view of the form, one a row.</summary>
@@ -24,7 +24,7 @@ Public Class TradeJobTests
     <Fact>
     Public Sub DriverCardSavesTwoDriversAndListsThemNumbered()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim card = Open(Of FrmWelvezoDriver)(main, "BarWelvezoDriver")
@@ -47,14 +47,14 @@ Public Class TradeJobTests
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub RoomsCardSavesTwoRoomsWithFloorCapacityAndPriceAndListsThem()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim card = Open(Of FrmRoom)(main, "BarRoom")
@@ -71,7 +71,7 @@ Public Class TradeJobTests
                     Next
                     ' The rooms list (filled as the card is cleared after the save) shows both with floor, capacity and price.
                     Dim listed = Function() Enumerable.Range(0, Column(card, "GridView1", "ItemName").Length).Select(Function(r) String.Join(" ", {"ItemName", "RoomFloor", "RoomCount", "ItemSar"}.Select(Function(c) Plain(Column(card, "GridView1", c)(r))))).ToArray()
-                    SalesJobTests.Boxes(Sub()
+                    SalesTests.Boxes(Sub()
                                         End Sub, Function() listed().Count(Function(l) l.StartsWith("Room 10")) = 2)
                     Assert.Subset(listed().ToHashSet(), New HashSet(Of String) From {"Room 101 First 2 150", "Room 102 First 3 210"})
                 Finally
@@ -79,14 +79,14 @@ Public Class TradeJobTests
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub DailyRoomBookingsListTheSavedRoomsForTheMonthDayByDay()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim card = Open(Of FrmRoom)(main, "BarRoom")
@@ -116,20 +116,20 @@ Public Class TradeJobTests
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub HotelInvoiceBookingARoomWithAServiceShowsOnTheDailyRoomBookings()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess), book = "Hotel book " & Now.Ticks Mod 100000
         Try
             Using main As New FrmMain()
-                SalesJobTests.EnsureItems(main)
+                SalesTests.EnsureItems(main)
                 Dim guest = "Guest Amal " & Now.Ticks Mod 100000, room = "Lodge " & Now.Ticks Mod 100000
-                Dim card = SalesJobTests.AccountCard(main)
+                Dim card = SalesTests.AccountCard(main)
                 Try
                     Field(card, "TreeName").Text = guest
                     Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
@@ -162,17 +162,17 @@ Public Class TradeJobTests
                 End Try
                 ' The sales invoice asks for its book; the hotel book is picked.
                 Dim item = CType(Member(main, "BarFatoraPay"), DevExpress.XtraBars.BarItem)
-                Dim opened = SalesJobTests.Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso Listed(box, "name", book, "GridView1_KeyDown"))
+                Dim opened = SalesTests.Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso Listed(box, "name", book, "GridView1_KeyDown"))
                 Dim invoice = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault()
                 Assert.True(invoice IsNot Nothing, opened)
                 Try
                     Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
                     Dim idle = Function() Not CBool(busy.GetValue(invoice))
-                    SalesJobTests.Boxes(Sub() Return, Function() idle() AndAlso Field(invoice, "StoreID").Text <> "")
+                    SalesTests.Boxes(Sub() Return, Function() idle() AndAlso Field(invoice, "StoreID").Text <> "")
                     ' On the invoice's booking page (the hotel group) the room is picked in the rooms screen (as a picker), then the guest in the account search.
                     CType(Member(invoice, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Member(invoice, "XtraTabPageFatoraDetails2"), DevExpress.XtraTab.XtraTabPage)
                     Assert.True(Field(invoice, "GroupHotel").Visible)
-                    Dim picked = SalesJobTests.Boxes(AddressOf CType(Field(invoice, "BtnRoomName"), Button).PerformClick, Function() Field(invoice, "RoomID").Text <> "",
+                    Dim picked = SalesTests.Boxes(AddressOf CType(Field(invoice, "BtnRoomName"), Button).PerformClick, Function() Field(invoice, "RoomID").Text <> "",
                         pick:=Function(box) (TypeOf box Is FrmRoom AndAlso Listed(box, "ItemName", room, "GridView1_KeyDown")) OrElse (TypeOf box Is FrmSearchTree AndAlso Chosen(CType(box, FrmSearchTree), guest)))
                     If Val(Field(invoice, "TreeID").Text) = 0 Then picked &= Pick(invoice, "TreeName", guest)
                     Assert.True(Field(invoice, "RoomName").Text = room AndAlso Val(Field(invoice, "TreeID").Text) <> 0, picked & " / " & Field(invoice, "RoomName").Text)
@@ -180,12 +180,12 @@ Public Class TradeJobTests
                     Dim arrive = CType(Field(invoice, "CheckInDate"), DevExpress.XtraEditors.DateEdit), leave = CType(Field(invoice, "CheckOutDate"), DevExpress.XtraEditors.DateEdit)
                     arrive.EditValue = Date.Today : leave.EditValue = Date.Today.AddDays(2)
                     Assert.Equal("2", Field(invoice, "HajezDay").Text)
-                    Dim lines = SalesJobTests.Lines(invoice, {Field(invoice, "RoomID").Text, "2", "120"}, {"6221000000073", "1", "45"})
+                    Dim lines = SalesTests.Lines(invoice, {Field(invoice, "RoomID").Text, "2", "120"}, {"6221000000073", "1", "45"})
                     Assert.DoesNotContain("تعذر", String.Join(" ", lines))
                     ' Leaving the same day it arrives: the screen's own message.
                     leave.EditValue = Date.Today
                     Dim answered = False, approve = CType(Field(invoice, "BtnFatoraDon"), Button)
-                    Dim refused = SalesJobTests.Boxes(AddressOf approve.PerformClick, Function() answered,
+                    Dim refused = SalesTests.Boxes(AddressOf approve.PerformClick, Function() answered,
                         pick:=Function(box)
                                   answered = True
                                   Return False
@@ -198,7 +198,7 @@ Public Class TradeJobTests
                     Assert.Equal(Field(invoice, "FatoraID").Text, Field(invoice, "HajezID").Text)
                     Assert.Equal("محـجـوزة", Field(invoice, "RoomStatus").Text)
                 Finally
-                    SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                    SalesTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
                 ' The daily bookings: the room's row shows the guest arriving today.
                 Dim report = Open(Of FrmRoomHajeHaraka)(main, "BarRoomHaraka")
@@ -213,8 +213,8 @@ Public Class TradeJobTests
             End Using
         Finally
             ' The book is taken off again, so the other invoices open on the company's own books.
-            AdminJobTests.TakenOff(data.SQLconn.ConnectionString, book)
-            SalesJobTests.Licence(Nothing)
+            AdminTests.TakenOff(data.SQLconn.ConnectionString, book)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -253,13 +253,13 @@ Public Class TradeJobTests
     ''' <summary>An editor's button pressed (its ButtonClick), picking the row showing pick in the search it opens.</summary>
     Private Shared Function Pick(form As Control, editor As String, shown As String) As String
         Dim c = CType(Field(form, editor), DevExpress.XtraEditors.ButtonEdit), limit = Now.AddSeconds(30)
-        Return SalesJobTests.Boxes(Sub() c.PerformClick(New DevExpress.XtraEditors.Controls.EditorButton()), pick:=Function(box) TypeOf box Is FrmSearchTree AndAlso Chosen(CType(box, FrmSearchTree), shown) AndAlso Now < limit)
+        Return SalesTests.Boxes(Sub() c.PerformClick(New DevExpress.XtraEditors.Controls.EditorButton()), pick:=Function(box) TypeOf box Is FrmSearchTree AndAlso Chosen(CType(box, FrmSearchTree), shown) AndAlso Now < limit)
     End Function
 
     <Fact>
     Public Sub CementBookingReceiptSavesIntoTheCashBoxAndReadsBackByItsNumber()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim receipt = Open(Of FrmEsalHajez)(main, "BarWelvezoEsalHajez")
@@ -279,21 +279,21 @@ Public Class TradeJobTests
                     Assert.True(Val(number) > 0, said)
                     ' The screen opened again from the ribbon, the saved receipt typed in by its number: the accounts, amount and
                     ' note come back.
-                    SalesJobTests.Boxes(AddressOf receipt.Close)
+                    SalesTests.Boxes(AddressOf receipt.Close)
                     receipt = Open(Of FrmEsalHajez)(main, "BarWelvezoEsalHajez")
                     Assert.Equal("", Field(receipt, "EsalNote").Text)
                     Field(receipt, "EsalID").Text = number
                     Dim box = Field(receipt, "EsalID")
-                    SalesJobTests.Boxes(Sub() box.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {New KeyEventArgs(Keys.Enter)}), Function() Field(receipt, "EsalNote").Text <> "")
+                    SalesTests.Boxes(Sub() box.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {New KeyEventArgs(Keys.Enter)}), Function() Field(receipt, "EsalNote").Text <> "")
                     Assert.Equal({"Booking 20 t cement", "500"}, {Field(receipt, "EsalNote").Text, CDec(Field(receipt, "EsalAlQema").Text).ToString("0.##")})
                     Assert.EndsWith("الخزينة الرئيسية", Field(receipt, "TreeName_ma").Text)
                     Assert.EndsWith("إيرادات من خارج النشاط", Field(receipt, "TreeName_da").Text)
                 Finally
-                    SalesJobTests.Boxes(AddressOf receipt.Close)
+                    SalesTests.Boxes(AddressOf receipt.Close)
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -315,7 +315,7 @@ Public Class TradeJobTests
     <Fact>
     Public Sub TransportListSavesTwoCitiesWithLoadAndPriceAndListsThem()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim list = Open(Of FrmWelvezoNaqlList)(main, "BarWelvezoNaqlList")
@@ -330,11 +330,11 @@ Public Class TradeJobTests
                     ' is added to the list (the city list opening again after that is closed).
                     For Each city In {({"Zarqa", "12", "35"}), ({"Irbid", "20", "60"}), ({"Zarqa", "5", "15"})}
                         Dim name = city(0)
-                        SalesJobTests.Boxes(AddressOf CType(Field(list, "BtnAddWelvezoNaqlCity"), Button).PerformClick, Function() Val(Field(list, "WelvezoNaqlCityID").Text) > 0,
+                        SalesTests.Boxes(AddressOf CType(Field(list, "BtnAddWelvezoNaqlCity"), Button).PerformClick, Function() Val(Field(list, "WelvezoNaqlCityID").Text) > 0,
                                             pick:=Function(box) TypeOf box Is FrmSearchListEditor AndAlso CityPicked(CType(box, FrmSearchListEditor), name))
                         Assert.Equal(name, Field(list, "WelvezoNaqlCityName").Text)
                         Field(list, "WelvezoHajezKmia").Text = city(1) : Field(list, "WelvezoNaqlQema").Text = city(2)
-                        said = SalesJobTests.Boxes(AddressOf CType(Field(list, "BtnAddWelvezoNaqlCity"), Button).PerformClick, pick:=Function(box) False)
+                        said = SalesTests.Boxes(AddressOf CType(Field(list, "BtnAddWelvezoNaqlCity"), Button).PerformClick, pick:=Function(box) False)
                         ' Zarqa a second time: the screen's message.
                         If city(1) = "5" Then Assert.Contains("اسم المدينة موجود مسبقاً في هذه القائمة", said)
                     Next
@@ -343,11 +343,11 @@ Public Class TradeJobTests
                     Dim shown = Enumerable.Range(0, names.Length).Select(Function(r) String.Join(" ", names(r), Plain(Column(list, "GridView1", "WelvezoHajezKmia")(r)), Plain(Column(list, "GridView1", "WelvezoNaqlQema")(r)))).ToArray()
                     Assert.Equal({"Irbid 20 60", "Zarqa 12 35"}, shown.OrderBy(Function(l) l).ToArray())
                 Finally
-                    SalesJobTests.Boxes(AddressOf list.Close)
+                    SalesTests.Boxes(AddressOf list.Close)
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 End Class
@@ -368,10 +368,10 @@ Public Class MarbleCompany
         user.SetValue(Nothing, "0")
         Try
             Dim setting As New FrmSetting()
-            ClinicJobTests.Boxes(AddressOf setting.Show)
+            ClinicTests.Boxes(AddressOf setting.Show)
             Dim choice = CType(Field(setting, "ActivityChoice"), DevExpress.XtraEditors.RadioGroup)
             choice.SelectedIndex = choice.Properties.Items.GetItemIndexByValue("SystemEdit_Marble")
-            Saved = ClinicJobTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
+            Saved = ClinicTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
             setting.Close()
         Finally
             user.SetValue(Nothing, was)
@@ -387,7 +387,7 @@ Public Class MarbleCompany
 End Class
 
 ''' <summary>The marble workshop's screens, on the marble company (MarbleCompany).</summary>
-Public Class MarbleJobTests
+Public Class MarbleTests
     Implements IClassFixture(Of MarbleCompany)
 
     Private ReadOnly _company As MarbleCompany
@@ -403,7 +403,7 @@ Public Class MarbleJobTests
         Dim ribbon = CType(GetType(FrmMain).GetProperty(bar, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), DevExpress.XtraBars.BarItem)
         Dim busy = False, finished = False, limit = Now.AddSeconds(90), said As New List(Of String)
         Dim pick = Function(box As Form)
-                       If TypeOf box Is FrmSearchTree Then Return TradeJobTests.Chosen(CType(box, FrmSearchTree), account) AndAlso Now < limit
+                       If TypeOf box Is FrmSearchTree Then Return TradeTests.Chosen(CType(box, FrmSearchTree), account) AndAlso Now < limit
                        If TypeOf box Is FrmSearchItem Then Return Picked(CType(box, FrmSearchItem), item) AndAlso Now < limit
                        If other IsNot Nothing AndAlso other(box) Then Return Now < limit
                        Dim dialog = TryCast(box, T)
@@ -417,9 +417,9 @@ Public Class MarbleJobTests
                        Return True
                    End Function
         ' (the catalogue opens after its reads: the click returns first)
-        said.Add(SalesJobTests.Boxes(AddressOf ribbon.PerformClick, Function() finished, pick:=pick))
+        said.Add(SalesTests.Boxes(AddressOf ribbon.PerformClick, Function() finished, pick:=pick))
         While Not finished AndAlso Now < limit.AddSeconds(10)
-            said.Add(SalesJobTests.Boxes(Sub() Return, Function() finished, pick:=pick))
+            said.Add(SalesTests.Boxes(Sub() Return, Function() finished, pick:=pick))
         End While
         Return String.Join(" | ", said)
     End Function
@@ -442,7 +442,7 @@ Public Class MarbleJobTests
 
     <Fact>
     Public Sub MarbleSettingsKeepTheWageExpenseAccountChosenFromTheAccountSearch()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim stage = 0
@@ -480,16 +480,16 @@ Public Class MarbleJobTests
                 Assert.NotEqual("", read.Split("|"c)(1).Trim())
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub MarbleCatalogTakesAServiceItemAtATypedPriceAndShowsItAgain()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                StoresJobTests.SaveItem(main, "Cutting 2cm", "0", "6221000000943", 1, "30")
+                StoresTests.SaveItem(main, "Cutting 2cm", "0", "6221000000943", 1, "30")
                 Dim stage = 0, status = "", refused = "", price = ""
                 Dim services = Function(view As FrmMarbleCatalog) CType(Member(view, "GridViewServices"), DevExpress.XtraGrid.Views.Grid.GridView)
                 Dim row = Function(view As FrmMarbleCatalog) Enumerable.Range(0, services(view).RowCount).Where(Function(r) Convert.ToString(services(view).GetRowCellValue(r, "ServiceName")) = "Cutting 2cm").DefaultIfEmpty(-1).First()
@@ -528,21 +528,21 @@ Public Class MarbleJobTests
                 Assert.Equal("45", price)
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
     <Fact>
     Public Sub TechnicianDailyWageIsSavedAndShownOnHisWageStatement()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 ' The technician: an employee made on the employee card; the service he is paid for: an item made on the item card.
-                SalesJobTests.Boxes(AddressOf CType(Member(main, "BarEmployee"), DevExpress.XtraBars.BarItem).PerformClick, Function() Application.OpenForms.Cast(Of Form)().Any(Function(f) f.GetType().Name = "FrmAccountCard"))
+                SalesTests.Boxes(AddressOf CType(Member(main, "BarEmployee"), DevExpress.XtraBars.BarItem).PerformClick, Function() Application.OpenForms.Cast(Of Form)().Any(Function(f) f.GetType().Name = "FrmAccountCard"))
                 Dim card = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
                 Field(card, "TreeName").Text = "Technician Karim"
-                SalesJobTests.Boxes(AddressOf CType(Member(card, "SaveAccount"), Button).PerformClick)
+                SalesTests.Boxes(AddressOf CType(Member(card, "SaveAccount"), Button).PerformClick)
                 card.Close()
-                StoresJobTests.SaveItem(main, "Edging 3cm", "0", "6221000000967", 1, "20")
+                StoresTests.SaveItem(main, "Edging 3cm", "0", "6221000000967", 1, "20")
                 ' In the marble catalogue the service is added and the technician given a rate on it (picked in the account search).
                 Dim stage = 0, status = ""
                 Dim services = Function(view As FrmMarbleCatalog) CType(Member(view, "GridViewServices"), DevExpress.XtraGrid.Views.Grid.GridView)
@@ -575,7 +575,7 @@ Public Class MarbleJobTests
                 Assert.True(stage = 3, stage & " " & status & " | " & said)
                 ' The catalogue's session ends as its changes are read back (one marble screen at a time).
                 Dim session = GetType(FrmMain).Assembly.GetType("TelvaBex.SilaMarbleTools", True).GetField("_busy", BindingFlags.Static Or BindingFlags.NonPublic)
-                SalesJobTests.Boxes(Sub() Return, Function() Not CBool(session.GetValue(Nothing)))
+                SalesTests.Boxes(Sub() Return, Function() Not CBool(session.GetValue(Nothing)))
                 ' The wage statement: the daily wage pressed with no technician chosen asks for him (the account search), then
                 ' the daily wage screen refuses zero days with its message and saves two days at 120.
                 Dim wage = 0, statement = "", total = ""
@@ -604,7 +604,7 @@ Public Class MarbleJobTests
                                                                                                   Return False
                                                                                               End If
                                                                                               If grid.RowCount = 0 Then Return False
-                                                                                              statement = String.Join(" ", {"SourceKind", "WageAmount"}.Select(Function(c) TradeJobTests.Plain(Convert.ToString(grid.GetRowCellValue(0, c)))))
+                                                                                              statement = String.Join(" ", {"SourceKind", "WageAmount"}.Select(Function(c) TradeTests.Plain(Convert.ToString(grid.GetRowCellValue(0, c)))))
                                                                                               total = Field(view, "LblTotal").Text & " / " & Field(view, "WorkerName").Text
                                                                                               Return True
                                                                                           End Function, "Technician Karim", other:=daily)
@@ -616,16 +616,16 @@ Public Class MarbleJobTests
                 Assert.EndsWith("Technician Karim", total)
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub MarbleSlabsAddThreeSlabsToAPackAndListThem()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                StoresJobTests.SaveItem(main, "Carrara slab 2cm", "40", "6221000000950")
+                StoresTests.SaveItem(main, "Carrara slab 2cm", "40", "6221000000950")
                 Dim stage = 0, refused = "", added = "", rows As DataRow() = {}
                 Dim said = Modal(Of FrmSlabEditor)(main, "BarMarbleSlabs", Function(editor)
                                                                              If Not Idle(editor) OrElse Not CType(Field(editor, "BtnAddDimensions"), Button).Enabled Then Return False
@@ -659,17 +659,17 @@ Public Class MarbleJobTests
                 Assert.Equal(3, rows.Select(Function(r) Convert.ToString(r("ItemBarcode"))).Distinct().Count())
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub SlabsOfAPackPickedOnABarcodeBookInvoiceAreSavedAtTheirArea()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Dim book = "Slab book " & Now.Ticks Mod 100000
         Try
             Using main As New FrmMain()
-                StoresJobTests.SaveItem(main, "Travertine slab 2cm", "40", "6221000000974")
+                StoresTests.SaveItem(main, "Travertine slab 2cm", "40", "6221000000974")
                 ' Two slabs of 2 × 1.5 m added to a new pack in the slab editor; the pack's code.
                 Dim pack = ""
                 Modal(Of FrmSlabEditor)(main, "BarMarbleSlabs", Function(editor)
@@ -686,30 +686,30 @@ Public Class MarbleJobTests
                                                                     Return True
                                                                 End Function, item:="Travertine slab 2cm")
                 ' A sales book of its own with the dimension and barcode switches on (the books screen).
-                Dim books = SalesJobTests.Open(Of FrmSheet)(main, "BarSheet")
+                Dim books = SalesTests.Open(Of FrmSheet)(main, "BarSheet")
                 Field(books, "DocumentType").Text = "1"
                 Field(books, "DocumentTypeName").Text = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).GetValue("SELECT DocumentTypeName FROM TblDocumentType WHERE DocumentType=1", "DocumentTypeName")
                 books.ApplyDocumentTypePages()
                 Field(books, "SheetName").Text = book
                 CType(Field(books, "ShowAlbaad"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
                 CType(Field(books, "ChFatoraBarcode"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
-                SalesJobTests.Click(books, "BtnSave")
+                SalesTests.Click(books, "BtnSave")
                 books.Close()
                 ' A sales invoice on that book (picked as the invoice asks for its book); its lines: item and quantity.
                 Dim item = CType(Member(main, "BarFatoraPay"), DevExpress.XtraBars.BarItem)
                 Dim opened = Function()
-                                 SalesJobTests.Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso TradeJobTests.Listed(box, "name", book, "GridView1_KeyDown"))
+                                 SalesTests.Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso TradeTests.Listed(box, "name", book, "GridView1_KeyDown"))
                                  Return Application.OpenForms.OfType(Of FrmFatora)().Single()
                              End Function
                 Dim lines = Function(view As DevExpress.XtraGrid.Views.Grid.GridView) Enumerable.Range(0, view.RowCount).Select(Function(r) CStr(view.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(view.GetRowCellValue(r, "FatoraKmia")).ToString("0.##")).ToArray()
                 Dim invoice = opened()
                 Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
-                SalesJobTests.Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
+                SalesTests.Boxes(Sub() Return, Function() Field(invoice, "StoreID").Text <> "")
                 ' The pack's code typed: not the whole pack (the pack's question answered No); in the slab pick the available
                 ' slabs are selected and inserted, a line each at its area.
                 Dim entry = Field(invoice, "ItemBarcode")
                 entry.Text = pack
-                Dim said = SalesJobTests.Boxes(Sub() entry.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(entry, {New KeyEventArgs(Keys.Enter)}), Function() grid.RowCount = 2,
+                Dim said = SalesTests.Boxes(Sub() entry.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(entry, {New KeyEventArgs(Keys.Enter)}), Function() grid.RowCount = 2,
                     pick:=Function(f)
                               If f.Text = "ألواح الحزمة" Then f.DialogResult = DialogResult.No : f.Close() : Return True
                               If Not TypeOf f Is FrmSlabSelection Then Return False
@@ -718,42 +718,42 @@ Public Class MarbleJobTests
                               Return True
                           End Function)
                 Assert.True(grid.RowCount = 2, said & " / " & pack)
-                Dim saved = SalesJobTests.Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0" AndAlso Val(Field(invoice, "QaidID").Text) <> 0)
+                Dim saved = SalesTests.Click(invoice, "BtnFatoraDon", Function() Field(invoice, "DocumentWait").Text = "0" AndAlso Val(Field(invoice, "QaidID").Text) <> 0)
                 Assert.True(Field(invoice, "DocumentWait").Text = "0", saved)
-                SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                SalesTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 ' Read back on a new invoice of the book ("previous"): both slabs, 2 × 1.5 = 3 m² each.
                 invoice = opened()
                 grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                 Dim prev = Field(invoice, "BtnPrev")
-                SalesJobTests.Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() grid.RowCount = 2)
+                SalesTests.Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() grid.RowCount = 2)
                 Assert.Equal({"Travertine slab 2cm 3", "Travertine slab 2cm 3"}, lines(grid))
-                SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                SalesTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
             End Using
         Finally
-            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
-            SalesJobTests.Licence(Nothing)
+            AdminTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub MarbleDimensionsOfAnInvoiceLineKeepTheirSizeAndASketchNote()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         ' The editor opens after the invoice's awaits, which go on on its window thread, as under Application.Run.
         Dim context = Threading.SynchronizationContext.Current
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Try
             Using main As New FrmMain()
-                StoresJobTests.SaveItem(main, "Galala slab 2cm", "40", "6221000000981", price:="90")
-                Dim invoice = SalesJobTests.Open(Of FrmFatora)(main, "BarFatoraPay")
+                StoresTests.SaveItem(main, "Galala slab 2cm", "40", "6221000000981", price:="90")
+                Dim invoice = SalesTests.Open(Of FrmFatora)(main, "BarFatoraPay")
                 Try
                     ' A draft line of the slab; the line's marble dimensions (its menu item) open the editor, given to use.
-                    SalesJobTests.Lines(invoice, {"6221000000981", "1", "90"})
+                    SalesTests.Lines(invoice, {"6221000000981", "1", "90"})
                     Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                     Dim dimensions = CType(Member(invoice, "BarMarbleDimensions"), DevExpress.XtraBars.BarItem)
                     Dim editor = Function(use As Action(Of FrmMarbleEditor)) As String
                                      Dim used = False
                                      grid.FocusedRowHandle = 0
-                                     Return SalesJobTests.Boxes(AddressOf dimensions.PerformClick, Function() used AndAlso Not Application.OpenForms.OfType(Of FrmMarbleEditor)().Any(), pick:=Function(box)
+                                     Return SalesTests.Boxes(AddressOf dimensions.PerformClick, Function() used AndAlso Not Application.OpenForms.OfType(Of FrmMarbleEditor)().Any(), pick:=Function(box)
                                          If TypeOf box Is FrmMarbleSketchNotes Then Return True ' (answered below)
                                          If Not TypeOf box Is FrmMarbleEditor OrElse Not box.Visible Then Return False
                                          If used Then Return True
@@ -771,7 +771,7 @@ Public Class MarbleJobTests
                         lines.SetRowCellValue(0, "LengthCm", 120D) : lines.SetRowCellValue(0, "WidthCm", 60D)
                         after = sketch.Enabled.ToString()
                         ' A text note written on the piece in the sketch notes, saved there, then the editor confirmed.
-                        noted = SalesJobTests.Boxes(AddressOf sketch.PerformClick, Function() Not Application.OpenForms.OfType(Of FrmMarbleSketchNotes)().Any(), pick:=Function(b)
+                        noted = SalesTests.Boxes(AddressOf sketch.PerformClick, Function() Not Application.OpenForms.OfType(Of FrmMarbleSketchNotes)().Any(), pick:=Function(b)
                             If b Is box Then Return True
                             If Not TypeOf b Is FrmMarbleSketchNotes Then Return False
                             Dim canvas = CType(Member(b, "SketchCanvas"), VelratoMarbleSketchCanvas)
@@ -781,14 +781,14 @@ Public Class MarbleJobTests
                             b.GetType().GetMethod("SaveClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(b, {Nothing, EventArgs.Empty})
                             Return True
                         End Function)
-                        SalesJobTests.Boxes(Sub() box.GetType().GetMethod("ConfirmDraft", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, EventArgs.Empty}), Function() box.IsDisposed OrElse Not box.Visible, pick:=Function(b) b Is box)
+                        SalesTests.Boxes(Sub() box.GetType().GetMethod("ConfirmDraft", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Nothing, EventArgs.Empty}), Function() box.IsDisposed OrElse Not box.Visible, pick:=Function(b) b Is box)
                     End Sub)
                     Assert.True(before = "False اكتب الطول والعرض أولًا", before & " | " & said & " | " & dimensions.Enabled & " " & dimensions.Visibility.ToString())
                     Assert.Equal("True", after)
                     ' Saved with the invoice (it now has marble details); opened again, the line reads back its size and the note.
                     ' (the invoice's save after the editor ends its entry session first: till then a click on the item does nothing)
                     Dim pending = invoice.GetType().GetMethod("HasPendingItemEntry", BindingFlags.Instance Or BindingFlags.NonPublic)
-                    SalesJobTests.Boxes(Sub() Return, Function() Field(invoice, "HasMarbleDetails").Text = "1" AndAlso Not CBool(pending.Invoke(invoice, Nothing)))
+                    SalesTests.Boxes(Sub() Return, Function() Field(invoice, "HasMarbleDetails").Text = "1" AndAlso Not CBool(pending.Invoke(invoice, Nothing)))
                     Assert.True(Field(invoice, "HasMarbleDetails").Text = "1", said & " | " & noted)
                     Dim size = "", markup = ""
                     Dim reopened = editor(Sub(box)
@@ -800,12 +800,12 @@ Public Class MarbleJobTests
                     Assert.True(size = "120 × 60", size & " | " & reopened)
                     Assert.Contains("Drill 35mm hole", markup)
                 Finally
-                    SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                    SalesTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
             End Using
         Finally
             Threading.SynchronizationContext.SetSynchronizationContext(context)
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 End Class

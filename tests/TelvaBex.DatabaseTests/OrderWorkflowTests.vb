@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' Purchases and order workflow jobs on the signed-in company (SignedInCompany), on the SQL Server stand-in, behind the
+' Purchases and order workflow tests on the signed-in company (SignedInCompany), on the SQL Server stand-in, behind the
 ' licence check (which refuses here): the licence's answer for the screens they open is what an activated licence gives.
 ' A company of its own for the order workflow (the shared one's books stay as the sales tests expect them), made through
 ' the new company wizard, its admin signed in through FrmLogin and the workflow switched on in FrmSetting (which sets up
@@ -18,9 +18,9 @@ Public Class OrderCompany
         HospitalCompany.MadeInWizard("Order job test", Database)
         HospitalCompany.SignIn(Database)
         Dim setting As New FrmSetting()
-        ClinicJobTests.Boxes(AddressOf setting.Show)
+        ClinicTests.Boxes(AddressOf setting.Show)
         CType(Field(setting, "OrderWorkflowToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
-        Saved = ClinicJobTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
+        Saved = ClinicTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
         setting.Close()
     End Sub
 
@@ -30,19 +30,19 @@ Public Class OrderCompany
     End Sub
 End Class
 
-Public Class OrderWorkflowJobTests
+Public Class OrderWorkflowTests
 
     Private Shared ReadOnly _itemsMade As New HashSet(Of String)
 
-    ''' <summary>The two items these jobs buy, made once a company on the item card: name, unit, sale price and barcode.</summary>
+    ''' <summary>The two items these tests buy, made once a company on the item card: name, unit, sale price and barcode.</summary>
     Friend Shared Sub EnsureItems(main As FrmMain)
         If Not _itemsMade.Add(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.Database) Then Return
-        Dim card = SalesJobTests.Open(Of FrmItem)(main, "BarItem")
+        Dim card = SalesTests.Open(Of FrmItem)(main, "BarItem")
         For Each item In {({"Sugar sack 10kg", "كيس", "60", "6221000000509"}), ({"Tea box 100", "علبة", "25", "6221000000516"})}
-            SalesJobTests.Click(card, "BtnNew") : SalesJobTests.Click(card, "BtnNew")
+            SalesTests.Click(card, "BtnNew") : SalesTests.Click(card, "BtnNew")
             Field(card, "ItemName").Text = item(0) : Field(card, "DefultUnitName").Text = item(1)
             Field(card, "ItemSar").Text = item(2) : Field(card, "ItemBarcode").Text = item(3)
-            Assert.Equal("", SalesJobTests.Click(card, "BtnSave"))
+            Assert.Equal("", SalesTests.Click(card, "BtnSave"))
         Next
         card.Close()
     End Sub
@@ -50,41 +50,41 @@ Public Class OrderWorkflowJobTests
     <Fact>
     Public Sub PurchaseRequestSavedAsFinalBecomesAPurchaseInvoice()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 EnsureItems(main)
-                Dim request = SalesJobTests.Open(Of FrmFatora)(main, "BarFatoraTempShra"), made As FrmFatora = Nothing
+                Dim request = SalesTests.Open(Of FrmFatora)(main, "BarFatoraTempShra"), made As FrmFatora = Nothing
                 Try
-                    Dim said = SalesJobTests.Lines(request, {"6221000000509", "0", "50"}, {"6221000000509", "6", "50"}, {"6221000000516", "10", "18"})
+                    Dim said = SalesTests.Lines(request, {"6221000000509", "0", "50"}, {"6221000000509", "6", "50"}, {"6221000000516", "10", "18"})
                     Assert.Equal("طلب شراء", Field(request, "LblTitel").Text)
                     ' A quantity of 0 is refused with the screen's message; the two lines after it save.
                     Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said(0))
                     Assert.Equal({"", ""}, said.Skip(1))
                     ' Saved as final (the question answered Yes): a purchase invoice opens with the request's lines as a draft.
-                    Dim shown = SalesJobTests.Click(request, "BtnSaveAsFinalFatora", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot request))
+                    Dim shown = SalesTests.Click(request, "BtnSaveAsFinalFatora", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot request))
                     made = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) f IsNot request)
                     Assert.True(made IsNot Nothing, shown)
                     Dim grid = CType(Member(made, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
-                    SalesJobTests.Boxes(Sub() Return, Function() grid.RowCount = 2)
+                    SalesTests.Boxes(Sub() Return, Function() grid.RowCount = 2)
                     Assert.Equal({"فاتورة مشتريات", "1", "480"}, {Field(made, "LblTitel").Text, Field(made, "DocumentWait").Text, CDec(Field(made, "CurrFatoraTotal").Text).ToString("0.##")})
                     Assert.Equal({"Sugar sack 10kg 6 50", "Tea box 100 10 18"}, Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(r, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(r, "CurrSar")).ToString("0.##")))
                     ' The request now names the invoice it became and can't be saved as final again.
                     Assert.Equal("رُحّلت إلى فاتورة مشتريات رقم " & Field(made, "FatoraID").Text, CType(Member(request, "BtnConvertedLink"), Control).Text)
                     Assert.False(CType(Member(request, "BtnSaveAsFinalFatora"), Control).Enabled)
                 Finally
-                    If made IsNot Nothing Then SalesJobTests.Boxes(AddressOf made.Close, answer:=DialogResult.No)
-                    SalesJobTests.Boxes(AddressOf request.Close, answer:=DialogResult.No)
+                    If made IsNot Nothing Then SalesTests.Boxes(AddressOf made.Close, answer:=DialogResult.No)
+                    SalesTests.Boxes(AddressOf request.Close, answer:=DialogResult.No)
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 End Class
 
 ' The order workflow's screens, on the company of its own (OrderCompany) where the workflow is switched on.
-Public Class OrderCycleJobTests
+Public Class OrderCycleTests
     Implements IClassFixture(Of OrderCompany)
 
     Private ReadOnly _company As OrderCompany
@@ -105,26 +105,26 @@ Public Class OrderCycleJobTests
         Try
             If supplier Is Nothing Then
                 Dim create = CType(Member(request, "BtnOrderWfCreateOrder"), Control)
-                SalesJobTests.Boxes(Sub() Return, Function() create.Visible)
+                SalesTests.Boxes(Sub() Return, Function() create.Visible)
                 Assert.Equal("إنشاء أمر شراء", create.Text)
-                said = SalesJobTests.Click(request, "BtnOrderWfCreateOrder", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot request))
+                said = SalesTests.Click(request, "BtnOrderWfCreateOrder", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot request))
             Else
                 ' The supplier's bid (45 and 16, 3 days) on the quotes dialog makes the one order, which opens.
                 said = String.Join(" ## ", Quoted(request, {supplier}, {New Decimal() {45, 16}}, Nothing))
-                SalesJobTests.Boxes(Sub() Return, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot request))
+                SalesTests.Boxes(Sub() Return, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot request))
             End If
             Dim order = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) f IsNot request)
             Assert.True(order IsNot Nothing, said)
             Dim confirm = CType(Member(order, "BtnOrderWfConfirm"), DevExpress.XtraEditors.SimpleButton)
-            SalesJobTests.Boxes(Sub() Return, Function() confirm.Visible)
+            SalesTests.Boxes(Sub() Return, Function() confirm.Visible)
             If unapproved IsNot Nothing Then unapproved(confirm)
-            Assert.Equal("", SalesJobTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
-            SalesJobTests.Boxes(Sub() Return, Function() confirm.Enabled)
-            said = SalesJobTests.Click(order, "BtnOrderWfConfirm", Function() Not confirm.Visible)
+            Assert.Equal("", SalesTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
+            SalesTests.Boxes(Sub() Return, Function() confirm.Enabled)
+            said = SalesTests.Click(order, "BtnOrderWfConfirm", Function() Not confirm.Visible)
             Assert.Equal("الأمر: مؤكَّد", CType(Member(order, "OrderWfStateBadge"), Control).Text & If(confirm.Visible, said, ""))
             Return order
         Finally
-            SalesJobTests.Boxes(AddressOf request.Close, answer:=DialogResult.No)
+            SalesTests.Boxes(AddressOf request.Close, answer:=DialogResult.No)
         End Try
     End Function
 
@@ -136,10 +136,10 @@ Public Class OrderCycleJobTests
     Private Shared Sub EnsureSuppliers(main As FrmMain)
         If Not _suppliersMade.Add(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.Database) Then Return
         For Each name In OwnSuppliers
-            Dim card = SalesJobTests.AccountCard(main, "BarSupplier")
+            Dim card = SalesTests.AccountCard(main, "BarSupplier")
             Try
                 Field(card, "TreeName").Text = name
-                Dim said = SalesJobTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+                Dim said = SalesTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
                 Assert.True(CDec("0" & Field(card, "TreeID").Text) <> 0, said)
             Finally
                 card.Close()
@@ -149,109 +149,109 @@ Public Class OrderCycleJobTests
 
     ''' <summary>A purchase request of two lines (6 sugar sacks at 50, 10 tea boxes at 18), approved; its screen, open.</summary>
     Private Shared Function ApprovedRequest(main As FrmMain) As FrmFatora
-        OrderWorkflowJobTests.EnsureItems(main)
-        Dim request = SalesJobTests.Open(Of FrmFatora)(main, "BarFatoraTempShra")
-        SalesJobTests.Lines(request, {"6221000000509", "6", "50"}, {"6221000000516", "10", "18"})
-        Assert.Equal("", SalesJobTests.Click(request, "BtnFatoraDon", Function() Field(request, "DocumentWait").Text = "0"))
+        OrderWorkflowTests.EnsureItems(main)
+        Dim request = SalesTests.Open(Of FrmFatora)(main, "BarFatoraTempShra")
+        SalesTests.Lines(request, {"6221000000509", "6", "50"}, {"6221000000516", "10", "18"})
+        Assert.Equal("", SalesTests.Click(request, "BtnFatoraDon", Function() Field(request, "DocumentWait").Text = "0"))
         Return request
     End Function
 
     ''' <summary>The order's pending receipt permit found in the receipt queue (BarOrderQueueFulfil), opened and approved; its queue row.</summary>
     Private Shared Function Received(main As FrmMain, number As String) As String
-        Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueFulfil"), permit As FrmFatora = Nothing
+        Dim queue = SalesTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueFulfil"), permit As FrmFatora = Nothing
         Try
             Dim list = Member(queue, "QueueView")
-            SalesJobTests.Boxes(Sub() Return, Function() Rows(list, "OrderNumbers").Contains(number))
+            SalesTests.Boxes(Sub() Return, Function() Rows(list, "OrderNumbers").Contains(number))
             Dim row = Array.IndexOf(Rows(list, "OrderNumbers"), number)
             CType(list, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = row
-            SalesJobTests.Click(queue, "BtnOpen", Function() Application.OpenForms.OfType(Of FrmFatora)().Any())
+            SalesTests.Click(queue, "BtnOpen", Function() Application.OpenForms.OfType(Of FrmFatora)().Any())
             permit = Application.OpenForms.OfType(Of FrmFatora)().Single()
             Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-            SalesJobTests.Boxes(Sub() Return, Function() Not CBool(busy.GetValue(permit)) AndAlso Field(permit, "FatoraID").Text <> "")
-            Dim said = SalesJobTests.Click(permit, "BtnFatoraDon", Function() Field(permit, "DocumentWait").Text = "0")
+            SalesTests.Boxes(Sub() Return, Function() Not CBool(busy.GetValue(permit)) AndAlso Field(permit, "FatoraID").Text <> "")
+            Dim said = SalesTests.Click(permit, "BtnFatoraDon", Function() Field(permit, "DocumentWait").Text = "0")
             Assert.True(Field(permit, "DocumentWait").Text = "0", said)
             Return Rows(list, "TypeCaption", "TotalQty", "StoreName")(row)
         Finally
-            If permit IsNot Nothing Then SalesJobTests.Boxes(AddressOf permit.Close, answer:=DialogResult.No)
+            If permit IsNot Nothing Then SalesTests.Boxes(AddressOf permit.Close, answer:=DialogResult.No)
             queue.Close()
         End Try
     End Function
 
     <Fact>
     Public Sub PurchaseOrderFromARequestIsConfirmedAndTrackedWithItsQuantitiesAndValue()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 ' Before it is approved, the order's confirm button is shown disabled, its tip saying why.
                 Dim order = ConfirmedOrder(main, Sub(confirm) Assert.Equal("False اعتمد الأمر أولًا ثم أكّده", confirm.Enabled & " " & confirm.ToolTip))
                 Dim number = Field(order, "DocumentNo").Text
-                SalesJobTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
-                Dim tracking = SalesJobTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingShra")
+                SalesTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
+                Dim tracking = SalesTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingShra")
                 Try
                     Dim list = Member(tracking, "OrdersView")
-                    SalesJobTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
+                    SalesTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
                     Assert.Contains(number & " أمر شراء مؤكَّد 480.000 16.000 0.000 2", Rows(list, "DocumentNo", "SheetName", "StateCaption", "OrderedValue", "OrderedQty", "BilledQty", "LineCount"))
                 Finally
                     tracking.Close()
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub ConfirmedOrdersReceiptWaitsInTheReceiptQueueAndOnceApprovedTheOrderWaitsForItsInvoice()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim order = ConfirmedOrder(main)
                 Dim number = Field(order, "DocumentNo").Text
-                SalesJobTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
+                SalesTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
                 ' The confirmation made a pending receipt permit; the receipt queue lists it with the order it comes from.
                 Assert.Equal("إذن استلام 16.000 المخزن الرئيسي", Received(main, number))
                 ' Received in full, the order waits in the purchase billing queue.
-                Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillShra")
+                Dim queue = SalesTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillShra")
                 Try
                     Dim list = Member(queue, "QueueView")
-                    SalesJobTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
+                    SalesTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
                     Assert.Contains(number & " 480.000", Rows(list, "DocumentNo", "OrderedValue"))
                 Finally
                     queue.Close()
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub InvoicePricedAboveItsOrderIsApprovedOnlyWithAVarianceReason()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim order = ConfirmedOrder(main)
                 Dim number = Field(order, "DocumentNo").Text
-                SalesJobTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
+                SalesTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
                 Received(main, number)
                 ' The received order billed from the purchase billing queue: its invoice opens as a draft of the order's lines.
-                Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillShra"), invoice As FrmFatora = Nothing
+                Dim queue = SalesTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillShra"), invoice As FrmFatora = Nothing
                 Try
                     Dim list = Member(queue, "QueueView")
-                    SalesJobTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
+                    SalesTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
                     CType(list, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = Array.IndexOf(Rows(list, "DocumentNo"), number)
-                    Dim said = SalesJobTests.Click(queue, "BtnInvoice", Function() Application.OpenForms.OfType(Of FrmFatora)().Any())
+                    Dim said = SalesTests.Click(queue, "BtnInvoice", Function() Application.OpenForms.OfType(Of FrmFatora)().Any())
                     invoice = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault()
                     Assert.True(invoice IsNot Nothing, said)
                     Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
-                    SalesJobTests.Boxes(Sub() Return, Function() grid.RowCount = 2 AndAlso Member(invoice, "_orderWfSnapshot") IsNot Nothing)
+                    SalesTests.Boxes(Sub() Return, Function() grid.RowCount = 2 AndAlso Member(invoice, "_orderWfSnapshot") IsNot Nothing)
                     ' The sugar sack's price raised from 50 to 75 on its line (the price cell's prompt).
                     grid.FocusedRowHandle = Enumerable.Range(0, grid.RowCount).First(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() = "Sugar sack 10kg")
-                    SalesJobTests.Boxes(Sub() GetType(FrmFatora).GetMethod("GridView1_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(invoice, {grid, Nothing, "colCurrSar", False, Nothing}),
+                    SalesTests.Boxes(Sub() GetType(FrmFatora).GetMethod("GridView1_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(invoice, {grid, Nothing, "colCurrSar", False, Nothing}),
                                         Function() CDec(grid.GetRowCellValue(grid.FocusedRowHandle, "CurrSar")) = 75, typed:="75")
                     ' Approving shows the variance; accepting it without a reason is refused with the screen's message.
                     Dim variance As New List(Of String)
-                    said = SalesJobTests.Boxes(AddressOf CType(Field(invoice, "BtnFatoraDon"), Button).PerformClick, Function() Field(invoice, "DocumentWait").Text = "0" AndAlso CDec("0" & Field(invoice, "QaidID").Text) <> 0,
+                    said = SalesTests.Boxes(AddressOf CType(Field(invoice, "BtnFatoraDon"), Button).PerformClick, Function() Field(invoice, "DocumentWait").Text = "0" AndAlso CDec("0" & Field(invoice, "QaidID").Text) <> 0,
                         pick:=Function(box)
                                   If Not TypeOf box Is FrmPurchaseVarianceAccept Then Return False
                                   If Not box.Visible OrElse variance.Count > 0 Then Return True
@@ -267,41 +267,41 @@ Public Class OrderCycleJobTests
                     ' With the reason, the invoice is approved and posted.
                     Assert.True(CDec("0" & Field(invoice, "QaidID").Text) <> 0, said)
                 Finally
-                    If invoice IsNot Nothing Then SalesJobTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                    If invoice IsNot Nothing Then SalesTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                     queue.Close()
                 End Try
                 ' The order's tracking shows both lines billed.
-                Dim tracking = SalesJobTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingShra")
+                Dim tracking = SalesTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingShra")
                 Try
                     Dim list = Member(tracking, "OrdersView")
-                    SalesJobTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
+                    SalesTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(number))
                     Assert.Contains(number & " 16.000", Rows(list, "DocumentNo", "BilledQty"))
                 Finally
                     tracking.Close()
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub PurchaseAnalysisRefusesAReversedPeriodThenCountsTheConfirmedOrderPerItem()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                SalesJobTests.Boxes(AddressOf ConfirmedOrder(main).Close, answer:=DialogResult.No)
-                Dim analysis = SalesJobTests.Open(Of FrmPurchaseAnalysis)(main, "BarPurchaseAnalysis")
+                SalesTests.Boxes(AddressOf ConfirmedOrder(main).Close, answer:=DialogResult.No)
+                Dim analysis = SalesTests.Open(Of FrmPurchaseAnalysis)(main, "BarPurchaseAnalysis")
                 Try
                     Dim list = Member(analysis, "View")
                     ' A period that ends before it starts is refused with the screen's message.
                     CType(Field(analysis, "DateFrom"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today
                     CType(Field(analysis, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today.AddDays(-1)
-                    SalesJobTests.Click(analysis, "BtnSearch")
+                    SalesTests.Click(analysis, "BtnSearch")
                     Assert.Equal("تاريخ النهاية قبل تاريخ البداية.", Field(analysis, "StatusLabel").Text)
                     ' Today's analysis by item lists both ordered items, nothing invoiced yet.
                     CType(Field(analysis, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today
-                    Dim shown = SalesJobTests.Click(analysis, "BtnSearch", Function() Rows(list, "DimName").Length = 2)
+                    Dim shown = SalesTests.Click(analysis, "BtnSearch", Function() Rows(list, "DimName").Length = 2)
                     Dim items = Rows(list, "DimName", "Value", "InvoiceCount", "OrderCount")
                     Assert.True(items.Length = 2, shown & " | " & Field(analysis, "StatusLabel").Text)
                     Assert.All(items, Sub(r) Assert.Matches("^(Sugar sack 10kg|Tea box 100) 0.000 0 [1-9]", r))
@@ -310,37 +310,37 @@ Public Class OrderCycleJobTests
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub SupplierPriceAgreementsRefuseAMissingSupplierThenListTwoItemsPrices()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                OrderWorkflowJobTests.EnsureItems(main)
+                OrderWorkflowTests.EnsureItems(main)
                 Dim data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
                 Dim supplier As DataRow
                 Using connection As New SqlClient.SqlConnection(data.SQLconn.ConnectionString)
                     connection.Open()
                     supplier = SilaRfqService.SupplierCandidates(connection, Nothing).Rows(0)
                 End Using
-                Dim prices = SalesJobTests.Open(Of FrmSupplierPriceList)(main, "BarSupplierPriceList")
+                Dim prices = SalesTests.Open(Of FrmSupplierPriceList)(main, "BarSupplierPriceList")
                 Try
                     Dim list = Member(prices, "View")
-                    SalesJobTests.Boxes(Sub() Return, Function() Field(prices, "StatusLabel").Text.StartsWith("الاتفاقيات"))
+                    SalesTests.Boxes(Sub() Return, Function() Field(prices, "StatusLabel").Text.StartsWith("الاتفاقيات"))
                     ' No supplier chosen: the screen's message.
-                    Assert.Contains("اختر المورد.", SalesJobTests.Click(prices, "BtnSave"))
+                    Assert.Contains("اختر المورد.", SalesTests.Click(prices, "BtnSave"))
                     ' The supplier and each item as their pickers set them, a price and a minimum quantity typed.
                     For Each line In {({"Sugar sack 10kg", "48", "5"}), ({"Tea box 100", "17", "10"})}
-                        SalesJobTests.Click(prices, "BtnNew")
+                        SalesTests.Click(prices, "BtnNew")
                         Field(prices, "SupplierID").Text = CStr(supplier("i")) : Field(prices, "SupplierName").Text = CStr(supplier("name"))
                         Field(prices, "ItemID").Text = data.GetValue("SELECT ItemID FROM TblItem WHERE ItemName=N'" & line(0) & "'", "ItemID").ToString()
                         Field(prices, "ItemName").Text = line(0)
                         CType(Field(prices, "PriceEditor"), DevExpress.XtraEditors.BaseEdit).EditValue = CDec(line(1))
                         CType(Field(prices, "MinQtyEditor"), DevExpress.XtraEditors.BaseEdit).EditValue = CDec(line(2))
-                        Dim said = SalesJobTests.Click(prices, "BtnSave", Function() Field(prices, "StatusLabel").Text.StartsWith("تم حفظ الاتفاقية"))
+                        Dim said = SalesTests.Click(prices, "BtnSave", Function() Field(prices, "StatusLabel").Text.StartsWith("تم حفظ الاتفاقية"))
                         Assert.True(Field(prices, "StatusLabel").Text.StartsWith("تم حفظ الاتفاقية"), said & " | " & Field(prices, "StatusLabel").Text)
                     Next
                     Dim listed = Rows(list, "SupplierTreeID", "ItemName", "Price", "MinQty", "StateCaption")
@@ -352,7 +352,7 @@ Public Class OrderCycleJobTests
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
     <Fact>
@@ -374,10 +374,10 @@ Public Class OrderCycleJobTests
     Private Shared Function Compared(compare As FrmRfqCompare, names As String(), prices As Decimal()(), ByRef suppliers As String()) As List(Of String)
         Dim seen As New List(Of String)
         Dim status = Field(compare, "StatusLabel"), keep = Function(b As Form) b Is compare
-        SalesJobTests.Boxes(Sub() Return, Function() status.Text.StartsWith("الموردون"))
+        SalesTests.Boxes(Sub() Return, Function() status.Text.StartsWith("الموردون"))
         For added = 1 To prices.Length
             Dim count = added
-            seen.Add(SalesJobTests.Boxes(Pressing(compare, "BtnAddSupplier"),
+            seen.Add(SalesTests.Boxes(Pressing(compare, "BtnAddSupplier"),
                 Function() Rows(Member(compare, "SuppliersView"), "SupplierName").Length = count,
                 pick:=Function(b)
                           If b Is compare Then Return True
@@ -395,7 +395,7 @@ Public Class OrderCycleJobTests
         suppliers = Rows(supplierView, "SupplierName")
         Assert.True(suppliers.Length = prices.Length, String.Join(" / ", seen) & " / " & status.Text)
         ' Cheapest per line before any price: the screen says how many lines nobody priced.
-        seen.Add(SalesJobTests.Boxes(Pressing(compare, "BtnCheapest"), pick:=keep))
+        seen.Add(SalesTests.Boxes(Pressing(compare, "BtnCheapest"), pick:=keep))
         seen.Add(status.Text)
         For s = 0 To prices.Length - 1
             Dim id = CType(Member(compare, "_quotes"), List(Of SilaRfqSupplierQuote))(s).SupplierTreeID
@@ -404,17 +404,17 @@ Public Class OrderCycleJobTests
                 lineView.SetRowCellValue(line, "P_" & id, prices(s)(line))
             Next
         Next
-        seen.Add(SalesJobTests.Boxes(Pressing(compare, "BtnSaveQuotes"), pick:=keep))
+        seen.Add(SalesTests.Boxes(Pressing(compare, "BtnSaveQuotes"), pick:=keep))
         seen.Add(status.Text)
-        seen.Add(SalesJobTests.Boxes(Pressing(compare, "BtnCheapest"), pick:=keep))
+        seen.Add(SalesTests.Boxes(Pressing(compare, "BtnCheapest"), pick:=keep))
         seen.Add(String.Join(" ", Rows(lineView, "ItemName", "ChosenID")))
-        seen.Add(SalesJobTests.Boxes(Pressing(compare, "BtnGenerate"), Function() Not compare.Visible, pick:=Function(b) b Is compare OrElse Yes(b, seen)))
+        seen.Add(SalesTests.Boxes(Pressing(compare, "BtnGenerate"), Function() Not compare.Visible, pick:=Function(b) b Is compare OrElse Yes(b, seen)))
         Return seen
     End Function
 
     ''' <summary>A question box answered Yes (the box helper answers a box with a default button OK); its text noted.</summary>
     Private Shared Function Yes(box As Form, seen As List(Of String)) As Boolean
-        Dim texts = {box.Text}.Concat(AdminJobTests.Texts(box)).ToList()
+        Dim texts = {box.Text}.Concat(AdminTests.Texts(box)).ToList()
         If Not texts.Contains("Yes") Then Return False
         seen.Add(String.Join(" ", texts))
         box.DialogResult = DialogResult.Yes
@@ -431,10 +431,10 @@ Public Class OrderCycleJobTests
     ''' <summary>The request's quotes button pressed and the comparison dialog worked through (Compared).</summary>
     Private Shared Function Quoted(request As FrmFatora, names As String(), prices As Decimal()(), ByRef suppliers As String()) As List(Of String)
         Dim quotes = CType(Member(request, "BtnOrderWfQuotes"), DevExpress.XtraEditors.SimpleButton)
-        SalesJobTests.Boxes(Sub() Return, Function() CType(Member(request, "BtnOrderWfCreateOrder"), Control).Visible)
+        SalesTests.Boxes(Sub() Return, Function() CType(Member(request, "BtnOrderWfCreateOrder"), Control).Visible)
         Assert.True(quotes.Enabled, quotes.ToolTip)
         Dim seen As List(Of String) = Nothing, named As String() = Nothing, inside = False
-        Dim said = SalesJobTests.Boxes(AddressOf quotes.PerformClick, Function() seen IsNot Nothing AndAlso Not inside,
+        Dim said = SalesTests.Boxes(AddressOf quotes.PerformClick, Function() seen IsNot Nothing AndAlso Not inside,
             pick:=Function(box)
                       If inside Then Return True
                       If Not TypeOf box Is FrmRfqCompare Then Return False
@@ -454,7 +454,7 @@ Public Class OrderCycleJobTests
 
     <Fact>
     Public Sub SupplierQuotesAreComparedAndEachLineIsOrderedFromItsCheapestSupplier()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 EnsureSuppliers(main)
@@ -470,10 +470,10 @@ Public Class OrderCycleJobTests
                     ' generated, one pending order per supplier.
                     Dim made = Text.RegularExpressions.Regex.Match(seen.Last(), "تم إنشاء 2 أمر شراء معلّق: (\S+)، (\S+)\.")
                     Assert.True(made.Success, String.Join(" ## ", seen))
-                    Dim tracking = SalesJobTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingShra")
+                    Dim tracking = SalesTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingShra")
                     Try
                         Dim list = Member(tracking, "OrdersView")
-                        SalesJobTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(made.Groups(2).Value))
+                        SalesTests.Boxes(Sub() Return, Function() Rows(list, "DocumentNo").Contains(made.Groups(2).Value))
                         Dim listed = Rows(list, "DocumentNo", "PartyName", "OrderedValue", "OrderedQty", "LineCount")
                         Assert.Contains(made.Groups(1).Value & " " & OwnSuppliers(0) & " 288.000 6.000 1", listed)
                         Assert.Contains(made.Groups(2).Value & " " & OwnSuppliers(1) & " 170.000 10.000 1", listed)
@@ -481,33 +481,33 @@ Public Class OrderCycleJobTests
                         tracking.Close()
                     End Try
                 Finally
-                    SalesJobTests.Boxes(AddressOf request.Close, answer:=DialogResult.No)
+                    SalesTests.Boxes(AddressOf request.Close, answer:=DialogResult.No)
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub SupplierPerformanceRefusesAReversedPeriodThenCountsTheSuppliersConfirmedOrder()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 ' An order of this test's own supplier, from its bid on the quotes dialog (three days' lead), approved and confirmed.
                 EnsureSuppliers(main)
-                SalesJobTests.Boxes(AddressOf ConfirmedOrder(main, supplier:=OwnSuppliers(2)).Close, answer:=DialogResult.No)
-                Dim performance = SalesJobTests.Open(Of FrmSupplierPerformance)(main, "BarSupplierPerformance")
+                SalesTests.Boxes(AddressOf ConfirmedOrder(main, supplier:=OwnSuppliers(2)).Close, answer:=DialogResult.No)
+                Dim performance = SalesTests.Open(Of FrmSupplierPerformance)(main, "BarSupplierPerformance")
                 Try
                     Dim list = Member(performance, "View")
                     ' A period that ends before it starts is refused with the screen's message.
                     CType(Field(performance, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today.AddYears(-1)
-                    SalesJobTests.Click(performance, "BtnSearch")
+                    SalesTests.Click(performance, "BtnSearch")
                     Assert.Equal("تاريخ النهاية قبل تاريخ البداية.", Field(performance, "StatusLabel").Text)
                     ' The supplier picked from the screen's picker; this year's performance lists it alone.
                     CType(Field(performance, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today
                     Dim supplier = CType(Field(performance, "SupplierName"), DevExpress.XtraEditors.ButtonEdit)
-                    SalesJobTests.Boxes(Sub() supplier.PerformClick(New DevExpress.XtraEditors.Controls.EditorButton()), Function() Field(performance, "SupplierID").Text <> "",
+                    SalesTests.Boxes(Sub() supplier.PerformClick(New DevExpress.XtraEditors.Controls.EditorButton()), Function() Field(performance, "SupplierID").Text <> "",
                         pick:=Function(b)
                                   If Not TypeOf b Is FrmSearch Then Return False
                                   Dim names = CType(Member(b, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
@@ -517,7 +517,7 @@ Public Class OrderCycleJobTests
                                   b.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(b, {Nothing, Nothing})
                                   Return True
                               End Function)
-                    Dim shown = SalesJobTests.Click(performance, "BtnSearch", Function() Rows(list, "SupplierName").Length > 0)
+                    Dim shown = SalesTests.Click(performance, "BtnSearch", Function() Rows(list, "SupplierName").Length > 0)
                     ' Its one order is counted; due in three days and not yet received, it is not evaluated, so the score says the data
                     ' are too few.
                     Assert.True(shown = "" AndAlso Rows(list, "SupplierName").Length = 1, shown & " | " & Field(performance, "StatusLabel").Text)
@@ -527,35 +527,35 @@ Public Class OrderCycleJobTests
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub SalesOrderTrackingShowsTheSalesSideWithoutThePurchaseOrderUntilPurchasesAreChosen()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
                 Dim order = ConfirmedOrder(main)
                 Dim number = Field(order, "DocumentNo").Text
-                SalesJobTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
-                Dim tracking = SalesJobTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingPay")
+                SalesTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
+                Dim tracking = SalesTests.Open(Of FrmOrderTracking)(main, "BarOrderTrackingPay")
                 Try
                     Dim list = Member(tracking, "OrdersView"), side = CType(Field(tracking, "SideEditor"), DevExpress.XtraEditors.ComboBoxEdit)
-                    SalesJobTests.Boxes(Sub() Return, Function() Field(tracking, "StatusLabel").Text.StartsWith("الأوامر:"))
+                    SalesTests.Boxes(Sub() Return, Function() Field(tracking, "StatusLabel").Text.StartsWith("الأوامر:"))
                     ' Opened for sales orders, the purchase order is not among them.
                     Assert.Equal(2, side.SelectedIndex)
                     Assert.DoesNotContain(number, Rows(list, "DocumentNo"))
                     ' The purchase side chosen and shown again, it is listed confirmed with its value.
                     side.SelectedIndex = 1
-                    SalesJobTests.Click(tracking, "BtnShow", Function() Rows(list, "DocumentNo").Contains(number))
+                    SalesTests.Click(tracking, "BtnShow", Function() Rows(list, "DocumentNo").Contains(number))
                     Assert.Contains(number & " مؤكَّد 480.000", Rows(list, "DocumentNo", "StateCaption", "OrderedValue"))
                 Finally
                     tracking.Close()
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 End Class

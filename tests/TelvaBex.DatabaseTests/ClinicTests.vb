@@ -24,12 +24,12 @@ Public Class HospitalCompany
         ' The wizard works on the connection settings the company screen keeps (an earlier test may have reloaded them).
         SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())
         Using wizard As New FrmNewCompany()
-            ClinicJobTests.Boxes(AddressOf wizard.Show)
+            ClinicTests.Boxes(AddressOf wizard.Show)
             wizard.Controls.Find("TXT_NAME", True).Single().Text = name
             wizard.Controls.Find("TXT_DATABASE", True).Single().Text = database
             If systemType >= 0 Then CType(wizard.Controls.Find("SystemType", True).Single(), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = systemType
             CType(wizard.Controls.Find("NextButton", True).Single(), Button).PerformClick()
-            Dim shown = ClinicJobTests.Boxes(Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Button).PerformClick())
+            Dim shown = ClinicTests.Boxes(Sub() CType(wizard.Controls.Find("FinishButton", True).Single(), Button).PerformClick())
             If wizard.Visible Then Throw New InvalidOperationException(wizard.Controls.Find("StatusLabel", True).Single().Text & " | " & shown)
             Return shown
         End Using
@@ -58,7 +58,7 @@ Public Class HospitalCompany
             login.Controls.Find("UserNo", True).Single().Text = If(user, SignedInCompany.AdminUser)
             login.Controls.Find("UserPass", True).Single().Text = If(password, SignedInCompany.AdminPassword)
             Dim shown = Noting(login, Sub() CType(login.Controls.Find("BtnEnter", True).Single(), Button).PerformClick())
-            If login.DialogResult <> DialogResult.OK Then Throw New InvalidOperationException("sign-in: " & String.Join(" | ", shown) & String.Join(" | ", ClinicJobTests.All(login).OfType(Of DevExpress.XtraEditors.LabelControl)().Select(Function(l) l.Text)))
+            If login.DialogResult <> DialogResult.OK Then Throw New InvalidOperationException("sign-in: " & String.Join(" | ", shown) & String.Join(" | ", ClinicTests.All(login).OfType(Of DevExpress.XtraEditors.LabelControl)().Select(Function(l) l.Text)))
         End Using
     End Sub
 
@@ -68,7 +68,7 @@ Public Class HospitalCompany
     End Sub
 End Class
 
-Public Class ClinicJobTests
+Public Class ClinicTests
     Implements IClassFixture(Of HospitalCompany)
 
     Private Shared Sub Licence(answer As Func(Of String, Boolean?))
@@ -271,20 +271,20 @@ Public Class ClinicJobTests
         Dim main = SignedInMain()
         ' The doctors' parent (number P) already holds an account numbered P & "0" & P (parent "12": "12012"); the next
         ' doctor's account follows it ("12013").
-        Dim parent = CLng(SalesJobTests.Scalar("SELECT TOP (1) TreeID_HospitalDoctor FROM dbo.TblTreeStatic"))
-        Dim parentNum = CStr(SalesJobTests.Scalar("SELECT TreeNum FROM dbo.TblTree WHERE TreeID=@p0", parent)).Trim()
+        Dim parent = CLng(SalesTests.Scalar("SELECT TOP (1) TreeID_HospitalDoctor FROM dbo.TblTreeStatic"))
+        Dim parentNum = CStr(SalesTests.Scalar("SELECT TreeNum FROM dbo.TblTree WHERE TreeID=@p0", parent)).Trim()
         Dim last = parentNum & "0" & parentNum
-        SalesJobTests.Scalar("INSERT dbo.TblTree (TreeParentID, TreeLevel, TreeNum, TreeName, TreeType, MelsavelFirstMa, MelsavelFirstDa, HideTree, TreeCurrID, TreeCostID) " &
+        SalesTests.Scalar("INSERT dbo.TblTree (TreeParentID, TreeLevel, TreeNum, TreeName, TreeType, MelsavelFirstMa, MelsavelFirstDa, HideTree, TreeCurrID, TreeCostID) " &
                              "SELECT TreeID, TreeLevel + 1, @p1, N'Doctors before', TreeType, 0, 0, 0, TreeCurrID, 0 FROM dbo.TblTree WHERE TreeID=@p0", parent, last)
         Dim card = Open(Of FrmDoctor)(main, "BarHospitalDoctor")
         Try
             Field(card, "DocName").Text = "Dr. Sami Numbered"
             Field(card, "takhasos").Text = "Cardiology"
             Assert.Contains("تم حفظ الحسابات  بنجاح", Click(card, "BtnSave"))
-            Assert.Equal((CLng(last) + 1).ToString(), CStr(SalesJobTests.Scalar("SELECT TreeNum FROM dbo.TblTree WHERE TreeParentID=@p0 AND TreeName=N'Dr. Sami Numbered'", parent)))
+            Assert.Equal((CLng(last) + 1).ToString(), CStr(SalesTests.Scalar("SELECT TreeNum FROM dbo.TblTree WHERE TreeParentID=@p0 AND TreeName=N'Dr. Sami Numbered'", parent)))
         Finally
             card.Close()
-            SalesJobTests.Scalar("DELETE dbo.TblTree WHERE TreeParentID=@p0 AND TreeNum=@p1", parent, last)
+            SalesTests.Scalar("DELETE dbo.TblTree WHERE TreeParentID=@p0 AND TreeNum=@p1", parent, last)
             Licence(Nothing)
         End Try
     End Sub

@@ -2,8 +2,8 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' The CRM, shift and payroll jobs as a user runs them, signed in on a company made from the template (SignedInCompany).
-Public Class CrmHrJobTests
+' The CRM, shift and payroll tasks as a user runs them, signed in on a company made from the template (SignedInCompany).
+Public Class CrmHrTests
 
     Private Shared depth As Integer
 
@@ -85,7 +85,7 @@ Public Class CrmHrJobTests
 
     Private Shared dealAndCaseDone As Boolean
 
-    ''' <summary>The deal and case jobs, once a run and before the other CRM jobs add customers: they begin on a CRM with none.</summary>
+    ''' <summary>The deal and case tests, once a run and before the other CRM tests add customers: they begin on a CRM with none.</summary>
     Private Shared Sub CrmDealAndCase()
         If dealAndCaseDone Then Return
         SignedInCompany.Ensure()
@@ -1032,7 +1032,7 @@ Public Class CrmHrJobTests
                         ' Opened: no program opens it here, the screen's own message; its offer of a copy declined.
                         Dim tiles = CType(Member(box, "Tiles"), DevExpress.XtraGrid.Views.Base.ColumnView)
                         tiles.FocusedRowHandle = 0
-                        asked = SalesJobTests.Boxes(Sub() Handler(box, "MenuOpen_ItemClick", Nothing, Nothing), Function() Not CBool(Member(box, "busy")), answer:=DialogResult.No)
+                        asked = SalesTests.Boxes(Sub() Handler(box, "MenuOpen_ItemClick", Nothing, Nothing), Function() Not CBool(Member(box, "busy")), answer:=DialogResult.No)
                         ' The price list removed, with a reason.
                         tiles.FocusedRowHandle = Enumerable.Range(0, tiles.RowCount).Single(Function(r) CStr(Member(tiles.GetRow(r), "FileName")) = "Price list.png")
                         told.AddRange(Answering(Sub()
@@ -1152,21 +1152,21 @@ Public Class CrmHrJobTests
         If owing IsNot Nothing Then Return owing
         SignedInCompany.Ensure()
         Behind({VelratoModuleAccessService.LicenseAccounting, "المحاسبة المالية", "الحسابات"}, Sub() OnMain(Sub(main)
-            SalesJobTests.Boxes(AddressOf CType(Member(main, "BarCustomer"), DevExpress.XtraBars.BarItem).PerformClick)
+            SalesTests.Boxes(AddressOf CType(Member(main, "BarCustomer"), DevExpress.XtraBars.BarItem).PerformClick)
             Dim card = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
             card.Controls.Find("TreeName", True).Single().Text = "مؤسسة النخيل للبناء"
             card.Controls.Find("TreeGroup", True).Single().Text = "مقاولو الرخام"
-            Dim said = SalesJobTests.Click(card, "SaveAccount", Function() card.Controls.Find("TreeID", True).Single().Text <> "0")
+            Dim said = SalesTests.Click(card, "SaveAccount", Function() card.Controls.Find("TreeID", True).Single().Text <> "0")
             Dim account = {card.Controls.Find("TreeID", True).Single().Text, card.Controls.Find("TreeNum", True).Single().Text, "مؤسسة النخيل للبناء"}
-            SalesJobTests.Boxes(AddressOf card.Close)
+            SalesTests.Boxes(AddressOf card.Close)
             Assert.True(Val(account(0)) > 0, said)
-            Dim journal = SalesJobTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
+            Dim journal = SalesTests.Open(Of FrmQaidMaly)(main, "BarQaidMaly")
             journal.Controls.Find("QaidNote", True).Single().Text = "رخام مورد على الحساب"
-            AccountsJobTests.TypeLine(journal, account(1), "Currma", 640D)
-            AccountsJobTests.TypeLine(journal, "4111", "Currda", 640D)
-            said = SalesJobTests.Click(journal, "BtnQaidDon")
+            AccountsTests.TypeLine(journal, account(1), "Currma", 640D)
+            AccountsTests.TypeLine(journal, "4111", "Currda", 640D)
+            said = SalesTests.Click(journal, "BtnQaidDon")
             Dim waiting = journal.Controls.Find("DocumentWait", True).Single().Text
-            SalesJobTests.Boxes(AddressOf journal.Close)
+            SalesTests.Boxes(AddressOf journal.Close)
             Assert.True(waiting = "0", said)
             owing = account
         End Sub))
@@ -1224,17 +1224,17 @@ Public Class CrmHrJobTests
         Dim account = OwingCustomer()
         Dim early = "", told = "", shown = 0D
         Behind({VelratoModuleAccessService.LicenseAccounting, "المحاسبة المالية", "الحسابات"}, Sub() OnMain(Sub(main)
-            Dim balances = SalesJobTests.Open(Of FrmTreeMelsavel)(main, "BarTreeMelsavel")
+            Dim balances = SalesTests.Open(Of FrmTreeMelsavel)(main, "BarTreeMelsavel")
             Try
                 ' Narrowed to his accounts group (as the group search fills it); before the report is shown the button sends nothing.
                 CType(Member(balances, "TreeGroup"), Control).Text = "مقاولو الرخام"
-                early = SalesJobTests.Click(balances, "BtnSendSMS")
+                early = SalesTests.Click(balances, "BtnSendSMS")
                 Dim grid = CType(Member(balances, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), go = CType(Member(balances, "BtnSearch"), Button)
-                SalesJobTests.Boxes(AddressOf go.PerformClick, Function() go.Enabled AndAlso grid.RowCount > 0)
+                SalesTests.Boxes(AddressOf go.PerformClick, Function() go.Enabled AndAlso grid.RowCount > 0)
                 shown = CDec(grid.GetRowCellValue(Enumerable.Range(0, grid.RowCount).Single(Function(r) Convert.ToString(grid.GetRowCellValue(r, "TreeName")) = account(2)), "TreeMelsavel"))
-                told = SalesJobTests.Click(balances, "BtnSendSMS")
+                told = SalesTests.Click(balances, "BtnSendSMS")
             Finally
-                SalesJobTests.Boxes(AddressOf balances.Close)
+                SalesTests.Boxes(AddressOf balances.Close)
             End Try
         End Sub))
         Assert.Equal("", early)

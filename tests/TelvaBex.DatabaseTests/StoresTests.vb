@@ -2,10 +2,10 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' The stores jobs as a user runs them: signed in on a company made from the template (SignedInCompany), each screen
+' The stores tasks as a user runs them: signed in on a company made from the template (SignedInCompany), each screen
 ' opened from FrmMain's ribbon item, on the SQL Server stand-in. The licence check (which refuses here) stays in the
 ' program; the tests begin behind it, with the licence's answer for the inventory and work-order modules.
-Public Class StoresJobTests
+Public Class StoresTests
 
     Private Shared Function SignedInMain() As FrmMain
         SignedInCompany.Ensure()
@@ -365,7 +365,7 @@ Public Class StoresJobTests
             SaveItem(main, "Grout 1kg", "5", "6221000000997")
             Document(main, "BarFatoraFirst", {"6221000000997", "24"})
             ' A box of 12 added to the item's units.
-            SalesJobTests.Scalar("INSERT INTO dbo.TblUnity(ItemID, UnitName, UnitKmia, UnitDefult) SELECT ItemID, N'box', 12, 0 FROM dbo.TblItem WHERE ItemBarcode=@p0", "6221000000997")
+            SalesTests.Scalar("INSERT INTO dbo.TblUnity(ItemID, UnitName, UnitKmia, UnitDefult) SELECT ItemID, N'box', 12, 0 FROM dbo.TblItem WHERE ItemBarcode=@p0", "6221000000997")
             Dim report = Open(Of FrmItemHaraka)(main, "BarItemHaraka")
             Try
                 Raise(report, "TxtItemBarcode", "Click", "6221000000997", Function() Field(report, "ItemName").Text <> "")
@@ -436,7 +436,7 @@ Public Class StoresJobTests
                 ' order's cost list shows it.
                 CType(Field(order, "XtraTabControl1"), DevExpress.XtraTab.XtraTabControl).SelectedTabPage = CType(Field(order, "XtraTabPageAmalCost"), DevExpress.XtraTab.XtraTabPage)
                 Dim costs = CType(Member(order, "GridView2"), DevExpress.XtraGrid.Views.Grid.GridView)
-                Dim searched = Click(order, "BtnAddAmalCost", pick:=Function(box) TypeOf box Is FrmSearchTree AndAlso TradeJobTests.Chosen(CType(box, FrmSearchTree), "الخزينة الرئيسية"), done:=Function() Field(order, "AmalTreeID").Text <> "")
+                Dim searched = Click(order, "BtnAddAmalCost", pick:=Function(box) TypeOf box Is FrmSearchTree AndAlso TradeTests.Chosen(CType(box, FrmSearchTree), "الخزينة الرئيسية"), done:=Function() Field(order, "AmalTreeID").Text <> "")
                 Dim added = Click(order, "BtnAddAmalCost", done:=Function() costs.RowCount = 1)
                 Assert.True(costs.RowCount = 1, searched & " / " & added)
                 page()
@@ -619,7 +619,7 @@ Public Class StoresJobTests
         settings("SystemType") = 3
         Try
             Template(main, "Garden bench 120cm", "6221000000741", {({"Teak slat 1.2m", "30", "6221000000758", "10"}), ({"Bench bolt set", "12", "6221000000765", "2"})}).Close()
-            SalesJobTests.Approved(main, "BarFatoraPay", {"6221000000741", "3", "900"})
+            SalesTests.Approved(main, "BarFatoraPay", {"6221000000741", "3", "900"})
             Dim stock = Open(Of FrmMakhzonHaraka)(main, "BarMakhzonHaraka")
             Try
                 Click(stock, "BtnSearch", done:=Function() Rows(stock, "Garden bench 120cm").Length > 0)
@@ -1421,11 +1421,11 @@ Public Class StoresJobTests
         ' store order test sets it; its switch put back as it was.
         Dim product = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("SystemTypeName"), was = product.GetValue(Nothing)
         product.SetValue(Nothing, SignedInCompany.Session("VelratoName"))
-        Dim enabled = Convert.ToString(SalesJobTests.Scalar("IF OBJECT_ID('velrato_store.Settings') IS NOT NULL SELECT CONVERT(int,Enabled) FROM velrato_store.Settings WHERE Id=1")) = "1"
+        Dim enabled = Convert.ToString(SalesTests.Scalar("IF OBJECT_ID('velrato_store.Settings') IS NOT NULL SELECT CONVERT(int,Enabled) FROM velrato_store.Settings WHERE Id=1")) = "1"
         Dim setup As VelratoStoreRepository = Nothing
         Try
             Using main As New FrmMain()
-                setup = SalesJobTests.StoreSetUp(main)
+                setup = SalesTests.StoreSetUp(main)
                 Dim card = Open(Of FrmItem)(main, "BarItem")
                 Try
                     ' The card's online store tab: its show-in-store box ticked on a new item whose name was left out, the
@@ -1463,85 +1463,85 @@ Public Class StoresJobTests
     <Fact>
     Public Sub SalesAndPurchaseOrdersTypedOnTheirRibbonItemsAreApprovedAndReadBackWithTheirLines()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                SalesJobTests.EnsureItems(main)
+                SalesTests.EnsureItems(main)
                 For Each side In {({"BarFatoraGarmetraPayNo", "30", "44"}), ({"BarFatoraGarmetraShraNo", "25", "35"})}
-                    Dim order = SalesJobTests.Open(Of FrmFatora)(main, side(0)), title = ""
+                    Dim order = SalesTests.Open(Of FrmFatora)(main, side(0)), title = ""
                     Try
                         ' A quantity of 0 is refused with the screen's message; two lines typed after it save.
-                        Dim said = SalesJobTests.Lines(order, {"6221000000066", "0", side(1)}, {"6221000000066", "5", side(1)}, {"6221000000073", "2", side(2)})
+                        Dim said = SalesTests.Lines(order, {"6221000000066", "0", side(1)}, {"6221000000066", "5", side(1)}, {"6221000000073", "2", side(2)})
                         Assert.Contains("الـرجـاء إدخـال الوحـدة والكميـة", said(0))
                         Assert.Equal({"", ""}, said.Skip(1))
                         title = Field(order, "LblTitel").Text
-                        Assert.Equal("", SalesJobTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
+                        Assert.Equal("", SalesTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
                     Finally
-                        SalesJobTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
                     End Try
                     ' A new screen of the same item shows it again with the previous-record button: its title, lines and total.
-                    order = SalesJobTests.Open(Of FrmFatora)(main, side(0))
+                    order = SalesTests.Open(Of FrmFatora)(main, side(0))
                     Try
                         Dim grid = CType(Member(order, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                         Dim prev = Field(order, "BtnPrev")
-                        SalesJobTests.Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() grid.RowCount = 2)
+                        SalesTests.Boxes(Sub() prev.GetType().GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(prev, {EventArgs.Empty}), Function() grid.RowCount = 2)
                         Assert.Equal(title, Field(order, "LblTitel").Text)
                         Assert.Equal({"Rice bag 5kg 5 " & side(1), "Olive oil 1L 2 " & side(2)},
                                      Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & String.Join(" ", {"FatoraKmia", "CurrSar"}.Select(Function(c) CDec(grid.GetRowCellValue(r, c)).ToString("0.##")))))
                         Assert.Equal(5 * CDec(side(1)) + 2 * CDec(side(2)), CDec(Field(order, "CurrFatoraTotal").Text))
                     Finally
-                        SalesJobTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf order.Close, answer:=DialogResult.No)
                     End Try
                 Next
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 End Class
 
-' The production queue on the order company's fixture (SalesJobTests.vb holds the class's other jobs and its helpers).
-Partial Public Class SalesOrderJobTests
+' The production queue on the order company's fixture (SalesTests.vb holds the class's other tests and its helpers).
+Partial Public Class SalesOrderTests
 
     <Fact>
     Public Sub ProductionQueueListsAConfirmedOrdersProductAndRecordsPartOfIt()
         Industrial(
             Sub(main, saved)
                 ' A made product on a confirmed sales order of 4.
-                StoresJobTests.SaveItem(main, "Pine shelf 80cm", "0", "6221000000642", 3)
+                StoresTests.SaveItem(main, "Pine shelf 80cm", "0", "6221000000642", 3)
                 Dim number As String
                 Try
                     number = Field(ConfirmedOrder(main, {"6221000000642", "4", "70"})(1), "DocumentNo").Text
                 Finally
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
-                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
                 End Try
                 ' The production queue (بانتظار التصنيع) lists the order's line, none of it made yet.
-                Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueProduce")
+                Dim queue = SalesTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueProduce")
                 Try
                     Dim view = CType(Member(queue, "QueueView"), DevExpress.XtraGrid.Views.Grid.GridView)
                     Dim line = Function() Enumerable.Range(0, view.RowCount).Where(Function(r) Convert.ToString(view.GetRowCellValue(r, "DocumentNo")) = number).DefaultIfEmpty(-1).First()
                     Dim shown = Function() String.Join(" ", {"ItemName", "OrderedQty", "RemainingQty"}.Select(Function(c) If(TypeOf view.GetRowCellValue(line(), c) Is Decimal, CDec(view.GetRowCellValue(line(), c)).ToString("0.##"), Convert.ToString(view.GetRowCellValue(line(), c)))))
-                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0)
+                    SalesTests.Boxes(Sub() Return, Function() line() >= 0)
                     Assert.True(line() >= 0, saved & " | " & Field(queue, "StatusLabel").Text)
                     Assert.Equal("Pine shelf 80cm 4 4", shown())
                     ' Its production recorded from the queue: none entered is refused with the dialog's message; 1 made as a
                     ' production receipt (not opened).
                     view.FocusedRowHandle = line()
                     Dim produce As Form = Nothing, refused = "", produced = ""
-                    Dim said = SalesJobTests.Boxes(AddressOf CType(Field(queue, "BtnProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
+                    Dim said = SalesTests.Boxes(AddressOf CType(Field(queue, "BtnProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
                         Function(box)
                             If produce IsNot Nothing OrElse Not TypeOf box Is FrmOrderProduce Then Return produce IsNot Nothing
                             produce = box
                             Dim lines = CType(Member(box, "ProduceView"), DevExpress.XtraGrid.Views.Grid.GridView)
-                            SalesJobTests.Boxes(Sub() Return, Function() lines.RowCount > 0 AndAlso CType(Field(box, "BtnCreate"), Control).Enabled)
+                            SalesTests.Boxes(Sub() Return, Function() lines.RowCount > 0 AndAlso CType(Field(box, "BtnCreate"), Control).Enabled)
                             Dim create = Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty})
                             lines.SetRowCellValue(0, "ThisQty", 0D)
-                            refused = SalesJobTests.Boxes(create, pick:=Function(b) b Is box)
+                            refused = SalesTests.Boxes(create, pick:=Function(b) b Is box)
                             lines.SetRowCellValue(0, "ThisQty", 1D)
                             Dim asked = False
-                            produced = SalesJobTests.Boxes(create, Function() asked, answer:=DialogResult.No, pick:=
+                            produced = SalesTests.Boxes(create, Function() asked, answer:=DialogResult.No, pick:=
                                 Function(b)
                                     asked = asked OrElse b IsNot box
                                     Return b Is box
@@ -1552,7 +1552,7 @@ Partial Public Class SalesOrderJobTests
                     Assert.Contains("أدخل كمية لصنف واحد على الأقل في عمود «هذا الاستلام».", refused)
                     Assert.True(produced.Contains("أُنشئ إذن استلام الإنتاج رقم"), produced & " | " & said)
                     ' The queue, reloaded after the dialog, shows 3 still to make.
-                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0 AndAlso shown() = "Pine shelf 80cm 4 3")
+                    SalesTests.Boxes(Sub() Return, Function() line() >= 0 AndAlso shown() = "Pine shelf 80cm 4 3")
                     Assert.Equal("Pine shelf 80cm 4 3", shown())
                 Finally
                     queue.Close()

@@ -26,7 +26,7 @@ Public Class CompanyTemplateTests
         Dim names = {"server_name", "name_sa", "pas_sa", "Company_db", "serverCn"}
         Dim saved = names.Select(Function(n) settings(n)).ToList()
         Dim database = "TplTest" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        ' The session a job test may have signed in (its connection and rows) is put back too.
+        ' The session a database test may have signed in (its connection and rows) is put back too.
         Dim sessionNames = {"ProgDr", "UserDr", "TreeDr", "User"}
         Dim sessionSaved = sessionNames.Select(Function(n) Member(n)).ToList()
         Dim signedIn = CType(Member("OBJ"), SilaDataAccess).SQLconn.ConnectionString, wasOpen = CType(Member("OBJ"), SilaDataAccess).SQLconn.State = ConnectionState.Open

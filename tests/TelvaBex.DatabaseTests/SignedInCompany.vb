@@ -2,7 +2,7 @@ Imports System.Configuration
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' For the job tests: a company signed in as the program signs one in, made once per test run.
+' For the database tests: a company signed in as the program signs one in, made once per test run.
 '     SignedInCompany.Ensure()          ' the company's database name; the session's globals are then set
 '     Dim main = ...                    ' open a screen as FrmMain's ribbon item does (Bar*.PerformClick)
 ' Ensure saves the connection settings as the connection screen does (SQL Server stand-in: 127.0.0.1, sa), makes a
@@ -11,11 +11,11 @@ Imports TelvaBex
 ' through its Enter button: the version gate, repairs, Tree/User/Prog_Setting, lab catalog and user history run.
 ' It needs the stand-in built from this tree (stubs/SqlServer/start.sh; with SQLSERVER_PORT set, a stand-in of one's
 ' own on that port, which Ensure then uses). It throws with the form's status or the windows shown when a step fails.
-' The job tests share this company and one message loop under Xvfb, so they run one at a time.
+' The database tests share this company and one message loop under Xvfb, so they run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 <Assembly: UpdateScriptBesideTheHost>
 
-''' <summary>Before every job test (the new company wizard and the sign-in read the program's update script beside the
+''' <summary>Before every database test (the new company wizard and the sign-in read the program's update script beside the
 ''' running program, which under the test host is the host's own folder, shared by every checkout): this build's script
 ''' is put there once per test host, replacing one that another build left.</summary>
 Friend NotInheritable Class UpdateScriptBesideTheHostAttribute

@@ -2,10 +2,10 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports TelvaBex
 
-' Sales jobs on a company made from the template, its admin signed in (SignedInCompany), on the SQL Server stand-in.
+' Sales tests on a company made from the template, its admin signed in (SignedInCompany), on the SQL Server stand-in.
 ' The licence check refuses here (no activation), so the tests begin behind it: the licence's answer for the screens
 ' they open is what an activated licence gives.
-Public Class SalesJobTests
+Public Class SalesTests
 
     Friend Shared Sub Licence(answer As Func(Of String, Boolean?))
         GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer").SetValue(Nothing, answer)
@@ -329,7 +329,7 @@ Public Class SalesJobTests
             End Using
         Finally
             company.SqlCommand("UPDATE TblSheet SET Del = 0 WHERE SheetID = " & first, False)
-            AdminJobTests.TakenOff(company.SQLconn.ConnectionString, "Second sales book")
+            AdminTests.TakenOff(company.SQLconn.ConnectionString, "Second sales book")
             Licence(Nothing)
         End Try
     End Sub
@@ -904,7 +904,7 @@ Public Class SalesJobTests
         Click(books, "BtnSave")
         books.Close()
         Dim item = CType(Member(main, "BarFatoraPay"), DevExpress.XtraBars.BarItem)
-        Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso TradeJobTests.Listed(box, "name", book, "GridView1_KeyDown"))
+        Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso TradeTests.Listed(box, "name", book, "GridView1_KeyDown"))
         Return Application.OpenForms.OfType(Of FrmFatora)().Single()
     End Function
 
@@ -937,7 +937,7 @@ Public Class SalesJobTests
                     Dim shown = Boxes(AddressOf CType(Field(invoice, "BtnFatoraNisba"), Button).PerformClick, Function() total <> "", pick:=
                         Function(box)
                             If Now > limit Then Return False
-                            If TypeOf box Is FrmSearchTree Then Return TradeJobTests.Chosen(CType(box, FrmSearchTree), rep)
+                            If TypeOf box Is FrmSearchTree Then Return TradeTests.Chosen(CType(box, FrmSearchTree), rep)
                             If Not TypeOf box Is FrmFatoraNisba Then Return False
                             Dim add = New MethodInvoker(AddressOf CType(Field(box, "BtnAddNisba"), Button).PerformClick)
                             If stage = 0 Then
@@ -955,7 +955,7 @@ Public Class SalesJobTests
                 End Try
             End Using
         Finally
-            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            AdminTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
             Licence(Nothing)
         End Try
     End Sub
@@ -977,7 +977,7 @@ Public Class SalesJobTests
                 End Try
                 Dim invoice = OnBook(main, book, "Fatora_Resturant")
                 Dim limit = Now.AddSeconds(40)
-                Dim pickCustomer = Function(box As Form) Now < limit AndAlso TypeOf box Is FrmSearchTree AndAlso TradeJobTests.Chosen(CType(box, FrmSearchTree), customer)
+                Dim pickCustomer = Function(box As Form) Now < limit AndAlso TypeOf box Is FrmSearchTree AndAlso TradeTests.Chosen(CType(box, FrmSearchTree), customer)
                 Try
                     ' The customer's invoice of 3 × 30 (the customer picked in the account search), approved.
                     Dim account = CType(Field(invoice, "TreeName"), DevExpress.XtraEditors.ButtonEdit)
@@ -1006,7 +1006,7 @@ Public Class SalesJobTests
                 End Try
             End Using
         Finally
-            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            AdminTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
             Licence(Nothing)
         End Try
     End Sub
@@ -1047,7 +1047,7 @@ Public Class SalesJobTests
                 End Try
             End Using
         Finally
-            AdminJobTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
+            AdminTests.TakenOff(CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString, book)
             Licence(Nothing)
         End Try
     End Sub
@@ -1275,7 +1275,7 @@ Public Class SalesJobTests
 End Class
 
 ' The sales order, on a company of its own where the order workflow is switched on (OrderCompany).
-Public Class SalesOrderJobTests
+Public Class SalesOrderTests
     Implements IClassFixture(Of OrderCompany)
 
     Public Sub New(company As OrderCompany)
@@ -1284,22 +1284,22 @@ Public Class SalesOrderJobTests
     ''' <summary>A quotation of the lines, approved, makes a sales order from its workflow strip; the order approved and confirmed.
     ''' The quotation's and the order's screens, both left open.</summary>
     Private Shared Function ConfirmedOrder(main As FrmMain, ParamArray lines()() As String) As FrmFatora()
-        Dim quote = SalesJobTests.Open(Of FrmFatora)(main, "BarFatoraTempPay")
-        SalesJobTests.Lines(quote, lines)
-        Assert.Equal("", SalesJobTests.Click(quote, "BtnFatoraDon", Function() Field(quote, "DocumentWait").Text = "0"))
+        Dim quote = SalesTests.Open(Of FrmFatora)(main, "BarFatoraTempPay")
+        SalesTests.Lines(quote, lines)
+        Assert.Equal("", SalesTests.Click(quote, "BtnFatoraDon", Function() Field(quote, "DocumentWait").Text = "0"))
         Dim create = CType(Member(quote, "BtnOrderWfCreateOrder"), Control)
-        SalesJobTests.Boxes(Sub() Return, Function() create.Visible)
+        SalesTests.Boxes(Sub() Return, Function() create.Visible)
         Assert.Equal("إنشاء أمر بيع", create.Text)
-        Dim said = SalesJobTests.Click(quote, "BtnOrderWfCreateOrder", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot quote))
+        Dim said = SalesTests.Click(quote, "BtnOrderWfCreateOrder", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) f IsNot quote))
         Dim order = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) f IsNot quote)
         Assert.True(order IsNot Nothing, said)
         ' Before the order is approved, its confirm button is shown disabled, its tip saying why.
         Dim confirm = CType(Member(order, "BtnOrderWfConfirm"), DevExpress.XtraEditors.SimpleButton)
-        SalesJobTests.Boxes(Sub() Return, Function() confirm.Visible)
+        SalesTests.Boxes(Sub() Return, Function() confirm.Visible)
         Assert.Equal("False اعتمد الأمر أولًا ثم أكّده", confirm.Enabled & " " & confirm.ToolTip)
-        Assert.Equal("", SalesJobTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
-        SalesJobTests.Boxes(Sub() Return, Function() confirm.Enabled)
-        said = SalesJobTests.Click(order, "BtnOrderWfConfirm", Function() Not confirm.Visible)
+        Assert.Equal("", SalesTests.Click(order, "BtnFatoraDon", Function() Field(order, "DocumentWait").Text = "0"))
+        SalesTests.Boxes(Sub() Return, Function() confirm.Enabled)
+        said = SalesTests.Click(order, "BtnOrderWfConfirm", Function() Not confirm.Visible)
         Assert.Equal("الأمر: مؤكَّد", CType(Member(order, "OrderWfStateBadge"), Control).Text & If(confirm.Visible, said, ""))
         Return {quote, order}
     End Function
@@ -1308,7 +1308,7 @@ Public Class SalesOrderJobTests
     ''' in), at most 20 s; whether it shows it.</summary>
     Private Shared Function Shown(order As FrmFatora, button As String) As Boolean
         Dim target = CType(Member(order, button), Control)
-        SalesJobTests.Boxes(Sub() Return, Function()
+        SalesTests.Boxes(Sub() Return, Function()
                                               If Not target.Visible AndAlso Not CBool(Member(order, "_orderWfRefreshQueued")) AndAlso Not CBool(Member(order, "_orderWfStripLoading")) Then
                                                   GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing)
                                               End If
@@ -1323,16 +1323,16 @@ Public Class SalesOrderJobTests
         Dim before = Application.OpenForms.OfType(Of FrmFatora)().ToList()
         Dim others = Function() Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) Not before.Contains(f))
         Dim listed = Shown(order, list)
-        Dim said = SalesJobTests.Click(order, If(listed, list, create), Function() others() IsNot Nothing)
+        Dim said = SalesTests.Click(order, If(listed, list, create), Function() others() IsNot Nothing)
         Dim opened = others()
         Assert.True(opened IsNot Nothing, said & " | " & listed & " " & CType(Member(order, list), Control).Text)
         Try
             Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
-            SalesJobTests.Boxes(Sub() Return, Function() Not CBool(busy.GetValue(opened)) AndAlso Field(opened, "FatoraID").Text <> "")
-            said = SalesJobTests.Click(opened, "BtnFatoraDon", Function() Field(opened, "DocumentWait").Text = "0")
+            SalesTests.Boxes(Sub() Return, Function() Not CBool(busy.GetValue(opened)) AndAlso Field(opened, "FatoraID").Text <> "")
+            said = SalesTests.Click(opened, "BtnFatoraDon", Function() Field(opened, "DocumentWait").Text = "0")
             Assert.True(Field(opened, "DocumentWait").Text = "0", Field(opened, "LblTitel").Text & " " & said)
         Finally
-            SalesJobTests.Boxes(AddressOf opened.Close, answer:=DialogResult.No)
+            SalesTests.Boxes(AddressOf opened.Close, answer:=DialogResult.No)
         End Try
     End Sub
 
@@ -1342,7 +1342,7 @@ Public Class SalesOrderJobTests
         ApprovedFromStrip(order, "BtnOrderWfFulfilList", "BtnOrderWfCreateFulfil")
         Dim before = Application.OpenForms.OfType(Of FrmFatora)().ToList()
         Shown(order, "BtnOrderWfCreateBill")
-        Dim said = SalesJobTests.Click(order, "BtnOrderWfCreateBill", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) Not before.Contains(f)))
+        Dim said = SalesTests.Click(order, "BtnOrderWfCreateBill", Function() Application.OpenForms.OfType(Of FrmFatora)().Any(Function(f) Not before.Contains(f)))
         Dim bill = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(Function(f) Not before.Contains(f))
         Assert.True(bill IsNot Nothing, said)
         Return bill
@@ -1351,10 +1351,10 @@ Public Class SalesOrderJobTests
     <Fact>
     Public Sub ApprovedQuotationBecomesAConfirmedSalesOrderWhoseInvoiceTakesItsLines()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                OrderWorkflowJobTests.EnsureItems(main)
+                OrderWorkflowTests.EnsureItems(main)
                 Dim quote As FrmFatora = Nothing, order As FrmFatora = Nothing, bill As FrmFatora = Nothing
                 Try
                     ' A quotation of two lines makes a sales order, approved and confirmed.
@@ -1363,27 +1363,27 @@ Public Class SalesOrderJobTests
                     ' Delivered, its invoice button makes a sales invoice in the billing book (فواتير التسليم) with the order's lines.
                     bill = Invoiced(order)
                     Dim grid = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
-                    SalesJobTests.Boxes(Sub() Return, Function() grid.RowCount = 2)
+                    SalesTests.Boxes(Sub() Return, Function() grid.RowCount = 2)
                     Assert.Equal({"فواتير التسليم", "584"}, {Field(bill, "LblTitel").Text, CDec("0" & Field(bill, "CurrFatoraTotal").Text).ToString("0.##")})
                     Assert.Equal({"Sugar sack 10kg 4 65", "Tea box 100 12 27"}, Enumerable.Range(0, grid.RowCount).Select(Function(r) CStr(grid.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(r, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(r, "CurrSar")).ToString("0.##")))
                 Finally
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
-                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub DeliveredSalesOrderWaitsInTheSalesBillingQueueWithItsValue()
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
+        SalesTests.Licence(Function(tag) True)
         Try
             Using main As New FrmMain()
-                OrderWorkflowJobTests.EnsureItems(main)
+                OrderWorkflowTests.EnsureItems(main)
                 Dim number As String
                 Try
                     ' A confirmed sales order of 3 at 66, delivered (its delivery permit approved from its strip).
@@ -1392,22 +1392,22 @@ Public Class SalesOrderJobTests
                     ApprovedFromStrip(order, "BtnOrderWfFulfilList", "BtnOrderWfCreateFulfil")
                 Finally
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
-                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
                 End Try
                 ' The sales billing queue (BarOrderQueueBillPay) lists it with its value, waiting for its invoice.
-                Dim queue = SalesJobTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillPay")
+                Dim queue = SalesTests.Open(Of FrmOrderQueue)(main, "BarOrderQueueBillPay")
                 Try
                     Dim view = CType(Member(queue, "QueueView"), DevExpress.XtraGrid.Views.Grid.GridView)
                     Dim listed = Function() Enumerable.Range(0, view.RowCount).Select(Function(r) view.GetRowCellValue(r, "DocumentNo") & " " & view.GetRowCellValue(r, "OrderedValue")).ToArray()
-                    SalesJobTests.Boxes(Sub() Return, Function() listed().Any(Function(row) row.StartsWith(number & " ")))
+                    SalesTests.Boxes(Sub() Return, Function() listed().Any(Function(row) row.StartsWith(number & " ")))
                     Assert.Contains(number & " 198.000", listed())
                 Finally
                     queue.Close()
                 End Try
             End Using
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -1416,23 +1416,23 @@ Public Class SalesOrderJobTests
     ''' body only; body is given what saving the settings said.</summary>
     Private Shared Sub Industrial(body As Action(Of FrmMain, String))
         SignedInCompany.Ensure()
-        SalesJobTests.Licence(Function(tag) True)
-        Dim was = CStr(SalesJobTests.Scalar("SELECT CONVERT(nvarchar(20), ISNULL(SystemType,0)) + ',' + CONVERT(nvarchar(20), ISNULL(UseOrderWorkOrder,0)) + ',' + CONVERT(nvarchar(20), ISNULL(OrderProductionValuation,1)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0")).Split(","c)
-        SalesJobTests.Scalar("UPDATE dbo.TblProgSetting SET SystemType=2 WHERE ISNULL(ProgGroupNo,0)=0")
+        SalesTests.Licence(Function(tag) True)
+        Dim was = CStr(SalesTests.Scalar("SELECT CONVERT(nvarchar(20), ISNULL(SystemType,0)) + ',' + CONVERT(nvarchar(20), ISNULL(UseOrderWorkOrder,0)) + ',' + CONVERT(nvarchar(20), ISNULL(OrderProductionValuation,1)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0")).Split(","c)
+        SalesTests.Scalar("UPDATE dbo.TblProgSetting SET SystemType=2 WHERE ISNULL(ProgGroupNo,0)=0")
         Try
             Dim setting As New FrmSetting()
-            ClinicJobTests.Boxes(AddressOf setting.Show)
+            ClinicTests.Boxes(AddressOf setting.Show)
             CType(Field(setting, "OrderWorkOrderToggle"), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
             CType(Field(setting, "OrderProductionValuationEditor"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
-            Dim saved = ClinicJobTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
+            Dim saved = ClinicTests.Boxes(AddressOf CType(Field(setting, "btn_save"), Button).PerformClick)
             setting.Close()
             Using main As New FrmMain()
                 body(main, saved)
             End Using
         Finally
-            SalesJobTests.Scalar("UPDATE dbo.TblProgSetting SET SystemType=@p0, UseOrderWorkOrder=@p1, OrderProductionValuation=@p2 WHERE ISNULL(ProgGroupNo,0)=0", CLng(was(0)), CLng(was(1)), CLng(was(2)))
+            SalesTests.Scalar("UPDATE dbo.TblProgSetting SET SystemType=@p0, UseOrderWorkOrder=@p1, OrderProductionValuation=@p2 WHERE ISNULL(ProgGroupNo,0)=0", CLng(was(0)), CLng(was(1)), CLng(was(2)))
             VelratoOrderWorkflowSettings.Invalidate()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
@@ -1441,24 +1441,24 @@ Public Class SalesOrderJobTests
         Industrial(
             Sub(main, saved)
                 ' A made product (type 3) with no price, on a confirmed sales order at 0.
-                StoresJobTests.SaveItem(main, "Oak cabinet door", "0", "6221000000530", 3)
+                StoresTests.SaveItem(main, "Oak cabinet door", "0", "6221000000530", 3)
                 Try
                     Dim order = ConfirmedOrder(main, {"6221000000530", "3", "0"})(1)
                     ' Its production recorded from the order's strip: the order's 3 as a production receipt awaiting the storekeeper.
                     Dim strip = Function(name As String) CType(Member(order, name), Control)
-                    SalesJobTests.Boxes(Sub() Return, Function() strip("BtnOrderWfProduce").Visible)
+                    SalesTests.Boxes(Sub() Return, Function() strip("BtnOrderWfProduce").Visible)
                     Assert.True(strip("BtnOrderWfProduce").Visible, saved)
                     Dim produce As Form = Nothing, produced = ""
-                    Dim said = SalesJobTests.Boxes(AddressOf CType(strip("BtnOrderWfProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
+                    Dim said = SalesTests.Boxes(AddressOf CType(strip("BtnOrderWfProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
                         Function(box)
                             If produce IsNot Nothing OrElse Not TypeOf box Is FrmOrderProduce Then Return produce IsNot Nothing
                             produce = box
                             Dim view = CType(Member(box, "ProduceView"), DevExpress.XtraGrid.Views.Grid.GridView)
-                            SalesJobTests.Boxes(Sub() Return, Function() view.RowCount > 0)
+                            SalesTests.Boxes(Sub() Return, Function() view.RowCount > 0)
                             ' Made (the dialog's buttons run through their click handlers: unfocused on the dialog, a click through the
                             ' base button is not taken here), it asks whether to open the receipt: No.
                             Dim asked = False
-                            produced = SalesJobTests.Boxes(Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty}),
+                            produced = SalesTests.Boxes(Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty}),
                                                            Function() asked, answer:=DialogResult.No, pick:=
                                 Function(b)
                                     asked = asked OrElse b IsNot box
@@ -1468,22 +1468,22 @@ Public Class SalesOrderJobTests
                             Return True
                         End Function)
                     ' The order now needs a price: its pricing button opens the pricing screen.
-                    SalesJobTests.Boxes(Sub() GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing), Function() strip("BtnOrderWfPrice").Visible)
+                    SalesTests.Boxes(Sub() GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing), Function() strip("BtnOrderWfPrice").Visible)
                     Assert.True(strip("BtnOrderWfPrice").Visible, produced & " | " & said)
                     Assert.Contains("أُنشئ إذن استلام الإنتاج رقم", produced)
                     Dim pricing As Form = Nothing, zero = "", priced = "", shown = ""
-                    said = SalesJobTests.Boxes(AddressOf CType(strip("BtnOrderWfPrice"), IButtonControl).PerformClick, Function() pricing IsNot Nothing AndAlso pricing.IsDisposed, pick:=
+                    said = SalesTests.Boxes(AddressOf CType(strip("BtnOrderWfPrice"), IButtonControl).PerformClick, Function() pricing IsNot Nothing AndAlso pricing.IsDisposed, pick:=
                         Function(box)
                             If pricing IsNot Nothing OrElse Not TypeOf box Is FrmOrderPricing Then Return pricing IsNot Nothing
                             pricing = box
                             Dim view = CType(Member(box, "PricingView"), DevExpress.XtraGrid.Views.Grid.GridView)
-                            SalesJobTests.Boxes(Sub() Return, Function() view.RowCount > 0)
+                            SalesTests.Boxes(Sub() Return, Function() view.RowCount > 0)
                             shown = String.Join(" ", {"ItemName", "DeliveredQty", "ProducedQty"}.Select(Function(c) Convert.ToString(view.GetRowCellValue(0, c)))) & " | " & Field(box, "StatusLabel").Text
                             ' Saved with no price: the screen's message.
                             Dim save = Sub() box.GetType().GetMethod("BtnSave_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnSave"), EventArgs.Empty})
-                            zero = SalesJobTests.Boxes(save, pick:=Function(b) b Is box)
+                            zero = SalesTests.Boxes(save, pick:=Function(b) b Is box)
                             view.SetRowCellValue(0, "Price", 85D)
-                            priced = SalesJobTests.Boxes(save, Function() CBool(Member(box, "Priced")), pick:=Function(b) b Is box) & " " & CBool(Member(box, "Priced"))
+                            priced = SalesTests.Boxes(save, Function() CBool(Member(box, "Priced")), pick:=Function(b) b Is box) & " " & CBool(Member(box, "Priced"))
                             If Not box.IsDisposed Then box.Close()
                             Return True
                         End Function)
@@ -1492,19 +1492,19 @@ Public Class SalesOrderJobTests
                     Assert.Equal("Oak cabinet door 0 3", shown.Split("|"c)(0).Trim())
                     Assert.Contains("أدخل سعرًا أكبر من صفر للصنف «Oak cabinet door».", zero)
                     Assert.True(priced.EndsWith("True"), priced & " | " & said)
-                    SalesJobTests.Boxes(Sub() GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing), Function() Not strip("BtnOrderWfPrice").Visible)
+                    SalesTests.Boxes(Sub() GetType(FrmFatora).GetMethod("QueueOrderWorkflowRefresh", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(order, Nothing), Function() Not strip("BtnOrderWfPrice").Visible)
                     Assert.False(strip("BtnOrderWfPrice").Visible)
-                    Assert.Equal(85D, CDec(SalesJobTests.Scalar("SELECT MAX(CurrSar) FROM dbo.TblFatoraHaraka WHERE DocumentType=@p0 AND FatoraID=@p1", CLng(Member(order, "OrderWfSheet")), CLng(Member(order, "OrderWfDocument")))))
+                    Assert.Equal(85D, CDec(SalesTests.Scalar("SELECT MAX(CurrSar) FROM dbo.TblFatoraHaraka WHERE DocumentType=@p0 AND FatoraID=@p1", CLng(Member(order, "OrderWfSheet")), CLng(Member(order, "OrderWfDocument")))))
                     ' Its production receipt approved (the storekeeper's step) and the product delivered, the priced order's invoice
                     ' button makes its sales invoice with the line at 85.
                     ApprovedFromStrip(order, "BtnOrderWfProduceList")
                     Dim bill = Invoiced(order)
                     Dim grid = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
-                    SalesJobTests.Boxes(Sub() Return, Function() grid.RowCount = 1)
+                    SalesTests.Boxes(Sub() Return, Function() grid.RowCount = 1)
                     Assert.Equal("Oak cabinet door 3 85 255", CStr(grid.GetRowCellValue(0, "ItemName")).Trim() & " " & CDec(grid.GetRowCellValue(0, "FatoraKmia")).ToString("0.##") & " " & CDec(grid.GetRowCellValue(0, "CurrSar")).ToString("0.##") & " " & CDec("0" & Field(bill, "CurrFatoraTotal").Text).ToString("0.##"))
                 Finally
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
-                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
                 End Try
             End Sub)
@@ -1515,41 +1515,41 @@ Public Class SalesOrderJobTests
         Industrial(
             Sub(main, saved)
                 ' A made product on a confirmed sales order of 5.
-                StoresJobTests.SaveItem(main, "Walnut table top", "0", "6221000000547", 3)
+                StoresTests.SaveItem(main, "Walnut table top", "0", "6221000000547", 3)
                 Dim number As String
                 Try
                     Dim order = ConfirmedOrder(main, {"6221000000547", "5", "120"})(1)
                     number = Field(order, "DocumentNo").Text
                 Finally
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
-                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
                 End Try
                 ' The production tracking lists the order's line, nothing produced yet.
-                Dim tracking = SalesJobTests.Open(Of FrmOrderProductionTracking)(main, "BarOrderProductionTracking")
+                Dim tracking = SalesTests.Open(Of FrmOrderProductionTracking)(main, "BarOrderProductionTracking")
                 Try
                     Dim view = CType(Member(tracking, "TrackingView"), DevExpress.XtraGrid.Views.Grid.GridView)
                     Dim line = Function() Enumerable.Range(0, view.RowCount).Where(Function(r) CStr(view.GetRowCellValue(r, "OrderNo")) = number).DefaultIfEmpty(-1).First()
                     Dim shown = Function() String.Join(" ", {"ItemName", "Ordered", "Produced", "Remaining"}.Select(Function(c) If(TypeOf view.GetRowCellValue(line(), c) Is Decimal, CDec(view.GetRowCellValue(line(), c)).ToString("0.##"), Convert.ToString(view.GetRowCellValue(line(), c)))))
-                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0)
+                    SalesTests.Boxes(Sub() Return, Function() line() >= 0)
                     Assert.True(line() >= 0, saved & " | " & CType(Field(tracking, "StatusLabel"), Control).Text)
                     Assert.Equal("Walnut table top 5 0 5", shown())
                     ' Its production recorded from the tracking screen: none entered is refused with the dialog's message;
                     ' 2 made as a production receipt (not opened).
                     view.FocusedRowHandle = line()
                     Dim produce As Form = Nothing, refused = "", produced = ""
-                    Dim said = SalesJobTests.Boxes(AddressOf CType(Field(tracking, "BtnProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
+                    Dim said = SalesTests.Boxes(AddressOf CType(Field(tracking, "BtnProduce"), IButtonControl).PerformClick, Function() produce IsNot Nothing AndAlso produce.IsDisposed, pick:=
                         Function(box)
                             If produce IsNot Nothing OrElse Not TypeOf box Is FrmOrderProduce Then Return produce IsNot Nothing
                             produce = box
                             Dim lines = CType(Member(box, "ProduceView"), DevExpress.XtraGrid.Views.Grid.GridView)
-                            SalesJobTests.Boxes(Sub() Return, Function() lines.RowCount > 0 AndAlso CType(Field(box, "BtnCreate"), Control).Enabled)
+                            SalesTests.Boxes(Sub() Return, Function() lines.RowCount > 0 AndAlso CType(Field(box, "BtnCreate"), Control).Enabled)
                             Dim create = Sub() box.GetType().GetMethod("BtnCreate_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {Field(box, "BtnCreate"), EventArgs.Empty})
                             lines.SetRowCellValue(0, "ThisQty", 0D)
-                            refused = SalesJobTests.Boxes(create, pick:=Function(b) b Is box)
+                            refused = SalesTests.Boxes(create, pick:=Function(b) b Is box)
                             lines.SetRowCellValue(0, "ThisQty", 2D)
                             Dim asked = False
-                            produced = SalesJobTests.Boxes(create, Function() asked, answer:=DialogResult.No, pick:=
+                            produced = SalesTests.Boxes(create, Function() asked, answer:=DialogResult.No, pick:=
                                 Function(b)
                                     asked = asked OrElse b IsNot box
                                     Return b Is box
@@ -1560,7 +1560,7 @@ Public Class SalesOrderJobTests
                     Assert.Contains("أدخل كمية لصنف واحد على الأقل في عمود «هذا الاستلام».", refused)
                     Assert.True(produced.Contains("أُنشئ إذن استلام الإنتاج رقم"), produced & " | " & said)
                     ' Reloaded, the tracking shows the 2 produced and 3 remaining.
-                    SalesJobTests.Boxes(Sub() Return, Function() line() >= 0 AndAlso shown() = "Walnut table top 5 2 3")
+                    SalesTests.Boxes(Sub() Return, Function() line() >= 0 AndAlso shown() = "Walnut table top 5 2 3")
                     Assert.Equal("Walnut table top 5 2 3", shown())
                 Finally
                     tracking.Close()
@@ -1573,14 +1573,14 @@ Public Class SalesOrderJobTests
         Industrial(
             Sub(main, saved)
                 ' A made product on a confirmed sales order of 4, with its work order.
-                StoresJobTests.SaveItem(main, "Cedar shelf", "0", "6221000000561", 3)
+                StoresTests.SaveItem(main, "Cedar shelf", "0", "6221000000561", 3)
                 Dim sheet, document As Long
                 Try
                     Dim order = ConfirmedOrder(main, {"6221000000561", "4", "60"})(1)
                     sheet = CLng(Member(order, "OrderWfSheet")) : document = CLng(Member(order, "OrderWfDocument"))
                 Finally
                     For Each f In Application.OpenForms.OfType(Of FrmFatora)().ToList()
-                        SalesJobTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
+                        SalesTests.Boxes(AddressOf f.Close, answer:=DialogResult.No)
                     Next
                 End Try
                 Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
@@ -1594,8 +1594,8 @@ Public Class SalesOrderJobTests
                                         End Using
                                     End Sub
                 Dim workOrder As Long
-                Dim stateAndDay = Function() CInt(SalesJobTests.Scalar("SELECT GarmetraAmalState FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@p0", workOrder)) & " " &
-                                             CDate(SalesJobTests.Scalar("SELECT GarmetraAmalDateClose FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@p0", workOrder)).ToString("yyyy-MM-dd")
+                Dim stateAndDay = Function() CInt(SalesTests.Scalar("SELECT GarmetraAmalState FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@p0", workOrder)) & " " &
+                                             CDate(SalesTests.Scalar("SELECT GarmetraAmalDateClose FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@p0", workOrder)).ToString("yyyy-MM-dd")
                 ' The order closed short: its work order closes with it, dated today.
                 inTransaction(Sub(c, tx)
                                   workOrder = SilaOrderWorkOrderService.EnsureForOrder(c, tx, sheet, document, 1)
@@ -1604,7 +1604,7 @@ Public Class SalesOrderJobTests
                               End Sub)
                 Assert.Equal("3 " & Date.Today.ToString("yyyy-MM-dd"), stateAndDay())
                 ' As if that was three days ago, the state synced again today keeps the day it was closed.
-                SalesJobTests.Scalar("UPDATE dbo.TblGarmetraAmal SET GarmetraAmalDateClose=@p1 WHERE GarmetraAmalID=@p0", workOrder, Date.Today.AddDays(-3))
+                SalesTests.Scalar("UPDATE dbo.TblGarmetraAmal SET GarmetraAmalDateClose=@p1 WHERE GarmetraAmalID=@p0", workOrder, Date.Today.AddDays(-3))
                 inTransaction(Sub(c, tx) SilaOrderWorkOrderService.SyncState(c, tx, sheet, document, 1))
                 Assert.Equal("3 " & Date.Today.AddDays(-3).ToString("yyyy-MM-dd"), stateAndDay())
             End Sub)

@@ -3,12 +3,12 @@ Imports System.Windows.Forms
 Imports TelvaBex
 
 ' The clinic's setup (departments, services, price lists, doctors' percentages) on the hospital company of
-' ClinicJobTests (HospitalCompany), through its helpers (price class and doctor, doctor-department link, list pickers).
-Public Class ClinicSetupJobTests
+' ClinicTests (HospitalCompany), through its helpers (price class and doctor, doctor-department link, list pickers).
+Public Class ClinicSetupTests
     Implements IClassFixture(Of HospitalCompany)
 
     Private Shared Function Click(form As Control, button As String) As String
-        Return ClinicJobTests.Boxes(AddressOf CType(Field(form, button), Button).PerformClick)
+        Return ClinicTests.Boxes(AddressOf CType(Field(form, button), Button).PerformClick)
     End Function
 
     Private Shared Function Listed(form As Control, column As String) As List(Of String)
@@ -18,9 +18,9 @@ Public Class ClinicSetupJobTests
 
     <Fact>
     Public Sub DepartmentsScreenSavesANamedDepartmentAndListsIt()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim name = "Sleep clinic " & Guid.NewGuid().ToString("N").Substring(0, 4)
-        Dim departments = SalesJobTests.Open(Of FrmEiada)(main, "BarHospitalEiada")
+        Dim departments = SalesTests.Open(Of FrmEiada)(main, "BarHospitalEiada")
         Try
             CType(Field(departments, "EiadaTypeName"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
             Dim type = Field(departments, "EiadaTypeName").Text
@@ -34,20 +34,20 @@ Public Class ClinicSetupJobTests
             Assert.Equal(type, Listed(departments, "EiadaTypeName")(names.IndexOf(name)))
         Finally
             departments.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub ServicesScreenSavesAPricedServiceInADepartmentAndListsIt()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim name = "Abdominal ultrasound " & Guid.NewGuid().ToString("N").Substring(0, 4)
-        Dim services = SalesJobTests.Open(Of FrmExam)(main, "BarHospitalItem")
+        Dim services = SalesTests.Open(Of FrmExam)(main, "BarHospitalItem")
         Try
             Field(services, "ItemName").Text = name
             Assert.Contains("الرجـاء إخـتـيـار الـقـسـم أولاً", Click(services, "BtnSave"))
-            ClinicJobTests.Picking(services, "EiadaTypeName_ButtonClick", Nothing)
-            ClinicJobTests.Picking(services, "EiadaName_ButtonClick", Nothing)
+            ClinicTests.Picking(services, "EiadaTypeName_ButtonClick", Nothing)
+            ClinicTests.Picking(services, "EiadaName_ButtonClick", Nothing)
             Assert.NotEqual("", Field(services, "EiadaName").Text)
             Field(services, "ItemName").Text = name
             Field(services, "ItemSar").Text = "85"
@@ -58,27 +58,27 @@ Public Class ClinicSetupJobTests
             Assert.Equal(85D, CDec(Listed(services, "ItemSar")(names.IndexOf(name))))
         Finally
             services.Close()
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
     <Fact>
     Public Sub DoctorsPriceListAndHisPercentageOnAServiceAreSavedAndReadBack()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim doctor = "Dr. Samir Derma " & tag
         Try
-            ClinicJobTests.PricedDoctor(main, doctor, "Dermatology", "Skin care " & tag, "35")
-            Dim unit = ClinicJobTests.Linked(main, doctor)
+            ClinicTests.PricedDoctor(main, doctor, "Dermatology", "Skin care " & tag, "35")
+            Dim unit = ClinicTests.Linked(main, doctor)
             ' The doctors' price list (BarHospitalDoctorNisba): a new list, the department's first service at 120.
             Dim service As String
-            Dim prices = SalesJobTests.Open(Of FrmPriceExam)(main, "BarHospitalDoctorNisba")
+            Dim prices = SalesTests.Open(Of FrmPriceExam)(main, "BarHospitalDoctorNisba")
             Try
                 Assert.Contains("الـرجـاء التـأكـد مـن إخـتيـار قـائـمـة الأسـعار أولاً", Click(prices, "BtnAssignDoctors"))
                 Click(prices, "btn_allow_edit")
                 Field(prices, "PriceExamName").Text = "Doctors list " & tag
-                ClinicJobTests.Key(prices, "price_exam_name_KeyDown")
-                ClinicJobTests.Picking(prices, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(prices, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Key(prices, "price_exam_name_KeyDown")
+                ClinicTests.Picking(prices, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(prices, "EiadaName_ButtonClick", unit(1))
                 Dim list = CType(Member(prices, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                 service = CStr(list.GetRowCellValue(0, "ItemName"))
                 list.SetRowCellValue(0, "ItemSar", "120.000")
@@ -87,57 +87,57 @@ Public Class ClinicSetupJobTests
                 prices.Close()
             End Try
             ' Opened again, the list picked by its name shows the service at its price.
-            prices = SalesJobTests.Open(Of FrmPriceExam)(main, "BarHospitalDoctorNisba")
+            prices = SalesTests.Open(Of FrmPriceExam)(main, "BarHospitalDoctorNisba")
             Try
-                ClinicJobTests.Picking(prices, "price_exam_name_ButtonClick", "Doctors list " & tag)
-                ClinicJobTests.Picking(prices, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(prices, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(prices, "price_exam_name_ButtonClick", "Doctors list " & tag)
+                ClinicTests.Picking(prices, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(prices, "EiadaName_ButtonClick", unit(1))
                 Dim names = Listed(prices, "ItemName")
                 Assert.Equal(120D, CDec(Listed(prices, "ItemSar")(names.IndexOf(service))))
             Finally
                 prices.Close()
             End Try
             ' His percentage on that service (BarHospitalDoctorItemNisba): without a price class first, the screen's message.
-            Dim shares = SalesJobTests.Open(Of FrmNisba)(main, "BarHospitalDoctorItemNisba")
+            Dim shares = SalesTests.Open(Of FrmNisba)(main, "BarHospitalDoctorItemNisba")
             Try
-                ClinicJobTests.Picking(shares, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(shares, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(shares, "DocName_ButtonClick", doctor)
-                ClinicJobTests.Picking(shares, "ItemName_ButtonClick", service)
+                ClinicTests.Picking(shares, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(shares, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(shares, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(shares, "ItemName_ButtonClick", service)
                 Field(shares, "alnisba").Text = "15"
                 Assert.Contains("يـجـب إخـتيـار الـفـئـة الـسـعـريـة أولاً", Click(shares, "BtnSave"))
-                ClinicJobTests.Picking(shares, "PriceName_ButtonClick", "Skin care " & tag)
+                ClinicTests.Picking(shares, "PriceName_ButtonClick", "Skin care " & tag)
                 Assert.Equal("", Click(shares, "BtnSave"))
                 Assert.Equal({service}, Listed(shares, "ItemName"))
                 ' The service picked again reads his percentage back.
-                ClinicJobTests.Picking(shares, "ItemName_ButtonClick", service)
+                ClinicTests.Picking(shares, "ItemName_ButtonClick", service)
                 Assert.Equal("15 %", Field(shares, "alnisba").Text)
             Finally
                 shares.Close()
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub ServiceInvoiceTakesTheDoctorsShareFromHisPercentageOnTheServiceElseFromHisCard()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim doctor = "Dr. Walid Share " & tag
         Try
-            Dim patient = ClinicJobTests.Registered(main, {"Sara", "Omar", "Ali", "Kikli"}, "0925551234")
-            ClinicJobTests.PricedDoctor(main, doctor, "Orthopedics", "Shares " & tag, "65", "20")
-            Dim unit = ClinicJobTests.Linked(main, doctor)
+            Dim patient = ClinicTests.Registered(main, {"Sara", "Omar", "Ali", "Kikli"}, "0925551234")
+            ClinicTests.PricedDoctor(main, doctor, "Orthopedics", "Shares " & tag, "65", "20")
+            Dim unit = ClinicTests.Linked(main, doctor)
             ' His percentage on the department's first service (BarHospitalDoctorItemNisba): 15 %; his card carries 20 %.
             Dim service As String
-            Dim shares = SalesJobTests.Open(Of FrmNisba)(main, "BarHospitalDoctorItemNisba")
+            Dim shares = SalesTests.Open(Of FrmNisba)(main, "BarHospitalDoctorItemNisba")
             Try
-                ClinicJobTests.Picking(shares, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(shares, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(shares, "DocName_ButtonClick", doctor)
-                ClinicJobTests.Picking(shares, "ItemName_ButtonClick", Nothing)
-                ClinicJobTests.Picking(shares, "PriceName_ButtonClick", "Shares " & tag)
+                ClinicTests.Picking(shares, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(shares, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(shares, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(shares, "ItemName_ButtonClick", Nothing)
+                ClinicTests.Picking(shares, "PriceName_ButtonClick", "Shares " & tag)
                 service = Field(shares, "ItemName").Text.Trim()
                 Field(shares, "alnisba").Text = "15"
                 Assert.Equal("", Click(shares, "BtnSave"))
@@ -145,19 +145,19 @@ Public Class ClinicSetupJobTests
                 shares.Close()
             End Try
             ' The service invoice (BarHospitalKhedma): that service at 200 and another at 100 from the department's quick list.
-            Dim bill = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+            Dim bill = SalesTests.Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
             Try
                 Field(bill, "SickNo").Text = patient
-                ClinicJobTests.Key(bill, "SickNo_KeyDown")
+                ClinicTests.Key(bill, "SickNo_KeyDown")
                 CType(Field(bill, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
-                ClinicJobTests.Picking(bill, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(bill, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(bill, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(bill, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(bill, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(bill, "DocName_ButtonClick", doctor)
                 Dim quick = CType(Member(bill, "QuickServiceLookup"), DevExpress.XtraEditors.LookUpEdit)
                 Dim items = CType(quick.Properties.DataSource, DataTable).Rows.Cast(Of DataRow)()
                 For Each item In {items.First(Function(r) Convert.ToString(r("ItemName")).Trim() = service), items.First(Function(r) Convert.ToString(r("ItemName")).Trim() <> service)}
                     quick.EditValue = item("ItemID")
-                    ClinicJobTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
+                    ClinicTests.Boxes(Sub() bill.GetType().GetMethod("AddQuickServiceFromEditor", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(bill, Nothing))
                 Next
                 Dim lines = CType(Member(bill, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                 lines.SetRowCellValue(0, "ItemSar", 200D)
@@ -170,64 +170,64 @@ Public Class ClinicSetupJobTests
                 bill.Close()
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub VisitReceiptTakesTheDoctorsConsultationAsItsOneLineAndIsSaved()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim doctor = "Dr. Laila Visit " & tag
         Try
-            Dim patient = ClinicJobTests.Registered(main, {"Nour", "Adel", "Sami", "Warfalli"}, "0921112233")
-            ClinicJobTests.PricedDoctor(main, doctor, "Pediatrics", "Visits " & tag, "45")
+            Dim patient = ClinicTests.Registered(main, {"Nour", "Adel", "Sami", "Warfalli"}, "0921112233")
+            ClinicTests.PricedDoctor(main, doctor, "Pediatrics", "Visits " & tag, "45")
             ' The link takes the department's consultation (its service marked «كشف»).
-            Dim unit = ClinicJobTests.Linked(main, doctor)
+            Dim unit = ClinicTests.Linked(main, doctor)
             ' The visit receipt (BarHospitalEsalSick): the service invoice with its service and item search shut.
-            Dim receipt = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalEsalSick")
+            Dim receipt = SalesTests.Open(Of FrmSickFatora)(main, "BarHospitalEsalSick")
             Try
                 Assert.False(Field(receipt, "btn_search_khedma").Enabled)
                 Field(receipt, "SickNo").Text = patient
-                ClinicJobTests.Key(receipt, "SickNo_KeyDown")
+                ClinicTests.Key(receipt, "SickNo_KeyDown")
                 CType(Field(receipt, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
-                ClinicJobTests.Picking(receipt, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(receipt, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(receipt, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(receipt, "EiadaName_ButtonClick", unit(1))
                 ' «كشف» before the doctor is chosen finds no consultation: the screen's message.
                 Assert.Contains("تحتوي المجموعة المختارة على خدمة غير صالحة", Click(receipt, "btn_kashf"))
-                ClinicJobTests.Picking(receipt, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(receipt, "DocName_ButtonClick", doctor)
                 Assert.Equal("", Click(receipt, "btn_kashf"))
                 Dim lines = CType(Member(receipt, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                 Assert.Equal(1, lines.RowCount)
                 Assert.StartsWith("كشف", Convert.ToString(lines.GetRowCellValue(0, "ItemName")).Trim())
-                Assert.Equal("", ClinicJobTests.Boxes(AddressOf CType(Field(receipt, "BtnSave"), Button).PerformClick,
-                                                      Function(box) TypeOf box Is FrmSadad AndAlso ClinicJobTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
+                Assert.Equal("", ClinicTests.Boxes(AddressOf CType(Field(receipt, "BtnSave"), Button).PerformClick,
+                                                      Function(box) TypeOf box Is FrmSadad AndAlso ClinicTests.Boxes(AddressOf CType(Field(box, "BtnOk"), Button).PerformClick) = ""))
                 Assert.NotEqual(0D, CDec("0" & Field(receipt, "FatoraID").Text))
             Finally
                 receipt.Close()
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     <Fact>
     Public Sub VisitReceiptKeepsItsConsultationLineWhenTheFollowUpFindsNoService()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim tag = Guid.NewGuid().ToString("N").Substring(0, 4)
         Dim doctor = "Dr. Samia Visit " & tag
         Try
-            Dim patient = ClinicJobTests.Registered(main, {"Hana", "Tarek", "Fathi", "Misrati"}, "0926667777")
-            ClinicJobTests.PricedDoctor(main, doctor, "Pediatrics", "Follow-ups " & tag, "75")
-            Dim unit = ClinicJobTests.Linked(main, doctor)
-            Dim receipt = SalesJobTests.Open(Of FrmSickFatora)(main, "BarHospitalEsalSick")
+            Dim patient = ClinicTests.Registered(main, {"Hana", "Tarek", "Fathi", "Misrati"}, "0926667777")
+            ClinicTests.PricedDoctor(main, doctor, "Pediatrics", "Follow-ups " & tag, "75")
+            Dim unit = ClinicTests.Linked(main, doctor)
+            Dim receipt = SalesTests.Open(Of FrmSickFatora)(main, "BarHospitalEsalSick")
             Try
                 Field(receipt, "SickNo").Text = patient
-                ClinicJobTests.Key(receipt, "SickNo_KeyDown")
+                ClinicTests.Key(receipt, "SickNo_KeyDown")
                 CType(Field(receipt, "VisitFatra"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
-                ClinicJobTests.Picking(receipt, "EiadaTypeName_ButtonClick", unit(0))
-                ClinicJobTests.Picking(receipt, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(receipt, "DocName_ButtonClick", doctor)
+                ClinicTests.Picking(receipt, "EiadaTypeName_ButtonClick", unit(0))
+                ClinicTests.Picking(receipt, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(receipt, "DocName_ButtonClick", doctor)
                 Assert.Equal("", Click(receipt, "btn_kashf"))
                 ' «مراجعة» finds no follow-up service in the department: the batch is refused and the consultation stays.
                 Assert.Contains("تحتوي المجموعة المختارة على خدمة غير صالحة", Click(receipt, "btn_morajaa"))
@@ -238,21 +238,21 @@ Public Class ClinicSetupJobTests
                 receipt.Close()
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 
     ''' <summary>Runs act, which opens a window of type T as a dialog, and hands it to use before it is closed.</summary>
     Private Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
         Dim busy As Form = Nothing
-        Return ClinicJobTests.Boxes(act, Function(box)
+        Return ClinicTests.Boxes(act, Function(box)
                                              If box Is busy Then Return True
                                              If Not TypeOf box Is T OrElse busy IsNot Nothing Then Return False
                                              busy = box
                                              Try
                                                  use(CType(box, T))
                                              Finally
-                                                 ClinicJobTests.Boxes(AddressOf box.Close, Function(other) other Is box)
+                                                 ClinicTests.Boxes(AddressOf box.Close, Function(other) other Is box)
                                              End Try
                                              Return True
                                          End Function)
@@ -260,17 +260,17 @@ Public Class ClinicSetupJobTests
 
     <Fact>
     Public Sub DoctorsClinicOpensItsDepartmentsWorkspaceAndSavesTheDepartmentsSpecialtyForms()
-        Dim main = ClinicJobTests.SignedInMain()
+        Dim main = ClinicTests.SignedInMain()
         Dim doctor = "Dr. Rami Module " & Guid.NewGuid().ToString("N").Substring(0, 4)
         Try
-            ClinicJobTests.PricedDoctor(main, doctor, "Pediatrics", "Children " & doctor.Substring(doctor.Length - 4), "55")
-            Dim unit = ClinicJobTests.Linked(main, doctor)
-            Dim card = SalesJobTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            ClinicTests.PricedDoctor(main, doctor, "Pediatrics", "Children " & doctor.Substring(doctor.Length - 4), "55")
+            Dim unit = ClinicTests.Linked(main, doctor)
+            Dim card = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
             Try
                 ' The specialty forms before a department is chosen: the card's message.
-                Assert.Contains("اختر القسم أولاً.", ClinicJobTests.Boxes(AddressOf CType(Member(card, "MenuMedicalModules"), DevExpress.XtraBars.BarItem).PerformClick))
-                ClinicJobTests.Picking(card, "EiadaName_ButtonClick", unit(1))
-                ClinicJobTests.Picking(card, "DocName_ButtonClick", doctor)
+                Assert.Contains("اختر القسم أولاً.", ClinicTests.Boxes(AddressOf CType(Member(card, "MenuMedicalModules"), DevExpress.XtraBars.BarItem).PerformClick))
+                ClinicTests.Picking(card, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(card, "DocName_ButtonClick", doctor)
                 ' The department's workspace opens on the card's department with its service inbox.
                 Dim seen As New List(Of String)
                 Within(Of FrmMedicalDepartmentWorkspace)(AddressOf CType(Member(card, "BtnDepartmentWorkspace"), Button).PerformClick,
@@ -283,7 +283,7 @@ Public Class ClinicSetupJobTests
                             Dim children = Enumerable.Range(0, modules.Items.Count).First(Function(i) CStr(CType(modules.Items(i), DevExpress.XtraEditors.Controls.ListBoxItem).Value) = "Pediatrics")
                             If pass Then
                                 modules.SetItemChecked(children, True)
-                                ClinicJobTests.Boxes(AddressOf CType(Member(settings, "BtnSave"), Button).PerformClick)
+                                ClinicTests.Boxes(AddressOf CType(Member(settings, "BtnSave"), Button).PerformClick)
                             End If
                             seen.Add(modules.GetItemChecked(children) & "|" & CType(Member(settings, "ClinicLabel"), Control).Text)
                         End Sub)
@@ -294,7 +294,7 @@ Public Class ClinicSetupJobTests
                 card.Close()
             End Try
         Finally
-            SalesJobTests.Licence(Nothing)
+            SalesTests.Licence(Nothing)
         End Try
     End Sub
 

@@ -8,7 +8,7 @@ Public Class SignInTests
     <Fact>
     Public Sub AdminSignsInAfterAWrongPasswordAndTheMainWindowShowsTheRibbonOfTheirPermissions()
         ' What the company screen's open leaves for the login: the company's settings and no connection, so the login
-        ' connects from them as at a start (another job test may have pointed the session elsewhere meanwhile); the
+        ' connects from them as at a start (another database test may have pointed the session elsewhere meanwhile); the
         ' port setting, read at start, is empty (the server name carries the stand-in's port).
         SignedInCompany.ConnectionSettings(SignedInCompany.Ensure())("AccessPort") = ""
         GetType(FrmLogin).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("AccessPort").SetValue(Nothing, "")
@@ -58,16 +58,16 @@ Public Class SignInTests
                 Dim pass = login.Controls.Find("UserPass", True).Single(), change = CType(login.Controls.Find("BtnChangePass", True).Single(), Button)
                 login.Controls.Find("UserNo", True).Single().Text = SignedInCompany.AdminUser
                 pass.Text = "wrong"
-                Assert.Contains("أدخل رقم المستخدم وكلمة المرور الحالية أولًا", SalesJobTests.Boxes(AddressOf change.PerformClick, typed:="51"))
+                Assert.Contains("أدخل رقم المستخدم وكلمة المرور الحالية أولًا", SalesTests.Boxes(AddressOf change.PerformClick, typed:="51"))
                 Assert.Equal("wrong", pass.Text)
                 pass.Text = SignedInCompany.AdminPassword
-                SalesJobTests.Boxes(AddressOf change.PerformClick, typed:="51")
+                SalesTests.Boxes(AddressOf change.PerformClick, typed:="51")
                 Assert.Equal("51", pass.Text)
                 Dim signIn = Noting(login, AddressOf CType(login.Controls.Find("BtnEnter", True).Single(), Button).PerformClick)
                 Assert.True(login.DialogResult = DialogResult.OK, String.Join(" | ", signIn))
             End Using
         Finally
-            SalesJobTests.Scalar("UPDATE dbo.TblUser SET UserPassword=@p0 WHERE UserNo=@p1", SignedInCompany.AdminPassword, CLng(SignedInCompany.AdminUser))
+            SalesTests.Scalar("UPDATE dbo.TblUser SET UserPassword=@p0 WHERE UserNo=@p1", SignedInCompany.AdminPassword, CLng(SignedInCompany.AdminUser))
         End Try
     End Sub
 
@@ -128,7 +128,7 @@ Public Class SignInTests
             AddHandler answering.Tick, Sub()
                                            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(o) o IsNot main).ToList()
                                                companyScreen = companyScreen OrElse TypeOf f Is FrmChoseCombany
-                                               If f.Modal AndAlso TypeOf f IsNot FrmLogin Then told.Add(f.Text & ": " & String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(AdminJobTests.Texts(f))))
+                                               If f.Modal AndAlso TypeOf f IsNot FrmLogin Then told.Add(f.Text & ": " & String.Join(" ", f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Where(Function(x) x.FieldType Is GetType(String)).Select(Function(x) CStr(x.GetValue(f))).Concat(AdminTests.Texts(f))))
                                                f.Close()
                                            Next
                                        End Sub

@@ -3,9 +3,9 @@ Imports System.Windows.Forms
 Imports DevExpress.XtraGrid.Views.Grid
 Imports TelvaBex
 
-' Ledger jobs (foreign currency, receipt reports, fixed assets, cost centres, projects, sub-ledgers, financial statements, year end) on
-' the signed-in company (SignedInCompany), on the SQL Server stand-in, behind the licence check as AccountsJobTests begins.
-Public Class LedgerJobTests
+' Ledger tests (foreign currency, receipt reports, fixed assets, cost centres, projects, sub-ledgers, financial statements, year end) on
+' the signed-in company (SignedInCompany), on the SQL Server stand-in, behind the licence check as AccountsTests begins.
+Public Class LedgerTests
 
     Friend Shared Sub Behind(licensed As String(), act As Action)
         Dim answer = GetType(FrmLogin).Assembly.GetType("TelvaBex.GlobalVariables", True).GetField("ReferenceLicenceAnswer")
@@ -638,12 +638,12 @@ Public Class LedgerJobTests
             Dim journal = Open(Of FrmQaidMaly)("BarQaidMaly")
             Try
                 journal.Controls.Find("QaidNote", True).Single().Text = "Packing tape bought"
-                AccountsJobTests.TypeLine(journal, "3112", "Currma", 260D)
+                AccountsTests.TypeLine(journal, "3112", "Currma", 260D)
                 Dim grid = CType(Prop(journal, "GridView1"), GridView)
                 grid.FocusedRowHandle = 0
                 grid.FocusedColumn = grid.Columns("TreeCostName")
                 Assert.Equal("", Boxes(Sub() Press(CType(Prop(journal, "GridControl1"), Control), Keys.Down), centre))
-                AccountsJobTests.TypeLine(journal, "1111", "Currda", 260D)
+                AccountsTests.TypeLine(journal, "1111", "Currda", 260D)
                 Click(journal, "BtnQaidDon")
                 Assert.Equal("0", journal.Controls.Find("DocumentWait", True).Single().Text)
                 number = journal.Controls.Find("QaidMalyID", True).Single().Text
@@ -716,7 +716,7 @@ Public Class LedgerJobTests
         Dim card = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
         Try
             Field(card, "TreeName").Text = name
-            Dim said = SalesJobTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
+            Dim said = SalesTests.Click(card, "SaveAccount", Function() Field(card, "TreeID").Text <> "0")
             Assert.True(CDec("0" & Field(card, "TreeID").Text) <> 0, said)
             id = Field(card, "TreeID").Text
             Return Field(card, "TreeNum").Text
@@ -731,8 +731,8 @@ Public Class LedgerJobTests
         Dim journal = Open(Of FrmQaidMaly)("BarQaidMaly")
         Try
             journal.Controls.Find("QaidNote", True).Single().Text = note
-            AccountsJobTests.TypeLine(journal, debit, "Currma", amount)
-            AccountsJobTests.TypeLine(journal, credit, "Currda", amount)
+            AccountsTests.TypeLine(journal, debit, "Currma", amount)
+            AccountsTests.TypeLine(journal, credit, "Currda", amount)
             Click(journal, "BtnQaidDon")
             Assert.Equal("0", journal.Controls.Find("DocumentWait", True).Single().Text)
             Return journal.Controls.Find("DocumentNo", True).Single().Text
@@ -850,7 +850,7 @@ Public Class LedgerJobTests
                     CType(P("ControlEditor"), DevExpress.XtraEditors.BaseEdit).EditValue = customers.TreeID
                     ' Its card (FrmAccountCard, opened for the new account) takes the name and is saved.
                     Dim typed = False
-                    SalesJobTests.Boxes(AddressOf CType(P("BtnNewParty"), Button).PerformClick, Function() P("StatusLabel").Text.StartsWith("أُضيف"),
+                    SalesTests.Boxes(AddressOf CType(P("BtnNewParty"), Button).PerformClick, Function() P("StatusLabel").Text.StartsWith("أُضيف"),
                                         pick:=Function(card)
                                                   If card.GetType().Name <> "FrmAccountCard" Then Return False
                                                   If typed Then Return True
@@ -987,12 +987,12 @@ Public Class LedgerJobTests
         Behind({"المحاسبة المالية", "الحسابات", "المخزون", "الفواتير", "أوامر العمل"}, Sub()
             ' A sales invoice and a purchase invoice approved (the sales tests' items), and a new item received (25) and
             ' issued (10) on the stock permits, an unknown barcode first refused (the stores tests' document typing).
-            SalesJobTests.EnsureItems(_main)
-            Dim sold = SalesJobTests.Approved(_main, "BarFatoraPay", {"6221000000066", "2", "30"})
-            Dim bought = SalesJobTests.Approved(_main, "BarFatoraShra", {"6221000000073", "3", "40"})
-            StoresJobTests.SaveItem(_main, "Copper wire 2mm", "12", "6221000000318")
-            StoresJobTests.Document(_main, "BarFatoraEstelam", {"6221000000318", "25"})
-            StoresJobTests.Document(_main, "BarFatoraSarf", {"6221000000318", "10"})
+            SalesTests.EnsureItems(_main)
+            Dim sold = SalesTests.Approved(_main, "BarFatoraPay", {"6221000000066", "2", "30"})
+            Dim bought = SalesTests.Approved(_main, "BarFatoraShra", {"6221000000073", "3", "40"})
+            StoresTests.SaveItem(_main, "Copper wire 2mm", "12", "6221000000318")
+            StoresTests.Document(_main, "BarFatoraEstelam", {"6221000000318", "25"})
+            StoresTests.Document(_main, "BarFatoraSarf", {"6221000000318", "10"})
             ' Each module's movement list, refreshed: the rows of its own document (its key) with two of their figures (the
             ' invoice's net and what is left to pay on it, the permits' quantities in and out; an invoice's number is its book's,
             ' and other tests keep books of their own).
@@ -1006,8 +1006,8 @@ Public Class LedgerJobTests
                                                             issued = Convert.ToString(list.GetRowCellValue(Rows(list, "ItemName", "Copper wire 2mm").Single(Function(r) CDec(list.GetRowCellValue(r, "OutgoingQuantity")) = 10D), "RecordID"))
                                                         End Sub)
             ' The stock documents module (stock memos and opening stock) lists an opening stock of two lines by its count of lines.
-            StoresJobTests.Document(_main, "BarFatoraFirst", {"6221000000318", "4"}, {"6221000000066", "3"})
-            Dim opening = Convert.ToString(SalesJobTests.Scalar("SELECT MAX(f.FatoraID) FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE s.DocumentType=6"))
+            StoresTests.Document(_main, "BarFatoraFirst", {"6221000000318", "4"}, {"6221000000066", "3"})
+            Dim opening = Convert.ToString(SalesTests.Scalar("SELECT MAX(f.FatoraID) FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE s.DocumentType=6"))
             InModule("OpenWorkspaceStockDocumentsDashboard", Sub(workspace, board)
                 ' Its opening stock page chosen on its ribbon (it opens on the stock memos).
                 Dim pages = CType(Member(workspace, "_pageDocumentTypes"), IDictionary)
@@ -1056,7 +1056,7 @@ Public Class YearEndCompany
 End Class
 
 ''' <summary>The year-end closing executed, on the year-end company (YearEndCompany).</summary>
-Public Class YearEndJobTests
+Public Class YearEndTests
     Implements IClassFixture(Of YearEndCompany)
 
     Public Sub New(company As YearEndCompany)
@@ -1064,17 +1064,17 @@ Public Class YearEndJobTests
 
     <Fact>
     Public Sub YearEndClosingChecksTheYearThenZeroesItAndOpensTheNextWithItsBalances()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات"}, Sub()
             ' 500 of sales taken into the cash box and 120 of rent paid from it, dated today (in the year).
-            LedgerJobTests.Posted("Year's sales", "1111", "4111", 500D)
-            LedgerJobTests.Posted("Year's rent", "3112", "1111", 120D)
-            Dim final = LedgerJobTests.Open(Of FrmFinalReport)("BarFinalReport")
+            LedgerTests.Posted("Year's sales", "1111", "4111", 500D)
+            LedgerTests.Posted("Year's rent", "3112", "1111", 120D)
+            Dim final = LedgerTests.Open(Of FrmFinalReport)("BarFinalReport")
             Dim refused = "", done = "", newYear As Date
             Try
-                LedgerJobTests.Shown(final, "BtnSearch", "GridView2")
+                LedgerTests.Shown(final, "BtnSearch", "GridView2")
                 ' The wizard from the final accounts, on zeroing the year within the company; with no opening-balance method
                 ' chosen its check refuses executing; with the opening journal chosen it executes (its question answered Yes).
-                Dim said = AccountsJobTests.Dialog(New Action(AddressOf CType(final.Controls.Find("BtnTarhel", True).Single(), Button).PerformClick), "FrmFiscalYearClosingWizard", New Action(Of Form)(
+                Dim said = AccountsTests.Dialog(New Action(AddressOf CType(final.Controls.Find("BtnTarhel", True).Single(), Button).PerformClick), "FrmFiscalYearClosingWizard", New Action(Of Form)(
                     Sub(wizard)
                         Dim W = Function(name As String) wizard.Controls.Find(name, True).Single()
                         Dim Status = Function(act As Action, until As Func(Of String, Boolean)) As String
@@ -1098,24 +1098,24 @@ Public Class YearEndJobTests
                 Assert.True(refused.StartsWith("لا يمكن التنفيذ") AndAlso refused.Contains("اختر أسلوب إثبات الأرصدة الافتتاحية صراحة قبل التنفيذ"), refused)
                 Assert.True(done.StartsWith("تصفير فقط — تم تصفير الحركة وفتح السنة الجديدة"), done & " | " & said)
             Finally
-                LedgerJobTests.Boxes(AddressOf final.Close)
+                LedgerTests.Boxes(AddressOf final.Close)
             End Try
             ' The cash-box statement, over the closed year and over the new one: the year's sales and rent are zeroed; the only
             ' entry left is the opening journal the closing posted on the new year's first day, with the year's net 380.
-            Dim statement = LedgerJobTests.Open(Of FrmTreeHaraka)("BarTreeHarakaKhazena")
+            Dim statement = LedgerTests.Open(Of FrmTreeHaraka)("BarTreeHarakaKhazena")
             Try
-                LedgerJobTests.Boxes(Sub() LedgerJobTests.Press(statement.Controls.Find("TreeName", True).Single(), Keys.Down), "1111")
+                LedgerTests.Boxes(Sub() LedgerTests.Press(statement.Controls.Find("TreeName", True).Single(), Keys.Down), "1111")
                 For Each yearFrom In {newYear.AddYears(-1), newYear}
                     CType(statement.Controls.Find("FromDate", True).Single(), DevExpress.XtraEditors.DateEdit).DateTime = yearFrom
                     CType(statement.Controls.Find("ToDate", True).Single(), DevExpress.XtraEditors.DateEdit).DateTime = yearFrom.AddYears(1).AddDays(-1)
-                    Dim lines = LedgerJobTests.Shown(statement, "BtnSearch", "GridView1")
+                    Dim lines = LedgerTests.Shown(statement, "BtnSearch", "GridView1")
                     Dim posted = Enumerable.Range(0, lines.RowCount).Where(Function(r) Convert.ToString(lines.GetRowCellValue(r, "DocumentNo")) <> "").ToList()
                     Dim opening = posted.Single()
                     Assert.StartsWith("قيد افتتاح السنة من عملية الترحيل رقم", Convert.ToString(lines.GetRowCellValue(opening, "Note")))
                     Assert.Equal({newYear, 380D, 380D}, {CDate(lines.GetRowCellValue(opening, "DocumentDate")), CDec(lines.GetRowCellValue(opening, "ma")), CDec(lines.GetRowCellValue(opening, "Melsavel"))})
                 Next
             Finally
-                LedgerJobTests.Boxes(AddressOf statement.Close)
+                LedgerTests.Boxes(AddressOf statement.Close)
             End Try
         End Sub)
     End Sub
@@ -1140,7 +1140,7 @@ Public Class AutoDepreciationCompany
 End Class
 
 ''' <summary>The automatic depreciation at the main window's start, on its own company (AutoDepreciationCompany).</summary>
-Public Class AutoDepreciationJobTests
+Public Class AutoDepreciationTests
     Implements IClassFixture(Of AutoDepreciationCompany)
 
     Public Sub New(company As AutoDepreciationCompany)
@@ -1148,8 +1148,8 @@ Public Class AutoDepreciationJobTests
 
     <Fact>
     Public Sub MainWindowStartPostsLastMonthsDepreciationOnce()
-        LedgerJobTests.Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
-            Dim main = LedgerJobTests._main, flags = BindingFlags.Instance Or BindingFlags.NonPublic, context = Threading.SynchronizationContext.Current
+        LedgerTests.Behind({"المحاسبة المالية", "الحسابات", "الأصول الثابتة"}, Sub()
+            Dim main = LedgerTests._main, flags = BindingFlags.Instance Or BindingFlags.NonPublic, context = Threading.SynchronizationContext.Current
             Dim Check = Sub() GetType(FrmMain).GetMethod("RunFixedAssetAutoDepreciationCheckOnce", flags).Invoke(main, Nothing)
             Dim lastMonth = Today.AddDays(-Today.Day), data = CType(SignedInCompany.Session("OBJ"), SilaDataAccess)
             Dim runs = " FROM TblFixedAssetDepRun WHERE DepYear=" & lastMonth.Year & " AND DepMonth=" & lastMonth.Month
@@ -1160,7 +1160,7 @@ Public Class AutoDepreciationJobTests
             Check()
             Assert.Equal("0/0", Posted())
             ' A van of 12,000 over 60 months, in service since two months ago.
-            LedgerJobTests.Asset("Delivery van", "12000", 2)
+            LedgerTests.Asset("Delivery van", "12000", 2)
             ' Signed in again as the program does on opening a company: the session reset, the shell, then the user services'
             ' deferred startup work (on the window's thread, as under Application.Run), whose check posts last month's 200.
             Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
@@ -1170,7 +1170,7 @@ Public Class AutoDepreciationJobTests
                 Dim shell = main.ApplyAuthenticatedShellForLoginAsync(VelratoMainShellModeResolver.Resolve())
                 While Not shell.IsCompleted : Application.DoEvents() : End While
                 shell.GetAwaiter().GetResult()
-                Dim told = LedgerJobTests.Boxes(Sub()
+                Dim told = LedgerTests.Boxes(Sub()
                                                     GetType(FrmMain).GetMethod("RunDeferredUserStartupServices", flags).Invoke(main, Nothing)
                                                     Dim until = Now.AddSeconds(60)
                                                     While Posted().StartsWith("0") AndAlso Now < until : Application.DoEvents() : Threading.Thread.Sleep(50) : End While
