@@ -247,8 +247,7 @@ Public Class MVWhatsAppMessaging
             .VideoUrl = videoUrl.Trim()
         }
 
-        Dim msg As MVWhatsAppMessage = Await SendMessageAsync(sessionId, data)
-        Return msg
+        Return Await SendMessageAsync(sessionId, data)
     End Function
 
     ' Sends a document from a URL with an optional file name.
