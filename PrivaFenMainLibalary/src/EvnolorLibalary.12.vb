@@ -354,8 +354,7 @@ Partial Public Class EvnolorLibalary
             Return ""
         Catch ex As Exception
             If Conn.State = ConnectionState.Open Then Conn.Close()
-            Dim SQ As String = ex.Message
-            Return SQ
+            Return ex.Message
         Finally
             Conn.Dispose()
         End Try

@@ -566,8 +566,7 @@ Partial Public Class EvnolorLibalary
             Return ""
             End Using
         Catch ex As Exception
-            Dim txt As String = ex.Message
-            Return txt
+            Return ex.Message
 
         End Try
 
@@ -589,8 +588,7 @@ Partial Public Class EvnolorLibalary
             Return ""
             End Using
         Catch ex As Exception
-            Dim txt As String = ex.Message
-            Return txt
+            Return ex.Message
 
         End Try
 
