@@ -21,8 +21,7 @@ namespace DevExpress.XtraReports.UI
         {
             ctx = context; pos = 0;
             if (tokens.Count == 0) return null;
-            var v = Or(true);
-            return v;
+            return Or(true);
         }
 
         internal static bool IsTrue(object v)
