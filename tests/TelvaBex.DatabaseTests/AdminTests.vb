@@ -673,7 +673,7 @@ Public Class AdminTests
             ' The admin and the sign-in movement picked in the screen's filters, today's dates as it opens.
             Dim pick = Sub(box As String, text As String)
                            Dim combo = Find(Of DevExpress.XtraEditors.ComboBoxEdit)(history, box)
-                           combo.SelectedIndex = Enumerable.Range(0, combo.Properties.Items.Count).First(Function(i) CStr(combo.Properties.Items(i).ToString()) = text)
+                           combo.SelectedIndex = Enumerable.Range(0, combo.Properties.Items.Count).First(Function(i) combo.Properties.Items(i).ToString() = text)
                        End Sub
             pick("UserName", "المدير")
             pick("HarakaType", "تسجيل الدخول")
