@@ -1,6 +1,6 @@
 Imports DevExpress.XtraEditors
 
-' The control/field copy helpers that the save, load and clear routines call, written from their callers:
+' The control/field copy helpers that the save, load and clear routines call:
 ' a control whose Name equals a column's name is copied into the current row (Dr) on save and filled from
 ' the row on load; a combo box tagged "index" keeps its selected index. Tag "SKIP_Save" keeps a control out of the save, Tag "SKIP" out of the load.
 Partial Public Class EvnolorLibalary

@@ -2,7 +2,7 @@ using System;
 
 namespace TaldeTra
 {
-    // Callback types of the taldeTra.dll imports, written from the form's handlers that are passed as them.
+    // Callback types of the taldeTra.dll imports, matching the form's handlers that are passed as them.
     // The arrival, touch and reader callbacks are never registered here (always passed as null), so their
     // parameters follow the sibling callbacks.
     public delegate void TALLETRA_DEVCHANGECALLBACK(int type, int idx, int dbt, IntPtr userData);
