@@ -6,7 +6,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 Imports TelvaBex
 
 ' Events of the statements, stock count, sync desk and workspace home reach the handlers that their names call for.
-Public Class EventJoinScreenTests
+Public Class ScreenEventTests
     Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
         Return CType(parent.Controls.Find(name, True).Single(), T)
     End Function

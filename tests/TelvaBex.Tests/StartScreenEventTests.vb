@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports TelvaBex
 
 ' The login opens without a database server here: its load warns of the closed connection.
-Public Class StartJoinTests
+Public Class StartScreenEventTests
 
     Private Shared Function ShownLogin() As FrmLogin
         Dim login As New FrmLogin()

@@ -4,7 +4,7 @@ Imports DevExpress.XtraBars
 Imports TelvaBex
 
 ' Events of the main screens reach the handlers that their names call for.
-Public Class EventJoinMainTests
+Public Class MainScreenEventTests
     ''' <summary>A key as the keyboard delivers it to the form (under Xvfb no window takes focus).</summary>
     Private Shared Sub PressKey(target As Control, keyData As Keys)
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {New KeyEventArgs(keyData)})

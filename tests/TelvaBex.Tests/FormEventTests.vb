@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports DevExpress.XtraGrid
 Imports TelvaBex
 
-Public Class EventJoinFormTests
+Public Class FormEventTests
     Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
         Return CType(form.Controls.Find(name, True).Single(), T)
     End Function
