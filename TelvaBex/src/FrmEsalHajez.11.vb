@@ -24,7 +24,7 @@ Partial Public Class FrmEsalHajez
     End Sub
 
     Private Sub EsalNote_KeyPress(sender As Object, e As KeyPressEventArgs) Handles EsalNote.KeyPress
-        If e.KeyChar = ChrW(13) AndAlso My.Computer.Keyboard.ShiftKeyDown = False Then
+        If e.KeyChar = ChrW(Keys.Enter) AndAlso My.Computer.Keyboard.ShiftKeyDown = False Then
             e.Handled = True
             If FormType_Number = 21 Then
                 ' Enter without Shift moves focus instead of adding a line break; Shift+Enter

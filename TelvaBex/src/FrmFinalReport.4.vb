@@ -73,9 +73,9 @@ Partial Public Class FrmFinalReport
     End Sub
     Private Sub TreeCostName_KeyDown(sender As Object, e As KeyEventArgs) Handles TreeCostName.KeyDown
         ' Enter on an empty field, or Up/Down, opens the picker instead of editing the text.
-        If (e.KeyCode = 13 And TreeCostName.Text.Trim = "") Or e.KeyCode = 38 Or e.KeyCode = 40 Then
+        If (e.KeyCode = Keys.Enter And TreeCostName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             TreeCostName_ButtonClick(Nothing, Nothing)
-        ElseIf (e.KeyCode = 08 Or e.KeyCode = 46) AndAlso CType(TreeCostName.Properties, RepositoryItemButtonEdit).TextEditStyle <> TextEditStyles.Standard Then
+        ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso CType(TreeCostName.Properties, RepositoryItemButtonEdit).TextEditStyle <> TextEditStyles.Standard Then
             TreeCostName.Text = ""
             TreeCostID.Text = ""
         End If

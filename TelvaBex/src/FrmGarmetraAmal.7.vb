@@ -9,7 +9,7 @@ Partial Public Class FrmGarmetraAmal
         Dim DT As DataTable
         Dim ITmeID
         ' A Nothing argument forces the lookup without a key press.
-        If IsNothing(e) OrElse e.KeyCode = 13 Then
+        If IsNothing(e) OrElse e.KeyCode = Keys.Enter Then
             DT = OBJ.GetDataTable("SELECT ItemID, ItemName FROM TblItem WHERE ItemID=" & OBJ.ToDec(ItemID.Text))
             If IsNothing(DT) OrElse DT.Rows.Count = 0 Then
                 FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmGarmetraAmal.ItemID_KeyDown", Me, MessageBoxIcon.Error)
@@ -39,7 +39,7 @@ Partial Public Class FrmGarmetraAmal
 
     Private Sub ItemName_KeyDown(sender As Object, e As KeyEventArgs) Handles ItemName.KeyDown
         ' Enter opens the search only while the name editor and the search button are both usable.
-        If ItemName.Enabled AndAlso ItemName.Properties.ReadOnly = False AndAlso BtnEntajSearchItem.Enabled AndAlso e.KeyCode = 13 Then
+        If ItemName.Enabled AndAlso ItemName.Properties.ReadOnly = False AndAlso BtnEntajSearchItem.Enabled AndAlso e.KeyCode = Keys.Enter Then
             BtnEntajSearchItem_Click(Nothing, Nothing)
         End If
     End Sub

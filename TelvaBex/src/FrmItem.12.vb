@@ -313,7 +313,7 @@ Partial Public Class FrmItem
     Private Sub BarcodeUnitName_KeyDown(sender As Object, e As KeyEventArgs) Handles BarcodeUnitName.KeyDown
         ' Enter opens the search only when StopAutoSelectUnity is 1 and the box is empty. Up and
         ' Down always open it.
-        If ((ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = 13) And (BarcodeUnitName.Text.Trim = "")) Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
+        If ((ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter) And (BarcodeUnitName.Text.Trim = "")) Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
             BarcodeUnitName_ButtonClick(Nothing, Nothing)
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) Then
             ' In free-typing mode, Back and Delete edit the text normally instead of clearing the
@@ -362,7 +362,7 @@ Partial Public Class FrmItem
         Dim Combo As DevExpress.XtraEditors.ComboBoxEdit = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
         If IsNothing(Combo) Then Exit Sub
         ' Same key rule as BarcodeUnitName_KeyDown.
-        If ((ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = 13) And (Combo.Text.Trim = "")) Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
+        If ((ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter) And (Combo.Text.Trim = "")) Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
             ItemAlraqmAltejary_ButtonClick(sender, Nothing)
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) Then
             If CType(Combo.Properties, RepositoryItemButtonEdit).TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then

@@ -166,7 +166,7 @@ Partial Public Class FrmItem
     Private Sub ItemAlwasf_KeyPress(sender As Object, e As KeyPressEventArgs) Handles ItemAlwasf.KeyPress, ItemName.KeyPress
         ' Swallowing the carriage return stops the Enter that moved focus from also reaching the
         ' box as a character.
-        If e.KeyChar = Chr(13) AndAlso (Control.ModifierKeys And (Keys.Shift)) = 0 Then
+        If e.KeyChar = ChrW(Keys.Enter) AndAlso (Control.ModifierKeys And (Keys.Shift)) = 0 Then
             e.KeyChar = Chr(0)
         End If
     End Sub
