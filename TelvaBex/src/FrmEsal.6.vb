@@ -31,7 +31,7 @@ Partial Public Class FrmEsal
         If OBJ.ToDec(SaveUser.Text, Nothing) = 0 Then SaveUser.Text = User
 
         ' Lines are written with Del = 0, so they count as live lines.
-        Del.Text = CInt(0)
+        Del.Text = 0
 
         ' The header is written by passing Me to the row writers, so these controls must be filled
         ' before that write.
@@ -44,7 +44,7 @@ Partial Public Class FrmEsal
         ' With no currency chosen, the system currency is used at rate 1.
         If OBJ.ToDec(CurrID.Text, Nothing) = 0 Then
             CurrID.Text = SysCurrID
-            CurrSarf.Text = CInt(1)
+            CurrSarf.Text = 1
         End If
 
         Dim dt As DataTable
@@ -76,7 +76,7 @@ Partial Public Class FrmEsal
                 ' 0. That makes the next block create a fresh header.
                 OBJ.SqlCommand("DELETE FROM TblQaid WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing) & "", False)
                 OBJ.SqlCommand("DELETE FROM TblQaidNo WHERE QaidID=" & OBJ.ToDec(QaidID.Text, Nothing) & "", False)
-                QaidID.Text = CInt(0)
+                QaidID.Text = 0
             End If
         End If
 

@@ -19,7 +19,7 @@ Partial Public Class FrmFatora
             Return Nothing
         End If
 
-        Dim invoice As Long = CType(OBJ.ToDec(CType(FatoraID.Text, String), Nothing), Long)
+        Dim invoice As Long = CType(OBJ.ToDec(FatoraID.Text, Nothing), Long)
         Dim sheet = CType(DocumentType_Sheet, Long)
         ' The display query fetches rows with an IDNumber above this value, so a grid with no
         ' positive ID cannot start an entry.
@@ -32,7 +32,7 @@ Partial Public Class FrmFatora
             Return Nothing
         End If
 
-        Dim authority = SilaInvoiceDraftTools.CaptureHeaderWriter(CType(OBJ.SQLconn.ConnectionString, String), originalHeader, CType(FormType_Number, Integer))
+        Dim authority = SilaInvoiceDraftTools.CaptureHeaderWriter(OBJ.SQLconn.ConnectionString, originalHeader, CType(FormType_Number, Integer))
         Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber
         Dim validationParameters = New List(Of SqlClient.SqlParameter)
         Dim validationTableCount As Integer
@@ -52,7 +52,7 @@ Partial Public Class FrmFatora
         .ValidationSql = validationSql,
         .ValidationParameters = validationParameters,
         .ValidationTableCount = validationTableCount,
-        .KhazenaTreeID = CType(OBJ.ToDec(CType(TreeID_Khazena.Text, String), Nothing), Long),
+        .KhazenaTreeID = CType(OBJ.ToDec(TreeID_Khazena.Text, Nothing), Long),
         .LineFixSql = BuildInvoiceLineDimensionFixSql()
         }
 
@@ -88,7 +88,7 @@ Partial Public Class FrmFatora
             StartInvoiceEntryGap()
             ' This is true only when an entry gap started, the header CurrSar is nonzero, and the
             ' returned row has a non-null CurrSar of zero.
-            _twoTripZeroPriceMismatch = _entryGapOperation IsNot Nothing AndAlso OBJ.ToDec(CType(CurrSar.Text, String), Nothing) <> 0D AndAlso session.DisplayRows.Columns.Contains("CurrSar") AndAlso Not session.DisplayRows.Rows(0).IsNull("CurrSar") AndAlso OBJ.ToDec(session.DisplayRows.Rows(0)("CurrSar"), Nothing) = 0D
+            _twoTripZeroPriceMismatch = _entryGapOperation IsNot Nothing AndAlso OBJ.ToDec(CurrSar.Text, Nothing) <> 0D AndAlso session.DisplayRows.Columns.Contains("CurrSar") AndAlso Not session.DisplayRows.Rows(0).IsNull("CurrSar") AndAlso OBJ.ToDec(session.DisplayRows.Rows(0)("CurrSar"), Nothing) = 0D
         End If
 
         Return ""
@@ -110,14 +110,14 @@ Partial Public Class FrmFatora
             Return Nothing
         End If
 
-        Dim invoice As Long = CType(OBJ.ToDec(CType(FatoraID.Text, String), Nothing), Long)
+        Dim invoice As Long = CType(OBJ.ToDec(FatoraID.Text, Nothing), Long)
         Dim sheet = CType(DocumentType_Sheet, Long)
         Dim originalHeader = GetInvoiceOriginalHeader()
         If originalHeader Is Nothing Then
             Return Nothing
         End If
 
-        Dim authority = SilaInvoiceDraftTools.CaptureHeaderWriter(CType(OBJ.SQLconn.ConnectionString, String), originalHeader, CType(FormType_Number, Integer))
+        Dim authority = SilaInvoiceDraftTools.CaptureHeaderWriter(OBJ.SQLconn.ConnectionString, originalHeader, CType(FormType_Number, Integer))
         ' The store-change permission check is added only on request.
         If requiresStoreChange Then authority.RequireLineStoreChangePermission = True
         Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber
@@ -139,7 +139,7 @@ Partial Public Class FrmFatora
             .ValidationSql = validationSql,
             .ValidationParameters = validationParameters,
             .ValidationTableCount = validationTableCount,
-            .KhazenaTreeID = CType(OBJ.ToDec(CType(TreeID_Khazena.Text, String), Nothing), Long),
+            .KhazenaTreeID = CType(OBJ.ToDec(TreeID_Khazena.Text, Nothing), Long),
             .LineFixSql = BuildInvoiceLineDimensionFixSql()
         }
 

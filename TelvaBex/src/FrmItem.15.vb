@@ -109,7 +109,7 @@ Partial Public Class FrmItem
     Private Sub CarColor_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CarColor.KeyDown, CarCountry.KeyDown, CarMoreInfo.KeyDown, CarYearMade.KeyDown, ItemGearBox.KeyDown, CarStoreName.KeyDown, CarSaleName.KeyDown, CarHajezName.KeyDown
         Dim Cmb As DevExpress.XtraEditors.ComboBoxEdit = TryCast(sender, DevExpress.XtraEditors.ComboBoxEdit)
         If IsNothing(Cmb) Then Exit Sub
-        If ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter And CStr(Cmb.Text).Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then CarColor_ButtonClick(sender, Nothing) : Exit Sub
+        If ProgDr("StopAutoSelectUnity") = 1 AndAlso e.KeyCode = Keys.Enter And Cmb.Text.Trim = "" Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then CarColor_ButtonClick(sender, Nothing) : Exit Sub
         ' Back or Delete empties the whole value only when the combo is not free-typed. In
         ' Standard style, normal character editing applies.
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then If Cmb.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then Cmb.Text = ""

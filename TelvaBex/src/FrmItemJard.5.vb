@@ -51,7 +51,7 @@ Partial Public Class FrmItemJard
             Dim selectedSlahiaDate As Date? = Nothing
             ' A blank expiry means none. Text that is not a date aborts the save through the Catch
             ' below.
-            If CStr(SlahiaDate.Text).Trim <> "" Then
+            If SlahiaDate.Text.Trim <> "" Then
                 If Not IsDate(SlahiaDate.Text) Then Throw New Exception("تاريخ الصلاحية المحدد غير صحيح.")
                 selectedSlahiaDate = CDate(SlahiaDate.Text).Date
             End If
@@ -160,7 +160,7 @@ Partial Public Class FrmItemJard
         If OBJ.ToDec(ItemID.Text) = 0 OrElse OBJ.ToDec(StoreID.Text) = 0 Then Exit Sub
         ' An item tracked by expiry needs an expiry date before its balance is read. Until then
         ' the previous balance stays on screen.
-        If CurrentItemHasSlahia AndAlso CStr(SlahiaDate.Text).Trim = "" Then Exit Sub
+        If CurrentItemHasSlahia AndAlso SlahiaDate.Text.Trim = "" Then Exit Sub
 
         Dim editingExistingCount As Boolean = (OBJ.ToDec(FatoraID.Text) <> 0)
         Dim countDate As Date = CurrentCountDate()
