@@ -103,7 +103,6 @@ Public NotInheritable Class FendaTraedAssetsWorkspaceDashboardProvider
         ' and BETWEEN is inclusive, so PageStart 51 and PageEnd 100 return 50 rows.
         ' InvariantCulture keeps group separators such as "1,000" out of the SQL text.
         Dim pageSql = ";WITH WorkspaceRows AS (SELECT m.FixedAssetID,a.AssetCode AS [كود الأصل],a.AssetName AS [الأصل], m.MovementDate AS [التاريخ],m.MovementType AS [نوع الحركة]" & financialColumns & ", CASE WHEN ISNULL(m.IsApproved,0)=1 THEN N'معتمدة' ELSE N'معلقة' END AS [الحالة], ISNULL(m.MovementNote,N'') AS [البيان], ROW_NUMBER() OVER(ORDER BY m.MovementDate DESC,m.MovementID DESC) AS RowNo" & fromWhere & ") SELECT * FROM WorkspaceRows WHERE RowNo BETWEEN " & PageStart(context).ToString(Globalization.CultureInfo.InvariantCulture) & " AND " & PageEnd(context).ToString(Globalization.CultureInfo.InvariantCulture) & " ORDER BY RowNo"
-        Dim result = Await ExecuteMovementPageAsync(context, countSql, pageSql, cancellationToken)
-        Return result
+        Return Await ExecuteMovementPageAsync(context, countSql, pageSql, cancellationToken)
     End Function
 End Class
