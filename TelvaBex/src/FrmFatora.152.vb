@@ -22,19 +22,19 @@ Imports DevExpress.Data.ExpressionEditor
 Partial Public Class FrmFatora
     Inherits XtraForm
 
-    Partial Friend NotInheritable Class azs
-        Public viy As Integer
-        Public viz As Object
-        Public vja As Object
-        Public vjb As Long
-        Public vjc As SilaDataAccess
-        Public vjd As Boolean
-        Public vje As Object
-        Public vjf As Object
-        Public vjg As Long
-        Public vjh As Object
-        Public vji As Object
-        Public vjj As FrmFatora
+    Partial Friend NotInheritable Class SetItemMelsavelClosure
+        Public SkipSetItemMelsavel As Integer
+        Public DocumentFatoraID As Object
+        Public DocumentSheetID As Object
+        Public SelectedItemID As Long
+        Public DataAccess As SilaDataAccess
+        Public CalcDocumentWait As Boolean
+        Public DocumentStoreID As Object
+        Public DocumentToStoreID As Object
+        Public SelectedStoreID As Long
+        Public FormTypeNumber As Object
+        Public EntajItemID As Object
+        Public FatoraForm As FrmFatora
 
         ''' <summary>
         ''' Rebuilds, for the items on this document, the total balance (TblItem), the balance per
@@ -44,24 +44,24 @@ Partial Public Class FrmFatora
         ''' </summary>
         Friend Sub SetItemMelsavelLegacyLoop()
             Try
-                If viy = 1 Then Exit Sub
+                If SkipSetItemMelsavel = 1 Then Exit Sub
 
-                Dim OnelineQuery As String = "SELECT ItemID, SlahiaDate FROM TblFatoraHaraka WHERE FatoraID=" & viz & " AND DocumentType=" & vja
-                ' When vjb is nonzero only the first line by IDNumber is read, its ItemID is
-                ' replaced by vjb further down, and the loop leaves after that single pass.
-                If vjb <> 0 Then OnelineQuery = "SELECT TOP(1) ItemID, SlahiaDate FROM TblFatoraHaraka WHERE FatoraID=" & viz & " AND DocumentType=" & vja & " ORDER BY IDNumber ASC"
+                Dim OnelineQuery As String = "SELECT ItemID, SlahiaDate FROM TblFatoraHaraka WHERE FatoraID=" & DocumentFatoraID & " AND DocumentType=" & DocumentSheetID
+                ' When SelectedItemID is nonzero only the first line by IDNumber is read, its ItemID is
+                ' replaced by SelectedItemID further down, and the loop leaves after that single pass.
+                If SelectedItemID <> 0 Then OnelineQuery = "SELECT TOP(1) ItemID, SlahiaDate FROM TblFatoraHaraka WHERE FatoraID=" & DocumentFatoraID & " AND DocumentType=" & DocumentSheetID & " ORDER BY IDNumber ASC"
 
-                Dim dtFatoraHaraka As DataTable = vjc.GetDataTable(OnelineQuery)
+                Dim dtFatoraHaraka As DataTable = DataAccess.GetDataTable(OnelineQuery)
                 ' With no lines nothing is rebuilt, and SetItemCost is not reached either.
                 If IsNothing(dtFatoraHaraka) OrElse dtFatoraHaraka.Rows.Count = 0 Then Exit Sub
 
-                ' Lines of documents with DocumentWait = 1 never count. When vjd is True, this
-                ' document (viz, vja) counts even if it is itself waiting.
+                ' Lines of documents with DocumentWait = 1 never count. When CalcDocumentWait is True, this
+                ' document (DocumentFatoraID, DocumentSheetID) counts even if it is itself waiting.
                 Dim WaitSql As String = ""
-                If vjd = False Then
+                If CalcDocumentWait = False Then
                     WaitSql = " (b.DocumentWait<>1) "
-                ElseIf vjd = True Then
-                    WaitSql = " (b.DocumentWait<>1 OR (b.FatoraID=" & viz & " AND b.DocumentType=" & vja & ")) "
+                ElseIf CalcDocumentWait = True Then
+                    WaitSql = " (b.DocumentWait<>1 OR (b.FatoraID=" & DocumentFatoraID & " AND b.DocumentType=" & DocumentSheetID & ")) "
                 End If
 
                 Dim sql As String = ""
@@ -73,17 +73,17 @@ Partial Public Class FrmFatora
                 Dim HdStoreUpdated As New HashSet(Of String)
 
                 For i = 0 To dtFatoraHaraka.Rows.Count - 1
-                    Dim ItemID As Object = vjc.ToDec(dtFatoraHaraka.Rows(i)("ItemID"), Nothing)
-                    Dim StoreID As Object = vje
-                    Dim StoreID2 As Object = vjf
+                    Dim ItemID As Object = DataAccess.ToDec(dtFatoraHaraka.Rows(i)("ItemID"), Nothing)
+                    Dim StoreID As Object = DocumentStoreID
+                    Dim StoreID2 As Object = DocumentToStoreID
                     Dim SlahiaDate As String = ""
                     ' Only the date part is kept, so lines differing only in time share one key
                     ' and one SQL literal. A value that is not a date leaves "" and skips the
                     ' expiry block.
                     If IsDate(dtFatoraHaraka.Rows(i)("SlahiaDate")) Then SlahiaDate = Format(CDate(dtFatoraHaraka.Rows(i)("SlahiaDate")), "yyyy-MM-dd")
-                    ' A nonzero vjg replaces the store of every line.
-                    If vjg <> 0 Then StoreID = vjg
-                    If vjb <> 0 Then ItemID = vjb
+                    ' A nonzero SelectedStoreID replaces the store of every line.
+                    If SelectedStoreID <> 0 Then StoreID = SelectedStoreID
+                    If SelectedItemID <> 0 Then ItemID = SelectedItemID
 
                     If HdItemUpdated.Add(ItemID.ToString) = True Then
                         ' A balance is SUM(KmiaShra) - SUM(KmiaPay) over lines of documents not
@@ -102,30 +102,30 @@ Partial Public Class FrmFatora
                         ' SUM over no rows is NULL, so the update above can leave NULL. This must
                         ' run after it so the item ends at 0.
                         Dim ItemMelsavelNullSql As String = "UPDATE TblItem SET ItemMelsavel=0 WHERE ItemID=" & ItemID & " AND ItemMelsavel IS NULL "
-                        sql &= vjc.SqlCommandBatch(New String() {ItemMelsavelSql, ItemMelsavelNullSql})
+                        sql &= DataAccess.SqlCommandBatch(New String() {ItemMelsavelSql, ItemMelsavelNullSql})
                     End If
 
-                    ' When vjh is 14 and vji is nonzero, item vji is rebuilt as well. This is only
+                    ' When FormTypeNumber is 14 and EntajItemID is nonzero, item EntajItemID is rebuilt as well. This is only
                     ' on the first line because neither value changes from line to line.
-                    If vjh = 14 AndAlso vji <> 0 AndAlso i = 0 Then
-                        If HdItemUpdated.Add(vji.ToString) = True Then
+                    If FormTypeNumber = 14 AndAlso EntajItemID <> 0 AndAlso i = 0 Then
+                        If HdItemUpdated.Add(EntajItemID.ToString) = True Then
                             Dim ItemMelsavelSql As String = "UPDATE TblItem SET ItemMelsavel=(SELECT (SUM(a.KmiaShra)-SUM(a.KmiaPay)) AS ItemMelsavel " _
                             & "FROM TblFatoraHaraka a " _
                             & "JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) " _
                             & "JOIN TblSheet s ON a.DocumentType=s.SheetID " _
-                            & "WHERE a.ItemID=" & vji & " AND ItemType<>1 " _
+                            & "WHERE a.ItemID=" & EntajItemID & " AND ItemType<>1 " _
                             & "AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 " _
                             & "AND s.DocumentType<>18 AND s.StopFatoraHaraka<>1 " _
-                            & "AND " & WaitSql & " AND b.Del<>1 )  WHERE ItemID=" & vji
-                            Dim ItemMelsavelNullSql As String = "UPDATE TblItem SET ItemMelsavel=0 WHERE ItemID=" & vji & " AND ItemMelsavel IS NULL "
-                            sql &= vjc.SqlCommandBatch(New String() {ItemMelsavelSql, ItemMelsavelNullSql})
+                            & "AND " & WaitSql & " AND b.Del<>1 )  WHERE ItemID=" & EntajItemID
+                            Dim ItemMelsavelNullSql As String = "UPDATE TblItem SET ItemMelsavel=0 WHERE ItemID=" & EntajItemID & " AND ItemMelsavel IS NULL "
+                            sql &= DataAccess.SqlCommandBatch(New String() {ItemMelsavelSql, ItemMelsavelNullSql})
                         End If
                     End If
 
                     If SlahiaDate <> "" Then
                         Dim CheckItemStoreSLahia = ItemID & "|" & StoreID & "|" & SlahiaDate
                         If StoreID > 0 AndAlso HdStoreUpdated.Add(CheckItemStoreSLahia) = True Then
-                            Dim StoreDec As Object = vjc.ToDec(StoreID, Nothing)
+                            Dim StoreDec As Object = DataAccess.ToDec(StoreID, Nothing)
                             ' Delete then insert replaces the row, so one exists afterwards even
                             ' if the item was never in this store and date before. The insert
                             ' writes a row even when the sum is NULL.
@@ -143,9 +143,9 @@ Partial Public Class FrmFatora
                             ' not by store, so it zeroes a NULL balance for that item and date in
                             ' any store.
                             Dim ZeroSql As String = "UPDATE TblSlahiaDate SET SlahiaMelsavel=0 WHERE ItemID=" & ItemID & " AND SlahiaDate='" & SlahiaDate & "'  AND SlahiaMelsavel IS NULL "
-                            sql = sql & vbCrLf & vjc.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
+                            sql = sql & vbCrLf & DataAccess.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
                         End If
-                        ' Store vjf is rebuilt for the same item and date in addition to the
+                        ' Store DocumentToStoreID is rebuilt for the same item and date in addition to the
                         ' line's store, with its own key, so it is not skipped when it equals
                         ' StoreID.
                         If StoreID2 > 0 Then
@@ -162,7 +162,7 @@ Partial Public Class FrmFatora
                                 & "AND s.DocumentType<>17 AND s.DocumentType<>13 AND s.DocumentType<>18 " _
                                 & "AND s.StopFatoraHaraka<>1 AND " & WaitSql & " AND b.Del<>1 ) )"
                                 Dim ZeroSql As String = "UPDATE TblSlahiaDate SET SlahiaMelsavel=0 WHERE ItemID=" & ItemID & " AND SlahiaDate='" & SlahiaDate & "'  AND SlahiaMelsavel IS NULL "
-                                sql = sql & vbCrLf & vjc.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
+                                sql = sql & vbCrLf & DataAccess.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
                             End If
                         End If
                     End If
@@ -172,7 +172,7 @@ Partial Public Class FrmFatora
                     Dim CheckStoreItemExsist = ItemID & "|" & StoreID
                     ' Stores 0 or below are never written to TblStoreItem.
                     If StoreID > 0 AndAlso HdStoreDeleted.Add(CheckStoreItemExsist) = True Then
-                        Dim StoreDec As Object = vjc.ToDec(StoreID, Nothing)
+                        Dim StoreDec As Object = DataAccess.ToDec(StoreID, Nothing)
                         Dim DeleteSql As String = "DELETE FROM TblStoreItem  WHERE ItemID=" & ItemID & " AND StoreID=" & StoreDec & " "
                         Dim InsertSql As String = "INSERT INTO TblStoreItem (StoreID, ItemID, StoreMelsavel) VALUES (" & StoreDec & ", " & ItemID & ", " _
                         & "(SELECT (SUM(a.KmiaShra)-SUM(a.KmiaPay)) AS StoreMelsavel " _
@@ -182,7 +182,7 @@ Partial Public Class FrmFatora
                         & "WHERE a.ItemID=" & ItemID & " AND a.StoreID=" & StoreDec & "  AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 " _
                         & "AND s.DocumentType<>18 AND s.StopFatoraHaraka<>1 AND " & WaitSql & " AND b.Del<>1 ) )"
                         Dim ZeroSql As String = "UPDATE TblStoreItem SET StoreMelsavel=0 WHERE ItemID=" & ItemID & " AND StoreID=" & StoreDec & "  AND StoreMelsavel IS NULL "
-                        sql = sql & vbCrLf & vjc.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
+                        sql = sql & vbCrLf & DataAccess.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
                     End If
 
                     If StoreID2 > 0 Then
@@ -197,35 +197,35 @@ Partial Public Class FrmFatora
                             & "WHERE a.ItemID=" & ItemID & " AND a.StoreID=" & StoreID2 & "  AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 " _
                             & "AND s.DocumentType<>18 AND s.StopFatoraHaraka<>1 AND " & WaitSql & " AND b.Del<>1 ) )"
                             Dim ZeroSql As String = "UPDATE TblStoreItem SET StoreMelsavel=0 WHERE ItemID=" & ItemID & " AND StoreID=" & StoreID2 & "  AND StoreMelsavel IS NULL "
-                            sql = sql & vbCrLf & vjc.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
+                            sql = sql & vbCrLf & DataAccess.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
                         End If
                     End If
 
-                    ' Item vji is rebuilt only in store vjf, and only when that store is above 0.
-                    If vjh = 14 AndAlso vji <> 0 AndAlso StoreID2 > 0 AndAlso i = 0 Then
-                        Dim CheckStoreItemExsist3 = vji & "|" & StoreID2
+                    ' Item EntajItemID is rebuilt only in store DocumentToStoreID, and only when that store is above 0.
+                    If FormTypeNumber = 14 AndAlso EntajItemID <> 0 AndAlso StoreID2 > 0 AndAlso i = 0 Then
+                        Dim CheckStoreItemExsist3 = EntajItemID & "|" & StoreID2
                         If HdStoreDeleted.Add(CheckStoreItemExsist3) = True Then
-                            Dim DeleteSql As String = "DELETE FROM TblStoreItem  WHERE ItemID=" & vji & " AND StoreID=" & StoreID2 & " "
-                            Dim InsertSql As String = "INSERT INTO TblStoreItem (StoreID, ItemID, StoreMelsavel) VALUES (" & StoreID2 & ", " & vji & ", " _
+                            Dim DeleteSql As String = "DELETE FROM TblStoreItem  WHERE ItemID=" & EntajItemID & " AND StoreID=" & StoreID2 & " "
+                            Dim InsertSql As String = "INSERT INTO TblStoreItem (StoreID, ItemID, StoreMelsavel) VALUES (" & StoreID2 & ", " & EntajItemID & ", " _
                             & "(SELECT (SUM(a.KmiaShra)-SUM(a.KmiaPay)) AS StoreMelsavel " _
                             & "FROM TblFatoraHaraka a " _
                             & "JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) " _
                             & "JOIN TblSheet s ON a.DocumentType=s.SheetID " _
-                            & "WHERE a.ItemID=" & vji & " AND a.StoreID=" & StoreID2 & "  AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 " _
+                            & "WHERE a.ItemID=" & EntajItemID & " AND a.StoreID=" & StoreID2 & "  AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 " _
                             & "AND s.DocumentType<>18 AND s.StopFatoraHaraka<>1 AND " & WaitSql & " AND b.Del<>1 ) )"
-                            Dim ZeroSql As String = "UPDATE TblStoreItem SET StoreMelsavel=0 WHERE ItemID=" & vji & " AND StoreID=" & StoreID2 & "  AND StoreMelsavel IS NULL "
-                            sql = sql & vbCrLf & vjc.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
+                            Dim ZeroSql As String = "UPDATE TblStoreItem SET StoreMelsavel=0 WHERE ItemID=" & EntajItemID & " AND StoreID=" & StoreID2 & "  AND StoreMelsavel IS NULL "
+                            sql = sql & vbCrLf & DataAccess.SqlCommandBatch(New String() {DeleteSql, InsertSql, ZeroSql})
                         End If
                     End If
 
                     ' This runs at the end of the first pass, after that line's store and expiry
                     ' statements were added. The loop always leaves here. RefreshSlahiaMelsavel is
                     ' called only for items flagged ItemHasSlahia = 1 and not deleted.
-                    If vjb <> 0 Then
+                    If SelectedItemID <> 0 Then
                         Dim s As String = "SELECT TOP(1) ItemHasSlahia FROM TblItem WHERE ItemID=" & ItemID & " AND ItemHasSlahia=1 AND Del<>1 "
-                        Dim ItemHasSlahia As Boolean = vjc.CheckRecordExsist(s)
+                        Dim ItemHasSlahia As Boolean = DataAccess.CheckRecordExsist(s)
                         If ItemHasSlahia = False Then Exit For 'بالنسبة لتدقيق المستندات . عند تدقيق مستند ما وكان يوجد مستند اخر فوقه متاخر التدقيق فيجب ان تحسب الوحدات الصلاحة للوحدة فقط  بناء على الحركات الخاصة بالوحدة
-                        FrmItem.RefreshSlahiaMelsavel(CInt(ItemID), True, CLng(viz), CLng(vja))
+                        FrmItem.RefreshSlahiaMelsavel(CInt(ItemID), True, CLng(DocumentFatoraID), CLng(DocumentSheetID))
                         Exit For
                     End If
                 Next
@@ -233,16 +233,16 @@ Partial Public Class FrmFatora
                 ' Nothing is handed on when no statement was built, for example when every key was
                 ' already seen.
                 If sql.Trim <> "" Then
-                    vjj.ShowWriterRefusal("FrmFatora.SetItemMelsavelLegacyLoop", sql, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
+                    FatoraForm.ShowWriterRefusal("FrmFatora.SetItemMelsavelLegacyLoop", sql, "تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.")
                 End If
 
                 ' This comes after the batch so costs follow the rebuilt balances. It is skipped
-                ' when viy is 1, when there are no lines, or when an exception occurs.
-                vjj.SetItemCost(CLng(viz), vjb)
+                ' when SkipSetItemMelsavel is 1, when there are no lines, or when an exception occurs.
+                FatoraForm.SetItemCost(CLng(DocumentFatoraID), SelectedItemID)
             Catch ex As Exception
                 ' Any failure above, including in SetItemCost, ends here with the same message.
                 ' Statements already handed on are not undone here.
-                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.SetItemMelsavelLegacyLoop", vjj, "", "")
+                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.SetItemMelsavelLegacyLoop", FatoraForm, "", "")
             End Try
         End Sub
 

@@ -192,14 +192,14 @@ Partial Public Class FrmFatora
     Friend ReadOnly siticoneNameButtonSaveFatora As New Button
     Friend ReadOnly siticoneNameButtonCancelFatora As New Button
 
-    ' SetItemMelsavelLegacyLoop's worker: the stock rebuild (azs) with the values captured on the UI
+    ' SetItemMelsavelLegacyLoop's worker: the stock rebuild (SetItemMelsavelClosure) with the values captured on the UI
     ' thread; the rebuild then refreshes the costs itself.
     Private Function SetItemMelsavelCoreAsync(selectedItem As Long, selectedStore As Long, calcDocumentWait As Boolean, skip As Integer,
                                               invoice As Object, sheet As Object, store As Object, toStore As Object, formType As Long, productItem As Object) As Task
         Dim reader As New SilaDataAccess
         reader.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
-        Dim rebuild As New azs With {.viy = skip, .viz = invoice, .vja = sheet, .vjb = selectedItem, .vjc = reader, .vjd = calcDocumentWait,
-                                     .vje = store, .vjf = toStore, .vjg = selectedStore, .vjh = formType, .vji = productItem, .vjj = Me}
+        Dim rebuild As New SetItemMelsavelClosure With {.SkipSetItemMelsavel = skip, .DocumentFatoraID = invoice, .DocumentSheetID = sheet, .SelectedItemID = selectedItem, .DataAccess = reader, .CalcDocumentWait = calcDocumentWait,
+                                     .DocumentStoreID = store, .DocumentToStoreID = toStore, .SelectedStoreID = selectedStore, .FormTypeNumber = formType, .EntajItemID = productItem, .FatoraForm = Me}
         rebuild.SetItemMelsavelLegacyLoop()
         Return Task.CompletedTask
     End Function
