@@ -347,60 +347,60 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axf
+    Friend NotInheritable Class MarbleLineClosure
 
-        Public uwv As SilaMarbleFactoryService
+        Public FactoryService As SilaMarbleFactoryService
 
-        Public uww As Long
+        Public InvoiceID As Long
 
-        Public uwx As Long
+        Public SheetID As Long
 
-        Public uwy As Long
+        Public LineID As Long
 
-        Public uwz As Decimal
+        Public ExchangeRate As Decimal
 
-        Public uxa As String
+        Public ConnectionString As String
 
-        Public uxb As Object
+        Public FormTypeNumber As Object
 
-        Public Sub New(other As axf)
+        Public Sub New(other As MarbleLineClosure)
             If other IsNot Nothing Then
-                uwv = other.uwv
-                uww = other.uww
-                uwx = other.uwx
-                uwy = other.uwy
-                uwz = other.uwz
-                uxa = other.uxa
-                uxb = other.uxb
+                FactoryService = other.FactoryService
+                InvoiceID = other.InvoiceID
+                SheetID = other.SheetID
+                LineID = other.LineID
+                ExchangeRate = other.ExchangeRate
+                ConnectionString = other.ConnectionString
+                FormTypeNumber = other.FormTypeNumber
             End If
         End Sub
 
-        Friend Function uxc() As VelratoMarbleCatalog
-            Return uwv.LoadCatalog(False)
+        Friend Function LoadCatalog() As VelratoMarbleCatalog
+            Return FactoryService.LoadCatalog(False)
         End Function
 
-        Friend Function uxd() As VelratoMarbleGroupDraft
-            Return uwv.LoadGroupForLine(uww, uwx, uwy)
+        Friend Function LoadGroupForLine() As VelratoMarbleGroupDraft
+            Return FactoryService.LoadGroupForLine(InvoiceID, SheetID, LineID)
         End Function
 
-        Friend Function uxe(definition As VelratoMarbleServiceDefinition) As VelratoMarbleServiceDefinition
+        Friend Function InDocumentCurrency(definition As VelratoMarbleServiceDefinition) As VelratoMarbleServiceDefinition
             ' Builds a new definition, so the source is left unchanged. Every field is copied
-            ' except SellingPrice, which is divided by uwz and rounded to 3 places away from zero.
+            ' except SellingPrice, which is divided by ExchangeRate and rounded to 3 places away from zero.
             ' For example, 100 / 3.75 = 26.6666… becomes 26.667, and a midpoint such as 1.2345
-            ' becomes 1.235. If uwz is 0, Decimal division throws.
+            ' becomes 1.235. If ExchangeRate is 0, Decimal division throws.
             Return New VelratoMarbleServiceDefinition() With {
                     .ServiceItemID = definition.ServiceItemID,
                     .ServiceName = definition.ServiceName,
                     .SalesUnit = definition.SalesUnit,
                     .Enabled = definition.Enabled,
                     .Category = definition.Category,
-                    .SellingPrice = Math.Round(definition.SellingPrice / uwz, 3, MidpointRounding.AwayFromZero)
+                    .SellingPrice = Math.Round(definition.SellingPrice / ExchangeRate, 3, MidpointRounding.AwayFromZero)
                 }
         End Function
 
-        Friend Function uxf() As String
-            ' uxb is held as Object and narrowed to Integer only at call time.
-            Return SilaInvoiceDocumentPostingService.CaptureSnapshot(uxa, uww, uwx, CType(uxb, Integer))
+        Friend Function CaptureSnapshot() As String
+            ' FormTypeNumber is held as Object and narrowed to Integer only at call time.
+            Return SilaInvoiceDocumentPostingService.CaptureSnapshot(ConnectionString, InvoiceID, SheetID, CType(FormTypeNumber, Integer))
         End Function
 
     End Class
@@ -409,7 +409,7 @@ Partial Public Class FrmFatora
 
         Public uxg As Long
 
-        Public uxh As axf
+        Public uxh As MarbleLineClosure
 
         Public Sub New(other As axg)
             If other IsNot Nothing Then
@@ -422,7 +422,7 @@ Partial Public Class FrmFatora
         End Function
 
         Friend Function uxj() As List(Of VelratoMarbleCutWageOption)
-            Return uxh.uwv.LoadCutWageOptions(uxg)
+            Return uxh.FactoryService.LoadCutWageOptions(uxg)
         End Function
 
     End Class
@@ -440,7 +440,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Function uxm() As Dictionary(Of Long, VelratoMarbleGroupDraft)
-            Return uxl.uxh.uwv.LoadGroupsForLines(uxl.uxh.uww, uxl.uxh.uwx, uxk)
+            Return uxl.uxh.FactoryService.LoadGroupsForLines(uxl.uxh.InvoiceID, uxl.uxh.SheetID, uxk)
         End Function
 
     End Class
@@ -461,7 +461,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Sub uxq()
-            uxp.uxh.uwv.SaveSketchNotes(uxp.uxh.uww, uxp.uxh.uwx, uxn, uxo)
+            uxp.uxh.FactoryService.SaveSketchNotes(uxp.uxh.InvoiceID, uxp.uxh.SheetID, uxn, uxo)
         End Sub
 
     End Class
@@ -479,7 +479,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Function uxt() As VelratoMarbleSaveResult
-            Return uxs.uxh.uwv.SaveGroup(uxr, Nothing)
+            Return uxs.uxh.FactoryService.SaveGroup(uxr, Nothing)
         End Function
 
     End Class
@@ -497,7 +497,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Function uxw() As List(Of VelratoMarbleSaveResult)
-            Return uxv.uxh.uwv.SaveGroups(uxu, Nothing)
+            Return uxv.uxh.FactoryService.SaveGroups(uxu, Nothing)
         End Function
 
     End Class

@@ -79,11 +79,11 @@ Partial Public Class FrmFatora
             End If
             ' Services are copied into a new list with their prices in the document's currency, so
             ' the cached catalog's own Services list is not replaced.
-            Dim documentPrice As New axf(Nothing) With {.uwz = companyExchangeRate}
+            Dim documentPrice As New MarbleLineClosure(Nothing) With {.ExchangeRate = companyExchangeRate}
             Dim editorCatalog As New VelratoMarbleCatalog With {
                 .Version = invoiceCatalog.Version,
                 .TechnicianRates = invoiceCatalog.TechnicianRates,
-                .Services = invoiceCatalog.Services.Select(Function(item) documentPrice.uxe(item)).ToList()
+                .Services = invoiceCatalog.Services.Select(Function(item) documentPrice.InDocumentCurrency(item)).ToList()
             }
             Using editor As New FrmMarbleEditor() With {
                 .DocumentTypeSheet = documentTypeSheet,
