@@ -209,26 +209,26 @@ Partial Public Class FrmFatora
             For Each pt In placements
                 If ReferenceEquals(pt.Key, ed.Key) Then rc = pt.Value : hasRc = True : Exit For
             Next
-            Dim fef = ed.Key
+            Dim editor = ed.Key
             If Not hasRc Then
                 ' an editor without a placement parks off-frame, and so does
                 ' its own host when that isn't the slot's container
-                If fef.Left <> EntryOffscreenX Then fef.SetBounds(EntryOffscreenX, 0, Max(1, fef.Width), Max(1, fef.Height))
-                Dim f2 = fef.Parent
-                If f2 IsNot Nothing AndAlso Not ReferenceEquals(f2, slot.Container) Then
-                    If f2.Left <> EntryOffscreenX Then f2.SetBounds(EntryOffscreenX, 0, Max(1, f2.Width), Max(1, f2.Height))
+                If editor.Left <> EntryOffscreenX Then editor.SetBounds(EntryOffscreenX, 0, Max(1, editor.Width), Max(1, editor.Height))
+                Dim host = editor.Parent
+                If host IsNot Nothing AndAlso Not ReferenceEquals(host, slot.Container) Then
+                    If host.Left <> EntryOffscreenX Then host.SetBounds(EntryOffscreenX, 0, Max(1, host.Width), Max(1, host.Height))
                 End If
                 Continue For
             End If
             Dim local = New Rectangle(rc.X - containerRect.X, rc.Y - containerRect.Y, rc.Width, rc.Height)
-            Dim parent = fef.Parent
+            Dim parent = editor.Parent
             ' An editor wrapped in its own parent: the parent takes the rect and the editor fills
             ' it from (0,0).
             If parent IsNot Nothing AndAlso Not ReferenceEquals(parent, slot.Container) Then
                 If parent.Bounds <> local Then parent.SetBounds(local.X, local.Y, local.Width, local.Height)
-                If fef.Bounds <> New Rectangle(0, 0, local.Width, local.Height) Then fef.SetBounds(0, 0, local.Width, local.Height)
+                If editor.Bounds <> New Rectangle(0, 0, local.Width, local.Height) Then editor.SetBounds(0, 0, local.Width, local.Height)
             Else
-                If fef.Bounds <> local Then fef.SetBounds(local.X, local.Y, local.Width, local.Height)
+                If editor.Bounds <> local Then editor.SetBounds(local.X, local.Y, local.Width, local.Height)
             End If
         Next
     End Sub
