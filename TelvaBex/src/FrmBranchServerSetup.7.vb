@@ -188,13 +188,13 @@ Partial Public Class FrmBranchServerSetup
             ' read. Otherwise the profile keeps its default.
             If jg IsNot Nothing AndAlso jg.Verdict <> SilaBranchBinding.Verdict.Other AndAlso jg.CopyMark.HasValue Then machine.CompanyMark = jg.CopyMark.Value
             ' The entry of this machine's local copy, filled in like an ordinary machine entry.
-            Dim berg = New VelratoBranchLocalCopyEntry With {.BranchID = CInt(branch.Id), .ServerName = localInstancePath, .DatabaseName = machine.Database,
+            Dim localCopyEntry = New VelratoBranchLocalCopyEntry With {.BranchID = CInt(branch.Id), .ServerName = localInstancePath, .DatabaseName = machine.Database,
                 .MachineName = Environment.MachineName, .LoginName = machineLogin,
                 .LoginSecret = machinePassword, .LastRefreshUtc = referenceDate,
                 .ProgramVersion = ProgramVersion(), .MachineKey = SilaOfflineDesk.MachineHash()}
             Dim branchLogin = Await RunAsync(Of Boolean)("يُسجَّل هذا الجهاز في الشركة…",
                 Function(say) SilaBranchSeedService.RegisterBranchLogin(seedStart, machine.CompanyDatabase, branch.Id, branch.Text, say))
-            Me.LastEntry = berg
+            Me.LastEntry = localCopyEntry
             Me._profile = machine
             Dim lcAdopt = CompanyLinkAdopter
             Dim linkConn = SilaBranchSeedService.DatabaseConnection(cloudServer, machine.Database)
