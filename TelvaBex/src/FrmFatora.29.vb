@@ -42,8 +42,8 @@ Partial Public Class FrmFatora
                 Try
                     ' Without the permission, CurrSar keeps the value read from CurrSarf instead
                     ' of TemCurrSar.
-                    If CanChangeSar Then CurrSar = CDec(TemCurrSar)
-                    ApplyPriceChange(_SkipFatoraQaid, Titel, FatoraID, ItemName, ItemID, CurrSar, TempIDNumber, CDec(TempUnitKmia), OldCurrSar, OldSar, True, FastEditMode, OfferSameItemPrice)
+                    If CanChangeSar Then CurrSar = TemCurrSar
+                    ApplyPriceChange(_SkipFatoraQaid, Titel, FatoraID, ItemName, ItemID, CurrSar, TempIDNumber, TempUnitKmia, OldCurrSar, OldSar, True, FastEditMode, OfferSameItemPrice)
                 Catch ex As Exception
                     LogItemEntryFailure(ex, "FrmFatora.SetSar")
                     ShowTransientWarning("TelvaBex", "تعذر تعديل السعر", "لم يتم تطبيق السعر الجديد. راجع الرسالة التفصيلية ثم أعد المحاولة.")

@@ -61,7 +61,7 @@ Partial Public Class FrmItemJard
 
         ' A Nothing e counts as Enter, so the barcode, search and item-number handlers can run
         ' this lookup by passing Nothing.
-        If IsNothing(e) OrElse CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = Keys.Enter Then
+        If IsNothing(e) OrElse e.KeyCode = Keys.Enter Then
 
             ' The typed number is kept here before BtnNew_Click runs, so the store check and
             ' lookups below still work on the item the user entered.
