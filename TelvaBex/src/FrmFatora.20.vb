@@ -434,7 +434,7 @@ Partial Public Class FrmFatora
         Dim scale As Double = DeviceDpiOf(Me) / 96
         ' The baseline is GroupControl11's width when the layout is built. Before it has a size,
         ' 1013 px scaled by DPI is used, for example 1520 at 150%.
-        _elasticDesignWidth = If(GroupControl11.Width > 0, GroupControl11.Width, CInt(1013 * scale))
+        _elasticDesignWidth = If(GroupControl11.Width > 0, GroupControl11.Width, CInt(ElasticDesignWidth * scale))
         _elastic = New VelratoInvoiceElasticLayout(scale)
         _elasticSpecs = New List(Of VelratoInvoiceElasticLayout.Spec)
         _elasticSpecs.Add(New VelratoInvoiceElasticLayout.Spec(GroupControl11).Stretch(New Control() {TreeName, StoreName, GroupTree2}).Nest(GroupTree2, New VelratoInvoiceElasticLayout.Spec(GroupTree2).Stretch(New Control() {TreeName_2})))
