@@ -179,7 +179,7 @@ Partial Public Class FrmFatora
     ''' form, so a non-zero result means the room is taken. Only the room and the current FatoraID
     ''' from the form are used in the query.
     ''' </summary>
-    Public Function IsRoomAvailable(itemID As Integer, newCheckIn As Date, newCheckOut As Date) As Long
+    Public Function ConflictingRoomBookingID(itemID As Integer, newCheckIn As Date, newCheckOut As Date) As Long
         ' A row is a booking only when its FatoraID and DocumentType equal its own HajezID and
         ' HajezDocumentType. The current document is excluded so it does not clash with itself.
         ' Overlap means new check-in is before the existing check-out (the real check-out when

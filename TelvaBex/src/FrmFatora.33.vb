@@ -334,7 +334,7 @@ Partial Public Class FrmFatora
                 ' Availability is checked only when this invoice is the booking itself. A returned
                 ' ID of 0, or this invoice's own ID, means the room is free for the period.
                 If (OBJ.ToDec(FatoraID.Text) = OBJ.ToDec(HajezID.Text) And OBJ.ToDec(DocumentType_Sheet) = OBJ.ToDec(HajezDocumentType.Text)) Then
-                    Dim ret_id = IsRoomAvailable(OBJ.ToDec(RoomID.Text), CheckInDate.EditValue, CheckOutDate.EditValue)
+                    Dim ret_id = ConflictingRoomBookingID(OBJ.ToDec(RoomID.Text), CheckInDate.EditValue, CheckOutDate.EditValue)
                     If ret_id <> 0 And ret_id <> OBJ.ToDec(FatoraID.Text) Then
                         XtraMessageBox.Show("!الغرفة غير متاحة في هذه الفترة, الرجاء التأكد", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Return False
