@@ -21,7 +21,7 @@ Partial Public Class FrmEsal
                 Return
             End If
 
-            If Not SilaReceiptLifecycle.CanEdit(CLng(OBJ.ToDec(EsalID.Text, Nothing)), CLng(OBJ.ToDec(DocumentWait.Text, Nothing)), CBool(DonDocumentLable.Visible), FormType_Number) Then
+            If Not SilaReceiptLifecycle.CanEdit(CLng(OBJ.ToDec(EsalID.Text, Nothing)), CLng(OBJ.ToDec(DocumentWait.Text, Nothing)), DonDocumentLable.Visible, FormType_Number) Then
                 XtraMessageBox.Show(Me, "علّق المستند وفك قفله قبل تعديله، وتأكد من صلاحية التعديل.", "حالة المستند", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return
             End If

@@ -38,7 +38,7 @@ Partial Public Class FrmEsalHajez
         ' The selected index of the booking-type combo is used as the stored type code, so the
         ' item order must match the values in TblWelvezoNaqlList. With nothing selected the filter
         ' becomes -1.
-        Dim Query As String = "SELECT  WelvezoNaqlListID AS i, WelvezoNaqlListID AS no, WelvezoNaqlListName AS name FROM TblWelvezoNaqlList WHERE Del<>1 AND WelvezoHajezType=" & OBJ.ToDec(CInt(WelvezoHajezType.SelectedIndex)) & "  "
+        Dim Query As String = "SELECT  WelvezoNaqlListID AS i, WelvezoNaqlListID AS no, WelvezoNaqlListName AS name FROM TblWelvezoNaqlList WHERE Del<>1 AND WelvezoHajezType=" & OBJ.ToDec(WelvezoHajezType.SelectedIndex) & "  "
         frm.Query = Query
         frm.GridView1.Columns.ColumnByName("colName").Caption = "قوائم النقل"
         Try

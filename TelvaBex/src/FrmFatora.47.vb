@@ -41,7 +41,7 @@ Partial Public Class FrmFatora
                             ClearItemDetails(False)
                             ' Reloads the grid with the edited row's IDNumber after the detail
                             ' panel is cleared.
-                            FillGrid("", CStr(TempIDNumber), False, FatoraGridRefreshMode.Full)
+                            FillGrid("", TempIDNumber, False, FatoraGridRefreshMode.Full)
                             EditTblFatora(1, False)
                             ' Built before Dispose because it reads TempTxtEdafat from the dialog
                             ' form.
