@@ -137,9 +137,8 @@ Partial Public Class FrmFatora
         Me.BtnWaithigFatoraMesg.Visible = False : Me.is_Dirty = False
         ShowManufacturingValuationHint()
         Try
-            Dim reloadedDoc = Await Task.Run(Function() _
+            Return Await Task.Run(Function() _
                 SilaManufacturingBatchService.Load(operationConnection, operationInvoice, operationSheet))
-            Return reloadedDoc
         Catch ex As Exception
             ' The edit is already committed at this point, so a failed reload returns a minimal
             ' approved document (DocumentWait 0) instead of Nothing, and the user is asked to
