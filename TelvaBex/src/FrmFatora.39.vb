@@ -120,9 +120,9 @@ Partial Public Class FrmFatora
         End If
 
         If hasDirtyDocument Then
-            Dim won As DialogResult = XtraMessageBox.Show("هل تريد حفظ تعديلات المستند المعلق قبل الانتقال؟", "رسـالة", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation)
+            Dim answer As DialogResult = XtraMessageBox.Show("هل تريد حفظ تعديلات المستند المعلق قبل الانتقال؟", "رسـالة", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation)
 
-            If won = DialogResult.Yes Then
+            If answer = DialogResult.Yes Then
                 ' These types may be saved without an account. Any other type with no account
                 ' needs a user allowed cash invoices and linked to a cash box.
                 Dim PermitNaqdy = FormType_Number = 5 Or FormType_Number = 17 Or FormType_Number = 6 Or
@@ -146,8 +146,8 @@ Partial Public Class FrmFatora
                     BtnNewFatore_Click(Nothing, Nothing)
                 End If
 
-            ElseIf won = DialogResult.No Then
-            ElseIf won = DialogResult.Cancel Then
+            ElseIf answer = DialogResult.No Then
+            ElseIf answer = DialogResult.Cancel Then
                 e.Cancel = True
                 Exit Sub
             End If

@@ -297,16 +297,16 @@ Partial Public Class FrmFatora
         tx.StringFormat = New BrickStringFormat(StringAlignment.Near)
 
         ' Page number (page X of Y):
-        Dim but As New PageInfoBrick()
+        Dim pageBrick As New PageInfoBrick()
         ' NumberOfTotal fills {0} with the current page and {1} with the page count. For example,
         ' page 2 of 5 prints "صفحة 2 من 5".
-        but.PageInfo = PageInfo.NumberOfTotal
-        but.Format = "صفحة {0} من {1}"
-        but.Font = New Font("Segoe UI", 9)
-        but.ForeColor = Color.Black
-        but.Rect = New RectangleF(10, 0, 125, 20)
-        but.Alignment = BrickAlignment.Near
-        e.Graph.DrawBrick(but)
+        pageBrick.PageInfo = PageInfo.NumberOfTotal
+        pageBrick.Format = "صفحة {0} من {1}"
+        pageBrick.Font = New Font("Segoe UI", 9)
+        pageBrick.ForeColor = Color.Black
+        pageBrick.Rect = New RectangleF(10, 0, 125, 20)
+        pageBrick.Alignment = BrickAlignment.Near
+        e.Graph.DrawBrick(pageBrick)
 
     End Sub
 
