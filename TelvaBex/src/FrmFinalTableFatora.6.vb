@@ -9,37 +9,37 @@ Imports Newtonsoft.Json
 Partial Public Class FrmFinalTableFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-Partial Friend NotInheritable Class fer
-    Public atwn As SilaScopedAccountBalanceRequest
-    Public atwo As String
-    Public atwp, atwq As Long
+Partial Friend NotInheritable Class CompanySettlementReader
+    Public Request As SilaScopedAccountBalanceRequest
+    Public ConnectionString As String
+    Public AccountID, CurrencyID As Long
 
     ''' <summary>
     ''' Any failed check returns with Amount unassigned, and an exception leaves it Nothing.
     ''' </summary>
-    Private Function atwr() As CompanySettlementRead
-        Dim result As New CompanySettlementRead() With {.Context = atwn}
+    Private Function Read() As CompanySettlementRead
+        Dim result As New CompanySettlementRead() With {.Context = Request}
         Try
             ' A stale request is dropped before a connection is opened.
-            If Not SilaScopedAccountBalance.IsCurrentRequest(atwn) Then
+            If Not SilaScopedAccountBalance.IsCurrentRequest(Request) Then
                 Return result
             End If
-            Using conn As New SqlConnection(atwo)
+            Using conn As New SqlConnection(ConnectionString)
                 conn.Open()
                 ' Serializable plus HOLDLOCK keeps every row checked below unchanged until commit,
                 ' so the balance read sees the state the checks passed on.
                 Using tran As SqlTransaction = conn.BeginTransaction(IsolationLevel.Serializable)
                     SilaPermissionPriorPolicyStore.LockCompanyForRead(conn, tran)
                     ' A changed source binding or permission generation makes the request stale.
-                    If SilaPermissionPriorPolicyStore.ReadSourceBinding(conn, tran) <> atwn.SourceBinding OrElse SilaPermissionEvaluator.GenerationForReader(atwo, atwn.Actor) <> atwn.Generation Then
+                    If SilaPermissionPriorPolicyStore.ReadSourceBinding(conn, tran) <> Request.SourceBinding OrElse SilaPermissionEvaluator.GenerationForReader(ConnectionString, Request.Actor) <> Request.Generation Then
                         Return result
                     End If
                     Using cmd As New SqlCommand() With {.Connection = conn, .Transaction = tran}
                         Using ds As New DataSet()
                             ' This parameter is added first; AppendBranchFilter may add its own
                             ' parameters to the same command.
-                            cmd.Parameters.Add("@tree", SqlDbType.BigInt).Value = atwp
-                            Dim branchFilter As String = SilaScopedAccountBalance.AppendBranchFilter(atwn, "q.BranchID", "@companyBranch", cmd)
+                            cmd.Parameters.Add("@tree", SqlDbType.BigInt).Value = AccountID
+                            Dim branchFilter As String = SilaScopedAccountBalance.AppendBranchFilter(Request, "q.BranchID", "@companyBranch", cmd)
                             ' Three result sets: postings for the tree with branch coverage, the
                             ' privacy flag, and whether a fiscal-year opening amount lacks an
                             ' opening entry. That check only runs when its tables and column
@@ -53,10 +53,10 @@ Partial Friend NotInheritable Class fer
                             End If
                             ' A single uncovered row blocks the read; with no rows,
                             ' ValidateCoverage alone decides.
-                            If ds.Tables(0).AsEnumerable().Any(Function(row) Not CInt(row("BranchCovered")) = 1) OrElse Not SilaScopedAccountBalance.ValidateCoverage(atwn, ds.Tables(0)) Then
+                            If ds.Tables(0).AsEnumerable().Any(Function(row) Not CInt(row("BranchCovered")) = 1) OrElse Not SilaScopedAccountBalance.ValidateCoverage(Request, ds.Tables(0)) Then
                                 Return result
                             End If
-                            result.Amount = SilaInventoryAtomicOperations.ReadAccountBalance(atwp, atwq, atwq, conn, tran)
+                            result.Amount = SilaInventoryAtomicOperations.ReadAccountBalance(AccountID, CurrencyID, CurrencyID, conn, tran)
                         End Using
                     End Using
                     ' An early Return disposes the transaction without committing, so it rolls
@@ -65,7 +65,7 @@ Partial Friend NotInheritable Class fer
                 End Using
             End Using
             ' A newer request issued during the read discards this amount.
-            If Not SilaScopedAccountBalance.IsCurrentRequest(atwn) Then
+            If Not SilaScopedAccountBalance.IsCurrentRequest(Request) Then
                 result.Amount = Nothing
             End If
         Catch ex As Exception
@@ -76,10 +76,10 @@ Partial Friend NotInheritable Class fer
     End Function
 End Class
 
-Partial Friend NotInheritable Class fes
-    Private atws As CompanySettlementRead
-    Friend Function atwt() As Boolean
-        Return SilaScopedAccountBalance.IsCurrentRequest(atws.Context)
+Partial Friend NotInheritable Class CompanySettlementRequestCheck
+    Private Settlement As CompanySettlementRead
+    Friend Function IsCurrent() As Boolean
+        Return SilaScopedAccountBalance.IsCurrentRequest(Settlement.Context)
     End Function
 End Class
 End Class
