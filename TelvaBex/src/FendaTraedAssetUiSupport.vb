@@ -107,7 +107,7 @@ Public Module FendaTraedAssetUiSupport
         Dim item = TryCast(edit.SelectedItem, FendaTraedAssetComboItem)
         If item IsNot Nothing Then Return item.Value
         If edit.SelectedItem IsNot Nothing Then Return Convert.ToString(edit.SelectedItem)
-        Return Convert.ToString(edit.Text).Trim()
+        Return edit.Text.Trim()
     End Function
 
     Public Function ComboIntValue(edit As ComboBoxEdit) As Integer

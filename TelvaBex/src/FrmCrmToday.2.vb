@@ -343,7 +343,7 @@ Partial Public Class FrmCrmToday
     End Sub
 
     Private Function RouteUserName() As String
-        Dim text = Convert.ToString(RouteUserEdit.Text)
+        Dim text = RouteUserEdit.Text
         Return If(String.IsNullOrWhiteSpace(text), "المندوب", text.Trim())
     End Function
 
