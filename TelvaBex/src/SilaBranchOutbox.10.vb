@@ -126,7 +126,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim payloadFor As Func(Of Long, Date, String) =
                 Function(refSeq As Long, capturedUtc As Date) _
                     body(SealedEntryRef(refSeq), device, capturedUtc)
-            If row.State = 1 OrElse row.State = 3 Then
+            If row.State = StateSealed OrElse row.State = StateStays Then
                 If row.Seq > 0 Then
                     Dim old As SilaOfflineStateInfo = Nothing
                     _bySeq.TryGetValue(row.Seq, old)
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     ' entry still forces a new seal even when the content is equal.
                     If String.Equals(row.Hash, hash, StringComparison.OrdinalIgnoreCase) AndAlso
                        row.VoidSeq = 0 AndAlso Not replaceFailedEntry Then
-                        Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CStr(CInt(1)) &
+                        Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateSealed.ToString(Inv) &
                             ", Reason = NULL, BuiltChangeNo = @c " &
                             "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo,
                             "@f", row.Family, "@k", row.KeyId)
@@ -187,7 +187,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     End If
                     ' Any other outcome is held with ReasonChangedAfterSending until the entry
                     ' state changes.
-                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CStr(CInt(3)) &
+                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateStays.ToString(Inv) &
                         ", Reason = @r, BuiltChangeNo = @c " &
                         "WHERE Family = @f AND KeyId = @k", "@r", ReasonChangedAfterSending,
                         "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
@@ -280,7 +280,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     Return
                 End If
             End If
-            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CStr(CInt(3)) &
+            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateStays.ToString(Inv) &
                 ", Reason = @r, BuiltChangeNo = @c " &
                 "WHERE Family = @f AND KeyId = @k", "@r", ReasonChangedAfterSending,
                 "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
@@ -302,7 +302,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' When the stored payload no longer matches a fresh render, the seq, ref and request
             ' id are kept but Hash is blanked. The next tick then sees a hash mismatch and goes
             ' through the replace path. BuiltChangeNo is left unchanged.
-            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CStr(CInt(1)) &
+            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateSealed.ToString(Inv) &
                 ", Reason = NULL, Seq = @q, Ref = @r, RequestId = @i, Hash = '', " &
                 "Gen = @g, SendState = 'pending', ResultCode = NULL, Frozen = 0 " &
                 "WHERE Family = @f AND KeyId = @k", "@q", seq, "@r", ref,
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                                ByVal generation As Integer)
             ' Sealing clears VoidSeq, Frozen and ResultCode and resets SendState to pending for
             ' the new entry.
-            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CStr(CInt(1)) &
+            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateSealed.ToString(Inv) &
                 ", Reason = NULL, Seq = @q, Ref = @r, RequestId = @i, Hash = @h, Gen = @g, " &
                 "BuiltChangeNo = @c, SendState = 'pending', ResultCode = NULL, Frozen = 0, VoidSeq = NULL " &
                 "WHERE Family = @f AND KeyId = @k", "@q", seq, "@r", ref,
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' to be rebuilt are left alone, and the bump makes the held rows eligible again.
             Run("UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " &
                 "FROM dbo.TblSilaBranchOutbox o " &
-                "WHERE o.State = " & CStr(CInt(3)) & " AND o.BuiltChangeNo = o.ChangeNo " &
+                "WHERE o.State = " & StateStays.ToString(Inv) & " AND o.BuiltChangeNo = o.ChangeNo " &
                 "AND o.Reason IN (@r, @c)", "@r", ReasonNewCard, "@c", ReasonNewCategory)
         End Sub
 
@@ -435,7 +435,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Private Sub Stay(ByVal row As Row, ByVal reason As String)
             ' BuiltChangeNo is set to the current ChangeNo, so the row is not rebuilt until its
             ' ChangeNo moves. That happens through PokeHeldBehindCards or a new change.
-            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CStr(CInt(3)) &
+            Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateStays.ToString(Inv) &
                 ", Reason = @r, BuiltChangeNo = @c " &
                 "WHERE Family = @f AND KeyId = @k", "@r", reason, "@c", row.ChangeNo,
                 "@f", row.Family, "@k", row.KeyId)

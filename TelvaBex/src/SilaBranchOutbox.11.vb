@@ -14,7 +14,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Private Sub Gone(row As Row, h As Header)
             ' A row that was sent (State 1 with a sequence) must be undone rather than dropped. A
             ' sequence with no offline state info counts as pending.
-            If row.State = 1 AndAlso row.Seq > 0 Then
+            If row.State = StateSealed AndAlso row.Seq > 0 Then
                 Dim info As SilaOfflineStateInfo = Nothing
                 _bySeq.TryGetValue(row.Seq, info)
                 Dim st As String = If(info Is Nothing, "pending", info.State)
@@ -35,21 +35,21 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     End If
                     ' State 4 means voided. Gen is incremented, and SendState and Frozen are
                     ' cleared along with the reason.
-                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CInt(4).ToString(Inv) & ", Reason = NULL, Gen = Gen + 1, BuiltChangeNo = @c, SendState = NULL, Frozen = 0 " & "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
+                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateVoided.ToString(Inv) & ", Reason = NULL, Gen = Gen + 1, BuiltChangeNo = @c, SendState = NULL, Frozen = 0 " & "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
                     _result.Voided += 1
                 ElseIf st = "failed" Then
-                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CInt(2).ToString(Inv) & ", Reason = NULL, Gen = Gen + 1, BuiltChangeNo = @c " & "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
+                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateNothing.ToString(Inv) & ", Reason = NULL, Gen = Gen + 1, BuiltChangeNo = @c " & "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
                     _result.NothingToSend += 1
                 Else
-                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & CInt(3).ToString(Inv) & ", Reason = @r, BuiltChangeNo = @c " & "WHERE Family = @f AND KeyId = @k", "@r", ReasonChangedAfterSending, "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
+                    Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateStays.ToString(Inv) & ", Reason = @r, BuiltChangeNo = @c " & "WHERE Family = @f AND KeyId = @k", "@r", ReasonChangedAfterSending, "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
                     _result.Stays += 1
                 End If
-            ElseIf row.State = 3 AndAlso row.Seq > 0 Then
+            ElseIf row.State = StateStays AndAlso row.Seq > 0 Then
                 Run("UPDATE dbo.TblSilaBranchOutbox SET BuiltChangeNo = @c WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
                 _result.Stays += 1
             Else
-                Dim erasing As Boolean = row.State = 4
-                Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & If(erasing, 4, 2).ToString(Inv) & ", Reason = NULL, BuiltChangeNo = @c " & "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
+                Dim erasing As Boolean = row.State = StateVoided
+                Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & If(erasing, StateVoided, StateNothing).ToString(Inv) & ", Reason = NULL, BuiltChangeNo = @c " & "WHERE Family = @f AND KeyId = @k", "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
                 _result.NothingToSend += 1
             End If
         End Sub
@@ -68,7 +68,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' build matches its current change. The TblFinancialTxn statement is guarded by
             ' OBJECT_ID so the batch also runs on databases without that table. The journal's own
             ' Q row then becomes nothing to send.
-            Run("UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblFatora f ON o.Family = 'F' AND o.KeyId = f.IDNumber " & "WHERE f.QaidID = @k AND o.BuiltChangeNo = o.ChangeNo; " & "UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblEsal e ON o.Family = 'E' AND o.KeyId = e.IDNumber " & "WHERE e.QaidID = @k AND o.BuiltChangeNo = o.ChangeNo; " & "IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NOT NULL " & "UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblFinancialTxn v ON o.Family = 'T' AND o.KeyId = v.IDNumber " & "WHERE v.QaidID = @k AND o.BuiltChangeNo = o.ChangeNo; " & "UPDATE dbo.TblSilaBranchOutbox SET State = " & CInt(2).ToString(Inv) & ", Reason = NULL, BuiltChangeNo = @c " & "WHERE Family = 'Q' AND KeyId = @k", "@k", row.KeyId, "@c", row.ChangeNo)
+            Run("UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblFatora f ON o.Family = 'F' AND o.KeyId = f.IDNumber " & "WHERE f.QaidID = @k AND o.BuiltChangeNo = o.ChangeNo; " & "UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblEsal e ON o.Family = 'E' AND o.KeyId = e.IDNumber " & "WHERE e.QaidID = @k AND o.BuiltChangeNo = o.ChangeNo; " & "IF OBJECT_ID(N'dbo.TblFinancialTxn', N'U') IS NOT NULL " & "UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblFinancialTxn v ON o.Family = 'T' AND o.KeyId = v.IDNumber " & "WHERE v.QaidID = @k AND o.BuiltChangeNo = o.ChangeNo; " & "UPDATE dbo.TblSilaBranchOutbox SET State = " & StateNothing.ToString(Inv) & ", Reason = NULL, BuiltChangeNo = @c " & "WHERE Family = 'Q' AND KeyId = @k", "@k", row.KeyId, "@c", row.ChangeNo)
             _result.NothingToSend += 1
             Return True
         End Function
@@ -222,7 +222,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Private Function PokeMemoOwner(row As Row, h As Header) As Boolean
             ' Memos tied to this invoice's FatoraID and sheet are bumped only where their build is
             ' current. The invoice's own row then becomes nothing to send.
-            Run("UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblItemJardMemo m ON o.Family = 'J' AND o.KeyId = m.JardSessionID " & "WHERE m.FatoraID = @i AND m.DocumentType = @s AND o.BuiltChangeNo = o.ChangeNo; " & "UPDATE dbo.TblSilaBranchOutbox SET State = " & CInt(2).ToString(Inv) & ", Reason = NULL, BuiltChangeNo = @c " & "WHERE Family = 'F' AND KeyId = @k", "@i", h.Id, "@s", h.Sheet, "@c", row.ChangeNo, "@k", row.KeyId)
+            Run("UPDATE o SET ChangeNo = o.ChangeNo + 1, LastUtc = SYSUTCDATETIME() " & "FROM dbo.TblSilaBranchOutbox o JOIN dbo.TblItemJardMemo m ON o.Family = 'J' AND o.KeyId = m.JardSessionID " & "WHERE m.FatoraID = @i AND m.DocumentType = @s AND o.BuiltChangeNo = o.ChangeNo; " & "UPDATE dbo.TblSilaBranchOutbox SET State = " & StateNothing.ToString(Inv) & ", Reason = NULL, BuiltChangeNo = @c " & "WHERE Family = 'F' AND KeyId = @k", "@i", h.Id, "@s", h.Sheet, "@c", row.ChangeNo, "@k", row.KeyId)
             _result.NothingToSend += 1
             Return True
         End Function

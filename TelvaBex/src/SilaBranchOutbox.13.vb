@@ -67,7 +67,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim output = body
             ' A pending capture of a different kind (an edit turning into a delete or back) cannot
             ' be replaced in place. It is voided first and the new body is captured anew with Gen + 1.
-            If row.State = 1 AndAlso row.Seq > 0L Then
+            If row.State = StateSealed AndAlso row.Seq > 0L Then
                 Dim prior As SilaOfflineStateInfo = Nothing
                 _bySeq.TryGetValue(row.Seq, prior)
                 If prior IsNot Nothing AndAlso Not prior.Voided AndAlso prior.State = "pending" _

@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If Not (fromPrior AndAlso head.Exists AndAlso head.Deleted AndAlso SealWorkOrderDelete(row, l.Rows(0))) Then
 
                 ' A live prior order whose event at this Seq was a delete is treated as gone.
-                If fromPrior AndAlso head.Exists AndAlso Not head.Deleted AndAlso row.State = 1 AndAlso row.Seq > 0 Then
+                If fromPrior AndAlso head.Exists AndAlso Not head.Deleted AndAlso row.State = StateSealed AndAlso row.Seq > 0 Then
                     Dim cur As SilaOfflineStateInfo = Nothing
                     If _bySeq.TryGetValue(row.Seq, cur) AndAlso String.Equals(cur.Kind, WorkOrderDeleteKind, StringComparison.Ordinal) Then
                         Gone(row, head)
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     If fromPrior Then
                         ' Prior orders that are missing or deleted are marked built (state 2) and
                         ' counted as nothing to send. Other orders go to Gone.
-                        Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & (2).ToString(Inv) &
+                        Run("UPDATE dbo.TblSilaBranchOutbox SET State = " & StateNothing.ToString(Inv) &
                             ", Reason = NULL, BuiltChangeNo = @c WHERE Family = @f AND KeyId = @k",
                             "@c", row.ChangeNo, "@f", row.Family, "@k", row.KeyId)
                         _result.NothingToSend += 1
@@ -394,7 +394,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
                 ' An order already sent is captured as a new event with generation Gen + 1 instead
                 ' of replacing what was sent.
-                If wasSent AndAlso row.State = 1 Then
+                If wasSent AndAlso row.State = StateSealed Then
                     ' seq here holds _contract.BranchID, clamped the same way.
                     Dim seq As Integer = CInt(Math.Max(0L, Math.Min(Integer.MaxValue, _contract.BranchID)))
                     Dim stamper As String = _store.Device.DeviceCode
