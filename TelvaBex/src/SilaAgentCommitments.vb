@@ -767,7 +767,7 @@ Public NotInheritable Class SilaAgentCommitments
             rows As Integer)
         account = SilaTreeResolver.OneLine(account)
         ' A statement card is skipped when one with the same one-line account title exists.
-        If _cards.Count >= MaxCards OrElse _cards.Any(Function(c) c.Value(Of String)("type") = "statement" AndAlso c.Value(Of String)("title") = CStr(account)) Then Return
+        If _cards.Count >= MaxCards OrElse _cards.Any(Function(c) c.Value(Of String)("type") = "statement" AndAlso c.Value(Of String)("title") = account) Then Return
         Dim fields As New JArray From {
             Field("رصيد أول المدة", opening, "money"),
             Field("مجموع المدين", debit, "money"),

@@ -375,7 +375,7 @@ Public NotInheritable Class SilaBookService
             ' Arguments come as name/value pairs; a trailing unpaired element is ignored and
             ' Nothing is sent as DBNull.
             For i As Integer = 0 To pairs.Length - 2 Step 2
-                cmd.Parameters.AddWithValue(CStr(pairs(i)), If(pairs(i + 1), CType(DBNull.Value, Object)))
+                cmd.Parameters.AddWithValue(CStr(pairs(i)), If(pairs(i + 1), DBNull.Value))
             Next
             ' Both no row and a NULL result come back as DBNull, so callers test only IsDBNull.
             Return If(cmd.ExecuteScalar(), CType(DBNull.Value, Object))
@@ -385,7 +385,7 @@ Public NotInheritable Class SilaBookService
     Private Shared Sub Exec(connection As SqlConnection, transaction As SqlTransaction, sql As String, ParamArray pairs() As Object)
         Using cmd = NewCommand(connection, transaction, sql)
             For i As Integer = 0 To pairs.Length - 2 Step 2
-                cmd.Parameters.AddWithValue(CStr(pairs(i)), If(pairs(i + 1), CType(DBNull.Value, Object)))
+                cmd.Parameters.AddWithValue(CStr(pairs(i)), If(pairs(i + 1), DBNull.Value))
             Next
             cmd.ExecuteNonQuery()
         End Using

@@ -198,7 +198,7 @@ Private Function ExecutePermissionUserWrite(container As System.Windows.Forms.Co
             Else
                 result.NativeStamp = Nothing
                 Dim sqlError As SqlException = TryCast(ex, SqlException)
-                result.DiagnosticCode = If(sqlError IsNot Nothing, "PERMISSION_PRIOR_SQL_" & (If(sqlError Is Nothing, 0, (CType(sqlError, SqlException).Number))).ToString(CultureInfo.InvariantCulture), If(System.Text.RegularExpressions.Regex.IsMatch(ex.Message, "^PERMISSION_PRIOR_[A-Z0-9_]+$"), ex.Message, "PERMISSION_PRIOR_USER_WRITE_FAILED"))
+                result.DiagnosticCode = If(sqlError IsNot Nothing, "PERMISSION_PRIOR_SQL_" & (If(sqlError Is Nothing, 0, (sqlError.Number))).ToString(CultureInfo.InvariantCulture), If(System.Text.RegularExpressions.Regex.IsMatch(ex.Message, "^PERMISSION_PRIOR_[A-Z0-9_]+$"), ex.Message, "PERMISSION_PRIOR_USER_WRITE_FAILED"))
                 result.ErrorMessage = If(result.DiagnosticCode = "PERMISSION_PRIOR_USERNAME_EXISTS", "اسم المستخدم موجود بالفعل؛ اختر اسمًا آخر أو افتح المستخدم الموجود لتعديله.", "لم يُحفظ تعديل المستخدم. أعد فتح البطاقة والتحقق من المجموعة والهوية والإصدار.")
             End If
         End Try

@@ -363,7 +363,7 @@ Partial Public Class SilaDataAccess
                 ' own DocumentType for TblFatora and baseType for every other table.
                 Dim update = CreateLegacyUpdateCommand(
                     targetTable, targetValues, values("FatoraID"),
-                    values("CompanyID"), connectionString, {"FatoraID", "CompanyID"}, New SqlParameter("@rowDocumentType", SqlDbType.BigInt) With {.Value = If(targetTable = "TblFatora", values("DocumentType"), CInt(baseType))})
+                    values("CompanyID"), connectionString, {"FatoraID", "CompanyID"}, New SqlParameter("@rowDocumentType", SqlDbType.BigInt) With {.Value = If(targetTable = "TblFatora", values("DocumentType"), baseType)})
 
                 Dim commands = New List(Of SqlCommand)()
                 Dim success As Boolean

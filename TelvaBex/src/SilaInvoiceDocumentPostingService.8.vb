@@ -545,7 +545,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                        .Table = "TblInventoryEffectiveMovementLink", .Identity = "EffectiveMovementLinkID",
                        .ID = linkId, .Values = linkValues})
             expectedRowBindings.Rows.Add(nativeMovementId, nativeInvoiceId,
-                                          CLng(destinationSheet), nativeJournalId)
+                                          destinationSheet, nativeJournalId)
         Next
         For Each legRow As DataRow In journal.Rows
             Dim legValues = EffectiveRowPayload(con, tx, "TblQaid", legRow)
