@@ -357,7 +357,7 @@ Partial Public Class SilaDataAccess
         Dim work As Func(Of String) = Function() capture(
             Function(targetTable, targetValues)
                 If targetTable = "TblFatora" Then SilaInvoiceDraftTools.AddFixedIntegerValues(
-                    targetValues, CType(8, PrivaFen.MainLibalary.SqlType),
+                    targetValues, PrivaFen.MainLibalary.SqlType.Int,
                     "FatoraType", "DocumentType")
                 ' The update is keyed by FatoraID and CompanyID. @rowDocumentType is the header's
                 ' own DocumentType for TblFatora and baseType for every other table.
