@@ -23,8 +23,7 @@ Partial Public Class SilaDataAccess
     End Function
 
     Public Function InsertSalesInvoiceFromImage(sql As DataTable, TableName As String) As String
-        Dim result As String = ""
-        Return result
+        Return ""
     End Function
 
     ''' <summary>

@@ -511,7 +511,6 @@ Public NotInheritable Class SilaSemanticParser
         SilaAiRuntimeLogger.MarkStage(logContext, "parse")
         ' The plan is built synchronously before the await. Task.FromResult only wraps the
         ' finished plan, so the regex work and the currency queries run on the caller's thread.
-        Dim plan As SilaQueryPlan = Await Task.FromResult(BuildFallbackPlan(context, logContext)).ConfigureAwait(False)
-        Return plan
+        Return Await Task.FromResult(BuildFallbackPlan(context, logContext)).ConfigureAwait(False)
     End Function
 End Class

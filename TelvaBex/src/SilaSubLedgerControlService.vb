@@ -560,8 +560,7 @@ Public NotInheritable Class SilaSubLedgerControlService
             Select(Function(control) NormalizePartyType(control.PartyType)).
             Where(Function(t As String) t <> "").Distinct().ToList()
         ' يحترم ترتيب العرض ويبقي الأنواع المألوفة في أعلى القائمة، ثم يعرض الموجود منها.
-        Dim known = PartyTypes.Where(Function(t As String) usedTypes.Contains(t)).Select(Function(item As String) PartyTypeCaption(item)).ToArray()
-        Return known
+        Return PartyTypes.Where(Function(t As String) usedTypes.Contains(t)).Select(Function(item As String) PartyTypeCaption(item)).ToArray()
     End Function
 
     Public Shared Function PartyTypeOrder(partyType As String) As Integer
