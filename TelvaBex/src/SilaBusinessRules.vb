@@ -871,10 +871,9 @@ Public NotInheritable Class SilaBusinessRules
         For Each pattern In inlinePatterns
             Dim inlineMatch = Regex.Match(normalized, pattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             If inlineMatch.Success Then
-                Dim cleanedInline = CleanItemProjectionColumnClause(
+                Return CleanItemProjectionColumnClause(
                     Regex.Replace(inlineMatch.Groups(1).Value, "(^|\s)و(?=(?:الاسم|اسم\s+الصنف|رقم\s+الصنف|السعر|الرصيد|التكلفة|التصنيف|المجموعة|الباركود|الوحدة))", "$1", RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant).Trim()
                 )
-                Return cleanedInline
             End If
         Next
 
