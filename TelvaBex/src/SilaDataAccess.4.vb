@@ -290,8 +290,8 @@ Friend Function CommitInvoiceLineEntryAsync(session As SilaInvoiceLineEntrySessi
     Dim earlyHeader = session.CurrentHeader
     ' If StopTimeout returns False, nothing is written and the transaction is left as it was.
     If Not session.StopTimeout() Then Throw New DBConcurrencyException("انتهت مهلة حفظ الصنف؛ أعد المحاولة.")
-    Dim commit = New ccr With {.acfk = session, .acfl = desired, .acfm = earlyHeader}
-    Return Task.Run(AddressOf commit.acfn)
+    Dim commit = New InvoiceLineEntryCommit With {.Session = session, .DesiredFields = desired, .EarlyHeader = earlyHeader}
+    Return Task.Run(AddressOf commit.Run)
 End Function
 
     Private Shared Function TryInsertInvoiceLineWithGuard(quotedTable As String, schemaRows As DataTable, row As DataRow, connection As SqlConnection, transaction As SqlTransaction) As Boolean

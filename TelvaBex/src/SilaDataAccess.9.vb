@@ -194,23 +194,23 @@ End Class
 Partial Public Class SilaDataAccess
     Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
-    Partial Friend NotInheritable Class ccr
-        Public acfk As SilaInvoiceLineEntrySession
-        Public acfl As IDictionary(Of String, Object)
-        Public acfm As DataRow
+    Partial Friend NotInheritable Class InvoiceLineEntryCommit
+        Public Session As SilaInvoiceLineEntrySession
+        Public DesiredFields As IDictionary(Of String, Object)
+        Public EarlyHeader As DataRow
 
-        Friend Function acfn() As DataRow
+        Friend Function Run() As DataRow
             Try
-                Using command = New SqlCommand("", acfk.Connection, acfk.Transaction)
+                Using command = New SqlCommand("", Session.Connection, Session.Transaction)
                     command.CommandTimeout = 60
                     Dim sql = New StringBuilder()
-                    Dim historyRows = If(acfk.Request.HistoryEntries, New List(Of VelratoUserHistoryBatchEntry)()).Where(Function(row) row IsNot Nothing).ToList()
+                    Dim historyRows = If(Session.Request.HistoryEntries, New List(Of VelratoUserHistoryBatchEntry)()).Where(Function(row) row IsNot Nothing).ToList()
                     If historyRows.Count > 0 Then AppendUserHistoryInserts(command, sql, historyRows)
                     Dim assignments = New List(Of String)()
-                    For Each field In acfl
+                    For Each field In DesiredFields
                         ' Unknown columns, key columns, read-only columns and identity columns are
                         ' never written, whatever the caller passes.
-                        If acfm.Table.Columns.Contains(field.Key) AndAlso Not field.Key.Equals("FatoraID", StringComparison.OrdinalIgnoreCase) AndAlso Not field.Key.Equals("DocumentType", StringComparison.OrdinalIgnoreCase) AndAlso Not field.Key.Equals("IDNumber", StringComparison.OrdinalIgnoreCase) AndAlso Not acfm.Table.Columns(field.Key).ReadOnly AndAlso Not acfm.Table.Columns(field.Key).AutoIncrement Then
+                        If EarlyHeader.Table.Columns.Contains(field.Key) AndAlso Not field.Key.Equals("FatoraID", StringComparison.OrdinalIgnoreCase) AndAlso Not field.Key.Equals("DocumentType", StringComparison.OrdinalIgnoreCase) AndAlso Not field.Key.Equals("IDNumber", StringComparison.OrdinalIgnoreCase) AndAlso Not EarlyHeader.Table.Columns(field.Key).ReadOnly AndAlso Not EarlyHeader.Table.Columns(field.Key).AutoIncrement Then
                             ' Names run @v0, @v1, … by position, so they never collide.
                             Dim parameter = "@v" + assignments.Count.ToString(CultureInfo.InvariantCulture)
                             ' A closing bracket is doubled so a column name cannot break out of
@@ -224,12 +224,12 @@ Partial Public Class SilaDataAccess
                     ' error 51000 aborts the batch. The header is then read back under HOLDLOCK.
                     Dim updateSql = If(assignments.Count = 0, "IF (SELECT COUNT(*) FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet)<>1 THROW 51000,N'تغير المستند قبل الحفظ.',1; ", "UPDATE dbo.TblFatora SET " + String.Join(",", assignments) + " WHERE FatoraID=@invoice AND DocumentType=@sheet; IF @@ROWCOUNT<>1 THROW 51000,N'تغير المستند قبل الحفظ.',1; ")
                     command.CommandText = sql.ToString() + updateSql + "SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet;"
-                    command.Parameters.Add("@invoice", SqlDbType.BigInt).Value = acfk.Request.Invoice
-                    command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = acfk.Request.Sheet
-                    SilaCompanyLinkState.GuardOperation(acfk.LossToken)
+                    command.Parameters.Add("@invoice", SqlDbType.BigInt).Value = Session.Request.Invoice
+                    command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = Session.Request.Sheet
+                    SilaCompanyLinkState.GuardOperation(Session.LossToken)
                     ' This is set before the batch is sent, so it stays true even when the batch
                     ' fails partway.
-                    acfk.CommitSent = True
+                    Session.CommitSent = True
                     Using results = New DataSet()
                         Using adapter = New SqlDataAdapter(command)
                             adapter.Fill(results)
@@ -239,10 +239,10 @@ Partial Public Class SilaDataAccess
                             Dim afterHeader = results.Tables(0).Copy().Rows(0)
                             ' The link is checked again after the round trip, so a connection lost
                             ' during Fill never reaches Commit.
-                            SilaCompanyLinkState.GuardOperation(acfk.LossToken)
-                            acfk.Transaction.Commit()
+                            SilaCompanyLinkState.GuardOperation(Session.LossToken)
+                            Session.Transaction.Commit()
                             ' Marked before the Finally dispose, so Dispose skips the rollback.
-                            acfk.MarkCommitted()
+                            Session.MarkCommitted()
                             Return afterHeader
                         End Using
                     End Using
@@ -250,7 +250,7 @@ Partial Public Class SilaDataAccess
             Finally
                 ' The session is disposed on every path. Without a commit the transaction rolls
                 ' back, and the connection is always disposed, so a session serves one save only.
-                acfk.Dispose()
+                Session.Dispose()
             End Try
         End Function
     End Class
