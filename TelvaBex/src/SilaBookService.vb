@@ -378,7 +378,7 @@ Public NotInheritable Class SilaBookService
                 cmd.Parameters.AddWithValue(CStr(pairs(i)), If(pairs(i + 1), DBNull.Value))
             Next
             ' Both no row and a NULL result come back as DBNull, so callers test only IsDBNull.
-            Return If(cmd.ExecuteScalar(), CType(DBNull.Value, Object))
+            Return If(cmd.ExecuteScalar(), DBNull.Value)
         End Using
     End Function
 
