@@ -38,11 +38,11 @@ Public NotInheritable Class SilaOrderStateService
             result.Outcome = SilaOrderCommandOutcome.WorkflowOff
             Return result
         End If
-        Dim nook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+        Dim book = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
         ' Predecessor types are accepted here as well as order types, while the commands accept
         ' order types only.
-        Dim isPredecessor = VelratoOrderWorkflowChain.IsPredecessorType(nook.BookType)
-        If Not isPredecessor AndAlso Not VelratoOrderWorkflowChain.IsOrderType(nook.BookType) Then
+        Dim isPredecessor = VelratoOrderWorkflowChain.IsPredecessorType(book.BookType)
+        If Not isPredecessor AndAlso Not VelratoOrderWorkflowChain.IsOrderType(book.BookType) Then
             result.Outcome = SilaOrderCommandOutcome.NotAnOrder
             Return result
         End If
@@ -222,8 +222,8 @@ Public NotInheritable Class SilaOrderStateService
             context.Result = Fail(SilaOrderCommandOutcome.WorkflowOff, "دورة الأوامر غير مفعّلة لهذا الدفتر.")
             Return context
         End If
-        Dim nook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
-        If Not VelratoOrderWorkflowChain.IsOrderType(nook.BookType) Then
+        Dim book = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+        If Not VelratoOrderWorkflowChain.IsOrderType(book.BookType) Then
             context.Result = Fail(SilaOrderCommandOutcome.NotAnOrder, "هذا المستند ليس أمر شراء أو بيع.")
             Return context
         End If
@@ -237,8 +237,8 @@ Public NotInheritable Class SilaOrderStateService
         End If
         ' BookType and ActionKey are set only on success. A refused context keeps 0 and an empty
         ' key.
-        context.BookType = nook.BookType
-        context.ActionKey = SilaOrderWorkflowHost.PermissionKey(nook.BookType, actionName)
+        context.BookType = book.BookType
+        context.ActionKey = SilaOrderWorkflowHost.PermissionKey(book.BookType, actionName)
         Return context
     End Function
 
