@@ -209,7 +209,7 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
             ReportFormat(report, "XrSar", " ")
             ReportFormat(report, "XrSum", " ")
         End If
-        Dim sanp As New SilaWebPrints.Snap With {.TreeName = accountName,
+        Dim snap As New SilaWebPrints.Snap With {.TreeName = accountName,
             .TreeOnlyName = If(account Is Nothing, "", TextOf(account("name"))),
             .MobileNo = If(account Is Nothing, "", TextOf(account("mobile"))),
             .FatoraNote = fatoraNote, .FatoraPCs = pieces, .CurrFatoraAlsafy = sumTotal,
@@ -218,8 +218,8 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
         Dim sysTable As New DataTable("Prog")
         sysTable.Columns.Add("SystemType", GetType(Decimal))
         sysTable.Rows.Add(DecOf(settings("systemType")))
-        ReportParam(report, "TreeInfo", SilaWebPrints.BuildTreeInfo(sanp, currName, "", sysTable.Rows(0), docType, False) _
-            & SilaWebPrints.BuildExtraInfo(sanp))
+        ReportParam(report, "TreeInfo", SilaWebPrints.BuildTreeInfo(snap, currName, "", sysTable.Rows(0), docType, False) _
+            & SilaWebPrints.BuildExtraInfo(snap))
         ' Only paper kind 1 switches to A5; other non-thermal kinds keep the template's paper.
         If printedPaperKind = 1 Then report.PaperKind = DXPaperKind.A5
         Return report
