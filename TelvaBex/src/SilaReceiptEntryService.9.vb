@@ -34,7 +34,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
         Dim direct = CurrencyDecimal(r("IsReEnterQema_ma")) <> 0D
         Dim customerId = CInt(CurrencyDecimal(r("TreeID_Customer")))
-        Dim croot = CurrencyDecimal(r("EsalAlQema_da"))
+        Dim creditLocal = CurrencyDecimal(r("EsalAlQema_da"))
         Dim oldLegs As New List(Of Integer)()
         For Each lq As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblQaid WHERE QaidID=@q ORDER BY IDNumber", "@q", qaidId).Rows
             oldLegs.Add(Convert.ToInt32(lq("IDNumber"), System.Globalization.CultureInfo.InvariantCulture))
@@ -63,14 +63,14 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' One extra leg exists when the stored local credit differs from the stored cost sum. If
         ' the legs do not match that layout plus the charge legs, the voucher is left alone rather
         ' than being rewritten against an unknown structure.
-        If oldLegs.Count <> normalLegCount + If(croot <> CurrencyDecimal(r("SumCurrCost_da")), 1, 0) + chargeLegCount OrElse chargeLegCount > oldLegs.Count Then Exit Sub
+        If oldLegs.Count <> normalLegCount + If(creditLocal <> CurrencyDecimal(r("SumCurrCost_da")), 1, 0) + chargeLegCount OrElse chargeLegCount > oldLegs.Count Then Exit Sub
 
         ' Charge legs are taken to be the last rows by IDNumber, so they are kept out of the
         ' rebuild and stay as they are.
         Dim legsWithoutCharge = oldLegs.Take(oldLegs.Count - chargeLegCount).ToList()
         ' Based on the new cost sum, so the target differs from the current non-charge count by at
         ' most one leg.
-        Dim targetLegCount = normalLegCount + If(croot <> sumCost, 1, 0)
+        Dim targetLegCount = normalLegCount + If(creditLocal <> sumCost, 1, 0)
         Dim ids = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyRebah,0) Rebah,ISNULL(TreeID_CurrencyKhasara,0) Khasara FROM dbo.TblTreeStatic ORDER BY IDNumber")
         Dim profit = Convert.ToInt32(If(ids.Rows.Count = 1, CurrencyDecimal(ids.Rows(0)("Rebah")), 0D))
         Dim loss = Convert.ToInt32(If(ids.Rows.Count = 1, CurrencyDecimal(ids.Rows(0)("Khasara")), 0D))
@@ -86,7 +86,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             .DebitCurrAmount = CurrencyDecimal(r("CurrEsalAlQema_ma")), .DebitLocal = CurrencyDecimal(r("EsalAlQema_ma")),
             .CreditAccountId = CInt(CurrencyDecimal(r("TreeID_da"))), .CreditCostCenterId = CInt(CurrencyDecimal(r("TreeCostID_da"))),
             .CreditCurrID = creditCurrency, .CreditRate = CurrencyDecimal(r("CurrSarf_da")), .CreditCost = rate,
-            .CreditCurrAmount = amount, .CreditLocal = croot, .CustomerAccountId = customerId, .DirectValue = direct,
+            .CreditCurrAmount = amount, .CreditLocal = creditLocal, .CustomerAccountId = customerId, .DirectValue = direct,
             .ProfitAccountId = profit, .LossAccountId = loss,
             .Note = Convert.ToString(r("EsalNote"), System.Globalization.CultureInfo.InvariantCulture)
         }
