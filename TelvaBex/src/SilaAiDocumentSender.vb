@@ -740,7 +740,7 @@ Public NotInheritable Class SilaAiDocumentSender
     End Function
 
     Private Shared Sub Cleanup()
-        For Each key In _pending.Where(Function(x) (DateTime.UtcNow - x.Value.CreatedUtc).TotalMinutes > 20).Select(Function(x) x.Key).ToList()
+        For Each key In _pending.Where(Function(x) (DateTime.UtcNow - x.Value.CreatedUtc).TotalMinutes > PendingMinutes).Select(Function(x) x.Key).ToList()
             Dim removed As Pending = Nothing
             _pending.TryRemove(key, removed)
         Next

@@ -281,7 +281,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
             ' Do nothing while armed or flushing, and at most once every 30 s per database.
             If state.Armed OrElse Threading.Volatile.Read(state.Flushing) > 0 Then Exit Sub
             Dim nowUtc = DateTime.UtcNow
-            If (nowUtc - state.LastPendingUtc).TotalMilliseconds < 30000 Then Exit Sub
+            If (nowUtc - state.LastPendingUtc).TotalMilliseconds < RunPendingThrottleMilliseconds Then Exit Sub
             state.LastPendingUtc = nowUtc
             state.Armed = True
             state.FirstNoteUtc = nowUtc
