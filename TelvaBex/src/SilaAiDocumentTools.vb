@@ -268,14 +268,14 @@ Public NotInheritable Class SilaAiDocumentTools
             ' فاتورة مشتريات: رقم مورد مسجّل مسبقاً أو مكرر في الدفعة = تحذير صريح
             Dim lineAccount As Long = SilaAgentText.Int(row, "account_id", 0L)
             ' Appending an empty string turns a missing number into an empty string.
-            Dim lineSupplierNo As String = CType(row, JToken).Value(Of String)("supplier_invoice_no") & ""
+            Dim lineSupplierNo As String = row.Value(Of String)("supplier_invoice_no") & ""
             If lineSupplierNo <> "" AndAlso kind.DocumentType = 2 Then
                 Dim seenIn As String = SupplierInvoiceSeen(lineAccount, lineSupplierNo)
                 If seenIn <> "" Then warnings.Add("فاتورة المورد رقم " & lineSupplierNo & " مسجلة من قبل في فاتورة المشتريات رقم " & seenIn & " (قد تكون تكرارًا)")
                 ' Only earlier documents of this batch are in normalized at this point. A repeat
                 ' is therefore flagged on the second and later occurrences, matched by both
                 ' supplier number and account.
-                If normalized.OfType(Of JObject)().Any(Function(r) CType(r, JToken).Value(Of String)("supplier_invoice_no") = lineSupplierNo AndAlso CType(r, JToken).Value(Of Long)("account_id") = lineAccount) Then _
+                If normalized.OfType(Of JObject)().Any(Function(r) r.Value(Of String)("supplier_invoice_no") = lineSupplierNo AndAlso r.Value(Of Long)("account_id") = lineAccount) Then _
                     warnings.Add("رقم فاتورة المورد " & lineSupplierNo & " مكرر في هذه الدفعة")
             End If
             ' تاريخ الورقة: الفواتير ومستندات المخزون تُسجَّل به؛ غيرها بتاريخ اليوم (كما في سيلا ويب، ويُذكر في البيان)
@@ -283,7 +283,7 @@ Public NotInheritable Class SilaAiDocumentTools
                 warnings.Add("يُسجَّل بتاريخ اليوم (كما في سيلا ويب)، وتاريخ الورقة في البيان")
             ' قبض/دفع: تحذير من مستند مشابه حديث
             If lineAccount > 0 AndAlso (kind.DocumentType = 8 OrElse kind.DocumentType = 9) Then
-                Dim insight As String = VelratoAiInsights.DraftWarning(ctx, lineAccount, CType(row, JToken).Value(Of Decimal)("amount"))
+                Dim insight As String = VelratoAiInsights.DraftWarning(ctx, lineAccount, row.Value(Of Decimal)("amount"))
                 If insight <> "" Then warnings.Add("مستند مشابه حديث (قد يكون تكرارًا)")
                 ' The card shows a short warning, while the detailed insight text goes to the
                 ' model.
@@ -332,10 +332,10 @@ Public NotInheritable Class SilaAiDocumentTools
 
         ' حفظ مباشر مسموح فقط حين يكون طلب المستخدم إنشاءً صريحًا ولا توجد قرارات معلّقة داخل الدفعة.
         Dim rows = normalized.OfType(Of JObject)().ToList()
-        Dim allCreatable As Boolean = rows.All(Function(r) CType(r, JToken).Value(Of Boolean)("can_create"))
-        Dim allApprovable As Boolean = allCreatable AndAlso rows.All(Function(r) CType(r, JToken).Value(Of Boolean)("can_approve"))
+        Dim allCreatable As Boolean = rows.All(Function(r) r.Value(Of Boolean)("can_create"))
+        Dim allApprovable As Boolean = allCreatable AndAlso rows.All(Function(r) r.Value(Of Boolean)("can_approve"))
         ' لا مستند في الدفعة يُعتمد تلقائيًّا عند حفظه (يُتاح «حفظ معلّقًا»).
-        Dim nonePostedOnSave As Boolean = rows.All(Function(r) Not VelratoAiDocumentRegistry.Find(CType(r, JToken).Value(Of String)("kind")).PostedOnSave)
+        Dim nonePostedOnSave As Boolean = rows.All(Function(r) Not VelratoAiDocumentRegistry.Find(r.Value(Of String)("kind")).PostedOnSave)
         ' A direct save needs three things: an explicit create wording, every document creatable,
         ' and no warning on any row. A request such as "create and approve" also needs every row
         ' approvable. Otherwise it falls through to the review card.
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaAiDocumentTools
         Dim review As New StringBuilder
         review.AppendLine("**مراجعة قبل الحفظ (" & rows.Count.ToString(CultureInfo.InvariantCulture) & If(rows.Count = 1, " مستند", " مستندات") & ")**")
         For Each r As JObject In rows
-            review.AppendLine(CType(r, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture) & ") " & CType(r, JToken).Value(Of String)("display"))
+            review.AppendLine(r.Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture) & ") " & r.Value(Of String)("display"))
             For Each warning As JToken In CType(r("warnings"), JArray)
                 review.AppendLine("   ⚠ " & warning.ToString())
             Next
@@ -429,7 +429,7 @@ Public NotInheritable Class SilaAiDocumentTools
             If Not note.Contains(canon) Then note = SilaAgentText.Truncate(canon & If(note = "", "", " — " & note), 480)
         End If
         ' تاريخ الورقة للمستندات التي لا تُسجَّل به يظهر في البيان
-        If paperDateText <> "" AndAlso Not DatedKind(kind) Then note = SilaAgentText.Truncate(note & If(note = "", "", " — ") & "تاريخ الورقة " & CType(row, JToken).Value(Of String)("document_date"), 480)
+        If paperDateText <> "" AndAlso Not DatedKind(kind) Then note = SilaAgentText.Truncate(note & If(note = "", "", " — ") & "تاريخ الورقة " & row.Value(Of String)("document_date"), 480)
         row("note") = note
         If kind.HasItems Then
             Dim account As Long = SilaAgentText.Int(d, "account_id", 0L)
@@ -575,16 +575,16 @@ Public NotInheritable Class SilaAiDocumentTools
     Private Shared Function PriceItems(cs As String, ctx As SilaAgentToolContext, kind As VelratoAiDocKind, row As JObject, notes As StringBuilder) As String
         ' صلاحية «تغيير السعر عند البيع» تقبل أسعار الورقة
         Dim priceChange As Boolean = SilaAiAccess.Can(ctx.Session, "sales.changeprice.access")
-        Dim accountId As Long = If(row("account_id") Is Nothing, 0L, CType(row, JToken).Value(Of Long)("account_id"))
+        Dim accountId As Long = If(row("account_id") Is Nothing, 0L, row.Value(Of Long)("account_id"))
         For Each item As JObject In CType(row("items"), JArray).OfType(Of JObject)()
-            Dim itemId As Integer = CType(item, JToken).Value(Of Integer)("item_id")
+            Dim itemId As Integer = item.Value(Of Integer)("item_id")
             ' A missing unit falls back to the item's default unit. The resolved unit is then
             ' written back into the line so that the later payload uses it.
-            Dim unitId As Integer = If(item("unit_id") Is Nothing, VelratoAiInvoicePricing.DefaultUnit(cs, itemId), CType(item, JToken).Value(Of Integer)("unit_id"))
+            Dim unitId As Integer = If(item("unit_id") Is Nothing, VelratoAiInvoicePricing.DefaultUnit(cs, itemId), item.Value(Of Integer)("unit_id"))
             If unitId <= 0 Then Return "الصنف " & itemId.ToString(CultureInfo.InvariantCulture) & " بلا وحدة صالحة."
             ' The price depends on the sheet, the account and the currency together, so the same
             ' item can be priced differently for another customer or book.
-            Dim line = VelratoAiInvoicePricing.Resolve(cs, ctx.Session.UserNo, kind.DocumentType, CType(row, JToken).Value(Of Long)("sheet_id"), accountId, CType(row, JToken).Value(Of Integer)("currency_id"), itemId, unitId)
+            Dim line = VelratoAiInvoicePricing.Resolve(cs, ctx.Session.UserNo, kind.DocumentType, row.Value(Of Long)("sheet_id"), accountId, row.Value(Of Integer)("currency_id"), itemId, unitId)
             If line Is Nothing Then Return "الصنف " & itemId.ToString(CultureInfo.InvariantCulture) & " غير موجود أو وحدته غير صالحة (find_item)."
             item("unit_id") = unitId
             item("item_name") = line.ItemName
@@ -603,14 +603,14 @@ Public NotInheritable Class SilaAiDocumentTools
                 item("price") = 0D
                 item("total") = 0D
             Else
-            Dim askedPrice As Decimal = If(item("asked_price") Is Nothing, 0D, CType(item, JToken).Value(Of Decimal)("asked_price"))
+            Dim askedPrice As Decimal = If(item("asked_price") Is Nothing, 0D, item.Value(Of Decimal)("asked_price"))
             Dim unitPrice As Decimal ' مبلغ المسودة نفسه
             ' For cost-priced kinds any paper price is ignored. The price comes only from pricing,
             ' and Payload does not send it.
             If kind.CostPriced Then
                 ' مستندات التكلفة: السعر تكلفة الصنف كما يعيدها التسعير
                 item("price") = line.Price.GetValueOrDefault()
-                item("total") = Decimal.Round(line.Price.GetValueOrDefault() * CType(item, JToken).Value(Of Decimal)("quantity"), 3)
+                item("total") = Decimal.Round(line.Price.GetValueOrDefault() * item.Value(Of Decimal)("quantity"), 3)
             Else
                 ' The paper price is used only when it is above zero and one of these holds: the
                 ' user has the change-price permission, the item is a service, or Sila has no
@@ -636,7 +636,7 @@ Public NotInheritable Class SilaAiDocumentTools
                 item("price") = unitPrice
                 ' Decimal.Round rounds a midpoint to even. Example: 3 × 1.3335 = 4.0005 becomes
                 ' 4.000, not 4.001.
-                item("total") = Decimal.Round(unitPrice * CType(item, JToken).Value(Of Decimal)("quantity"), 3)
+                item("total") = Decimal.Round(unitPrice * item.Value(Of Decimal)("quantity"), 3)
                 ' سعر الورقة غير المقبول يُعرض في البطاقة
                 If askedPrice > 0 AndAlso askedPrice <> unitPrice Then item("paper_price_rejected") = askedPrice
                 ' سعر سيلا الحالي يظهر في البطاقة حين يختلف عن سعر المسودة
@@ -651,37 +651,37 @@ Public NotInheritable Class SilaAiDocumentTools
     ''' <summary>بطاقة ملخص الدفعة في مربع الرسالة: التفصيل بنص عادي (لا HTML).</summary>
     Private Shared Function Describe(kind As VelratoAiDocKind, row As JObject) As String
         Dim fmt = Function(v As Decimal) v.ToString("#,##0.###", CultureInfo.InvariantCulture)
-        Dim sb As New StringBuilder("«" & kind.Name & "» — دفتر «" & CType(row, JToken).Value(Of String)("sheet_name") & "»")
+        Dim sb As New StringBuilder("«" & kind.Name & "» — دفتر «" & row.Value(Of String)("sheet_name") & "»")
         If kind.HasItems Then
             ' Types 1 and 3 without an account are shown as cash on the user's cashbox.
-            sb.Append(If(row("account_id") IsNot Nothing, " | الحساب: " & AccountLabel(CType(row, JToken).Value(Of Long)("account_id")), If(kind.DocumentType = 1 OrElse kind.DocumentType = 3, " | نقدي على خزينتك", "")))
+            sb.Append(If(row("account_id") IsNot Nothing, " | الحساب: " & AccountLabel(row.Value(Of Long)("account_id")), If(kind.DocumentType = 1 OrElse kind.DocumentType = 3, " | نقدي على خزينتك", "")))
             ' A stock transfer always shows its source store, falling back to the sheet's store.
-            If row("store_id") IsNot Nothing OrElse kind.DocumentType = 10 Then sb.Append(" | " & If(kind.DocumentType = 10, "من مخزن: ", "المخزن: ") & If(row("store_id") IsNot Nothing, StoreLabel(CType(row, JToken).Value(Of Long)("store_id")), "مخزن الدفتر"))
-            If row("to_store_id") IsNot Nothing Then sb.Append(" | إلى مخزن: " & StoreLabel(CType(row, JToken).Value(Of Long)("to_store_id")))
+            If row("store_id") IsNot Nothing OrElse kind.DocumentType = 10 Then sb.Append(" | " & If(kind.DocumentType = 10, "من مخزن: ", "المخزن: ") & If(row("store_id") IsNot Nothing, StoreLabel(row.Value(Of Long)("store_id")), "مخزن الدفتر"))
+            If row("to_store_id") IsNot Nothing Then sb.Append(" | إلى مخزن: " & StoreLabel(row.Value(Of Long)("to_store_id")))
             Dim total As Decimal = 0D
             For Each item As JObject In CType(row("items"), JArray).OfType(Of JObject)()
-                total += CType(item, JToken).Value(Of Decimal)("total")
+                total += item.Value(Of Decimal)("total")
                 If kind.DocumentType = 14 Then
-                    sb.Append(ControlChars.Lf & "   • تصنيع «" & CType(item, JToken).Value(Of String)("item_name") & "»: " & fmt(CType(item, JToken).Value(Of Decimal)("quantity")) & " " & CType(item, JToken).Value(Of String)("unit_name"))
+                    sb.Append(ControlChars.Lf & "   • تصنيع «" & item.Value(Of String)("item_name") & "»: " & fmt(item.Value(Of Decimal)("quantity")) & " " & item.Value(Of String)("unit_name"))
                 ElseIf kind.DocumentType = 24 Then
-                    sb.Append(ControlChars.Lf & "   • «" & CType(item, JToken).Value(Of String)("item_name") & "» المعدود: " & fmt(CType(item, JToken).Value(Of Decimal)("quantity")) & " " & CType(item, JToken).Value(Of String)("unit_name"))
+                    sb.Append(ControlChars.Lf & "   • «" & item.Value(Of String)("item_name") & "» المعدود: " & fmt(item.Value(Of Decimal)("quantity")) & " " & item.Value(Of String)("unit_name"))
                 Else
-                    Dim paperName As String = CType(item, JToken).Value(Of String)("paper_name") & ""
-                    Dim prettyName As String = If(paperName <> "" AndAlso paperName <> CType(item, JToken).Value(Of String)("item_name"),
-                        "الورقة: «" & paperName & "» ← سيلا: «" & CType(item, JToken).Value(Of String)("item_name") & "»",
-                        "«" & CType(item, JToken).Value(Of String)("item_name") & "»")
-                    sb.Append(ControlChars.Lf & "   • " & prettyName & " " & fmt(CType(item, JToken).Value(Of Decimal)("quantity")) & " " & CType(item, JToken).Value(Of String)("unit_name") & " × " & fmt(CType(item, JToken).Value(Of Decimal)("price")) & " = " & fmt(CType(item, JToken).Value(Of Decimal)("total")))
-                    If item("paper_price_rejected") IsNot Nothing Then sb.Append(" — سعر الورقة " & fmt(CType(item, JToken).Value(Of Decimal)("paper_price_rejected")) & " لم يُقبل (يحتاج صلاحية «تغيير السعر»)")
+                    Dim paperName As String = item.Value(Of String)("paper_name") & ""
+                    Dim prettyName As String = If(paperName <> "" AndAlso paperName <> item.Value(Of String)("item_name"),
+                        "الورقة: «" & paperName & "» ← سيلا: «" & item.Value(Of String)("item_name") & "»",
+                        "«" & item.Value(Of String)("item_name") & "»")
+                    sb.Append(ControlChars.Lf & "   • " & prettyName & " " & fmt(item.Value(Of Decimal)("quantity")) & " " & item.Value(Of String)("unit_name") & " × " & fmt(item.Value(Of Decimal)("price")) & " = " & fmt(item.Value(Of Decimal)("total")))
+                    If item("paper_price_rejected") IsNot Nothing Then sb.Append(" — سعر الورقة " & fmt(item.Value(Of Decimal)("paper_price_rejected")) & " لم يُقبل (يحتاج صلاحية «تغيير السعر»)")
                     If item("sila_price") IsNot Nothing Then
-                        Dim silaPrice As Decimal = CType(item, JToken).Value(Of Decimal)("sila_price")
+                        Dim silaPrice As Decimal = item.Value(Of Decimal)("sila_price")
                         ' sila_price is only set when it is above zero, so this never divides by
                         ' zero. Example: price 12 against 10 gives +20.0%, rounded to one decimal.
-                        Dim movePct As Decimal = Decimal.Round((CType(item, JToken).Value(Of Decimal)("price") - silaPrice) / silaPrice * 100D, 1)
+                        Dim movePct As Decimal = Decimal.Round((item.Value(Of Decimal)("price") - silaPrice) / silaPrice * 100D, 1)
                         sb.Append(" — " & If(kind.DocumentType = 2 OrElse kind.DocumentType = 4, "آخر شراء ", "سعر سيلا ") & fmt(silaPrice) & " (" & If(movePct >= 0, "+", "") & movePct.ToString("0.0", CultureInfo.InvariantCulture) & "٪)")
                     End If
                 End If
             Next
-            Dim discount As Decimal = If(row("discount") Is Nothing, 0D, CType(row, JToken).Value(Of Decimal)("discount"))
+            Dim discount As Decimal = If(row("discount") Is Nothing, 0D, row.Value(Of Decimal)("discount"))
             If kind.DocumentType = 14 Then
                 sb.Append(ControlChars.Lf & "   الخامات وكمياتها من قالب كل منتج، وتُصرف من مخزن الدفتر؛ التكلفة يحسبها سيلا كما في الشاشة.")
             ElseIf kind.DocumentType = 24 Then
@@ -690,23 +690,23 @@ Public NotInheritable Class SilaAiDocumentTools
                 sb.Append(ControlChars.Lf & "   " & If(kind.CostPriced, "القيمة بالتكلفة: ", "الإجمالي: ") & fmt(total) &
                     If(discount > 0, " | الخصم: " & fmt(discount) & " | الصافي: " & fmt(total - discount), ""))
             End If
-            If Not String.IsNullOrWhiteSpace(CType(row, JToken).Value(Of String)("note")) Then sb.Append(ControlChars.Lf & "   البيان: " & CType(row, JToken).Value(Of String)("note"))
+            If Not String.IsNullOrWhiteSpace(row.Value(Of String)("note")) Then sb.Append(ControlChars.Lf & "   البيان: " & row.Value(Of String)("note"))
             ' Item documents return here, and other kinds append their note below.
             Return sb.ToString()
         End If
         Select Case kind.DocumentType
-            Case 8 : sb.Append(" | من: " & AccountLabel(CType(row, JToken).Value(Of Long)("account_id")) & " | المبلغ: " & fmt(CType(row, JToken).Value(Of Decimal)("amount")) & If(row("cashbox_id") IsNot Nothing, " | إلى: " & AccountLabel(CType(row, JToken).Value(Of Long)("cashbox_id")), " | إلى خزينتك"))
-            Case 9 : sb.Append(" | إلى: " & AccountLabel(CType(row, JToken).Value(Of Long)("account_id")) & " | المبلغ: " & fmt(CType(row, JToken).Value(Of Decimal)("amount")) & If(row("cashbox_id") IsNot Nothing, " | من: " & AccountLabel(CType(row, JToken).Value(Of Long)("cashbox_id")), " | من خزينتك"))
-            Case 12 : sb.Append(" | من: " & AccountLabel(CType(row, JToken).Value(Of Long)("from_account_id")) & " | إلى: " & If(row("to_account_id") IsNot Nothing, AccountLabel(CType(row, JToken).Value(Of Long)("to_account_id")), "خزينتك") & " | المبلغ: " & fmt(CType(row, JToken).Value(Of Decimal)("amount")))
-            Case 19, 20 : sb.Append(" | العملة: " & AccountLabel(CType(row, JToken).Value(Of Long)("currency_account_id")) & " | الكمية: " & fmt(CType(row, JToken).Value(Of Decimal)("amount")))
+            Case 8 : sb.Append(" | من: " & AccountLabel(row.Value(Of Long)("account_id")) & " | المبلغ: " & fmt(row.Value(Of Decimal)("amount")) & If(row("cashbox_id") IsNot Nothing, " | إلى: " & AccountLabel(row.Value(Of Long)("cashbox_id")), " | إلى خزينتك"))
+            Case 9 : sb.Append(" | إلى: " & AccountLabel(row.Value(Of Long)("account_id")) & " | المبلغ: " & fmt(row.Value(Of Decimal)("amount")) & If(row("cashbox_id") IsNot Nothing, " | من: " & AccountLabel(row.Value(Of Long)("cashbox_id")), " | من خزينتك"))
+            Case 12 : sb.Append(" | من: " & AccountLabel(row.Value(Of Long)("from_account_id")) & " | إلى: " & If(row("to_account_id") IsNot Nothing, AccountLabel(row.Value(Of Long)("to_account_id")), "خزينتك") & " | المبلغ: " & fmt(row.Value(Of Decimal)("amount")))
+            Case 19, 20 : sb.Append(" | العملة: " & AccountLabel(row.Value(Of Long)("currency_account_id")) & " | الكمية: " & fmt(row.Value(Of Decimal)("amount")))
             Case 11, 25
-                If kind.DocumentType = 25 Then sb.Append(" | الحساب الرئيسي: " & AccountLabel(CType(row, JToken).Value(Of Long)("header_account_id")))
+                If kind.DocumentType = 25 Then sb.Append(" | الحساب الرئيسي: " & AccountLabel(row.Value(Of Long)("header_account_id")))
                 For Each line As JObject In CType(row("lines"), JArray).OfType(Of JObject)()
-                    sb.Append(ControlChars.Lf & "   • " & If(CType(line, JToken).Value(Of String)("side") = "debit", "مدين ", "دائن ") & AccountLabel(CType(line, JToken).Value(Of Long)("account_id")) & ": " & fmt(CType(line, JToken).Value(Of Decimal)("amount")) & If(String.IsNullOrWhiteSpace(CType(line, JToken).Value(Of String)("note")), "", " — " & CType(line, JToken).Value(Of String)("note")))
+                    sb.Append(ControlChars.Lf & "   • " & If(line.Value(Of String)("side") = "debit", "مدين ", "دائن ") & AccountLabel(line.Value(Of Long)("account_id")) & ": " & fmt(line.Value(Of Decimal)("amount")) & If(String.IsNullOrWhiteSpace(line.Value(Of String)("note")), "", " — " & line.Value(Of String)("note")))
                 Next
             Case Else
         End Select
-        If Not String.IsNullOrWhiteSpace(CType(row, JToken).Value(Of String)("note")) Then sb.Append(ControlChars.Lf & "   البيان: " & CType(row, JToken).Value(Of String)("note"))
+        If Not String.IsNullOrWhiteSpace(row.Value(Of String)("note")) Then sb.Append(ControlChars.Lf & "   البيان: " & row.Value(Of String)("note"))
         Return sb.ToString()
     End Function
 
@@ -735,13 +735,13 @@ Public NotInheritable Class SilaAiDocumentTools
 
     Private Shared Function Summary(rows As JArray) As String
         Return String.Join("، ", rows.OfType(Of JObject)().Select(Function(r)
-                                                                      Dim kindName As String = VelratoAiDocumentRegistry.Find(CType(r, JToken).Value(Of String)("kind")).Name
+                                                                      Dim kindName As String = VelratoAiDocumentRegistry.Find(r.Value(Of String)("kind")).Name
                                                                       ' The summary shows the amount when there is one,
                                                                       ' otherwise the sum of the item totals, otherwise
                                                                       ' only the kind name.
                                                                       Dim tail As String = If(r("amount") Is Nothing,
-                                                                        If(r("items") Is Nothing, "", " " & CType(r("items"), JToken).Sum(Function(x) x.Value(Of Decimal)("total")).ToString("#,##0.###", CultureInfo.InvariantCulture)),
-                                                                        " " & CType(r, JToken).Value(Of Decimal)("amount").ToString("#,##0.###", CultureInfo.InvariantCulture))
+                                                                        If(r("items") Is Nothing, "", " " & r("items").Sum(Function(x) x.Value(Of Decimal)("total")).ToString("#,##0.###", CultureInfo.InvariantCulture)),
+                                                                        " " & r.Value(Of Decimal)("amount").ToString("#,##0.###", CultureInfo.InvariantCulture))
                                                                       Return kindName & tail
                                                                   End Function))
     End Function
@@ -766,11 +766,11 @@ Public NotInheritable Class SilaAiDocumentTools
         If kind Is Nothing OrElse row Is Nothing Then Return
         Dim family As String = PrintFamily(kind)
         If family = "" Then Return
-        Dim sheetId = If(row("saved_sheet_id") Is Nothing, 0L, CType(row, JToken).Value(Of Long)("saved_sheet_id"))
-        Dim docId = If(row("document_id") Is Nothing, 0L, CType(row, JToken).Value(Of Long)("document_id"))
+        Dim sheetId = If(row("saved_sheet_id") Is Nothing, 0L, row.Value(Of Long)("saved_sheet_id"))
+        Dim docId = If(row("document_id") Is Nothing, 0L, row.Value(Of Long)("document_id"))
         ' A PDF is offered only once both a saved sheet and a document id exist.
         If sheetId <= 0 OrElse docId <= 0 Then Return
-        Dim label As String = kind.Name & If(row("document_no") IsNot Nothing, " رقم " & CType(row, JToken).Value(Of String)("document_no"), "")
+        Dim label As String = kind.Name & If(row("document_no") IsNot Nothing, " رقم " & row.Value(Of String)("document_no"), "")
         SilaAgentCommitments.OfferDocumentPdf(family, sheetId, docId, label)
     End Sub
 
@@ -852,10 +852,10 @@ Public NotInheritable Class SilaAiDocumentTools
         Dim failedCount As Integer = 0
         For Each row As JObject In CType(entry.Batch("documents"), JArray).OfType(Of JObject)()
             ' مفتاح أثر ثابت لكل بند من معرّف الدفعة ورقم البند، فلا تتكرر الكتابة عند إعادة المحاولة.
-            row("effect_id") = SilaAiWebDocumentRunner.StableEffectId(entry.DraftId, "line:" & CType(row, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture)).ToString("D")
-            Dim rowState As String = CType(row, JToken).Value(Of String)("state") & ""
-            Dim prefix As String = CType(row, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture) & ") "
-            Dim rowKind As VelratoAiDocKind = VelratoAiDocumentRegistry.Find(CType(row, JToken).Value(Of String)("kind"))
+            row("effect_id") = SilaAiWebDocumentRunner.StableEffectId(entry.DraftId, "line:" & row.Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture)).ToString("D")
+            Dim rowState As String = row.Value(Of String)("state") & ""
+            Dim prefix As String = row.Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture) & ") "
+            Dim rowKind As VelratoAiDocKind = VelratoAiDocumentRegistry.Find(row.Value(Of String)("kind"))
             ' الحفظ المباشر يعتمد ما يُعتمد عند حفظه في الشاشة
             Dim rowApprove As Boolean = approving OrElse (action = "native_save" AndAlso rowKind.PostedOnSave)
             ' This is true only for a confirm press on a manufacturing row that was saved and left
@@ -867,7 +867,7 @@ Public NotInheritable Class SilaAiDocumentTools
             ' and marked confirm_pending.
             If rowState = "approved" OrElse rowState = "saved" Then
                 If Not replayConfirm Then
-                    done.AppendLine(prefix & CType(row, JToken).Value(Of String)("result"))
+                    done.AppendLine(prefix & row.Value(Of String)("result"))
                     SilaAiDocumentTools.RecordSavedDocumentPdf(rowKind, row)
                     savedCount += 1
                     Continue For
@@ -889,15 +889,15 @@ Public NotInheritable Class SilaAiDocumentTools
             ElseIf rowKind.DocumentType = 14 Then
                 ' مذكرة تصنيع: حفظ ثم اعتماد (الخامات من القوالب)
                 Dim mfgResult As String = ExecuteManufacturing(cs, session.UserNo, entry.WebSessionId, row, rowApprove, replayConfirm)
-                If CType(row, JToken).Value(Of String)("state") = "failed" Then failedCount += 1 Else savedCount += 1
+                If row.Value(Of String)("state") = "failed" Then failedCount += 1 Else savedCount += 1
                 ' فشل الاعتماد بعد الحفظ لا يمنع ظهور ملف المستند المحفوظ
-                If CType(row, JToken).Value(Of String)("state") <> "failed" Then SilaAiDocumentTools.RecordSavedDocumentPdf(rowKind, row)
+                If row.Value(Of String)("state") <> "failed" Then SilaAiDocumentTools.RecordSavedDocumentPdf(rowKind, row)
                 done.AppendLine(prefix & mfgResult)
             ElseIf rowKind.DocumentType = 24 Then
                 ' مذكرة الجرد: حفظ العد، والاعتماد يرحّل الفروقات بعد عد كل أصناف المخزن
                 Dim countResult As String = ExecuteCount(cs, session.UserNo, entry.WebSessionId, row, rowApprove)
-                If CType(row, JToken).Value(Of String)("state") = "failed" Then failedCount += 1 Else savedCount += 1
-                If CType(row, JToken).Value(Of String)("state") <> "failed" Then SilaAiDocumentTools.RecordSavedDocumentPdf(rowKind, row)
+                If row.Value(Of String)("state") = "failed" Then failedCount += 1 Else savedCount += 1
+                If row.Value(Of String)("state") <> "failed" Then SilaAiDocumentTools.RecordSavedDocumentPdf(rowKind, row)
                 done.AppendLine(prefix & countResult)
             Else
             writeResult = SilaAiWebDocumentRunner.Execute(cs, session.UserNo, entry.WebSessionId, rowKind.WebKind, Payload(cs, rowKind, row, rowApprove), False, RowEffect(row, "save"))
@@ -937,7 +937,7 @@ Public NotInheritable Class SilaAiDocumentTools
                 If rowKind.HasItems AndAlso row("items") IsNot Nothing Then
                     ' Paper names are learnt only after a successful save on this generic path.
                     For Each bi As JObject In CType(row("items"), JArray).OfType(Of JObject)()
-                        If bi("paper_name") IsNot Nothing Then SilaAiItemAliases.Learn(session.UserNo, CType(bi, JToken).Value(Of String)("paper_name"), CType(bi, JToken).Value(Of Long)("item_id"), CType(bi, JToken).Value(Of String)("item_name"))
+                        If bi("paper_name") IsNot Nothing Then SilaAiItemAliases.Learn(session.UserNo, bi.Value(Of String)("paper_name"), bi.Value(Of Long)("item_id"), bi.Value(Of String)("item_name"))
                     Next
                 End If
             Else
@@ -949,7 +949,7 @@ Public NotInheritable Class SilaAiDocumentTools
             End If
         Next
         Dim entryRows = CType(entry.Batch("documents"), JArray).OfType(Of JObject)()
-        Dim allApproved As Boolean = entryRows.All(Function(r) CType(r, JToken).Value(Of String)("state") = "approved")
+        Dim allApproved As Boolean = entryRows.All(Function(r) r.Value(Of String)("state") = "approved")
         Dim anyConfirm As Boolean = entryRows.Any(Function(r) r("confirm_pending") IsNot Nothing)
         ' Any row still waiting for confirmation keeps the batch partial. If nothing failed, the
         ' batch is approved only when every row is approved, otherwise saved. With failures, it is
@@ -975,7 +975,7 @@ Public NotInheritable Class SilaAiDocumentTools
 
     Private Shared Function RowEffect(row As JObject, operation As String) As Guid
         Dim baseEffect As Guid
-        If Not Guid.TryParse(CType(row, JToken).Value(Of String)("effect_id"), baseEffect) Then
+        If Not Guid.TryParse(row.Value(Of String)("effect_id"), baseEffect) Then
             Throw New InvalidOperationException("Missing durable document effect identity.")
         End If
         Return SilaAiWebDocumentRunner.StableEffectId(baseEffect, operation)
@@ -987,12 +987,12 @@ Public NotInheritable Class SilaAiDocumentTools
         ' count_session_id is stored only after the open succeeds and is removed again if sending
         ' the lines fails. While it is present, the count is taken as already opened with its
         ' lines sent, and both steps are skipped.
-        Dim count As Long = If(row("count_session_id") Is Nothing, 0L, CType(row, JToken).Value(Of Long)("count_session_id"))
+        Dim count As Long = If(row("count_session_id") Is Nothing, 0L, row.Value(Of Long)("count_session_id"))
         If count <= 0 Then
             ' فتح جلسة الجرد على الدفتر والمخزن
-            Dim open As New JObject From {{"version", "1"}, {"sheet_id", CType(row, JToken).Value(Of Long)("sheet_id")}}
-            If row("store_id") IsNot Nothing Then open("store_id") = CType(row, JToken).Value(Of Long)("store_id")
-            If Not String.IsNullOrWhiteSpace(CType(row, JToken).Value(Of String)("note")) Then open("note") = CType(row, JToken).Value(Of String)("note")
+            Dim open As New JObject From {{"version", "1"}, {"sheet_id", row.Value(Of Long)("sheet_id")}}
+            If row("store_id") IsNot Nothing Then open("store_id") = row.Value(Of Long)("store_id")
+            If Not String.IsNullOrWhiteSpace(row.Value(Of String)("note")) Then open("note") = row.Value(Of String)("note")
             Dim openResult = SilaAiWebDocumentRunner.Execute(cs, userNo, webSession, "stock.count.open", open, False, RowEffect(row, "count-open"))
             If Not openResult.Succeeded Then
                 row("state") = "failed"
@@ -1007,9 +1007,9 @@ Public NotInheritable Class SilaAiDocumentTools
             For Each it As JObject In CType(row("items"), JArray).OfType(Of JObject)()
                 lineNo += 1
                 countLines.Add(New JObject From {{"line_id", "c" & lineNo.ToString(CultureInfo.InvariantCulture)},
-                    {"item_id", CType(it, JToken).Value(Of Integer)("item_id")},
-                    {"unit_id", CType(it, JToken).Value(Of Integer)("unit_id")},
-                    {"quantity", CType(it, JToken).Value(Of Decimal)("quantity")}})
+                    {"item_id", it.Value(Of Integer)("item_id")},
+                    {"unit_id", it.Value(Of Integer)("unit_id")},
+                    {"quantity", it.Value(Of Decimal)("quantity")}})
             Next
             Dim linesResult = SilaAiWebDocumentRunner.Execute(cs, userNo, webSession, "stock.count.lines",
                 New JObject From {{"version", "1"}, {"session_id", count}, {"lines", countLines}}, False, RowEffect(row, "count-lines"))
@@ -1030,10 +1030,10 @@ Public NotInheritable Class SilaAiDocumentTools
         ' For a count memo, document_id holds the count session id rather than a document number.
         ' The PDF offer and the report both use this value.
         row("document_id") = count
-        row("saved_sheet_id") = CType(row, JToken).Value(Of Long)("sheet_id")
+        row("saved_sheet_id") = row.Value(Of Long)("sheet_id")
         If Not approve Then Return savedLine
         ' الاعتماد يرحّل الفروقات
-        Dim approveOutcome = SilaAiCountMemo.Approve(cs, userNo, CType(row, JToken).Value(Of Long)("sheet_id"), count)
+        Dim approveOutcome = SilaAiCountMemo.Approve(cs, userNo, row.Value(Of Long)("sheet_id"), count)
         If approveOutcome.Approved Then
             Dim approvedLine As String = "«مذكرة جرد» رقم " &
                 If(approveOutcome.DocumentNo <> "", approveOutcome.DocumentNo, approveOutcome.FatoraId.ToString(CultureInfo.InvariantCulture)) &
@@ -1055,20 +1055,20 @@ Public NotInheritable Class SilaAiDocumentTools
     Private Shared Function ExecuteManufacturing(cs As String, userNo As Long, webSession As Guid, row As JObject, approve As Boolean, Optional confirmed As Boolean = False) As String
         ' An existing document_id means the memo was already created, so only approval is
         ' attempted.
-        Dim documentId As Long = If(row("document_id") Is Nothing, 0L, CType(row, JToken).Value(Of Long)("document_id"))
-        Dim documentNo As String = CType(row, JToken).Value(Of String)("document_no") & ""
+        Dim documentId As Long = If(row("document_id") Is Nothing, 0L, row.Value(Of Long)("document_id"))
+        Dim documentNo As String = row.Value(Of String)("document_no") & ""
         If documentId <= 0 Then
             ' حفظ المذكرة مرة واحدة
             Dim goods As New List(Of SilaAiManufacturing.Product)
             For Each it As JObject In CType(row("items"), JArray).OfType(Of JObject)()
                 goods.Add(New SilaAiManufacturing.Product With {
-                    .ItemId = CType(it, JToken).Value(Of Long)("item_id"),
-                    .UnitId = CType(it, JToken).Value(Of Long)("unit_id"),
-                    .Quantity = CType(it, JToken).Value(Of Decimal)("quantity"),
-                    .StoreId = If(row("store_id") IsNot Nothing, CType(row, JToken).Value(Of Long)("store_id"), 0L)})
+                    .ItemId = it.Value(Of Long)("item_id"),
+                    .UnitId = it.Value(Of Long)("unit_id"),
+                    .Quantity = it.Value(Of Decimal)("quantity"),
+                    .StoreId = If(row("store_id") IsNot Nothing, row.Value(Of Long)("store_id"), 0L)})
             Next
             ' The effect key makes a repeated create after a retry map to the same write.
-            Dim made = SilaAiManufacturing.Create(cs, userNo, CType(row, JToken).Value(Of Long)("sheet_id"), goods, CType(row, JToken).Value(Of String)("note"), webSession, RowEffect(row, "manufacturing-create"))
+            Dim made = SilaAiManufacturing.Create(cs, userNo, row.Value(Of Long)("sheet_id"), goods, row.Value(Of String)("note"), webSession, RowEffect(row, "manufacturing-create"))
             If Not made.Saved Then
                 row("state") = "failed"
                 row("error") = "SILAAI_MFG_CREATE"
@@ -1078,14 +1078,14 @@ Public NotInheritable Class SilaAiDocumentTools
             documentNo = made.DocumentNo
             row("document_id") = documentId
             row("document_no") = documentNo
-            row("saved_sheet_id") = CType(row, JToken).Value(Of Long)("sheet_id")
+            row("saved_sheet_id") = row.Value(Of Long)("sheet_id")
         End If
         Dim savedLine As String = "«مذكرة تصنيع» رقم " & documentNo & " — حُفظت معلّقة (الخامات من القوالب)."
         row("state") = "saved"
         row("result") = savedLine
         If Not approve Then Return savedLine
         ' الاعتماد مع بصمة التعديل الحالية
-        Dim sheetId As Long = CType(row, JToken).Value(Of Long)("sheet_id")
+        Dim sheetId As Long = row.Value(Of Long)("sheet_id")
         Dim editStamp As String = SilaAiWebDocumentRunner.EditStamp(cs, "invoice", sheetId, documentId)
         Dim approvePayload As New JObject From {{"version", "1"}, {"sheet_id", sheetId}, {"document_id", documentId}, {"edit_stamp", editStamp}}
         If confirmed Then approvePayload("confirm") = True
@@ -1112,17 +1112,17 @@ Public NotInheritable Class SilaAiDocumentTools
     End Function
 
     Private Shared Function Payload(cs As String, kind As VelratoAiDocKind, row As JObject, approve As Boolean) As JObject
-        Dim result As New JObject From {{"version", "1"}, {"sheet_id", CType(row, JToken).Value(Of Long)("sheet_id")}}
+        Dim result As New JObject From {{"version", "1"}, {"sheet_id", row.Value(Of Long)("sheet_id")}}
         ' البيان كما في المسودة
-        Dim note As String = CType(row, JToken).Value(Of String)("note")
+        Dim note As String = row.Value(Of String)("note")
         If kind.HasItems Then
             result("entry_contract") = "invoice.v2" : result("intent") = If(approve, "save_and_approve", "save")
-            If row("document_date") IsNot Nothing Then result("header") = New JObject From {{"schema", "invoice.header.v2"}, {"document_date", CType(row, JToken).Value(Of String)("document_date")}}
-            result("currency_id") = CType(row, JToken).Value(Of Integer)("currency_id")
-            If row("account_id") IsNot Nothing Then result("account_id") = CType(row, JToken).Value(Of Long)("account_id")
-            If row("store_id") IsNot Nothing Then result("store_id") = CType(row, JToken).Value(Of Long)("store_id")
-            If row("to_store_id") IsNot Nothing Then result("to_store_id") = CType(row, JToken).Value(Of Long)("to_store_id")
-            If row("discount") IsNot Nothing Then result("discount") = CType(row, JToken).Value(Of Decimal)("discount")
+            If row("document_date") IsNot Nothing Then result("header") = New JObject From {{"schema", "invoice.header.v2"}, {"document_date", row.Value(Of String)("document_date")}}
+            result("currency_id") = row.Value(Of Integer)("currency_id")
+            If row("account_id") IsNot Nothing Then result("account_id") = row.Value(Of Long)("account_id")
+            If row("store_id") IsNot Nothing Then result("store_id") = row.Value(Of Long)("store_id")
+            If row("to_store_id") IsNot Nothing Then result("to_store_id") = row.Value(Of Long)("to_store_id")
+            If row("discount") IsNot Nothing Then result("discount") = row.Value(Of Decimal)("discount")
             If note <> "" Then result("note") = note
             ' طريقة الدفع: للنوع 1 دائمًا، وللنوع 3 حين لا حساب
             If kind.DocumentType = 1 OrElse (kind.DocumentType = 3 AndAlso row("account_id") Is Nothing) Then
@@ -1132,9 +1132,9 @@ Public NotInheritable Class SilaAiDocumentTools
             Dim lineNo As Integer = 0
             For Each item As JObject In CType(row("items"), JArray).OfType(Of JObject)()
                 lineNo += 1
-                Dim line As New JObject From {{"line_id", "i" & lineNo.ToString(CultureInfo.InvariantCulture)}, {"item_id", CType(item, JToken).Value(Of Integer)("item_id")}, {"unit_id", CType(item, JToken).Value(Of Integer)("unit_id")}, {"quantity", CType(item, JToken).Value(Of Decimal)("quantity")}}
+                Dim line As New JObject From {{"line_id", "i" & lineNo.ToString(CultureInfo.InvariantCulture)}, {"item_id", item.Value(Of Integer)("item_id")}, {"unit_id", item.Value(Of Integer)("unit_id")}, {"quantity", item.Value(Of Decimal)("quantity")}}
                 ' Cost-priced lines send no price.
-                If Not kind.CostPriced Then line("price") = CType(item, JToken).Value(Of Decimal)("price")
+                If Not kind.CostPriced Then line("price") = item.Value(Of Decimal)("price")
                 itemLines.Add(line)
             Next
             result("lines") = itemLines
@@ -1142,32 +1142,32 @@ Public NotInheritable Class SilaAiDocumentTools
         End If
         Select Case kind.DocumentType
             Case 8, 9
-                result("account_id") = CType(row, JToken).Value(Of Long)("account_id") : result("amount") = CType(row, JToken).Value(Of Decimal)("amount")
-                result("currency_id") = CType(row, JToken).Value(Of Integer)("currency_id")
-                If row("cashbox_id") IsNot Nothing Then result("cashbox_id") = CType(row, JToken).Value(Of Long)("cashbox_id")
+                result("account_id") = row.Value(Of Long)("account_id") : result("amount") = row.Value(Of Decimal)("amount")
+                result("currency_id") = row.Value(Of Integer)("currency_id")
+                If row("cashbox_id") IsNot Nothing Then result("cashbox_id") = row.Value(Of Long)("cashbox_id")
                 If note <> "" Then result("note") = note
             Case 12
-                result("from_account_id") = CType(row, JToken).Value(Of Long)("from_account_id") : result("amount") = CType(row, JToken).Value(Of Decimal)("amount")
-                result("currency_id") = CType(row, JToken).Value(Of Integer)("currency_id")
-                If row("to_account_id") IsNot Nothing Then result("to_account_id") = CType(row, JToken).Value(Of Long)("to_account_id")
+                result("from_account_id") = row.Value(Of Long)("from_account_id") : result("amount") = row.Value(Of Decimal)("amount")
+                result("currency_id") = row.Value(Of Integer)("currency_id")
+                If row("to_account_id") IsNot Nothing Then result("to_account_id") = row.Value(Of Long)("to_account_id")
                 If note <> "" Then result("note") = note
             Case 19, 20
-                Dim currencyAccount As Long = CType(row, JToken).Value(Of Long)("currency_account_id")
-                result("currency_account_id") = currencyAccount : result("amount") = CType(row, JToken).Value(Of Decimal)("amount")
+                Dim currencyAccount As Long = row.Value(Of Long)("currency_account_id")
+                result("currency_account_id") = currencyAccount : result("amount") = row.Value(Of Decimal)("amount")
                 ' سعر الصرف المثبت على حساب العملة لا سعر اليوم الحر
                 result("rate") = StoredRate(currencyAccount)
-                If row("cashbox_id") IsNot Nothing Then result("cashbox_id") = CType(row, JToken).Value(Of Long)("cashbox_id")
+                If row("cashbox_id") IsNot Nothing Then result("cashbox_id") = row.Value(Of Long)("cashbox_id")
                 If note <> "" Then result("note") = note
             Case 11
                 ' قيد: سطور بالمعرّفات؛ العملة والبيان دائمًا
-                result("currency_id") = CType(row, JToken).Value(Of Integer)("currency_id")
+                result("currency_id") = row.Value(Of Integer)("currency_id")
                 ' The note is always sent, even when it is empty.
                 result("note") = note
                 result("lines") = Lines(row, False)
             Case 25
                 ' سند مالي: سطوره أطراف مقابلة لحساب رئيسي (الخزينة/المصرف)
-                result("currency_id") = CType(row, JToken).Value(Of Integer)("currency_id")
-                result("header_account_id") = CType(row, JToken).Value(Of Long)("header_account_id")
+                result("currency_id") = row.Value(Of Integer)("currency_id")
+                result("header_account_id") = row.Value(Of Long)("header_account_id")
                 If note <> "" Then result("note") = note
                 ' The voucher carries the approve flag inside its own payload.
                 result("approve") = approve
@@ -1182,10 +1182,10 @@ Public NotInheritable Class SilaAiDocumentTools
         For Each line As JObject In CType(row("lines"), JArray).OfType(Of JObject)()
             lineNo += 1
             ' مفتاح المبلغ هو جانب السطر (debit أو credit)
-            Dim entry As New JObject From {{"line_id", "l" & lineNo.ToString(CultureInfo.InvariantCulture)}, {"account_id", CType(line, JToken).Value(Of Long)("account_id")}}
+            Dim entry As New JObject From {{"line_id", "l" & lineNo.ToString(CultureInfo.InvariantCulture)}, {"account_id", line.Value(Of Long)("account_id")}}
             ' The amount is written under a key named by the line's side.
-            entry(If(CType(line, JToken).Value(Of String)("side") = "debit", "debit", "credit")) = CType(line, JToken).Value(Of Decimal)("amount")
-            If Not String.IsNullOrWhiteSpace(CType(line, JToken).Value(Of String)("note")) Then entry("note") = CType(line, JToken).Value(Of String)("note")
+            entry(If(line.Value(Of String)("side") = "debit", "debit", "credit")) = line.Value(Of Decimal)("amount")
+            If Not String.IsNullOrWhiteSpace(line.Value(Of String)("note")) Then entry("note") = line.Value(Of String)("note")
             result.Add(entry)
         Next
         Return result
