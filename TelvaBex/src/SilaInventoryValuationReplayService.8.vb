@@ -157,10 +157,10 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Dim row As DataRow = result.NewRow()
         ' Without a CurrID column the value is 0. That can never equal a positive job currency, so
         ' the caller sends the movement to review.
-        row("RowCurrID") = If(hv.Columns.Contains("CurrID"), L(hvr, "CurrID"), CType(0, Long))
+        row("RowCurrID") = If(hv.Columns.Contains("CurrID"), L(hvr, "CurrID"), 0L)
         row("SourceMovementID") = movement
         ' JardSessionID 0 marks a document binding. Count bindings carry their session ID instead.
-        row("SourceFatoraID") = invoice : row("SourceDocumentType") = sheet : row("SourceQaidID") = qaid : row("JardSessionID") = 0L : row("StoreID") = store : row("InventoryTreeID") = L(inventory, "TreeID") : row("VarianceTreeID") = If(variance Is Nothing, CType(0, Long), L(variance, "TreeID")) : row("EffectLegs") = expectedLegs
+        row("SourceFatoraID") = invoice : row("SourceDocumentType") = sheet : row("SourceQaidID") = qaid : row("JardSessionID") = 0L : row("StoreID") = store : row("InventoryTreeID") = L(inventory, "TreeID") : row("VarianceTreeID") = If(variance Is Nothing, 0L, L(variance, "TreeID")) : row("EffectLegs") = expectedLegs
         For Each c In classifications
             If legs.Columns.Contains(c) Then row(c) = inventory(c)
         Next
@@ -174,7 +174,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Dim decisionRows = Query(con, tx, "SELECT CurrID FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", invoice, "@sheet", sheet)
         ' Zero when the header is not unique. This makes every binding in this pass fail the
         ' currency check below.
-        Dim jobCurrency As Long = If(decisionRows.Rows.Count = 1, L(decisionRows.Rows(0), "CurrID"), CType(0, Long))
+        Dim jobCurrency As Long = If(decisionRows.Rows.Count = 1, L(decisionRows.Rows(0), "CurrID"), 0L)
         Dim costImpact As New Dictionary(Of String, Decimal)(StringComparer.Ordinal)
         For Each row As DataRow In result.EffectiveChanges.Rows
             ' Only event kind 3 with a nonzero pending value needs its accounts proven.

@@ -119,7 +119,7 @@ Public NotInheritable Class SilaPartyService
         table.Columns.Add("WhatsApp", GetType(String))
         table.Columns.Add("Preferred", GetType(Boolean))
         table.Columns.Add("Note", GetType(String))
-        table.Columns("IDNumber").DefaultValue = CType(0, Long)
+        table.Columns("IDNumber").DefaultValue = 0L
         table.Columns("Preferred").DefaultValue = False
         Return table
     End Function

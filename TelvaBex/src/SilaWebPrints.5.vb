@@ -96,7 +96,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim currencyName = Convert.ToString(Scalar(cs, "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@c", "@c", currencyId), CultureInfo.InvariantCulture).Split("-"c)(0).Trim
         SetParam(report, "ReportTitel", Txt(sheet, "SheetName") & " - " & currencyName)
         SetParam(report, "UserName", user.Name)
-        Dim taradodTreeId = CLng(0)
+        Dim taradodTreeId = 0L
         If formType = 8 OrElse formType = 12 Then
             SetParam(report, "TreeName", Txt(row, "TreeName_da"))
             SetParam(report, "TreeName2", Txt(row, "TreeName_ma"))
