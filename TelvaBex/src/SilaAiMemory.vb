@@ -272,7 +272,7 @@ VALUES (@conv, N'raw', @content, N'', N'', @req, 0, 0, 0, 0, N'silaai_v2', @user
                 DirectCast(prev("content"), JArray).OfType(Of JObject)().Where(Function(b) b.Value(Of String)("type") = "tool_use").Select(Function(b) b.Value(Of String)("id")).ToList())
             For Each rb In DirectCast(m("content"), JArray).OfType(Of JObject)().ToList()
                 If rb.Value(Of String)("type") = "tool_result" AndAlso Not use.Contains(rb.Value(Of String)("tool_use_id")) Then
-                    DirectCast(rb, JToken).Remove()
+                    rb.Remove()
                 End If
             Next
         Next
@@ -300,7 +300,7 @@ VALUES (@conv, N'raw', @content, N'', N'', @req, 0, 0, 0, 0, N'silaai_v2', @user
 
     Private Shared Sub RemoveBlocks(message As JObject, type As String)
         For Each b In DirectCast(message("content"), JArray).OfType(Of JObject)().ToList()
-            If b.Value(Of String)("type") = type Then DirectCast(b, JToken).Remove()
+            If b.Value(Of String)("type") = type Then b.Remove()
         Next
     End Sub
 
@@ -318,7 +318,7 @@ VALUES (@conv, N'raw', @content, N'', N'', @req, 0, 0, 0, 0, N'silaai_v2', @user
             ' Blank text blocks are removed, so a message made only of them counts as empty
             ' and Normalize skips it.
             If b.Value(Of String)("type") = "text" AndAlso If(b.Value(Of String)("text"), "").Trim() = "" Then
-                DirectCast(b, JToken).Remove()
+                b.Remove()
             End If
         Next
         Return arr

@@ -283,9 +283,9 @@ Public NotInheritable Class SilaBranchMailboxTransport
             For Each token In CType(root("requeued"), JArray)
                 loaded.Requeued.Add(token.ToObject(Of Long)())
             Next
-            loaded.InProgressFile = If(CType(root, JToken).Value(Of String)("progressFile"), String.Empty)
-            loaded.InProgressFirst = CType(root, JToken).Value(Of Long)("progressFirst")
-            loaded.InProgressLast = CType(root, JToken).Value(Of Long)("progressLast")
+            loaded.InProgressFile = If(root.Value(Of String)("progressFile"), String.Empty)
+            loaded.InProgressFirst = root.Value(Of Long)("progressFirst")
+            loaded.InProgressLast = root.Value(Of Long)("progressLast")
         Catch ex As Exception When TypeOf ex Is IOException OrElse
                 TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is JsonException OrElse
                 TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse
