@@ -115,9 +115,9 @@ Partial Public Class FrmPriceExam
     Private Sub com_tamen_name_KeyDown(sender As Object, e As KeyEventArgs) Handles com_tamen_name.KeyDown
         ' Enter on an empty box, or Up or Down, opens the search. Backspace or Delete clears the
         ' value only when it was picked, not typed.
-        If ((e.KeyCode = 13) And com_tamen_name.Text.Trim = "") Or (e.KeyCode = 38) Or (e.KeyCode = 40) Then
+        If ((e.KeyCode = Keys.Enter) And com_tamen_name.Text.Trim = "") Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
             com_tamen_name_ButtonClick(Nothing, Nothing)
-        ElseIf ((e.KeyCode = 8) Or (e.KeyCode = 46)) AndAlso com_tamen_name.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+        ElseIf ((e.KeyCode = Keys.Back) Or (e.KeyCode = Keys.Delete)) AndAlso com_tamen_name.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             com_tamen_name.Text = ""
         End If
     End Sub
@@ -153,9 +153,9 @@ Partial Public Class FrmPriceExam
         End If
     End Sub
     Private Sub com_name_KeyDown(sender As Object, e As KeyEventArgs) Handles ComName.KeyDown
-        If ((e.KeyCode = 13) And ComName.Text.Trim = "") Or (e.KeyCode = 38) Or (e.KeyCode = 40) Then
+        If ((e.KeyCode = Keys.Enter) And ComName.Text.Trim = "") Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
             com_name_ButtonClick(Nothing, Nothing)
-        ElseIf ((e.KeyCode = 8) Or (e.KeyCode = 46)) AndAlso ComName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+        ElseIf ((e.KeyCode = Keys.Back) Or (e.KeyCode = Keys.Delete)) AndAlso ComName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             ComName.Text = "" : ComNo.Text = ""
         End If
     End Sub
@@ -193,7 +193,7 @@ Partial Public Class FrmPriceExam
         End If
     End Sub
     Private Sub price_exam_name_KeyDown(sender As Object, e As KeyEventArgs) Handles PriceExamName.KeyDown
-        If IsNothing(e) OrElse e.KeyCode = 13 Then
+        If IsNothing(e) OrElse e.KeyCode = Keys.Enter Then
             If Group_1.Visible AndAlso OBJ.ToDec(ComNo.Text) = 0 Then XtraMessageBox.Show("الـرجـاء التـأكـد مـن إخـتيـار شـركة التـأمـيـن أولاً", "الـحـفـظ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
             ' DisableTextEditor marks a name that was picked or already saved. Enter only creates
             ' or renames while the name is still editable, and it locks the name again below.
@@ -228,9 +228,9 @@ Partial Public Class FrmPriceExam
 
                 PriceExamName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
             End If
-        ElseIf (Not IsNothing(e) AndAlso e.KeyCode = 13) And PriceExamName.Text.Trim = "" Or (e.KeyCode = 38) Or (e.KeyCode = 40) Then
+        ElseIf (Not IsNothing(e) AndAlso e.KeyCode = Keys.Enter) And PriceExamName.Text.Trim = "" Or (e.KeyCode = Keys.Up) Or (e.KeyCode = Keys.Down) Then
             price_exam_name_ButtonClick(Nothing, Nothing)
-        ElseIf Not IsNothing(e) AndAlso e.KeyCode = 46 AndAlso PriceExamName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+        ElseIf Not IsNothing(e) AndAlso e.KeyCode = Keys.Delete AndAlso PriceExamName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             If OBJ.CheckRecordExsist("SELECT PriceExamNo FROM TblPriceExamNo WHERE PriceExamNo=" & OBJ.ToDec(PriceExamNo.Text) & " AND ISNULL(Del,0)<>1") = False Then XtraMessageBox.Show("عـذراً هـذه الـقـائـمـة الـسـعـريـة غـيـر مـوجـودة", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
             Dim EditRec1 = XtraMessageBox.Show("هل تريد تأكـيـد حـذف الـقـائـمـة الـسـعـريـة بكامل خدماتها ؟", "تأكيد الـحـذف", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2)
             If EditRec1 = vbNo Then Exit Sub

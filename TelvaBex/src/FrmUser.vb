@@ -1232,9 +1232,8 @@ Public Class FrmUser
     End Sub
 
     Private Sub UserSingPath_KeyDown(sender As Object, e As KeyEventArgs) Handles UserSingPath.KeyDown
-        ' KeyValue 46 is Keys.Delete. The field is read-only, so this is how the chosen file is
-        ' cleared.
-        If e.KeyValue = 46 Then
+        ' The field is read-only, so Delete is how the chosen file is cleared.
+        If e.KeyValue = Keys.Delete Then
             UserSingPath.Text = ""
         End If
     End Sub

@@ -327,12 +327,12 @@ Public Class FrmWelvezoNaqlList
     End Sub
 
     Private Sub WelvezoNaqlListName_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles WelvezoNaqlListName.KeyDown
-        ' Key 13 is Enter, and it opens the picker only when the field is empty; 38 and 40 are Up
-        ' and Down. Keys 8 and 46, Backspace and Delete, clear both the ID and the name.
-        If (e.KeyCode = 13 And WelvezoNaqlListName.Text.Trim = "") Or e.KeyCode = 38 Or e.KeyCode = 40 Then
+        ' Enter opens the picker only when the field is empty; Up or Down always opens it.
+        ' Backspace or Delete clears both the ID and the name.
+        If (e.KeyCode = Keys.Enter And WelvezoNaqlListName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             WelvezoNaqlListName_ButtonClick(Nothing, Nothing)
 
-        ElseIf (e.KeyCode = 8 Or e.KeyCode = 46) AndAlso WelvezoNaqlListName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+        ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso WelvezoNaqlListName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             WelvezoNaqlListID.Text = "" : WelvezoNaqlListName.Text = ""
         End If
     End Sub
@@ -427,9 +427,9 @@ Public Class FrmWelvezoNaqlList
 
 
     Private Sub FrmWelvezoNaqlList_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        ' Up, or key 40 (Down), moves focus to the grid. Escape clears the return values so a
+        ' Up or Down moves focus to the grid. Escape clears the return values so a
         ' picker caller sees no selection.
-        If e.KeyCode = Keys.Up Or e.KeyCode = 40 Then
+        If e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             GridControl1.Select()
         ElseIf e.KeyCode = Keys.Escape Then
             ReturnedNo = 0 : ReturnedName = ""
@@ -470,10 +470,10 @@ Public Class FrmWelvezoNaqlList
     Private Sub WelvezoNaqlCity_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles WelvezoNaqlCityName.KeyDown
         ' Same key mapping as the list field: Enter on an empty field, Up or Down opens the
         ' picker, and Backspace or Delete clears the ID and name.
-        If (e.KeyCode = 13 And WelvezoNaqlCityName.Text.Trim = "") Or e.KeyCode = 38 Or e.KeyCode = 40 Then
+        If (e.KeyCode = Keys.Enter And WelvezoNaqlCityName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             WelvezoNaqlCity_ButtonClick(Nothing, Nothing)
 
-        ElseIf (e.KeyCode = 8 Or e.KeyCode = 46) AndAlso WelvezoNaqlCityName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
+        ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso WelvezoNaqlCityName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             WelvezoNaqlCityID.Text = "" : WelvezoNaqlCityName.Text = ""
         End If
     End Sub
