@@ -124,8 +124,7 @@ Partial Public Class FrmSilaStudio
             Dim ctx = context
             Status("يقرأ البيانات ويحسب التقرير…")
             run = Await Task.Run(Function()
-                                     Dim res = SilaReportStudio.Run(ctx, definition, token)
-                                     Return res
+                                     Return SilaReportStudio.Run(ctx, definition, token)
                                  End Function, token)
         End If
         If IsDisposed Then Return

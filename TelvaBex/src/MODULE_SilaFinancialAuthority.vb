@@ -56,8 +56,7 @@ Friend NotInheritable Class SilaFinancialCostScope
         If Not workBranchVisible Then Throw New UnauthorizedAccessException("فرع العمل غير مصرح.")
         ' Example: a card cost of 7 where a visible branch defaults to 7 gives 0. If no visible
         ' branch defaults to 7, it gives 7.
-        Dim effectiveTreeCostId = If(defaultCostVisible, 0L, cardCost)
-        Return effectiveTreeCostId
+        Return If(defaultCostVisible, 0L, cardCost)
     End Function
 End Class
 

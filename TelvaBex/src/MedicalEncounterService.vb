@@ -29,8 +29,7 @@ Public Class MedicalEncounterService
     Public Shared Function GetEncounterStatus(encounterId As Long) As String
         If encounterId = 0 Then Return ""
         If Not MedicalClinicalSql.TableExists("TblDoctorEncounter") Then Return ""
-        Dim st As String = OBJ.GetValue("SELECT TOP(1) Status FROM TblDoctorEncounter WHERE ISNULL(Del,0)<>1 AND IDNumber=" & encounterId, "Status").ToString().Trim()
-        Return st
+        Return OBJ.GetValue("SELECT TOP(1) Status FROM TblDoctorEncounter WHERE ISNULL(Del,0)<>1 AND IDNumber=" & encounterId, "Status").ToString().Trim()
     End Function
 
     Public Shared Function IsFinalized(encounterId As Long) As Boolean
