@@ -31,7 +31,7 @@ Public Class FrmWelvezoDriver
     ''' </summary>
     Public Function CheckValidation(ByVal Container As Object) As Boolean
         Try
-            For Each ctrl As Control In CType(Container, Object).Controls
+            For Each ctrl As Control In Container.Controls
                 If ctrl.HasChildren Then
                     CheckValidation(ctrl)
                 End If

@@ -70,7 +70,7 @@ Partial Public Class FrmWhatsAppCenter
 
         If preview.QueuedToMove > 0 Then
             ' Invariant culture keeps the count in ASCII digits.
-            lines.Add(CStr(preview.QueuedToMove.ToString(System.Globalization.CultureInfo.InvariantCulture)) & " رسالة منتظرة ستُرسل من هذه الجلسة.")
+            lines.Add(preview.QueuedToMove.ToString(System.Globalization.CultureInfo.InvariantCulture) & " رسالة منتظرة ستُرسل من هذه الجلسة.")
         End If
 
         If preview.OtherDevicesBound > 0 Then

@@ -44,8 +44,8 @@ Friend NotInheritable Class SilaReportStudioYears
         If yearsValue Is Nothing OrElse yearsValue.Type = JTokenType.Null Then Return result
         If yearsValue.Type = JTokenType.String Then
             ' Only the exact lowercase text "all" is accepted.
-            If String.Equals(CStr(Convert.ToString(yearsValue,
-                             Globalization.CultureInfo.InvariantCulture)), "all", StringComparison.Ordinal) Then
+            If String.Equals(Convert.ToString(yearsValue,
+                             Globalization.CultureInfo.InvariantCulture), "all", StringComparison.Ordinal) Then
                 result.AllYears = True
             Else
                 errors.Add("قيمة years غير صالحة؛ اذكر سنوات رقمية أو ""all"".")
