@@ -31,7 +31,7 @@ Public Class FrmMultiLineInputBox
 
     Private Sub ReturnedText_KeyPress(sender As Object, e As KeyPressEventArgs) Handles ReturnedText.KeyPress
         ' Enter alone submits; Shift+Enter still inserts a line break.
-        If e.KeyChar = Chr(13) AndAlso My.Computer.Keyboard.ShiftKeyDown = False Then
+        If e.KeyChar = ControlChars.Cr AndAlso My.Computer.Keyboard.ShiftKeyDown = False Then
             e.Handled = True
             BtnOK_Click(Nothing, Nothing)
         End If

@@ -184,7 +184,7 @@ Public NotInheritable Class LabHl7Message
 
         ' MLLP framing bytes and line breaks are trimmed from both ends, so a framed buffer can be
         ' passed in directly.
-        Dim Raw = text.Trim(ChrW(11), ChrW(28), ChrW(13), ChrW(10), " "c)
+        Dim Raw = text.Trim(ChrW(StartBlock), ChrW(EndBlock), ControlChars.Cr, ControlChars.Lf, " "c)
         ' Requiring at least 8 characters guarantees that MSH-1 and the four encoding characters
         ' can be read by index.
         If Not Raw.StartsWith("MSH", StringComparison.Ordinal) OrElse Raw.Length < 8 Then
@@ -200,7 +200,7 @@ Public NotInheritable Class LabHl7Message
 
         ' Splitting on both CR and LF and dropping empties accepts CR, LF or CRLF segment
         ' terminators.
-        Dim Lines = Raw.Split(New Char() {ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
+        Dim Lines = Raw.Split(New Char() {ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
         For Each LineItem In Lines
             Dim Segment = LineItem.Trim()
             If Segment.Length < 3 Then Continue For
@@ -348,11 +348,11 @@ Public NotInheritable Class LabHl7Message
           .Append(Sanitize(SendingApplication)).Append("|") _
           .Append(Sanitize(SendingFacility)).Append("|") _
           .Append(Now_).Append("||ACK^").Append(Event_).Append("|") _
-          .Append(Now_).Append("|P|2.3.1||||||UNICODE").Append(ChrW(13))
+          .Append(Now_).Append("|P|2.3.1||||||UNICODE").Append(ControlChars.Cr)
         ' A blank code becomes AA. A non-blank code is written without trimming or sanitising.
         Sb.Append("MSA|").Append(If(String.IsNullOrWhiteSpace(ackCode), "AA", ackCode)).Append("|") _
           .Append(Sanitize(ControlId)).Append("|") _
-          .Append(Sanitize(textMessage)).Append(ChrW(13))
+          .Append(Sanitize(textMessage)).Append(ControlChars.Cr)
         Return Sb.ToString()
     End Function
 
@@ -374,12 +374,12 @@ Public NotInheritable Class LabHl7Message
         ' This is a fixed layout with empty MSH-3 to MSH-6, the original control ID echoed in
         ' MSH-10, "0" in MSH-16 and ASCII in MSH-18.
         Sb.Append("MSH|^~\&|||||").Append(Now_).Append("||ACK^").Append(Event_).Append("|") _
-          .Append(Sanitize(ControlId)).Append("|P|2.3.1||||0||ASCII|||").Append(ChrW(13))
+          .Append(Sanitize(ControlId)).Append("|P|2.3.1||||0||ASCII|||").Append(ControlChars.Cr)
         ' The layout is MSA-1 code, MSA-2 control ID, MSA-3 text, empty MSA-4 and MSA-5, then
         ' MSA-6: 0 when accepted, otherwise 207. When accepted, the caller's text is ignored.
         Sb.Append("MSA|").Append(Ack).Append("|").Append(Sanitize(ControlId)).Append("|") _
           .Append(If(Accepted, "Message accepted", AsciiText(textMessage))).Append("|||") _
-          .Append(If(Accepted, "0", "207")).Append("|").Append(ChrW(13))
+          .Append(If(Accepted, "0", "207")).Append("|").Append(ControlChars.Cr)
         Return Sb.ToString()
     End Function
 
@@ -423,7 +423,7 @@ Public NotInheritable Class LabHl7Message
     ''' <summary>رد استعلام بلا بيانات.</summary>
     Public Shared Function BuildQueryNoData(original As LabHl7Message) As String
         ' BuildReply ends with a CR, so ERR and QAK are appended as separate segments after MSA.
-        Return BuildReply(original, "QCK^Q02", "Message accepted") & "ERR|0" & ChrW(13) & "QAK|SR|NF" & ChrW(13)
+        Return BuildReply(original, "QCK^Q02", "Message accepted") & "ERR|0" & ControlChars.Cr & "QAK|SR|NF" & ControlChars.Cr
     End Function
 
     ''' <summary>رد طلب عمل بلا طلب معلق.</summary>
@@ -442,16 +442,16 @@ Public NotInheritable Class LabHl7Message
           .Append(Sanitize(SendingApplication)).Append("|") _
           .Append(Sanitize(SendingFacility)).Append("|") _
           .Append(Now_).Append("||").Append(messageType).Append("|") _
-          .Append(Now_).Append("|P|2.3.1||||||UNICODE").Append(ChrW(13))
+          .Append(Now_).Append("|P|2.3.1||||||UNICODE").Append(ControlChars.Cr)
         ' MSA-1 is always AA here, including for the no-data replies.
         Sb.Append("MSA|AA|").Append(Sanitize(ControlId)).Append("|") _
-          .Append(Sanitize(textMessage)).Append(ChrW(13))
+          .Append(Sanitize(textMessage)).Append(ControlChars.Cr)
         Return Sb.ToString()
     End Function
 
     Private Shared Function Sanitize(value As String) As String
         ' Only | and ^ and line breaks are replaced. ~, \ and & pass through unchanged.
-        Return If(value, "").Replace("|"c, " "c).Replace("^"c, " "c).Replace(ChrW(13), " "c).Replace(ChrW(10), " "c)
+        Return If(value, "").Replace("|"c, " "c).Replace("^"c, " "c).Replace(ControlChars.Cr, " "c).Replace(ControlChars.Lf, " "c)
     End Function
 #End Region
 

@@ -116,7 +116,7 @@ Public Class MedicalEncounterService
         ' SickNo.
         Dim ph As String = MedicalHistoryService.BuildProfileSummary(CLng(TelvaBexModule.OBJ.ToDec(OBJ.GetValue(skSql, "SickNo"), Nothing)))
         MedicalClinicalSql.Exec("UPDATE TblKhedma SET PatientHistory=N'" & MedicalClinicalSql.SafeSql(ph) &
-            "', MainComplain=N'" & MedicalClinicalSql.SafeSql((comp & Chr(13) & Chr(10) & hx).Trim()) &
+            "', MainComplain=N'" & MedicalClinicalSql.SafeSql((comp & ControlChars.CrLf & hx).Trim()) &
             "', Examination=N'" & MedicalClinicalSql.SafeSql(exam) &
             "', UltraSound=N'" & MedicalClinicalSql.SafeSql(diag) &
             "', Advice=N'" & MedicalClinicalSql.SafeSql(planText) &

@@ -263,7 +263,7 @@ Public NotInheritable Class MedicalServiceSearchText
                 result.Append(Char.ToLowerInvariant(character))
             End If
         Next
-        Return String.Join(" ", result.ToString.Split({" "c, ChrW(9), ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries))
+        Return String.Join(" ", result.ToString.Split({" "c, ControlChars.Tab, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries))
     End Function
 
     Public Shared Function Build(ParamArray parts() As Object) As String
