@@ -90,8 +90,8 @@ COLLATE Arabic_CI_AS;
 "
             If conn_sqlserver_get.State = ConnectionState.Open Then conn_sqlserver_get.Close()
             conn_sqlserver_get.Open()
-            Dim xconnect3 As New SqlCommand(str_insert_database_naame, conn_sqlserver_get)
-            xconnect3.ExecuteNonQuery()
+            Dim createDatabaseCommand As New SqlCommand(str_insert_database_naame, conn_sqlserver_get)
+            createDatabaseCommand.ExecuteNonQuery()
             conn_sqlserver_get.Close()
             Dim conn_sqlserver_get2 As New System.Data.SqlClient.SqlConnection(str_connection_config)
             If conn_sqlserver_get2.State = ConnectionState.Open Then conn_sqlserver_get2.Close()
@@ -101,8 +101,8 @@ COLLATE Arabic_CI_AS;
             ' databasename.
             str_insert_database = "CREATE TABLE [dbo].[COMPANY](	[COMPANY] [nvarchar](max) NULL,[databasename] [nvarchar](max) NULL)"
             str_button = str_insert_database
-            Dim xcmd2 As New SqlCommand(str_button, conn_sqlserver_get2)
-            xcmd2.ExecuteNonQuery()
+            Dim createCompanyTableCommand As New SqlCommand(str_button, conn_sqlserver_get2)
+            createCompanyTableCommand.ExecuteNonQuery()
             conn_sqlserver_get2.Close()
         Catch ex As Exception
             FrmVelratoErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. تحقق من البيانات ثم أعد المحاولة.", ex, "FrmNewCompany.createconfig", Me, ex.Message, MessageBoxIcon.Error, "")

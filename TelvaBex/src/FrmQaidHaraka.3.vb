@@ -95,10 +95,10 @@ Partial Public Class FrmQaidHaraka
 
         'wrap the text in all grid columns
         For Each col As DevExpress.XtraGrid.Columns.GridColumn In GridView1.Columns
-            Dim colxx As DevExpress.XtraGrid.Columns.GridColumn = GridView1.Columns.ColumnByName(col.Name)
-            colxx.AppearanceCell.TextOptions.WordWrap = WordWrap.Wrap
+            Dim namedColumn As DevExpress.XtraGrid.Columns.GridColumn = GridView1.Columns.ColumnByName(col.Name)
+            namedColumn.AppearanceCell.TextOptions.WordWrap = WordWrap.Wrap
             Dim editor As DevExpress.XtraEditors.Repository.RepositoryItemMemoEdit = New DevExpress.XtraEditors.Repository.RepositoryItemMemoEdit()
-            colxx.ColumnEdit = editor
+            namedColumn.ColumnEdit = editor
         Next
 
         ' The date format is set after the memo editors are assigned, so it applies on top of

@@ -76,7 +76,7 @@ Partial Public Class FrmQaidMaly
             Else
                 Select Case Sheet.Rows.Count
                     Case 2 To Integer.MaxValue
-                        Dim Fs As New FrmSearch, QQ As String = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & where : Fs.Query = QQ
+                        Dim Fs As New FrmSearch, sheetQuery As String = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & FormType_Number & where : Fs.Query = sheetQuery
                         Dim Tbl As New DataTable, Labels As New System.Collections.Generic.Dictionary(Of Long, String), hasBranch = Sheet.Columns.Contains("BranchID")
                         Tbl.Columns.Add("i", GetType(Integer)) : Tbl.Columns.Add("no", GetType(Long)) : Tbl.Columns.Add("name", GetType(String)) : Tbl.Columns.Add("Col5", GetType(String)) : Tbl.Columns.Add("Col6", GetType(String))
                         For Each R As DataRow In Sheet.Rows

@@ -227,11 +227,11 @@ ORDER BY ItemID;
         OBJ.FillDataGrid(GridControl1, SQLtxt, False)
 
         If CDate(FromDate.EditValue).Month = Now.Month AndAlso CDate(FromDate.EditValue).Year = Now.Year Then
-            Dim strTTTT As String = Date.Today.Day.ToString
+            Dim todayDayText As String = Date.Today.Day.ToString
             Dim lastDayOfMonth As Integer = Date.DaysInMonth(Now.Year, Now.Month)
             ' محاولة تحديد اليوم الحالي أو آخر يوم متاح في الشهر
-            If strTTTT + 5 <= lastDayOfMonth Then
-                lastDayOfMonth = strTTTT + 5
+            If todayDayText + 5 <= lastDayOfMonth Then
+                lastDayOfMonth = todayDayText + 5
             End If
             Dim columnName As String = "colDay" & lastDayOfMonth
             Dim targetColumn = GridView1.Columns.ColumnByFieldName(columnName)

@@ -18,13 +18,13 @@ Friend NotInheritable Class SilaFinancialCostScope
         If snapshot Is Nothing OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse
            snapshot.UserNo <> subject.UserNo OrElse String.IsNullOrWhiteSpace(snapshot.NativeSourceBinding) OrElse
            snapshot.NativeSourceBinding <> SilaPermissionPriorPolicyStore.ReadSourceBinding(connection, transaction) Then Throw New UnauthorizedAccessException("مصدر صلاحية مركز التكلفة غير مطابق.")
-        Dim cmd = VelratoStoreRepository.Table(connection, transaction, "SELECT ISNULL(TreeCostID,0) TreeCostID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@u", "@u", subject.UserNo)
-        If cmd.Rows.Count <> 1 Then
+        Dim userCardRows = VelratoStoreRepository.Table(connection, transaction, "SELECT ISNULL(TreeCostID,0) TreeCostID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@u", "@u", subject.UserNo)
+        If userCardRows.Rows.Count <> 1 Then
             ' User 0 with no card row gets 0. Any other user, or duplicate rows, fails instead of
             ' guessing.
-            If subject.UserNo = 0 AndAlso cmd.Rows.Count = 0 Then Return 0 Else Throw New UnauthorizedAccessException("بطاقة المستخدم غير متاحة.")
+            If subject.UserNo = 0 AndAlso userCardRows.Rows.Count = 0 Then Return 0 Else Throw New UnauthorizedAccessException("بطاقة المستخدم غير متاحة.")
         End If
-        Dim cardCost = Convert.ToInt64(cmd.Rows(0)("TreeCostID"), Globalization.CultureInfo.InvariantCulture)
+        Dim cardCost = Convert.ToInt64(userCardRows.Rows(0)("TreeCostID"), Globalization.CultureInfo.InvariantCulture)
         If cardCost < 0 Then Throw New UnauthorizedAccessException("مركز تكلفة المستخدم غير صالح.")
         ' With the branch feature off, or no cost center on the card, the card value is returned
         ' before the work branch is checked.
