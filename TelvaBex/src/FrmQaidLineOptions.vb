@@ -238,7 +238,7 @@ Partial Public Class FrmQaidLineOptions
                 Return
             End If
             GarmetraAmalID.Text = garmetraAmalForm.TempGarmetraAmalID.ToString(Globalization.CultureInfo.InvariantCulture)
-            pickedWorkOrderState = CInt(garmetraAmalForm.TempGarmetraAmalState)
+            pickedWorkOrderState = garmetraAmalForm.TempGarmetraAmalState
             ' The display name carries the ID prefix, for example "12 - Name", and is saved in
             ' that form.
             GarmetraAmalName.Text = garmetraAmalForm.TempGarmetraAmalID & " - " & garmetraAmalForm.TempGarmetraAmalName

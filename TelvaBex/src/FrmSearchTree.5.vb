@@ -138,7 +138,7 @@ Partial Public Class FrmSearchTree
             Return String.Empty
         End If
 
-        Return Convert.ToString(TxtSearch.Text).Trim()
+        Return TxtSearch.Text.Trim()
     End Function
 
     Private Function NormalizeSearchText(searchText As String) As String
