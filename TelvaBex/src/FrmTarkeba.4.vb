@@ -230,8 +230,8 @@ Partial Public Class FrmTarkeba
 
                 ' The price is UnitSar times the currency rate. The LEFT JOIN gives a null price
                 ' when the item has no currency.
-                Dim dt As String = "SELECT UnitID AS i, UnitID AS no, UnitName AS name, UnitKmia AS Col5, (UnitSar * d.CurrSarf) AS Col6 FROM TblUnity a  JOIN TblItem b On a.ItemID=b.ItemID LEFT JOIN TblCurrency d ON b.ItemCurrID = d.CurrID WHERE a.ItemID=" & ItemID
-                frm.Query = dt
+                Dim unitQuery As String = "SELECT UnitID AS i, UnitID AS no, UnitName AS name, UnitKmia AS Col5, (UnitSar * d.CurrSarf) AS Col6 FROM TblUnity a  JOIN TblItem b On a.ItemID=b.ItemID LEFT JOIN TblCurrency d ON b.ItemCurrID = d.CurrID WHERE a.ItemID=" & ItemID
+                frm.Query = unitQuery
                 frm.GridView1.Columns.ColumnByName("colName").Caption = "الوحدة"
                 frm.GridView1.Columns.ColumnByName("colCol5").Visible = True
                 frm.GridView1.Columns.ColumnByName("colCol5").Caption = "معامل التحويل"
@@ -366,8 +366,8 @@ Partial Public Class FrmTarkeba
 
         Dim ItemID As Object = OBJ.ToDec(MontajID.Text)
         Using frm As New FrmSearch()
-        Dim dt As String = "SELECT UnitID AS i, UnitID AS no, UnitName AS name, UnitKmia AS Col5, (UnitSar * d.CurrSarf) AS Col6 FROM TblUnity a  JOIN TblItem b On a.ItemID=b.ItemID LEFT JOIN TblCurrency d ON b.ItemCurrID = d.CurrID WHERE a.ItemID=" & ItemID
-        frm.Query = dt
+        Dim unitQuery As String = "SELECT UnitID AS i, UnitID AS no, UnitName AS name, UnitKmia AS Col5, (UnitSar * d.CurrSarf) AS Col6 FROM TblUnity a  JOIN TblItem b On a.ItemID=b.ItemID LEFT JOIN TblCurrency d ON b.ItemCurrID = d.CurrID WHERE a.ItemID=" & ItemID
+        frm.Query = unitQuery
         frm.GridView1.Columns.ColumnByName("colName").Caption = "الوحدة"
         frm.GridView1.Columns.ColumnByName("colCol5").Visible = True
         frm.GridView1.Columns.ColumnByName("colCol5").Caption = "معامل التحويل"
