@@ -105,7 +105,7 @@ Partial Public Class FrmQaidMaly
         ' A click on the delete button was already handled by ButtonClick and must not also open
         ' the picker.
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
-        If CurrName.Properties.TextEditStyle = 0 Then Return
+        If CurrName.Properties.TextEditStyle = TextEditStyles.Standard Then Return
         CurrName_ButtonClick(Nothing, Nothing)
     End Sub
 
@@ -364,7 +364,7 @@ Partial Public Class FrmQaidMaly
     End Sub
     Private Sub GarmetraAmalName_Click(sender As Object, e As EventArgs) Handles GarmetraAmalName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Return
-        If GarmetraAmalName.Properties.TextEditStyle = 0 Then Return
+        If GarmetraAmalName.Properties.TextEditStyle = TextEditStyles.Standard Then Return
         GarmetraAmalName_ButtonClick(Nothing, Nothing)
     End Sub
 
