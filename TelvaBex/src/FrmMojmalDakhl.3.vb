@@ -271,7 +271,7 @@ Partial Public Class FrmMojmalDakhl
             ' With a non-zero TextEditStyle, Backspace or Delete clears the whole value rather
             ' than one character. Clearing the group also clears the classification. Clearing the
             ' classification leaves the group in place.
-            If ItemGroup.Properties.TextEditStyle <> 0 Then
+            If ItemGroup.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 ItemGroup.Text = ""
                 ItemAltasnef.Text = ""
             End If
@@ -280,7 +280,7 @@ Partial Public Class FrmMojmalDakhl
     Private Sub ItemGroup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemGroup.Click
         ' Exits when this click belongs to a delete-button press already handled in ButtonClick.
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If ItemGroup.Properties.TextEditStyle <> 0 Then
+        If ItemGroup.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             ItemGroup_ButtonClick(Nothing, Nothing)
         End If
     End Sub
@@ -299,14 +299,14 @@ Partial Public Class FrmMojmalDakhl
             Exit Sub
         End If
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If ItemAltasnef.Properties.TextEditStyle <> 0 Then
+            If ItemAltasnef.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 ItemAltasnef.Text = ""
             End If
         End If
     End Sub
     Private Sub ItemAltasnef_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemAltasnef.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If ItemAltasnef.Properties.TextEditStyle <> 0 Then
+        If ItemAltasnef.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             ItemAltasnef_ButtonClick(Nothing, Nothing)
         End If
     End Sub
@@ -337,7 +337,7 @@ Partial Public Class FrmMojmalDakhl
             Exit Sub
         End If
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If StoreName.Properties.TextEditStyle <> 0 Then
+            If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 StoreID.Text = ""
                 StoreName.Text = ""
             End If
@@ -345,7 +345,7 @@ Partial Public Class FrmMojmalDakhl
     End Sub
     Private Sub StoreName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StoreName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If StoreName.Properties.TextEditStyle <> 0 Then
+        If StoreName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             StoreName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
@@ -377,7 +377,7 @@ Partial Public Class FrmMojmalDakhl
             Exit Sub
         End If
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If TreeName.Properties.TextEditStyle <> 0 Then
+            If TreeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 TreeName.Text = ""
                 TreeID.Text = ""
             End If
@@ -385,7 +385,7 @@ Partial Public Class FrmMojmalDakhl
     End Sub
     Private Sub TreeName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If TreeName.Properties.TextEditStyle <> 0 Then
+        If TreeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeName_ButtonClick(Nothing, Nothing)
         End If
     End Sub
@@ -423,7 +423,7 @@ Partial Public Class FrmMojmalDakhl
                 Exit Sub
             End If
             If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-                If ItemAlraqmAltejary.Properties.TextEditStyle <> 0 Then
+                If ItemAlraqmAltejary.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                     ItemAlraqmAltejary.Text = ""
                 End If
             End If
@@ -433,7 +433,7 @@ Partial Public Class FrmMojmalDakhl
     Private Sub ItemAlraqmAltejary_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ItemStoreName.Click, ItemGlassType.Click, ItemGlassColor.Click, ItemAlmaqas.Click, ItemAlraqmAltejary.Click, ItemCarName.Click, ItemCarModel.Click
         Dim ItemAlraqmAltejary = TryCast(sender, ComboBoxEdit)
         If Not IsNothing(ItemAlraqmAltejary) Then
-            If ItemAlraqmAltejary.Properties.TextEditStyle <> 0 Then
+            If ItemAlraqmAltejary.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 ItemAlraqmAltejary_ButtonClick(sender, Nothing)
             End If
         End If
@@ -466,7 +466,7 @@ Partial Public Class FrmMojmalDakhl
             Exit Sub
         End If
         If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
-            If TreeCostName.Properties.TextEditStyle <> 0 Then
+            If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
                 TreeCostName.Text = ""
                 TreeCostID.Text = ""
             End If
@@ -474,7 +474,7 @@ Partial Public Class FrmMojmalDakhl
     End Sub
     Private Sub TreeCostName_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeCostName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If TreeCostName.Properties.TextEditStyle <> 0 Then
+        If TreeCostName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then
             TreeCostName_ButtonClick(Nothing, Nothing)
         End If
     End Sub

@@ -81,7 +81,7 @@ Partial Public Class FrmQaidMaly
             CurrName_ButtonClick(Nothing, Nothing)
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             If CurrName.ReadOnly = False Then
-                If CurrName.Properties.TextEditStyle <> 0 Then
+                If CurrName.Properties.TextEditStyle <> TextEditStyles.Standard Then
                     ' Clearing resets to the sheet's currency at its stored rate and locks it.
                     ' Without a sheet currency it falls back to the system currency at rate 1 and
                     ' stays editable.
@@ -349,7 +349,7 @@ Partial Public Class FrmQaidMaly
             GarmetraAmalHarakaType.Select()
         ElseIf e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete Then
             If GarmetraAmalName.ReadOnly = False Then
-                If GarmetraAmalName.Properties.TextEditStyle <> 0 Then
+                If GarmetraAmalName.Properties.TextEditStyle <> TextEditStyles.Standard Then
                     GarmetraAmalID.Text = ""
                     GarmetraAmalState.Text = ""
                     GarmetraAmalName.Text = ""

@@ -214,14 +214,14 @@ Public Class FrmSearchAlkhadamat
         If (e.KeyCode = Keys.Enter And EiadaTypeName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             EiadaTypeName_ButtonClick(Nothing, Nothing)
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso
-               EiadaTypeName.Properties.TextEditStyle <> 0 AndAlso ConfirmContextChange() Then
+               EiadaTypeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard AndAlso ConfirmContextChange() Then
             EiadaTypeName.Text = ""
             EiadaTypeNo.Text = ""
         End If
     End Sub
     Private Sub EiadaTypeName_Click(sender As Object, e As EventArgs) Handles EiadaTypeName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If EiadaTypeName.Properties.TextEditStyle <> 0 Then EiadaTypeName_ButtonClick(Nothing, Nothing)
+        If EiadaTypeName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then EiadaTypeName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub EiadaTypeNo_TextChanged(sender As Object, e As EventArgs) Handles EiadaTypeNo.TextChanged
         EiadaNo.Text = ""
@@ -265,14 +265,14 @@ Public Class FrmSearchAlkhadamat
         If (e.KeyCode = Keys.Enter And EiadaName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             EiadaName_ButtonClick(Nothing, Nothing)
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso
-               EiadaName.Properties.TextEditStyle <> 0 AndAlso ConfirmContextChange() Then
+               EiadaName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard AndAlso ConfirmContextChange() Then
             EiadaName.Text = ""
             EiadaNo.Text = ""
         End If
     End Sub
     Private Sub EiadaName_Click(sender As Object, e As EventArgs) Handles EiadaName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If EiadaName.Properties.TextEditStyle <> 0 Then EiadaName_ButtonClick(Nothing, Nothing)
+        If EiadaName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then EiadaName_ButtonClick(Nothing, Nothing)
     End Sub
     Private Sub EiadaNo_TextChanged(sender As Object, e As EventArgs) Handles EiadaNo.TextChanged
         ' After setup in GlobalCatalogMode, the clinic field is context only. Changing it neither
@@ -367,14 +367,14 @@ Public Class FrmSearchAlkhadamat
         If (e.KeyCode = Keys.Enter And DocName.Text.Trim = "") Or e.KeyCode = Keys.Up Or e.KeyCode = Keys.Down Then
             DocName_ButtonClick(Nothing, Nothing)
         ElseIf (e.KeyCode = Keys.Back Or e.KeyCode = Keys.Delete) AndAlso
-               DocName.Properties.TextEditStyle <> 0 AndAlso ConfirmContextChange() Then
+               DocName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard AndAlso ConfirmContextChange() Then
             DocName.Text = ""
             DocNo.Text = ""
         End If
     End Sub
     Private Sub DocName_Click(sender As Object, e As EventArgs) Handles DocName.Click
         If VelratoComboBoxEditDeleteSupport.ConsumeDeleteButtonClick(sender) Then Exit Sub
-        If DocName.Properties.TextEditStyle <> 0 Then DocName_ButtonClick(Nothing, Nothing)
+        If DocName.Properties.TextEditStyle <> DevExpress.XtraEditors.Controls.TextEditStyles.Standard Then DocName_ButtonClick(Nothing, Nothing)
     End Sub
 
     Private Sub GridView1_KeyDown(sender As Object, e As KeyEventArgs) Handles GridView1.KeyDown
