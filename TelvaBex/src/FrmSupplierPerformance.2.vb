@@ -273,7 +273,7 @@ Partial Public Class FrmSupplierPerformance
                 "لا أوامر ولا مشتريات معتمدة في هذه الفترة.",
                 "الموردون: " & dt.Rows.Count.ToString(System.Globalization.CultureInfo.InvariantCulture) &
                     "    |    موردون تأخروا مرة على الأقل: " & lowOnTime.ToString(System.Globalization.CultureInfo.InvariantCulture) &
-                    If(insufficient > 0, "    |    بيانات غير كافية (أقل من " & CStr(3) & " أوامر مستحقة): " & insufficient.ToString(System.Globalization.CultureInfo.InvariantCulture), "") &
+                    If(insufficient > 0, "    |    بيانات غير كافية (أقل من " & CStr(SilaSupplierPerformanceService.MinimumDueOrders) & " أوامر مستحقة): " & insufficient.ToString(System.Globalization.CultureInfo.InvariantCulture), "") &
                     "    |    التقييم: الموعد 50، المرتجعات 30، فروق الأسعار 20    |    " &
                     sw.ElapsedMilliseconds.ToString(System.Globalization.CultureInfo.InvariantCulture) & " م.ث")
 
