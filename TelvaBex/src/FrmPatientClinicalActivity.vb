@@ -174,7 +174,7 @@ Public Class FrmPatientClinicalActivity
                 ' A multi-line detail shows its first line plus " …". A single line longer than
                 ' 120 characters is cut to 120 plus "…". Shorter single lines are left as they
                 ' are.
-                Dim cut = full.IndexOfAny(New Char() {Convert.ToChar(13), Convert.ToChar(10)})
+                Dim cut = full.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf})
                 If cut >= 0 Then
                     e.DisplayText = full.Substring(0, cut) & " …"
                 ElseIf full.Length > 120 Then
