@@ -51,12 +51,12 @@ Partial Public Class FrmPurchaseAnalysis
                 Invoices += SilaOrderWorkflowSql.ToInt(Row("InvoiceCount"))
             Next
             StatusLabel.Text =
-                CStr(If(Data.Rows.Count = 0, "لا مشتريات معتمدة في هذا النطاق.",
+                If(Data.Rows.Count = 0, "لا مشتريات معتمدة في هذا النطاق.",
                     VelratoPurchaseAnalysisService.DimensionCaption(Flt.Dimension) & ": " & Data.Rows.Count.ToString(System.Globalization.CultureInfo.InvariantCulture) &
                     "    |    صافي المشتريات: " & NetTotal.ToString("#,##0.000", System.Globalization.CultureInfo.InvariantCulture) &
                     "    |    المرتجعات: " & RetTotal.ToString("#,##0.000", System.Globalization.CultureInfo.InvariantCulture) &
                     "    |    الفواتير: " & Invoices.ToString(System.Globalization.CultureInfo.InvariantCulture) &
-                    "    |    " & Clock.ElapsedMilliseconds.ToString(System.Globalization.CultureInfo.InvariantCulture) & " م.ث"))
+                    "    |    " & Clock.ElapsedMilliseconds.ToString(System.Globalization.CultureInfo.InvariantCulture) & " م.ث")
             WriteHistory("عرض تقرير", "عرض [ " & Me.Text & " ] حسب [ " & colDimName.Caption & " ] عند الساعة: " & Now & " ")
         Catch Ex As Exception
             ' If the form closed during the run, no status or dialog is shown.
