@@ -258,7 +258,7 @@ Partial Public Class FrmTreeHaraka
                     prefetchedRow("__ParentDocumentID") = Convert.ChangeType(scannedRow("__ParentDocumentID"), result.Columns("__ParentDocumentID").DataType, Globalization.CultureInfo.InvariantCulture)
                     prefetchedRow("__ParentDocumentType") = Convert.ChangeType(scannedRow("__ParentDocumentType"), result.Columns("__ParentDocumentType").DataType, Globalization.CultureInfo.InvariantCulture)
                     ' Placeholder rows get empty text and zero amounts so that no column is left
-                    ' null. __SilaPlaceholder marks them as not yet loaded.
+                    ' null. __VelratoPlaceholder marks them as not yet loaded.
                     prefetchedRow("ItemName") = ""
                     prefetchedRow("UnitName") = ""
                     prefetchedRow("CarIDNo") = ""
@@ -269,7 +269,7 @@ Partial Public Class FrmTreeHaraka
                     prefetchedRow("FatoraKmia") = 0D
                     prefetchedRow("Sar") = 0D
                     prefetchedRow("Sum") = 0D
-                    prefetchedRow("__SilaPlaceholder") = True
+                    prefetchedRow("__VelratoPlaceholder") = True
                     result.Rows.Add(prefetchedRow)
                 Next
             End If
