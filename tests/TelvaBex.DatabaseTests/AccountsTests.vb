@@ -965,6 +965,21 @@ Public Class AccountsTests
                 Finally
                     Boxes(AddressOf statement.Close)
                 End Try
+                ' The cash box's statement lists the cash purchase invoice, its lines made ready to show under it.
+                ClosingBoxes(AddressOf Ribbon(main, "BarTreeHaraka").PerformClick)
+                statement = Application.OpenForms.OfType(Of FrmTreeHaraka)().Single()
+                Try
+                    Boxes(Sub() Press(statement.Controls.Find("TreeName", True).Single(), Keys.Enter), "1111")
+                    Dim lines = Shown(statement, "BtnSearch", "GridView1"), invoice = Rows(lines, "FormType_Number", "2").Single()
+                    CType(statement.Controls.Find("ChShowFatoraDetails", True).Single(), DevExpress.XtraEditors.ToggleSwitch).IsOn = True
+                    Dim giveUp = Now.AddSeconds(30)
+                    Do While Not lines.GetMasterRowExpanded(invoice) AndAlso Now < giveUp
+                        Application.DoEvents() : Threading.Thread.Sleep(20)
+                    Loop
+                    Assert.True(lines.GetMasterRowExpanded(invoice))
+                Finally
+                    Boxes(AddressOf statement.Close)
+                End Try
             End Using
         End Sub)
     End Sub
