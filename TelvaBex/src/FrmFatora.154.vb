@@ -1,7 +1,7 @@
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Partial Friend NotInheritable Class azy
+    Partial Friend NotInheritable Class JournalPostingRun
 
         ''' <summary>
         ''' Posts the journal for document vlh of type vli under QaidID vlp. It drops the old legs,
@@ -10,7 +10,7 @@ Partial Public Class FrmFatora
         ''' below, including each early Exit Sub after a failed leg. Those blocks restore the thread
         ''' cultures and, on an uncommitted vlq run, suspend the posting.
         ''' </summary>
-        Friend Sub vnw()
+        Friend Sub PostJournal()
             ' These cultures are captured before anything else so the innermost Finally can put
             ' them back. The thread keeps running other work after this method, whatever way it
             ' leaves.
@@ -103,7 +103,7 @@ Partial Public Class FrmFatora
                         End If
 
                         ' When vmg is 1 and vmh is nonzero, vmh replaces the credit account vmi.
-                        ' vmj records that the override happened, so vny is invoked from the
+                        ' vmj records that the override happened, so RefreshBalanceLineAfterOverride is invoked from the
                         ' Finally.
                         If vmg = 1 And vmh <> 0 Then
                             vmi = vmh
@@ -535,7 +535,7 @@ Partial Public Class FrmFatora
                         ElseIf vmp = 1 Then
                             ' The debit account is the store's StoreTreeID for store vmr. If vmg
                             ' is 1 and vmh is nonzero, vmh is used instead. Unlike the vmp = 0
-                            ' path, this override sets no flag, so it does not cause vny to be
+                            ' path, this override sets no flag, so it does not cause RefreshBalanceLineAfterOverride to be
                             ' invoked.
                             Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
                             Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
@@ -1064,12 +1064,12 @@ Partial Public Class FrmFatora
                     End If
                 End If
 
-                ' Runs vnx on the form's thread through vns.Invoke, using vnt when it is set. Any
+                ' Runs RefreshBalanceLine on the form's thread through vns.Invoke, using vnt when it is set. Any
                 ' exception from Invoke, including a disposed form, is swallowed, so it never
                 ' reaches the Catch and never reports a posted journal as failed.
                 If vlg.TreeID <> 0 Then
                     Try
-                        vns.Invoke(If(vnt, New z(AddressOf vnx)))
+                        vns.Invoke(If(vnt, New z(AddressOf RefreshBalanceLine)))
                     Catch
                     End Try
                 End If
@@ -1162,7 +1162,7 @@ Partial Public Class FrmFatora
                     ' The flags are set only where the vmh override replaced an account. Any
                     ' exception from the UI call is swallowed.
                     If vmj OrElse vmy OrElse vna OrElse vne Then
-                        vns.Invoke(If(vnu, New z(AddressOf vny)))
+                        vns.Invoke(If(vnu, New z(AddressOf RefreshBalanceLineAfterOverride)))
                     End If
                 Catch
 

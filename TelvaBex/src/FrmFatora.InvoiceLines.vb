@@ -107,10 +107,10 @@ Partial Public Class FrmFatora
         End Function
     End Class
 
-    Partial Friend NotInheritable Class azy
+    Partial Friend NotInheritable Class JournalPostingRun
         ' After a posting that touched an account, the form's balance line is read again, but only
         ' while the form still shows this journal's invoice.
-        Friend Sub vnx()
+        Friend Sub RefreshBalanceLine()
             If vns.IsFatoraJournalContextCurrent(vlg) Then vns.TreeMelsavel.Text = vns.InvoiceBranchBalanceText()
         End Sub
     End Class

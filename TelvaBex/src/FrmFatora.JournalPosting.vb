@@ -1,8 +1,8 @@
 Partial Public Class FrmFatora
 
     ''' <summary>
-    ''' Builds the journal posting run (azy) from the values SaveTblQaid_FireAndForget took on the UI
-    ''' thread. Each field gets the value its use in azy.vnw names: vlh/vli/vlp the document and its
+    ''' Builds the journal posting run (JournalPostingRun) from the values SaveTblQaid_FireAndForget took on the UI
+    ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: vlh/vli/vlp the document and its
     ''' QaidID, vlu/vly and vls/vlt the cash and card debits, vmf the net, vmk/vml the total and
     ''' discount, vmi/vmm the sheet's sales and allowed-discount accounts, vmo/vms/vmq/vmr the cost,
     ''' its account, the stop-cost flag and the store, vmt/vmu/vmv/vmw the commission account, its
@@ -23,7 +23,7 @@ Partial Public Class FrmFatora
                                                  salesTree As String, allowedDiscountTree As String, costSaleTree As String, stopCostSale As Integer,
                                                  storeId As Object, mandobExpenseTree As String, currNet As Object, title As String, fatoraType As Integer,
                                                  treeJardType As Object, mandobPayRule As Object, totalCost As Object, baseNet As Object,
-                                                 oldTrees As DataTable) As azy
+                                                 oldTrees As DataTable) As JournalPostingRun
         Dim invoice = CLng(OBJ.ToDec(fatoraId, Nothing))
         Dim sheet = CLng(OBJ.ToDec(documentType, Nothing))
         Dim qaid = CLng(OBJ.ToDec(qaidId, Nothing))
@@ -36,7 +36,7 @@ Partial Public Class FrmFatora
         Dim connection = OBJ.SQLconn.ConnectionString
         Dim writer As New SilaDataAccess
         writer.SQLconn.ConnectionString = connection
-        Dim job As New azy With {
+        Dim job As New JournalPostingRun With {
             .vlg = CaptureFatoraJournalContext(), .vlh = invoice, .vli = sheet, .vlj = FormType_Number, .vlp = qaid,
             .vlk = Threading.Thread.CurrentThread.CurrentCulture, .vll = Threading.Thread.CurrentThread.CurrentUICulture,
             .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .vlr = writer,
@@ -74,14 +74,14 @@ Partial Public Class FrmFatora
     ''' Queues the run behind the form's earlier journal writes; with nothing queued yet it starts at
     ''' once. The task's message is the run's refusal text, or the saved entry's check.
     ''' </summary>
-    Private Sub RunQaidPostingJobNowOrQueue(job As azy)
+    Private Sub RunQaidPostingJobNowOrQueue(job As JournalPostingRun)
         SyncLock PendingSaveQaidLock
             If JournalSaveTail Is Nothing Then JournalSaveTail = Task.CompletedTask
         End SyncLock
         Dim context = job.vlg
         Dim waitState = CDec(OBJ.ToDec(job.vma, Nothing))
         QueueInvoiceJournalWrite(
-            AddressOf job.vnw,
+            AddressOf job.PostJournal,
             Function()
                 If Not String.IsNullOrWhiteSpace(job.vno) Then Return job.vno
                 If job.vlo IsNot Nothing AndAlso job.vlo.SuppressJournal Then Return ""

@@ -1,10 +1,10 @@
 Partial Public Class FrmFatora
 
-    Partial Friend NotInheritable Class azy
+    Partial Friend NotInheritable Class JournalPostingRun
         ' An override account (vmh) took a leg of the journal, so the balance line is read again,
-        ' as vnx does, while the form still shows this journal's invoice; it also covers an invoice
-        ' whose own account is 0, for which vnx does not run.
-        Friend Sub vny()
+        ' as RefreshBalanceLine does, while the form still shows this journal's invoice; it also covers an invoice
+        ' whose own account is 0, for which RefreshBalanceLine does not run.
+        Friend Sub RefreshBalanceLineAfterOverride()
             If vns.IsFatoraJournalContextCurrent(vlg) Then vns.TreeMelsavel.Text = vns.InvoiceBranchBalanceText()
         End Sub
 

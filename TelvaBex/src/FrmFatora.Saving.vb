@@ -12,8 +12,8 @@ Partial Public Class FrmFatora
     Private Const VK_RETURN As Integer = &HD
     Private Const VK_ESCAPE As Integer = &H1B
 
-    ' State of one journal posting run by azy.vnw.
-    Partial Friend NotInheritable Class azy
+    ' State of one journal posting run by JournalPostingRun.PostJournal.
+    Partial Friend NotInheritable Class JournalPostingRun
         Public vlg As FatoraJournalContext
         Public vlh, vli, vlj, vlp As Object
         Public vlk, vll As Globalization.CultureInfo
