@@ -4,8 +4,8 @@ Partial Public Class FrmFatora
     Partial Friend NotInheritable Class JournalPostingRun
 
         ''' <summary>
-        ''' Posts the journal for document vlh of type vli under QaidID vlp. It drops the old legs,
-        ''' writes debit and credit legs for the branch chosen by vlj, then either commits the batch
+        ''' Posts the journal for document DocumentId of type DocumentType under QaidID QaidId. It drops the old legs,
+        ''' writes debit and credit legs for the branch chosen by FormType, then either commits the batch
         ''' (vlq) or recomputes the touched account balances. Every exit runs the Finally blocks
         ''' below, including each early Exit Sub after a failed leg. Those blocks restore the thread
         ''' cultures and, on an uncommitted vlq run, suspend the posting.
@@ -35,9 +35,9 @@ Partial Public Class FrmFatora
                 ' balance and UI steps after this block still run.
                 If vlo Is Nothing OrElse Not vlo.SuppressJournal Then
                     ' Matches on document id and type, or on the QaidID alone. This removes legs
-                    ' left under this document as well as any still under vlp, so a repost does
+                    ' left under this document as well as any still under QaidId, so a repost does
                     ' not add to an old set.
-                    MySQL = "DELETE FROM TblQaid WHERE (DocumentID=" & vlr.ToDec(vlh, Nothing) & "  AND DocumentType=" & vlr.ToDec(vli, Nothing) & ") OR QaidID=" & vlr.ToDec(vlp, Nothing)
+                    MySQL = "DELETE FROM TblQaid WHERE (DocumentID=" & vlr.ToDec(DocumentId, Nothing) & "  AND DocumentType=" & vlr.ToDec(DocumentType, Nothing) & ") OR QaidID=" & vlr.ToDec(QaidId, Nothing)
                     ' When vlq is set, the DELETE is not run here. RES stays empty, so the check
                     ' below passes.
                     If Not vlq Then
@@ -53,10 +53,10 @@ Partial Public Class FrmFatora
 
                     End If
 
-                    ' vlj picks the leg layout. The handled values are 1, 3, 2, 4, 6, 10, 14, 15
+                    ' FormType picks the leg layout. The handled values are 1, 3, 2, 4, 6, 10, 14, 15
                     ' and 16. Any other value writes no legs but still reaches the commit and
                     ' balance steps.
-                    If vlj = 1 Then
+                    If FormType = 1 Then
                         ' Both vls and vlt must be nonzero for the amount to be split into two
                         ' debits, on vlu for vly and on vls for vlt. Otherwise a single debit of
                         ' vmf goes to vlu.
@@ -65,7 +65,7 @@ Partial Public Class FrmFatora
                             ' example, Currma 100 at vlz 3.75 gives ma 375. The same product is
                             ' used in every leg below.
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                                     vlr.ToDec(vlx, Nothing)}, {"Currma", vly}, {"Currda", 0}, {"ma", vly * vlr.ToDec(vlz, Nothing)},
                                 {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -77,7 +77,7 @@ Partial Public Class FrmFatora
 
                             End If
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vls},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vls},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                                 vlr.ToDec(vlx, Nothing)}, {"Currma", vlt}, {"Currda", 0}, {"ma", vlt * vlr.ToDec(vlz, Nothing)}, {"da", 0},
                                 {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
                             End If
                         Else
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                                 vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
                                 {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -114,7 +114,7 @@ Partial Public Class FrmFatora
                         ' written.
                         If vmi <> 0 Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmi},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmi},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
                                 {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
                                 {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -129,9 +129,9 @@ Partial Public Class FrmFatora
                         ' ma.
                         If vml Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmm},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
                             {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
@@ -150,7 +150,7 @@ Partial Public Class FrmFatora
                         Dim DecimalTotal As Decimal = vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)
                         ' Store shares are looked up only when vmg is 0, vmp is 1 and vmq is 0.
                         If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
-                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
+                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
                             ' With several shares, the cost debit becomes the sum of the shares so
                             ' it equals the per-store credits written later. For example, shares
                             ' of 300 and 450 base give a debit of 750. With one share, the debit
@@ -169,7 +169,7 @@ Partial Public Class FrmFatora
                         ' unsplit vmo figures and no cost credit follows.
                         If vmg = 0 AndAlso vmp = 1 AndAlso vms Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vms},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
                             {"ma", DecimalSingle}, {"da", 0}, {"DocumentWait",
                              vlr.ToDec(vma, Nothing)},
@@ -187,7 +187,7 @@ Partial Public Class FrmFatora
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)},
                                 {"ma", 0}, {"da", vlr.ToDec(vmo, Nothing)}, {"DocumentWait",
                             vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
@@ -202,7 +202,7 @@ Partial Public Class FrmFatora
                                 ' passes its StoreID. The single-share path above passes 0.
                                 For Each col In DtSilaStocks
                                     RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                     {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0},
                                     {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
                                      vlr.ToDec(vma, Nothing)},
@@ -220,7 +220,7 @@ Partial Public Class FrmFatora
                         ' vmt is tested as a Boolean. Extra charges are read only when it is
                         ' nonzero.
                         If vmt Then
-                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(vlh, Nothing) & " AND DocumentType=" & vlr.ToDec(vli, Nothing) & ""
+                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(DocumentId, Nothing) & " AND DocumentType=" & vlr.ToDec(DocumentType, Nothing) & ""
                             Dim DtbNisba As DataTable = vlr.GetDataTable(SqlStr)
                             If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
                                 ' Rows are posted only when vmu is 0, or when vmu is 1 and vmv is
@@ -249,7 +249,7 @@ Partial Public Class FrmFatora
                                             ' The debit and credit of one charge row carry the
                                             ' same number, Row + 2. The first row is numbered 2.
                                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                         {"TreeID", vmt}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
                                         {"ma", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
                                          vlr.ToDec(vma, Nothing)},
@@ -263,7 +263,7 @@ Partial Public Class FrmFatora
                                             ' This credit mirrors the debit above with the same
                                             ' NisbaAmount, so each charge row nets to zero.
                                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                         {"TreeID", NisbaTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                                         {"Currma", 0}, {"Currda", NisbaAmount}, {"ma", 0}, {"da", NisbaAmount * vlr.ToDec(vlz, Nothing)},
                                         {"DocumentWait", vlr.ToDec(vma, Nothing)},
@@ -280,18 +280,18 @@ Partial Public Class FrmFatora
                                 End If
                             End If
                         End If
-                    ElseIf vlj = 3 Then
-                        ' Same override rule as in the vlj = 1 branch, here replacing vmx and
+                    ElseIf FormType = 3 Then
+                        ' Same override rule as in the FormType = 1 branch, here replacing vmx and
                         ' setting vmy.
                         If vmg = 1 And vmh <> 0 Then
                             vmx = vmh
                             vmy = True
                         End If
 
-                        ' Mirror of the vlj = 1 layout. Here vmk is debited and the cost, discount
+                        ' Mirror of the FormType = 1 layout. Here vmk is debited and the cost, discount
                         ' and settlement accounts are credited.
                         RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmx},
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmx},
                         {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(vlz, Nothing)},
                         {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                         {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -306,15 +306,15 @@ Partial Public Class FrmFatora
                         Dim DecimalSingle As Decimal = vlr.ToDec(vmo, Nothing)
                         Dim DecimalTotal As Decimal = vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)
 
-                        ' Unlike the vlj = 1 branch, the share lookup here does not depend on vmq.
+                        ' Unlike the FormType = 1 branch, the share lookup here does not depend on vmq.
                         If vmg = 0 AndAlso vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
                             ' A single share debits the whole of vmo. Several shares each debit
                             ' their own amounts, and an empty list writes no cost debit.
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)}, {"Currda", 0},
                                 {"ma", vlr.ToDec(vmo, Nothing)}, {"da", 0}, {"DocumentWait",
                              vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
@@ -327,7 +327,7 @@ Partial Public Class FrmFatora
                             Else
                                 For Each col In DtSilaStocks
                                     RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                     {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
                                      vlr.ToDec(vma, Nothing)},
@@ -351,11 +351,11 @@ Partial Public Class FrmFatora
                             End If
                         End If
 
-                        ' The vms credit is written without testing vms, unlike the vlj = 1
+                        ' The vms credit is written without testing vms, unlike the FormType = 1
                         ' branch.
                         If vmg = 0 AndAlso vmp = 1 Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vms},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
                             {"ma", 0}, {"da", DecimalSingle}, {"DocumentWait",
                              vlr.ToDec(vma, Nothing)},
@@ -366,12 +366,12 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
                         End If
-                        ' The discount leg here is a credit, the reverse of the vlj = 1 branch.
+                        ' The discount leg here is a credit, the reverse of the FormType = 1 branch.
                         If vml Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmm},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * vlr.ToDec(
-                            vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                            vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
                             {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
@@ -381,11 +381,11 @@ Partial Public Class FrmFatora
 
                         End If
 
-                        ' Same split rule as in the vlj = 1 branch: both vls and vlt must be
+                        ' Same split rule as in the FormType = 1 branch: both vls and vlt must be
                         ' nonzero. These legs carry GarmetraAmalID but not GarmetraAmalHarakaType.
                         If vls <> 0 AndAlso vlt <> 0 Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                 {"TreeID", vlu}, {"Currma", 0}, {"Currda", vly},
                                 {"ma", 0}, {"da", vly * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                                 {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
@@ -399,7 +399,7 @@ Partial Public Class FrmFatora
 
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                 {"TreeID", vls}, {"Currma", 0}, {"Currda", vlt},
                                 {"ma", 0}, {"da", vlt * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                                 {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
@@ -413,7 +413,7 @@ Partial Public Class FrmFatora
 
                         Else
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                 {"TreeID", vlu}, {"Currma", 0}, {"Currda", vmf},
                                 {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                                 {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
@@ -426,10 +426,10 @@ Partial Public Class FrmFatora
                             End If
 
                         End If
-                        ' The charge pairs are mirrored against the vlj = 1 branch. NisbaTree is
+                        ' The charge pairs are mirrored against the FormType = 1 branch. NisbaTree is
                         ' debited and vmt is credited, with the same Row + 2 numbering.
                         If vmt Then
-                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(vlh, Nothing) & " AND DocumentType=" & vlr.ToDec(vli, Nothing) & ""
+                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(DocumentId, Nothing) & " AND DocumentType=" & vlr.ToDec(DocumentType, Nothing) & ""
                             Dim DtbNisba As DataTable = vlr.GetDataTable(SqlStr)
                             If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
                                 If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
@@ -449,7 +449,7 @@ Partial Public Class FrmFatora
                                         If NisbaAmount Then
 
                                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                         {"TreeID", NisbaTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
                         {"ma", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
                          vlr.ToDec(vma, Nothing)},
@@ -461,7 +461,7 @@ Partial Public Class FrmFatora
                                                 Exit Sub
                                             End If
                                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                         {"TreeID", vmt}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
                         {"ma", 0}, {"da", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
                          vlr.ToDec(vma, Nothing)},
@@ -479,7 +479,7 @@ Partial Public Class FrmFatora
                             End If
                         End If
 
-                    ElseIf vlj = 2 Then
+                    ElseIf FormType = 2 Then
                         ' Only vmp values 0 and 1 write legs in this branch. Any other value posts
                         ' nothing for this document.
                         If vmp = 0 Then
@@ -490,7 +490,7 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmz},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmz},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0},
                             {"ma", vmk * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
                             {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -504,11 +504,11 @@ Partial Public Class FrmFatora
                             ' vnc.
                             If vml Then
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnb},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
                                 {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
                                  vlr.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -521,7 +521,7 @@ Partial Public Class FrmFatora
                             ' This credit to vlu carries the GarmetraAmal fields, which the debit above
                             ' does not.
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                             vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
                             {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -544,7 +544,7 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _StoreTree},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(
                             vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -558,11 +558,11 @@ Partial Public Class FrmFatora
                             ' path, except that the discount goes to vnc.
                             If vml Then
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
                                 {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
                                  vlr.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -572,7 +572,7 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                             vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
                             {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -585,12 +585,12 @@ Partial Public Class FrmFatora
                             End If
 
                         End If
-                    ElseIf vlj = 4 Then
-                        ' Mirror of the vlj = 2 branch. vlu is debited for vmf, the discount is
+                    ElseIf FormType = 4 Then
+                        ' Mirror of the FormType = 2 branch. vlu is debited for vmf, the discount is
                         ' debited, and the other account is credited for vmk.
                         If vmp = 0 Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                             vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
                             {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -603,9 +603,9 @@ Partial Public Class FrmFatora
                             End If
                             If vml Then
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnb},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
-                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
                                 {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -623,7 +623,7 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnd},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnd},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
                             {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
                             {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -637,7 +637,7 @@ Partial Public Class FrmFatora
                             ' Same debits as the vmp = 0 path. The credit then goes to the store
                             ' account of vmr, looked up below.
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                             vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
                             {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -650,9 +650,9 @@ Partial Public Class FrmFatora
 
                             If vml Then
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
-                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
                                 {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -662,7 +662,7 @@ Partial Public Class FrmFatora
 
                             End If
 
-                            ' As in the vlj = 2 branch, a vmh override in this path sets no flag.
+                            ' As in the FormType = 2 branch, a vmh override in this path sets no flag.
                             Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
                             Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
                             If vmg = 1 And vmh <> 0 Then
@@ -670,7 +670,7 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _StoreTree},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * vlr.ToDec(
                             vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -681,19 +681,19 @@ Partial Public Class FrmFatora
                             End If
 
                         End If
-                    ElseIf vlj = 6 Then
+                    ElseIf FormType = 6 Then
                         ' Only vmp = 1 writes legs. Any other value, including 0, posts nothing
                         ' for this document.
                         If vmp <> 0 Then
                             If vmp = 1 Then
-                                ' Unlike the cost lookups in the vlj = 1 and vlj = 3 branches,
+                                ' Unlike the cost lookups in the FormType = 1 and FormType = 3 branches,
                                 ' this call passes True and uses vmk times vlz as the base amount.
                                 ' The shares are then debited in place of one account.
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(
                             vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -705,7 +705,7 @@ Partial Public Class FrmFatora
                                 Else
                                     For Each col In DtSilaStocks
                                         RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                     {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
                                      vlr.ToDec(vma, Nothing)},
@@ -722,11 +722,11 @@ Partial Public Class FrmFatora
                                 ' The discount is a credit to vnc, then vlu is credited for vmf.
                                 If vml Then
                                     RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
                                     {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
                                     {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
                                      vlr.ToDec(vma, Nothing)},
-                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                                     {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
@@ -737,7 +737,7 @@ Partial Public Class FrmFatora
                                 End If
 
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                                 vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
                                 {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -750,7 +750,7 @@ Partial Public Class FrmFatora
                                 End If
                             End If
                         End If
-                    ElseIf vlj = 10 Then
+                    ElseIf FormType = 10 Then
                         If vmp <> 0 Then
                             If vmp = 1 Then
                                 ' Store-to-store move of the base amount vmo, with the currency
@@ -761,7 +761,7 @@ Partial Public Class FrmFatora
                                 Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
 
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                             {"Currma", (vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing))}, {"Currda", 0},
                             {"ma", (vlr.ToDec(vmo, Nothing))}, {"da", 0}, {"DocumentWait",
@@ -781,7 +781,7 @@ Partial Public Class FrmFatora
                                 Dim _StoreToTree As Object = vlr.ToDec(vlr.GetValue(strStorTo, "StoreTreeID"), Nothing)
 
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreToTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                             {"Currma", 0}, {"Currda", (vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing))},
                             {"ma", 0}, {"da", (vlr.ToDec(vmo, Nothing))}, {"DocumentWait",
@@ -796,7 +796,7 @@ Partial Public Class FrmFatora
 
                             End If
                         End If
-                    ElseIf vlj = 14 Then
+                    ElseIf FormType = 14 Then
                         If vmp <> 0 Then
                             If vmp = 1 Then
                                 ' Store-to-store move of the currency amount vni. For example, vni
@@ -805,7 +805,7 @@ Partial Public Class FrmFatora
                                 Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vnh, Nothing)
                                 Dim _StoreFromTree As Object = vlr.ToDec(vlr.GetValue(strStorFrom, "StoreTreeID"), Nothing)
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreFromTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                             {"Currma", vlr.ToDec(vni, Nothing)}, {"Currda", 0},
                             {"ma", vlr.ToDec(vni, Nothing) * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
@@ -821,7 +821,7 @@ Partial Public Class FrmFatora
                                 Dim _StoreToTree As Object = vlr.ToDec(vlr.GetValue(strStorTo, "StoreTreeID"), Nothing)
 
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreToTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
                             {"Currma", 0}, {"Currda", vlr.ToDec(vni, Nothing)},
                             {"ma", 0}, {"da", vlr.ToDec(vni, Nothing) * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
@@ -835,12 +835,12 @@ Partial Public Class FrmFatora
                                 End If
                             End If
                         End If
-                    ElseIf vlj = 15 Then
+                    ElseIf FormType = 15 Then
                         ' vlu is debited for vmf and the discount account vmm for vml. The stock
                         ' shares of vmk are credited below.
                         If vmp = 1 Then
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                         {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                         vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
                         {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -854,11 +854,11 @@ Partial Public Class FrmFatora
 
                             If vml Then
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmm},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0},
                                 {"ma", vml * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
                                  vlr.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                                 {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -867,15 +867,15 @@ Partial Public Class FrmFatora
                                 End If
                             End If
 
-                            ' The credit side comes from the same share lookup as in the vlj = 6
+                            ' The credit side comes from the same share lookup as in the FormType = 6
                             ' branch. A single share takes all of vmk, and an empty list writes no
                             ' credit.
                             If vmp = 1 Then
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
                                 {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
                                 {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
                                 {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -889,7 +889,7 @@ Partial Public Class FrmFatora
                                 Else
                                     For Each col In DtSilaStocks
                                         RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                     {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0},
                                     {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
                                      vlr.ToDec(vma, Nothing)},
@@ -906,17 +906,17 @@ Partial Public Class FrmFatora
                             End If
                         End If
 
-                    ElseIf vlj = 16 Then
+                    ElseIf FormType = 16 Then
                         ' The store shares of vmk are debited. The discount credit goes to vnc and
-                        ' the vlu credit is vmf, as in the vlj = 6 branch but without the vmp <> 0
+                        ' the vlu credit is vmf, as in the FormType = 6 branch but without the vmp <> 0
                         ' wrapper.
                         If vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
                             If DtSilaStocks.Count = 1 Then
 
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(vlz, Nothing)},
                             {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
@@ -929,7 +929,7 @@ Partial Public Class FrmFatora
                             Else
                                 For Each col In DtSilaStocks
                                     RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
                                     {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
                                      vlr.ToDec(vma, Nothing)},
@@ -946,11 +946,11 @@ Partial Public Class FrmFatora
 
                             If vml Then
                                 RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
                             {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
                              vlr.ToDec(vma, Nothing)},
-                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
                             {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -962,7 +962,7 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
                             {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
                              vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0},
                             {"da", vmf * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
@@ -983,19 +983,19 @@ Partial Public Class FrmFatora
                 If vlq Then
                     ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
                     ' whether balances are recomputed on a non-vlq run.
-                    vlr.CommitInvoiceJournalBatch(vlh, vli, vlp, vma, vnj = 0, vnj = 0, vnk, vlm, vlj, vnl, vlo)
+                    vlr.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, vlm, FormType, vnl, vlo)
                     vnm = True
                     If vlo IsNot Nothing Then
                         ' The committed QaidID can differ from the one the legs were built with.
-                        ' vlp is replaced before anything else uses it.
-                        vlp = vlo.CommittedQaidID
+                        ' QaidId is replaced before anything else uses it.
+                        QaidId = vlo.CommittedQaidID
                         vns.PublishAtomicSalesPosting(vlo, vlg)
                     End If
                     ' This lock also guards JournalRequestByDocument in the Finally, so the
                     ' snapshot write and the version check there do not interleave. The key is
                     ' built from document id, type and connection string.
                     SyncLock vns.PendingSaveQaidLock
-                        vns.JournalCommittedSnapshots(vns.InvoiceJournalTaskKey(vlh, vli, vlg.ConnectionString)) = vlm
+                        vns.JournalCommittedSnapshots(vns.InvoiceJournalTaskKey(DocumentId, DocumentType, vlg.ConnectionString)) = vlm
                     End SyncLock
                 End If
 
@@ -1010,7 +1010,7 @@ Partial Public Class FrmFatora
                         Exit Sub
                     Else
                         ' Each account is collected once, both from vnn and from the legs now
-                        ' stored under vlp. That way, accounts that lost legs and accounts that
+                        ' stored under QaidId. That way, accounts that lost legs and accounts that
                         ' gained them are both recomputed.
                         Dim TreeIDsTbl As New List(Of Long)
                         For Rowe = 0 To vnn.Rows.Count - 1 Step 1
@@ -1030,7 +1030,7 @@ Partial Public Class FrmFatora
                         Using cnTrees As New Data.SqlClient.SqlConnection(vlg.ConnectionString)
                             cnTrees.Open()
                             Using cmTrees As New Data.SqlClient.SqlCommand("SELECT TreeID FROM TblQaid WHERE QaidID=@qaid", cnTrees)
-                                cmTrees.Parameters.Add("@qaid", Data.SqlDbType.BigInt).Value = CLng(vlr.ToDec(vlp, Nothing))
+                                cmTrees.Parameters.Add("@qaid", Data.SqlDbType.BigInt).Value = CLng(vlr.ToDec(QaidId, Nothing))
                                 Using dr = cmTrees.ExecuteReader()
                                     While dr.Read()
                                         ' A NULL TreeID is read as 0, so it sets X and is
@@ -1121,7 +1121,7 @@ Partial Public Class FrmFatora
                         Dim suspendOutcome As TelvaBex.VelratoInvoicePostingResult = Nothing
                         ' The key must be built exactly as at the commit step, from document id,
                         ' type and connection string, or the version lookup misses.
-                        Dim taskKey = vns.InvoiceJournalTaskKey(vlh, vli, vlg.ConnectionString)
+                        Dim taskKey = vns.InvoiceJournalTaskKey(DocumentId, DocumentType, vlg.ConnectionString)
                         ' The version check and the suspension call run under one hold of the
                         ' lock. If the stored version differs from vlg.RequestVersion, or none is
                         ' stored, nothing is suspended.
@@ -1131,10 +1131,10 @@ Partial Public Class FrmFatora
                                taskVersion = vlg.RequestVersion Then
                                 suspendOutcome = SilaInvoiceDocumentPostingService.SuspendFailedLegacyPosting(
                                     vlg.ConnectionString,
-                                    CLng(vlh),
-                                    CLng(vli),
-                                    CInt(vlj),
-                                    CLng(vlp),
+                                    CLng(DocumentId),
+                                    CLng(DocumentType),
+                                    CInt(FormType),
+                                    CLng(QaidId),
                                     vlm,
                                     CBool(vnk),
                                     CLng(vnq),

@@ -2,7 +2,7 @@ Partial Public Class FrmFatora
 
     ''' <summary>
     ''' Builds the journal posting run (JournalPostingRun) from the values SaveTblQaid_FireAndForget took on the UI
-    ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: vlh/vli/vlp the document and its
+    ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: DocumentId/DocumentType/QaidId the document and its
     ''' QaidID, vlu/vly and vls/vlt the cash and card debits, vmf the net, vmk/vml the total and
     ''' discount, vmi/vmm the sheet's sales and allowed-discount accounts, vmo/vms/vmq/vmr the cost,
     ''' its account, the stop-cost flag and the store, vmt/vmu/vmv/vmw the commission account, its
@@ -37,7 +37,7 @@ Partial Public Class FrmFatora
         Dim writer As New SilaDataAccess
         writer.SQLconn.ConnectionString = connection
         Dim job As New JournalPostingRun With {
-            .vlg = CaptureFatoraJournalContext(), .vlh = invoice, .vli = sheet, .vlj = FormType_Number, .vlp = qaid,
+            .vlg = CaptureFatoraJournalContext(), .DocumentId = invoice, .DocumentType = sheet, .FormType = FormType_Number, .QaidId = qaid,
             .vlk = Threading.Thread.CurrentThread.CurrentCulture, .vll = Threading.Thread.CurrentThread.CurrentUICulture,
             .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .vlr = writer,
             .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
@@ -85,7 +85,7 @@ Partial Public Class FrmFatora
             Function()
                 If Not String.IsNullOrWhiteSpace(job.vno) Then Return job.vno
                 If job.vlo IsNot Nothing AndAlso job.vlo.SuppressJournal Then Return ""
-                Return ValidateSavedQaidForPrint(CLng(OBJ.ToDec(job.vlp, Nothing)), context.FatoraID, context.DocumentType, waitState, context.ConnectionString)
+                Return ValidateSavedQaidForPrint(CLng(OBJ.ToDec(job.QaidId, Nothing)), context.FatoraID, context.DocumentType, waitState, context.ConnectionString)
             End Function,
             Sub()
                 If job.vnn IsNot Nothing Then job.vnn.Dispose()

@@ -15,7 +15,7 @@ Partial Public Class FrmFatora
     ' State of one journal posting run by JournalPostingRun.PostJournal.
     Partial Friend NotInheritable Class JournalPostingRun
         Public vlg As FatoraJournalContext
-        Public vlh, vli, vlj, vlp As Object
+        Public DocumentId, DocumentType, FormType, QaidId As Object
         Public vlk, vll As Globalization.CultureInfo
         Public vlm As String
         Public vln As Task(Of String)
