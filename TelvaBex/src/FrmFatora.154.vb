@@ -37,18 +37,18 @@ Partial Public Class FrmFatora
                     ' Matches on document id and type, or on the QaidID alone. This removes legs
                     ' left under this document as well as any still under QaidId, so a repost does
                     ' not add to an old set.
-                    MySQL = "DELETE FROM TblQaid WHERE (DocumentID=" & vlr.ToDec(DocumentId, Nothing) & "  AND DocumentType=" & vlr.ToDec(DocumentType, Nothing) & ") OR QaidID=" & vlr.ToDec(QaidId, Nothing)
+                    MySQL = "DELETE FROM TblQaid WHERE (DocumentID=" & Writer.ToDec(DocumentId, Nothing) & "  AND DocumentType=" & Writer.ToDec(DocumentType, Nothing) & ") OR QaidID=" & Writer.ToDec(QaidId, Nothing)
                     ' When vlq is set, the DELETE is not run here. RES stays empty, so the check
                     ' below passes.
                     If Not vlq Then
-                        RES = vlr.SqlCommand(MySQL, False)
+                        RES = Writer.SqlCommand(MySQL, False)
                     End If
                     ' Every write below follows the same rule: an empty RES means success, and any
                     ' other text is the failure. That text is shown and the method leaves at once.
                     ' In a vlq run, vnm is still False then, so the Finally treats the run as
                     ' uncommitted.
                     If RES <> "" Then
-                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                         Exit Sub
 
                     End If
@@ -64,40 +64,40 @@ Partial Public Class FrmFatora
                             ' Each base amount is the currency amount times the rate vlz. For
                             ' example, Currma 100 at vlz 3.75 gives ma 375. The same product is
                             ' used in every leg below.
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                    vlr.ToDec(vlx, Nothing)}, {"Currma", vly}, {"Currda", 0}, {"ma", vly * vlr.ToDec(vlz, Nothing)},
-                                {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                    Writer.ToDec(vlx, Nothing)}, {"Currma", vly}, {"Currda", 0}, {"ma", vly * Writer.ToDec(vlz, Nothing)},
+                                {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
 
                             End If
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vls},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                vlr.ToDec(vlx, Nothing)}, {"Currma", vlt}, {"Currda", 0}, {"ma", vlt * vlr.ToDec(vlz, Nothing)}, {"da", 0},
-                                {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vls},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                Writer.ToDec(vlx, Nothing)}, {"Currma", vlt}, {"Currda", 0}, {"ma", vlt * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                                {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
 
                             End If
                         Else
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
-                                {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                                {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -113,14 +113,14 @@ Partial Public Class FrmFatora
                         ' A zero vmi writes no credit leg, even though the debit legs above were
                         ' written.
                         If vmi <> 0 Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmi},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                                {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
-                                {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmi},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                                {"da", vmk * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
+                                {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -128,14 +128,14 @@ Partial Public Class FrmFatora
                         ' when vml is nonzero. The same amount then becomes Currma and, times vlz,
                         ' ma.
                         If vml Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                            {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                            {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
@@ -143,14 +143,14 @@ Partial Public Class FrmFatora
                         ' Stays Nothing unless the condition below holds. The credit block further
                         ' down tests that same condition before touching it.
                         Dim DtSilaStocks As List(Of VelratoStockAccountShare) = Nothing
-                        Dim DecimalSingle As Decimal = vlr.ToDec(vmo, Nothing)
+                        Dim DecimalSingle As Decimal = Writer.ToDec(vmo, Nothing)
                         ' The currency figure is derived from the base amount. For example, vmo
                         ' 750 at vlz 3.75 gives 200. A zero vlz throws here, and the run ends in
                         ' the Catch.
-                        Dim DecimalTotal As Decimal = vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)
+                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)
                         ' Store shares are looked up only when vmg is 0, vmp is 1 and vmq is 0.
                         If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
-                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
+                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(vlz, Nothing))
                             ' With several shares, the cost debit becomes the sum of the shares so
                             ' it equals the per-store credits written later. For example, shares
                             ' of 300 and 450 base give a debit of 750. With one share, the debit
@@ -168,15 +168,15 @@ Partial Public Class FrmFatora
                         ' test leaves out vmq. With vmq nonzero, the debit is written with the
                         ' unsplit vmo figures and no cost credit follows.
                         If vmg = 0 AndAlso vmp = 1 AndAlso vms Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
                             {"ma", DecimalSingle}, {"da", 0}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -186,31 +186,31 @@ Partial Public Class FrmFatora
                             ' writes no cost credit.
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)},
-                                {"ma", 0}, {"da", vlr.ToDec(vmo, Nothing)}, {"DocumentWait",
-                            vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)},
+                                {"ma", 0}, {"da", Writer.ToDec(vmo, Nothing)}, {"DocumentWait",
+                            Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
                             Else
                                 ' Each share credits its own account for its own amounts and
                                 ' passes its StoreID. The single-share path above passes 0.
                                 For Each col In DtSilaStocks
-                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0},
+                                    RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0},
                                     {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
-                                     vlr.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                     Writer.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                    {"Del", Writer.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, col.StoreID)
                                     If RES <> "" Then
-                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
                                     End If
                                 Next
@@ -220,15 +220,15 @@ Partial Public Class FrmFatora
                         ' vmt is tested as a Boolean. Extra charges are read only when it is
                         ' nonzero.
                         If vmt Then
-                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(DocumentId, Nothing) & " AND DocumentType=" & vlr.ToDec(DocumentType, Nothing) & ""
-                            Dim DtbNisba As DataTable = vlr.GetDataTable(SqlStr)
+                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & Writer.ToDec(DocumentId, Nothing) & " AND DocumentType=" & Writer.ToDec(DocumentType, Nothing) & ""
+                            Dim DtbNisba As DataTable = Writer.GetDataTable(SqlStr)
                             If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
                                 ' Rows are posted only when vmu is 0, or when vmu is 1 and vmv is
                                 ' 0. Otherwise the rows read are ignored.
                                 If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
                                     For Row = 0 To DtbNisba.Rows.Count - 1 Step 1
 
-                                        Dim NisbaTree As Object = vlr.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
+                                        Dim NisbaTree As Object = Writer.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
                                         Dim NisbaAmount As Double = 0.0
                                         Dim _Val = DtbNisba.Rows(Row)("NisbaQema")
                                         Dim _Name = ""
@@ -236,10 +236,10 @@ Partial Public Class FrmFatora
                                         ' on vmw 2000 gives 100. A value without "%" is taken as a
                                         ' fixed currency amount.
                                         If _Val.ToString.Contains("%") Then
-                                            NisbaAmount = vlr.ToDec(vmw, Nothing) * (vlr.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
+                                            NisbaAmount = Writer.ToDec(vmw, Nothing) * (Writer.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
                                             _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
                                         Else
-                                            NisbaAmount = vlr.ToDec(_Val, Nothing)
+                                            NisbaAmount = Writer.ToDec(_Val, Nothing)
                                             _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
                                         End If
                                         ' NisbaAmount is a Double tested as a Boolean, so a zero
@@ -248,30 +248,30 @@ Partial Public Class FrmFatora
 
                                             ' The debit and credit of one charge row carry the
                                             ' same number, Row + 2. The first row is numbered 2.
-                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                        {"TreeID", vmt}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
-                                        {"ma", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                                         vlr.ToDec(vma, Nothing)},
-                                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                                        {"ma", NisbaAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                                         Writer.ToDec(vma, Nothing)},
+                                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
                                             End If
                                             ' This credit mirrors the debit above with the same
                                             ' NisbaAmount, so each charge row nets to zero.
-                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                        {"TreeID", NisbaTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                                        {"Currma", 0}, {"Currda", NisbaAmount}, {"ma", 0}, {"da", NisbaAmount * vlr.ToDec(vlz, Nothing)},
-                                        {"DocumentWait", vlr.ToDec(vma, Nothing)},
-                                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                        {"TreeID", NisbaTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                        {"Currma", 0}, {"Currda", NisbaAmount}, {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(vlz, Nothing)},
+                                        {"DocumentWait", Writer.ToDec(vma, Nothing)},
+                                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
                                             End If
                                         End If
@@ -290,52 +290,52 @@ Partial Public Class FrmFatora
 
                         ' Mirror of the FormType = 1 layout. Here vmk is debited and the cost, discount
                         ' and settlement accounts are credited.
-                        RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmx},
-                        {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(vlz, Nothing)},
-                        {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmx},
+                        {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(vlz, Nothing)},
+                        {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                         If RES <> "" Then
-                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                             Exit Sub
                         End If
 
                         ' These stay at the whole vmo figures when there is one share. The cost
                         ' credit below then equals the single debit.
-                        Dim DecimalSingle As Decimal = vlr.ToDec(vmo, Nothing)
-                        Dim DecimalTotal As Decimal = vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)
+                        Dim DecimalSingle As Decimal = Writer.ToDec(vmo, Nothing)
+                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)
 
                         ' Unlike the FormType = 1 branch, the share lookup here does not depend on vmq.
                         If vmg = 0 AndAlso vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(vlz, Nothing))
                             ' A single share debits the whole of vmo. Several shares each debit
                             ' their own amounts, and an empty list writes no cost debit.
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)}, {"Currda", 0},
-                                {"ma", vlr.ToDec(vmo, Nothing)}, {"da", 0}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)}, {"Currda", 0},
+                                {"ma", Writer.ToDec(vmo, Nothing)}, {"da", 0}, {"DocumentWait",
+                             Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
                             Else
                                 For Each col In DtSilaStocks
-                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
-                                     vlr.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                     Writer.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                    {"Del", Writer.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, col.StoreID)
                                     If RES <> "" Then
-                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
                                     End If
                                 Next
@@ -354,28 +354,28 @@ Partial Public Class FrmFatora
                         ' The vms credit is written without testing vms, unlike the FormType = 1
                         ' branch.
                         If vmg = 0 AndAlso vmp = 1 Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
                             {"ma", 0}, {"da", DecimalSingle}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         End If
                         ' The discount leg here is a credit, the reverse of the FormType = 1 branch.
                         If vml Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * vlr.ToDec(
-                            vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                            {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * Writer.ToDec(
+                            vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                            {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
@@ -384,44 +384,44 @@ Partial Public Class FrmFatora
                         ' Same split rule as in the FormType = 1 branch: both vls and vlt must be
                         ' nonzero. These legs carry GarmetraAmalID but not GarmetraAmalHarakaType.
                         If vls <> 0 AndAlso vlt <> 0 Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                                 {"TreeID", vlu}, {"Currma", 0}, {"Currda", vly},
-                                {"ma", 0}, {"da", vly * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                                {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
-                                {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                {"ma", 0}, {"da", vly * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
+                                {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                                 {"TreeID", vls}, {"Currma", 0}, {"Currda", vlt},
-                                {"ma", 0}, {"da", vlt * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                                {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
-                                {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                {"ma", 0}, {"da", vlt * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
+                                {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
                         Else
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                                 {"TreeID", vlu}, {"Currma", 0}, {"Currda", vmf},
-                                {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                                {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
-                                {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
+                                {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
@@ -429,47 +429,47 @@ Partial Public Class FrmFatora
                         ' The charge pairs are mirrored against the FormType = 1 branch. NisbaTree is
                         ' debited and vmt is credited, with the same Row + 2 numbering.
                         If vmt Then
-                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(DocumentId, Nothing) & " AND DocumentType=" & vlr.ToDec(DocumentType, Nothing) & ""
-                            Dim DtbNisba As DataTable = vlr.GetDataTable(SqlStr)
+                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & Writer.ToDec(DocumentId, Nothing) & " AND DocumentType=" & Writer.ToDec(DocumentType, Nothing) & ""
+                            Dim DtbNisba As DataTable = Writer.GetDataTable(SqlStr)
                             If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
                                 If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
                                     For Row = 0 To DtbNisba.Rows.Count - 1 Step 1
 
-                                        Dim NisbaTree As Object = vlr.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
+                                        Dim NisbaTree As Object = Writer.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
                                         Dim NisbaAmount As Double = 0.0
                                         Dim _Val = DtbNisba.Rows(Row)("NisbaQema")
                                         Dim _Name = ""
                                         If _Val.ToString.Contains("%") Then
-                                            NisbaAmount = vlr.ToDec(vmw, Nothing) * (vlr.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
+                                            NisbaAmount = Writer.ToDec(vmw, Nothing) * (Writer.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
                                             _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
                                         Else
-                                            NisbaAmount = vlr.ToDec(_Val, Nothing)
+                                            NisbaAmount = Writer.ToDec(_Val, Nothing)
                                             _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
                                         End If
                                         If NisbaAmount Then
 
-                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                        {"TreeID", NisbaTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
-                        {"ma", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                         vlr.ToDec(vma, Nothing)},
-                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                        {"TreeID", NisbaTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                        {"ma", NisbaAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                         Writer.ToDec(vma, Nothing)},
+                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
                                             End If
-                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                        {"TreeID", vmt}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
-                        {"ma", 0}, {"da", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
-                         vlr.ToDec(vma, Nothing)},
-                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
+                        {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
+                         Writer.ToDec(vma, Nothing)},
+                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
                                             If RES <> "" Then
-                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
                                             End If
                                         End If
@@ -489,30 +489,30 @@ Partial Public Class FrmFatora
                                 vna = True
                             End If
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmz},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0},
-                            {"ma", vmk * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
-                            {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmz},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0},
+                            {"ma", vmk * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
+                            {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                             ' The discount account here is vnb, while the vmp = 1 path below uses
                             ' vnc.
                             If vml Then
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
-                                 vlr.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                {"ma", 0}, {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
+                                 Writer.ToDec(vma, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
 
@@ -520,15 +520,15 @@ Partial Public Class FrmFatora
                             End If
                             ' This credit to vlu carries the GarmetraAmal fields, which the debit above
                             ' does not.
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
-                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)},
+                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
@@ -537,49 +537,49 @@ Partial Public Class FrmFatora
                             ' is 1 and vmh is nonzero, vmh is used instead. Unlike the vmp = 0
                             ' path, this override sets no flag, so it does not cause RefreshBalanceLineAfterOverride to be
                             ' invoked.
-                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
-                            Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
+                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
+                            Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
                             If vmg = 1 And vmh <> 0 Then
                                 _StoreTree = vmh
                             End If
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
                             ' The credit accounts in this path are the same as in the vmp = 0
                             ' path, except that the discount goes to vnc.
                             If vml Then
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
-                                 vlr.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                {"ma", 0}, {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
+                                 Writer.ToDec(vma, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
                             End If
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
-                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)},
+                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
 
                             End If
@@ -589,27 +589,27 @@ Partial Public Class FrmFatora
                         ' Mirror of the FormType = 2 branch. vlu is debited for vmf, the discount is
                         ' debited, and the other account is credited for vmk.
                         If vmp = 0 Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
-                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
 
                             End If
                             If vml Then
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
-                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
 
@@ -622,61 +622,61 @@ Partial Public Class FrmFatora
                                 vne = True
                             End If
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnd},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                            {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
-                            {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnd},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                            {"da", vmk * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
+                            {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         ElseIf vmp = 1 Then
 
                             ' Same debits as the vmp = 0 path. The credit then goes to the store
                             ' account of vmr, looked up below.
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
-                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
                             If vml Then
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
-                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
 
                             End If
 
                             ' As in the FormType = 2 branch, a vmh override in this path sets no flag.
-                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
-                            Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
+                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
+                            Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
                             If vmg = 1 And vmh <> 0 Then
                                 _StoreTree = vmh
                             End If
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * vlr.ToDec(
-                            vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * Writer.ToDec(
+                            vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
 
@@ -689,31 +689,31 @@ Partial Public Class FrmFatora
                                 ' Unlike the cost lookups in the FormType = 1 and FormType = 3 branches,
                                 ' this call passes True and uses vmk times vlz as the base amount.
                                 ' The shares are then debited in place of one account.
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
-                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                    RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
-                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
                                     End If
                                 Else
                                     For Each col In DtSilaStocks
-                                        RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                        RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
-                                     vlr.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                     Writer.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                    {"Del", Writer.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                         If RES <> "" Then
-                                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                             Exit Sub
                                         End If
                                     Next
@@ -721,30 +721,30 @@ Partial Public Class FrmFatora
 
                                 ' The discount is a credit to vnc, then vlu is credited for vmf.
                                 If vml Then
-                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                    {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                    {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
-                                     vlr.ToDec(vma, Nothing)},
-                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                    {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                    RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
+                                    {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                    {"ma", 0}, {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
+                                     Writer.ToDec(vma, Nothing)},
+                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                    {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
-                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
                                     End If
 
                                 End If
 
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
-                                {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)},
+                                {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
 
                                 End If
@@ -757,40 +757,40 @@ Partial Public Class FrmFatora
                                 ' figure derived as vmo / vlz. The store account of vnf is debited
                                 ' and the store account of vng is credited for the same figures,
                                 ' so the pair nets to zero.
-                                Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vnf, Nothing)
-                                Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
+                                Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnf, Nothing)
+                                Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
 
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                            {"Currma", (vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing))}, {"Currda", 0},
-                            {"ma", (vlr.ToDec(vmo, Nothing))}, {"da", 0}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                            {"TreeID", _StoreTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                            {"Currma", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing))}, {"Currda", 0},
+                            {"ma", (Writer.ToDec(vmo, Nothing))}, {"da", 0}, {"DocumentWait",
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
 
 
                                 ' The receiving store's account is looked up separately. When vnf
                                 ' and vng name the same store, both legs hit one account.
-                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vng, Nothing)
-                                Dim _StoreToTree As Object = vlr.ToDec(vlr.GetValue(strStorTo, "StoreTreeID"), Nothing)
+                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vng, Nothing)
+                                Dim _StoreToTree As Object = Writer.ToDec(Writer.GetValue(strStorTo, "StoreTreeID"), Nothing)
 
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreToTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                            {"Currma", 0}, {"Currda", (vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing))},
-                            {"ma", 0}, {"da", (vlr.ToDec(vmo, Nothing))}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                            {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                            {"Currma", 0}, {"Currda", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing))},
+                            {"ma", 0}, {"da", (Writer.ToDec(vmo, Nothing))}, {"DocumentWait",
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
 
@@ -802,35 +802,35 @@ Partial Public Class FrmFatora
                                 ' Store-to-store move of the currency amount vni. For example, vni
                                 ' 200 at vlz 3.75 gives 750 on each leg. The store account of vnh
                                 ' is debited and the store account of vmr is credited.
-                                Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vnh, Nothing)
-                                Dim _StoreFromTree As Object = vlr.ToDec(vlr.GetValue(strStorFrom, "StoreTreeID"), Nothing)
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreFromTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                            {"Currma", vlr.ToDec(vni, Nothing)}, {"Currda", 0},
-                            {"ma", vlr.ToDec(vni, Nothing) * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnh, Nothing)
+                                Dim _StoreFromTree As Object = Writer.ToDec(Writer.GetValue(strStorFrom, "StoreTreeID"), Nothing)
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                            {"TreeID", _StoreFromTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                            {"Currma", Writer.ToDec(vni, Nothing)}, {"Currda", 0},
+                            {"ma", Writer.ToDec(vni, Nothing) * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
-                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
-                                Dim _StoreToTree As Object = vlr.ToDec(vlr.GetValue(strStorTo, "StoreTreeID"), Nothing)
+                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
+                                Dim _StoreToTree As Object = Writer.ToDec(Writer.GetValue(strStorTo, "StoreTreeID"), Nothing)
 
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreToTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
-                            {"Currma", 0}, {"Currda", vlr.ToDec(vni, Nothing)},
-                            {"ma", 0}, {"da", vlr.ToDec(vni, Nothing) * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                            {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                            {"Currma", 0}, {"Currda", Writer.ToDec(vni, Nothing)},
+                            {"ma", 0}, {"da", Writer.ToDec(vni, Nothing) * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
                             End If
@@ -839,30 +839,30 @@ Partial Public Class FrmFatora
                         ' vlu is debited for vmf and the discount account vmm for vml. The stock
                         ' shares of vmk are credited below.
                         If vmp = 1 Then
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                        {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                        vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
-                        {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                        {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                        Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                        {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
 
                             End If
 
                             If vml Then
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0},
-                                {"ma", vml * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                                 vlr.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0},
+                                {"ma", vml * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                                 Writer.ToDec(vma, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
                             End If
@@ -871,33 +871,33 @@ Partial Public Class FrmFatora
                             ' branch. A single share takes all of vmk, and an empty list writes no
                             ' credit.
                             If vmp = 1 Then
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
-                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                                {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
-                                {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                    RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                                {"da", vmk * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
+                                {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
 
                                     If RES <> "" Then
-                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
 
                                     End If
                                 Else
                                     For Each col In DtSilaStocks
-                                        RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0},
+                                        RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0},
                                     {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
-                                     vlr.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                     Writer.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                    {"Del", Writer.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                         If RES <> "" Then
-                                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                            FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                             Exit Sub
 
                                         End If
@@ -911,33 +911,33 @@ Partial Public Class FrmFatora
                         ' the vlu credit is vmf, as in the FormType = 6 branch but without the vmp <> 0
                         ' wrapper.
                         If vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, DocumentId, DocumentType, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
                             If DtSilaStocks.Count = 1 Then
 
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(vlz, Nothing)},
-                            {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(vlz, Nothing)},
+                            {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
 
                                 End If
                             Else
                                 For Each col In DtSilaStocks
-                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
-                                     vlr.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
-                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                     Writer.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
+                                    {"Del", Writer.ToDec(vmd, Nothing)}
                                 }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
-                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
 
                                     End If
@@ -945,31 +945,31 @@ Partial Public Class FrmFatora
                             End If
 
                             If vml Then
-                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
-                            {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
-                             vlr.ToDec(vma, Nothing)},
-                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
+                            {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
+                             Writer.ToDec(vma, Nothing)},
+                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
-                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
 
                                 End If
 
                             End If
 
-                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", vlr.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
-                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                             vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0},
-                            {"da", vmf * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
-                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                             Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0},
+                            {"da", vmf * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
-                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         End If
@@ -983,19 +983,19 @@ Partial Public Class FrmFatora
                 If vlq Then
                     ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
                     ' whether balances are recomputed on a non-vlq run.
-                    vlr.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, vlm, FormType, vnl, vlo)
+                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, vlm, FormType, vnl, vlo)
                     vnm = True
                     If vlo IsNot Nothing Then
                         ' The committed QaidID can differ from the one the legs were built with.
                         ' QaidId is replaced before anything else uses it.
                         QaidId = vlo.CommittedQaidID
-                        vns.PublishAtomicSalesPosting(vlo, vlg)
+                        FatoraForm.PublishAtomicSalesPosting(vlo, JournalContext)
                     End If
                     ' This lock also guards JournalRequestByDocument in the Finally, so the
                     ' snapshot write and the version check there do not interleave. The key is
                     ' built from document id, type and connection string.
-                    SyncLock vns.PendingSaveQaidLock
-                        vns.JournalCommittedSnapshots(vns.InvoiceJournalTaskKey(DocumentId, DocumentType, vlg.ConnectionString)) = vlm
+                    SyncLock FatoraForm.PendingSaveQaidLock
+                        FatoraForm.JournalCommittedSnapshots(FatoraForm.InvoiceJournalTaskKey(DocumentId, DocumentType, JournalContext.ConnectionString)) = vlm
                     End SyncLock
                 End If
 
@@ -1019,7 +1019,7 @@ Partial Public Class FrmFatora
                             If vnn.Rows(Rowe).Item("TreeID") = 0 Then
                                 X = 1
                             End If
-                            Dim TreeID As Long = CLng(vlr.ToDec(vnn.Rows(Rowe).Item("TreeID"), Nothing))
+                            Dim TreeID As Long = CLng(Writer.ToDec(vnn.Rows(Rowe).Item("TreeID"), Nothing))
                             If Not TreeIDsTbl.Contains(TreeID) Then
                                 TreeIDsTbl.Add(TreeID)
                             End If
@@ -1027,10 +1027,10 @@ Partial Public Class FrmFatora
 
                         ' A separate connection reads the legs as stored now, after the writes
                         ' above. The QaidID is passed as a BigInt parameter.
-                        Using cnTrees As New Data.SqlClient.SqlConnection(vlg.ConnectionString)
+                        Using cnTrees As New Data.SqlClient.SqlConnection(JournalContext.ConnectionString)
                             cnTrees.Open()
                             Using cmTrees As New Data.SqlClient.SqlCommand("SELECT TreeID FROM TblQaid WHERE QaidID=@qaid", cnTrees)
-                                cmTrees.Parameters.Add("@qaid", Data.SqlDbType.BigInt).Value = CLng(vlr.ToDec(QaidId, Nothing))
+                                cmTrees.Parameters.Add("@qaid", Data.SqlDbType.BigInt).Value = CLng(Writer.ToDec(QaidId, Nothing))
                                 Using dr = cmTrees.ExecuteReader()
                                     While dr.Read()
                                         ' A NULL TreeID is read as 0, so it sets X and is
@@ -1051,12 +1051,12 @@ Partial Public Class FrmFatora
                         ' Each distinct account is recomputed exactly once, however many legs it
                         ' has.
                         For Each Fatora In TreeIDsTbl
-                            SetTreeMelsavel_Core(Fatora, vlg.ConnectionString, True)
+                            SetTreeMelsavel_Core(Fatora, JournalContext.ConnectionString, True)
                         Next
 
                         ' The account file warning is shown only when vnp is nonzero and a zero
                         ' account id was seen.
-                        If vlr.ToDec(vnp, Nothing) <> 0 Then
+                        If Writer.ToDec(vnp, Nothing) <> 0 Then
                             If IsNothing(vnn) OrElse X = 1 Then
                                 DevExpress.XtraEditors.XtraMessageBox.Show("يوجد خطأ في ملف الحسابات, يجب الإتصال بمسـؤول النظـام", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             End If
@@ -1064,12 +1064,12 @@ Partial Public Class FrmFatora
                     End If
                 End If
 
-                ' Runs RefreshBalanceLine on the form's thread through vns.Invoke, using vnt when it is set. Any
+                ' Runs RefreshBalanceLine on the form's thread through FatoraForm.Invoke, using vnt when it is set. Any
                 ' exception from Invoke, including a disposed form, is swallowed, so it never
                 ' reaches the Catch and never reports a posted journal as failed.
-                If vlg.TreeID <> 0 Then
+                If JournalContext.TreeID <> 0 Then
                     Try
-                        vns.Invoke(If(vnt, New z(AddressOf RefreshBalanceLine)))
+                        FatoraForm.Invoke(If(vnt, New z(AddressOf RefreshBalanceLine)))
                     Catch
                     End Try
                 End If
@@ -1077,7 +1077,7 @@ Partial Public Class FrmFatora
                 ' Once vnm is True the journal is already committed. Only a reopen hint is shown,
                 ' and the Finally neither suspends nor restores a draft.
                 If vnm Then
-                    FrmVelratoErrorDetails.ShowFailure("تم ترحيل الفاتورة. أعد فتحها لتحديث العرض.", failure, "FrmFatora.SaveTblQaid_FireAndForget", vns, "", "")
+                    FrmVelratoErrorDetails.ShowFailure("تم ترحيل الفاتورة. أعد فتحها لتحديث العرض.", failure, "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, "", "")
 
                 Else
                     ' Before commit, the failure is recorded and turned into the refusal text kept
@@ -1086,7 +1086,7 @@ Partial Public Class FrmFatora
                             failure, "FrmFatora.SaveTblQaid_FireAndForget", "", Nothing)
                     ' vno is also the text the Finally extends with the suspension outcome. It
                     ' must be set before the Finally runs.
-                    vno = vns.InvoicePostingRefusalText(failure)
+                    vno = FatoraForm.InvoicePostingRefusalText(failure)
                     ' A vlq run shows nothing here. Its message is built up in vno by the Finally
                     ' instead.
                     If Not vlq Then
@@ -1094,7 +1094,7 @@ Partial Public Class FrmFatora
                             vno,
                             failure,
                             "FrmFatora.SaveTblQaid_FireAndForget",
-                            vns,
+                            FatoraForm,
                             vno,
                             MessageBoxIcon.Exclamation,
                             "")
@@ -1111,7 +1111,7 @@ Partial Public Class FrmFatora
                 ' In the atomic path (vlo set), an uncommitted run restores the draft presentation
                 ' instead of suspending anything.
                 If vlo IsNot Nothing AndAlso Not vnm Then
-                    vns.RestoreAtomicSalesDraftPresentation(vlg)
+                    FatoraForm.RestoreAtomicSalesDraftPresentation(JournalContext)
                 End If
 
                 ' In the legacy path, an uncommitted vlq run suspends the posting. The suspension
@@ -1121,16 +1121,16 @@ Partial Public Class FrmFatora
                         Dim suspendOutcome As TelvaBex.VelratoInvoicePostingResult = Nothing
                         ' The key must be built exactly as at the commit step, from document id,
                         ' type and connection string, or the version lookup misses.
-                        Dim taskKey = vns.InvoiceJournalTaskKey(DocumentId, DocumentType, vlg.ConnectionString)
+                        Dim taskKey = FatoraForm.InvoiceJournalTaskKey(DocumentId, DocumentType, JournalContext.ConnectionString)
                         ' The version check and the suspension call run under one hold of the
-                        ' lock. If the stored version differs from vlg.RequestVersion, or none is
+                        ' lock. If the stored version differs from JournalContext.RequestVersion, or none is
                         ' stored, nothing is suspended.
-                        SyncLock vns.PendingSaveQaidLock
+                        SyncLock FatoraForm.PendingSaveQaidLock
                             Dim taskVersion As Long
-                            If vns.JournalRequestByDocument.TryGetValue(taskKey, taskVersion) AndAlso
-                               taskVersion = vlg.RequestVersion Then
+                            If FatoraForm.JournalRequestByDocument.TryGetValue(taskKey, taskVersion) AndAlso
+                               taskVersion = JournalContext.RequestVersion Then
                                 suspendOutcome = SilaInvoiceDocumentPostingService.SuspendFailedLegacyPosting(
-                                    vlg.ConnectionString,
+                                    JournalContext.ConnectionString,
                                     CLng(DocumentId),
                                     CLng(DocumentType),
                                     CInt(FormType),
@@ -1148,7 +1148,7 @@ Partial Public Class FrmFatora
                             vno = $"{vno}{vbCrLf}{If(suspendOutcome.PreservedApprovedState, "بقي اعتماد الفاتورة وقيدها السابق دون تغيير؛ لم يُرحّل الاستبدال الفاشل.", "أُعيدت الفاتورة إلى مسودة؛ راجع السبب ثم أعد اعتمادها.")}"
                             ' ShowRefusal is run on the form's thread. Unlike the other UI calls
                             ' here, an exception from it is caught below and added to vno.
-                            vns.Invoke(New z(AddressOf ShowRefusal))
+                            FatoraForm.Invoke(New z(AddressOf ShowRefusal))
 
                         End If
                     Catch suspendFailure As Exception
@@ -1162,7 +1162,7 @@ Partial Public Class FrmFatora
                     ' The flags are set only where the vmh override replaced an account. Any
                     ' exception from the UI call is swallowed.
                     If vmj OrElse vmy OrElse vna OrElse vne Then
-                        vns.Invoke(If(vnu, New z(AddressOf RefreshBalanceLineAfterOverride)))
+                        FatoraForm.Invoke(If(vnu, New z(AddressOf RefreshBalanceLineAfterOverride)))
                     End If
                 Catch
 

@@ -111,7 +111,7 @@ Partial Public Class FrmFatora
         ' After a posting that touched an account, the form's balance line is read again, but only
         ' while the form still shows this journal's invoice.
         Friend Sub RefreshBalanceLine()
-            If vns.IsFatoraJournalContextCurrent(vlg) Then vns.TreeMelsavel.Text = vns.InvoiceBranchBalanceText()
+            If FatoraForm.IsFatoraJournalContextCurrent(JournalContext) Then FatoraForm.TreeMelsavel.Text = FatoraForm.InvoiceBranchBalanceText()
         End Sub
     End Class
 

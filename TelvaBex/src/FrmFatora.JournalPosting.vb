@@ -37,9 +37,9 @@ Partial Public Class FrmFatora
         Dim writer As New SilaDataAccess
         writer.SQLconn.ConnectionString = connection
         Dim job As New JournalPostingRun With {
-            .vlg = CaptureFatoraJournalContext(), .DocumentId = invoice, .DocumentType = sheet, .FormType = FormType_Number, .QaidId = qaid,
+            .JournalContext = CaptureFatoraJournalContext(), .DocumentId = invoice, .DocumentType = sheet, .FormType = FormType_Number, .QaidId = qaid,
             .vlk = Threading.Thread.CurrentThread.CurrentCulture, .vll = Threading.Thread.CurrentThread.CurrentUICulture,
-            .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .vlr = writer,
+            .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .Writer = writer,
             .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
             .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
             .vmb = fatoraNote, .vmc = currId, .vmd = del, .vme = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
@@ -50,7 +50,7 @@ Partial Public Class FrmFatora
             .vmt = mandobExpenseTree, .vmu = mandobPayRule, .vmv = fatoraType, .vmw = currNet,
             .vnf = fromStoreId, .vng = toStoreId, .vnh = entajStoreId, .vni = invoiceAlsafy,
             .vnj = Sheet_SkipSetItemOrHesabMelsavel, .vnk = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .vnn = oldTrees,
-            .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .vns = Me}
+            .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .FatoraForm = Me}
         ' The staged sales posting is consumed by this run.
         _stagedSalesPosting = Nothing
         If job.vlq Then
@@ -78,7 +78,7 @@ Partial Public Class FrmFatora
         SyncLock PendingSaveQaidLock
             If JournalSaveTail Is Nothing Then JournalSaveTail = Task.CompletedTask
         End SyncLock
-        Dim context = job.vlg
+        Dim context = job.JournalContext
         Dim waitState = CDec(OBJ.ToDec(job.vma, Nothing))
         QueueInvoiceJournalWrite(
             AddressOf job.PostJournal,

@@ -5,14 +5,14 @@ Partial Public Class FrmFatora
         ' as RefreshBalanceLine does, while the form still shows this journal's invoice; it also covers an invoice
         ' whose own account is 0, for which RefreshBalanceLine does not run.
         Friend Sub RefreshBalanceLineAfterOverride()
-            If vns.IsFatoraJournalContextCurrent(vlg) Then vns.TreeMelsavel.Text = vns.InvoiceBranchBalanceText()
+            If FatoraForm.IsFatoraJournalContextCurrent(JournalContext) Then FatoraForm.TreeMelsavel.Text = FatoraForm.InvoiceBranchBalanceText()
         End Sub
 
         ' Shows the refusal collected in vno, with the suspension's outcome, once a queued posting
         ' was not committed, the way an unqueued posting's refusal is shown.
         Friend Sub ShowRefusal()
             FrmVelratoErrorDetails.ShowFailureWithSeverity(vno, New InvalidOperationException(vno), "FrmFatora.SaveTblQaid_FireAndForget",
-                                                           vns, vno, MessageBoxIcon.Exclamation, "")
+                                                           FatoraForm, vno, MessageBoxIcon.Exclamation, "")
         End Sub
     End Class
 

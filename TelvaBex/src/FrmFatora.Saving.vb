@@ -14,14 +14,14 @@ Partial Public Class FrmFatora
 
     ' State of one journal posting run by JournalPostingRun.PostJournal.
     Partial Friend NotInheritable Class JournalPostingRun
-        Public vlg As FatoraJournalContext
+        Public JournalContext As FatoraJournalContext
         Public DocumentId, DocumentType, FormType, QaidId As Object
         Public vlk, vll As Globalization.CultureInfo
         Public vlm As String
         Public vln As Task(Of String)
         Public vlo As VelratoSalesInvoicePosting
         Public vlq As Boolean
-        Public vlr As SilaDataAccess
+        Public Writer As SilaDataAccess
         Public vls, vlu, vlv, vlw, vlx, vlz, vma, vmc, vmd As Object
         Public vlt, vly, vmf, vmk, vml As Decimal
         Public vmb, vme, vmn As String
@@ -33,7 +33,7 @@ Partial Public Class FrmFatora
         ' The Finally calls vno.Trim(), so it starts as a string.
         Public vno As String = ""
         Public vnr As String
-        Public vns As FrmFatora
+        Public FatoraForm As FrmFatora
         Public vnt, vnu As z
     End Class
 
