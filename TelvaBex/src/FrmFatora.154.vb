@@ -18,15 +18,15 @@ Partial Public Class FrmFatora
             Dim previousUiCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
             Try
                 ' Decimals joined into SQL text with & are formatted by the current culture. So
-                ' vlk has to be in force before the DELETE and SELECT strings below are built, or
+                ' NumberCulture has to be in force before the DELETE and SELECT strings below are built, or
                 ' the separators in those numbers follow whatever culture the thread had.
-                Threading.Thread.CurrentThread.CurrentCulture = vlk
-                Threading.Thread.CurrentThread.CurrentUICulture = vll
-                ' GetAwaiter().GetResult() blocks until vln finishes and rethrows its own
+                Threading.Thread.CurrentThread.CurrentCulture = NumberCulture
+                Threading.Thread.CurrentThread.CurrentUICulture = UiCulture
+                ' GetAwaiter().GetResult() blocks until SnapshotTask finishes and rethrows its own
                 ' exception, not an AggregateException. That lets the Catch below see the real
-                ' failure. vlm is later stored as the committed snapshot and passed to the
+                ' failure. JournalSnapshot is later stored as the committed snapshot and passed to the
                 ' suspension call, so it must be set before any leg is written.
-                vlm = vln.GetAwaiter().GetResult()
+                JournalSnapshot = SnapshotTask.GetAwaiter().GetResult()
 
                 Dim MySQL As String
                 Dim RES As String = ""
@@ -983,7 +983,7 @@ Partial Public Class FrmFatora
                 If vlq Then
                     ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
                     ' whether balances are recomputed on a non-vlq run.
-                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, vlm, FormType, vnl, vlo)
+                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, JournalSnapshot, FormType, vnl, vlo)
                     vnm = True
                     If vlo IsNot Nothing Then
                         ' The committed QaidID can differ from the one the legs were built with.
@@ -995,7 +995,7 @@ Partial Public Class FrmFatora
                     ' snapshot write and the version check there do not interleave. The key is
                     ' built from document id, type and connection string.
                     SyncLock FatoraForm.PendingSaveQaidLock
-                        FatoraForm.JournalCommittedSnapshots(FatoraForm.InvoiceJournalTaskKey(DocumentId, DocumentType, JournalContext.ConnectionString)) = vlm
+                        FatoraForm.JournalCommittedSnapshots(FatoraForm.InvoiceJournalTaskKey(DocumentId, DocumentType, JournalContext.ConnectionString)) = JournalSnapshot
                     End SyncLock
                 End If
 
@@ -1135,7 +1135,7 @@ Partial Public Class FrmFatora
                                     CLng(DocumentType),
                                     CInt(FormType),
                                     CLng(QaidId),
-                                    vlm,
+                                    JournalSnapshot,
                                     CBool(vnk),
                                     CLng(vnq),
                                     vnr)

@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
         writer.SQLconn.ConnectionString = connection
         Dim job As New JournalPostingRun With {
             .JournalContext = CaptureFatoraJournalContext(), .DocumentId = invoice, .DocumentType = sheet, .FormType = FormType_Number, .QaidId = qaid,
-            .vlk = Threading.Thread.CurrentThread.CurrentCulture, .vll = Threading.Thread.CurrentThread.CurrentUICulture,
+            .NumberCulture = Threading.Thread.CurrentThread.CurrentCulture, .UiCulture = Threading.Thread.CurrentThread.CurrentUICulture,
             .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .Writer = writer,
             .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
             .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
@@ -62,10 +62,10 @@ Partial Public Class FrmFatora
             ' snapshot (one taken now would not match the header Prepare wrote).
             writer.BeginInvoiceJournalBatch()
             Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
-            job.vln = If(job.vlo Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
+            job.SnapshotTask = If(job.vlo Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
             job.vnl = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
         Else
-            job.vln = Task.FromResult(Of String)(Nothing)
+            job.SnapshotTask = Task.FromResult(Of String)(Nothing)
         End If
         Return job
     End Function

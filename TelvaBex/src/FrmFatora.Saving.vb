@@ -16,9 +16,9 @@ Partial Public Class FrmFatora
     Partial Friend NotInheritable Class JournalPostingRun
         Public JournalContext As FatoraJournalContext
         Public DocumentId, DocumentType, FormType, QaidId As Object
-        Public vlk, vll As Globalization.CultureInfo
-        Public vlm As String
-        Public vln As Task(Of String)
+        Public NumberCulture, UiCulture As Globalization.CultureInfo
+        Public JournalSnapshot As String
+        Public SnapshotTask As Task(Of String)
         Public vlo As VelratoSalesInvoicePosting
         Public vlq As Boolean
         Public Writer As SilaDataAccess
