@@ -6,9 +6,9 @@ Partial Public Class FrmFatora
         ''' <summary>
         ''' Posts the journal for document DocumentId of type DocumentType under QaidID QaidId. It drops the old legs,
         ''' writes debit and credit legs for the branch chosen by FormType, then either commits the batch
-        ''' (vlq) or recomputes the touched account balances. Every exit runs the Finally blocks
+        ''' (CommitAsBatch) or recomputes the touched account balances. Every exit runs the Finally blocks
         ''' below, including each early Exit Sub after a failed leg. Those blocks restore the thread
-        ''' cultures and, on an uncommitted vlq run, suspend the posting.
+        ''' cultures and, on an uncommitted CommitAsBatch run, suspend the posting.
         ''' </summary>
         Friend Sub PostJournal()
             ' These cultures are captured before anything else so the innermost Finally can put
@@ -31,21 +31,21 @@ Partial Public Class FrmFatora
                 Dim MySQL As String
                 Dim RES As String = ""
 
-                ' With vlo.SuppressJournal set, no legs are deleted or written. The commit,
+                ' With StagedSalesPosting.SuppressJournal set, no legs are deleted or written. The commit,
                 ' balance and UI steps after this block still run.
-                If vlo Is Nothing OrElse Not vlo.SuppressJournal Then
+                If StagedSalesPosting Is Nothing OrElse Not StagedSalesPosting.SuppressJournal Then
                     ' Matches on document id and type, or on the QaidID alone. This removes legs
                     ' left under this document as well as any still under QaidId, so a repost does
                     ' not add to an old set.
                     MySQL = "DELETE FROM TblQaid WHERE (DocumentID=" & Writer.ToDec(DocumentId, Nothing) & "  AND DocumentType=" & Writer.ToDec(DocumentType, Nothing) & ") OR QaidID=" & Writer.ToDec(QaidId, Nothing)
-                    ' When vlq is set, the DELETE is not run here. RES stays empty, so the check
+                    ' When CommitAsBatch is set, the DELETE is not run here. RES stays empty, so the check
                     ' below passes.
-                    If Not vlq Then
+                    If Not CommitAsBatch Then
                         RES = Writer.SqlCommand(MySQL, False)
                     End If
                     ' Every write below follows the same rule: an empty RES means success, and any
                     ' other text is the failure. That text is shown and the method leaves at once.
-                    ' In a vlq run, vnm is still False then, so the Finally treats the run as
+                    ' In a CommitAsBatch run, Committed is still False then, so the Finally treats the run as
                     ' uncommitted.
                     If RES <> "" Then
                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
@@ -977,19 +977,19 @@ Partial Public Class FrmFatora
                     End If
                 End If
 
-                ' In a vlq run, nothing is final until this call returns. vnm is set only after it
+                ' In a CommitAsBatch run, nothing is final until this call returns. Committed is set only after it
                 ' succeeds, so an exception inside it still counts as uncommitted in the Catch and
                 ' the Finally.
-                If vlq Then
+                If CommitAsBatch Then
                     ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
-                    ' whether balances are recomputed on a non-vlq run.
-                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, JournalSnapshot, FormType, vnl, vlo)
-                    vnm = True
-                    If vlo IsNot Nothing Then
+                    ' whether balances are recomputed on a non-CommitAsBatch run.
+                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, JournalSnapshot, FormType, vnl, StagedSalesPosting)
+                    Committed = True
+                    If StagedSalesPosting IsNot Nothing Then
                         ' The committed QaidID can differ from the one the legs were built with.
                         ' QaidId is replaced before anything else uses it.
-                        QaidId = vlo.CommittedQaidID
-                        FatoraForm.PublishAtomicSalesPosting(vlo, JournalContext)
+                        QaidId = StagedSalesPosting.CommittedQaidID
+                        FatoraForm.PublishAtomicSalesPosting(StagedSalesPosting, JournalContext)
                     End If
                     ' This lock also guards JournalRequestByDocument in the Finally, so the
                     ' snapshot write and the version check there do not interleave. The key is
@@ -999,13 +999,13 @@ Partial Public Class FrmFatora
                     End SyncLock
                 End If
 
-                ' Balances are recomputed here only when vnj is 0 and the run is not vlq.
-                If vnj = 0 AndAlso Not vlq Then
+                ' Balances are recomputed here only when vnj is 0 and the run is not CommitAsBatch.
+                If vnj = 0 AndAlso Not CommitAsBatch Then
                     Dim X = 0
-                    ' Without vnn, no balances are recomputed. vno is set so the failure text is
+                    ' Without vnn, no balances are recomputed. RefusalText is set so the failure text is
                     ' kept, and the method leaves with the Finally still running.
                     If IsNothing(vnn) Then
-                        vno = "خـطـأ فـي تـعـديـل رصـيد الـحسـاب"
+                        RefusalText = "خـطـأ فـي تـعـديـل رصـيد الـحسـاب"
                         DevExpress.XtraEditors.XtraMessageBox.Show("خـطـأ فـي تـعـديـل رصـيد الـحسـاب", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Exit Sub
                     Else
@@ -1074,49 +1074,49 @@ Partial Public Class FrmFatora
                     End Try
                 End If
             Catch failure As Exception
-                ' Once vnm is True the journal is already committed. Only a reopen hint is shown,
+                ' Once Committed is True the journal is already committed. Only a reopen hint is shown,
                 ' and the Finally neither suspends nor restores a draft.
-                If vnm Then
+                If Committed Then
                     FrmVelratoErrorDetails.ShowFailure("تم ترحيل الفاتورة. أعد فتحها لتحديث العرض.", failure, "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, "", "")
 
                 Else
                     ' Before commit, the failure is recorded and turned into the refusal text kept
-                    ' in vno.
+                    ' in RefusalText.
                     VelratoFailureDiagnostics.Capture(
                             failure, "FrmFatora.SaveTblQaid_FireAndForget", "", Nothing)
-                    ' vno is also the text the Finally extends with the suspension outcome. It
+                    ' RefusalText is also the text the Finally extends with the suspension outcome. It
                     ' must be set before the Finally runs.
-                    vno = FatoraForm.InvoicePostingRefusalText(failure)
-                    ' A vlq run shows nothing here. Its message is built up in vno by the Finally
+                    RefusalText = FatoraForm.InvoicePostingRefusalText(failure)
+                    ' A CommitAsBatch run shows nothing here. Its message is built up in RefusalText by the Finally
                     ' instead.
-                    If Not vlq Then
+                    If Not CommitAsBatch Then
                         FrmVelratoErrorDetails.ShowFailureWithSeverity(
-                            vno,
+                            RefusalText,
                             failure,
                             "FrmFatora.SaveTblQaid_FireAndForget",
                             FatoraForm,
-                            vno,
+                            RefusalText,
                             MessageBoxIcon.Exclamation,
                             "")
                     End If
 
                 End If
             Finally
-                ' This covers the Exit Sub paths, which show a failure but leave vno blank. vno
+                ' This covers the Exit Sub paths, which show a failure but leave RefusalText blank. RefusalText
                 ' must be a string, not Nothing, when this line runs.
-                If vlq AndAlso Not vnm AndAlso vno.Trim() = "" Then
-                    vno = "لم يكتمل تكوين قيد الفاتورة؛ لم تُستبدل أطرافه. أعد تحميل المستند وراجع بياناته."
+                If CommitAsBatch AndAlso Not Committed AndAlso RefusalText.Trim() = "" Then
+                    RefusalText = "لم يكتمل تكوين قيد الفاتورة؛ لم تُستبدل أطرافه. أعد تحميل المستند وراجع بياناته."
                 End If
 
-                ' In the atomic path (vlo set), an uncommitted run restores the draft presentation
+                ' In the atomic path (StagedSalesPosting set), an uncommitted run restores the draft presentation
                 ' instead of suspending anything.
-                If vlo IsNot Nothing AndAlso Not vnm Then
+                If StagedSalesPosting IsNot Nothing AndAlso Not Committed Then
                     FatoraForm.RestoreAtomicSalesDraftPresentation(JournalContext)
                 End If
 
-                ' In the legacy path, an uncommitted vlq run suspends the posting. The suspension
+                ' In the legacy path, an uncommitted CommitAsBatch run suspends the posting. The suspension
                 ' is skipped when a newer request has since been registered for the same document.
-                If vlq AndAlso vlo Is Nothing AndAlso Not vnm Then
+                If CommitAsBatch AndAlso StagedSalesPosting Is Nothing AndAlso Not Committed Then
                     Try
                         Dim suspendOutcome As TelvaBex.VelratoInvoicePostingResult = Nothing
                         ' The key must be built exactly as at the commit step, from document id,
@@ -1141,20 +1141,20 @@ Partial Public Class FrmFatora
                                     vnr)
                             End If
                         End SyncLock
-                        ' The outcome decides the extra line appended to vno. Either the approved
+                        ' The outcome decides the extra line appended to RefusalText. Either the approved
                         ' state and the earlier journal were kept, or the document went back to
                         ' draft.
                         If suspendOutcome IsNot Nothing Then
-                            vno = $"{vno}{vbCrLf}{If(suspendOutcome.PreservedApprovedState, "بقي اعتماد الفاتورة وقيدها السابق دون تغيير؛ لم يُرحّل الاستبدال الفاشل.", "أُعيدت الفاتورة إلى مسودة؛ راجع السبب ثم أعد اعتمادها.")}"
+                            RefusalText = $"{RefusalText}{vbCrLf}{If(suspendOutcome.PreservedApprovedState, "بقي اعتماد الفاتورة وقيدها السابق دون تغيير؛ لم يُرحّل الاستبدال الفاشل.", "أُعيدت الفاتورة إلى مسودة؛ راجع السبب ثم أعد اعتمادها.")}"
                             ' ShowRefusal is run on the form's thread. Unlike the other UI calls
-                            ' here, an exception from it is caught below and added to vno.
+                            ' here, an exception from it is caught below and added to RefusalText.
                             FatoraForm.Invoke(New z(AddressOf ShowRefusal))
 
                         End If
                     Catch suspendFailure As Exception
-                        ' A failed suspension is added to vno instead of being thrown, so the
+                        ' A failed suspension is added to RefusalText instead of being thrown, so the
                         ' cultures are still restored below.
-                        vno = $"{vno}{vbCrLf}تعذر إعادة المستند إلى مسودة؛ أعد تحميله للمراجعة: {suspendFailure.Message}"
+                        RefusalText = $"{RefusalText}{vbCrLf}تعذر إعادة المستند إلى مسودة؛ أعد تحميله للمراجعة: {suspendFailure.Message}"
                     End Try
                 End If
 

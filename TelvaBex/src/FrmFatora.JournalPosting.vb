@@ -39,7 +39,7 @@ Partial Public Class FrmFatora
         Dim job As New JournalPostingRun With {
             .JournalContext = CaptureFatoraJournalContext(), .DocumentId = invoice, .DocumentType = sheet, .FormType = FormType_Number, .QaidId = qaid,
             .NumberCulture = Threading.Thread.CurrentThread.CurrentCulture, .UiCulture = Threading.Thread.CurrentThread.CurrentUICulture,
-            .vlo = _stagedSalesPosting, .vlq = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .Writer = writer,
+            .StagedSalesPosting = _stagedSalesPosting, .CommitAsBatch = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .Writer = writer,
             .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
             .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
             .vmb = fatoraNote, .vmc = currId, .vmd = del, .vme = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
@@ -53,7 +53,7 @@ Partial Public Class FrmFatora
             .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .FatoraForm = Me}
         ' The staged sales posting is consumed by this run.
         _stagedSalesPosting = Nothing
-        If job.vlq Then
+        If job.CommitAsBatch Then
             ' Sales and sales returns, and any staged posting, stage their legs and commit them in
             ' one transaction (which also refreshes the balances and stock), checked against the
             ' invoice as it stands now and with the marble postings run inside it. Other forms
@@ -62,7 +62,7 @@ Partial Public Class FrmFatora
             ' snapshot (one taken now would not match the header Prepare wrote).
             writer.BeginInvoiceJournalBatch()
             Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
-            job.SnapshotTask = If(job.vlo Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
+            job.SnapshotTask = If(job.StagedSalesPosting Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
             job.vnl = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
         Else
             job.SnapshotTask = Task.FromResult(Of String)(Nothing)
@@ -83,8 +83,8 @@ Partial Public Class FrmFatora
         QueueInvoiceJournalWrite(
             AddressOf job.PostJournal,
             Function()
-                If Not String.IsNullOrWhiteSpace(job.vno) Then Return job.vno
-                If job.vlo IsNot Nothing AndAlso job.vlo.SuppressJournal Then Return ""
+                If Not String.IsNullOrWhiteSpace(job.RefusalText) Then Return job.RefusalText
+                If job.StagedSalesPosting IsNot Nothing AndAlso job.StagedSalesPosting.SuppressJournal Then Return ""
                 Return ValidateSavedQaidForPrint(CLng(OBJ.ToDec(job.QaidId, Nothing)), context.FatoraID, context.DocumentType, waitState, context.ConnectionString)
             End Function,
             Sub()

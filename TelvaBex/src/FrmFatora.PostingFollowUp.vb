@@ -8,11 +8,11 @@ Partial Public Class FrmFatora
             If FatoraForm.IsFatoraJournalContextCurrent(JournalContext) Then FatoraForm.TreeMelsavel.Text = FatoraForm.InvoiceBranchBalanceText()
         End Sub
 
-        ' Shows the refusal collected in vno, with the suspension's outcome, once a queued posting
+        ' Shows the refusal collected in RefusalText, with the suspension's outcome, once a queued posting
         ' was not committed, the way an unqueued posting's refusal is shown.
         Friend Sub ShowRefusal()
-            FrmVelratoErrorDetails.ShowFailureWithSeverity(vno, New InvalidOperationException(vno), "FrmFatora.SaveTblQaid_FireAndForget",
-                                                           FatoraForm, vno, MessageBoxIcon.Exclamation, "")
+            FrmVelratoErrorDetails.ShowFailureWithSeverity(RefusalText, New InvalidOperationException(RefusalText), "FrmFatora.SaveTblQaid_FireAndForget",
+                                                           FatoraForm, RefusalText, MessageBoxIcon.Exclamation, "")
         End Sub
     End Class
 

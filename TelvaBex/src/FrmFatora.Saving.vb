@@ -19,19 +19,19 @@ Partial Public Class FrmFatora
         Public NumberCulture, UiCulture As Globalization.CultureInfo
         Public JournalSnapshot As String
         Public SnapshotTask As Task(Of String)
-        Public vlo As VelratoSalesInvoicePosting
-        Public vlq As Boolean
+        Public StagedSalesPosting As VelratoSalesInvoicePosting
+        Public CommitAsBatch As Boolean
         Public Writer As SilaDataAccess
         Public vls, vlu, vlv, vlw, vlx, vlz, vma, vmc, vmd As Object
         Public vlt, vly, vmf, vmk, vml As Decimal
         Public vmb, vme, vmn As String
         Public vmg, vmh, vmi, vmm, vmo, vmp, vmq, vmr, vms, vmt, vmu, vmv, vmw, vmx, vmz As Object
         Public vnb, vnc, vnd, vnf, vng, vnh, vni, vnj, vnk, vnp, vnq As Object
-        Public vmj, vmy, vna, vne, vnm As Boolean
+        Public vmj, vmy, vna, vne, Committed As Boolean
         Public vnl As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)
         Public vnn As DataTable
-        ' The Finally calls vno.Trim(), so it starts as a string.
-        Public vno As String = ""
+        ' The Finally calls RefusalText.Trim(), so it starts as a string.
+        Public RefusalText As String = ""
         Public vnr As String
         Public FatoraForm As FrmFatora
         Public vnt, vnu As z
