@@ -57,17 +57,17 @@ Partial Public Class FrmFatora
                     ' and 16. Any other value writes no legs but still reaches the commit and
                     ' balance steps.
                     If FormType = 1 Then
-                        ' Both vls and vlt must be nonzero for the amount to be split into two
-                        ' debits, on vlu for vly and on vls for vlt. Otherwise a single debit of
-                        ' vmf goes to vlu.
-                        If vls <> 0 AndAlso vlt <> 0 Then
+                        ' Both CardTree and CardAmount must be nonzero for the amount to be split into two
+                        ' debits, on CashTree for CashAmount and on CardTree for CardAmount. Otherwise a single debit of
+                        ' NetAmount goes to CashTree.
+                        If CardTree <> 0 AndAlso CardAmount <> 0 Then
                             ' Each base amount is the currency amount times the rate vlz. For
                             ' example, Currma 100 at vlz 3.75 gives ma 375. The same product is
                             ' used in every leg below.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                                 {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                    Writer.ToDec(vlx, Nothing)}, {"Currma", vly}, {"Currda", 0}, {"ma", vly * Writer.ToDec(vlz, Nothing)},
+                                    Writer.ToDec(vlx, Nothing)}, {"Currma", CashAmount}, {"Currda", 0}, {"ma", CashAmount * Writer.ToDec(vlz, Nothing)},
                                 {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -77,9 +77,9 @@ Partial Public Class FrmFatora
 
                             End If
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vls},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CardTree},
                                 {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                Writer.ToDec(vlx, Nothing)}, {"Currma", vlt}, {"Currda", 0}, {"ma", vlt * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                                Writer.ToDec(vlx, Nothing)}, {"Currma", CardAmount}, {"Currda", 0}, {"ma", CardAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
                                 {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -90,9 +90,9 @@ Partial Public Class FrmFatora
                             End If
                         Else
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                                 {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                                Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
                                 {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -381,13 +381,13 @@ Partial Public Class FrmFatora
 
                         End If
 
-                        ' Same split rule as in the FormType = 1 branch: both vls and vlt must be
+                        ' Same split rule as in the FormType = 1 branch: both CardTree and CardAmount must be
                         ' nonzero. These legs carry GarmetraAmalID but not GarmetraAmalHarakaType.
-                        If vls <> 0 AndAlso vlt <> 0 Then
+                        If CardTree <> 0 AndAlso CardAmount <> 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                {"TreeID", vlu}, {"Currma", 0}, {"Currda", vly},
-                                {"ma", 0}, {"da", vly * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                {"TreeID", CashTree}, {"Currma", 0}, {"Currda", CashAmount},
+                                {"ma", 0}, {"da", CashAmount * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
                                 {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
                                 {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
@@ -400,8 +400,8 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                {"TreeID", vls}, {"Currma", 0}, {"Currda", vlt},
-                                {"ma", 0}, {"da", vlt * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                {"TreeID", CardTree}, {"Currma", 0}, {"Currda", CardAmount},
+                                {"ma", 0}, {"da", CardAmount * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
                                 {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
                                 {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
@@ -414,8 +414,8 @@ Partial Public Class FrmFatora
                         Else
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                {"TreeID", vlu}, {"Currma", 0}, {"Currda", vmf},
-                                {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                                {"TreeID", CashTree}, {"Currma", 0}, {"Currda", NetAmount},
+                                {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
                                 {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
                                 {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
@@ -518,12 +518,12 @@ Partial Public Class FrmFatora
 
 
                             End If
-                            ' This credit to vlu carries the GarmetraAmal fields, which the debit above
+                            ' This credit to CashTree carries the GarmetraAmal fields, which the debit above
                             ' does not.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)},
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)},
                             {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                             {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -572,9 +572,9 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)},
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)},
                             {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                             {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -586,13 +586,13 @@ Partial Public Class FrmFatora
 
                         End If
                     ElseIf FormType = 4 Then
-                        ' Mirror of the FormType = 2 branch. vlu is debited for vmf, the discount is
+                        ' Mirror of the FormType = 2 branch. CashTree is debited for NetAmount, the discount is
                         ' debited, and the other account is credited for vmk.
                         If vmp = 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
                             {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                             {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -637,9 +637,9 @@ Partial Public Class FrmFatora
                             ' Same debits as the vmp = 0 path. The credit then goes to the store
                             ' account of vmr, looked up below.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                            Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
                             {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                             {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -719,7 +719,7 @@ Partial Public Class FrmFatora
                                     Next
                                 End If
 
-                                ' The discount is a credit to vnc, then vlu is credited for vmf.
+                                ' The discount is a credit to vnc, then CashTree is credited for NetAmount.
                                 If vml Then
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
@@ -737,9 +737,9 @@ Partial Public Class FrmFatora
                                 End If
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                                 {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * Writer.ToDec(vlz, Nothing)},
+                                Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)},
                                 {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                                 {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                             }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -836,13 +836,13 @@ Partial Public Class FrmFatora
                             End If
                         End If
                     ElseIf FormType = 15 Then
-                        ' vlu is debited for vmf and the discount account vmm for vml. The stock
+                        ' CashTree is debited for NetAmount and the discount account vmm for vml. The stock
                         ' shares of vmk are credited below.
                         If vmp = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                         {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                        Writer.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * Writer.ToDec(vlz, Nothing)}, {"da", 0},
+                        Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
                         {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                         {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                     }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -908,7 +908,7 @@ Partial Public Class FrmFatora
 
                     ElseIf FormType = 16 Then
                         ' The store shares of vmk are debited. The discount credit goes to vnc and
-                        ' the vlu credit is vmf, as in the FormType = 6 branch but without the vmp <> 0
+                        ' the CashTree credit is NetAmount, as in the FormType = 6 branch but without the vmp <> 0
                         ' wrapper.
                         If vmp = 1 Then
                             Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
@@ -962,10 +962,10 @@ Partial Public Class FrmFatora
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vlu},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                             Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0},
-                            {"da", vmf * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
+                             Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0},
+                            {"da", NetAmount * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
                             {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
                         }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then

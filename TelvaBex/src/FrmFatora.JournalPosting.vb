@@ -3,7 +3,7 @@ Partial Public Class FrmFatora
     ''' <summary>
     ''' Builds the journal posting run (JournalPostingRun) from the values SaveTblQaid_FireAndForget took on the UI
     ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: DocumentId/DocumentType/QaidId the document and its
-    ''' QaidID, vlu/vly and vls/vlt the cash and card debits, vmf the net, vmk/vml the total and
+    ''' QaidID, CashTree/CashAmount and CardTree/CardAmount the cash and card debits, NetAmount the net, vmk/vml the total and
     ''' discount, vmi/vmm the sheet's sales and allowed-discount accounts, vmo/vms/vmq/vmr the cost,
     ''' its account, the stop-cost flag and the store, vmt/vmu/vmv/vmw the commission account, its
     ''' pay rule, the invoice kind and the percent base, vnf/vng/vnh/vni the store moves. The
@@ -40,7 +40,7 @@ Partial Public Class FrmFatora
             .JournalContext = CaptureFatoraJournalContext(), .DocumentId = invoice, .DocumentType = sheet, .FormType = FormType_Number, .QaidId = qaid,
             .NumberCulture = Threading.Thread.CurrentThread.CurrentCulture, .UiCulture = Threading.Thread.CurrentThread.CurrentUICulture,
             .StagedSalesPosting = _stagedSalesPosting, .CommitAsBatch = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .Writer = writer,
-            .vls = OBJ.ToDec(cardTree, Nothing), .vlt = cardAmount, .vlu = OBJ.ToDec(cashTree, Nothing), .vly = cashAmount, .vmf = netAmount,
+            .CardTree = OBJ.ToDec(cardTree, Nothing), .CardAmount = cardAmount, .CashTree = OBJ.ToDec(cashTree, Nothing), .CashAmount = cashAmount, .NetAmount = netAmount,
             .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
             .vmb = fatoraNote, .vmc = currId, .vmd = del, .vme = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
             .vmg = Sheet_Fatora_Masrof, .vmh = secondTree,
