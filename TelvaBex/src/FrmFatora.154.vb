@@ -61,16 +61,16 @@ Partial Public Class FrmFatora
                         ' debits, on CashTree for CashAmount and on CardTree for CardAmount. Otherwise a single debit of
                         ' NetAmount goes to CashTree.
                         If CardTree <> 0 AndAlso CardAmount <> 0 Then
-                            ' Each base amount is the currency amount times the rate vlz. For
-                            ' example, Currma 100 at vlz 3.75 gives ma 375. The same product is
+                            ' Each base amount is the currency amount times the rate ExchangeRate. For
+                            ' example, Currma 100 at ExchangeRate 3.75 gives ma 375. The same product is
                             ' used in every leg below.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                    Writer.ToDec(vlx, Nothing)}, {"Currma", CashAmount}, {"Currda", 0}, {"ma", CashAmount * Writer.ToDec(vlz, Nothing)},
-                                {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                                    Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", CashAmount}, {"Currda", 0}, {"ma", CashAmount * Writer.ToDec(ExchangeRate, Nothing)},
+                                {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -78,11 +78,11 @@ Partial Public Class FrmFatora
                             End If
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CardTree},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                Writer.ToDec(vlx, Nothing)}, {"Currma", CardAmount}, {"Currda", 0}, {"ma", CardAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
-                                {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                                Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", CardAmount}, {"Currda", 0}, {"ma", CardAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0},
+                                {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -91,11 +91,11 @@ Partial Public Class FrmFatora
                         Else
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
-                                {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                                Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0},
+                                {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -115,25 +115,25 @@ Partial Public Class FrmFatora
                         If vmi <> 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmi},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                                {"da", vmk * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
-                                {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                                {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                                {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
                         End If
                         ' vml is a number tested as a Boolean, so the discount leg is written only
-                        ' when vml is nonzero. The same amount then becomes Currma and, times vlz,
+                        ' when vml is nonzero. The same amount then becomes Currma and, times ExchangeRate,
                         ' ma.
                         If vml Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                            {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                            ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                            {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -145,12 +145,12 @@ Partial Public Class FrmFatora
                         Dim DtSilaStocks As List(Of VelratoStockAccountShare) = Nothing
                         Dim DecimalSingle As Decimal = Writer.ToDec(vmo, Nothing)
                         ' The currency figure is derived from the base amount. For example, vmo
-                        ' 750 at vlz 3.75 gives 200. A zero vlz throws here, and the run ends in
+                        ' 750 at ExchangeRate 3.75 gives 200. A zero ExchangeRate throws here, and the run ends in
                         ' the Catch.
-                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)
+                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
                         ' Store shares are looked up only when vmg is 0, vmp is 1 and vmq is 0.
                         If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
-                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(vlz, Nothing))
+                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             ' With several shares, the cost debit becomes the sum of the shares so
                             ' it equals the per-store credits written later. For example, shares
                             ' of 300 and 450 base give a debit of 750. With one share, the debit
@@ -170,11 +170,11 @@ Partial Public Class FrmFatora
                         If vmg = 0 AndAlso vmp = 1 AndAlso vms Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
                             {"ma", DecimalSingle}, {"da", 0}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -188,11 +188,11 @@ Partial Public Class FrmFatora
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)},
                                 {"ma", 0}, {"da", Writer.ToDec(vmo, Nothing)}, {"DocumentWait",
-                            Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
+                            Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -203,12 +203,12 @@ Partial Public Class FrmFatora
                                 For Each col In DtSilaStocks
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0},
                                     {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
-                                     Writer.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                    {"Del", Writer.ToDec(vmd, Nothing)}
-                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, col.StoreID)
+                                     Writer.ToDec(DocumentWait, Nothing)},
+                                    {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                    {"Del", Writer.ToDec(Del, Nothing)}
+                                }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, col.StoreID)
                                     If RES <> "" Then
                                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
@@ -250,12 +250,12 @@ Partial Public Class FrmFatora
                                             ' same number, Row + 2. The first row is numbered 2.
                                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
-                                        {"ma", NisbaAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                                         Writer.ToDec(vma, Nothing)},
-                                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
+                                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                                        {"ma", NisbaAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
+                                         Writer.ToDec(DocumentWait, Nothing)},
+                                        {"Note", _Name}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                        {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                                    }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
                                             If RES <> "" Then
                                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
@@ -264,12 +264,12 @@ Partial Public Class FrmFatora
                                             ' NisbaAmount, so each charge row nets to zero.
                                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                        {"TreeID", NisbaTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
-                                        {"Currma", 0}, {"Currda", NisbaAmount}, {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(vlz, Nothing)},
-                                        {"DocumentWait", Writer.ToDec(vma, Nothing)},
-                                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
+                                        {"TreeID", NisbaTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
+                                        {"Currma", 0}, {"Currda", NisbaAmount}, {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(ExchangeRate, Nothing)},
+                                        {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)},
+                                        {"Note", _Name}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                        {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                                    }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
                                             If RES <> "" Then
                                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
@@ -292,10 +292,10 @@ Partial Public Class FrmFatora
                         ' and settlement accounts are credited.
                         RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmx},
-                        {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(vlz, Nothing)},
-                        {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                        {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)},
+                        {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                        {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                    }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                         If RES <> "" Then
                             FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                             Exit Sub
@@ -304,22 +304,22 @@ Partial Public Class FrmFatora
                         ' These stay at the whole vmo figures when there is one share. The cost
                         ' credit below then equals the single debit.
                         Dim DecimalSingle As Decimal = Writer.ToDec(vmo, Nothing)
-                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)
+                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
 
                         ' Unlike the FormType = 1 branch, the share lookup here does not depend on vmq.
                         If vmg = 0 AndAlso vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(vlz, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             ' A single share debits the whole of vmo. Several shares each debit
                             ' their own amounts, and an empty list writes no cost debit.
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing)}, {"Currda", 0},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)}, {"Currda", 0},
                                 {"ma", Writer.ToDec(vmo, Nothing)}, {"da", 0}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
+                             Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -328,12 +328,12 @@ Partial Public Class FrmFatora
                                 For Each col In DtSilaStocks
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
-                                     Writer.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                    {"Del", Writer.ToDec(vmd, Nothing)}
-                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, col.StoreID)
+                                     Writer.ToDec(DocumentWait, Nothing)},
+                                    {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                    {"Del", Writer.ToDec(Del, Nothing)}
+                                }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, col.StoreID)
                                     If RES <> "" Then
                                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
@@ -356,11 +356,11 @@ Partial Public Class FrmFatora
                         If vmg = 0 AndAlso vmp = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
                             {"ma", 0}, {"da", DecimalSingle}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -370,10 +370,10 @@ Partial Public Class FrmFatora
                         If vml Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * Writer.ToDec(
-                            vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                            {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * Writer.ToDec(
+                            ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                            {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -387,11 +387,11 @@ Partial Public Class FrmFatora
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                                 {"TreeID", CashTree}, {"Currma", 0}, {"Currda", CashAmount},
-                                {"ma", 0}, {"da", CashAmount * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
-                                {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
-                                {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                                {"ma", 0}, {"da", CashAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
+                                {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)},
+                                {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -401,11 +401,11 @@ Partial Public Class FrmFatora
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                                 {"TreeID", CardTree}, {"Currma", 0}, {"Currda", CardAmount},
-                                {"ma", 0}, {"da", CardAmount * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
-                                {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
-                                {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                                {"ma", 0}, {"da", CardAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
+                                {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)},
+                                {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -415,11 +415,11 @@ Partial Public Class FrmFatora
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                                 {"TreeID", CashTree}, {"Currma", 0}, {"Currda", NetAmount},
-                                {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
-                                {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)},
-                                {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                                {"ma", 0}, {"da", NetAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
+                                {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)},
+                                {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -450,24 +450,24 @@ Partial Public Class FrmFatora
 
                                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                        {"TreeID", NisbaTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
-                        {"ma", NisbaAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                         Writer.ToDec(vma, Nothing)},
-                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
+                        {"TreeID", NisbaTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                        {"ma", NisbaAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
+                         Writer.ToDec(DocumentWait, Nothing)},
+                        {"Note", _Name}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                        {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                    }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
                                             If RES <> "" Then
                                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
                                             End If
                                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
-                        {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
-                         Writer.ToDec(vma, Nothing)},
-                        {"Note", _Name}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
+                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
+                        {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                         Writer.ToDec(DocumentWait, Nothing)},
+                        {"Note", _Name}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                        {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                    }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
                                             If RES <> "" Then
                                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                                 Exit Sub
@@ -491,11 +491,11 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmz},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0},
-                            {"ma", vmk * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
-                            {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0},
+                            {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                            {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -505,12 +505,12 @@ Partial Public Class FrmFatora
                             If vml Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                {"ma", 0}, {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
-                                 Writer.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                {"ma", 0}, {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                                 Writer.ToDec(DocumentWait, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -522,11 +522,11 @@ Partial Public Class FrmFatora
                             ' does not.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)},
-                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(ExchangeRate, Nothing)},
+                            {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -545,10 +545,10 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
+                            ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -559,12 +559,12 @@ Partial Public Class FrmFatora
                             If vml Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                {"ma", 0}, {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
-                                 Writer.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                {"ma", 0}, {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                                 Writer.ToDec(DocumentWait, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -573,11 +573,11 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)},
-                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(ExchangeRate, Nothing)},
+                            {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -591,11 +591,11 @@ Partial Public Class FrmFatora
                         If vmp = 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
-                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0},
+                            {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -604,10 +604,10 @@ Partial Public Class FrmFatora
                             If vml Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
-                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                                ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -624,10 +624,10 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnd},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                            {"da", vmk * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
-                            {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                            {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                            {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -638,11 +638,11 @@ Partial Public Class FrmFatora
                             ' account of vmr, looked up below.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                            Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
-                            {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                            Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0},
+                            {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -651,10 +651,10 @@ Partial Public Class FrmFatora
                             If vml Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
-                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                                ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -671,10 +671,10 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * Writer.ToDec(
-                            vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * Writer.ToDec(
+                            ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -687,17 +687,17 @@ Partial Public Class FrmFatora
                         If vmp <> 0 Then
                             If vmp = 1 Then
                                 ' Unlike the cost lookups in the FormType = 1 and FormType = 3 branches,
-                                ' this call passes True and uses vmk times vlz as the base amount.
+                                ' this call passes True and uses vmk times ExchangeRate as the base amount.
                                 ' The shares are then debited in place of one account.
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
-                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
+                            ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
                                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
@@ -706,12 +706,12 @@ Partial Public Class FrmFatora
                                     For Each col In DtSilaStocks
                                         RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
-                                     Writer.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                    {"Del", Writer.ToDec(vmd, Nothing)}
-                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                     Writer.ToDec(DocumentWait, Nothing)},
+                                    {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                    {"Del", Writer.ToDec(Del, Nothing)}
+                                }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                         If RES <> "" Then
                                             FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                             Exit Sub
@@ -723,12 +723,12 @@ Partial Public Class FrmFatora
                                 If vml Then
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                    {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                    {"ma", 0}, {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
-                                     Writer.ToDec(vma, Nothing)},
-                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                    {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                    {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                    {"ma", 0}, {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                                     Writer.ToDec(DocumentWait, Nothing)},
+                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                    {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                                }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
                                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
@@ -738,11 +738,11 @@ Partial Public Class FrmFatora
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                                Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(vlz, Nothing)},
-                                {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                                Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0}, {"da", NetAmount * Writer.ToDec(ExchangeRate, Nothing)},
+                                {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -754,7 +754,7 @@ Partial Public Class FrmFatora
                         If vmp <> 0 Then
                             If vmp = 1 Then
                                 ' Store-to-store move of the base amount vmo, with the currency
-                                ' figure derived as vmo / vlz. The store account of vnf is debited
+                                ' figure derived as vmo / ExchangeRate. The store account of vnf is debited
                                 ' and the store account of vng is credited for the same figures,
                                 ' so the pair nets to zero.
                                 Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnf, Nothing)
@@ -762,13 +762,13 @@ Partial Public Class FrmFatora
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
-                            {"Currma", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing))}, {"Currda", 0},
+                            {"TreeID", _StoreTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
+                            {"Currma", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing))}, {"Currda", 0},
                             {"ma", (Writer.ToDec(vmo, Nothing))}, {"da", 0}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -782,13 +782,13 @@ Partial Public Class FrmFatora
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
-                            {"Currma", 0}, {"Currda", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(vlz, Nothing))},
+                            {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
+                            {"Currma", 0}, {"Currda", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing))},
                             {"ma", 0}, {"da", (Writer.ToDec(vmo, Nothing))}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -800,19 +800,19 @@ Partial Public Class FrmFatora
                         If vmp <> 0 Then
                             If vmp = 1 Then
                                 ' Store-to-store move of the currency amount vni. For example, vni
-                                ' 200 at vlz 3.75 gives 750 on each leg. The store account of vnh
+                                ' 200 at ExchangeRate 3.75 gives 750 on each leg. The store account of vnh
                                 ' is debited and the store account of vmr is credited.
                                 Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnh, Nothing)
                                 Dim _StoreFromTree As Object = Writer.ToDec(Writer.GetValue(strStorFrom, "StoreTreeID"), Nothing)
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreFromTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                            {"TreeID", _StoreFromTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
                             {"Currma", Writer.ToDec(vni, Nothing)}, {"Currda", 0},
-                            {"ma", Writer.ToDec(vni, Nothing) * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"ma", Writer.ToDec(vni, Nothing) * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -822,13 +822,13 @@ Partial Public Class FrmFatora
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                            {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(vlv, Nothing)},
+                            {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
                             {"Currma", 0}, {"Currda", Writer.ToDec(vni, Nothing)},
-                            {"ma", 0}, {"da", Writer.ToDec(vni, Nothing) * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"ma", 0}, {"da", Writer.ToDec(vni, Nothing) * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -841,11 +841,11 @@ Partial Public Class FrmFatora
                         If vmp = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                        {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                        Writer.ToDec(vlx, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(vlz, Nothing)}, {"da", 0},
-                        {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                        {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                        {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                        Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", NetAmount}, {"Currda", 0}, {"ma", NetAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0},
+                        {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                        {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                    }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -855,12 +855,12 @@ Partial Public Class FrmFatora
                             If vml Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0},
-                                {"ma", vml * Writer.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
-                                 Writer.ToDec(vma, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                                {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0},
+                                {"ma", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
+                                 Writer.ToDec(DocumentWait, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -871,15 +871,15 @@ Partial Public Class FrmFatora
                             ' branch. A single share takes all of vmk, and an empty list writes no
                             ' credit.
                             If vmp = 1 Then
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                                {"da", vmk * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb},
-                                {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                                {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                                {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                            }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
 
                                     If RES <> "" Then
                                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
@@ -890,12 +890,12 @@ Partial Public Class FrmFatora
                                     For Each col In DtSilaStocks
                                         RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0},
                                     {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
-                                     Writer.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                    {"Del", Writer.ToDec(vmd, Nothing)}
-                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                     Writer.ToDec(DocumentWait, Nothing)},
+                                    {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                    {"Del", Writer.ToDec(Del, Nothing)}
+                                }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                         If RES <> "" Then
                                             FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                             Exit Sub
@@ -911,16 +911,16 @@ Partial Public Class FrmFatora
                         ' the CashTree credit is NetAmount, as in the FormType = 6 branch but without the vmp <> 0
                         ' wrapper.
                         If vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(vlz, Nothing), Writer.ToDec(vlz, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             If DtSilaStocks.Count = 1 Then
 
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(vlz, Nothing)},
-                            {"da", 0}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)},
+                            {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -930,12 +930,12 @@ Partial Public Class FrmFatora
                                 For Each col In DtSilaStocks
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                     {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", col.CurrAmount},
                                     {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
-                                     Writer.ToDec(vma, Nothing)},
-                                    {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)}, {"CurrSarf", Writer.ToDec(vlz, Nothing)},
-                                    {"Del", Writer.ToDec(vmd, Nothing)}
-                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                     Writer.ToDec(DocumentWait, Nothing)},
+                                    {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                    {"Del", Writer.ToDec(Del, Nothing)}
+                                }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
                                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                         Exit Sub
@@ -947,12 +947,12 @@ Partial Public Class FrmFatora
                             If vml Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
-                            {"da", vml * Writer.ToDec(vlz, Nothing)}, {"DocumentWait",
-                             Writer.ToDec(vma, Nothing)},
-                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
+                            {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                             Writer.ToDec(DocumentWait, Nothing)},
+                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
@@ -963,11 +963,11 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
-                            {"TreeCostID", Writer.ToDec(vlv, Nothing)}, {"GarmetraAmalID", Writer.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
-                             Writer.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0},
-                            {"da", NetAmount * Writer.ToDec(vlz, Nothing)}, {"DocumentWait", Writer.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", Writer.ToDec(vmc, Nothing)},
-                            {"CurrSarf", Writer.ToDec(vlz, Nothing)}, {"Del", Writer.ToDec(vmd, Nothing)}
-                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
+                             Writer.ToDec(WorkOrderMoveType, Nothing)}, {"Currma", 0}, {"Currda", NetAmount}, {"ma", 0},
+                            {"da", NetAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
+                        }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
@@ -983,7 +983,7 @@ Partial Public Class FrmFatora
                 If CommitAsBatch Then
                     ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
                     ' whether balances are recomputed on a non-CommitAsBatch run.
-                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, vma, vnj = 0, vnj = 0, vnk, JournalSnapshot, FormType, vnl, StagedSalesPosting)
+                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, DocumentWait, vnj = 0, vnj = 0, vnk, JournalSnapshot, FormType, vnl, StagedSalesPosting)
                     Committed = True
                     If StagedSalesPosting IsNot Nothing Then
                         ' The committed QaidID can differ from the one the legs were built with.

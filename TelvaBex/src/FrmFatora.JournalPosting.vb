@@ -41,8 +41,8 @@ Partial Public Class FrmFatora
             .NumberCulture = Threading.Thread.CurrentThread.CurrentCulture, .UiCulture = Threading.Thread.CurrentThread.CurrentUICulture,
             .StagedSalesPosting = _stagedSalesPosting, .CommitAsBatch = (FormType_Number = 1 OrElse FormType_Number = 3 OrElse _stagedSalesPosting IsNot Nothing), .Writer = writer,
             .CardTree = OBJ.ToDec(cardTree, Nothing), .CardAmount = cardAmount, .CashTree = OBJ.ToDec(cashTree, Nothing), .CashAmount = cashAmount, .NetAmount = netAmount,
-            .vlv = treeCostId, .vlw = workOrderId, .vlx = workOrderMoveType, .vlz = currSarf, .vma = documentWait,
-            .vmb = fatoraNote, .vmc = currId, .vmd = del, .vme = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
+            .TreeCostId = treeCostId, .WorkOrderId = workOrderId, .WorkOrderMoveType = workOrderMoveType, .ExchangeRate = currSarf, .DocumentWait = documentWait,
+            .Note = fatoraNote, .CurrencyId = currId, .Del = del, .DimensionFragment = SilaDimensionTags.QaidFragment(projectId, branchId, projectItemId),
             .vmg = Sheet_Fatora_Masrof, .vmh = secondTree,
             .vmi = salesTree, .vmx = Sheet_TreeID_MardodPay, .vmz = Sheet_TreeID_TotalShra, .vnd = Sheet_TreeID_MardodShra,
             .vmk = invoiceTotalPay, .vml = invoiceAlkhasm, .vmm = allowedDiscountTree, .vnb = Sheet_TreeID_AlKhasmAlMoktasab, .vnc = Sheet_TreeID_AlKhasmAlMoktasab1,
@@ -79,7 +79,7 @@ Partial Public Class FrmFatora
             If JournalSaveTail Is Nothing Then JournalSaveTail = Task.CompletedTask
         End SyncLock
         Dim context = job.JournalContext
-        Dim waitState = CDec(OBJ.ToDec(job.vma, Nothing))
+        Dim waitState = CDec(OBJ.ToDec(job.DocumentWait, Nothing))
         QueueInvoiceJournalWrite(
             AddressOf job.PostJournal,
             Function()

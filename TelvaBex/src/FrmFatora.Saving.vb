@@ -22,9 +22,9 @@ Partial Public Class FrmFatora
         Public StagedSalesPosting As VelratoSalesInvoicePosting
         Public CommitAsBatch As Boolean
         Public Writer As SilaDataAccess
-        Public CardTree, CashTree, vlv, vlw, vlx, vlz, vma, vmc, vmd As Object
+        Public CardTree, CashTree, TreeCostId, WorkOrderId, WorkOrderMoveType, ExchangeRate, DocumentWait, CurrencyId, Del As Object
         Public CardAmount, CashAmount, NetAmount, vmk, vml As Decimal
-        Public vmb, vme, vmn As String
+        Public Note, DimensionFragment, vmn As String
         Public vmg, vmh, vmi, vmm, vmo, vmp, vmq, vmr, vms, vmt, vmu, vmv, vmw, vmx, vmz As Object
         Public vnb, vnc, vnd, vnf, vng, vnh, vni, vnj, vnk, vnp, vnq As Object
         Public vmj, vmy, vna, vne, Committed As Boolean
