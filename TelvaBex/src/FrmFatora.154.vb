@@ -102,19 +102,19 @@ Partial Public Class FrmFatora
                             End If
                         End If
 
-                        ' When vmg is 1 and vmh is nonzero, vmh replaces the credit account vmi.
+                        ' When SheetFatoraMasrof is 1 and SecondTree is nonzero, SecondTree replaces the credit account SalesTree.
                         ' vmj records that the override happened, so RefreshBalanceLineAfterOverride is invoked from the
                         ' Finally.
-                        If vmg = 1 And vmh <> 0 Then
-                            vmi = vmh
+                        If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
+                            SalesTree = SecondTree
                             vmj = True
                         End If
 
-                        ' A zero vmi writes no credit leg, even though the debit legs above were
+                        ' A zero SalesTree writes no credit leg, even though the debit legs above were
                         ' written.
-                        If vmi <> 0 Then
+                        If SalesTree <> 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmi},
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", SalesTree},
                                 {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
                                 {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                                 {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -148,8 +148,8 @@ Partial Public Class FrmFatora
                         ' 750 at ExchangeRate 3.75 gives 200. A zero ExchangeRate throws here, and the run ends in
                         ' the Catch.
                         Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
-                        ' Store shares are looked up only when vmg is 0, vmp is 1 and vmq is 0.
-                        If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
+                        ' Store shares are looked up only when SheetFatoraMasrof is 0, vmp is 1 and vmq is 0.
+                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
                             DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             ' With several shares, the cost debit becomes the sum of the shares so
                             ' it equals the per-store credits written later. For example, shares
@@ -167,7 +167,7 @@ Partial Public Class FrmFatora
                         ' vms is tested as a Boolean, so a zero account writes no cost debit. This
                         ' test leaves out vmq. With vmq nonzero, the debit is written with the
                         ' unsplit vmo figures and no cost credit follows.
-                        If vmg = 0 AndAlso vmp = 1 AndAlso vms Then
+                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 AndAlso vms Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
@@ -180,7 +180,7 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
                         End If
-                        If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
+                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
                             ' One share posts the whole of vmo to that share's account, which
                             ' matches the unsplit debit. An empty list falls to the loop and
                             ' writes no cost credit.
@@ -281,17 +281,17 @@ Partial Public Class FrmFatora
                             End If
                         End If
                     ElseIf FormType = 3 Then
-                        ' Same override rule as in the FormType = 1 branch, here replacing vmx and
+                        ' Same override rule as in the FormType = 1 branch, here replacing MardodPayTree and
                         ' setting vmy.
-                        If vmg = 1 And vmh <> 0 Then
-                            vmx = vmh
+                        If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
+                            MardodPayTree = SecondTree
                             vmy = True
                         End If
 
                         ' Mirror of the FormType = 1 layout. Here vmk is debited and the cost, discount
                         ' and settlement accounts are credited.
                         RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmx},
+                        {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", MardodPayTree},
                         {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)},
                         {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                         {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -307,7 +307,7 @@ Partial Public Class FrmFatora
                         Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
 
                         ' Unlike the FormType = 1 branch, the share lookup here does not depend on vmq.
-                        If vmg = 0 AndAlso vmp = 1 Then
+                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 Then
                             Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             ' A single share debits the whole of vmo. Several shares each debit
                             ' their own amounts, and an empty list writes no cost debit.
@@ -353,7 +353,7 @@ Partial Public Class FrmFatora
 
                         ' The vms credit is written without testing vms, unlike the FormType = 1
                         ' branch.
-                        If vmg = 0 AndAlso vmp = 1 Then
+                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
@@ -484,13 +484,13 @@ Partial Public Class FrmFatora
                         ' nothing for this document.
                         If vmp = 0 Then
 
-                            If vmg = 1 And vmh <> 0 Then
-                                vmz = vmh
+                            If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
+                                TotalShraTree = SecondTree
                                 vna = True
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmz},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", TotalShraTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0},
                             {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                             {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
@@ -533,14 +533,14 @@ Partial Public Class FrmFatora
                             End If
 
                         ElseIf vmp = 1 Then
-                            ' The debit account is the store's StoreTreeID for store vmr. If vmg
-                            ' is 1 and vmh is nonzero, vmh is used instead. Unlike the vmp = 0
+                            ' The debit account is the store's StoreTreeID for store vmr. If SheetFatoraMasrof
+                            ' is 1 and SecondTree is nonzero, SecondTree is used instead. Unlike the vmp = 0
                             ' path, this override sets no flag, so it does not cause RefreshBalanceLineAfterOverride to be
                             ' invoked.
                             Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
                             Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
-                            If vmg = 1 And vmh <> 0 Then
-                                _StoreTree = vmh
+                            If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
+                                _StoreTree = SecondTree
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -615,15 +615,15 @@ Partial Public Class FrmFatora
 
                             End If
 
-                            ' Same override as the other branches, here replacing vnd and setting
+                            ' Same override as the other branches, here replacing MardodShraTree and setting
                             ' vne.
-                            If vmg = 1 And vmh <> 0 Then
-                                vnd = vmh
+                            If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
+                                MardodShraTree = SecondTree
                                 vne = True
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnd},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", MardodShraTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
                             {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                             {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -662,11 +662,11 @@ Partial Public Class FrmFatora
 
                             End If
 
-                            ' As in the FormType = 2 branch, a vmh override in this path sets no flag.
+                            ' As in the FormType = 2 branch, a SecondTree override in this path sets no flag.
                             Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
                             Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
-                            If vmg = 1 And vmh <> 0 Then
-                                _StoreTree = vmh
+                            If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
+                                _StoreTree = SecondTree
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -1159,7 +1159,7 @@ Partial Public Class FrmFatora
                 End If
 
                 Try
-                    ' The flags are set only where the vmh override replaced an account. Any
+                    ' The flags are set only where the SecondTree override replaced an account. Any
                     ' exception from the UI call is swallowed.
                     If vmj OrElse vmy OrElse vna OrElse vne Then
                         FatoraForm.Invoke(If(vnu, New z(AddressOf RefreshBalanceLineAfterOverride)))

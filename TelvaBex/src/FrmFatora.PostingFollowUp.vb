@@ -1,7 +1,7 @@
 Partial Public Class FrmFatora
 
     Partial Friend NotInheritable Class JournalPostingRun
-        ' An override account (vmh) took a leg of the journal, so the balance line is read again,
+        ' An override account (SecondTree) took a leg of the journal, so the balance line is read again,
         ' as RefreshBalanceLine does, while the form still shows this journal's invoice; it also covers an invoice
         ' whose own account is 0, for which RefreshBalanceLine does not run.
         Friend Sub RefreshBalanceLineAfterOverride()

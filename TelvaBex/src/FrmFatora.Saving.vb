@@ -25,8 +25,8 @@ Partial Public Class FrmFatora
         Public CardTree, CashTree, TreeCostId, WorkOrderId, WorkOrderMoveType, ExchangeRate, DocumentWait, CurrencyId, Del As Object
         Public CardAmount, CashAmount, NetAmount, vmk, vml As Decimal
         Public Note, DimensionFragment, vmn As String
-        Public vmg, vmh, vmi, vmm, vmo, vmp, vmq, vmr, vms, vmt, vmu, vmv, vmw, vmx, vmz As Object
-        Public vnb, vnc, vnd, vnf, vng, vnh, vni, vnj, vnk, vnp, vnq As Object
+        Public SheetFatoraMasrof, SecondTree, SalesTree, vmm, vmo, vmp, vmq, vmr, vms, vmt, vmu, vmv, vmw, MardodPayTree, TotalShraTree As Object
+        Public vnb, vnc, MardodShraTree, vnf, vng, vnh, vni, vnj, vnk, vnp, vnq As Object
         Public vmj, vmy, vna, vne, Committed As Boolean
         Public vnl As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)
         Public vnn As DataTable
