@@ -103,11 +103,11 @@ Partial Public Class FrmFatora
                         End If
 
                         ' When SheetFatoraMasrof is 1 and SecondTree is nonzero, SecondTree replaces the credit account SalesTree.
-                        ' vmj records that the override happened, so RefreshBalanceLineAfterOverride is invoked from the
+                        ' SalesTreeOverridden records that the override happened, so RefreshBalanceLineAfterOverride is invoked from the
                         ' Finally.
                         If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                             SalesTree = SecondTree
-                            vmj = True
+                            SalesTreeOverridden = True
                         End If
 
                         ' A zero SalesTree writes no credit leg, even though the debit legs above were
@@ -282,10 +282,10 @@ Partial Public Class FrmFatora
                         End If
                     ElseIf FormType = 3 Then
                         ' Same override rule as in the FormType = 1 branch, here replacing MardodPayTree and
-                        ' setting vmy.
+                        ' setting MardodPayTreeOverridden.
                         If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                             MardodPayTree = SecondTree
-                            vmy = True
+                            MardodPayTreeOverridden = True
                         End If
 
                         ' Mirror of the FormType = 1 layout. Here vmk is debited and the cost, discount
@@ -486,7 +486,7 @@ Partial Public Class FrmFatora
 
                             If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                                 TotalShraTree = SecondTree
-                                vna = True
+                                TotalShraTreeOverridden = True
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -616,10 +616,10 @@ Partial Public Class FrmFatora
                             End If
 
                             ' Same override as the other branches, here replacing MardodShraTree and setting
-                            ' vne.
+                            ' MardodShraTreeOverridden.
                             If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                                 MardodShraTree = SecondTree
-                                vne = True
+                                MardodShraTreeOverridden = True
                             End If
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -1161,7 +1161,7 @@ Partial Public Class FrmFatora
                 Try
                     ' The flags are set only where the SecondTree override replaced an account. Any
                     ' exception from the UI call is swallowed.
-                    If vmj OrElse vmy OrElse vna OrElse vne Then
+                    If SalesTreeOverridden OrElse MardodPayTreeOverridden OrElse TotalShraTreeOverridden OrElse MardodShraTreeOverridden Then
                         FatoraForm.Invoke(If(vnu, New z(AddressOf RefreshBalanceLineAfterOverride)))
                     End If
                 Catch

@@ -27,7 +27,7 @@ Partial Public Class FrmFatora
         Public Note, DimensionFragment, vmn As String
         Public SheetFatoraMasrof, SecondTree, SalesTree, vmm, vmo, vmp, vmq, vmr, vms, vmt, vmu, vmv, vmw, MardodPayTree, TotalShraTree As Object
         Public vnb, vnc, MardodShraTree, vnf, vng, vnh, vni, vnj, vnk, vnp, vnq As Object
-        Public vmj, vmy, vna, vne, Committed As Boolean
+        Public SalesTreeOverridden, MardodPayTreeOverridden, TotalShraTreeOverridden, MardodShraTreeOverridden, Committed As Boolean
         Public vnl As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)
         Public vnn As DataTable
         ' The Finally calls RefusalText.Trim(), so it starts as a string.
