@@ -115,8 +115,8 @@ Partial Public Class FrmFatora
                         If SalesTree <> 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", SalesTree},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                                {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", InvoiceTotal}, {"ma", 0},
+                                {"da", InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                                 {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
                             If RES <> "" Then
@@ -124,13 +124,13 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
                         End If
-                        ' vml is a number tested as a Boolean, so the discount leg is written only
-                        ' when vml is nonzero. The same amount then becomes Currma and, times ExchangeRate,
+                        ' DiscountAmount is a number tested as a Boolean, so the discount leg is written only
+                        ' when DiscountAmount is nonzero. The same amount then becomes Currma and, times ExchangeRate,
                         ' ma.
-                        If vml Then
+                        If DiscountAmount Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AllowedDiscountTree},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0}, {"ma", DiscountAmount * Writer.ToDec(
                             ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                             {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -288,11 +288,11 @@ Partial Public Class FrmFatora
                             MardodPayTreeOverridden = True
                         End If
 
-                        ' Mirror of the FormType = 1 layout. Here vmk is debited and the cost, discount
+                        ' Mirror of the FormType = 1 layout. Here InvoiceTotal is debited and the cost, discount
                         ' and settlement accounts are credited.
                         RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", MardodPayTree},
-                        {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)},
+                        {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", InvoiceTotal}, {"Currda", 0}, {"ma", InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing)},
                         {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                         {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                     }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -367,10 +367,10 @@ Partial Public Class FrmFatora
                             End If
                         End If
                         ' The discount leg here is a credit, the reverse of the FormType = 1 branch.
-                        If vml Then
+                        If DiscountAmount Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * Writer.ToDec(
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AllowedDiscountTree},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount}, {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(
                             ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                             {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -491,8 +491,8 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", TotalShraTree},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0},
-                            {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", InvoiceTotal}, {"Currda", 0},
+                            {"ma", InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                             {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -500,13 +500,13 @@ Partial Public Class FrmFatora
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
-                            ' The discount account here is vnb, while the vmp = 1 path below uses
-                            ' vnc.
-                            If vml Then
+                            ' The discount account here is AlKhasmAlMoktasabTree, while the vmp = 1 path below uses
+                            ' AlKhasmAlMoktasabTree1.
+                            If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                {"ma", 0}, {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount},
+                                {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                                  Writer.ToDec(DocumentWait, Nothing)},
                                 {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -545,7 +545,7 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", InvoiceTotal}, {"Currda", 0}, {"ma", InvoiceTotal * Writer.ToDec(
                             ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -555,12 +555,12 @@ Partial Public Class FrmFatora
                             End If
 
                             ' The credit accounts in this path are the same as in the vmp = 0
-                            ' path, except that the discount goes to vnc.
-                            If vml Then
+                            ' path, except that the discount goes to AlKhasmAlMoktasabTree1.
+                            If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                {"ma", 0}, {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree1},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount},
+                                {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                                  Writer.ToDec(DocumentWait, Nothing)},
                                 {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -587,7 +587,7 @@ Partial Public Class FrmFatora
                         End If
                     ElseIf FormType = 4 Then
                         ' Mirror of the FormType = 2 branch. CashTree is debited for NetAmount, the discount is
-                        ' debited, and the other account is credited for vmk.
+                        ' debited, and the other account is credited for InvoiceTotal.
                         If vmp = 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
@@ -601,10 +601,10 @@ Partial Public Class FrmFatora
                                 Exit Sub
 
                             End If
-                            If vml Then
+                            If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnb},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0}, {"ma", DiscountAmount * Writer.ToDec(
                                 ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                                 {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -624,8 +624,8 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", MardodShraTree},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                            {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", InvoiceTotal}, {"ma", 0},
+                            {"da", InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                             {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
@@ -648,10 +648,10 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
 
-                            If vml Then
+                            If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * Writer.ToDec(
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree1},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0}, {"ma", DiscountAmount * Writer.ToDec(
                                 ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                                 {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -671,7 +671,7 @@ Partial Public Class FrmFatora
 
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _StoreTree},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * Writer.ToDec(
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", InvoiceTotal}, {"ma", 0}, {"da", InvoiceTotal * Writer.ToDec(
                             ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -687,14 +687,14 @@ Partial Public Class FrmFatora
                         If vmp <> 0 Then
                             If vmp = 1 Then
                                 ' Unlike the cost lookups in the FormType = 1 and FormType = 3 branches,
-                                ' this call passes True and uses vmk times ExchangeRate as the base amount.
+                                ' this call passes True and uses InvoiceTotal times ExchangeRate as the base amount.
                                 ' The shares are then debited in place of one account.
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", InvoiceTotal}, {"Currda", 0}, {"ma", InvoiceTotal * Writer.ToDec(
                             ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -719,12 +719,12 @@ Partial Public Class FrmFatora
                                     Next
                                 End If
 
-                                ' The discount is a credit to vnc, then CashTree is credited for NetAmount.
-                                If vml Then
+                                ' The discount is a credit to AlKhasmAlMoktasabTree1, then CashTree is credited for NetAmount.
+                                If DiscountAmount Then
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                                    {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml},
-                                    {"ma", 0}, {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                                    {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree1},
+                                    {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount},
+                                    {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                                      Writer.ToDec(DocumentWait, Nothing)},
                                     {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                     {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -836,8 +836,8 @@ Partial Public Class FrmFatora
                             End If
                         End If
                     ElseIf FormType = 15 Then
-                        ' CashTree is debited for NetAmount and the discount account vmm for vml. The stock
-                        ' shares of vmk are credited below.
+                        ' CashTree is debited for NetAmount and the discount account AllowedDiscountTree for DiscountAmount. The stock
+                        ' shares of InvoiceTotal are credited below.
                         If vmp = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
@@ -852,11 +852,11 @@ Partial Public Class FrmFatora
 
                             End If
 
-                            If vml Then
+                            If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vmm},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vml}, {"Currda", 0},
-                                {"ma", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
+                                {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AllowedDiscountTree},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0},
+                                {"ma", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
                                  Writer.ToDec(DocumentWait, Nothing)},
                                 {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -868,16 +868,16 @@ Partial Public Class FrmFatora
                             End If
 
                             ' The credit side comes from the same share lookup as in the FormType = 6
-                            ' branch. A single share takes all of vmk, and an empty list writes no
+                            ' branch. A single share takes all of InvoiceTotal, and an empty list writes no
                             ' credit.
                             If vmp = 1 Then
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
-                                {"da", vmk * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", InvoiceTotal}, {"ma", 0},
+                                {"da", InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note},
                                 {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
 
@@ -907,17 +907,17 @@ Partial Public Class FrmFatora
                         End If
 
                     ElseIf FormType = 16 Then
-                        ' The store shares of vmk are debited. The discount credit goes to vnc and
+                        ' The store shares of InvoiceTotal are debited. The discount credit goes to AlKhasmAlMoktasabTree1 and
                         ' the CashTree credit is NetAmount, as in the FormType = 6 branch but without the vmp <> 0
                         ' wrapper.
                         If vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, vmk * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             If DtSilaStocks.Count = 1 Then
 
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * Writer.ToDec(ExchangeRate, Nothing)},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", InvoiceTotal}, {"Currda", 0}, {"ma", InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing)},
                             {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
@@ -944,11 +944,11 @@ Partial Public Class FrmFatora
                                 Next
                             End If
 
-                            If vml Then
+                            If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vnc},
-                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
-                            {"da", vml * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree1},
+                            {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount}, {"ma", 0},
+                            {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
                             {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
