@@ -131,7 +131,7 @@ Partial Public Class FrmFatora
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AllowedDiscountTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0}, {"ma", DiscountAmount * Writer.ToDec(
-                            ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                            ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                             {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
@@ -143,18 +143,18 @@ Partial Public Class FrmFatora
                         ' Stays Nothing unless the condition below holds. The credit block further
                         ' down tests that same condition before touching it.
                         Dim DtSilaStocks As List(Of VelratoStockAccountShare) = Nothing
-                        Dim DecimalSingle As Decimal = Writer.ToDec(vmo, Nothing)
-                        ' The currency figure is derived from the base amount. For example, vmo
+                        Dim DecimalSingle As Decimal = Writer.ToDec(TotalCost, Nothing)
+                        ' The currency figure is derived from the base amount. For example, TotalCost
                         ' 750 at ExchangeRate 3.75 gives 200. A zero ExchangeRate throws here, and the run ends in
                         ' the Catch.
-                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
-                        ' Store shares are looked up only when SheetFatoraMasrof is 0, vmp is 1 and vmq is 0.
-                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
-                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                        Dim DecimalTotal As Decimal = Writer.ToDec(TotalCost, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
+                        ' Store shares are looked up only when SheetFatoraMasrof is 0, TreeJardType is 1 and StopCostSale is 0.
+                        If SheetFatoraMasrof = 0 AndAlso TreeJardType = 1 AndAlso StopCostSale = 0 Then
+                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(StoreId, Nothing), False, Writer.ToDec(TotalCost, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             ' With several shares, the cost debit becomes the sum of the shares so
                             ' it equals the per-store credits written later. For example, shares
                             ' of 300 and 450 base give a debit of 750. With one share, the debit
-                            ' keeps the vmo figures.
+                            ' keeps the TotalCost figures.
                             If (DtSilaStocks.Count > 1) Then
                                 DecimalSingle = 0
                                 DecimalTotal = 0
@@ -164,12 +164,12 @@ Partial Public Class FrmFatora
                                 Next
                             End If
                         End If
-                        ' vms is tested as a Boolean, so a zero account writes no cost debit. This
-                        ' test leaves out vmq. With vmq nonzero, the debit is written with the
-                        ' unsplit vmo figures and no cost credit follows.
-                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 AndAlso vms Then
+                        ' CostSaleTree is tested as a Boolean, so a zero account writes no cost debit. This
+                        ' test leaves out StopCostSale. With StopCostSale nonzero, the debit is written with the
+                        ' unsplit TotalCost figures and no cost credit follows.
+                        If SheetFatoraMasrof = 0 AndAlso TreeJardType = 1 AndAlso CostSaleTree Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CostSaleTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
                             {"ma", DecimalSingle}, {"da", 0}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
@@ -180,16 +180,16 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
                         End If
-                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
-                            ' One share posts the whole of vmo to that share's account, which
+                        If SheetFatoraMasrof = 0 AndAlso TreeJardType = 1 AndAlso StopCostSale = 0 Then
+                            ' One share posts the whole of TotalCost to that share's account, which
                             ' matches the unsplit debit. An empty list falls to the loop and
                             ' writes no cost credit.
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)},
-                                {"ma", 0}, {"da", Writer.ToDec(vmo, Nothing)}, {"DocumentWait",
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", Writer.ToDec(TotalCost, Nothing) / Writer.ToDec(ExchangeRate, Nothing)},
+                                {"ma", 0}, {"da", Writer.ToDec(TotalCost, Nothing)}, {"DocumentWait",
                             Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                                 {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
@@ -301,22 +301,22 @@ Partial Public Class FrmFatora
                             Exit Sub
                         End If
 
-                        ' These stay at the whole vmo figures when there is one share. The cost
+                        ' These stay at the whole TotalCost figures when there is one share. The cost
                         ' credit below then equals the single debit.
-                        Dim DecimalSingle As Decimal = Writer.ToDec(vmo, Nothing)
-                        Dim DecimalTotal As Decimal = Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
+                        Dim DecimalSingle As Decimal = Writer.ToDec(TotalCost, Nothing)
+                        Dim DecimalTotal As Decimal = Writer.ToDec(TotalCost, Nothing) / Writer.ToDec(ExchangeRate, Nothing)
 
-                        ' Unlike the FormType = 1 branch, the share lookup here does not depend on vmq.
-                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), False, Writer.ToDec(vmo, Nothing), Writer.ToDec(ExchangeRate, Nothing))
-                            ' A single share debits the whole of vmo. Several shares each debit
+                        ' Unlike the FormType = 1 branch, the share lookup here does not depend on StopCostSale.
+                        If SheetFatoraMasrof = 0 AndAlso TreeJardType = 1 Then
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(StoreId, Nothing), False, Writer.ToDec(TotalCost, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                            ' A single share debits the whole of TotalCost. Several shares each debit
                             ' their own amounts, and an empty list writes no cost debit.
                             If DtSilaStocks.Count = 1 Then
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", _Column},
-                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing)}, {"Currda", 0},
-                                {"ma", Writer.ToDec(vmo, Nothing)}, {"da", 0}, {"DocumentWait",
+                                {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", Writer.ToDec(TotalCost, Nothing) / Writer.ToDec(ExchangeRate, Nothing)}, {"Currda", 0},
+                                {"ma", Writer.ToDec(TotalCost, Nothing)}, {"da", 0}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)}, {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                                 {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
@@ -340,7 +340,7 @@ Partial Public Class FrmFatora
                                     End If
                                 Next
                                 ' The totals are rebuilt from the shares after they are posted, so
-                                ' the single credit to vms equals the per-store debits. For
+                                ' the single credit to CostSaleTree equals the per-store debits. For
                                 ' example, 300 + 450 base gives a credit of 750.
                                 DecimalSingle = 0
                                 DecimalTotal = 0
@@ -351,11 +351,11 @@ Partial Public Class FrmFatora
                             End If
                         End If
 
-                        ' The vms credit is written without testing vms, unlike the FormType = 1
+                        ' The CostSaleTree credit is written without testing CostSaleTree, unlike the FormType = 1
                         ' branch.
-                        If SheetFatoraMasrof = 0 AndAlso vmp = 1 Then
+                        If SheetFatoraMasrof = 0 AndAlso TreeJardType = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
-                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", vms},
+                            {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CostSaleTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
                             {"ma", 0}, {"da", DecimalSingle}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
@@ -371,7 +371,7 @@ Partial Public Class FrmFatora
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AllowedDiscountTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount}, {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(
-                            ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                            ExchangeRate, Nothing)}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                             {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                             If RES <> "" Then
@@ -480,9 +480,9 @@ Partial Public Class FrmFatora
                         End If
 
                     ElseIf FormType = 2 Then
-                        ' Only vmp values 0 and 1 write legs in this branch. Any other value posts
+                        ' Only TreeJardType values 0 and 1 write legs in this branch. Any other value posts
                         ' nothing for this document.
-                        If vmp = 0 Then
+                        If TreeJardType = 0 Then
 
                             If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                                 TotalShraTree = SecondTree
@@ -500,7 +500,7 @@ Partial Public Class FrmFatora
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
-                            ' The discount account here is AlKhasmAlMoktasabTree, while the vmp = 1 path below uses
+                            ' The discount account here is AlKhasmAlMoktasabTree, while the TreeJardType = 1 path below uses
                             ' AlKhasmAlMoktasabTree1.
                             If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -508,7 +508,7 @@ Partial Public Class FrmFatora
                                 {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount},
                                 {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                                  Writer.ToDec(DocumentWait, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -532,12 +532,12 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
 
-                        ElseIf vmp = 1 Then
-                            ' The debit account is the store's StoreTreeID for store vmr. If SheetFatoraMasrof
-                            ' is 1 and SecondTree is nonzero, SecondTree is used instead. Unlike the vmp = 0
+                        ElseIf TreeJardType = 1 Then
+                            ' The debit account is the store's StoreTreeID for store StoreId. If SheetFatoraMasrof
+                            ' is 1 and SecondTree is nonzero, SecondTree is used instead. Unlike the TreeJardType = 0
                             ' path, this override sets no flag, so it does not cause RefreshBalanceLineAfterOverride to be
                             ' invoked.
-                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
+                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(StoreId, Nothing)
                             Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
                             If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                                 _StoreTree = SecondTree
@@ -554,7 +554,7 @@ Partial Public Class FrmFatora
                                 Exit Sub
                             End If
 
-                            ' The credit accounts in this path are the same as in the vmp = 0
+                            ' The credit accounts in this path are the same as in the TreeJardType = 0
                             ' path, except that the discount goes to AlKhasmAlMoktasabTree1.
                             If DiscountAmount Then
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -562,7 +562,7 @@ Partial Public Class FrmFatora
                                 {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount},
                                 {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                                  Writer.ToDec(DocumentWait, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -588,7 +588,7 @@ Partial Public Class FrmFatora
                     ElseIf FormType = 4 Then
                         ' Mirror of the FormType = 2 branch. CashTree is debited for NetAmount, the discount is
                         ' debited, and the other account is credited for InvoiceTotal.
-                        If vmp = 0 Then
+                        If TreeJardType = 0 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
@@ -605,7 +605,7 @@ Partial Public Class FrmFatora
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree},
                                 {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0}, {"ma", DiscountAmount * Writer.ToDec(
-                                ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                                 {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -632,10 +632,10 @@ Partial Public Class FrmFatora
                                 FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                 Exit Sub
                             End If
-                        ElseIf vmp = 1 Then
+                        ElseIf TreeJardType = 1 Then
 
-                            ' Same debits as the vmp = 0 path. The credit then goes to the store
-                            ' account of vmr, looked up below.
+                            ' Same debits as the TreeJardType = 0 path. The credit then goes to the store
+                            ' account of StoreId, looked up below.
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
@@ -652,7 +652,7 @@ Partial Public Class FrmFatora
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                 {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", AlKhasmAlMoktasabTree1},
                                 {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0}, {"ma", DiscountAmount * Writer.ToDec(
-                                ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
+                                ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait", Writer.ToDec(DocumentWait, Nothing)}, {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)}, {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)},
                                 {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -663,7 +663,7 @@ Partial Public Class FrmFatora
                             End If
 
                             ' As in the FormType = 2 branch, a SecondTree override in this path sets no flag.
-                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
+                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(StoreId, Nothing)
                             Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
                             If SheetFatoraMasrof = 1 And SecondTree <> 0 Then
                                 _StoreTree = SecondTree
@@ -682,14 +682,14 @@ Partial Public Class FrmFatora
 
                         End If
                     ElseIf FormType = 6 Then
-                        ' Only vmp = 1 writes legs. Any other value, including 0, posts nothing
+                        ' Only TreeJardType = 1 writes legs. Any other value, including 0, posts nothing
                         ' for this document.
-                        If vmp <> 0 Then
-                            If vmp = 1 Then
+                        If TreeJardType <> 0 Then
+                            If TreeJardType = 1 Then
                                 ' Unlike the cost lookups in the FormType = 1 and FormType = 3 branches,
                                 ' this call passes True and uses InvoiceTotal times ExchangeRate as the base amount.
                                 ' The shares are then debited in place of one account.
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(StoreId, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -726,7 +726,7 @@ Partial Public Class FrmFatora
                                     {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount},
                                     {"ma", 0}, {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                                      Writer.ToDec(DocumentWait, Nothing)},
-                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                    {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                     {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                                 }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                     If RES <> "" Then
@@ -751,10 +751,10 @@ Partial Public Class FrmFatora
                             End If
                         End If
                     ElseIf FormType = 10 Then
-                        If vmp <> 0 Then
-                            If vmp = 1 Then
-                                ' Store-to-store move of the base amount vmo, with the currency
-                                ' figure derived as vmo / ExchangeRate. The store account of vnf is debited
+                        If TreeJardType <> 0 Then
+                            If TreeJardType = 1 Then
+                                ' Store-to-store move of the base amount TotalCost, with the currency
+                                ' figure derived as TotalCost / ExchangeRate. The store account of vnf is debited
                                 ' and the store account of vng is credited for the same figures,
                                 ' so the pair nets to zero.
                                 Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnf, Nothing)
@@ -763,8 +763,8 @@ Partial Public Class FrmFatora
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
-                            {"Currma", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing))}, {"Currda", 0},
-                            {"ma", (Writer.ToDec(vmo, Nothing))}, {"da", 0}, {"DocumentWait",
+                            {"Currma", (Writer.ToDec(TotalCost, Nothing) / Writer.ToDec(ExchangeRate, Nothing))}, {"Currda", 0},
+                            {"ma", (Writer.ToDec(TotalCost, Nothing))}, {"da", 0}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
                             {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -783,8 +783,8 @@ Partial Public Class FrmFatora
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
-                            {"Currma", 0}, {"Currda", (Writer.ToDec(vmo, Nothing) / Writer.ToDec(ExchangeRate, Nothing))},
-                            {"ma", 0}, {"da", (Writer.ToDec(vmo, Nothing))}, {"DocumentWait",
+                            {"Currma", 0}, {"Currda", (Writer.ToDec(TotalCost, Nothing) / Writer.ToDec(ExchangeRate, Nothing))},
+                            {"ma", 0}, {"da", (Writer.ToDec(TotalCost, Nothing))}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
                             {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -797,11 +797,11 @@ Partial Public Class FrmFatora
                             End If
                         End If
                     ElseIf FormType = 14 Then
-                        If vmp <> 0 Then
-                            If vmp = 1 Then
+                        If TreeJardType <> 0 Then
+                            If TreeJardType = 1 Then
                                 ' Store-to-store move of the currency amount vni. For example, vni
                                 ' 200 at ExchangeRate 3.75 gives 750 on each leg. The store account of vnh
-                                ' is debited and the store account of vmr is credited.
+                                ' is debited and the store account of StoreId is credited.
                                 Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnh, Nothing)
                                 Dim _StoreFromTree As Object = Writer.ToDec(Writer.GetValue(strStorFrom, "StoreTreeID"), Nothing)
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -817,7 +817,7 @@ Partial Public Class FrmFatora
                                     FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", FatoraForm, RES, "")
                                     Exit Sub
                                 End If
-                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vmr, Nothing)
+                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(StoreId, Nothing)
                                 Dim _StoreToTree As Object = Writer.ToDec(Writer.GetValue(strStorTo, "StoreTreeID"), Nothing)
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -838,7 +838,7 @@ Partial Public Class FrmFatora
                     ElseIf FormType = 15 Then
                         ' CashTree is debited for NetAmount and the discount account AllowedDiscountTree for DiscountAmount. The stock
                         ' shares of InvoiceTotal are credited below.
-                        If vmp = 1 Then
+                        If TreeJardType = 1 Then
                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)}, {"TreeID", CashTree},
                         {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"GarmetraAmalID", Writer.ToDec(WorkOrderId, Nothing)}, {"GarmetraAmalHarakaType",
@@ -858,7 +858,7 @@ Partial Public Class FrmFatora
                                 {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", DiscountAmount}, {"Currda", 0},
                                 {"ma", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
                                  Writer.ToDec(DocumentWait, Nothing)},
-                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                                {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                                 {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                             }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then
@@ -870,8 +870,8 @@ Partial Public Class FrmFatora
                             ' The credit side comes from the same share lookup as in the FormType = 6
                             ' branch. A single share takes all of InvoiceTotal, and an empty list writes no
                             ' credit.
-                            If vmp = 1 Then
-                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                            If TreeJardType = 1 Then
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(StoreId, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                                 If DtSilaStocks.Count = 1 Then
                                     Dim _Column As Long = DtSilaStocks.Item(0).TreeID
                                     RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -908,10 +908,10 @@ Partial Public Class FrmFatora
 
                     ElseIf FormType = 16 Then
                         ' The store shares of InvoiceTotal are debited. The discount credit goes to AlKhasmAlMoktasabTree1 and
-                        ' the CashTree credit is NetAmount, as in the FormType = 6 branch but without the vmp <> 0
+                        ' the CashTree credit is NetAmount, as in the FormType = 6 branch but without the TreeJardType <> 0
                         ' wrapper.
-                        If vmp = 1 Then
-                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(vmr, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
+                        If TreeJardType = 1 Then
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(Writer.SQLconn.ConnectionString, DocumentId, DocumentType, Writer.ToDec(StoreId, Nothing), True, InvoiceTotal * Writer.ToDec(ExchangeRate, Nothing), Writer.ToDec(ExchangeRate, Nothing))
                             If DtSilaStocks.Count = 1 Then
 
                                 Dim _Column As Long = DtSilaStocks.Item(0).TreeID
@@ -950,7 +950,7 @@ Partial Public Class FrmFatora
                             {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", DiscountAmount}, {"ma", 0},
                             {"da", DiscountAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
-                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
+                            {"Note", "خصم من" & " [ " & Title & " ] " & "رقم: " & (DocumentId)}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
                         }, {DimensionFragment}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
                                 If RES <> "" Then

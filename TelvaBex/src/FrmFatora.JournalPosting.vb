@@ -4,7 +4,7 @@ Partial Public Class FrmFatora
     ''' Builds the journal posting run (JournalPostingRun) from the values SaveTblQaid_FireAndForget took on the UI
     ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: DocumentId/DocumentType/QaidId the document and its
     ''' QaidID, CashTree/CashAmount and CardTree/CardAmount the cash and card debits, NetAmount the net, InvoiceTotal/DiscountAmount the total and
-    ''' discount, SalesTree/AllowedDiscountTree the sheet's sales and allowed-discount accounts, vmo/vms/vmq/vmr the cost,
+    ''' discount, SalesTree/AllowedDiscountTree the sheet's sales and allowed-discount accounts, TotalCost/CostSaleTree/StopCostSale/StoreId the cost,
     ''' its account, the stop-cost flag and the store, vmt/vmu/vmv/vmw the commission account, its
     ''' pay rule, the invoice kind and the percent base, vnf/vng/vnh/vni the store moves. The
     ''' arguments that repeat a value already mapped (repeatedTotal1, repeatedTotal2 and invoiceTotal
@@ -46,7 +46,7 @@ Partial Public Class FrmFatora
             .SheetFatoraMasrof = Sheet_Fatora_Masrof, .SecondTree = secondTree,
             .SalesTree = salesTree, .MardodPayTree = Sheet_TreeID_MardodPay, .TotalShraTree = Sheet_TreeID_TotalShra, .MardodShraTree = Sheet_TreeID_MardodShra,
             .InvoiceTotal = invoiceTotalPay, .DiscountAmount = invoiceAlkhasm, .AllowedDiscountTree = allowedDiscountTree, .AlKhasmAlMoktasabTree = Sheet_TreeID_AlKhasmAlMoktasab, .AlKhasmAlMoktasabTree1 = Sheet_TreeID_AlKhasmAlMoktasab1,
-            .vmn = title, .vmo = totalCost, .vmp = treeJardType, .vmq = stopCostSale, .vmr = storeId, .vms = costSaleTree,
+            .Title = title, .TotalCost = totalCost, .TreeJardType = treeJardType, .StopCostSale = stopCostSale, .StoreId = storeId, .CostSaleTree = costSaleTree,
             .vmt = mandobExpenseTree, .vmu = mandobPayRule, .vmv = fatoraType, .vmw = currNet,
             .vnf = fromStoreId, .vng = toStoreId, .vnh = entajStoreId, .vni = invoiceAlsafy,
             .vnj = Sheet_SkipSetItemOrHesabMelsavel, .vnk = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .vnn = oldTrees,
