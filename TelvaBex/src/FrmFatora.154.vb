@@ -217,26 +217,26 @@ Partial Public Class FrmFatora
                             End If
 
                         End If
-                        ' vmt is tested as a Boolean. Extra charges are read only when it is
+                        ' MandobExpenseTree is tested as a Boolean. Extra charges are read only when it is
                         ' nonzero.
-                        If vmt Then
+                        If MandobExpenseTree Then
                             Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & Writer.ToDec(DocumentId, Nothing) & " AND DocumentType=" & Writer.ToDec(DocumentType, Nothing) & ""
                             Dim DtbNisba As DataTable = Writer.GetDataTable(SqlStr)
                             If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
-                                ' Rows are posted only when vmu is 0, or when vmu is 1 and vmv is
+                                ' Rows are posted only when MandobPayRule is 0, or when MandobPayRule is 1 and FatoraType is
                                 ' 0. Otherwise the rows read are ignored.
-                                If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
+                                If MandobPayRule = 0 OrElse (MandobPayRule = 1 And FatoraType = 0) Then
                                     For Row = 0 To DtbNisba.Rows.Count - 1 Step 1
 
                                         Dim NisbaTree As Object = Writer.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
                                         Dim NisbaAmount As Double = 0.0
                                         Dim _Val = DtbNisba.Rows(Row)("NisbaQema")
                                         Dim _Name = ""
-                                        ' A value holding "%" is a rate on vmw. For example, "5%"
-                                        ' on vmw 2000 gives 100. A value without "%" is taken as a
+                                        ' A value holding "%" is a rate on CurrNet. For example, "5%"
+                                        ' on CurrNet 2000 gives 100. A value without "%" is taken as a
                                         ' fixed currency amount.
                                         If _Val.ToString.Contains("%") Then
-                                            NisbaAmount = Writer.ToDec(vmw, Nothing) * (Writer.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
+                                            NisbaAmount = Writer.ToDec(CurrNet, Nothing) * (Writer.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
                                             _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
                                         Else
                                             NisbaAmount = Writer.ToDec(_Val, Nothing)
@@ -250,7 +250,7 @@ Partial Public Class FrmFatora
                                             ' same number, Row + 2. The first row is numbered 2.
                                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                                        {"TreeID", MandobExpenseTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
                                         {"ma", NisbaAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
                                          Writer.ToDec(DocumentWait, Nothing)},
                                         {"Note", _Name}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
@@ -427,12 +427,12 @@ Partial Public Class FrmFatora
 
                         End If
                         ' The charge pairs are mirrored against the FormType = 1 branch. NisbaTree is
-                        ' debited and vmt is credited, with the same Row + 2 numbering.
-                        If vmt Then
+                        ' debited and MandobExpenseTree is credited, with the same Row + 2 numbering.
+                        If MandobExpenseTree Then
                             Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & Writer.ToDec(DocumentId, Nothing) & " AND DocumentType=" & Writer.ToDec(DocumentType, Nothing) & ""
                             Dim DtbNisba As DataTable = Writer.GetDataTable(SqlStr)
                             If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
-                                If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
+                                If MandobPayRule = 0 OrElse (MandobPayRule = 1 And FatoraType = 0) Then
                                     For Row = 0 To DtbNisba.Rows.Count - 1 Step 1
 
                                         Dim NisbaTree As Object = Writer.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
@@ -440,7 +440,7 @@ Partial Public Class FrmFatora
                                         Dim _Val = DtbNisba.Rows(Row)("NisbaQema")
                                         Dim _Name = ""
                                         If _Val.ToString.Contains("%") Then
-                                            NisbaAmount = Writer.ToDec(vmw, Nothing) * (Writer.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
+                                            NisbaAmount = Writer.ToDec(CurrNet, Nothing) * (Writer.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
                                             _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
                                         Else
                                             NisbaAmount = Writer.ToDec(_Val, Nothing)
@@ -462,7 +462,7 @@ Partial Public Class FrmFatora
                                             End If
                                             RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                         {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
-                        {"TreeID", vmt}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
+                        {"TreeID", MandobExpenseTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
                         {"ma", 0}, {"da", NisbaAmount * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                          Writer.ToDec(DocumentWait, Nothing)},
                         {"Note", _Name}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},

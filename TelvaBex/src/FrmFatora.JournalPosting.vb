@@ -5,7 +5,7 @@ Partial Public Class FrmFatora
     ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: DocumentId/DocumentType/QaidId the document and its
     ''' QaidID, CashTree/CashAmount and CardTree/CardAmount the cash and card debits, NetAmount the net, InvoiceTotal/DiscountAmount the total and
     ''' discount, SalesTree/AllowedDiscountTree the sheet's sales and allowed-discount accounts, TotalCost/CostSaleTree/StopCostSale/StoreId the cost,
-    ''' its account, the stop-cost flag and the store, vmt/vmu/vmv/vmw the commission account, its
+    ''' its account, the stop-cost flag and the store, MandobExpenseTree/MandobPayRule/FatoraType/CurrNet the commission account, its
     ''' pay rule, the invoice kind and the percent base, vnf/vng/vnh/vni the store moves. The
     ''' arguments that repeat a value already mapped (repeatedTotal1, repeatedTotal2 and invoiceTotal
     ''' repeat invoiceTotalPay, invoiceDiscount repeats invoiceAlkhasm) and baseNet (already in base
@@ -47,7 +47,7 @@ Partial Public Class FrmFatora
             .SalesTree = salesTree, .MardodPayTree = Sheet_TreeID_MardodPay, .TotalShraTree = Sheet_TreeID_TotalShra, .MardodShraTree = Sheet_TreeID_MardodShra,
             .InvoiceTotal = invoiceTotalPay, .DiscountAmount = invoiceAlkhasm, .AllowedDiscountTree = allowedDiscountTree, .AlKhasmAlMoktasabTree = Sheet_TreeID_AlKhasmAlMoktasab, .AlKhasmAlMoktasabTree1 = Sheet_TreeID_AlKhasmAlMoktasab1,
             .Title = title, .TotalCost = totalCost, .TreeJardType = treeJardType, .StopCostSale = stopCostSale, .StoreId = storeId, .CostSaleTree = costSaleTree,
-            .vmt = mandobExpenseTree, .vmu = mandobPayRule, .vmv = fatoraType, .vmw = currNet,
+            .MandobExpenseTree = mandobExpenseTree, .MandobPayRule = mandobPayRule, .FatoraType = fatoraType, .CurrNet = currNet,
             .vnf = fromStoreId, .vng = toStoreId, .vnh = entajStoreId, .vni = invoiceAlsafy,
             .vnj = Sheet_SkipSetItemOrHesabMelsavel, .vnk = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .vnn = oldTrees,
             .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .FatoraForm = Me}
