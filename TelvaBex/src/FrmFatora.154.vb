@@ -754,10 +754,10 @@ Partial Public Class FrmFatora
                         If TreeJardType <> 0 Then
                             If TreeJardType = 1 Then
                                 ' Store-to-store move of the base amount TotalCost, with the currency
-                                ' figure derived as TotalCost / ExchangeRate. The store account of vnf is debited
-                                ' and the store account of vng is credited for the same figures,
+                                ' figure derived as TotalCost / ExchangeRate. The store account of FromStoreId is debited
+                                ' and the store account of ToStoreId is credited for the same figures,
                                 ' so the pair nets to zero.
-                                Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnf, Nothing)
+                                Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(FromStoreId, Nothing)
                                 Dim _StoreTree As Object = Writer.ToDec(Writer.GetValue(strStor, "StoreTreeID"), Nothing)
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -775,9 +775,9 @@ Partial Public Class FrmFatora
                                 End If
 
 
-                                ' The receiving store's account is looked up separately. When vnf
-                                ' and vng name the same store, both legs hit one account.
-                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vng, Nothing)
+                                ' The receiving store's account is looked up separately. When FromStoreId
+                                ' and ToStoreId name the same store, both legs hit one account.
+                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(ToStoreId, Nothing)
                                 Dim _StoreToTree As Object = Writer.ToDec(Writer.GetValue(strStorTo, "StoreTreeID"), Nothing)
 
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
@@ -799,16 +799,16 @@ Partial Public Class FrmFatora
                     ElseIf FormType = 14 Then
                         If TreeJardType <> 0 Then
                             If TreeJardType = 1 Then
-                                ' Store-to-store move of the currency amount vni. For example, vni
-                                ' 200 at ExchangeRate 3.75 gives 750 on each leg. The store account of vnh
+                                ' Store-to-store move of the currency amount InvoiceAlsafy. For example, InvoiceAlsafy
+                                ' 200 at ExchangeRate 3.75 gives 750 on each leg. The store account of EntajStoreId
                                 ' is debited and the store account of StoreId is credited.
-                                Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(vnh, Nothing)
+                                Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & Writer.ToDec(EntajStoreId, Nothing)
                                 Dim _StoreFromTree As Object = Writer.ToDec(Writer.GetValue(strStorFrom, "StoreTreeID"), Nothing)
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreFromTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
-                            {"Currma", Writer.ToDec(vni, Nothing)}, {"Currda", 0},
-                            {"ma", Writer.ToDec(vni, Nothing) * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
+                            {"Currma", Writer.ToDec(InvoiceAlsafy, Nothing)}, {"Currda", 0},
+                            {"ma", Writer.ToDec(InvoiceAlsafy, Nothing) * Writer.ToDec(ExchangeRate, Nothing)}, {"da", 0}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
                             {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}
@@ -823,8 +823,8 @@ Partial Public Class FrmFatora
                                 RES = FatoraForm.AddJournalFieldRow(Writer, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
                             {"QaidID", QaidId}, {"DocumentType", DocumentType}, {"DocumentID", Writer.ToDec(DocumentId, Nothing)},
                             {"TreeID", _StoreToTree}, {"TreeCostID", Writer.ToDec(TreeCostId, Nothing)},
-                            {"Currma", 0}, {"Currda", Writer.ToDec(vni, Nothing)},
-                            {"ma", 0}, {"da", Writer.ToDec(vni, Nothing) * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
+                            {"Currma", 0}, {"Currda", Writer.ToDec(InvoiceAlsafy, Nothing)},
+                            {"ma", 0}, {"da", Writer.ToDec(InvoiceAlsafy, Nothing) * Writer.ToDec(ExchangeRate, Nothing)}, {"DocumentWait",
                              Writer.ToDec(DocumentWait, Nothing)},
                             {"Note", Note}, {"CurrID", Writer.ToDec(CurrencyId, Nothing)},
                             {"CurrSarf", Writer.ToDec(ExchangeRate, Nothing)}, {"Del", Writer.ToDec(Del, Nothing)}

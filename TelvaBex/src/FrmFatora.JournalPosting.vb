@@ -6,10 +6,10 @@ Partial Public Class FrmFatora
     ''' QaidID, CashTree/CashAmount and CardTree/CardAmount the cash and card debits, NetAmount the net, InvoiceTotal/DiscountAmount the total and
     ''' discount, SalesTree/AllowedDiscountTree the sheet's sales and allowed-discount accounts, TotalCost/CostSaleTree/StopCostSale/StoreId the cost,
     ''' its account, the stop-cost flag and the store, MandobExpenseTree/MandobPayRule/FatoraType/CurrNet the commission account, its
-    ''' pay rule, the invoice kind and the percent base, vnf/vng/vnh/vni the store moves. The
+    ''' pay rule, the invoice kind and the percent base, FromStoreId/ToStoreId/EntajStoreId/InvoiceAlsafy the store moves. The
     ''' arguments that repeat a value already mapped (repeatedTotal1, repeatedTotal2 and invoiceTotal
     ''' repeat invoiceTotalPay, invoiceDiscount repeats invoiceAlkhasm) and baseNet (already in base
-    ''' currency, while vni is multiplied by the rate) have no field of their own.
+    ''' currency, while InvoiceAlsafy is multiplied by the rate) have no field of their own.
     ''' Returns Nothing when there is no document or no journal header to post to, the same values
     ''' CommitInvoiceJournalBatch refuses.
     ''' </summary>
@@ -48,7 +48,7 @@ Partial Public Class FrmFatora
             .InvoiceTotal = invoiceTotalPay, .DiscountAmount = invoiceAlkhasm, .AllowedDiscountTree = allowedDiscountTree, .AlKhasmAlMoktasabTree = Sheet_TreeID_AlKhasmAlMoktasab, .AlKhasmAlMoktasabTree1 = Sheet_TreeID_AlKhasmAlMoktasab1,
             .Title = title, .TotalCost = totalCost, .TreeJardType = treeJardType, .StopCostSale = stopCostSale, .StoreId = storeId, .CostSaleTree = costSaleTree,
             .MandobExpenseTree = mandobExpenseTree, .MandobPayRule = mandobPayRule, .FatoraType = fatoraType, .CurrNet = currNet,
-            .vnf = fromStoreId, .vng = toStoreId, .vnh = entajStoreId, .vni = invoiceAlsafy,
+            .FromStoreId = fromStoreId, .ToStoreId = toStoreId, .EntajStoreId = entajStoreId, .InvoiceAlsafy = invoiceAlsafy,
             .vnj = Sheet_SkipSetItemOrHesabMelsavel, .vnk = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .vnn = oldTrees,
             .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .FatoraForm = Me}
         ' The staged sales posting is consumed by this run.

@@ -26,7 +26,7 @@ Partial Public Class FrmFatora
         Public CardAmount, CashAmount, NetAmount, InvoiceTotal, DiscountAmount As Decimal
         Public Note, DimensionFragment, Title As String
         Public SheetFatoraMasrof, SecondTree, SalesTree, AllowedDiscountTree, TotalCost, TreeJardType, StopCostSale, StoreId, CostSaleTree, MandobExpenseTree, MandobPayRule, FatoraType, CurrNet, MardodPayTree, TotalShraTree As Object
-        Public AlKhasmAlMoktasabTree, AlKhasmAlMoktasabTree1, MardodShraTree, vnf, vng, vnh, vni, vnj, vnk, vnp, vnq As Object
+        Public AlKhasmAlMoktasabTree, AlKhasmAlMoktasabTree1, MardodShraTree, FromStoreId, ToStoreId, EntajStoreId, InvoiceAlsafy, vnj, vnk, vnp, vnq As Object
         Public SalesTreeOverridden, MardodPayTreeOverridden, TotalShraTreeOverridden, MardodShraTreeOverridden, Committed As Boolean
         Public vnl As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)
         Public vnn As DataTable
