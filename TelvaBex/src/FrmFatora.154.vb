@@ -981,9 +981,9 @@ Partial Public Class FrmFatora
                 ' succeeds, so an exception inside it still counts as uncommitted in the Catch and
                 ' the Finally.
                 If CommitAsBatch Then
-                    ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
+                    ' SkipSetItemOrHesabMelsavel = 0 is passed as a Boolean in both positions. SkipSetItemOrHesabMelsavel = 0 also decides below
                     ' whether balances are recomputed on a non-CommitAsBatch run.
-                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, DocumentWait, vnj = 0, vnj = 0, vnk, JournalSnapshot, FormType, vnl, StagedSalesPosting)
+                    Writer.CommitInvoiceJournalBatch(DocumentId, DocumentType, QaidId, DocumentWait, SkipSetItemOrHesabMelsavel = 0, SkipSetItemOrHesabMelsavel = 0, CostAsSarShra, JournalSnapshot, FormType, MarblePostingAction, StagedSalesPosting)
                     Committed = True
                     If StagedSalesPosting IsNot Nothing Then
                         ' The committed QaidID can differ from the one the legs were built with.
@@ -999,27 +999,27 @@ Partial Public Class FrmFatora
                     End SyncLock
                 End If
 
-                ' Balances are recomputed here only when vnj is 0 and the run is not CommitAsBatch.
-                If vnj = 0 AndAlso Not CommitAsBatch Then
+                ' Balances are recomputed here only when SkipSetItemOrHesabMelsavel is 0 and the run is not CommitAsBatch.
+                If SkipSetItemOrHesabMelsavel = 0 AndAlso Not CommitAsBatch Then
                     Dim X = 0
-                    ' Without vnn, no balances are recomputed. RefusalText is set so the failure text is
+                    ' Without OldTrees, no balances are recomputed. RefusalText is set so the failure text is
                     ' kept, and the method leaves with the Finally still running.
-                    If IsNothing(vnn) Then
+                    If IsNothing(OldTrees) Then
                         RefusalText = "خـطـأ فـي تـعـديـل رصـيد الـحسـاب"
                         DevExpress.XtraEditors.XtraMessageBox.Show("خـطـأ فـي تـعـديـل رصـيد الـحسـاب", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Exit Sub
                     Else
-                        ' Each account is collected once, both from vnn and from the legs now
+                        ' Each account is collected once, both from OldTrees and from the legs now
                         ' stored under QaidId. That way, accounts that lost legs and accounts that
                         ' gained them are both recomputed.
                         Dim TreeIDsTbl As New List(Of Long)
-                        For Rowe = 0 To vnn.Rows.Count - 1 Step 1
-                            ' A zero account id in vnn marks the account file as faulty through X.
+                        For Rowe = 0 To OldTrees.Rows.Count - 1 Step 1
+                            ' A zero account id in OldTrees marks the account file as faulty through X.
                             ' The zero id is still added to the list.
-                            If vnn.Rows(Rowe).Item("TreeID") = 0 Then
+                            If OldTrees.Rows(Rowe).Item("TreeID") = 0 Then
                                 X = 1
                             End If
-                            Dim TreeID As Long = CLng(Writer.ToDec(vnn.Rows(Rowe).Item("TreeID"), Nothing))
+                            Dim TreeID As Long = CLng(Writer.ToDec(OldTrees.Rows(Rowe).Item("TreeID"), Nothing))
                             If Not TreeIDsTbl.Contains(TreeID) Then
                                 TreeIDsTbl.Add(TreeID)
                             End If
@@ -1054,10 +1054,10 @@ Partial Public Class FrmFatora
                             SetTreeMelsavel_Core(Fatora, JournalContext.ConnectionString, True)
                         Next
 
-                        ' The account file warning is shown only when vnp is nonzero and a zero
+                        ' The account file warning is shown only when UserId is nonzero and a zero
                         ' account id was seen.
-                        If Writer.ToDec(vnp, Nothing) <> 0 Then
-                            If IsNothing(vnn) OrElse X = 1 Then
+                        If Writer.ToDec(UserId, Nothing) <> 0 Then
+                            If IsNothing(OldTrees) OrElse X = 1 Then
                                 DevExpress.XtraEditors.XtraMessageBox.Show("يوجد خطأ في ملف الحسابات, يجب الإتصال بمسـؤول النظـام", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             End If
                         End If
@@ -1136,9 +1136,9 @@ Partial Public Class FrmFatora
                                     CInt(FormType),
                                     CLng(QaidId),
                                     JournalSnapshot,
-                                    CBool(vnk),
-                                    CLng(vnq),
-                                    vnr)
+                                    CBool(CostAsSarShra),
+                                    CLng(SysCurrId),
+                                    PreviousApprovedSnapshot)
                             End If
                         End SyncLock
                         ' The outcome decides the extra line appended to RefusalText. Either the approved

@@ -49,8 +49,8 @@ Partial Public Class FrmFatora
             .Title = title, .TotalCost = totalCost, .TreeJardType = treeJardType, .StopCostSale = stopCostSale, .StoreId = storeId, .CostSaleTree = costSaleTree,
             .MandobExpenseTree = mandobExpenseTree, .MandobPayRule = mandobPayRule, .FatoraType = fatoraType, .CurrNet = currNet,
             .FromStoreId = fromStoreId, .ToStoreId = toStoreId, .EntajStoreId = entajStoreId, .InvoiceAlsafy = invoiceAlsafy,
-            .vnj = Sheet_SkipSetItemOrHesabMelsavel, .vnk = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .vnn = oldTrees,
-            .vnp = OBJ.ToDec(User, Nothing), .vnq = SysCurrID, .vnr = _legacyPreviousApprovedSnapshot, .FatoraForm = Me}
+            .SkipSetItemOrHesabMelsavel = Sheet_SkipSetItemOrHesabMelsavel, .CostAsSarShra = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0, .OldTrees = oldTrees,
+            .UserId = OBJ.ToDec(User, Nothing), .SysCurrId = SysCurrID, .PreviousApprovedSnapshot = _legacyPreviousApprovedSnapshot, .FatoraForm = Me}
         ' The staged sales posting is consumed by this run.
         _stagedSalesPosting = Nothing
         If job.CommitAsBatch Then
@@ -63,7 +63,7 @@ Partial Public Class FrmFatora
             writer.BeginInvoiceJournalBatch()
             Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
             job.SnapshotTask = If(job.StagedSalesPosting Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
-            job.vnl = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
+            job.MarblePostingAction = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
         Else
             job.SnapshotTask = Task.FromResult(Of String)(Nothing)
         End If
@@ -88,7 +88,7 @@ Partial Public Class FrmFatora
                 Return ValidateSavedQaidForPrint(CLng(OBJ.ToDec(job.QaidId, Nothing)), context.FatoraID, context.DocumentType, waitState, context.ConnectionString)
             End Function,
             Sub()
-                If job.vnn IsNot Nothing Then job.vnn.Dispose()
+                If job.OldTrees IsNot Nothing Then job.OldTrees.Dispose()
             End Sub,
             context.FatoraID, context.DocumentType, context.ConnectionString, context.RequestVersion)
     End Sub

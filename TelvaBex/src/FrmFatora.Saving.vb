@@ -26,13 +26,13 @@ Partial Public Class FrmFatora
         Public CardAmount, CashAmount, NetAmount, InvoiceTotal, DiscountAmount As Decimal
         Public Note, DimensionFragment, Title As String
         Public SheetFatoraMasrof, SecondTree, SalesTree, AllowedDiscountTree, TotalCost, TreeJardType, StopCostSale, StoreId, CostSaleTree, MandobExpenseTree, MandobPayRule, FatoraType, CurrNet, MardodPayTree, TotalShraTree As Object
-        Public AlKhasmAlMoktasabTree, AlKhasmAlMoktasabTree1, MardodShraTree, FromStoreId, ToStoreId, EntajStoreId, InvoiceAlsafy, vnj, vnk, vnp, vnq As Object
+        Public AlKhasmAlMoktasabTree, AlKhasmAlMoktasabTree1, MardodShraTree, FromStoreId, ToStoreId, EntajStoreId, InvoiceAlsafy, SkipSetItemOrHesabMelsavel, CostAsSarShra, UserId, SysCurrId As Object
         Public SalesTreeOverridden, MardodPayTreeOverridden, TotalShraTreeOverridden, MardodShraTreeOverridden, Committed As Boolean
-        Public vnl As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)
-        Public vnn As DataTable
+        Public MarblePostingAction As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction)
+        Public OldTrees As DataTable
         ' The Finally calls RefusalText.Trim(), so it starts as a string.
         Public RefusalText As String = ""
-        Public vnr As String
+        Public PreviousApprovedSnapshot As String
         Public FatoraForm As FrmFatora
         Public vnt, vnu As z
     End Class
