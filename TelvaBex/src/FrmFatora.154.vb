@@ -1064,12 +1064,12 @@ Partial Public Class FrmFatora
                     End If
                 End If
 
-                ' Runs RefreshBalanceLine on the form's thread through FatoraForm.Invoke, using vnt when it is set. Any
+                ' Runs RefreshBalanceLine on the form's thread through FatoraForm.Invoke, using BalanceRefreshStep when it is set. Any
                 ' exception from Invoke, including a disposed form, is swallowed, so it never
                 ' reaches the Catch and never reports a posted journal as failed.
                 If JournalContext.TreeID <> 0 Then
                     Try
-                        FatoraForm.Invoke(If(vnt, New z(AddressOf RefreshBalanceLine)))
+                        FatoraForm.Invoke(If(BalanceRefreshStep, New z(AddressOf RefreshBalanceLine)))
                     Catch
                     End Try
                 End If
@@ -1162,7 +1162,7 @@ Partial Public Class FrmFatora
                     ' The flags are set only where the SecondTree override replaced an account. Any
                     ' exception from the UI call is swallowed.
                     If SalesTreeOverridden OrElse MardodPayTreeOverridden OrElse TotalShraTreeOverridden OrElse MardodShraTreeOverridden Then
-                        FatoraForm.Invoke(If(vnu, New z(AddressOf RefreshBalanceLineAfterOverride)))
+                        FatoraForm.Invoke(If(OverrideRefreshStep, New z(AddressOf RefreshBalanceLineAfterOverride)))
                     End If
                 Catch
 

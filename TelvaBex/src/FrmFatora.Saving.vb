@@ -34,7 +34,7 @@ Partial Public Class FrmFatora
         Public RefusalText As String = ""
         Public PreviousApprovedSnapshot As String
         Public FatoraForm As FrmFatora
-        Public vnt, vnu As z
+        Public BalanceRefreshStep, OverrideRefreshStep As z
     End Class
 
     ' Runs the committed sales posting's UI step (axm.uyf) on the form's thread.
