@@ -4,7 +4,7 @@ Partial Public Class FrmFatora
     Partial Friend NotInheritable Class JournalPostingRun
 
         ''' <summary>
-        ''' Posts the journal for document DocumentId of type DocumentType under QaidID QaidId. It drops the old legs,
+        ''' Posts the journal for the document DocumentId of type DocumentType under QaidId. It drops the old legs,
         ''' writes debit and credit legs for the branch chosen by FormType, then either commits the batch
         ''' (CommitAsBatch) or recomputes the touched account balances. Every exit runs the Finally blocks
         ''' below, including each early Exit Sub after a failed leg. Those blocks restore the thread

@@ -1,8 +1,8 @@
 Partial Public Class FrmFatora
 
     ''' <summary>
-    ''' Builds the journal posting run (JournalPostingRun) from the values SaveTblQaid_FireAndForget took on the UI
-    ''' thread. Each field gets the value its use in JournalPostingRun.PostJournal names: DocumentId/DocumentType/QaidId the document and its
+    ''' Builds the journal posting run from the values SaveTblQaid_FireAndForget took on the UI
+    ''' thread. Each field gets the value its use in PostJournal names: DocumentId/DocumentType/QaidId the document and its
     ''' QaidID, CashTree/CashAmount and CardTree/CardAmount the cash and card debits, NetAmount the net, InvoiceTotal/DiscountAmount the total and
     ''' discount, SalesTree/AllowedDiscountTree the sheet's sales and allowed-discount accounts, TotalCost/CostSaleTree/StopCostSale/StoreId the cost,
     ''' its account, the stop-cost flag and the store, MandobExpenseTree/MandobPayRule/FatoraType/CurrNet the commission account, its

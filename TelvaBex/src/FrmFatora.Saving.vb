@@ -12,7 +12,7 @@ Partial Public Class FrmFatora
     Private Const VK_RETURN As Integer = &HD
     Private Const VK_ESCAPE As Integer = &H1B
 
-    ' State of one journal posting run by JournalPostingRun.PostJournal.
+    ' State of one journal posting, run by PostJournal.
     Partial Friend NotInheritable Class JournalPostingRun
         Public JournalContext As FatoraJournalContext
         Public DocumentId, DocumentType, FormType, QaidId As Object
