@@ -3,28 +3,28 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaBranchOutbox
 
-    Partial Friend NotInheritable Class ecg
-        Public anse As String
-        Public ansf As String
-        Public ansg As Integer
-        Public ansh As SilaBranchOutbox.ReleaseTarget
+    Partial Friend NotInheritable Class ReleaseNote
+        Public TargetRef As String
+        Public TargetRequestId As String
+        Public ReleasedBy As Integer
+        Public Target As SilaBranchOutbox.ReleaseTarget
 
         ''' <summary>
         ''' The ref joins the number and the device code. For example, 42 and device "D1" give
         ''' "42-D1".
         ''' </summary>
-        Friend Function ansi(ByVal s As Long, ByVal stamp As Date) As String
+        Friend Function Body(ByVal s As Long, ByVal stamp As Date) As String
             Dim o As New JObject() From {
-                    {"ref", New JValue(s.ToString(Inv) & "-" & Me.ansh.Store.Device.DeviceCode)},
-                    {"device", New JValue(Me.ansh.Store.Device.DeviceCode)},
+                    {"ref", New JValue(s.ToString(Inv) & "-" & Me.Target.Store.Device.DeviceCode)},
+                    {"device", New JValue(Me.Target.Store.Device.DeviceCode)},
                     {"captured_utc", New JValue(SilaOfflineSeal.FormatUtc(stamp))}}
             Dim root As New JObject() From {
                     {"offline", o},
                     {"note", New JValue("branch-release")},
-                    {"target_family", New JValue(Me.ansh.Family)},
-                    {"target_ref", New JValue(Me.anse)},
-                    {"target_request_id", New JValue(Me.ansf)},
-                    {"released_by", New JValue(CLng(Me.ansg))}}
+                    {"target_family", New JValue(Me.Target.Family)},
+                    {"target_ref", New JValue(Me.TargetRef)},
+                    {"target_request_id", New JValue(Me.TargetRequestId)},
+                    {"released_by", New JValue(CLng(Me.ReleasedBy))}}
             ' The text comes from SilaOfflineCanonicalJson.Write, not from JObject.ToString.
             Return VelratoOfflineCanonicalJson.Write(root)
         End Function

@@ -88,9 +88,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Try
                 ' The note is recorded before the transaction. If the update below matches no row,
                 ' the note stays recorded and the result is "not_held".
-                Dim note As New ecg With {.anse = ref, .ansf = releasedRequestId, .ansg = custodianNo, .ansh = New ReleaseTarget With {.Store = store, .Family = family}}
+                Dim note As New ReleaseNote With {.TargetRef = ref, .TargetRequestId = releasedRequestId, .ReleasedBy = custodianNo, .Target = New ReleaseTarget With {.Store = store, .Family = family}}
                 store.CaptureWith(ReleaseNoteKind,
-                                  AddressOf note.ansi,
+                                  AddressOf note.Body,
                                   requestId,
                                   custodianNo, branchId,
                                   DateTime.Now.ToString("yyyy-MM-dd", Inv), AppVersionText.Value)

@@ -1,4 +1,4 @@
-' Closure state of the release note (ecg): the branch's offline store and the released family.
+' Closure state of the release note (ReleaseNote): the branch's offline store and the released family.
 Partial Public NotInheritable Class SilaBranchOutbox
 
     Friend NotInheritable Class ReleaseTarget
