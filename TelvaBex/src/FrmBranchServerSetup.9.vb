@@ -1,29 +1,29 @@
 Partial Public Class FrmBranchServerSetup
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Partial Friend NotInheritable Class fba
-        Public ateg As SilaBranchLocalProfile
-        Public atek As VelratoBranchLocalCopyEntry
-        Public atel As Func(Of String, SilaBranchCompanyLinkResult)
-        Public atem As String
-        Public aten As FrmBranchServerSetup.fay
+    Partial Friend NotInheritable Class BranchLinkSteps
+        Public Profile As SilaBranchLocalProfile
+        Public RegistryEntry As VelratoBranchLocalCopyEntry
+        Public LinkAdopter As Func(Of String, SilaBranchCompanyLinkResult)
+        Public BranchConnection As String
+        Public State As FrmBranchServerSetup.BranchLinkState
 
         ''' <summary>
         ''' Has no catch, so a failure in any step reaches the caller. True is returned only when
         ''' all three steps complete.
         ''' </summary>
-        Friend Function ater(report As Action(Of String)) As Boolean
-            aten.atea.ProfileSaver.Invoke(ateg, aten.atdv)
-            aten.atea.RegistryWriter.Invoke(aten.atdz, atek)
+        Friend Function SaveProfile(report As Action(Of String)) As Boolean
+            State.Owner.ProfileSaver.Invoke(Profile, State.Password)
+            State.Owner.RegistryWriter.Invoke(State.CompanyConnection, RegistryEntry)
             ' Runs only after the profile and the registry entry have both been written, so the
             ' reset marker is not cleared if either write throws.
-            SilaBranchReset.ClearTombstone(ateg.CompanyDatabase)
+            SilaBranchReset.ClearTombstone(Profile.CompanyDatabase)
             Return True
         End Function
 
-        Friend Function ates(report As Action(Of String)) As SilaBranchCompanyLinkResult
+        Friend Function AdoptLink(report As Action(Of String)) As SilaBranchCompanyLinkResult
             Try
-                Return atel.Invoke(atem)
+                Return LinkAdopter.Invoke(BranchConnection)
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 ' A failed link call becomes a "failed" status with an empty line instead of an
                 ' exception.

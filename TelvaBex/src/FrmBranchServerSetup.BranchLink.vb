@@ -1,10 +1,10 @@
-' Closure state of the link steps (fba): the form, the password the profile is saved with and the registry key.
+' Closure state of the link steps (BranchLinkSteps): the form, the password the profile is saved with and the registry key.
 Partial Public Class FrmBranchServerSetup
 
-    Friend NotInheritable Class fay
-        Public atea As FrmBranchServerSetup
-        Public atdv As String
-        Public atdz As String
+    Friend NotInheritable Class BranchLinkState
+        Public Owner As FrmBranchServerSetup
+        Public Password As String
+        Public CompanyConnection As String
     End Class
 
     ' The company's visible branches for the picker, and the main branch as the company default
