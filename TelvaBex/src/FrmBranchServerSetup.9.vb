@@ -80,15 +80,15 @@ Partial Public Class FrmBranchServerSetup
         End Function
     End Class
 
-    Friend NotInheritable Class fbc
-        Public atff As VelratoBranchResetOptions
+    Friend NotInheritable Class BranchResetSteps
+        Public Options As VelratoBranchResetOptions
 
-        Friend Function atfg(report As Action(Of String)) As List(Of VelratoBranchResetItem)
-            Return SilaBranchReset.Inventory(atff)
+        Friend Function Inventory(report As Action(Of String)) As List(Of VelratoBranchResetItem)
+            Return SilaBranchReset.Inventory(Options)
         End Function
 
-        Friend Function atfh(report As Action(Of String)) As VelratoBranchResetResult
-            Return SilaBranchReset.Apply(atff, report)
+        Friend Function Apply(report As Action(Of String)) As VelratoBranchResetResult
+            Return SilaBranchReset.Apply(Options, report)
         End Function
     End Class
 
