@@ -32,19 +32,19 @@ Partial Public Class FrmBranchServerSetup
         End Function
     End Class
 
-    Friend NotInheritable Class fbb
-        Public atet As SilaBranchLocalProfile
-        Public ateu As Func(Of String, Boolean)
-        Public atev As String
-        Public atew As Func(Of String, Integer, Integer)
-        Public atex As String
-        Public atey As Integer
-        Public atez As Action(Of String)
-        Public atfa As Func(Of Integer)
+    Friend NotInheritable Class BranchStopSteps
+        Public Profile As SilaBranchLocalProfile
+        Public CloudDeviceRemover As Func(Of String, Boolean)
+        Public CompanyDatabase As String
+        Public RegistryRemover As Func(Of String, Integer, Integer)
+        Public CompanyConnection As String
+        Public BranchId As Integer
+        Public ProfileRemover As Action(Of String)
+        Public ServiceReconfigurer As Func(Of Integer)
 
-        Friend Function atfb(report As Action(Of String)) As Tuple(Of Boolean, String)
+        Friend Function ReadRefreshSafety(report As Action(Of String)) As Tuple(Of Boolean, String)
             Try
-                Dim safety As VelratoBranchRefreshSafety = SilaBranchSeedService.ReadRefreshSafety(atet.ConnectionString(15))
+                Dim safety As VelratoBranchRefreshSafety = SilaBranchSeedService.ReadRefreshSafety(Profile.ConnectionString(15))
                 Return Tuple.Create(safety.Safe, If(safety.Sentence, String.Empty))
             Catch exSql As SqlClient.SqlException When exSql.Number = 4060
                 Return Tuple.Create(True, String.Empty)
@@ -53,9 +53,9 @@ Partial Public Class FrmBranchServerSetup
             End Try
         End Function
 
-        Friend Function atfc(report As Action(Of String)) As Boolean
+        Friend Function RemoveCloudDevice(report As Action(Of String)) As Boolean
             Try
-                Return ateu.Invoke(atev)
+                Return CloudDeviceRemover.Invoke(CompanyDatabase)
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 Return False
             End Try
@@ -64,15 +64,15 @@ Partial Public Class FrmBranchServerSetup
         ''' <summary>
         ''' Has no catch. The second call runs only after the first returns.
         ''' </summary>
-        Friend Function atfd(report As Action(Of String)) As Boolean
-            atew.Invoke(atex, atey)
-            atez.Invoke(atev)
+        Friend Function RemoveRegistryAndProfile(report As Action(Of String)) As Boolean
+            RegistryRemover.Invoke(CompanyConnection, BranchId)
+            ProfileRemover.Invoke(CompanyDatabase)
             Return True
         End Function
 
-        Friend Function atfe(report As Action(Of String)) As Integer
+        Friend Function ReconfigureService(report As Action(Of String)) As Integer
             Try
-                Return atfa.Invoke()
+                Return ServiceReconfigurer.Invoke()
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
                 ' Returns -1 when the call throws.
                 Return -1
