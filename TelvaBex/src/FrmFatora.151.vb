@@ -502,18 +502,18 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axl
+    Friend NotInheritable Class InvoiceSnapshotClosure
 
-        Public uxx As String
+        Public ConnectionString As String
 
-        Public uxy As Long
+        Public InvoiceID As Long
 
-        Public uxz As Long
+        Public SheetID As Long
 
-        Public uya As Object
+        Public FormTypeNumber As Object
 
-        Friend Function uyb() As String
-            Return SilaInvoiceDocumentPostingService.CaptureSnapshot(uxx, uxy, uxz, CType(uya, Integer))
+        Friend Function CaptureSnapshot() As String
+            Return SilaInvoiceDocumentPostingService.CaptureSnapshot(ConnectionString, InvoiceID, SheetID, CType(FormTypeNumber, Integer))
         End Function
 
     End Class

@@ -61,8 +61,8 @@ Partial Public Class FrmFatora
             ' Prepare writes the header first and checks its own opening stamp, so its run takes no
             ' snapshot (one taken now would not match the header Prepare wrote).
             writer.BeginInvoiceJournalBatch()
-            Dim snapshot As New axl With {.uxx = connection, .uxy = invoice, .uxz = sheet, .uya = FormType_Number}
-            job.SnapshotTask = If(job.StagedSalesPosting Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.uyb)), Task.FromResult(Of String)(Nothing))
+            Dim snapshot As New InvoiceSnapshotClosure With {.ConnectionString = connection, .InvoiceID = invoice, .SheetID = sheet, .FormTypeNumber = FormType_Number}
+            job.SnapshotTask = If(job.StagedSalesPosting Is Nothing, Task.Run(New Func(Of String)(AddressOf snapshot.CaptureSnapshot)), Task.FromResult(Of String)(Nothing))
             job.MarblePostingAction = CaptureMarblePostingAction(invoice, sheet, CDec(OBJ.ToDec(documentWait, Nothing)), CLng(OBJ.ToDec(SysCurrID, Nothing)), CLng(OBJ.ToDec(User, Nothing)), connection)
         Else
             job.SnapshotTask = Task.FromResult(Of String)(Nothing)
