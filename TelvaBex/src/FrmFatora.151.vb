@@ -518,72 +518,72 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Partial Friend NotInheritable Class axm
+    Partial Friend NotInheritable Class CommittedPostingUiStep
 
-        Public uyd As VelratoSalesInvoicePosting
+        Public Posting As VelratoSalesInvoicePosting
 
-        Public uye As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub uyf()
+        Friend Sub Apply()
             ' Clears the atomic-posting flag only if the active posting context is the same
             ' invoice, document type and connection string. A completion for another posting
             ' leaves the flag set.
-            If uye._activeSalesPostingContext IsNot Nothing AndAlso
-               uye._activeSalesPostingContext.FatoraID = uyc.FatoraID AndAlso
-               uye._activeSalesPostingContext.DocumentType = uyc.DocumentType AndAlso
-               uye._activeSalesPostingContext.ConnectionString = uyc.ConnectionString Then
-                uye._atomicSalesPostingActive = False
+            If Owner._activeSalesPostingContext IsNot Nothing AndAlso
+               Owner._activeSalesPostingContext.FatoraID = Context.FatoraID AndAlso
+               Owner._activeSalesPostingContext.DocumentType = Context.DocumentType AndAlso
+               Owner._activeSalesPostingContext.ConnectionString = Context.ConnectionString Then
+                Owner._atomicSalesPostingActive = False
             End If
 
             ' The form's fields change only if it still shows this journal's context, so a late
             ' completion does not overwrite an invoice the user has since opened.
-            If uye.IsFatoraJournalContextCurrent(uyc) Then
-                uye._atomicSalesPostingActive = False
+            If Owner.IsFatoraJournalContextCurrent(Context) Then
+                Owner._atomicSalesPostingActive = False
                 ' The Using block ends the programmatic update even if an assignment inside it
                 ' throws.
-                Using uye.BeginProgrammaticUpdate(False)
+                Using Owner.BeginProgrammaticUpdate(False)
                     ' InvariantCulture keeps the ID text free of culture-specific formatting.
-                    uye.QaidID.Text = uyd.CommittedQaidID.ToString(CultureInfo.InvariantCulture)
+                    Owner.QaidID.Text = Posting.CommittedQaidID.ToString(CultureInfo.InvariantCulture)
                     ' Success path: the wait marker is set to "0", the waiting button is hidden
-                    ' and the invoice is marked clean. The failure path in axn does the reverse.
-                    uye.DocumentWait.Text = "0"
+                    ' and the invoice is marked clean. The failure path in DraftPostingUiStep does the reverse.
+                    Owner.DocumentWait.Text = "0"
                 End Using
 
                 ' Both stamps take the committed stamp, so later checks against either one see the
                 ' posted version.
-                uye._invoiceOrderStamp = uyd.CommittedStamp
-                uye._salesReadStamp = uyd.CommittedStamp
-                uye.BtnWaithigFatoraMesg.Visible = False
-                uye.is_Dirty = False
-                uye.RefreshInvoiceCommands()
+                Owner._invoiceOrderStamp = Posting.CommittedStamp
+                Owner._salesReadStamp = Posting.CommittedStamp
+                Owner.BtnWaithigFatoraMesg.Visible = False
+                Owner.is_Dirty = False
+                Owner.RefreshInvoiceCommands()
             End If
         End Sub
 
     End Class
 
-    Partial Friend NotInheritable Class axn
+    Partial Friend NotInheritable Class DraftPostingUiStep
 
-        Public uyh As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub uyi()
-            If uyh._activeSalesPostingContext IsNot Nothing AndAlso
-               uyh._activeSalesPostingContext.FatoraID = uyg.FatoraID AndAlso
-               uyh._activeSalesPostingContext.DocumentType = uyg.DocumentType AndAlso
-               uyh._activeSalesPostingContext.ConnectionString = uyg.ConnectionString Then
-                uyh._atomicSalesPostingActive = False
+        Friend Sub Apply()
+            If Owner._activeSalesPostingContext IsNot Nothing AndAlso
+               Owner._activeSalesPostingContext.FatoraID = Context.FatoraID AndAlso
+               Owner._activeSalesPostingContext.DocumentType = Context.DocumentType AndAlso
+               Owner._activeSalesPostingContext.ConnectionString = Context.ConnectionString Then
+                Owner._atomicSalesPostingActive = False
             End If
 
-            If uyh.IsFatoraJournalContextCurrent(uyg) Then
-                uyh._atomicSalesPostingActive = False
-                Using uyh.BeginProgrammaticUpdate(False)
+            If Owner.IsFatoraJournalContextCurrent(Context) Then
+                Owner._atomicSalesPostingActive = False
+                Using Owner.BeginProgrammaticUpdate(False)
                     ' Failure path: the wait marker becomes "1" and the invoice is marked dirty,
                     ' so it still counts as pending.
-                    uyh.DocumentWait.Text = "1"
+                    Owner.DocumentWait.Text = "1"
                 End Using
 
-                uyh.BtnWaithigFatoraMesg.Visible = True
-                uyh.is_Dirty = True
-                uyh.RefreshInvoiceCommands()
+                Owner.BtnWaithigFatoraMesg.Visible = True
+                Owner.is_Dirty = True
+                Owner.RefreshInvoiceCommands()
             End If
         End Sub
 

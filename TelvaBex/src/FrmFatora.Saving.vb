@@ -37,16 +37,16 @@ Partial Public Class FrmFatora
         Public BalanceRefreshStep, OverrideRefreshStep As z
     End Class
 
-    ' Runs the committed sales posting's UI step (axm.uyf) on the form's thread.
+    ' Runs the committed sales posting's UI step (CommittedPostingUiStep.Apply) on the form's thread.
     Friend Sub PublishAtomicSalesPosting(posting As VelratoSalesInvoicePosting, context As FatoraJournalContext)
-        Dim uiStep As New axm With {.uyc = context, .uyd = posting, .uye = Me}
-        RunPostingUiStep(AddressOf uiStep.uyf)
+        Dim uiStep As New CommittedPostingUiStep With {.Context = context, .Posting = posting, .Owner = Me}
+        RunPostingUiStep(AddressOf uiStep.Apply)
     End Sub
 
-    ' Runs the uncommitted sales posting's UI step (axn.uyi) on the form's thread.
+    ' Runs the uncommitted sales posting's UI step (DraftPostingUiStep.Apply) on the form's thread.
     Friend Sub RestoreAtomicSalesDraftPresentation(context As FatoraJournalContext)
-        Dim uiStep As New axn With {.uyg = context, .uyh = Me}
-        RunPostingUiStep(AddressOf uiStep.uyi)
+        Dim uiStep As New DraftPostingUiStep With {.Context = context, .Owner = Me}
+        RunPostingUiStep(AddressOf uiStep.Apply)
     End Sub
 
     Private Sub RunPostingUiStep(uiStep As z)
@@ -69,12 +69,12 @@ Partial Public Class FrmFatora
         Public Connection As SqlClient.SqlConnection
     End Class
 
-    Partial Friend NotInheritable Class axm
-        Public uyc As FatoraJournalContext
+    Partial Friend NotInheritable Class CommittedPostingUiStep
+        Public Context As FatoraJournalContext
     End Class
 
-    Partial Friend NotInheritable Class axn
-        Public uyg As FatoraJournalContext
+    Partial Friend NotInheritable Class DraftPostingUiStep
+        Public Context As FatoraJournalContext
     End Class
 
     ' Item-entry reads and writes go async only inside a tracked entry session, which holds the
