@@ -45,7 +45,7 @@ Partial Public Class FrmCrmToday
         ' The role code must equal "Leader" exactly. The comparison is case-sensitive.
         TeamPage.PageVisible = a.IsManager OrElse a.RoleCode = "Leader"
         RouteDayEdit.DateTime = Date.Today
-        AddHandler Shown, Sub() imx()
+        AddHandler Shown, Sub() LoadWhenShown()
     End Sub
 
     ''' <summary>

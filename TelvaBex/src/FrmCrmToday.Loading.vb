@@ -12,7 +12,7 @@ Partial Public Class FrmCrmToday
     End Sub
 
     ''' <summary>The first load of the day's work, run once the window is shown so the refresh timer can start.</summary>
-    Private Sub imx()
+    Private Sub LoadWhenShown()
         LoadData()
     End Sub
 
