@@ -349,7 +349,7 @@ Public Class FrmBackup
 #End Region
 
     Private Sub frm_Backup_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        ' Only a plain Escape, with no modifier keys, can close the form, and SilaEscClose decides
+        ' Only a plain Escape, with no modifier keys, can close the form, and VelratoEscClose decides
         ' whether it does.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             Me.Close()

@@ -142,7 +142,7 @@ Partial Public Class FrmBranchServerSetup
     ''' </summary>
     Friend Property CloudCompanyCheck As Func(Of Boolean) = Function() SilaCloudRuntime.IsOnline
     ''' <summary>
-    ''' A lambda rather than AddressOf, so SilaBranchRemoteCopy.CloudDeviceRegistrar is read on
+    ''' A lambda rather than AddressOf, so VelratoBranchRemoteCopy.CloudDeviceRegistrar is read on
     ''' every call and a later reassignment of it is still picked up.
     ''' </summary>
     Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, VelratoBranchCloudDeviceData) = Function(database, branchId, token) VelratoBranchRemoteCopy.CloudDeviceRegistrar.Invoke(database, branchId, token)

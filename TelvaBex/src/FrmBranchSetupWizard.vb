@@ -560,7 +560,7 @@ Partial Public Class FrmBranchSetupWizard
     Private Sub FrmBranchSetupWizard_KeyDown(ByVal sender As Object,
                                              ByVal e As KeyEventArgs) _
         Handles MyBase.KeyDown
-        ' Esc closes only without modifier keys and only when SilaEscClose.ShouldClose agrees.
+        ' Esc closes only without modifier keys and only when VelratoEscClose.ShouldClose agrees.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso
            VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True

@@ -274,7 +274,7 @@ Public Class FrmCompany
         End Try
     End Sub
     ''' <summary>
-    ''' F10 and F11 both save; Escape closes only without modifiers and when SilaEscClose allows it.
+    ''' F10 and F11 both save; Escape closes only without modifiers and when VelratoEscClose allows it.
     ''' </summary>
     Private Sub FrmCompany_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         If e.KeyCode = Keys.F10 Then

@@ -2,7 +2,7 @@ Imports DevExpress.XtraEditors
 
 ''' <summary>
 ''' Manager action — "Assign agent". Creates follow-up tasks for the chosen agent
-''' on one or more customers through VelratoCrmService.AssignActivities; the agent
+''' on one or more customers through SilaCrmService.AssignActivities; the agent
 ''' is notified of the new assignment.
 ''' </summary>
 Public Class FrmCrmAssign

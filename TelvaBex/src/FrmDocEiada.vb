@@ -313,7 +313,7 @@ Public Class FrmDocEiada
             BtnPrint_Click(Nothing, Nothing)
             Exit Sub
         End If
-        ' Esc closes only with no modifier keys and only when SilaEscClose allows it.
+        ' Esc closes only with no modifier keys and only when VelratoEscClose allows it.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()

@@ -805,7 +805,7 @@ Public Class FrmDoctor
         If e.KeyCode = Keys.F1 Then BtnNew_Click(Nothing, Nothing) : Exit Sub
         If e.KeyCode = Keys.F2 Then BtnPrint_Click(Nothing, Nothing) : Exit Sub
         ' Escape closes the form only with no modifier keys held and only when
-        ' SilaEscClose.ShouldClose agrees.
+        ' VelratoEscClose.ShouldClose agrees.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = 0 AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.Close()

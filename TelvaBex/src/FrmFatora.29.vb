@@ -16,7 +16,7 @@ Partial Public Class FrmFatora
 
         If IsMarbleServiceLine(TempIDNumber) Then Exit Sub
 
-        ' The writer is a separate VelratoDataAccess instance pointed at the same database as OBJ.
+        ' The writer is a separate SilaDataAccess instance pointed at the same database as OBJ.
         Dim writerDa As New SilaDataAccess
         writerDa.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
 

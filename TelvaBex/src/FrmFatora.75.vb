@@ -305,7 +305,7 @@ Partial Public Class FrmFatora
         End Sub
 
         ''' <summary>
-        ''' SilaValuationProgress.Current points here only while work runs, and is cleared in
+        ''' VelratoValuationProgress.Current points here only while work runs, and is cleared in
         ''' Finally even when work throws.
         ''' </summary>
         Public Function Run(Of T)(work As Func(Of T)) As T

@@ -13,7 +13,7 @@ Partial Public Class FrmFinalReport
     Inherits XtraForm
 
     ''' <summary>
-    ''' Legacy year-end closing, marked Obsolete in favour of VelratoFiscalYearClosingService. The
+    ''' Legacy year-end closing, marked Obsolete in favour of SilaFiscalYearClosingService. The
     ''' order is password, confirmation, package check, an optional archive clone, two backups,
     ''' snapshots, truncation, balance resets, marking the period closed, an opening stock invoice
     ''' per store, then the opening entry form. Each step that deletes data runs only after the

@@ -61,7 +61,7 @@ Public Class FrmFinancialComparativeImport
     End Sub
 
     Private Sub FrmFinancialComparativeImport_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        ' Escape closes only without modifiers and only when SilaEscClose.ShouldClose agrees.
+        ' Escape closes only without modifiers and only when VelratoEscClose.ShouldClose agrees.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Me.DialogResult = DialogResult.Cancel

@@ -214,7 +214,7 @@ Public Class FrmFiscalYearClosingActionInput
     End Sub
 
     Private Sub FrmFiscalYearClosingActionInput_KeyDown(sender As Object, e As Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        ' Esc closes as Cancel only with no modifier keys and only when SilaEscClose.ShouldClose
+        ' Esc closes as Cancel only with no modifier keys and only when VelratoEscClose.ShouldClose
         ' agrees. KeyPreview lets the form see the key before the focused editor.
         If e.KeyCode = Windows.Forms.Keys.Escape AndAlso e.Modifiers = Windows.Forms.Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True

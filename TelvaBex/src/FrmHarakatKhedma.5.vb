@@ -287,7 +287,7 @@ Partial Public Class FrmHarakatKhedma
             BtnNew_Click(Nothing, Nothing)
             Exit Sub
         End If
-        ' Esc closes only without modifiers and when SilaEscClose allows it. Marking it handled
+        ' Esc closes only without modifiers and when VelratoEscClose allows it. Marking it handled
         ' stops further processing of the key.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True

@@ -343,7 +343,7 @@ Partial Public Class FrmMain
         ShowFatoraFromMain(4, "فاتورة مردودات مشتريات", False, False, 0, 0, Nothing)
     End Sub
     Private Sub BarFatoraTempPay_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarFatoraTempPay.ItemClick
-        ' Types 5, 13, 15 and 16 take their caption from VelratoDocumentTypeNames. The other
+        ' Types 5, 13, 15 and 16 take their caption from SilaDocumentTypeNames. The other
         ' invoice types pass fixed captions.
         ShowFatoraFromMain(5, SilaDocumentTypeNames.Name(5), False, False, 0, 0, Nothing)
     End Sub

@@ -410,7 +410,7 @@ Partial Public Class FrmMarbleEditor
 
     Private Sub FormKeys(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If _lookupOpen Then Return
-        ' Escape closes only when SilaEscClose allows it for this form.
+        ' Escape closes only when VelratoEscClose allows it for this form.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             RequestCancel()

@@ -14,7 +14,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 ''' <summary>
 ''' Sales/production order tracking: one row per material line of every sales order,
 ''' with produced/under-process/remaining/in-store/delivered/billed quantities.
-''' Printing delegates to the shared <see cref="VelratoGridPrint"/> helper.
+''' Printing delegates to the shared <see cref="SilaGridPrint"/> helper.
 ''' </summary>
 Partial Public Class FrmOrderProductionTracking
     Private _loading As Boolean

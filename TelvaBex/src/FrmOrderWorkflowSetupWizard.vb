@@ -372,7 +372,7 @@ Partial Public Class FrmOrderWorkflowSetupWizard
 #Region "10) Keyboard"
 
     Private Sub FrmOrderWorkflowSetupWizard_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        ' Esc closes only with no modifier keys and only when SilaEscClose allows it. The
+        ' Esc closes only with no modifier keys and only when VelratoEscClose allows it. The
         ' designer's KeyPreview lets the form see the key before the focused control does.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True

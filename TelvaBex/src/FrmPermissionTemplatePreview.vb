@@ -50,7 +50,7 @@ Public Class FrmPermissionTemplatePreview
         End Using
     End Sub
     Private Sub FrmPermissionTemplatePreview_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        ' Only a plain Escape is handled, and only when SilaEscClose allows it. Handled stops the
+        ' Only a plain Escape is handled, and only when VelratoEscClose allows it. Handled stops the
         ' key from being processed further.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True

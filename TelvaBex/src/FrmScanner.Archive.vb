@@ -11,7 +11,7 @@ Partial Public Class FrmScanner
         Dim target = GroupList.CalcHitInfo(GroupList.PointToClient(New Point(e.X, e.Y))).Node
         e.Effect = DragDropEffects.None
         ' Drops are accepted only on group nodes, which have a String tag. Entry nodes carry
-        ' an VelratoArchiveEntry.
+        ' an SilaArchiveEntry.
         If Not CanWrite() OrElse busy OrElse scanning OrElse Not groupsReady OrElse target Is Nothing OrElse Not TypeOf target.Tag Is String Then Return
         ' Only a selection dragged from this same form is a move. A selection object from
         ' another window carries neither files nor a bitmap, so it ends up as None.

@@ -233,7 +233,7 @@ Partial Public Class FrmSetting
     ''' <summary>
     ''' الميزات التي شُغّلت في دورة الحفظ الحالية ضمن الإعدادات العامة: كل مفتاح
     ''' مشغّل على الشاشة ولم يكن مشغّلاً عند تحميلها، وهي ما يُمرَّر إلى
-    ''' SilaActivityProvisioning.
+    ''' VelratoActivityProvisioning.
     ''' </summary>
     Private Function BuildSwitchedOnSettings() As List(Of String)
         Dim turnedOn As New List(Of String)

@@ -41,7 +41,7 @@ Public Class FrmShiftClose
         End If
 
         CurrentShiftID = CLng(OBJ.ToDec(Me.SelectedShiftID))
-        ' When no shift ID was passed in, the open shift from VelratoShiftService.GetOpenShiftID
+        ' When no shift ID was passed in, the open shift from SilaShiftService.GetOpenShiftID
         ' is used.
         If CurrentShiftID = 0 Then CurrentShiftID = SilaShiftService.GetOpenShiftID(-1)
         If CurrentShiftID = 0 Then

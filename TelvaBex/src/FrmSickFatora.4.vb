@@ -75,7 +75,7 @@ Partial Public Class FrmSickFatora
     End Function
 
     ''' <summary>
-    ''' Delegates to the shared quick-entry criteria (SilaQuickEntry.PopupCriteria).
+    ''' Delegates to the shared quick-entry criteria (VelratoQuickEntry.PopupCriteria).
     ''' </summary>
     Friend Shared Function QuickServiceCriteria(search As String) As CriteriaOperator
         Return VelratoQuickEntry.PopupCriteria(search)

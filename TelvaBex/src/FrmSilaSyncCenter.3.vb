@@ -118,7 +118,7 @@ Partial Public Class FrmSilaSyncCenter
     End Sub
 
     Private Sub FrmSilaSyncCenter_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
-        ' Only a plain Escape closes the form, and only when SilaEscClose allows it.
+        ' Only a plain Escape closes the form, and only when VelratoEscClose allows it.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()

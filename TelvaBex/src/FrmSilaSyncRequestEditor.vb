@@ -244,7 +244,7 @@ Public Class FrmSilaSyncRequestEditor
 #Region " الاختصارات "
 
     Private Sub FrmSilaSyncRequestEditor_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
-        ' Only a plain Esc closes the form, and only when SilaEscClose.ShouldClose agrees.
+        ' Only a plain Esc closes the form, and only when VelratoEscClose.ShouldClose agrees.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True
             Close()

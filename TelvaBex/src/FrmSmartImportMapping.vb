@@ -360,7 +360,7 @@ Public Class FrmSmartImportMapping
     Private Sub FrmSmartImportMapping_KeyDown(sender As Object, e As KeyEventArgs) _
         Handles Me.KeyDown
 
-        ' Only a bare Escape closes the dialog, and only when SilaEscClose.ShouldClose allows it.
+        ' Only a bare Escape closes the dialog, and only when VelratoEscClose.ShouldClose allows it.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso
            VelratoEscClose.ShouldClose(Me) Then
             e.Handled = True

@@ -88,7 +88,7 @@ Public Class FrmUserSecurityRoles
 
     Private Sub FrmUserSecurityRoles_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) _
             Handles Me.KeyDown
-        ' Closes on a bare Escape only, and only when SilaEscClose.ShouldClose allows it.
+        ' Closes on a bare Escape only, and only when VelratoEscClose.ShouldClose allows it.
         ' KeyPreview lets the form see the key before the focused control.
         If e.KeyCode = Keys.Escape AndAlso e.Modifiers = Keys.None AndAlso _
                 VelratoEscClose.ShouldClose(Me) Then

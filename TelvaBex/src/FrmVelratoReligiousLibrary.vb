@@ -134,7 +134,7 @@ Partial Public Class FrmVelratoReligiousLibrary
         lblTimetableCaption.Text = If(Not isAvailable, "المواقيت غير متاحة حالياً",
             (If(snapshot.City Is Nothing, String.Empty, snapshot.City.NameAr & " · ")) & snapshot.GregorianDate.ToString("yyyy/MM/dd"))
         If isAvailable Then
-            ' Row i is read through CType(i, VelratoReligiousPrayerName), so this caption order
+            ' Row i is read through CType(i, SilaReligiousPrayerName), so this caption order
             ' must match that enum's numeric values. On Fridays only the third caption changes;
             ' the time stays the same.
             Dim captions() As String = {"الفجر", "الشروق", If(snapshot.GregorianDate.DayOfWeek = DayOfWeek.Friday, "الجمعة", "الظهر"), "العصر", "المغرب", "العشاء"}

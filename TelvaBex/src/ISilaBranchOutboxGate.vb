@@ -1,6 +1,6 @@
 Public Interface ISilaBranchOutboxGate
     ''' <summary>
-    ''' Returns a SilaBranchRefreshSafety value rather than a plain Boolean.
+    ''' Returns a VelratoBranchRefreshSafety value rather than a plain Boolean.
     ''' </summary>
     Function IsSafeToRefresh(ByVal branchConnectionString As String) As VelratoBranchRefreshSafety
 End Interface

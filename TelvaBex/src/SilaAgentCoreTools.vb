@@ -702,7 +702,7 @@ Public NotInheritable Class SilaAgentCoreTools
                     Dim lookupText As String = If(FindEntity("item", hintedName, ctx).TextForModel, "")
                     If lookupText.StartsWith("FOUND", StringComparison.Ordinal) Then
                         ' This pattern depends on the exact "FOUND id=… name=… code=…
-                        ' confidence=…" text that FindEntity and SilaAgentEntityScoring produce.
+                        ' confidence=…" text that FindEntity and VelratoAgentEntityScoring produce.
                         ' Changing that format stops item names from being replaced here.
                         Dim resolved = Regex.Match(lookupText, " name=(.+?)(?: code=| confidence=|$)")
                         If resolved.Success AndAlso resolved.Groups(1).Value.Trim() <> "" Then lineRow("name") = resolved.Groups(1).Value.Trim()

@@ -17,7 +17,7 @@ Friend NotInheritable Class SilaAiManufacturing
     End Sub
 
     ''' <summary>
-    ''' Invokes a non-public Shared member of SilaManufacturingDemandService by name. A missing
+    ''' Invokes a non-public Shared member of VelratoManufacturingDemandService by name. A missing
     ''' member throws with the name in the message. Exceptions from the target arrive wrapped in
     ''' TargetInvocationException.
     ''' </summary>

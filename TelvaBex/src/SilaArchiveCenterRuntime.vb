@@ -18,7 +18,7 @@ Public NotInheritable Class SilaArchiveCenterRuntime
             Function(name) VelratoModuleAccessService.PermissionAvailable(name) AndAlso VelratoModuleAccessService.PermissionLicenseAllowed(name, False),
             Sub()
                 ' The session, user and source were captured when the store was created, so this
-                ' reference comparison fails once SilaSessionContext.Current has been replaced,
+                ' reference comparison fails once VelratoSessionContext.Current has been replaced,
                 ' even if the new session has the same user.
                 If session IsNot VelratoSessionContext.Current Then Throw New UnauthorizedAccessException("انتهت جلسة الأرشيف؛ افتحه من جديد.")
                 ' The source is compared ordinally to the value captured at creation, so a company

@@ -160,7 +160,7 @@ Public NotInheritable Class SilaBranchDocPrint
     ''' <summary>
     ''' Work-order canonical string: "SILA-WORKORDER-PRINT-V1", then one LF +
     ''' "Column=value" for each non-empty value of
-    ''' SilaWorkOrderCardService.CarriedFields, then "--" and the cost lines
+    ''' VelratoWorkOrderCardService.CarriedFields, then "--" and the cost lines
     ''' sorted by ordinal string order, hashed and rendered as lowercase hex
     ''' SHA-256.
     ''' </summary>
@@ -193,7 +193,7 @@ Public NotInheritable Class SilaBranchDocPrint
     End Function
 
     ''' <summary>Work-order digest read from a connection through
-    ''' SilaWorkOrderCardService.CurrentState.</summary>
+    ''' VelratoWorkOrderCardService.CurrentState.</summary>
     Public Shared Function ComputeWorkOrder(c As SqlConnection, tx As SqlTransaction,
                                             workOrderId As Long) As String
         Dim fields As Dictionary(Of String, String) = Nothing

@@ -25,7 +25,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     {"target_ref", New JValue(Me.TargetRef)},
                     {"target_request_id", New JValue(Me.TargetRequestId)},
                     {"released_by", New JValue(CLng(Me.ReleasedBy))}}
-            ' The text comes from SilaOfflineCanonicalJson.Write, not from JObject.ToString.
+            ' The text comes from VelratoOfflineCanonicalJson.Write, not from JObject.ToString.
             Return VelratoOfflineCanonicalJson.Write(root)
         End Function
     End Class

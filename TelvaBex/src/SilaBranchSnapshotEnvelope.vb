@@ -393,7 +393,7 @@ Public NotInheritable Class SilaBranchSnapshotEnvelope
         Return value.ToString("D", CultureInfo.InvariantCulture).ToLowerInvariant()
     End Function
 
-    ' JSON قانونيّ للبيان عبر SilaOfflineCanonicalJson.
+    ' JSON قانونيّ للبيان عبر VelratoOfflineCanonicalJson.
     Private Shared Function ManifestJson(m As SilaBranchSnapshotManifest) As String
         Dim o As New JObject()
         o("version") = CLng(m.Version)

@@ -2,7 +2,7 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Adapts the MicroVision gateway to the Sila WhatsApp provider interfaces. Every remote call goes
-''' through ExecuteProviderAsync, so failures surface as SilaWhatsAppProviderException with a WA_
+''' through ExecuteProviderAsync, so failures surface as VelratoWhatsAppProviderException with a WA_
 ''' code and an Arabic message.
 ''' </summary>
 Public NotInheritable Class SilaCalbeRoProvider
@@ -126,7 +126,7 @@ Public NotInheritable Class SilaCalbeRoProvider
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         ' Arguments are checked before ExecuteProviderAsync runs, so these exceptions reach the
         ' caller directly instead of being converted to provider exceptions. The same holds for
-        ' any exception thrown by SilaWhatsAppE164.Normalize on the next line.
+        ' any exception thrown by VelratoWhatsAppE164.Normalize on the next line.
         If String.IsNullOrWhiteSpace(request.Name) Then Throw New ArgumentException("Session name is required.", NameOf(request))
         Dim normalizedPhone = VelratoWhatsAppE164.Normalize(request.PhoneNumber)
         ' Builds a copy so the caller's request is left unchanged and the gateway sees the trimmed

@@ -10,7 +10,7 @@ Imports Telegram.Bot.Types.ReplyMarkups
 ''' <summary>
 ''' Static service that drives the cash box reconciliation chat flow. It parses counted balances,
 ''' resolves each cash account and the shortage/surplus account, and hands a balanced entry to
-''' SilaJournalEntryService. State between messages lives only in the serialized draft saved through
+''' VelratoJournalEntryService. State between messages lives only in the serialized draft saved through
 ''' SilaAiSessionStore.
 ''' </summary>
 Public NotInheritable Class SilaCashReconciliationService

@@ -6,7 +6,7 @@ Imports System.Globalization
 ''' </summary>
 Public NotInheritable Class SilaCostCenterSettings
     ''' <summary>
-    ''' Feature is off only when this column holds a value that SilaProjectSettings.IsOn rejects; a
+    ''' Feature is off only when this column holds a value that VelratoProjectSettings.IsOn rejects; a
     ''' missing column or a blank value leaves it on.
     ''' </summary>
     Public Const ColumnName As String = "UseCostCenters"

@@ -21,7 +21,7 @@ Public NotInheritable Class SilaDatabaseBackupService
     End Sub
 
     ''' <summary>
-    ''' This opens its own connection built by SilaPortableRestoreService.MasterConnection and
+    ''' This opens its own connection built by VelratoPortableRestoreService.MasterConnection and
     ''' closes it before returning.
     ''' </summary>
     Public Shared Function ReadLocation(connectionString As String) As SilaDatabaseBackupLocation

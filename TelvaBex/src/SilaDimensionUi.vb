@@ -746,7 +746,7 @@ Public NotInheritable Class SilaDimensionUi
     End Function
 
     ''' <summary>Report picker: the allowed scope narrows the list
-    ''' (<see cref="SilaBranchScope.AllowedForPicker"/> via PickerFilterIds).</summary>
+    ''' (<see cref="VelratoBranchScope.AllowedForPicker"/> via PickerFilterIds).</summary>
     Public Shared Function PickReportBranch(idEdit As Control, nameEdit As Control) As Boolean
         If idEdit Is Nothing OrElse nameEdit Is Nothing Then Return False
         Using f As New FrmBranch

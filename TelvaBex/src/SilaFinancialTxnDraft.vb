@@ -39,7 +39,7 @@ Public NotInheritable Class SilaFinancialTxnDraft
     Public Property HeaderTreeName As String = ""
 
     ''' <summary>
-    ''' Computes current totals through SilaFinancialTxnService.
+    ''' Computes current totals through VelratoFinancialTxnService.
     ''' </summary>
     Public ReadOnly Property Totals As SilaFinancialTxnTotals
         Get

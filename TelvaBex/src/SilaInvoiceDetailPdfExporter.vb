@@ -42,7 +42,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
                 Try
                     ' The captured scope is entered on the worker thread, where ExportCore and
                     ' its helpers run. SafeSystemCurrencyId and SafeSystemCurrencyName read
-                    ' SilaCapturedReportReadScope.Current before falling back to
+                    ' VelratoCapturedReportReadScope.Current before falling back to
                     ' TelvaBexModule.
                     Using capturedScope.Enter()
                         exportResult = ExportCore(detailRows, plan, logContext, numberFormats)

@@ -597,7 +597,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         ' Digits are tried first. Number words go through
-        ' SilaCanonicalTerms.TryExtractLeadingNumber. On failure the quantity is left at 0.
+        ' VelratoCanonicalTerms.TryExtractLeadingNumber. On failure the quantity is left at 0.
         If TryParseDecimal(rawValue, quantity) Then
             Return True
         End If

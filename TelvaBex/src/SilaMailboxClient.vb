@@ -11,7 +11,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>Client for the mailbox service. Every operation resolves into a
-''' <see cref="SilaMailboxResult"/>, so callers see one error convention, and every
+''' <see cref="VelratoMailboxResult"/>, so callers see one error convention, and every
 ''' exchange is time-bounded.</summary>
 Partial Public NotInheritable Class SilaMailboxClient
 

@@ -17,7 +17,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
   ' 0      8    magic "SILAANSW"
   ' 8      2    formatVersion = 1
   ' 10     2    flags = 0 (reserved)
-  ' 12     32   companyKeyId : SilaOfflineFileSync.CompanyKeyId of the company public key =
+  ' 12     32   companyKeyId : VelratoOfflineFileSync.CompanyKeyId of the company public key =
   '             store.Device.CompanyPublicKey
   ' 44     16   localDeviceKey (raw 16-byte Guid == store.Device.DeviceKey, case-insensitive
   '             Guid comparison)
@@ -473,7 +473,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
 
   '------------------------------------------------------------------------------------------------
   ' Client side - verify + settle. The marking itself runs in
-  ' <see cref="SilaOfflineSync.ApplyAnswer"/>.
+  ' <see cref="VelratoOfflineSync.ApplyAnswer"/>.
   '------------------------------------------------------------------------------------------------
 
   ''' <summary>Verifies and applies the sealed file. "ok" = verified and applied under Serial;

@@ -370,7 +370,7 @@ Friend NotInheritable Class SilaOfflineDesk
             SilaOfflineLicence.RefusalLine(decision, card))
     End Function
 
-    ''' <summary>Record a licence refusal in <see cref="SilaActivationLog"/>, with a
+    ''' <summary>Record a licence refusal in <see cref="VelratoActivationLog"/>, with a
     ''' code built from the refusal's reason.</summary>
     Friend Shared Sub LogLicenceRefusal(decision As SilaOfflineLicenceDecision)
         Try

@@ -153,7 +153,7 @@ Public NotInheritable Class SilaOfflineLogin
         End If
 
         ' The card is written straight to disk through WriteFileAtomic and
-        ' SilaOfflineCrypto.Protect. TryReadCardFile unprotects it the same way.
+        ' VelratoOfflineCrypto.Protect. TryReadCardFile unprotects it the same way.
         WriteFileAtomic(Path.Combine(store.Folder, CardFileName),
                         VelratoOfflineCrypto.Protect(Encoding.UTF8.GetBytes(VelratoOfflineCanonicalJson.Write(card))))
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Offline unit pricing. Every path returns a SilaOfflinePrice; when a price cannot be decided, the
+''' Offline unit pricing. Every path returns a VelratoOfflinePrice; when a price cannot be decided, the
 ''' status is Unknown with a short reason code instead of a guessed price.
 ''' </summary>
 Public NotInheritable Class SilaOfflinePricing

@@ -126,7 +126,7 @@ Partial Public NotInheritable Class SilaPermissionCatalog
     End Function
 
     Private Shared Function BuildModulePresentations() As List(Of VelratoPermissionModulePresentation)
-        ' There is one presentation per entry of SilaAppCatalog.All, in the same order.
+        ' There is one presentation per entry of VelratoAppCatalog.All, in the same order.
         Return VelratoAppCatalog.All.Select(Function(app) ModulePresentation(app.Key, app.Caption, app.Category, app.DisplayOrder, app.IconField)).ToList()
     End Function
 

@@ -347,7 +347,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
 
     Friend Shared Function CreateLoadCommand(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long) As SqlCommand
         If connection Is Nothing Then Throw New ArgumentNullException(NameOf(connection))
-        ' The ORDER BY comes from SilaDocumentLineOrder, so loading uses the same order that
+        ' The ORDER BY comes from VelratoDocumentLineOrder, so loading uses the same order that
         ' SaveLineOrder writes.
         Dim command = New SqlCommand(OrderedSelectSql(connection, transaction) & " WHERE a.QaidID=@QaidID ORDER BY " & VelratoDocumentLineOrder.OrderSql(connection, transaction, False, "a"), connection, transaction)
         command.Parameters.Add("@QaidID", SqlDbType.BigInt).Value = qaidID

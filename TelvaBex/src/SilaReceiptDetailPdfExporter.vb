@@ -38,7 +38,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
                                          Try
                                              ' The scope is entered inside the worker thread.
                                              ' SafeSystemCurrencyId and SafeSystemCurrencyName
-                                             ' read SilaCapturedReportReadScope.Current first, so
+                                             ' read VelratoCapturedReportReadScope.Current first, so
                                              ' during the export they get the captured values
                                              ' rather than SysCurrID and SysCurrName.
                                              Using scope.Enter()

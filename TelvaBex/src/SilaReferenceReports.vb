@@ -9,8 +9,8 @@ Imports DevExpress.XtraGrid.Views.Grid
 ''' mode may open.
 '''
 ''' For each report the catalogue records:
-'''   - <see cref="SilaReferenceReportEntry.FormType"/> -- the form class to open;
-'''   - <see cref="SilaReferenceReportEntry.RibbonPage"/>/<see cref="SilaReferenceReportEntry.RibbonGroup"/>/<see cref="SilaReferenceReportEntry.Key"/>
+'''   - <see cref="VelratoReferenceReportEntry.FormType"/> -- the form class to open;
+'''   - <see cref="VelratoReferenceReportEntry.RibbonPage"/>/<see cref="VelratoReferenceReportEntry.RibbonGroup"/>/<see cref="VelratoReferenceReportEntry.Key"/>
 '''     -- the access gates, evaluated through
 '''     <see cref="SilaPermissionEvaluator.EvaluateLegacyField"/>.
 ''' </summary>
@@ -239,10 +239,10 @@ Public NotInheritable Class SilaReferenceReports
 
     ''' <summary>
     ''' Every write-action control named by
-    ''' <see cref="SilaReferenceReportEntry.WriteMembers"/> is made invisible and
+    ''' <see cref="VelratoReferenceReportEntry.WriteMembers"/> is made invisible and
     ''' disabled and kept so through later visibility/enable changes; bar items
     ''' are hidden and disabled; and the menu commands tagged in
-    ''' <see cref="SilaReferenceReportEntry.MenuCommandTags"/> are removed from the
+    ''' <see cref="VelratoReferenceReportEntry.MenuCommandTags"/> are removed from the
     ''' form's grid context menu.
     ''' </summary>
     Friend Shared Sub ApplyWritePosture(entry As VelratoReferenceReportEntry, frm As Form)

@@ -364,7 +364,7 @@ Public NotInheritable Class SilaReportFieldCatalog
     ''' <summary>
     ''' هل المدخل مطابق لنص البحث؟ كل كلمة بحث يجب أن توجد في نص يجمع
     ''' الاسم العربي والاسم الفني واسم القسم والملاحظة، بعد توحيد
-    ''' الكتابة بـ SilaCanonicalTerms.
+    ''' الكتابة بـ VelratoCanonicalTerms.
     ''' </summary>
     Public Shared Function Matches(entry As SilaReportFieldEntry, query As String) As Boolean
         If entry Is Nothing Then Return False

@@ -45,7 +45,7 @@ Friend NotInheritable Class SilaReportStudioService
         Demand(context)
         Dim capabilities = SilaReportStudioAccess.Evaluate(context, True)
         If Not capabilities.CanGenerateAi Then
-            ' A quota refusal is raised as SilaAiQuotaException, so it stays distinct from a
+            ' A quota refusal is raised as VelratoAiQuotaException, so it stays distinct from a
             ' permission refusal.
             If capabilities.ReasonCode = "quota" Then Throw New VelratoAiQuotaException(capabilities.ReasonText, "studio_quota", Nothing)
             Throw New UnauthorizedAccessException(capabilities.ReasonText)

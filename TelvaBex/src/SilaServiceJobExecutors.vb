@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Runs one claimed <see cref="SilaServiceJob"/> in service mode. Every job is
+''' Runs one claimed <see cref="VelratoServiceJob"/> in service mode. Every job is
 ''' company-scoped and touches no UI.
 ''' </summary>
 Public NotInheritable Class SilaServiceJobExecutors

@@ -4,7 +4,7 @@ Imports System.Globalization
 ''' <summary>
 ''' Core save/add/delete/query logic for the slab screens.
 ''' A slab belongs to a pack (Alhozma) and may carry a sub-pack code
-''' (SubPackCode) - see SilaSlabSubPacks for the sub-pack model.
+''' (SubPackCode) - see VelratoSlabSubPacks for the sub-pack model.
 ''' </summary>
 Public NotInheritable Class SilaSlabBarcodeService
     ''' <summary>

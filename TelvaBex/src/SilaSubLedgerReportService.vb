@@ -289,7 +289,7 @@ Public NotInheritable Class SilaSubLedgerReportService
     End Function
 
     ' توسيم كل صف ببطاقة الحساب (PartyID/PartyName) عبر حسابه الورقي من map
-    ' (SilaPartyLinkService.LeafOwnerMap). صف بلا حساب مرتبط يظهر بـ
+    ' (VelratoPartyLinkService.LeafOwnerMap). صف بلا حساب مرتبط يظهر بـ
     ' PartyID=0 / "بلا بطاقة".
     Public Shared Sub AttachPartyColumns(
         ByVal rows As DataTable,

@@ -12,7 +12,7 @@ Imports Newtonsoft.Json.Linq
 ''' Wasender adapter for the provider interfaces. Sends, uploads, status, user info and number
 ''' checks use a per-session API key, and session administration uses the account token. Sends and
 ''' uploads report provider and transport failures as results; the other operations throw
-''' SilaWhatsAppProviderException.
+''' VelratoWhatsAppProviderException.
 ''' </summary>
 Public NotInheritable Class SilaWasenderWhatsAppProvider
     Implements ISilaWhatsAppProvider

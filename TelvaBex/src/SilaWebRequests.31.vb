@@ -209,7 +209,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     ' Items are created one by one through the same engine a user creates
-    ' an item with (SilaItemCreationService.CreateItemWithinTransaction).
+    ' an item with (VelratoItemCreationService.CreateItemWithinTransaction).
     ' A category is looked up by its whole path, or created when missing.
     Private Shared Function ImportCommitItems(ByVal c As SqlConnection,
                                               ByVal tx As SqlTransaction,

@@ -639,7 +639,7 @@ Partial Public Class SilaWebSettingsControl
     Private Sub ReportProgress(outcome As SilaWebOneClickOutcome)
         Dim steps As String = StepsText(outcome)
         Dim header As String = ProgressHeader(outcome)
-        ' This callback is handed to SilaWebOneClick.Run inside Task.Run, so it can arrive off the
+        ' This callback is handed to VelratoWebOneClick.Run inside Task.Run, so it can arrive off the
         ' UI thread. The texts are built here, and only the control updates are marshalled.
         ' BeginInvoke needs a created handle, hence the check.
         If IsDisposed OrElse Not IsHandleCreated Then Exit Sub

@@ -46,7 +46,7 @@ Module TelvaBexModule
     Public Property CurrentBranchID As Long
         Get
             ' These properties hold no state of their own; they read and write
-            ' VelratoExecutionUserContext.Current.
+            ' SilaExecutionUserContext.Current.
             Return SilaExecutionUserContext.Current.CurrentBranchID
         End Get
         Set(value As Long)
@@ -122,7 +122,7 @@ Module TelvaBexModule
     End Sub
 
     ''' <summary>
-    ''' Refreshes one account balance through VelratoInventoryAtomicOperations.RefreshAccount, retrying on deadlocks.
+    ''' Refreshes one account balance through SilaInventoryAtomicOperations.RefreshAccount, retrying on deadlocks.
     ''' </summary>
     Friend Sub RefreshAccountOneFormula(treeID As Long, operationConnectionString As String)
         ' Zero and negative IDs are a no-op, so callers may pass IDs straight from journal rows.
@@ -236,7 +236,7 @@ Module TelvaBexModule
     End Sub
 
     ''' <summary>
-    ''' Refreshes the authoritative account balance through VelratoInventoryAtomicOperations.RefreshAccount (S-C310).
+    ''' Refreshes the authoritative account balance through SilaInventoryAtomicOperations.RefreshAccount (S-C310).
     ''' </summary>
     Friend Sub SetTreeMelsavel_Core(TreeID As Long, operationConnectionString As String, Optional requireSuccessfulSql As Boolean = False)
         RefreshAccountOneFormula(TreeID, operationConnectionString)

@@ -123,7 +123,7 @@ Public Interface ISilaWorkspaceShortcutService
 End Interface
 ''' <summary>
 ''' Takes SilaWorkspaceDashboardContext, while the module providers below take
-''' SilaWorkspaceModuleDashboardContext. These are separate types.
+''' VelratoWorkspaceModuleDashboardContext. These are separate types.
 ''' </summary>
 Public Interface ISilaWorkspaceDashboardProvider
 	Function LoadSheetsAsync(ByVal cancellationToken As CancellationToken) As Task(Of DataTable)

@@ -368,7 +368,7 @@ Public Class UcArchivePreview
             UpdatePreviewCommands()
             Dim limitException = TryCast(ex, ArchivePreviewLimitException)
             ' Limit refusals show their own message. Any other exception goes through
-            ' SilaFailureDiagnostics.
+            ' VelratoFailureDiagnostics.
             EmptyPreview.Text = If(limitException Is Nothing, VelratoFailureDiagnostics.CustomerFailureMessage(ex, "UcArchivePreview.ShowAsync", request.FileName & vbCrLf & ex.Message & vbCrLf & FailureHint), request.FileName & vbCrLf & limitException.Message & vbCrLf & FailureHint)
         Finally
             previewGate.Release()

@@ -6,7 +6,7 @@ Imports DevExpress.XtraEditors
 ''' <summary>
 ''' دليل حقول الطباعة. يعمل ضمن لوحة المصمم أو في نافذة مستقلة. يقرأ
 ''' الحقول المعروضة من <c>SilaReportFieldCatalog</c>، ويطبع عبر
-''' <c>SilaGridPrint</c> و<c>SilaReportFrameInfo</c>.
+''' <c>SilaGridPrint</c> و<c>VelratoReportFrameInfo</c>.
 ''' </summary>
 Public Class UcReportFieldGuide
 

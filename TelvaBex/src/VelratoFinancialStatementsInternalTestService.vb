@@ -771,7 +771,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     End Function
 
     ''' <summary>
-    ''' While VelratoCapturedFinancialRead.IsActive, the query goes to it and no connection is
+    ''' While SilaCapturedFinancialRead.IsActive, the query goes to it and no connection is
     ''' opened. Direct reads use a 240-second timeout.
     ''' </summary>
     Private Shared Function ExecuteTable(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray parameters As SqlParameter()) As DataTable

@@ -5,7 +5,7 @@ Imports System.Globalization
 ''' الحسابات الشجرية: بحث الحساب بالرقم أوّلاً (مع اسم مخصّص لحالة
 ''' رقم-برقم اسم)، حل قسم الحساب الرئيسي من نوع الحساب، ومقترح المطابقة
 ''' بالتشابه. منطق صِرف؛ الفحوص القاعدية (الحساب التحكّمي) من
-''' <see cref="VelratoSubLedgerControlService"/> عند الانتشار من المضيف.
+''' <see cref="SilaSubLedgerControlService"/> عند الانتشار من المضيف.
 ''' </summary>
 Public NotInheritable Class VelratoImportAccountLookup
 

@@ -2,7 +2,7 @@
 ''' RFC4180-style parser for text that comes from the clipboard or an untyped
 ''' source.  Handles tabs, commas and semicolons as delimiters, double-quoted
 ''' cells containing newlines or delimiters, and escaped quotes ("").  Rows
-''' whose cells are all empty after VelratoImportTextNormalizer.Clean are dropped.
+''' whose cells are all empty after SilaImportTextNormalizer.Clean are dropped.
 ''' </summary>
 Public NotInheritable Class VelratoImportClipboardParser
     Private Sub New()

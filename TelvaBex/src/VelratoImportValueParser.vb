@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' Converts the RAW text of an imported cell into a typed value.  This is the
 ''' seam that makes importing predictable: every number, date and yes/no answer
-''' flows through here, so the entire cleaning rule (see VelratoImportTextNormalizer)
+''' flows through here, so the entire cleaning rule (see SilaImportTextNormalizer)
 ''' gets applied at exactly one place before any conversion.
 ''' </summary>
 Public NotInheritable Class VelratoImportValueParser

@@ -38,7 +38,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 Not TypeOf ex Is SqlException AndAlso
                     TryCast(ex, SilaWebRejection) Is Nothing
                 ' This applies only when tolerant. Any failure other than a SqlException or
-                ' VelratoWebRejection drops the journal comparison. Those two always propagate,
+                ' SilaWebRejection drops the journal comparison. Those two always propagate,
                 ' and every failure propagates when not tolerant.
                 journal = Nothing
             End Try

@@ -19,7 +19,7 @@ Partial Public NotInheritable Class SilaItemJardMemoService
 
     Partial Private Class JardSessionHeader
         ''' <summary>
-        ''' Private to the service, so only code inside VelratoItemJardMemoService can create or
+        ''' Private to the service, so only code inside SilaItemJardMemoService can create or
         ''' read a session header.
         ''' </summary>
         Public Property SessionID As Long

@@ -316,7 +316,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         sheet As Long,
         actorUserNo As Long,
         baseCurrencyID As Long) As SilaMarbleAccrualResult
-        ' Each marble call builds a new VelratoMarbleFactoryService from the connection string and
+        ' Each marble call builds a new SilaMarbleFactoryService from the connection string and
         ' actor, passing an empty Sub. The work itself still runs on the con and tx given to the
         ' method.
         Return New SilaMarbleFactoryService(

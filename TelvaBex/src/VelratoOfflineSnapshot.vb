@@ -307,7 +307,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' Items whose name, item number or any barcode contains every word of
     ''' <paramref name="text"/>, matched diacritic insensitively, names that
     ''' START with the first word first, at most <paramref name="limit"/> of them.
-    ''' Returns the snapshot's own <see cref="VelratoSnapItem"/> objects.
+    ''' Returns the snapshot's own <see cref="SilaSnapItem"/> objects.
     ''' </summary>
     Public Function SearchItems(text As String, limit As Integer) As List(Of SilaSnapItem)
         EnsureIndexes()

@@ -4,7 +4,7 @@ Imports TelvaBex.SilaBusinessRules
 
 ''' <summary>
 ''' Resolves a requested invoice kind or receipt book type to one printable sheet from TblSheet, or
-''' to a ranked suggestion list. Rows pass through VelratoPermissionService before use, and the
+''' to a ranked suggestion list. Rows pass through SilaPermissionService before use, and the
 ''' class holds no state.
 ''' </summary>
 Public NotInheritable Class VelratoSheetResolver

@@ -6,7 +6,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     ''' <summary>
     ''' Validates a remote invoice request inside the caller's transaction and builds a draft. A
-    ''' failing rule throws VelratoWebRejection, but offline price, stock and credit-limit failures
+    ''' failing rule throws SilaWebRejection, but offline price, stock and credit-limit failures
     ''' are queued in Review and force a hold.
     ''' </summary>
     Private Shared Function PrepareInvoice(c As SqlConnection, tx As SqlTransaction,
