@@ -23,57 +23,57 @@ Imports System.Net.Http.Headers
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Partial Friend NotInheritable Class awq
+    Partial Friend NotInheritable Class RawMaterialOkHandler
 
-        Public uuq As GridView
+        Public Grid As GridView
 
-        Public uur As aws
+        Public DialogClosure As RawMaterialDialogClosure
 
-        Friend Sub uuu(sender As Object, args As EventArgs)
+        Friend Sub OnOkClick(sender As Object, args As EventArgs)
             ' Commit the open cell editor and the current row first, so a value still being typed
             ' reaches the bound list; without this a negative entry in the active cell would pass
             ' the check below.
-            uuq.CloseEditor()
-            uuq.UpdateCurrentRow()
+            Grid.CloseEditor()
+            Grid.UpdateCurrentRow()
             ' Only strictly negative quantities block; zero is accepted. On a block the dialog
             ' stays open with no DialogResult set.
-            If uur.uux.uuv.Any(Function(line) line.ActualQuantity < 0D) Then
-                XtraMessageBox.Show(uur.uuw, "كميات الخامات لا تكون سالبة.", "تفصيل الخامات")
+            If DialogClosure.LinesClosure.Lines.Any(Function(line) line.ActualQuantity < 0D) Then
+                XtraMessageBox.Show(DialogClosure.Dialog, "كميات الخامات لا تكون سالبة.", "تفصيل الخامات")
                 Return
             End If
 
-            uur.uuw.DialogResult = System.Windows.Forms.DialogResult.OK
+            DialogClosure.Dialog.DialogResult = System.Windows.Forms.DialogResult.OK
         End Sub
 
     End Class
 
-    Friend NotInheritable Class awr
+    Friend NotInheritable Class RawMaterialLinesClosure
 
-        Public uuv As BindingList(Of SilaManufacturingContributionUiRow)
+        Public Lines As BindingList(Of SilaManufacturingContributionUiRow)
 
         ''' <summary>
-        ''' Copies only uuv; any other field must be assigned after copying.
+        ''' Copies only Lines; any other field must be assigned after copying.
         ''' </summary>
-        Public Sub New(other As awr)
+        Public Sub New(other As RawMaterialLinesClosure)
             If other IsNot Nothing Then
-                uuv = other.uuv
+                Lines = other.Lines
             End If
         End Sub
 
     End Class
 
-    Friend NotInheritable Class aws
+    Friend NotInheritable Class RawMaterialDialogClosure
 
-        Public uuw As XtraForm
+        Public Dialog As XtraForm
 
-        Public uux As awr
+        Public LinesClosure As RawMaterialLinesClosure
 
         ''' <summary>
-        ''' Copies uuw but not uux, so uux must be set separately before uuu reads it.
+        ''' Copies Dialog but not LinesClosure, so LinesClosure must be set separately before OnOkClick reads it.
         ''' </summary>
-        Public Sub New(other As aws)
+        Public Sub New(other As RawMaterialDialogClosure)
             If other IsNot Nothing Then
-                uuw = other.uuw
+                Dialog = other.Dialog
             End If
         End Sub
 
