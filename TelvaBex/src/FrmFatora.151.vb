@@ -79,30 +79,30 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class awt
+    Friend NotInheritable Class ManufacturingRevisionReadClosure
 
-        Public uuy As String
+        Public ConnectionString As String
 
-        Public uuz As Long
+        Public InvoiceID As Long
 
-        Public uva As Long
+        Public SheetID As Long
 
-        Friend Function uvb() As SilaManufacturingRevisionResult
-            Return SilaInvoiceDocumentPostingService.ReadManufacturingRevision(uuy, uuz, uva)
+        Friend Function ReadRevision() As SilaManufacturingRevisionResult
+            Return SilaInvoiceDocumentPostingService.ReadManufacturingRevision(ConnectionString, InvoiceID, SheetID)
         End Function
 
     End Class
 
-    Friend NotInheritable Class awu
+    Friend NotInheritable Class ManufacturingRevisionBeginClosure
 
-        Public uvc As String
+        Public ExpectedSnapshot As String
 
-        Public uvd As String
+        Public PreviewToken As String
 
-        Public uve As awt
+        Public ReadClosure As ManufacturingRevisionReadClosure
 
-        Friend Function uvf() As SilaManufacturingRevisionResult
-            Return SilaInvoiceDocumentPostingService.BeginManufacturingRevision(uve.uuy, uve.uuz, uve.uva, uvc, uvd, Nothing)
+        Friend Function BeginRevision() As SilaManufacturingRevisionResult
+            Return SilaInvoiceDocumentPostingService.BeginManufacturingRevision(ReadClosure.ConnectionString, ReadClosure.InvoiceID, ReadClosure.SheetID, ExpectedSnapshot, PreviewToken, Nothing)
         End Function
 
     End Class
