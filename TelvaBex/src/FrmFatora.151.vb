@@ -107,112 +107,112 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class awv
+    Friend NotInheritable Class ManufacturingCorrectionClosure
 
-        Public uvg As String
+        Public ConnectionString As String
 
-        Public uvh As Long
+        Public InvoiceID As Long
 
-        Public uvi As Long
+        Public SheetID As Long
 
-        Public uvj As Boolean
+        Public Approved As Boolean
 
-        Public uvk As Long
+        Public CorrectionSheetID As Long
 
-        Public uvl As String
+        Public ExpectedSnapshot As String
 
-        Public uvm As String
+        Public PreviewToken As String
 
-        Public uvn As FrmFatora
+        Public Owner As FrmFatora
 
         ''' <summary>
-        ''' Copies every field except uvn, which uvo needs and must be set afterwards.
+        ''' Copies every field except Owner, which ReadCorrectionResult needs and must be set afterwards.
         ''' </summary>
-        Public Sub New(other As awv)
+        Public Sub New(other As ManufacturingCorrectionClosure)
             If other IsNot Nothing Then
-                uvg = other.uvg
-                uvh = other.uvh
-                uvi = other.uvi
-                uvj = other.uvj
-                uvk = other.uvk
-                uvl = other.uvl
-                uvm = other.uvm
+                ConnectionString = other.ConnectionString
+                InvoiceID = other.InvoiceID
+                SheetID = other.SheetID
+                Approved = other.Approved
+                CorrectionSheetID = other.CorrectionSheetID
+                ExpectedSnapshot = other.ExpectedSnapshot
+                PreviewToken = other.PreviewToken
             End If
         End Sub
 
-        Friend Function uvo() As VelratoInvoicePostingResult
+        Friend Function ReadCorrectionResult() As VelratoInvoicePostingResult
             Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionResult(
-                uvg,
-                uvh,
-                uvi,
-                uvn._manufacturingEffectPendingBook,
-                uvn._manufacturingEffectPendingRevision,
-                uvn._manufacturingEffectPendingApproved)
+                ConnectionString,
+                InvoiceID,
+                SheetID,
+                Owner._manufacturingEffectPendingBook,
+                Owner._manufacturingEffectPendingRevision,
+                Owner._manufacturingEffectPendingApproved)
         End Function
 
-        Friend Function uvp() As VelratoInventoryValuationPreview
-            Return SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(uvg, uvh, uvi, uvj)
+        Friend Function PreviewCorrection() As VelratoInventoryValuationPreview
+            Return SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(ConnectionString, InvoiceID, SheetID, Approved)
         End Function
 
-        Friend Function uvq() As DataTable
-            Return SilaInvoiceDocumentPostingService.ManufacturingCorrectionBooks(uvg, uvh, uvi, uvj)
+        Friend Function CorrectionBooks() As DataTable
+            Return SilaInvoiceDocumentPostingService.ManufacturingCorrectionBooks(ConnectionString, InvoiceID, SheetID, Approved)
         End Function
 
         ''' <summary>
         ''' Exact match on SheetID; CLng throws if the column holds DBNull.
         ''' </summary>
-        Friend Function uvr(row As DataRow) As Boolean
-            Return CLng(row("SheetID")) = uvk
+        Friend Function IsCorrectionSheetRow(row As DataRow) As Boolean
+            Return CLng(row("SheetID")) = CorrectionSheetID
         End Function
 
     End Class
 
-    Friend NotInheritable Class aww
+    Friend NotInheritable Class CorrectionPublicationClosure
 
-        Public uvs As VelratoInvoicePostingResult
+        Public KnownResult As VelratoInvoicePostingResult
 
-        Public uvt As awv
+        Public Correction As ManufacturingCorrectionClosure
 
         ''' <summary>
-        ''' Copies uvs only; uvt must be assigned before uvu runs.
+        ''' Copies KnownResult only; Correction must be assigned before ReadPublication runs.
         ''' </summary>
-        Public Sub New(other As aww)
+        Public Sub New(other As CorrectionPublicationClosure)
             If other IsNot Nothing Then
-                uvs = other.uvs
+                KnownResult = other.KnownResult
             End If
         End Sub
 
-        Friend Function uvu() As VelratoInvoicePostingResult
-            Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionPublication(uvt.uvg, uvt.uvh, uvt.uvi, uvs)
+        Friend Function ReadPublication() As VelratoInvoicePostingResult
+            Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionPublication(Correction.ConnectionString, Correction.InvoiceID, Correction.SheetID, KnownResult)
         End Function
 
     End Class
 
-    Friend NotInheritable Class awx
+    Friend NotInheritable Class CorrectionSaveClosure
 
-        Public uvv As Long
+        Public ReviewRecipient As Long
 
-        Public uvw As awv
+        Public Correction As ManufacturingCorrectionClosure
 
         ''' <summary>
-        ''' Copies uvv only; uvw must be assigned before uvx runs.
+        ''' Copies ReviewRecipient only; Correction must be assigned before SaveCorrection runs.
         ''' </summary>
-        Public Sub New(other As awx)
+        Public Sub New(other As CorrectionSaveClosure)
             If other IsNot Nothing Then
-                uvv = other.uvv
+                ReviewRecipient = other.ReviewRecipient
             End If
         End Sub
 
-        Friend Function uvx() As VelratoInvoicePostingResult
+        Friend Function SaveCorrection() As VelratoInvoicePostingResult
             Return SilaInvoiceDocumentPostingService.SaveManufacturingCorrection(
-                uvw.uvg,
-                uvw.uvh,
-                uvw.uvi,
-                uvw.uvk,
-                uvw.uvj,
-                uvw.uvl,
-                uvw.uvm,
-                uvv,
+                Correction.ConnectionString,
+                Correction.InvoiceID,
+                Correction.SheetID,
+                Correction.CorrectionSheetID,
+                Correction.Approved,
+                Correction.ExpectedSnapshot,
+                Correction.PreviewToken,
+                ReviewRecipient,
                 Nothing)
         End Function
 
