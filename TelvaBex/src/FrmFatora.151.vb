@@ -218,23 +218,23 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class awy
+    Friend NotInheritable Class EnabledServiceMatch
 
-        Public uvy As Long
+        Public ServiceItemID As Long
 
-        Public uvz As Func(Of VelratoMarbleServiceDefinition, Boolean)
+        Public Predicate As Func(Of VelratoMarbleServiceDefinition, Boolean)
 
-        Public Sub New(other As awy)
+        Public Sub New(other As EnabledServiceMatch)
             If other IsNot Nothing Then
-                uvy = other.uvy
+                ServiceItemID = other.ServiceItemID
             End If
         End Sub
 
         ''' <summary>
         ''' Only enabled definitions match, so a disabled service with the same ID counts as absent.
         ''' </summary>
-        Friend Function uwa(definition As VelratoMarbleServiceDefinition) As Boolean
-            Return definition.ServiceItemID = uvy AndAlso definition.Enabled
+        Friend Function IsEnabledService(definition As VelratoMarbleServiceDefinition) As Boolean
+            Return definition.ServiceItemID = ServiceItemID AndAlso definition.Enabled
         End Function
 
     End Class
