@@ -239,22 +239,22 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class awz
+    Friend NotInheritable Class InventoryValuationPreviewClosure
 
-        Public uwb As String
+        Public ConnectionString As String
 
-        Public uwc As Long
+        Public InvoiceID As Long
 
-        Public uwd As Long
+        Public SheetID As Long
 
-        Public uwe As Boolean
+        Public Approved As Boolean
 
-        Public uwf As Object
+        Public CostAsLastPurchase As Object
 
-        Friend Function uwg() As VelratoInventoryValuationPreview
-            ' uwf is held as Object and converted with CBool only here, so a value that cannot
+        Friend Function Preview() As VelratoInventoryValuationPreview
+            ' CostAsLastPurchase is held as Object and converted with CBool only here, so a value that cannot
             ' become Boolean fails at this call, not when assigned.
-            Return SilaInventoryValuationReplayService.Preview(uwb, uwc, uwd, uwe, CBool(uwf))
+            Return SilaInventoryValuationReplayService.Preview(ConnectionString, InvoiceID, SheetID, Approved, CBool(CostAsLastPurchase))
         End Function
 
     End Class
