@@ -259,13 +259,13 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axa
+    Friend NotInheritable Class RowNumberMatch
 
-        Public uwh As Long
+        Public Number As Long
 
-        Friend Function uwi(row As DataRow) As Boolean
+        Friend Function IsMatch(row As DataRow) As Boolean
             ' Convert.ToInt64 throws on a DBNull "no" value.
-            Return Convert.ToInt64(row("no")) = uwh
+            Return Convert.ToInt64(row("no")) = Number
         End Function
 
     End Class
