@@ -270,22 +270,22 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axb
+    Friend NotInheritable Class OutputPriceAmountFormatter
 
-        Public uwj As GridView
+        Public Grid As GridView
 
-        Public Sub New(other As axb)
+        Public Sub New(other As OutputPriceAmountFormatter)
             If other IsNot Nothing Then
-                uwj = other.uwj
+                Grid = other.Grid
             End If
         End Sub
 
-        Friend Sub uwk(sender As Object, e As CustomColumnDisplayTextEventArgs)
+        Friend Sub OnCustomColumnDisplayText(sender As Object, e As CustomColumnDisplayTextEventArgs)
             ' Only the two amount columns change, and only on rows whose Component text starts
             ' with the given prefix (ordinal, exact code points). These show six decimals, e.g.
             ' 12.5 as "12.500000"; other rows keep the default text.
             If e.Column.FieldName = "OldAmount" OrElse e.Column.FieldName = "NewAmount" Then
-                Dim componentText As String = Convert.ToString(uwj.GetListSourceRowCellValue(e.ListSourceRowIndex, "Component"))
+                Dim componentText As String = Convert.ToString(Grid.GetListSourceRowCellValue(e.ListSourceRowIndex, "Component"))
                 ' Null or DBNull values keep the default text, so Convert.ToDecimal never sees
                 ' them.
                 If componentText.StartsWith("سعر الناتج", StringComparison.Ordinal) AndAlso e.Value IsNot Nothing AndAlso e.Value IsNot DBNull.Value Then
