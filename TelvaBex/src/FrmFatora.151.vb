@@ -296,33 +296,33 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axc
+    Friend NotInheritable Class ManufacturingItemShortcutHandler
 
-        Public uwl As String
+        Public ShortcutAction As String
 
-        Public uwm As axd
+        Public ProductClosure As ManufacturingProductClosure
 
-        Public Sub New(other As axc)
+        Public Sub New(other As ManufacturingItemShortcutHandler)
             If other IsNot Nothing Then
-                uwl = other.uwl
+                ShortcutAction = other.ShortcutAction
             End If
         End Sub
 
-        Friend Sub uwn(sender As Object, e As EventArgs)
-            uwm.uwp.OpenManufacturingItemShortcut(uwl, uwm.uwo.Output.ItemID, uwm.uwo.Output.ItemName)
+        Friend Sub OnClick(sender As Object, e As EventArgs)
+            ProductClosure.Owner.OpenManufacturingItemShortcut(ShortcutAction, ProductClosure.Product.Output.ItemID, ProductClosure.Product.Output.ItemName)
         End Sub
 
     End Class
 
-    Friend NotInheritable Class axd
+    Friend NotInheritable Class ManufacturingProductClosure
 
-        Public uwo As VelratoManufacturingProductUiRow
+        Public Product As VelratoManufacturingProductUiRow
 
-        Public uwp As FrmFatora
+        Public Owner As FrmFatora
 
-        Public Sub New(other As axd)
+        Public Sub New(other As ManufacturingProductClosure)
             If other IsNot Nothing Then
-                uwo = other.uwo
+                Product = other.Product
             End If
         End Sub
 
