@@ -328,21 +328,21 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axe
+    Friend NotInheritable Class MarbleGroupRowClosure
 
-        Public uwq As DataRow
+        Public Row As DataRow
 
-        Public uwr As SilaMarbleFactoryService
+        Public FactoryService As SilaMarbleFactoryService
 
-        Public uws As VelratoMarbleGroupDraft
+        Public Group As VelratoMarbleGroupDraft
 
-        Friend Function uwt(name As String) As Decimal
+        Friend Function ReadDecimal(name As String) As Decimal
             ' A missing column or a null value reads as 0, never as an error.
-            Return If(uwq.Table.Columns.Contains(name) AndAlso Not uwq.IsNull(name), CDec(OBJ.ToDec(uwq(name), Nothing)), 0D)
+            Return If(Row.Table.Columns.Contains(name) AndAlso Not Row.IsNull(name), CDec(OBJ.ToDec(Row(name), Nothing)), 0D)
         End Function
 
-        Friend Function uwu() As Decimal()
-            Return uwr.LoadSlabDimensions(uws.SourceBarcodeID)
+        Friend Function LoadSlabDimensions() As Decimal()
+            Return FactoryService.LoadSlabDimensions(Group.SourceBarcodeID)
         End Function
 
     End Class
