@@ -405,24 +405,24 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axg
+    Friend NotInheritable Class MarbleServiceClosure
 
-        Public uxg As Long
+        Public ServiceItemID As Long
 
-        Public uxh As MarbleLineClosure
+        Public Line As MarbleLineClosure
 
-        Public Sub New(other As axg)
+        Public Sub New(other As MarbleServiceClosure)
             If other IsNot Nothing Then
-                uxg = other.uxg
+                ServiceItemID = other.ServiceItemID
             End If
         End Sub
 
-        Friend Function uxi(definition As VelratoMarbleServiceDefinition) As Boolean
-            Return definition.ServiceItemID = uxg AndAlso definition.Enabled
+        Friend Function IsEnabledService(definition As VelratoMarbleServiceDefinition) As Boolean
+            Return definition.ServiceItemID = ServiceItemID AndAlso definition.Enabled
         End Function
 
-        Friend Function uxj() As List(Of VelratoMarbleCutWageOption)
-            Return uxh.FactoryService.LoadCutWageOptions(uxg)
+        Friend Function LoadCutWageOptions() As List(Of VelratoMarbleCutWageOption)
+            Return Line.FactoryService.LoadCutWageOptions(ServiceItemID)
         End Function
 
     End Class
@@ -431,7 +431,7 @@ Partial Public Class FrmFatora
 
         Public uxk As List(Of Long)
 
-        Public uxl As axg
+        Public uxl As MarbleServiceClosure
 
         Public Sub New(other As axh)
             If other IsNot Nothing Then
@@ -440,7 +440,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Function uxm() As Dictionary(Of Long, VelratoMarbleGroupDraft)
-            Return uxl.uxh.FactoryService.LoadGroupsForLines(uxl.uxh.InvoiceID, uxl.uxh.SheetID, uxk)
+            Return uxl.Line.FactoryService.LoadGroupsForLines(uxl.Line.InvoiceID, uxl.Line.SheetID, uxk)
         End Function
 
     End Class
@@ -451,7 +451,7 @@ Partial Public Class FrmFatora
 
         Public uxo As Dictionary(Of Guid, String)
 
-        Public uxp As axg
+        Public uxp As MarbleServiceClosure
 
         Public Sub New(other As axi)
             If other IsNot Nothing Then
@@ -461,7 +461,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Sub uxq()
-            uxp.uxh.FactoryService.SaveSketchNotes(uxp.uxh.InvoiceID, uxp.uxh.SheetID, uxn, uxo)
+            uxp.Line.FactoryService.SaveSketchNotes(uxp.Line.InvoiceID, uxp.Line.SheetID, uxn, uxo)
         End Sub
 
     End Class
@@ -470,7 +470,7 @@ Partial Public Class FrmFatora
 
         Public uxr As VelratoMarbleGroupDraft
 
-        Public uxs As axg
+        Public uxs As MarbleServiceClosure
 
         Public Sub New(other As axj)
             If other IsNot Nothing Then
@@ -479,7 +479,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Function uxt() As VelratoMarbleSaveResult
-            Return uxs.uxh.FactoryService.SaveGroup(uxr, Nothing)
+            Return uxs.Line.FactoryService.SaveGroup(uxr, Nothing)
         End Function
 
     End Class
@@ -488,7 +488,7 @@ Partial Public Class FrmFatora
 
         Public uxu As List(Of VelratoMarbleGroupDraft)
 
-        Public uxv As axg
+        Public uxv As MarbleServiceClosure
 
         Public Sub New(other As axk)
             If other IsNot Nothing Then
@@ -497,7 +497,7 @@ Partial Public Class FrmFatora
         End Sub
 
         Friend Function uxw() As List(Of VelratoMarbleSaveResult)
-            Return uxv.uxh.FactoryService.SaveGroups(uxu, Nothing)
+            Return uxv.Line.FactoryService.SaveGroups(uxu, Nothing)
         End Function
 
     End Class
