@@ -427,77 +427,77 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axh
+    Friend NotInheritable Class MarbleGroupsLoadClosure
 
-        Public uxk As List(Of Long)
+        Public LineIDs As List(Of Long)
 
-        Public uxl As MarbleServiceClosure
+        Public Service As MarbleServiceClosure
 
-        Public Sub New(other As axh)
+        Public Sub New(other As MarbleGroupsLoadClosure)
             If other IsNot Nothing Then
-                uxk = other.uxk
+                LineIDs = other.LineIDs
             End If
         End Sub
 
-        Friend Function uxm() As Dictionary(Of Long, VelratoMarbleGroupDraft)
-            Return uxl.Line.FactoryService.LoadGroupsForLines(uxl.Line.InvoiceID, uxl.Line.SheetID, uxk)
+        Friend Function LoadGroups() As Dictionary(Of Long, VelratoMarbleGroupDraft)
+            Return Service.Line.FactoryService.LoadGroupsForLines(Service.Line.InvoiceID, Service.Line.SheetID, LineIDs)
         End Function
 
     End Class
 
-    Friend NotInheritable Class axi
+    Friend NotInheritable Class SketchNotesSaveClosure
 
-        Public uxn As Dictionary(Of Guid, String)
+        Public NotesByOperation As Dictionary(Of Guid, String)
 
-        Public uxo As Dictionary(Of Guid, String)
+        Public NotesByGroup As Dictionary(Of Guid, String)
 
-        Public uxp As MarbleServiceClosure
+        Public Service As MarbleServiceClosure
 
-        Public Sub New(other As axi)
+        Public Sub New(other As SketchNotesSaveClosure)
             If other IsNot Nothing Then
-                uxn = other.uxn
-                uxo = other.uxo
+                NotesByOperation = other.NotesByOperation
+                NotesByGroup = other.NotesByGroup
             End If
         End Sub
 
-        Friend Sub uxq()
-            uxp.Line.FactoryService.SaveSketchNotes(uxp.Line.InvoiceID, uxp.Line.SheetID, uxn, uxo)
+        Friend Sub SaveSketchNotes()
+            Service.Line.FactoryService.SaveSketchNotes(Service.Line.InvoiceID, Service.Line.SheetID, NotesByOperation, NotesByGroup)
         End Sub
 
     End Class
 
-    Friend NotInheritable Class axj
+    Friend NotInheritable Class MarbleGroupSaveClosure
 
-        Public uxr As VelratoMarbleGroupDraft
+        Public Group As VelratoMarbleGroupDraft
 
-        Public uxs As MarbleServiceClosure
+        Public Service As MarbleServiceClosure
 
-        Public Sub New(other As axj)
+        Public Sub New(other As MarbleGroupSaveClosure)
             If other IsNot Nothing Then
-                uxr = other.uxr
+                Group = other.Group
             End If
         End Sub
 
-        Friend Function uxt() As VelratoMarbleSaveResult
-            Return uxs.Line.FactoryService.SaveGroup(uxr, Nothing)
+        Friend Function SaveGroup() As VelratoMarbleSaveResult
+            Return Service.Line.FactoryService.SaveGroup(Group, Nothing)
         End Function
 
     End Class
 
-    Friend NotInheritable Class axk
+    Friend NotInheritable Class MarbleGroupsSaveClosure
 
-        Public uxu As List(Of VelratoMarbleGroupDraft)
+        Public Groups As List(Of VelratoMarbleGroupDraft)
 
-        Public uxv As MarbleServiceClosure
+        Public Service As MarbleServiceClosure
 
-        Public Sub New(other As axk)
+        Public Sub New(other As MarbleGroupsSaveClosure)
             If other IsNot Nothing Then
-                uxu = other.uxu
+                Groups = other.Groups
             End If
         End Sub
 
-        Friend Function uxw() As List(Of VelratoMarbleSaveResult)
-            Return uxv.Line.FactoryService.SaveGroups(uxu, Nothing)
+        Friend Function SaveGroups() As List(Of VelratoMarbleSaveResult)
+            Return Service.Line.FactoryService.SaveGroups(Groups, Nothing)
         End Function
 
     End Class
