@@ -589,23 +589,23 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axo
+    Friend NotInheritable Class EntryNameClosure
 
-        Public uyj As LabelControl
+        Public Caption As LabelControl
 
-        Public uyk As BaseEdit
+        Public Editor As BaseEdit
 
-        Public uyl As FrmFatora
+        Public Owner As FrmFatora
 
-        Public Sub New(other As axo)
+        Public Sub New(other As EntryNameClosure)
             If other IsNot Nothing Then
-                uyj = other.uyj
-                uyk = other.uyk
+                Caption = other.Caption
+                Editor = other.Editor
             End If
         End Sub
 
-        Friend Sub uym(s As Object, a As EventArgs)
-            uyl.ApplyEntryName(uyj, uyk)
+        Friend Sub ApplyName(s As Object, a As EventArgs)
+            Owner.ApplyEntryName(Caption, Editor)
         End Sub
 
     End Class
