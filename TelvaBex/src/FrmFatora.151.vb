@@ -610,25 +610,25 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axp
+    Friend NotInheritable Class MarbleLineRemovalClosure
 
-        Public uyn As SilaMarbleFactoryService
+        Public FactoryService As SilaMarbleFactoryService
 
-        Public uyo As axq
+        Public Line As MarbleLineKey
 
-        Friend Function uyp() As Boolean
-            Return uyn.RemoveInvoiceLine(uyo.uyq, uyo.uyr, uyo.uys, Nothing)
+        Friend Function RemoveLine() As Boolean
+            Return FactoryService.RemoveInvoiceLine(Line.InvoiceID, Line.SheetID, Line.LineID, Nothing)
         End Function
 
     End Class
 
-    Friend NotInheritable Class axq
+    Friend NotInheritable Class MarbleLineKey
 
-        Public uyq As Long
+        Public InvoiceID As Long
 
-        Public uyr As Long
+        Public SheetID As Long
 
-        Public uys As Long
+        Public LineID As Long
 
     End Class
 
