@@ -632,16 +632,16 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axr
+    Friend NotInheritable Class MarbleLinesClearClosure
 
-        Public uyt As SilaMarbleFactoryService
+        Public FactoryService As SilaMarbleFactoryService
 
-        Public uyu As Long
+        Public InvoiceID As Long
 
-        Public uyv As Long
+        Public SheetID As Long
 
-        Friend Sub uyw()
-            uyt.ClearInvoiceLines(uyu, uyv, Nothing)
+        Friend Sub ClearLines()
+            FactoryService.ClearInvoiceLines(InvoiceID, SheetID, Nothing)
         End Sub
 
     End Class
