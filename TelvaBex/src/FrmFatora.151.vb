@@ -646,47 +646,47 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axs
+    Friend NotInheritable Class EntryRedirectCheckClosure
 
-        Public uyx As Control
+        Public Source As Control
 
-        Public uyy As Boolean
+        Public Forward As Boolean
 
-        Public uyz As TextEdit
+        Public Editor As TextEdit
 
-        Public uza As Integer
+        Public CaretPosition As Integer
 
-        Public uzb As String
+        Public EditorText As String
 
-        Public uzc As FrmFatora
+        Public Owner As FrmFatora
 
-        Public uzd As Func(Of Control)
+        Public ResolveTarget As Func(Of Control)
 
-        Friend Function uze() As Control
-            Return uzc.EntryExpectedStop(uyx, uyy)
+        Friend Function ExpectedStop() As Control
+            Return Owner.EntryExpectedStop(Source, Forward)
         End Function
 
-        Friend Sub uzf()
+        Friend Sub RedirectIfUnchanged()
             ' Redirects only if the form is alive, the control still holds focus and the editor is
-            ' unchanged since the snapshot: no selection, caret at uza, same text (ordinal). Any
+            ' unchanged since the snapshot: no selection, caret at CaretPosition, same text (ordinal). Any
             ' keystroke or caret move cancels it.
-            If Not uzc.IsDisposed AndAlso
-               Not uzc.Disposing AndAlso
-               uyx.ContainsFocus AndAlso
-               uyz.SelectionLength = 0 AndAlso
-               uyz.SelectionStart = uza AndAlso
-               String.Equals(uyz.Text, uzb, StringComparison.Ordinal) AndAlso
-               Not uzc.HasPendingItemEntry() Then
+            If Not Owner.IsDisposed AndAlso
+               Not Owner.Disposing AndAlso
+               Source.ContainsFocus AndAlso
+               Editor.SelectionLength = 0 AndAlso
+               Editor.SelectionStart = CaretPosition AndAlso
+               String.Equals(Editor.Text, EditorText, StringComparison.Ordinal) AndAlso
+               Not Owner.HasPendingItemEntry() Then
                 ' The delegate is created on first use and reused afterwards.
-                If uzd Is Nothing Then
-                    uzd = AddressOf uzg
+                If ResolveTarget Is Nothing Then
+                    ResolveTarget = AddressOf ExpectedStopForRedirect
                 End If
-                uzc.QueueEntryRedirect(uyx, uzd)
+                Owner.QueueEntryRedirect(Source, ResolveTarget)
             End If
         End Sub
 
-        Friend Function uzg() As Control
-            Return uzc.EntryExpectedStop(uyx, uyy)
+        Friend Function ExpectedStopForRedirect() As Control
+            Return Owner.EntryExpectedStop(Source, Forward)
         End Function
 
     End Class
