@@ -691,16 +691,16 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axt
+    Friend NotInheritable Class EntryRedirectClosure
 
-        Public uzh As Control
+        Public Source As Control
 
-        Public uzi As Func(Of Control)
+        Public ResolveTarget As Func(Of Control)
 
-        Public uzj As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub uzk()
-            uzj.EntryRunRedirect(uzh, uzi)
+        Friend Sub RunRedirect()
+            Owner.EntryRunRedirect(Source, ResolveTarget)
         End Sub
 
     End Class
