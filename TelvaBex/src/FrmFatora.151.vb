@@ -705,35 +705,35 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axu
+    Friend NotInheritable Class EntryRedirectRetryTimer
 
-        Public uzl As System.Windows.Forms.Timer
+        Public RetryTimer As System.Windows.Forms.Timer
 
-        Public uzm As axv
+        Public Redirect As EntryRedirectRetry
 
-        Friend Sub uzn(sender As Object, e As EventArgs)
-            uzo()
+        Friend Sub OnTick(sender As Object, e As EventArgs)
+            Retry()
         End Sub
 
-        Friend Sub uzo()
+        Friend Sub Retry()
             ' Stop and dispose the timer before retrying, so each timer fires once. Every retry
             ' passes an attempt count one higher than before.
-            uzl.Stop()
-            uzl.Dispose()
-            uzm.uzs.EntryRunRedirect(uzm.uzp, uzm.uzq, 1 + uzm.uzr)
+            RetryTimer.Stop()
+            RetryTimer.Dispose()
+            Redirect.Owner.EntryRunRedirect(Redirect.Source, Redirect.ResolveTarget, 1 + Redirect.Attempt)
         End Sub
 
     End Class
 
-    Friend NotInheritable Class axv
+    Friend NotInheritable Class EntryRedirectRetry
 
-        Public uzp As Control
+        Public Source As Control
 
-        Public uzq As Func(Of Control)
+        Public ResolveTarget As Func(Of Control)
 
-        Public uzr As Integer
+        Public Attempt As Integer
 
-        Public uzs As FrmFatora
+        Public Owner As FrmFatora
 
     End Class
 
