@@ -737,32 +737,32 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axw
+    Friend NotInheritable Class EntryHopClosure
 
-        Public uzt As Control
+        Public Source As Control
 
-        Public uzu As Integer
+        Public FromRank As Integer
 
-        Public uzv As Boolean
+        Public Forward As Boolean
 
-        Public uzw As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub uzx()
+        Friend Sub Hop()
             ' Cleared first, so a new hop can be queued even when focus has already left and
             ' nothing moves.
-            uzw._entryHopQueued = False
-            If Not uzw.IsDisposed AndAlso
-               Not uzw.Disposing AndAlso
-               uzt.ContainsFocus Then
-                ' Fallback order: the next stop in direction uzv, then the opposite direction,
+            Owner._entryHopQueued = False
+            If Not Owner.IsDisposed AndAlso
+               Not Owner.Disposing AndAlso
+               Source.ContainsFocus Then
+                ' Fallback order: the next stop in direction Forward, then the opposite direction,
                 ' then ItemBarcode.
-                Dim nextStop As Control = uzw.EntryNextAvailableStop(uzu, uzv)
+                Dim nextStop As Control = Owner.EntryNextAvailableStop(FromRank, Forward)
                 If nextStop Is Nothing Then
-                    nextStop = uzw.EntryNextAvailableStop(uzu, Not uzv)
+                    nextStop = Owner.EntryNextAvailableStop(FromRank, Not Forward)
                 End If
 
                 If nextStop Is Nothing Then
-                    nextStop = uzw.ItemBarcode
+                    nextStop = Owner.ItemBarcode
                 End If
 
                 ' If the chosen stop cannot take focus, focus stays where it is.
