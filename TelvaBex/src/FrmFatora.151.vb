@@ -774,18 +774,18 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axx
+    Friend NotInheritable Class EntryRowActionClosure
 
-        Public uzy As Integer
+        Public RowHandle As Integer
 
-        Public uzz As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub vaa()
-            uzz.EntryOpenMarbleAt(uzy)
+        Friend Sub OpenMarble()
+            Owner.EntryOpenMarbleAt(RowHandle)
         End Sub
 
-        Friend Sub vab()
-            uzz.EntryDeleteLineAt(uzy)
+        Friend Sub DeleteLine()
+            Owner.EntryDeleteLineAt(RowHandle)
         End Sub
 
     End Class
