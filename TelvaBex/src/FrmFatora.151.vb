@@ -790,15 +790,15 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axy
+    Friend NotInheritable Class ApproveNoWaitCompletionClosure
 
-        Public vac As SilaInvoiceApprovalEntry
+        Public Entry As SilaInvoiceApprovalEntry
 
-        Public vad As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub vae(completed As Task)
+        Friend Sub OnCompleted(completed As Task)
             ' The cast throws InvalidCastException unless the task is a Task(Of String).
-            vad.OnApproveNoWaitPostingCompleted(vac, CType(completed, Task(Of String)))
+            Owner.OnApproveNoWaitPostingCompleted(Entry, CType(completed, Task(Of String)))
         End Sub
 
     End Class
