@@ -803,20 +803,20 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class axz
+    Friend NotInheritable Class ApprovalLeftoverScanClosure
 
-        Public vaf As SynchronizationContext
+        Public UiContext As SynchronizationContext
 
-        Public vag As String
+        Public Server As String
 
-        Public vah As String
+        Public Database As String
 
-        Public vai As String
+        Public Source As String
 
-        Public vaj As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub vak()
-            vaj.ScanApprovalLeftovers(vaf, vag, vah, vai)
+        Friend Sub Scan()
+            Owner.ScanApprovalLeftovers(UiContext, Server, Database, Source)
         End Sub
 
     End Class
