@@ -821,25 +821,25 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class aya
+    Friend NotInheritable Class ApprovalLeftoverReportClosure
 
-        Public vam As List(Of SilaInvoiceApprovalLeftover)
+        Public Leftovers As List(Of SilaInvoiceApprovalLeftover)
 
-        Public Sub New(other As aya)
+        Public Sub New(other As ApprovalLeftoverReportClosure)
             If other IsNot Nothing Then
-                vam = other.vam
+                Leftovers = other.Leftovers
             End If
         End Sub
 
         ''' <summary>
         ''' The Object parameter lets this run as a posted callback; the state is ignored.
         ''' </summary>
-        Friend Sub van(state As Object)
-            vao()
+        Friend Sub ReportPosted(state As Object)
+            Report()
         End Sub
 
-        Friend Sub vao()
-            FrmApprovalAlert.ReportLeftoverDrafts(vam)
+        Friend Sub Report()
+            FrmApprovalAlert.ReportLeftoverDrafts(Leftovers)
         End Sub
 
     End Class
