@@ -844,46 +844,46 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class ayb
+    Friend NotInheritable Class CurrencyChangeClosure
 
-        Public vap As String
+        Public ConnectionString As String
 
-        Public vaq As Long
+        Public InvoiceID As Long
 
-        Public vas As Long
+        Public SheetID As Long
 
-        Public vat As Long
+        Public NewCurrencyID As Long
 
-        Public vau As Decimal
+        Public NewRate As Decimal
 
-        Public vav As Long
+        Public UserNumber As Long
 
-        Public vaw As String
+        Public ScopeIdentity As String
 
-        Public vax As Long
+        Public OldCurrencyID As Long
 
-        Public vay As Decimal
+        Public OldRate As Decimal
 
-        Public vaz As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Function vba() As Object
+        Friend Function IsStillCurrent() As Object
             ' Returns True only if the form is alive and nothing has changed since capture:
             ' connection string, invoice ID, document type, currency ID, rate, user and scope. Any
             ' difference means results read with the captured values no longer match the form.
-            Return Not vaz.IsDisposed AndAlso
-                   Not vaz.Disposing AndAlso
+            Return Not Owner.IsDisposed AndAlso
+                   Not Owner.Disposing AndAlso
                    OBJ IsNot Nothing AndAlso
                    OBJ.SQLconn IsNot Nothing AndAlso
-                   String.Equals(vap, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) AndAlso
-                   vaq = CType(OBJ.ToDec(vaz.FatoraID.Text, Nothing), Long) AndAlso
-                   vas = vaz.DocumentType_Sheet AndAlso
-                   vat = CType(OBJ.ToDec(vaz.CurrID.Text, Nothing), Long) AndAlso
-                   vau = CType(OBJ.ToDec(vaz.CurrSarf.Text, Nothing), Decimal) AndAlso
-                   vav = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
-                   String.Equals(vaw, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
+                   String.Equals(ConnectionString, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) AndAlso
+                   InvoiceID = CType(OBJ.ToDec(Owner.FatoraID.Text, Nothing), Long) AndAlso
+                   SheetID = Owner.DocumentType_Sheet AndAlso
+                   NewCurrencyID = CType(OBJ.ToDec(Owner.CurrID.Text, Nothing), Long) AndAlso
+                   NewRate = CType(OBJ.ToDec(Owner.CurrSarf.Text, Nothing), Decimal) AndAlso
+                   UserNumber = VelratoWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+                   String.Equals(ScopeIdentity, VelratoWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
         End Function
 
-        Friend Function vbb() As DataTable
+        Friend Function ReadInvoiceCurrency() As DataTable
             ' Parameterized on invoice and sheet. The LEFT JOIN keeps the invoice row when its
             ' currency is missing; CurrName is then DBNull. An unknown invoice gives zero rows.
             Return VelratoReadOnlyDataLoader.ExecuteDataTableWithConnection(
@@ -891,21 +891,21 @@ Partial Public Class FrmFatora
                     "LEFT JOIN dbo.TblCurrency c ON c.CurrID=f.CurrID " &
                     "WHERE f.FatoraID=@invoice AND f.DocumentType=@sheet",
                     InvoiceMinimumRowHeight,
-                    vap,
-                    {New SqlParameter("@invoice", vaq),
-                    New SqlParameter("@sheet", vas)})
+                    ConnectionString,
+                    {New SqlParameter("@invoice", InvoiceID),
+                    New SqlParameter("@sheet", SheetID)})
         End Function
 
     End Class
 
-    Friend NotInheritable Class ayc
+    Friend NotInheritable Class CurrencyChangeSaveClosure
 
-        Public vbc As SilaMarbleFactoryService
+        Public FactoryService As SilaMarbleFactoryService
 
-        Public vbd As ayb
+        Public Change As CurrencyChangeClosure
 
-        Friend Sub vbe()
-            vbc.ChangeInvoiceCurrency(vbd.vaq, vbd.vas, vbd.vax, vbd.vay, vbd.vat, vbd.vau, Nothing)
+        Friend Sub SaveChange()
+            FactoryService.ChangeInvoiceCurrency(Change.InvoiceID, Change.SheetID, Change.OldCurrencyID, Change.OldRate, Change.NewCurrencyID, Change.NewRate, Nothing)
         End Sub
 
     End Class
