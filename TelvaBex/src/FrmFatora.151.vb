@@ -910,16 +910,16 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class ayd
+    Friend NotInheritable Class BranchBookNoticeClosure
 
-        Public vbf As Long
+        Public SheetID As Long
 
-        Public vbg As Long
+        Public SheetBranchID As Long
 
-        Public vbh As FrmFatora
+        Public Owner As FrmFatora
 
-        Friend Sub vbi()
-            VelratoBranchBookNotice.ShowOnce(vbh, vbf, vbg, vbh.SaveStatus, Nothing)
+        Friend Sub ShowNotice()
+            VelratoBranchBookNotice.ShowOnce(Owner, SheetID, SheetBranchID, Owner.SaveStatus, Nothing)
         End Sub
 
     End Class
