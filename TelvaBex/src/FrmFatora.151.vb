@@ -924,20 +924,20 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class aye
+    Friend NotInheritable Class IDNumberMatchClosure
 
-        Public vbj As KeyValuePair(Of Long, Decimal)
+        Public Entry As KeyValuePair(Of Long, Decimal)
 
-        Public Sub New(other As aye)
+        Public Sub New(other As IDNumberMatchClosure)
             If other IsNot Nothing Then
-                vbj = other.vbj
+                Entry = other.Entry
             End If
         End Sub
 
-        Friend Function vbk(r As DataRow) As Boolean
+        Friend Function Matches(r As DataRow) As Boolean
             ' Deleted rows are skipped before IDNumber is read, because reading a deleted row's
             ' field throws DeletedRowInaccessibleException.
-            Return r.RowState <> DataRowState.Deleted AndAlso CLng(r("IDNumber")) = vbj.Key
+            Return r.RowState <> DataRowState.Deleted AndAlso CLng(r("IDNumber")) = Entry.Key
         End Function
 
     End Class
