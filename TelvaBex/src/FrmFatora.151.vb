@@ -942,23 +942,23 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class ayf
+    Friend NotInheritable Class ExpenseModeMenuClosure
 
-        Public vbl As Integer
+        Public ModeIndex As Integer
 
-        Public vbm As FrmFatora
+        Public Owner As FrmFatora
 
-        Public Sub New(other As ayf)
+        Public Sub New(other As ExpenseModeMenuClosure)
             If other IsNot Nothing Then
-                vbl = other.vbl
+                ModeIndex = other.ModeIndex
             End If
         End Sub
 
-        Friend Sub vbn(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
+        Friend Sub OnItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
             ' Clicks change the mode only when expense editing is allowed and FormType_Number is 2
             ' or 4; otherwise they are ignored.
-            If vbm.InvoiceExpenseCanEdit() AndAlso (vbm.FormType_Number = 2 OrElse vbm.FormType_Number = 4) Then
-                vbm._expenseMode.SelectedIndex = vbl
+            If Owner.InvoiceExpenseCanEdit() AndAlso (Owner.FormType_Number = 2 OrElse Owner.FormType_Number = 4) Then
+                Owner._expenseMode.SelectedIndex = ModeIndex
             End If
         End Sub
 

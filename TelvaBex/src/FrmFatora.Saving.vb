@@ -150,7 +150,7 @@ Partial Public Class FrmFatora
             .Owner = Me}
     End Function
 
-    ' An allocation menu item picks its mode in the mode combo, as the menu's click closure (ayf.vbn)
+    ' An allocation menu item picks its mode in the mode combo, as the menu's click closure (ExpenseModeMenuClosure.OnItemClick)
     ' does: only while expenses can be edited and for form types 2 and 4.
     Private Sub SelectExpenseAllocationMethod(index As Integer)
         If InvoiceExpenseCanEdit() AndAlso (FormType_Number = 2 OrElse FormType_Number = 4) Then _expenseMode.SelectedIndex = index
