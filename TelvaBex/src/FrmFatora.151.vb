@@ -964,52 +964,52 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class ayg
+    Friend NotInheritable Class MarblePrintClosure
 
-        Public vbo As SilaMarbleFactoryService
+        Public FactoryService As SilaMarbleFactoryService
 
-        Public vbp As Long
+        Public InvoiceID As Long
 
-        Public vbq As Long
+        Public SheetID As Long
 
-        Public vbr As Boolean
+        Public IncludeImplicit As Boolean
 
-        Public vbs As Boolean
+        Public IncludeProfit As Boolean
 
-        Public vbt As Boolean
+        Public IncludeCosts As Boolean
 
-        Public vbu As Action
+        Public BeforeBranchRead As Action
 
-        Public vbv As Decimal
+        Public BranchID As Decimal
 
-        Public vbw As String
+        Public CapturedSource As String
 
-        Public vbx As ayh
+        Public Options As MarblePrintOptions
 
-        Friend Function vby() As VelratoMarbleInvoicePrintSnapshot
-            Return vbo.ReadInvoicePrintSnapshot(
-                vbp,
-                vbq,
-                vbx.vca = SilaMarblePrintMode.InternalWorkerPay,
-                vbx.vcb OrElse (vbx.vca = SilaMarblePrintMode.InternalWorkerPay AndAlso SilaMarbleRuntime.CanViewSalePrices()),
-                vbr,
-                vbs,
-                vbt)
+        Friend Function ReadSnapshot() As VelratoMarbleInvoicePrintSnapshot
+            Return FactoryService.ReadInvoicePrintSnapshot(
+                InvoiceID,
+                SheetID,
+                Options.Mode = SilaMarblePrintMode.InternalWorkerPay,
+                Options.IncludeSalePrices OrElse (Options.Mode = SilaMarblePrintMode.InternalWorkerPay AndAlso SilaMarbleRuntime.CanViewSalePrices()),
+                IncludeImplicit,
+                IncludeProfit,
+                IncludeCosts)
         End Function
 
-        Friend Function vbz() As DataTable
-            ' vbu runs before the branch info is read.
-            vbu.Invoke()
-            Return VelratoBranchInfoProvider.ReadInfoCaptured(vbv, vbw)
+        Friend Function ReadBranchInfo() As DataTable
+            ' BeforeBranchRead runs before the branch info is read.
+            BeforeBranchRead.Invoke()
+            Return VelratoBranchInfoProvider.ReadInfoCaptured(BranchID, CapturedSource)
         End Function
 
     End Class
 
-    Friend NotInheritable Class ayh
+    Friend NotInheritable Class MarblePrintOptions
 
-        Public vca As SilaMarblePrintMode
+        Public Mode As SilaMarblePrintMode
 
-        Public vcb As Boolean
+        Public IncludeSalePrices As Boolean
 
     End Class
 
