@@ -1013,19 +1013,19 @@ Partial Public Class FrmFatora
 
     End Class
 
-    Friend NotInheritable Class ayi
+    Friend NotInheritable Class SummaryRowClosure
 
-        Public vcc As DevExpress.XtraGrid.GridSummaryItem
+        Public SummaryItem As DevExpress.XtraGrid.GridSummaryItem
 
-        Friend Function vcd(row As DataRow) As Boolean
+        Friend Function HasValue(row As DataRow) As Boolean
             ' Skips deleted rows, whose fields cannot be read, and rows where the summary field is
             ' null.
-            Return row.RowState <> DataRowState.Deleted AndAlso Not row.IsNull(vcc.FieldName)
+            Return row.RowState <> DataRowState.Deleted AndAlso Not row.IsNull(SummaryItem.FieldName)
         End Function
 
-        Friend Function vce(row As DataRow) As Decimal
-            ' No null check here: call only on rows that pass vcd.
-            Return Convert.ToDecimal(row(vcc.FieldName))
+        Friend Function ValueOf(row As DataRow) As Decimal
+            ' No null check here: call only on rows that pass HasValue.
+            Return Convert.ToDecimal(row(SummaryItem.FieldName))
         End Function
 
     End Class
