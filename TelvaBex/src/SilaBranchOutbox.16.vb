@@ -30,122 +30,122 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Function
     End Class
 
-    Friend NotInheritable Class ech
-        Public ansj As Long
-        Public ansk As Long
-        Public ansl As Dictionary(Of Long, Decimal)
-        Public ansm As Long
+    Friend NotInheritable Class OrderPricing
+        Public OrderSheet As Long
+        Public OrderId As Long
+        Public Prices As Dictionary(Of Long, Decimal)
+        Public Actor As Long
 
         ''' <summary>
         ''' A null source leaves every field at its default. The dictionary is shared with the
         ''' source, not copied.
         ''' </summary>
-        Public Sub New(ByVal arg0 As SilaBranchOutbox.ech)
+        Public Sub New(ByVal arg0 As SilaBranchOutbox.OrderPricing)
             If arg0 IsNot Nothing Then
-                ansj = arg0.ansj
-                ansk = arg0.ansk
-                ansl = arg0.ansl
-                ansm = arg0.ansm
+                OrderSheet = arg0.OrderSheet
+                OrderId = arg0.OrderId
+                Prices = arg0.Prices
+                Actor = arg0.Actor
             End If
         End Sub
 
-        Friend Function ansn(ByVal c As SqlClient.SqlConnection, ByVal t As SqlClient.SqlTransaction) As VelratoOrderPricingResult
-            Return VelratoOrderPricingService.PriceOrder(c, t, ansj, ansk, ansl, ansm, Nothing)
+        Friend Function Price(ByVal c As SqlClient.SqlConnection, ByVal t As SqlClient.SqlTransaction) As VelratoOrderPricingResult
+            Return VelratoOrderPricingService.PriceOrder(c, t, OrderSheet, OrderId, Prices, Actor, Nothing)
         End Function
     End Class
 
-    Friend NotInheritable Class eci
-        Public anso As Long
+    Friend NotInheritable Class KeyIdMatch
+        Public KeyId As Long
 
-        Public Sub New(ByVal arg0 As SilaBranchOutbox.eci)
+        Public Sub New(ByVal arg0 As SilaBranchOutbox.KeyIdMatch)
             If arg0 IsNot Nothing Then
-                anso = arg0.anso
+                KeyId = arg0.KeyId
             End If
         End Sub
 
-        Friend Function ansp(ByVal x As Data.DataRow) As Boolean
-            Return VelratoBranchOutboxReader.Lng(x("KeyId")) = anso
+        Friend Function Matches(ByVal x As Data.DataRow) As Boolean
+            Return VelratoBranchOutboxReader.Lng(x("KeyId")) = KeyId
         End Function
     End Class
 
-    Friend NotInheritable Class ecj
-        Public ansq As String
-        Public ansr As ICollection(Of String)
+    Friend NotInheritable Class OwnedTableColumns
+        Public Table As String
+        Public Columns As ICollection(Of String)
 
-        Private Function anss(ByVal x As SilaBranchOutbox.OwnedSpec) As Boolean
-            Return String.Equals(x.Table, Me.ansq, StringComparison.Ordinal)
+        Private Function IsTable(ByVal x As SilaBranchOutbox.OwnedSpec) As Boolean
+            Return String.Equals(x.Table, Me.Table, StringComparison.Ordinal)
         End Function
 
-        Friend Function anst(ByVal c As String) As Boolean
+        Friend Function HasColumn(ByVal c As String) As Boolean
             ' Column names match without regard to case, while table names match by ordinal
             ' comparison.
-            Return ansr.Contains(c, StringComparer.OrdinalIgnoreCase)
+            Return Columns.Contains(c, StringComparer.OrdinalIgnoreCase)
         End Function
     End Class
 
-    Friend NotInheritable Class eck
-        Public ansu As String
+    Friend NotInheritable Class OwnedFamily
+        Public Family As String
 
-        Private Function ansv(ByVal x As SilaBranchOutbox.OwnedSpec) As Boolean
-            Return String.Equals(x.Family, Me.ansu, StringComparison.Ordinal)
+        Private Function IsFamily(ByVal x As SilaBranchOutbox.OwnedSpec) As Boolean
+            Return String.Equals(x.Family, Me.Family, StringComparison.Ordinal)
         End Function
     End Class
 
-    Friend NotInheritable Class ecl
-        Public answ As String
-        Public ansx As ICollection(Of String)
+    Friend NotInheritable Class CaptureTableColumns
+        Public Table As String
+        Public Columns As ICollection(Of String)
 
-        Private Function ansy(ByVal x As SilaBranchOutbox.CaptureSpec) As Boolean
-            Return String.Equals(x.Table, Me.answ, StringComparison.Ordinal)
+        Private Function IsTable(ByVal x As SilaBranchOutbox.CaptureSpec) As Boolean
+            Return String.Equals(x.Table, Me.Table, StringComparison.Ordinal)
         End Function
 
-        Friend Function ansz(ByVal c As String) As Boolean
-            Return ansx.Contains(c, StringComparer.OrdinalIgnoreCase)
+        Friend Function HasColumn(ByVal c As String) As Boolean
+            Return Columns.Contains(c, StringComparer.OrdinalIgnoreCase)
         End Function
 
-        Friend Function anta(ByVal c As String) As Boolean
-            Return ansx.Contains(c, StringComparer.OrdinalIgnoreCase)
+        Friend Function IncludesColumn(ByVal c As String) As Boolean
+            Return Columns.Contains(c, StringComparer.OrdinalIgnoreCase)
         End Function
     End Class
 
-    Friend NotInheritable Class ecm
-        Public antb As String
-        Public antc As IDictionary(Of String, String)
-        Public antd As Func(Of String, Boolean)
+    Friend NotInheritable Class CardTableColumns
+        Public Table As String
+        Public ColumnTypes As IDictionary(Of String, String)
+        Public Keeps As Func(Of String, Boolean)
 
-        Public Sub New(ByVal arg0 As SilaBranchOutbox.ecm)
+        Public Sub New(ByVal arg0 As SilaBranchOutbox.CardTableColumns)
             If arg0 IsNot Nothing Then
-                antb = arg0.antb
-                antc = arg0.antc
-                antd = arg0.antd
+                Table = arg0.Table
+                ColumnTypes = arg0.ColumnTypes
+                Keeps = arg0.Keeps
             End If
         End Sub
 
-        Private Function ante(ByVal x As SilaBranchOutbox.CardTableSpec) As Boolean
-            Return String.Equals(x.Table, Me.antb, StringComparison.Ordinal)
+        Private Function IsTable(ByVal x As SilaBranchOutbox.CardTableSpec) As Boolean
+            Return String.Equals(x.Table, Me.Table, StringComparison.Ordinal)
         End Function
 
-        Friend Function antf(ByVal column As String) As Boolean
+        Friend Function IsComparable(ByVal column As String) As Boolean
             Dim key As String = Nothing
             ' Columns with an unknown type are excluded, and so are text, ntext and image,
             ' because SQL Server cannot compare those with = or <>.
-            If Not Me.antc.TryGetValue(column, key) OrElse String.Equals(key, "text", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(key, "ntext", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(key, "image", StringComparison.OrdinalIgnoreCase) Then
+            If Not Me.ColumnTypes.TryGetValue(column, key) OrElse String.Equals(key, "text", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(key, "ntext", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(key, "image", StringComparison.OrdinalIgnoreCase) Then
                 Return False
             End If
             Return True
         End Function
 
-        Friend Function antg(ByVal f As SilaWebRequests.CardField) As Boolean
-            Return Me.antd(f.Column)
+        Friend Function KeepsField(ByVal f As SilaWebRequests.CardField) As Boolean
+            Return Me.Keeps(f.Column)
         End Function
 
-        Friend Function anth(ByVal c As String) As Boolean
-            Return Me.antd(c)
+        Friend Function KeepsColumn(ByVal c As String) As Boolean
+            Return Me.Keeps(c)
         End Function
 
-        Friend Function anti(ByVal column As String) As Boolean
+        Friend Function IsCharacterColumn(ByVal column As String) As Boolean
             Dim key As String = Nothing
-            If Not Me.antc.TryGetValue(column, key) Then
+            If Not Me.ColumnTypes.TryGetValue(column, key) Then
                 Return False
             End If
             ' True only for the four fixed and variable character types. An unknown column
@@ -154,37 +154,37 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Function
     End Class
 
-    Friend NotInheritable Class ecn
-        Public antj As Func(Of String, Boolean)
+    Friend NotInheritable Class CardFieldSql
+        Public IsCharacterColumn As Func(Of String, Boolean)
 
-        Public Sub New(ByVal arg0 As SilaBranchOutbox.ecn)
+        Public Sub New(ByVal arg0 As SilaBranchOutbox.CardFieldSql)
             If arg0 IsNot Nothing Then
-                antj = arg0.antj
+                IsCharacterColumn = arg0.IsCharacterColumn
             End If
         End Sub
 
-        Friend Function antk(ByVal f As SilaWebRequests.CardField) As String
+        Friend Function InsertedValue(ByVal f As SilaWebRequests.CardField) As String
             ' When the predicate holds, a NULL is turned into N'' so it compares equal to an
             ' empty string. The column name goes inside the brackets as it is.
-            If Me.antj(f.Column) Then
+            If Me.IsCharacterColumn(f.Column) Then
                 Return "ISNULL(i.[" & f.Column & "], N'')"
             End If
             Return "i.[" & f.Column & "]"
         End Function
 
-        Friend Function antl(ByVal f As SilaWebRequests.CardField) As String
-            If Me.antj(f.Column) Then
+        Friend Function DeletedValue(ByVal f As SilaWebRequests.CardField) As String
+            If Me.IsCharacterColumn(f.Column) Then
                 Return "ISNULL(d.[" & f.Column & "], N'')"
             End If
             Return "d.[" & f.Column & "]"
         End Function
     End Class
 
-    Friend NotInheritable Class eco
-        Public antm As String
+    Friend NotInheritable Class BornTable
+        Public Table As String
 
-        Private Function antn(ByVal x As SilaBranchOutbox.BornSpec) As Boolean
-            Return String.Equals(x.Table, Me.antm, StringComparison.Ordinal)
+        Private Function IsTable(ByVal x As SilaBranchOutbox.BornSpec) As Boolean
+            Return String.Equals(x.Table, Me.Table, StringComparison.Ordinal)
         End Function
     End Class
 
