@@ -300,8 +300,8 @@ Partial Public Class FrmFatora
         Public SheetValue As Object
         Public LogText As String
         Public FatoraForm As FrmFatora
-        Public PreviousState As z
-        Public CurrentState As z
+        Public PreviousState As UiStepCallback
+        Public CurrentState As UiStepCallback
         Public Sub New(source As PostingClosure)
             If source IsNot Nothing Then
                 Connection = source.Connection

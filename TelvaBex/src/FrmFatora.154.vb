@@ -1069,7 +1069,7 @@ Partial Public Class FrmFatora
                 ' reaches the Catch and never reports a posted journal as failed.
                 If JournalContext.TreeID <> 0 Then
                     Try
-                        FatoraForm.Invoke(If(BalanceRefreshStep, New z(AddressOf RefreshBalanceLine)))
+                        FatoraForm.Invoke(If(BalanceRefreshStep, New UiStepCallback(AddressOf RefreshBalanceLine)))
                     Catch
                     End Try
                 End If
@@ -1148,7 +1148,7 @@ Partial Public Class FrmFatora
                             RefusalText = $"{RefusalText}{vbCrLf}{If(suspendOutcome.PreservedApprovedState, "بقي اعتماد الفاتورة وقيدها السابق دون تغيير؛ لم يُرحّل الاستبدال الفاشل.", "أُعيدت الفاتورة إلى مسودة؛ راجع السبب ثم أعد اعتمادها.")}"
                             ' ShowRefusal is run on the form's thread. Unlike the other UI calls
                             ' here, an exception from it is caught below and added to RefusalText.
-                            FatoraForm.Invoke(New z(AddressOf ShowRefusal))
+                            FatoraForm.Invoke(New UiStepCallback(AddressOf ShowRefusal))
 
                         End If
                     Catch suspendFailure As Exception
@@ -1162,7 +1162,7 @@ Partial Public Class FrmFatora
                     ' The flags are set only where the SecondTree override replaced an account. Any
                     ' exception from the UI call is swallowed.
                     If SalesTreeOverridden OrElse MardodPayTreeOverridden OrElse TotalShraTreeOverridden OrElse MardodShraTreeOverridden Then
-                        FatoraForm.Invoke(If(OverrideRefreshStep, New z(AddressOf RefreshBalanceLineAfterOverride)))
+                        FatoraForm.Invoke(If(OverrideRefreshStep, New UiStepCallback(AddressOf RefreshBalanceLineAfterOverride)))
                     End If
                 Catch
 

@@ -1,7 +1,7 @@
 ' The parameterless UI step the posting closures run on the form's thread through Control.Invoke.
 Partial Public Class FrmFatora
 
-    Friend Delegate Sub z()
+    Friend Delegate Sub UiStepCallback()
 
     ' Windows message and virtual-key codes read by the key filters.
     Private Const WM_KEYDOWN As Integer = &H100
@@ -34,7 +34,7 @@ Partial Public Class FrmFatora
         Public RefusalText As String = ""
         Public PreviousApprovedSnapshot As String
         Public FatoraForm As FrmFatora
-        Public BalanceRefreshStep, OverrideRefreshStep As z
+        Public BalanceRefreshStep, OverrideRefreshStep As UiStepCallback
     End Class
 
     ' Runs the committed sales posting's UI step (CommittedPostingUiStep.Apply) on the form's thread.
@@ -49,7 +49,7 @@ Partial Public Class FrmFatora
         RunPostingUiStep(AddressOf uiStep.Apply)
     End Sub
 
-    Private Sub RunPostingUiStep(uiStep As z)
+    Private Sub RunPostingUiStep(uiStep As UiStepCallback)
         If IsDisposed OrElse Not IsHandleCreated Then Return
         If InvokeRequired Then Invoke(uiStep) Else uiStep()
     End Sub
