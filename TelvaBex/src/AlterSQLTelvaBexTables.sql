@@ -2534,8 +2534,10 @@ IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'TargetUnit') IS NULL ALTER TABLE [dbo
 IF COL_LENGTH(N'dbo.TblLabDeviceResult', N'TemplateFieldID') IS NULL ALTER TABLE [dbo].[TblLabDeviceResult] ADD [TemplateFieldID] bigint NULL DEFAULT 0
 
 --[TblLabExternalRequest]
+-- A lab-to-lab case's number is its invoice number as well, in the one number space of the medical invoices (their
+-- publication state, and the lookups that try TblKhedma first): it starts where TblKhedmaNo's service invoices never reach.
 IF OBJECT_ID(N'dbo.TblLabExternalRequest', N'U') IS NULL CREATE TABLE [dbo].[TblLabExternalRequest] (
-    [RequestID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RequestID] bigint IDENTITY(1000000001,1) NOT NULL PRIMARY KEY,
     [BirthDate] datetime NULL,
     [CaseName] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,

@@ -1480,8 +1480,10 @@ CREATE TABLE [dbo].[TblLabDeviceResult] (
 )
 GO
 
+-- A lab-to-lab case's number is its invoice number as well, in the one number space of the medical invoices (their
+-- publication state, and the lookups that try TblKhedma first): it starts where TblKhedmaNo's service invoices never reach.
 CREATE TABLE [dbo].[TblLabExternalRequest] (
-    [RequestID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RequestID] bigint IDENTITY(1000000001,1) NOT NULL PRIMARY KEY,
     [BirthDate] datetime NULL,
     [CaseName] nvarchar(250) NULL,
     [Del] int NULL DEFAULT 0,
