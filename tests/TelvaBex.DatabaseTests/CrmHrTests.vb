@@ -192,13 +192,13 @@ Public Class CrmHrTests
     Private Shared Function ShiftEmployee(isOn As Boolean) As List(Of String)
         Using users As New FrmUser()
             Answering(AddressOf users.Show, Function(f) f Is users)
-            Dim loaded = users.GetType().GetMethod("LoadUserByNumber", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(users, {1L, "المدير"})
+            Dim noted = Answering(Sub() users.GetType().GetMethod("LoadUserByNumber", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(users, {1L, "المدير"}), Function(f) False)
             CType(Member(users, "IsShiftEmployee"), DevExpress.XtraEditors.ToggleSwitch).IsOn = isOn
-            Dim noted = Answering(Sub() CType(Member(users, "BtnSave"), Button).PerformClick(),
+            noted.AddRange(Answering(Sub() CType(Member(users, "BtnSave"), Button).PerformClick(),
                 Function(f)
                     If f.Text <> "تأكيد الـتـعـديـل" Then Return False
                     f.DialogResult = DialogResult.Yes : Return True
-                End Function)
+                End Function))
             users.Close()
             Return noted
         End Using
@@ -679,11 +679,22 @@ Public Class CrmHrTests
                 users.Add(CLng(add.ExecuteScalar()))
             Next
         End Using
-        manager.SaveUser(users(0), Nothing, New SilaCrmAccess With {.TeamId = team, .RoleCode = "Leader", .Enabled = True})
-        manager.SaveUser(users(1), Nothing, New SilaCrmAccess With {.TeamId = team, .RoleCode = "Employee", .Enabled = False})
-        ' The leader's board lists himself and not the rep who is off.
-        Dim board = New SilaCrmService(cs, users(0)).TeamBoard()
-        Assert.Equal({users(0)}, board.Rows.Cast(Of DataRow)().Select(Function(r) CLng(r("UserNo"))).Where(Function(u) users.Contains(u)).ToArray())
+        Try
+            manager.SaveUser(users(0), Nothing, New SilaCrmAccess With {.TeamId = team, .RoleCode = "Leader", .Enabled = True})
+            manager.SaveUser(users(1), Nothing, New SilaCrmAccess With {.TeamId = team, .RoleCode = "Employee", .Enabled = False})
+            ' The leader's board lists himself and not the rep who is off.
+            Dim board = New SilaCrmService(cs, users(0)).TeamBoard()
+            Assert.Equal({users(0)}, board.Rows.Cast(Of DataRow)().Select(Function(r) CLng(r("UserNo"))).Where(Function(u) users.Contains(u)).ToArray())
+        Finally
+            ' The two users were written past the users screen, without the permission records every user has: they go,
+            ' or the users screen of the later tests on this company refuses to write.
+            Using connection As New SqlClient.SqlConnection(cs)
+                connection.Open()
+                Dim remove As New SqlClient.SqlCommand("DELETE dbo.TblCrmAccess WHERE UserNo IN (@a,@b); DELETE dbo.TblUser WHERE UserNo IN (@a,@b);", connection)
+                remove.Parameters.AddWithValue("@a", users(0)) : remove.Parameters.AddWithValue("@b", users(1))
+                remove.ExecuteNonQuery()
+            End Using
+        End Try
     End Sub
 
     <Fact>
