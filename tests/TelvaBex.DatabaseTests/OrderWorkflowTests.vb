@@ -299,12 +299,13 @@ Public Class OrderCycleTests
                     CType(Field(analysis, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today.AddDays(-1)
                     SalesTests.Click(analysis, "BtnSearch")
                     Assert.Equal("تاريخ النهاية قبل تاريخ البداية.", Field(analysis, "StatusLabel").Text)
-                    ' Today's analysis by item lists both ordered items, nothing invoiced yet.
+                    ' Today's analysis by item lists both ordered items with their orders (what other tests of the company invoiced
+                    ' today stands beside them).
                     CType(Field(analysis, "DateTo"), DevExpress.XtraEditors.DateEdit).EditValue = Date.Today
                     Dim shown = SalesTests.Click(analysis, "BtnSearch", Function() Rows(list, "DimName").Length = 2)
                     Dim items = Rows(list, "DimName", "Value", "InvoiceCount", "OrderCount")
                     Assert.True(items.Length = 2, shown & " | " & Field(analysis, "StatusLabel").Text)
-                    Assert.All(items, Sub(r) Assert.Matches("^(Sugar sack 10kg|Tea box 100) 0.000 0 [1-9]", r))
+                    Assert.All(items, Sub(r) Assert.Matches("^(Sugar sack 10kg|Tea box 100) [0-9.]+ [0-9]+ [1-9]", r))
                 Finally
                     analysis.Close()
                 End Try
