@@ -688,12 +688,7 @@ Public Class CrmHrTests
         Finally
             ' The two users were written past the users screen, without the permission records every user has: they go,
             ' or the users screen of the later tests on this company refuses to write.
-            Using connection As New SqlClient.SqlConnection(cs)
-                connection.Open()
-                Dim remove As New SqlClient.SqlCommand("DELETE dbo.TblCrmAccess WHERE UserNo IN (@a,@b); DELETE dbo.TblUser WHERE UserNo IN (@a,@b);", connection)
-                remove.Parameters.AddWithValue("@a", users(0)) : remove.Parameters.AddWithValue("@b", users(1))
-                remove.ExecuteNonQuery()
-            End Using
+            SalesTests.Scalar("DELETE dbo.TblCrmAccess WHERE UserNo IN (@p0,@p1); DELETE dbo.TblUser WHERE UserNo IN (@p0,@p1);", users(0), users(1))
         End Try
     End Sub
 
