@@ -109,15 +109,17 @@ Public Class FrmAccountTxnCategories
                 ' without a message.
                 If name = "" AndAlso Convert.ToInt64(r("TreeID"), CultureInfo.InvariantCulture) = 0 Then Continue For
                 ' A named row without an account stops the whole save here. Rows earlier in this
-                ' pass were already sent, and the grid is not reloaded.
+                ' pass were already sent and took their stored IDs as unchanged rows, so the next
+                ' save does not send them again; the grid is not reloaded.
                 If Convert.ToInt64(r("TreeID"), CultureInfo.InvariantCulture) = 0 Then
                     StatusLabel.Text = "اختر الحساب المقابل للتصنيف «" & name & "»."
                     Return
                 End If
-                TelvaBex.SilaAccountTransactionService.SaveCategory(connectionString,
+                r("CategoryID") = TelvaBex.SilaAccountTransactionService.SaveCategory(connectionString,
                     Convert.ToInt64(r("CategoryID"), CultureInfo.InvariantCulture), name,
                     Convert.ToInt64(r("TreeID"), CultureInfo.InvariantCulture),
                     Convert.ToInt32(r("SortOrder"), CultureInfo.InvariantCulture), userID, _rights)
+                r.AcceptChanges()
                 saved += 1
             Next
             SaveStatus.ReportSaved(operation, "تم الحفظ")

@@ -1443,7 +1443,8 @@ Public Class AccountsTests
                 lines.FocusedRowHandle = Enumerable.Range(0, lines.RowCount).First(Function(r) Not CBool(lines.GetRowCellValue(r, "IsHeader")) AndAlso Convert.ToString(lines.GetRowCellValue(r, "TreeName")) = "")
                 lines.FocusedColumn = lines.Columns("TreeName")
                 ' The account cell's category button opens its menu; its last item opens the definitions, where a category named
-                ' without its account is refused with the screen's message, then saved with the fuel account picked in the search.
+                ' without its account is refused with the screen's message (a category with its account before it is sent), then
+                ' saved with the fuel account picked in the search, without sending the one before it again.
                 Dim status = "", account = ""
                 Dialog(Sub()
                            Pressed(screen, DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph)
@@ -1451,6 +1452,13 @@ Public Class AccountsTests
                        End Sub, "FrmAccountTxnCategories", Sub(box)
                                                                 Dim list = CType(M(box, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
                                                                 M(box, "BtnNew").PerformClick()
+                                                                list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van tolls")
+                                                                LedgerTests.Boxes(Sub() Pressed(box, DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis), "3221")
+                                                                ' The stand-in grid refuses the editor's cell on a row added below rows it shows; the row is added and focused first.
+                                                                Try
+                                                                    M(box, "BtnNew").PerformClick()
+                                                                Catch ex As ArgumentOutOfRangeException
+                                                                End Try
                                                                 list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van fuel")
                                                                 M(box, "BtnSave").PerformClick()
                                                                 status = M(box, "StatusLabel").Text
