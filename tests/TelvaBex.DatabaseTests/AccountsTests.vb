@@ -1454,11 +1454,7 @@ Public Class AccountsTests
                                                                 M(box, "BtnNew").PerformClick()
                                                                 list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van tolls")
                                                                 LedgerTests.Boxes(Sub() Pressed(box, DevExpress.XtraEditors.Controls.ButtonPredefines.Ellipsis), "3221")
-                                                                ' The stand-in grid refuses the editor's cell on a row added below rows it shows; the row is added and focused first.
-                                                                Try
-                                                                    M(box, "BtnNew").PerformClick()
-                                                                Catch ex As ArgumentOutOfRangeException
-                                                                End Try
+                                                                M(box, "BtnNew").PerformClick()
                                                                 list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van fuel")
                                                                 M(box, "BtnSave").PerformClick()
                                                                 status = M(box, "StatusLabel").Text

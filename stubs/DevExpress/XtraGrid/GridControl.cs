@@ -621,6 +621,8 @@ namespace DevExpress.XtraGrid
             if (cv is GridView gv) item = gv.RaiseCustomRowCellEditForEditing(row, c, item);
             var editor = item != null ? item.CreateEditor() : new DevExpress.XtraEditors.TextEdit();
             editor.ShareProperties(item);
+            // A row added since the last pass is not in the grid until its deferred sync: it is synced now.
+            if (syncPending) SyncView();
             int colIndex = shownColumns.IndexOf(c);
             if (colIndex < 0) return false;
             MakeRowVisible(row);
