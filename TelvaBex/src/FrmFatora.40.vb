@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
                 DevExpress.XtraEditors.XtraMessageBox.Show("عذرًا... ليست لديك صلاحية حذف هذا المستند.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
-            Dim Table As String = ""
+            Dim Table As String = "TblEsal"
             Dim MasterTable As String = ""
             ' MasterTable is the receipt form type handed to FrmEsal: 8 for these invoice types, 9
             ' for the next group. Other types leave it empty.
@@ -49,7 +49,7 @@ Partial Public Class FrmFatora
                 MasterTable = "9"
             End If
             Dim EsalDT
-            ' Types 1 and 3 and integrated expense documents look the receipt up in TblEsal.
+            ' Every invoice type looks the receipt up in TblEsal, where its receipts are saved.
             ' Del<>1 skips receipts that were already deleted.
             EsalDT = "SELECT EsalID FROM " & If(IsIntegratedExpenseDocument OrElse FormType_Number = 1 OrElse FormType_Number = 3, "TblEsal", Table) & " WHERE FatoraID=" & OBJ.ToDec(FatoraID.Text) & " AND FatoraType=" & DocumentType_Sheet & " AND Del<>1"
             Dim EsalID = OBJ.ToDec(OBJ.GetValue(EsalDT, "EsalID"))

@@ -505,11 +505,12 @@ Partial Public Class FrmFatora
                                 Frm.DefaultResponse = Date.Now.Date
 
                                 NewSlahiaDate = XtraInputBox.Show(Frm)
+                                If IsNothing(NewSlahiaDate) Then Exit Sub
                             End If
 
-                            ' A closed or blank prompt clears the stored date to NULL rather than
-                            ' leaving it unchanged. In fast mode, a Nothing or blank value does
-                            ' the same.
+                            ' A prompt cancelled, closed or left without a date has already left
+                            ' the stored date unchanged above. In fast mode, a Nothing or blank
+                            ' value clears it to NULL.
                             If IsNothing(NewSlahiaDate) OrElse NewSlahiaDate.ToString.Trim = "" Then
                                 ERR = RunInvoiceMovementCellSql("UPDATE TblFatoraHaraka SET SlahiaDate=NULL WHERE IDNumber=" & IDNumber)
                                 If FormType_Number = 10 Then ERR = RunInvoiceMovementCellSql("UPDATE TblFatoraHaraka SET SlahiaDate=NULL WHERE IDNumber=" & IDNumber + 1)

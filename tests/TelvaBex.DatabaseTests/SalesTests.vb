@@ -753,6 +753,70 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub DeletingADraftQuotationAsksToDeleteTheReceiptLinkedToItToo()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Dim receipt As Object = Nothing
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraTempPay")
+                Try
+                    Assert.Equal({""}, Lines(invoice, {"6221000000066", "1", "30"}))
+                    Dim id = CLng(Field(invoice, "FatoraID").Text)
+                    ' A receipt voucher tied to the draft, as the quotation's receipt button saves one.
+                    receipt = Scalar("INSERT INTO dbo.TblEsal(EsalID,FatoraID,FatoraType,Del) OUTPUT inserted.IDNumber SELECT ISNULL(MAX(EsalID),0)+1,@p0,@p1,0 FROM dbo.TblEsal", id, invoice.DocumentType_Sheet)
+                    ' Deleting it asks whether to delete that voucher too (answered No here); the quotation is deleted.
+                    Dim asked = ""
+                    Boxes(Sub() CType(Field(invoice, "BtnDelete"), Button).PerformClick(), Function() CInt(Scalar("SELECT Del FROM dbo.TblFatora WHERE FatoraID=@p0 AND DocumentType=@p1", id, invoice.DocumentType_Sheet)) = 1, pick:=
+                        Function(box)
+                            ' The message box holds its text in a field of its own.
+                            Dim text = String.Join(" ", box.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(box)))
+                            If Not text.Contains("إيصال مالي مرتبط") Then Return False
+                            asked = text : box.DialogResult = DialogResult.No : box.Close()
+                            Return True
+                        End Function)
+                    Assert.Contains("إيصال مالي مرتبط بالفاتورة", asked)
+                    Assert.Equal(1, CInt(Scalar("SELECT Del FROM dbo.TblFatora WHERE FatoraID=@p0 AND DocumentType=@p1", id, invoice.DocumentType_Sheet)))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            If receipt IsNot Nothing Then Scalar("DELETE dbo.TblEsal WHERE IDNumber=@p0", receipt)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseLinesExpiryDatePromptCancelledKeepsTheDate()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraShra")
+                Try
+                    Assert.Equal({""}, Lines(invoice, {"6221000000073", "1", "35"}))
+                    Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    grid.FocusedRowHandle = 0
+                    Dim line = CLng(grid.GetRowCellValue(0, "IDNumber"))
+                    Scalar("UPDATE dbo.TblFatoraHaraka SET SlahiaDate=@p1 WHERE IDNumber=@p0", line, New Date(2030, 5, 31))
+                    ' The line's expiry date asked for (as a double-click on its cell asks) and the prompt cancelled: the date stays.
+                    Dim asks = GetType(FrmFatora).GetMethod("GridView1_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+                    Dim shown = Boxes(Sub() asks.Invoke(invoice, {Nothing, Nothing, "colSlahiaDate", False, Nothing}), answer:=DialogResult.Cancel)
+                    Assert.Contains("تاريخ الصلاحية", shown)
+                    Assert.Equal(New Date(2030, 5, 31), CDate(Scalar("SELECT SlahiaDate FROM dbo.TblFatoraHaraka WHERE IDNumber=@p0", line)))
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReservationInvoiceWantsADeliveryDateNotBeforeItsDateAndIsListedAmongTheReservations()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
