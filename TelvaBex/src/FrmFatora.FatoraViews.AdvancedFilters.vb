@@ -198,7 +198,7 @@ Partial Public Class FrmFatora
         If OBJ.ToDec(FatoraID.Text) > 0 Then
             Return OBJ.InvoiceMutationBatchAsync(
             OBJ.ToDec(FatoraID.Text), DocumentType_Sheet,
-            sql).GetAwaiter().GetResult()
+            New String() {sql}).GetAwaiter().GetResult()
         End If
         Return OBJ.SqlCommand(sql, False)
     End Function

@@ -789,7 +789,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub PurchaseLinesExpiryDatePromptCancelledKeepsTheDate()
+    Public Sub PurchaseLinesExpiryDatePromptStoresItsDateAndACancelKeepsIt()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
         Try
@@ -801,12 +801,14 @@ Public Class SalesTests
                     Dim grid = CType(Member(invoice, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
                     grid.FocusedRowHandle = 0
                     Dim line = CLng(grid.GetRowCellValue(0, "IDNumber"))
-                    Scalar("UPDATE dbo.TblFatoraHaraka SET SlahiaDate=@p1 WHERE IDNumber=@p0", line, New Date(2030, 5, 31))
-                    ' The line's expiry date asked for (as a double-click on its cell asks) and the prompt cancelled: the date stays.
+                    ' The line's expiry date asked for (as a double-click on its cell asks): the prompt's date (today) is stored,
+                    ' and the prompt cancelled the next time leaves it.
                     Dim asks = GetType(FrmFatora).GetMethod("GridView1_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic)
-                    Dim shown = Boxes(Sub() asks.Invoke(invoice, {Nothing, Nothing, "colSlahiaDate", False, Nothing}), answer:=DialogResult.Cancel)
+                    Dim shown = Boxes(Sub() asks.Invoke(invoice, {Nothing, Nothing, "colSlahiaDate", False, Nothing}), answer:=DialogResult.OK)
+                    Assert.Equal(Date.Today, CDate(Scalar("SELECT SlahiaDate FROM dbo.TblFatoraHaraka WHERE IDNumber=@p0", line)))
+                    shown = Boxes(Sub() asks.Invoke(invoice, {Nothing, Nothing, "colSlahiaDate", False, Nothing}), answer:=DialogResult.Cancel)
                     Assert.Contains("تاريخ الصلاحية", shown)
-                    Assert.Equal(New Date(2030, 5, 31), CDate(Scalar("SELECT SlahiaDate FROM dbo.TblFatoraHaraka WHERE IDNumber=@p0", line)))
+                    Assert.Equal(Date.Today, CDate(Scalar("SELECT SlahiaDate FROM dbo.TblFatoraHaraka WHERE IDNumber=@p0", line)))
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
