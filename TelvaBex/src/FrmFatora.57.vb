@@ -315,6 +315,7 @@ Partial Public Class FrmFatora
 
             If OBJ.ToDec(TreeID.Text) = 0 Then
                 TreeID.Text = CustomerID
+                TreeName.Text = VelratoReadOnlyDataLoader.ExecuteDataTable("SELECT (TreeNum + '-' + TreeName) AS TreeName FROM TblTree WHERE TreeID=@TreeID", {New SqlParameter("@TreeID", OBJ.ToDec(TreeID.Text))}).Rows.Cast(Of DataRow)().Select(Function(r) Convert.ToString(r("TreeName"))).FirstOrDefault()
                 MobileNo.Text = OBJ.GetValue(FromMobileNO & OBJ.ToDec(TreeID.Text), "MobileNo")
                 If OBJ.ToDec(CurrID.Text) = SysCurrID Then
                     TreeMelsavel.Text = InvoiceBranchBalanceText()

@@ -366,6 +366,32 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub QuotationWithNoCustomerShowsTheCustomerItsAddButtonSaves()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                Dim quote = Open(Of FrmFatora)(main, "BarFatoraTempPay"), customer = "Quote client " & Now.Ticks Mod 100000, saved = False
+                Try
+                    ' The add button's customer card, given a name and saved, makes the quotation's customer: its id and "number-name".
+                    Dim shown = Boxes(AddressOf CType(Field(quote, "BtnAddTreeName"), Button).PerformClick, Function() CDec("0" & Field(quote, "TreeID").Text) <> 0, pick:=
+                        Function(box)
+                            If box.GetType().Name <> "FrmAccountCard" Then Return False
+                            If Not saved Then saved = True : Field(box, "TreeName").Text = customer : Click(box, "SaveAccount")
+                            Return True
+                        End Function)
+                    Assert.True(CDec("0" & Field(quote, "TreeID").Text) <> 0, shown)
+                    Assert.EndsWith("-" & customer, Field(quote, "TreeName").Text)
+                Finally
+                    Boxes(AddressOf quote.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub InvoiceMovementListsTheApprovedSalesInvoiceWithItsTotal()
         SignedInCompany.Ensure()
         Licence(Function(tag) True)
