@@ -382,9 +382,11 @@ Partial Public Class FrmFatora
             Case VelratoOrderStripRole.Target
                 ShowBadge(OrderWfStateBadge, If(isApproved, "مرتبط بأمر", "مرتبط بأمر (معلّق)"), Color.Empty)
                 ' Shown if at least one source is accessible. The text and tooltip still use all
-                ' sources, starting with the first.
-                BtnOrderWfSource.Visible = snapshot.SourceDocuments.Any(Function(item) SilaPermissionEvaluator.CanExecuteDocument(item.BookType, "Access", True))
-                If BtnOrderWfSource.Visible Then
+                ' sources, starting with the first. Kept in a local: while the strip itself is
+                ' still hidden, the button's Visible reads False.
+                Dim sourceShown = snapshot.SourceDocuments.Any(Function(item) SilaPermissionEvaluator.CanExecuteDocument(item.BookType, "Access", True))
+                BtnOrderWfSource.Visible = sourceShown
+                If sourceShown Then
                     Dim sourceDoc = snapshot.SourceDocuments(0)
                     ' An empty DocumentNo falls back to FatoraID, formatted culture-independently.
                     BtnOrderWfSource.Text = If(snapshot.SourceDocuments.Count = 1,
