@@ -123,6 +123,7 @@ Partial Public Class FrmFatora
                 Dim TempFatoraGarmetraPayShraID = OBJ.ToDec(FrmSearchFatoraGarmetraPayShra.FatoraID)
                 Dim TempFatoraGarmetraDocumentType = FatoraGarmetraDocumentType.Text
                 Dim TempFatoraGarmetraPayShraType = OBJ.ToDec(FatoraGarmetraPayShraType.SelectedIndex)
+                Dim TempFatoraGarmetraPayShraName As String = FatoraGarmetraPayShraName.Text
 
                 ' A load error is only shown. Execution continues, so the restore below still
                 ' runs.
@@ -137,10 +138,12 @@ Partial Public Class FrmFatora
                 SaveTime.Text = TempSaveTime
 
                 ' The link fields are also restored after the copy, so they point to the chosen
-                ' document rather than to whatever link the source document itself had.
+                ' document rather than to whatever link the source document itself had. The type
+                ' goes first, because changing it clears the link ID, document type and name.
+                FatoraGarmetraPayShraType.SelectedIndex = OBJ.ToDec(TempFatoraGarmetraPayShraType)
                 FatoraGarmetraPayShraID.Text = TempFatoraGarmetraPayShraID
                 FatoraGarmetraDocumentType.Text = TempFatoraGarmetraDocumentType
-                FatoraGarmetraPayShraType.SelectedIndex = OBJ.ToDec(TempFatoraGarmetraPayShraType)
+                FatoraGarmetraPayShraName.Text = TempFatoraGarmetraPayShraName
 
 
                 Dim TempNewFatoraPayShraName = FatoraGarmetraPayShraName.Text.Trim
@@ -221,9 +224,9 @@ Partial Public Class FrmFatora
             DocumentDate.EditValue = TempDocumentDate
             SaveTime.Text = TempSaveTime
 
+            FatoraPayShraType.SelectedIndex = OBJ.ToDec(TempFatoraPayShraTypeIndex)
             FatoraPayShraID.Text = TempFatoraPayShraID
             FatoraDocumentType.Text = TempFatoraDocumentType
-            FatoraPayShraType.SelectedIndex = OBJ.ToDec(TempFatoraPayShraTypeIndex)
             HasMarbleDetails.Text = TempHasMarbleDetails
 
 
