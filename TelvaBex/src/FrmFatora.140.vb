@@ -56,9 +56,9 @@ Partial Public Class FrmFatora
         QaidID.Text = TempBuyData_QaidID
         DocumentDate.EditValue = TempBuyData_DocumentDate
         SaveTime.Text = TempBuyData_SaveTime
+        Me.FatoraPayShraType.SelectedIndex = OBJ.ToDec(TempBuyData_FatoraPayShraType)
         Me.FatoraPayShraID.Text = TempBuyData_FatoraPayShraID
         Me.FatoraDocumentType.Text = TempBuyData_FatoraDocumentType
-        Me.FatoraPayShraType.SelectedIndex = OBJ.ToDec(TempBuyData_FatoraPayShraType)
         Me.HasMarbleDetails.Text = TempBuyData_HasMarbleDetails
         '-----------------------------------------------------------
         If OBJ.ToDec(TempBuyData_StoreID) <> 0 Then
