@@ -261,7 +261,9 @@ Public NotInheritable Class VelratoSqlPipeline
         value = value.Replace("[", "").Replace("]", "")
         If value.Contains(".") Then
             Dim parts As String() = value.Split("."c)
-            value = parts(parts.Length - 1)
+            ' Only the default dbo schema is dropped; another schema or database stays in the name,
+            ' so an allow-list of bare table names does not match it.
+            If parts.Length = 2 AndAlso String.Equals(parts(0).Trim(), "dbo", StringComparison.OrdinalIgnoreCase) Then value = parts(1)
         End If
         Return value.Trim()
     End Function

@@ -909,6 +909,13 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub AssistantQueryNamingAnAllowedTableOfAnotherDatabaseIsRefused()
+        ' Only TblTree is allowed: dbo.TblTree passes, another company's OtherCompany.dbo.TblTree refuses the query.
+        Assert.Contains("FROM dbo.TblTree", VelratoSqlPipeline.PrepareSafeSelectQuery("SELECT TreeName FROM dbo.TblTree", {"TblTree"}, 10))
+        Assert.ThrowsAny(Of Exception)(Function() VelratoSqlPipeline.PrepareSafeSelectQuery("SELECT TreeName FROM OtherCompany.dbo.TblTree", {"TblTree"}, 10))
+    End Sub
+
+    <Fact>
     Public Sub ReportScheduledThroughTheAssistantIsDeliveredToTheUsersConversationByTheJob()
         SignedInCompany.Ensure()
         Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
