@@ -82,6 +82,34 @@ Public Class ClinicCardTests
             SalesTests.Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DoctorsClinicPreviewsTheVisitOfAPatientWithNoBirthDate()
+        Dim main = ClinicTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Omar Nobirth"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Salem", "Ali", "Omar", "Tarhouni"}, "0927890123", patient, visit)
+            ' His file has no birth date (nor recorded age).
+            Stored("UPDATE dbo.TblSick SET BirthDate=NULL, AgeMonths=NULL WHERE SickNo=@p0", CLng(patient))
+            Dim clinicCard = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim age As Object = Nothing
+            Try
+                ClinicTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                Field(clinicCard, "FatoraID").Text = visit
+                Assert.Equal("", ClinicTests.Key(clinicCard, "FatoraID_KeyDown"))
+                ' «طباعة» right-clicked previews the visit's report, its age left at 0.
+                Assert.Equal("", Within(Of FrmReport)(Sub() clinicCard.GetType().GetMethod("BtnPrint_MouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(clinicCard, {Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)}),
+                    Sub(preview) age = CType(CType(Member(preview, "docViewer"), DevExpress.XtraPrinting.Preview.DocumentViewer).DocumentSource, DevExpress.XtraReports.UI.XtraReport).Parameters("age").Value))
+            Finally
+                Leave(clinicCard)
+            End Try
+            Assert.Equal("0", Convert.ToString(age))
+        Finally
+            SalesTests.Licence(Nothing)
+        End Try
+    End Sub
     <Fact>
     Public Sub DepartmentsServiceInboxOpensTheVisitsServiceWhichIsDocumentedAndCompleted()
         Dim main = ClinicTests.SignedInMain()
