@@ -246,6 +246,7 @@ Public Class FrmEiada
         ERR = OBJ.SqlCommand(SQL, False)
         If ERR <> "" Then
             FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmEiada.BtnDelete_Click", Me, MessageBoxIcon.Warning)
+            Exit Sub
         End If
         ' Also hides the department's account in TblTree. History is written only if this step
         ' succeeds.

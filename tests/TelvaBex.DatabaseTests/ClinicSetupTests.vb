@@ -39,6 +39,33 @@ Public Class ClinicSetupTests
     End Sub
 
     <Fact>
+    Public Sub DepartmentsScreenKeepsTheDepartmentsAccountWhenItsDeleteFails()
+        Dim main = ClinicTests.SignedInMain()
+        Dim name = "Kept ward " & Guid.NewGuid().ToString("N").Substring(0, 4)
+        Dim departments = SalesTests.Open(Of FrmEiada)(main, "BarHospitalEiada"), ruled = False
+        Try
+            CType(Field(departments, "EiadaTypeName"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 0
+            Field(departments, "EiadaName").Text = name
+            Assert.Contains("تم حفظ القسم وحسابه بنجاح", Click(departments, "BtnSave"))
+            Dim tree = SalesTests.Scalar("SELECT TreeID FROM dbo.TblEiada WHERE EiadaName=@p0", name)
+            ' The database refuses the department's delete (a rule on its table).
+            SalesTests.Scalar("ALTER TABLE dbo.TblEiada ADD CONSTRAINT CK_TblEiada_KeptWard CHECK (ISNULL(Del,0)=0 OR EiadaName NOT LIKE N'Kept ward %')")
+            ruled = True
+            ' The department opened from the list and deleted (confirmed): the failure is shown, its account stays shown.
+            Dim list = CType(Member(departments, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+            list.FocusedRowHandle = Listed(departments, "EiadaName").IndexOf(name)
+            departments.GetType().GetMethod("GridView_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(departments, {Nothing, EventArgs.Empty})
+            Assert.Equal(name, Field(departments, "EiadaName").Text)
+            Assert.Contains("تعذر تأكيد نتيجة العملية", Click(departments, "BtnDelete"))
+            Assert.False(CBool(SalesTests.Scalar("SELECT ISNULL(HideTree,0) FROM dbo.TblTree WHERE TreeID=@p0", tree)))
+        Finally
+            If ruled Then SalesTests.Scalar("ALTER TABLE dbo.TblEiada DROP CONSTRAINT CK_TblEiada_KeptWard")
+            departments.Close()
+            SalesTests.Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServicesScreenSavesAPricedServiceInADepartmentAndListsIt()
         Dim main = ClinicTests.SignedInMain()
         Dim name = "Abdominal ultrasound " & Guid.NewGuid().ToString("N").Substring(0, 4)
