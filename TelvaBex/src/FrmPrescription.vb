@@ -664,7 +664,8 @@ Public Class FrmPrescription
 
                 Dim age_query = "SELECT BirthDate FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(prescription_datalist.Rows(0)("SickNo"))
                 Dim AgeMonths = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(prescription_datalist.Rows(0)("SickNo")), "AgeMonths")
-                Report.Parameters("age").Value = VelratoPatientAge.PrintParameter(CDate(OBJ.GetValue(age_query, "BirthDate")), AgeMonths, Now.Date)
+                Dim BirthDate = OBJ.GetValue(age_query, "BirthDate")
+                Report.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(BirthDate = "", Nothing, CObj(CDate(BirthDate))), AgeMonths, Now.Date)
 
                 Dim prescription As String = "Rx:" & vbNewLine
 
