@@ -161,6 +161,31 @@ Public Class ClinicTests
         End Try
     End Sub
 
+    ''' <summary>His file loses its birth date and recorded age (TblSick.BirthDate, AgeMonths NULL), on the company signed in.</summary>
+    Friend Shared Sub NoBirthDate(patient As String)
+        Dim company = CStr(CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)("Database"))
+        Dim server = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
+        Using connection As New SqlClient.SqlConnection("Data Source=" & server & ";Initial Catalog=" & company & ";User ID=sa;Password=Telva.Local1"),
+              clear As New SqlClient.SqlCommand("UPDATE dbo.TblSick SET BirthDate=NULL, AgeMonths=NULL WHERE SickNo=@p0", connection)
+            clear.Parameters.AddWithValue("@p0", CLng(patient))
+            connection.Open()
+            Assert.Equal(1, clear.ExecuteNonQuery())
+        End Using
+    End Sub
+
+    ''' <summary>Runs act, a print that previews on FrmReport; returns the other boxes it showed and, after a bar, the age
+    ''' the previewed report carries (nothing after the bar where no preview showed). The preview is closed.</summary>
+    Friend Shared Function PreviewedAge(act As Action) As String
+        Dim age As String = Nothing
+        Dim shown = Boxes(act, Function(box)
+                                   If Not TypeOf box Is FrmReport Then Return False
+                                   If age Is Nothing Then age = Convert.ToString(CType(CType(Member(box, "docViewer"), DevExpress.XtraPrinting.Preview.DocumentViewer).DocumentSource, DevExpress.XtraReports.UI.XtraReport).Parameters("age").Value)
+                                   box.Close()
+                                   Return True
+                               End Function)
+        Return shown & "|" & age
+    End Function
+
     Friend Shared Function SignedInMain() As FrmMain
         Licence(Function(tag) If(tag = "إدارة المستشفيات", True, CType(Nothing, Boolean?)))
         Return New FrmMain()
@@ -497,6 +522,17 @@ Public Class ClinicTests
             Dim rows = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
             Assert.Equal(services.Select(Function(r) CStr(r("ItemName")) & " Dr. Rami Saad " & number).OrderBy(Function(t) t),
                          Enumerable.Range(0, rows.RowCount).Select(Function(r) CStr(rows.GetRowCellValue(r, "ItemName") & " " & rows.GetRowCellValue(r, "DocName") & " " & rows.GetRowCellValue(r, "FatoraID"))).OrderBy(Function(t) t))
+            ' With no birth date (nor recorded age) in his file, the invoice opened by its number and «طباعة» right-clicked
+            ' previews it, its age left at 0.
+            NoBirthDate(patient)
+            Dim again = Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
+            Try
+                Field(again, "FatoraID").Text = number
+                Key(again, "FatoraID_KeyDown")
+                Assert.Equal("|0", PreviewedAge(Sub() again.GetType().GetMethod("BtnPrint_MouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(again, {Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})))
+            Finally
+                again.Close()
+            End Try
         Finally
             report.Close()
             Licence(Nothing)
