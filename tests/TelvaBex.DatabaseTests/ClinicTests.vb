@@ -161,18 +161,6 @@ Public Class ClinicTests
         End Try
     End Sub
 
-    ''' <summary>His file loses its birth date and recorded age (TblSick.BirthDate, AgeMonths NULL), on the company signed in.</summary>
-    Friend Shared Sub NoBirthDate(patient As String)
-        Dim company = CStr(CType(GetType(FrmLogin).Assembly.GetType("TelvaBex.My.MySettings", True).GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)("Database"))
-        Dim server = "127.0.0.1" & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT") Is Nothing, "", "," & Environment.GetEnvironmentVariable("SQLSERVER_PORT"))
-        Using connection As New SqlClient.SqlConnection("Data Source=" & server & ";Initial Catalog=" & company & ";User ID=sa;Password=Telva.Local1"),
-              clear As New SqlClient.SqlCommand("UPDATE dbo.TblSick SET BirthDate=NULL, AgeMonths=NULL WHERE SickNo=@p0", connection)
-            clear.Parameters.AddWithValue("@p0", CLng(patient))
-            connection.Open()
-            Assert.Equal(1, clear.ExecuteNonQuery())
-        End Using
-    End Sub
-
     ''' <summary>Runs act, a print that previews on FrmReport; returns the other boxes it showed and, after a bar, the age
     ''' the previewed report carries (nothing after the bar where no preview showed). The preview is closed.</summary>
     Friend Shared Function PreviewedAge(act As Action) As String
@@ -524,7 +512,7 @@ Public Class ClinicTests
                          Enumerable.Range(0, rows.RowCount).Select(Function(r) CStr(rows.GetRowCellValue(r, "ItemName") & " " & rows.GetRowCellValue(r, "DocName") & " " & rows.GetRowCellValue(r, "FatoraID"))).OrderBy(Function(t) t))
             ' With no birth date (nor recorded age) in his file, the invoice opened by its number and «طباعة» right-clicked
             ' previews it, its age left at 0.
-            NoBirthDate(patient)
+            SalesTests.Scalar("UPDATE dbo.TblSick SET BirthDate=NULL, AgeMonths=NULL WHERE SickNo=@p0", CLng(patient))
             Dim again = Open(Of FrmSickFatora)(main, "BarHospitalKhedma")
             Try
                 Field(again, "FatoraID").Text = number
