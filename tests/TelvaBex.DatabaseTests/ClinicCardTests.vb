@@ -532,7 +532,7 @@ Public Class ClinicCardTests
 
     ''' <summary>Runs act; the modal window of type T it opens is handed to use once and closed after; other boxes are answered
     ''' (not the windows already in use further out).</summary>
-    Private Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
+    Friend Shared Function Within(Of T As Form)(act As Action, use As Action(Of T)) As String
         Dim used = False
         Return ClinicTests.Boxes(act, Function(box)
                                              If Busy.Contains(box) Then Return True

@@ -161,19 +161,6 @@ Public Class ClinicTests
         End Try
     End Sub
 
-    ''' <summary>Runs act, a print that previews on FrmReport; returns the other boxes it showed and, after a bar, the age
-    ''' the previewed report carries (nothing after the bar where no preview showed). The preview is closed.</summary>
-    Friend Shared Function PreviewedAge(act As Action) As String
-        Dim age As String = Nothing
-        Dim shown = Boxes(act, Function(box)
-                                   If Not TypeOf box Is FrmReport Then Return False
-                                   If age Is Nothing Then age = Convert.ToString(CType(CType(Member(box, "docViewer"), DevExpress.XtraPrinting.Preview.DocumentViewer).DocumentSource, DevExpress.XtraReports.UI.XtraReport).Parameters("age").Value)
-                                   box.Close()
-                                   Return True
-                               End Function)
-        Return shown & "|" & age
-    End Function
-
     Friend Shared Function SignedInMain() As FrmMain
         Licence(Function(tag) If(tag = "إدارة المستشفيات", True, CType(Nothing, Boolean?)))
         Return New FrmMain()
@@ -517,7 +504,10 @@ Public Class ClinicTests
             Try
                 Field(again, "FatoraID").Text = number
                 Key(again, "FatoraID_KeyDown")
-                Assert.Equal("|0", PreviewedAge(Sub() again.GetType().GetMethod("BtnPrint_MouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(again, {Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})))
+                Dim age As Object = Nothing
+                Assert.Equal("", ClinicCardTests.Within(Of FrmReport)(Sub() again.GetType().GetMethod("BtnPrint_MouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(again, {Nothing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)}),
+                    Sub(preview) age = CType(CType(Member(preview, "docViewer"), DevExpress.XtraPrinting.Preview.DocumentViewer).DocumentSource, DevExpress.XtraReports.UI.XtraReport).Parameters("age").Value))
+                Assert.Equal("0", Convert.ToString(age))
             Finally
                 again.Close()
             End Try
