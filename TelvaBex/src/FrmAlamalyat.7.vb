@@ -218,7 +218,7 @@ Partial Public Class FrmAlamalyat
         MyRpt.PrinterName = PrinterName
         Dim BIRTHDATE = OBJ.GetValue("SELECT BirthDate FROM TblSick WHERE SickNo=" & OBJ.ToDec(H("SickNo"), Nothing), "BirthDate")
         Dim AGEMONTHS As Object = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE SickNo=" & OBJ.ToDec(H("SickNo"), Nothing), "AgeMonths")
-        MyRpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(BIRTHDATE = "", Nothing, CObj(CDate(BIRTHDATE))), AGEMONTHS, Now.Date)
+        MyRpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(BIRTHDATE, AGEMONTHS, Now.Date)
         ' The operation's real length, shown in the report header.
         Dim DurationValue As String = ""
         Dim DurationStart, DurationEnd As DateTime

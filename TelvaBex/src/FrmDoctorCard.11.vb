@@ -127,7 +127,7 @@ Partial Public Class FrmDoctorCard
                 Dim SickBirthdateMonth As String = "SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(dt.Rows(0)("SickNo"), Nothing)
                 Dim AgeMonth As String = OBJ.GetValue(SickBirthdateMonth, "AgeMonths")
                 ' Age is computed from BirthDate and AgeMonths against today's date.
-                report_view.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(Birthdate = "", Nothing, CObj(CDate(Birthdate))), AgeMonth, Now.Date)
+                report_view.Parameters("age").Value = VelratoPatientAge.PrintParameter(Birthdate, AgeMonth, Now.Date)
                 report_view.Parameters("UserName").Value = UserCaption
                 report_view.Parameters("name1").Value = OBJ.GetValue("SELECT Titel AS name1 FROM TblInfo", "name1")
                 report_view.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")

@@ -258,7 +258,7 @@ Partial Public Class FrmLabResult
             Rpt.PrinterName = PrinterName
             Dim BirthDate As String = OBJ.GetValue("SELECT BirthDate FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(DT.Rows(0)("SickNo")), "BirthDate")
             Dim AgeMonths As String = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(DT.Rows(0)("SickNo")), "AgeMonths")
-            Rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(BirthDate = "", Nothing, CObj(CDate(BirthDate))), AgeMonths, Now.Date)
+            Rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(BirthDate, AgeMonths, Now.Date)
             Rpt.Parameters("UserName").Value = UserCaption
             Rpt.Parameters("name1").Value = OBJ.GetValue("SELECT Titel AS name1 FROM TblInfo", "name1")
             Rpt.Parameters("name2").Value = OBJ.GetValue("SELECT SubTitel AS name2 FROM TblInfo", "name2")

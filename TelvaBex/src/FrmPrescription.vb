@@ -664,8 +664,7 @@ Public Class FrmPrescription
 
                 Dim age_query = "SELECT BirthDate FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(prescription_datalist.Rows(0)("SickNo"))
                 Dim AgeMonths = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE ISNULL(Del,0)<>1 AND SickNo=" & OBJ.ToDec(prescription_datalist.Rows(0)("SickNo")), "AgeMonths")
-                Dim BirthDate = OBJ.GetValue(age_query, "BirthDate")
-                Report.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(BirthDate = "", Nothing, CObj(CDate(BirthDate))), AgeMonths, Now.Date)
+                Report.Parameters("age").Value = VelratoPatientAge.PrintParameter(OBJ.GetValue(age_query, "BirthDate"), AgeMonths, Now.Date)
 
                 Dim prescription As String = "Rx:" & vbNewLine
 

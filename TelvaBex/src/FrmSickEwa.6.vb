@@ -78,7 +78,7 @@ Partial Public Class FrmSickEwa
         Dim query3 = "SELECT AgeMonths FROM TblSick WHERE SickNo=" & OBJ.ToDec(ds.Rows(0).Item("SickNo"))
         Dim agemonths = OBJ.GetValue(query3, "AgeMonths")
         ' Age is computed against today's date, not the admission date.
-        rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(birthdate = "", Nothing, CObj(CDate(birthdate))), agemonths, Now.Date)
+        rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(birthdate, agemonths, Now.Date)
 
         'set com data
         If Not IsDBNull(ds.Rows(0).Item("ComNo")) AndAlso OBJ.ToDec(ds.Rows(0).Item("ComNo")) <> 0 Then

@@ -112,7 +112,7 @@ Partial Public Class FrmSickFatora
 
             Dim BirthDate As String = OBJ.GetValue("SELECT BirthDate FROM TblSick WHERE SickNo=" & OBJ.ToDec(DT.Rows(0).Item("SickNo"), Nothing), "BirthDate")
             Dim AgeMonths As String = OBJ.GetValue("SELECT AgeMonths FROM TblSick WHERE SickNo=" & OBJ.ToDec(DT.Rows(0).Item("SickNo"), Nothing), "AgeMonths")
-            Rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(If(BirthDate = "", Nothing, CObj(CDate(BirthDate))), AgeMonths, Now.Date)
+            Rpt.Parameters("age").Value = VelratoPatientAge.PrintParameter(BirthDate, AgeMonths, Now.Date)
             ' Remaining amount is net minus paid, e.g. 150.000 - 100.000 = 50.000.
             Rpt.Parameters("albaqe").Value = OBJ.ToDec(OBJ.ToDec(row("PrintHeaderAlsafy"), Nothing) - OBJ.ToDec(row("PrintHeaderTotalAlmadfo"), Nothing), "n3")
             Rpt.Parameters("CharTotal").Value = VelratoNumberDisplayHooks.AmountWords(numberSnapshot, OBJ.ToDec(DT.Rows(0).Item("TotalAlmadfo"), Nothing), SysCurrName, "جـزء",

@@ -223,15 +223,15 @@ Public NotInheritable Class VelratoPatientAge
         ' مريض بلا عمر مسجّل: نحسب العمر من تاريخ الميلاد.
         If ageMonths Is Nothing OrElse TypeOf ageMonths Is DBNull OrElse Not IsNumericCompat(ageMonths) Then
 
-            ' With a birth date this branch returns the Y/M text from full months. Without one it
-            ' returns the Integer 0. CDate throws if birth is not convertible to a
-            ' date.
-            If birth Is Nothing OrElse TypeOf birth Is DBNull Then Return 0
+            ' With a birth date this branch returns the Y/M text from full months. Without one
+            ' (Nothing, DBNull or empty text, as a NULL column reads) it returns the Integer 0. CDate
+            ' throws if birth is not convertible to a date.
+            If birth Is Nothing OrElse TypeOf birth Is DBNull OrElse Convert.ToString(birth) = "" Then Return 0
             Return PrintTextFromMonths(MonthsBetween(CDate(birth), at))
         End If
 
         ' A recorded birth date always wins over the stored month count.
-        If birth Is Nothing OrElse TypeOf birth Is DBNull Then
+        If birth Is Nothing OrElse TypeOf birth Is DBNull OrElse Convert.ToString(birth) = "" Then
             Return PrintTextFromMonths(Convert.ToInt32(ageMonths, CultureInfo.InvariantCulture))
         End If
         Return PrintTextFromMonths(MonthsBetween(CDate(birth), at))
