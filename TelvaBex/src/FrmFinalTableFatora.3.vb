@@ -380,6 +380,8 @@ ORDER BY DocumentDate, QaidID
         If read.Context Is Nothing OrElse Not read.Context.IsAvailable Then
             Return New CompanySettlementRead()
         End If
+        Dim row As SilaScopedAccountBalanceResult = Nothing
+        If batch.Rows.TryGetValue(account, row) Then read.Amount = row.Amount
 
         Return read
     End Function

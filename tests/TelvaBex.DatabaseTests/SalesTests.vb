@@ -1078,21 +1078,25 @@ Public Class SalesTests
                     Dim said = Click(invoice, "BtnFatoraDon", Function() Posted(invoice))
                     Assert.True(Posted(invoice), said)
                     ' The final table (its button on the side panel, unfolded from its rail) asks for the customer and lists
-                    ' the lines of the customer's invoices on the book since the account last stood at zero.
+                    ' the lines of the customer's invoices on the book since the account last stood at zero, with what is
+                    ' paid of them (their total less the account's company-wide balance: nothing yet).
                     Click(invoice, "BtnSidePanelRail")
-                    Dim rows = "", title = ""
+                    Dim rows = "", title = "", paid = ""
+                    limit = Now.AddSeconds(40)
                     Dim shown = Boxes(AddressOf CType(Field(invoice, "BtnFinalTableFatora"), Button).PerformClick, Function() title <> "", pick:=
                         Function(box)
                             If pickCustomer(box) Then Return True
                             If Not TypeOf box Is FrmFinalTableFatora OrElse Now > limit Then Return False
-                            Dim lines = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
-                            If lines.RowCount = 0 AndAlso Now < limit.AddSeconds(-30) Then Return True
+                            Dim lines = CType(Member(box, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView), settled = Field(box, "TextAlmadfoo")
+                            If lines.RowCount = 0 AndAlso Now < limit.AddSeconds(-30) OrElse Not settled.Visible AndAlso Now < limit.AddSeconds(-25) Then Return True
                             rows = String.Join(" | ", Enumerable.Range(0, lines.RowCount).Select(Function(r) CStr(lines.GetRowCellValue(r, "ItemName")).Trim() & " " & CDec(lines.GetRowCellValue(r, "FatoraKmia")).ToString("0.##")))
+                            paid = If(settled.Visible, settled.Text, "")
                             title = box.Text : box.Close()
                             Return True
                         End Function)
                     Assert.True(title.Contains(customer), shown & " | " & title)
                     Assert.Equal("Rice bag 5kg 3", rows)
+                    Assert.Equal("0.000", paid)
                 Finally
                     Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
                 End Try
