@@ -33,6 +33,11 @@ Partial Public Class FrmHarakatKhedma
             ' therefore filters PayMethod=1.
             sqlWhere &= " AND b.PayMethod=" & CmbPayMethod.SelectedIndex - 1
         End If
+        If ch_private.Checked = True And ch_company.Checked = False Then
+            sqlWhere &= " AND (b.ChPrivate=1 AND b.ChCompany=0)"
+        ElseIf ch_company.Checked = True And ch_private.Checked = False Then
+            sqlWhere &= " AND (b.ChPrivate=0 AND b.ChCompany=1)"
+        End If
         If OBJ.ToDec(ItemID.Text) <> 0 Then
             sqlWhere &= " AND a.ItemID=" & OBJ.ToDec(ItemID.Text)
         End If

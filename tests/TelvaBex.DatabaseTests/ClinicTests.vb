@@ -497,6 +497,18 @@ Public Class ClinicTests
             Dim rows = CType(Member(report, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
             Assert.Equal(services.Select(Function(r) CStr(r("ItemName")) & " Dr. Rami Saad " & number).OrderBy(Function(t) t),
                          Enumerable.Range(0, rows.RowCount).Select(Function(r) CStr(rows.GetRowCellValue(r, "ItemName") & " " & rows.GetRowCellValue(r, "DocName") & " " & rows.GetRowCellValue(r, "FatoraID"))).OrderBy(Function(t) t))
+            ' Printed grouped with only the private box ticked, the report totals the patient's two services; with only the
+            ' company box ticked, none of his (private) invoice is left and no report opens.
+            Dim grouped = Function(privateOnly As Boolean)
+                              CType(Member(report, "ch_private"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                              CType(Member(report, "ch_company"), DevExpress.XtraEditors.CheckEdit).Checked = True
+                              CType(Member(report, If(privateOnly, "ch_company", "ch_private")), DevExpress.XtraEditors.CheckEdit).Checked = False
+                              Dim count = 0
+                              ClinicCardTests.Within(Of FrmReport)(AddressOf CType(Member(report, "ReportActionBtnPrint_2"), DevExpress.XtraBars.BarItem).PerformClick,
+                                  Sub(preview) count = CType(CType(CType(Member(preview, "docViewer"), DevExpress.XtraPrinting.Preview.DocumentViewer).DocumentSource, DevExpress.XtraReports.UI.XtraReport).DataSource, DataTable).Rows.Count)
+                              Return count
+                          End Function
+            Assert.Equal({2, 0}, {grouped(True), grouped(False)})
             ' With no birth date (nor recorded age) in his file, the invoice opened by its number and «طباعة» right-clicked
             ' previews it, its age left at 0.
             SalesTests.Scalar("UPDATE dbo.TblSick SET BirthDate=NULL, AgeMonths=NULL WHERE SickNo=@p0", CLng(patient))
