@@ -166,7 +166,7 @@ Partial Public Class FrmItem
             stok = NormalizeArabicText(stok)
             ' Spaces become %, so the words of the search may have other text between them but
             ' must stay in the same order.
-            stok = VelratoSqlText.EscapeLikeText(ItemName.Text).Replace(" ", "%")
+            stok = VelratoSqlText.EscapeLikeText(stok).Replace(" ", "%")
             ' The term is matched against the ID as text, codes, barcode, the category path, the
             ' code or name of any ancestor category through the closure view, group and
             ' classification names, legacy names, and the descriptive fields.

@@ -123,6 +123,28 @@ Public Class StoresTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ItemCardSearchFindsTheItemWhenItsNameComesWithATrailingTab()
+        Dim main = SignedInMain()
+        Try
+            Dim tag = (Now.Ticks Mod 100000).ToString("00000")
+            SaveItem(main, "Tile glue " & tag, "5", "62211" & tag)
+            SaveItem(main, "Floor wax " & tag, "7", "62212" & tag)
+            Dim card = Open(Of FrmItem)(main, "BarItem")
+            Try
+                ' The name pasted from a sheet keeps its tab; Enter lists the one item it names.
+                Field(card, "ItemName").Text = "Tile glue " & tag & vbTab
+                Dim shown = Function() Rows(card, Nothing, "ItemName")
+                Press(card, "ItemName", Keys.Enter, done:=Function() shown().SequenceEqual({"Tile glue " & tag}))
+                Assert.Equal({"Tile glue " & tag}, shown())
+            Finally
+                card.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>A key pressed in the form's field (its KeyDown), answering what it opens.</summary>
     Private Shared Sub Press(form As Control, name As String, key As Keys, Optional done As Func(Of Boolean) = Nothing, Optional pick As Func(Of Form, Boolean) = Nothing)
         Dim c = Field(form, name)
