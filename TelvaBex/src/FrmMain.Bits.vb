@@ -34,7 +34,7 @@ Partial Public Class FrmMain
                                        If VelratoConnectionSettings.LocalCopyActive Then
                                            OfferReturn()
                                        Else
-                                           BranchOfferSwitch()
+                                           _branchCoordinator.OnProbe(ok)
                                        End If
                                    End Sub))
         End If

@@ -56,4 +56,34 @@ Public Class MainWindowTests
             VelratoStartupCoordinator.IsFinalExitRequested = finalExit
         End Try
     End Sub
+
+    ' A branch profile is kept on this machine and the company answers the connection check: the
+    ' main window asks nothing about working on the branch.
+    <Fact>
+    Public Sub AHealthyConnectionCheckDoesNotOfferToWorkOnTheBranch()
+        Dim root = IO.Path.Combine(IO.Path.GetTempPath(), "branch-" & Guid.NewGuid().ToString("N")), asked As New List(Of String)
+        Environment.SetEnvironmentVariable("VELRATO_BRANCH_PROFILE_ROOT", root)
+        VelratoOfflineDialogs.TestAskOne = Function(caption, text)
+                                               asked.Add(caption)
+                                               Return False
+                                           End Function
+        Try
+            ' The service writes the shared profile file (the program's own save sets Windows folder rights).
+            Service.VelratoBranchProfileStore.Save(New Service.VelratoBranchLocalProfile With {.CompanyDatabase = "Shop", .Server = "srv", .Database = "ShopLocal"}, "")
+            Using main As New FrmMain()
+                Dim windowWithoutLoad = main.Handle
+                Dim signedIn = GetType(FrmMain).GetField("AuthenticatedSessionInitialized", BindingFlags.Instance Or BindingFlags.NonPublic)
+                signedIn.SetValue(main, True)
+                GetType(FrmMain).GetMethod("BranchFallbackProbe", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(main, {True, Nothing})
+                Application.DoEvents()
+                signedIn.SetValue(main, False)
+            End Using
+            Assert.Empty(asked)
+        Finally
+            VelratoOfflineDialogs.TestAskOne = Nothing
+            Service.VelratoBranchProfileStore.Remove("Shop")
+            Environment.SetEnvironmentVariable("VELRATO_BRANCH_PROFILE_ROOT", Nothing)
+            If IO.Directory.Exists(root) Then IO.Directory.Delete(root, True)
+        End Try
+    End Sub
 End Class
