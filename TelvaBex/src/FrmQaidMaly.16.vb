@@ -82,8 +82,9 @@ Partial Public Class FrmQaidMaly
             End If
             ERR = AddNewTblQaidNoByForm()
 
-            ' This is read back the same way as QaidMalyID and depends on the same assumption.
-            QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & User)
+            ' Read back only when the add succeeded, the same way as QaidMalyID and on the same
+            ' assumption; after a failed add QaidID stays 0, so a retry adds the entry again.
+            If String.IsNullOrWhiteSpace(ERR) Then QaidID.Text = OBJ.GetMaxID("TblQaidNo", "QaidID", "WHERE SaveUser=" & User)
             If String.IsNullOrWhiteSpace(ERR) AndAlso OBJ.ToDec(QaidID.Text) > 0 Then
                 QaidRefreshCommandSnapshotAfterKnownSave()
             End If
