@@ -5385,7 +5385,7 @@ IF OBJECT_ID(N'dbo.TblReports', N'U') IS NULL CREATE TABLE [dbo].[TblReports] (
     [CreatedOn] datetime2(0) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [ReportId] bigint NULL DEFAULT 0,
-    [ReportLayout] nvarchar(250) NULL,
+    [ReportLayout] varbinary(max) NULL,
     [ReportName] nvarchar(250) NULL,
     [UpdatedBy] nvarchar(250) NULL,
     [UpdatedOn] datetime2(0) NULL)
@@ -5393,7 +5393,7 @@ IF COL_LENGTH(N'dbo.TblReports', N'CreatedBy') IS NULL ALTER TABLE [dbo].[TblRep
 IF COL_LENGTH(N'dbo.TblReports', N'CreatedOn') IS NULL ALTER TABLE [dbo].[TblReports] ADD [CreatedOn] datetime2(0) NULL
 IF COL_LENGTH(N'dbo.TblReports', N'DocumentType') IS NULL ALTER TABLE [dbo].[TblReports] ADD [DocumentType] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblReports', N'ReportId') IS NULL ALTER TABLE [dbo].[TblReports] ADD [ReportId] bigint NULL DEFAULT 0
-IF COL_LENGTH(N'dbo.TblReports', N'ReportLayout') IS NULL ALTER TABLE [dbo].[TblReports] ADD [ReportLayout] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblReports', N'ReportLayout') IS NULL ALTER TABLE [dbo].[TblReports] ADD [ReportLayout] varbinary(max) NULL
 IF COL_LENGTH(N'dbo.TblReports', N'ReportName') IS NULL ALTER TABLE [dbo].[TblReports] ADD [ReportName] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblReports', N'UpdatedBy') IS NULL ALTER TABLE [dbo].[TblReports] ADD [UpdatedBy] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblReports', N'UpdatedOn') IS NULL ALTER TABLE [dbo].[TblReports] ADD [UpdatedOn] datetime2(0) NULL

@@ -354,43 +354,47 @@ Partial Public Class FrmReportsDesigner
             VelratoReportDesignDataSource.SaveLayoutWithoutDesignSource(report, ms)
             xmlBytes = ms.ToArray()
         End Using
-        ' After this delete, the IF EXISTS below finds no row and the INSERT branch runs, so
-        ' CreatedBy receives the user.
-        Using deleteCmd As New SqlCommand("DELETE FROM TblReports WHERE ReportName=@n AND DocumentType=@t", OBJ.SQLconn)
-            deleteCmd.Parameters.Add("@n", SqlDbType.NVarChar, 200).Value = reportName.Trim()
-            deleteCmd.Parameters.Add("@t", SqlDbType.Int).Value = documentType
-            deleteCmd.ExecuteNonQuery()
-        End Using
-        Dim sql As String =
-            "IF EXISTS (SELECT 1 FROM dbo.TblReports WHERE ReportName=@ReportName AND DocumentType=@DocumentType)" & vbCrLf &
-            "BEGIN" & vbCrLf &
-            "    UPDATE dbo.TblReports" & vbCrLf &
-            "       SET ReportLayout=@ReportLayout," & vbCrLf &
-            "           UpdatedBy=@UserName," & vbCrLf &
-            "           UpdatedOn=SYSUTCDATETIME()" & vbCrLf &
-            "     WHERE ReportName=@ReportName AND DocumentType=@DocumentType;" & vbCrLf &
-            "END" & vbCrLf &
-            "ELSE" & vbCrLf &
-            "BEGIN" & vbCrLf &
-            "    INSERT INTO dbo.TblReports (ReportName, DocumentType, ReportLayout, CreatedBy)" & vbCrLf &
-            "    VALUES (@ReportName, @DocumentType, @ReportLayout, @UserName);" & vbCrLf &
-            "END"
+        ' The delete and the write below run in one transaction on the given connection, so a
+        ' failed write rolls the delete back and the stored layout stays. After this delete, the
+        ' IF EXISTS below finds no row and the INSERT branch runs, so CreatedBy receives the user.
+        Using tx As SqlTransaction = conn.BeginTransaction()
+            Using deleteCmd As New SqlCommand("DELETE FROM TblReports WHERE ReportName=@n AND DocumentType=@t", conn, tx)
+                deleteCmd.Parameters.Add("@n", SqlDbType.NVarChar, 200).Value = reportName.Trim()
+                deleteCmd.Parameters.Add("@t", SqlDbType.Int).Value = documentType
+                deleteCmd.ExecuteNonQuery()
+            End Using
+            Dim sql As String =
+                "IF EXISTS (SELECT 1 FROM dbo.TblReports WHERE ReportName=@ReportName AND DocumentType=@DocumentType)" & vbCrLf &
+                "BEGIN" & vbCrLf &
+                "    UPDATE dbo.TblReports" & vbCrLf &
+                "       SET ReportLayout=@ReportLayout," & vbCrLf &
+                "           UpdatedBy=@UserName," & vbCrLf &
+                "           UpdatedOn=SYSUTCDATETIME()" & vbCrLf &
+                "     WHERE ReportName=@ReportName AND DocumentType=@DocumentType;" & vbCrLf &
+                "END" & vbCrLf &
+                "ELSE" & vbCrLf &
+                "BEGIN" & vbCrLf &
+                "    INSERT INTO dbo.TblReports (ReportName, DocumentType, ReportLayout, CreatedBy)" & vbCrLf &
+                "    VALUES (@ReportName, @DocumentType, @ReportLayout, @UserName);" & vbCrLf &
+                "END"
 
-        Using cmd As New SqlCommand(sql, conn)
-            cmd.Parameters.Add("@ReportName", SqlDbType.NVarChar, 200).Value = reportName.Trim()
-            cmd.Parameters.Add("@DocumentType", SqlDbType.Int).Value = documentType
-            ' Size -1 maps to VARBINARY(MAX), so layout size is not truncated.
-            cmd.Parameters.Add("@ReportLayout", SqlDbType.VarBinary, -1).Value = xmlBytes
-            ' A blank or whitespace user name is stored as NULL, not as an empty string.
-            If String.IsNullOrWhiteSpace(userName) Then
-                cmd.Parameters.Add("@UserName", SqlDbType.NVarChar, 100).Value = DBNull.Value
-            Else
-                cmd.Parameters.Add("@UserName", SqlDbType.NVarChar, 100).Value = userName.Trim()
-            End If
-            cmd.ExecuteNonQuery()
+            Using cmd As New SqlCommand(sql, conn, tx)
+                cmd.Parameters.Add("@ReportName", SqlDbType.NVarChar, 200).Value = reportName.Trim()
+                cmd.Parameters.Add("@DocumentType", SqlDbType.Int).Value = documentType
+                ' Size -1 maps to VARBINARY(MAX), so layout size is not truncated.
+                cmd.Parameters.Add("@ReportLayout", SqlDbType.VarBinary, -1).Value = xmlBytes
+                ' A blank or whitespace user name is stored as NULL, not as an empty string.
+                If String.IsNullOrWhiteSpace(userName) Then
+                    cmd.Parameters.Add("@UserName", SqlDbType.NVarChar, 100).Value = DBNull.Value
+                Else
+                    cmd.Parameters.Add("@UserName", SqlDbType.NVarChar, 100).Value = userName.Trim()
+                End If
+                cmd.ExecuteNonQuery()
+            End Using
+            tx.Commit()
         End Using
 
-        Dim cacheKey As String = GetLayoutCacheKey(reportName, documentType, Nothing)
+        Dim cacheKey As String = GetLayoutCacheKey(reportName, documentType, conn.ConnectionString)
         SyncLock LayoutCacheLock
             ' Stores a copy, so the xmlBytes just written cannot be changed through the cache.
             LayoutCache(cacheKey) = CloneLayoutBytes(xmlBytes)

@@ -473,6 +473,11 @@ Public Class AdminTests
             Dim screen = Application.OpenForms.OfType(Of FrmReportFieldGuide)().Single()
             Assert.Equal("RptEsal", screen.GuideControl.ReportId)
             screen.Close()
+            ' Saved, the design is stored whole as the bytes that the prints read back, the new label with it.
+            said = SalesTests.Boxes(AddressOf CType(Member(designer, "BarSaveReport"), DevExpress.XtraBars.BarItem).PerformClick)
+            Dim stored = TryCast(SalesTests.Scalar("SELECT TOP 1 ReportLayout FROM dbo.TblReports WHERE ReportName=@p0", "RptEsal"), Byte())
+            Dim added = labels.First(Function(l) l.ExpressionBindings.Cast(Of DevExpress.XtraReports.UI.ExpressionBinding)().Any(Function(b) b.Expression = field.Expression))
+            Assert.True(stored IsNot Nothing AndAlso Text.Encoding.UTF8.GetString(stored).Contains("Name=""" & added.Name & """"), said)
             ' Closed through the design's delete (its question answered Yes): nothing is kept, other tests print the receipt as it was.
             said = SalesTests.Boxes(AddressOf CType(Member(designer, "BarDeleteReport"), DevExpress.XtraBars.BarItem).PerformClick)
             Assert.True(designer.IsDisposed OrElse Not designer.Visible, said)

@@ -3132,7 +3132,7 @@ CREATE TABLE [dbo].[TblReports] (
     [CreatedOn] datetime2(0) NULL,
     [DocumentType] bigint NULL DEFAULT 0,
     [ReportId] bigint NULL DEFAULT 0,
-    [ReportLayout] nvarchar(250) NULL,
+    [ReportLayout] varbinary(max) NULL,
     [ReportName] nvarchar(250) NULL,
     [UpdatedBy] nvarchar(250) NULL,
     [UpdatedOn] datetime2(0) NULL
