@@ -78,13 +78,14 @@ Partial Public Class FrmRoom
                     Dim FatoraID As Long = 0 : Dim Documenttype As Long = 0
                     ' Deleted and waiting invoices are skipped. BETWEEN includes both ends, so the
                     ' check-in day and the check-out day both count as covered.
-                    Dim Query As String = "SELECT TOP(1) FatoraID, DocumentType FROM TblFatora WHERE Del <> 1 AND DocumentWait <> 1 AND @TargetDate BETWEEN CheckInDate AND CheckOutDate"
+                    Dim Query As String = "SELECT TOP(1) FatoraID, DocumentType FROM TblFatora WHERE Del <> 1 AND DocumentWait <> 1 AND RoomID=@RoomID AND @TargetDate BETWEEN CheckInDate AND CheckOutDate"
 
                     ' استخدام معامل @ لتمريـر المعلـمة آمناً
                     Using conn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
                         Using cmd As New SqlClient.SqlCommand(Query, conn)
                             ' إضافة المعلـمة لتجنب SQL Injection
                             cmd.Parameters.AddWithValue("@TargetDate", CalenderDate)
+                            cmd.Parameters.AddWithValue("@RoomID", ReturnedRoomID)
 
                             conn.Open()
 

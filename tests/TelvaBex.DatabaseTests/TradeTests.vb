@@ -163,7 +163,7 @@ Public Class TradeTests
                 ' The sales invoice asks for its book; the hotel book is picked.
                 Dim item = CType(Member(main, "BarFatoraPay"), DevExpress.XtraBars.BarItem)
                 Dim opened = SalesTests.Boxes(AddressOf item.PerformClick, Function() Application.OpenForms.OfType(Of FrmFatora)().Any(), pick:=Function(box) TypeOf box Is FrmSearch AndAlso Listed(box, "name", book, "GridView1_KeyDown"))
-                Dim invoice = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault()
+                Dim invoice = Application.OpenForms.OfType(Of FrmFatora)().FirstOrDefault(), booked = ""
                 Assert.True(invoice IsNot Nothing, opened)
                 Try
                     Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
@@ -197,8 +197,35 @@ Public Class TradeTests
                     Assert.Equal(285D, CDec(Field(invoice, "CurrFatoraTotal").Text))
                     Assert.Equal(Field(invoice, "FatoraID").Text, Field(invoice, "HajezID").Text)
                     Assert.Equal("محـجـوزة", Field(invoice, "RoomStatus").Text)
+                    booked = Field(invoice, "FatoraID").Text
                 Finally
                     SalesTests.Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+                ' The rooms screen, with a second room saved: the booked room's status cell double-clicked opens its invoice,
+                ' the free room's opens none.
+                rooms = Open(Of FrmRoom)(main, "BarRoom")
+                Try
+                    Field(rooms, "ItemName").Text = room & " b" : Field(rooms, "RoomFloor").Text = "Fifth"
+                    CType(Field(rooms, "RoomCount"), DevExpress.XtraEditors.SpinEdit).Value = 2D
+                    Field(rooms, "ItemSar").Text = "120"
+                    Dim grid = CType(Member(rooms, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                    Click(rooms, "BtnSave", Function() grid.LocateByValue("ItemName", room & " b") >= 0)
+                    Dim statusOf = Function(name As String)
+                                       grid.FocusedRowHandle = grid.LocateByValue("ItemName", name) : grid.MakeRowVisible(grid.FocusedRowHandle)
+                                       Dim cell = CType(grid.GetViewInfo(), DevExpress.XtraGrid.Views.Grid.ViewInfo.GridViewInfo).GetGridCellInfo(grid.FocusedRowHandle, CType(Member(rooms, "colStatus"), DevExpress.XtraGrid.Columns.GridColumn)).Bounds
+                                       Dim shown = ""
+                                       Dim said = SalesTests.Boxes(Sub() rooms.GetType().GetMethod("GridView1_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(rooms, {grid, New DevExpress.Utils.DXMouseEventArgs(MouseButtons.Left, 2, cell.X + 2, cell.Y + 2, 0)}),
+                                           pick:=Function(box)
+                                                     If Not TypeOf box Is FrmFatora OrElse shown <> "" Then Return False
+                                                     shown = CStr(CType(box, FrmFatora).SelectedFatoraID)
+                                                     Return False
+                                                 End Function)
+                                       Return shown & said
+                                   End Function
+                    Assert.StartsWith(booked, statusOf(room))
+                    Assert.Equal("", statusOf(room & " b"))
+                Finally
+                    rooms.Close()
                 End Try
                 ' The daily bookings: the room's row shows the guest arriving today.
                 Dim report = Open(Of FrmRoomHajeHaraka)(main, "BarRoomHaraka")
