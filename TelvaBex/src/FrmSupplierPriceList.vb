@@ -202,7 +202,15 @@ Public Class FrmSupplierPriceList
             Return
         End If
         Dim schemaConnection As String = Cs()
-        Dim units As DataTable = Await Task.Run(Function() VelratoSupplierPriceListService.ItemUnits(schemaConnection, forItem))
+        Dim units As DataTable = Nothing
+        Try
+            units = Await Task.Run(Function() VelratoSupplierPriceListService.ItemUnits(schemaConnection, forItem))
+        Catch ex As Exception
+            ' A read failure leaves the item with no unit list, so no unit of the previous item
+            ' stays offered.
+            If IsDisposed Then Return
+            StatusLabel.Text = "تعذر قراءة وحدات الصنف: " & ex.Message
+        End Try
         If IsDisposed Then Return
         ' The item may have changed while the units were loading. Dropping a result for an older
         ' item keeps the unit list from belonging to a different item.
@@ -363,6 +371,7 @@ Public Class FrmSupplierPriceList
             StatusLabel.Text = "تعذر قراءة اسم الصنف: " & ex.Message
             Return
         End Try
+        If IsDisposed Then Return
         Await LoadUnitsAsync(chosen, 0L)
         PriceEditor.Select()
     End Function

@@ -348,6 +348,11 @@ Public Class OrderCycleTests
                     For Each expected In {"Sugar sack 10kg 48", "Tea box 100 17"}
                         Assert.Contains(listed, Function(r) r.StartsWith(CStr(supplier("i")) & " " & expected))
                     Next
+                    ' With the database out of reach, the other agreement focused says its item's units could not be read.
+                    prices.ConnectionString = "Data Source=127.0.0.1,1;Connect Timeout=2"
+                    Dim view = CType(list, DevExpress.XtraGrid.Views.Grid.GridView)
+                    Dim failed = SalesTests.Boxes(Sub() view.FocusedRowHandle = If(view.FocusedRowHandle = 0, 1, 0), Function() Field(prices, "StatusLabel").Text.StartsWith("تعذر"))
+                    Assert.True(Field(prices, "StatusLabel").Text.StartsWith("تعذر قراءة وحدات الصنف"), failed & " | " & Field(prices, "StatusLabel").Text)
                 Finally
                     prices.Close()
                 End Try
