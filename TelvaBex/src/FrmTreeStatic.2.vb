@@ -154,11 +154,9 @@ Partial Public Class FrmTreeStatic
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
 
         Dim SaveOperation = SaveStatus.BeginOperation()
-        ' The table is kept as a single row: every row is removed, then one row is added from this
-        ' form. If the add reports an error, the delete has already run, which is why the message
-        ' asks the user to reload before retrying.
-        OBJ.SqlCommand("DELETE FROM TblTreeStatic", False)
-        ERR = OBJ.AddNewRowByTableName("TblTreeStatic", Me, False, Nothing)
+        ' The table is kept as a single row: every row is removed and one row is added from this
+        ' form in one transaction, so if the add reports an error the stored row stays.
+        ERR = OBJ.AddNewRowByDelete("TblTreeStatic", "1=1", Me, False, Nothing)
         If ERR <> "" Then
             FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة." _
                 , ERR, "FrmTreeStatic.BtnSave_Click", Me, MessageBoxIcon.Warning)
