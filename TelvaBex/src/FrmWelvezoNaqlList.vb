@@ -5,7 +5,9 @@ Public Class FrmWelvezoNaqlList
     Public Function CheckValidation(ByVal Container As Object) As Boolean
         Try
             For Each ctrl As Control In Container.Controls
-                If ctrl.HasChildren Then CheckValidation(ctrl)
+                ' Nested panels are walked too. The city section (GroupControl2) is left out: its
+                ' price-row fields are filled only after the list is saved.
+                If ctrl.HasChildren AndAlso ctrl IsNot GroupControl2 AndAlso Not CheckValidation(ctrl) Then Return False
                 ' Controls tagged "*" are required. A blank one gets focus and the check fails. An
                 ' exception while walking the controls also counts as a failure.
                 If ctrl.Tag = "*" AndAlso ctrl.Text.Trim = "" Then

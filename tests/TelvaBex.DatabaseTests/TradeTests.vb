@@ -349,6 +349,8 @@ Public Class TradeTests
                 Try
                     ' A city before the list is saved: the screen's message.
                     Assert.Contains("يجب إختيار قائمة النقل أولاً", Click(list, "BtnAddWelvezoNaqlCity"))
+                    ' A list without a name is refused with the screen's message.
+                    Assert.Contains("الرجـاء التأكد من إدخال كافة البيانات المطلوبة", Click(list, "BtnSave"))
                     Field(list, "WelvezoNaqlListName").Text = "Bulk cement routes"
                     CType(Field(list, "WelvezoHajezType"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex = 1
                     Dim said = Click(list, "BtnSave")
