@@ -276,7 +276,7 @@ Partial Class RptGarmetraAmal_PelteZa
         'XrLabel91
         '
         Me.XrLabel91.BackColor = System.Drawing.Color.WhiteSmoke
-        Me.XrLabel91.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "[ItemTaglef]")})
+        Me.XrLabel91.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "[ItemTransfer]")})
         Me.XrLabel91.LocationFloat = New DevExpress.Utils.PointFloat(478.5441!, 193.5001!)
         Me.XrLabel91.Multiline = True
         Me.XrLabel91.Name = "XrLabel91"

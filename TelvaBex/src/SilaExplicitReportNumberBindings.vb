@@ -71,7 +71,7 @@ Public Module SilaExplicitReportNumberBindings
             New VelratoReportNumberBindingSpec("RptGarmetraAmal", "XrTableCell18", "[ma]", "Amount", "numeric-field", "Dt3"),
             New VelratoReportNumberBindingSpec("RptGarmetraAmal", "XrTableCell19", "[da]", "Amount", "numeric-field", "Dt3"),
             New VelratoReportNumberBindingSpec("RptGarmetraAmal", "XrLabel46", "?SumMa2", "Amount", "raw-parameter-required", "Dt3"),
-            New VelratoReportNumberBindingSpec("RptGarmetraAmal_PelteZa", "XrLabel91", "[ItemTaglef]", "", "preserve-text", "DS"),
+            New VelratoReportNumberBindingSpec("RptGarmetraAmal_PelteZa", "XrLabel91", "[ItemTransfer]", "", "preserve-text", "DS"),
             New VelratoReportNumberBindingSpec("RptGarmetraAmal_PelteZa", "XrLabel88", "[ItemTaglef]", "", "preserve-text", "DS"),
             New VelratoReportNumberBindingSpec("RptGarmetraAmal_PelteZa", "XrLabel86", "[MontajColor5]", "", "preserve-text", "DS"),
             New VelratoReportNumberBindingSpec("RptGarmetraAmal_PelteZa", "XrLabel87", "[MontajColor4]", "", "preserve-text", "DS"),
