@@ -34,7 +34,7 @@ Public NotInheritable Class SilaDateRangeResolver
     {"ثمانية", 8}, {"ثمانيه", 8}, {"الثامن", 8}, {"ثامن", 8},
     {"تسعة", 9}, {"تسعه", 9}, {"التاسع", 9}, {"تاسع", 9},
     {"عشرة", 10}, {"عشره", 10}, {"العاشر", 10}, {"عاشر", 10},
-    {"احدى عشر", 11}, {"إحدى عشر", 11}, {"الحادي عشر", 11}, {"الحادى عشر", 11},
+    {"احدى عشر", 11}, {"إحدى عشر", 11}, {"احدي عشر", 11}, {"الحادي عشر", 11}, {"الحادى عشر", 11},
     {"اثنى عشر", 12}, {"اثني عشر", 12}, {"الثاني عشر", 12}, {"الثانى عشر", 12}
   }
 
@@ -322,13 +322,13 @@ Public NotInheritable Class SilaDateRangeResolver
 
     Dim questionText = VelratoCanonicalTerms.NormalizeArabic(normalizedQuestion).ToLowerInvariant()
     Dim monthNumber = 0
-    ' Month-number words never carry a year, so they always get this current-year default.
+    ' A month written without a year gets this current-year default.
     Dim yearNumber = Date.Today.Year
     Dim monthToken = ""
 
     Dim numericMonthMatch = Regex.Match(
       questionText,
-      "(?:^|\s)(?:شهر|لشهر|للشهر|الشهر)\s*([0-9]{1,2})(?:\s*(?:سنة|عام|لعام|لسنة)?\s*((?:19|20)[0-9]{2}))?",
+      "(?:^|\s)(?:شهر|لشهر|للشهر|الشهر)\s*([0-9]{1,2})(?:\s*(?:سنه|عام|لعام|لسنه)?\s*((?:19|20)[0-9]{2}))?",
       RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
     ' A numeric month ends the search even when it is out of range. "شهر 13" sets 13, skips the
     ' month names and then fails the 1 to 12 check.
@@ -339,12 +339,13 @@ Public NotInheritable Class SilaDateRangeResolver
     Else
       Dim numberWordMonthMatch = Regex.Match(
         questionText,
-        "(?:^|\s)(?:شهر|لشهر|للشهر|الشهر)\s+([^\s]+(?:\s+[^\s]+)?)",
+        "(?:^|\s)(?:شهر|لشهر|للشهر|الشهر)\s+([^\s]+(?:\s+عشر)?)(?:\s*(?:سنه|عام|لعام|لسنه)?\s*((?:19|20)[0-9]{2}))?",
         RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
       If numberWordMonthMatch.Success Then
         Dim monthWord = VelratoCanonicalTerms.NormalizeArabic(numberWordMonthMatch.Groups(1).Value.Trim()).ToLowerInvariant()
         If ArabicMonthNumberWords.ContainsKey(monthWord) Then
           monthNumber = ArabicMonthNumberWords(monthWord)
+          If numberWordMonthMatch.Groups(2).Success Then Integer.TryParse(numberWordMonthMatch.Groups(2).Value, yearNumber)
           monthToken = numberWordMonthMatch.Value.Trim()
         End If
       End If
@@ -355,7 +356,7 @@ Public NotInheritable Class SilaDateRangeResolver
         Dim monthName = VelratoCanonicalTerms.NormalizeArabic(monthEntry.Key).ToLowerInvariant()
         ' An empty name would leave a pattern that matches any text.
         If monthName = "" Then Continue For
-        Dim monthPattern = "(?:^|\s)" & Regex.Escape(monthName) & "(?:\s*(?:سنة|عام|لعام|لسنة)?\s*((?:19|20)[0-9]{2}))?"
+        Dim monthPattern = "(?:^|\s)" & Regex.Escape(monthName) & "(?:\s*(?:سنه|عام|لعام|لسنه)?\s*((?:19|20)[0-9]{2}))?"
         Dim monthWordMatch = Regex.Match(questionText, monthPattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If monthWordMatch.Success Then
           monthNumber = monthEntry.Value

@@ -81,4 +81,12 @@ Public Class ProgramRulesTests
         Dim output = New ZaldaTorProcessRunner().Execute("/bin/sh", "-c ""yes | head -c 200000 >&2; yes | head -c 200000""", TimeSpan.FromSeconds(20))
         Assert.Equal(200000, output.Length)
     End Sub
+
+    <Fact>
+    Public Sub AMonthAfterTheWordMonthIsReadWhateverWordOrYearFollows()
+        ' March of this year with a word after it; November and March of 2024, the year after the month.
+        Assert.Equal(Date.Today.Year & "-03-01", SilaDateRangeResolver.Resolve("مبيعات شهر ثلاثة للفرع", Nothing).From)
+        Assert.Equal("2024-11-30", SilaDateRangeResolver.Resolve("مبيعات شهر احدى عشر 2024", Nothing).To)
+        Assert.Equal("2024-03-01", SilaDateRangeResolver.Resolve("مبيعات شهر 3 سنة 2024", Nothing).From)
+    End Sub
 End Class
