@@ -225,8 +225,7 @@ Friend NotInheritable Class SilaDocumentClassificationSchema
         ' so untouched databases stay untouched.
         Dim hasMark = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, transaction,
             "SELECT COUNT(*) FROM sys.extended_properties WHERE class=0 AND name=@name", "@name", Marker)) > 0
-        Dim engaged = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, transaction,
-            "SELECT COUNT(*) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND DocumentClassificationEnabled=1")) > 0
+        Dim engaged = SilaDocumentClassificationEngine.IsEngaged(connection, transaction)
         If hasMark OrElse engaged Then Apply(connection, transaction, force:=True)
     End Sub
 

@@ -344,7 +344,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' The first general settings row by IDNumber decides the flag. No row, or a NULL
                 ' value, means off.
                 protected_mode = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, Nothing,
-                                    "SELECT ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(DocumentClassificationEnabled,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),0)",
+                                    "IF COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled') IS NULL SELECT 0 ELSE EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(DocumentClassificationEnabled,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),0)'",
                                     New Object() {}), CultureInfo.InvariantCulture) = 1
             End Using
             ' The generation is captured only in protected mode, and before the user loads, so the

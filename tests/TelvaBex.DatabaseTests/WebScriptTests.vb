@@ -58,6 +58,20 @@ Public Class WebScriptTests
     End Sub
 
     <Fact>
+    Public Sub WebUpgradeLeavesACompanyWithoutTheClassificationSwitchUntouched()
+        Dim cs = NewCompany("dbWebNoClassificationTest")
+        ' A company from before document classification: its settings have no switch column.
+        Using c As New SqlConnection(cs), cmd As New SqlCommand("ALTER TABLE dbo.TblProgSetting DROP COLUMN DocumentClassificationEnabled", c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim repo As New SilaWebRepository(cs, 0)
+        repo.Install()
+        Assert.Equal(SilaWebRepository.ScriptHash(SilaWebRepository.SchemaScript()), repo.InstalledContractHash())
+        Assert.True(IsDBNull(repo.Read("SELECT COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled')").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub SignInWithLabelsInstallsTheClassificationScripts()
         Dim cs = NewCompany("dbClassificationTest")
         Call New SilaWebRepository(cs, 0).Install()
