@@ -111,7 +111,13 @@ Public NotInheritable Class SilaDatabaseRecoveryGuard
     Public Shared Function TryHealLogFull(connection As SqlConnection, failure As SqlException,
                                           registryConnectionString As String) As Boolean
         If Not IsLogBackupFull(failure) OrElse connection Is Nothing Then Return False
-        Return TryHealBeforeBackup(connection.ConnectionString, registryConnectionString)
+        ' Once opened, the connection's string drops the password unless Persist Security Info is
+        ' set, so it is taken from the registry string when that names the same SQL login.
+        Dim company As New SqlConnectionStringBuilder(connection.ConnectionString)
+        Dim registry As New SqlConnectionStringBuilder(registryConnectionString)
+        If Not company.IntegratedSecurity AndAlso company.Password.Length = 0 AndAlso
+           String.Equals(company.UserID, registry.UserID, StringComparison.OrdinalIgnoreCase) Then company.Password = registry.Password
+        Return TryHealBeforeBackup(company.ConnectionString, registryConnectionString)
     End Function
 
     Public Shared Function TryHealBeforeBackup(companyConnectionString As String,

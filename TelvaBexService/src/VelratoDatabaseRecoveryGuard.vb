@@ -19,13 +19,19 @@ Public NotInheritable Class VelratoDatabaseRecoveryGuard
     End Function
 
     ''' <summary>
-    ''' Only the failed connection's string is reused. The connection itself runs nothing.
+    ''' Only the failed connection's string is reused. The connection itself runs nothing. Once
+    ''' opened, that string drops the password unless Persist Security Info is set, so it is taken
+    ''' from the registry string when that names the same SQL login.
     ''' </summary>
     Public Shared Function TryHealLogFull(ByVal connection As SqlConnection,
                                           ByVal failure As SqlException,
                                           ByVal registryConnectionString As String) As Boolean
         If Not IsLogBackupFull(failure) OrElse connection Is Nothing Then Return False
-        Return TryHealBeforeBackup(connection.ConnectionString, registryConnectionString)
+        Dim company As New SqlConnectionStringBuilder(connection.ConnectionString)
+        Dim registry As New SqlConnectionStringBuilder(registryConnectionString)
+        If Not company.IntegratedSecurity AndAlso company.Password.Length = 0 AndAlso
+           String.Equals(company.UserID, registry.UserID, StringComparison.OrdinalIgnoreCase) Then company.Password = registry.Password
+        Return TryHealBeforeBackup(company.ConnectionString, registryConnectionString)
     End Function
 
     Public Shared Function TryHealBeforeBackup(ByVal companyConnectionString As String,
