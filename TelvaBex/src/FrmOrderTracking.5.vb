@@ -25,8 +25,8 @@ Partial Public Class FrmOrderTracking
             ' column fails the whole query. Rows with Del = 1 are skipped and a NULL Del counts as
             ' live. The highest GarmetraAmalID wins.
             Dim links As New List(Of String)()
-            If SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, Nothing, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblGarmetraAmal',N'OrderSheetID') IS NULL THEN 0 ELSE 1 END")) = 1 Then links.Add("(a.OrderSheetID=@d AND a.OrderFatoraID=@f)")
-            If SilaOrderWorkflowSql.ToInt(SilaOrderWorkflowSql.Scalar(connection, Nothing, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblGarmetraAmal',N'FatoraType') IS NULL THEN 0 ELSE 1 END")) = 1 Then links.Add("(a.FatoraType=@d AND a.FatoraID=@f)")
+            If AdmissionRoomChargeService.HasColumn(connection, "TblGarmetraAmal", "OrderSheetID") Then links.Add("(a.OrderSheetID=@d AND a.OrderFatoraID=@f)")
+            If AdmissionRoomChargeService.HasColumn(connection, "TblGarmetraAmal", "FatoraType") Then links.Add("(a.FatoraType=@d AND a.FatoraID=@f)")
             Return SilaOrderWorkflowSql.ToLong(SilaOrderWorkflowSql.Scalar(connection, Nothing, "SELECT TOP(1) a.GarmetraAmalID FROM dbo.TblGarmetraAmal a WHERE ISNULL(a.Del,0)<>1 AND (" & String.Join(" OR ", links) & ") ORDER BY a.GarmetraAmalID DESC", "@d", sheetId, "@f", fatoraId))
         Catch
             ' Any failure reads as "no work order". The row menu offers the work-order item only
