@@ -89,4 +89,13 @@ Public Class ProgramRulesTests
         Assert.Equal("2024-11-30", SilaDateRangeResolver.Resolve("مبيعات شهر احدى عشر 2024", Nothing).To)
         Assert.Equal("2024-03-01", SilaDateRangeResolver.Resolve("مبيعات شهر 3 سنة 2024", Nothing).From)
     End Sub
+
+    <Fact>
+    Public Sub ReceiptAmountWrittenBeforeADiscountIsTheAmount()
+        Dim draft As New VelratoReceiptEntryDraft()
+        Dim extract = GetType(SilaReceiptEntryService).GetMethod("ExtractAmounts", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        extract.Invoke(Nothing, New Object() {draft, "قبض من محمد 500 خصم 20", Nothing})
+        Assert.Equal(500D, draft.Amount)
+        Assert.Equal(20D, draft.Discount)
+    End Sub
 End Class
