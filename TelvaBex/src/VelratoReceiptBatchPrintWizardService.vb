@@ -480,11 +480,11 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
     Private Shared Sub ApplyBooksToPlan(draft As SilaReceiptBatchPrintDraft)
         If draft Is Nothing OrElse draft.Plan Is Nothing Then Return
-        If HasFilter(draft.Plan, "document_type") Then Return
 
         If draft.SelectedDocumentTypeIds Is Nothing OrElse draft.SelectedDocumentTypeIds.Count = 0 Then Return
 
         Dim selected = draft.SelectedDocumentTypeIds.Where(Function(x) x > 0).Distinct().ToList()
+        If selected.Count > 0 Then RemoveFilter(draft.Plan, "document_type") : RemoveFilter(draft.Plan, "document_type_name") : RemoveFilter(draft.Plan, "document_types")
         If selected.Count = 1 Then
             SetOrAddFilter(draft.Plan, "document_type", "=", selected(0).ToString(CultureInfo.InvariantCulture))
             Dim selectedOption = FindOption(draft.BookOptions, selected(0))

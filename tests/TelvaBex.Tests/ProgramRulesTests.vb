@@ -98,4 +98,17 @@ Public Class ProgramRulesTests
         Assert.Equal(500D, draft.Amount)
         Assert.Equal(20D, draft.Discount)
     End Sub
+
+    <Fact>
+    Public Sub ReceiptBatchPrintTakesTheBooksPickedAgainAfterOneBook()
+        ' Book 3 alone is applied, then books 3 and 4 are picked.
+        Dim draft As New SilaReceiptBatchPrintDraft()
+        Dim apply = GetType(VelratoReceiptBatchPrintWizardService).GetMethod("ApplyBooksToPlan", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        draft.SelectedDocumentTypeIds.Add(3)
+        apply.Invoke(Nothing, New Object() {draft})
+        draft.SelectedDocumentTypeIds.Add(4)
+        apply.Invoke(Nothing, New Object() {draft})
+        Assert.Equal("", SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type"))
+        Assert.Equal("3,4", SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_types"))
+    End Sub
 End Class
