@@ -70,7 +70,7 @@ Public Class MedicalTemplateService
                     "")
 
             Dim sqlTemplate As String =
-                    "SELECT TOP(50) " &
+                    "SELECT " &
                     "IDNumber AS SuggestionID, " &
                     "CASE WHEN ISNULL(IsFavorite,0)=1 THEN N'Favorite' " &
                     "WHEN ISNULL(IsSystemTemplate,0)=1 THEN N'System' ELSE N'Template' END AS SourceType, " &
@@ -113,7 +113,7 @@ Public Class MedicalTemplateService
                        "")
 
             Dim sqlEncounter As String =
-                    "SELECT TOP(50) " &
+                    "SELECT " &
                     "CAST(0 AS bigint) AS SuggestionID, " &
                     "N'Previous' AS SourceType, " &
                     "CONVERT(nvarchar(4000),v.ValueText) AS TemplateText, " &
