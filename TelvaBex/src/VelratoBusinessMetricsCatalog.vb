@@ -62,8 +62,8 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
                 If VelratoCanonicalTerms.ContainsAny(text, ItemCountTerms) OrElse a = "count" Then Return "item_count"
                 If VelratoCanonicalTerms.ContainsAny(text, New String() {"حركة", "تحرك", "دخل", "خرج", "وارد", "صادر", "وارد وصادر"}) OrElse a = "movement" Then Return "item_movement"
                 If VelratoCanonicalTerms.ContainsAny(text, New String() {"سعر", "اسعار", "سعر البيع"}) Then Return "item_price"
-                If VelratoCanonicalTerms.ContainsAny(text, New String() {"رصيد", "كمية", "متوفر", "نفد", "مخزون"}) OrElse a = "balance" Then Return "item_balance"
                 If VelratoCanonicalTerms.ContainsAny(text, New String() {"قيمه المخزون", "قيمة المخزون", "inventory value"}) Then Return "inventory_value"
+                If VelratoCanonicalTerms.ContainsAny(text, New String() {"رصيد", "كمية", "متوفر", "نفد", "مخزون"}) OrElse a = "balance" Then Return "item_balance"
                 Return "item_details"
 
             Case "receipts"
