@@ -67,7 +67,7 @@ Public NotInheritable Class VelratoDomainCatalog
             U(""),
             U("")
         }) Then
-            Return "accounts"
+            Return "inventory"
         End If
 
         For Each pair In DomainSynonyms
