@@ -16,9 +16,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
                 ' is left as it was.
                 If Not Object.ReferenceEquals(other, current) AndAlso Not other.NotCounted AndAlso other.Item.Id = current.Item.Id AndAlso Nullable.Equals(other.Expiry, newExpiry) Then Return CountExpiryTwiceLine
             Next
-            ' Lines are matched by reference, so an equal-looking line stays in the list. merged
-            ' is True only if this line object was in doc.Lines.
-            merged = doc.Lines.RemoveAll(Function(x) Object.ReferenceEquals(x, current)) > 0
+            ' With no clash the line keeps its place and its count; nothing is merged.
             current.Expiry = newExpiry
             Return String.Empty
         End If

@@ -111,4 +111,19 @@ Public Class ProgramRulesTests
         Assert.Equal("", SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type"))
         Assert.Equal("3,4", SilaSqlFilterBuilder.GetFilterValue(draft.Plan, "document_types"))
     End Sub
+
+    <Fact>
+    Public Sub StockCountLineKeepsItsPlaceAndCountWhenItsExpiryIsSet()
+        ' One counted line of a dated item, no other line of it: the expiry is set on the line.
+        Using desk = SilaOfflineDeskController.Open(New SilaOfflineSession() With {.UserNo = 1})
+            Dim line As New SilaDeskLine() With {.Item = New SilaSnapItem() With {.Id = 7, .HasExpiry = True}, .Quantity = 4D}
+            Dim doc As New SilaDeskDocument() With {.Mode = SilaDeskMode.StockCount}
+            doc.Lines.Add(line)
+            Dim merged As Boolean
+            Assert.Equal("", desk.SetExpiry(doc, line, New Date(2027, 5, 1), merged))
+            Assert.False(merged)
+            Assert.Same(line, doc.Lines.Single())
+            Assert.Equal(New Date(2027, 5, 1), line.Expiry.Value)
+        End Using
+    End Sub
 End Class
