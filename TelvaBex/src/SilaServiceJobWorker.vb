@@ -199,9 +199,9 @@ Public NotInheritable Class SilaServiceJobWorker
         Dim work = Task.Run(Function() SilaServiceJobExecutors.Execute(job, connection))
         ' Renewing every 60 seconds keeps the 2-minute job lease from expiring during long
         ' jobs.
+        ' A stop does not end this wait: the job task can't be cancelled, so its lease is
+        ' renewed until it finishes and its outcome is recorded.
         Do While Not work.Wait(TimeSpan.FromSeconds(60))
-            ' On cancellation this throws without waiting for the job task to finish.
-            token.ThrowIfCancellationRequested()
             If job.LeaseToken.HasValue Then VelratoServiceJobRepository.Renew(connection, job.JobID, job.LeaseToken.Value, JobLeaseMinutes)
             VelratoServiceJobRepository.Heartbeat(connection, lease, StatusLine())
         Loop
