@@ -687,6 +687,9 @@ Public NotInheritable Class VelratoOfflineStore
 
     ' Every reserved seq without an entry becomes a sealed gap marker, keeping the chain whole.
     Private Sub FillGaps()
+        ' A doc already renamed into place beyond the tip is an entry, not a gap: the tip
+        ' catches up over it first.
+        CatchUpDocs()
         ' Each marker chains onto the previous tip. For example, tip 6 with reserved 9 gives
         ' markers at 7, 8 and 9.
         While _lastSeq < _reserved
