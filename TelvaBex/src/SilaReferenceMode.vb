@@ -1,5 +1,5 @@
 ''' <summary>
-''' وضع الاستعلام والتقارير — حالة لا تُلغى بعد تفعيلها خلال العملية.
+''' وضع الاستعلام والتقارير — حالة لا تُلغى بعد دخول ناجح خلال العملية.
 ''' </summary>
 Public NotInheritable Class SilaReferenceMode
 
@@ -121,8 +121,8 @@ Public NotInheritable Class SilaReferenceMode
     Friend Shared Function Activate(asOfUtc As DateTime, companyKey As String, companyName As String,
                                     businessId As Guid, associationId As Guid) As Boolean
         SyncLock Gate
-            ' A second call keeps the first company and time and returns False; nothing here
-            ' turns the mode off again.
+            ' A second call keeps the first company and time and returns False; only Deactivate,
+            ' after an entry that was refused, turns the mode off again.
             If _active Then Return False
             ' SpecifyKind only relabels the value as UTC and does not convert it, so callers
             ' must already pass a UTC time.
@@ -135,6 +135,13 @@ Public NotInheritable Class SilaReferenceMode
             Return True
         End SyncLock
     End Function
+
+    ''' <summary>يُلغي تفعيلاً رُفض دخوله بعده، فتصح إعادة المحاولة.</summary>
+    Friend Shared Sub Deactivate()
+        SyncLock Gate
+            _active = False
+        End SyncLock
+    End Sub
 
     ''' <summary>حارس التنقل: في وضع الاستعلام والتقارير، كل شاشة غير مسموحة في <see cref="SilaReferenceReports"/>
     ''' مرفوضة، مع إشعار.

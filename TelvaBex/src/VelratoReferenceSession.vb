@@ -31,12 +31,15 @@ Public NotInheritable Class VelratoReferenceSession
     Public Shared Function Enter(ByVal ticket As SilaReferenceTicket) As VelratoReferenceEnterResult
         Dim timer As Stopwatch = Stopwatch.StartNew()
         Dim result As VelratoReferenceEnterResult
+        Dim wasActive As Boolean = SilaReferenceMode.Active
         Try
             result = EnterCore(ticket)
         Catch ex As Exception
             Trace.TraceWarning("VELRATO_REFERENCE_ENTER_FAILED " & ex.GetType().Name)
             result = Refuse(VelratoReferenceEnterStatus.Failed, "exception", FailedLine)
         End Try
+        ' A refusal after this entry's Activate turns the mode off again, so the user can retry.
+        If Not wasActive AndAlso Not result.Success Then SilaReferenceMode.Deactivate()
         ' Set after the Try so refusals and caught failures also carry the total elapsed time.
         result.Milliseconds = timer.ElapsedMilliseconds
         Return result
