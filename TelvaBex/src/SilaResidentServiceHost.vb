@@ -268,8 +268,9 @@ Public NotInheritable Class SilaResidentServiceHost
         Dim result = Await Task.Run(Function() SilaMainDeviceClaimRepository.Heartbeat(connection, SilaMainDeviceIdentity.Fingerprint, "desktop", status, Nothing))
         If result = SilaMainDeviceHeartbeatResult.Lost OrElse result = SilaMainDeviceHeartbeatResult.Yielded Then
             ' Cleared first so StopCompanyServices sends no release for a seat this device no
-            ' longer holds.
+            ' longer holds; the sleep setting this desktop changed is restored here instead.
             claimHeld = False
+            RestoreDesktopPowerPolicy()
             claimReason = If(result = SilaMainDeviceHeartbeatResult.Yielded, "تنحّى هذا الجهاز لجهاز رئيسي آخر بطلب منه.", "أصبح جهاز آخر هو الجهاز الرئيسي لهذه الشركة.")
             StopCompanyServices()
             ' Set after StopCompanyServices, which would otherwise leave its own generic message.
