@@ -6,7 +6,8 @@ Imports System.Security.Cryptography
 Imports System.Text
 
 ''' <summary>
-''' Result of one Prepare call. Eligible and Excluded keep the order of the preview rows.
+''' Result of one Prepare call. Eligible and Excluded keep the order of the preview rows; rows
+''' excluded for a Stopped consent follow the other excluded rows.
 ''' </summary>
 Public NotInheritable Class VelratoWhatsAppDebtPreparation
     Public Property Eligible As New List(Of SilaWhatsAppDebtClaimOutcome)
@@ -73,12 +74,12 @@ Public NotInheritable Class VelratoWhatsAppDebtClaimService
 
     Public Shared Function Prepare(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput),
                                    consentReader As Func(Of String, String)) As VelratoWhatsAppDebtPreparation
-        Return Prepare(CreatePreview(rows))
+        Return Prepare(CreatePreview(rows), If(consentReader Is Nothing, Nothing, New Func(Of String, Long, String)(Function(recipient, accountId) consentReader(recipient))))
     End Function
 
     Public Shared Function Prepare(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput),
                                    consentReader As Func(Of String, Long, String)) As VelratoWhatsAppDebtPreparation
-        Return Prepare(CreatePreview(rows))
+        Return Prepare(CreatePreview(rows), consentReader)
     End Function
 
     Public Shared Function Prepare(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput)) As VelratoWhatsAppDebtPreparation
@@ -143,7 +144,18 @@ Public NotInheritable Class VelratoWhatsAppDebtClaimService
 
     Public Shared Function Prepare(preview As VelratoWhatsAppDebtPreview,
                                    consentReader As Func(Of String, Long, String)) As VelratoWhatsAppDebtPreparation
-        Return Prepare(preview)
+        Dim prepared = Prepare(preview)
+        ' A recipient whose stored consent is Stopped is excluded instead of queued.
+        If consentReader IsNot Nothing Then
+            For Each claim In prepared.Eligible.ToList()
+                If String.Equals(consentReader(claim.RecipientE164, claim.AccountId), "Stopped", StringComparison.Ordinal) Then
+                    prepared.Eligible.Remove(claim)
+                    claim.Outcome = "ConsentStopped"
+                    prepared.Excluded.Add(claim)
+                End If
+            Next
+        End If
+        Return prepared
     End Function
 
     ''' <summary>

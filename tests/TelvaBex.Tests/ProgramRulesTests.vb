@@ -126,4 +126,15 @@ Public Class ProgramRulesTests
             Assert.Equal(New Date(2027, 5, 1), line.Expiry.Value)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DebtClaimToARecipientWhoStoppedWhatsAppIsNotQueued()
+        ' Two debtors; the first one's stored consent is Stopped.
+        Dim preview = VelratoWhatsAppDebtClaimService.CreatePreview({
+            New SilaWhatsAppDebtClaimInput With {.AccountId = 7, .Name = "سامي", .Phone = "+962795551234", .Message = "رصيدكم 100"},
+            New SilaWhatsAppDebtClaimInput With {.AccountId = 8, .Name = "منى", .Phone = "+962795551235", .Message = "رصيدكم 50"}})
+        Dim prepared = VelratoWhatsAppDebtClaimService.Prepare(preview, Function(recipient, account) If(account = 7, "Stopped", "Consented"))
+        Assert.Equal(8L, prepared.Eligible.Single().AccountId)
+        Assert.Equal(7L, prepared.Excluded.Single().AccountId)
+    End Sub
 End Class
