@@ -1290,4 +1290,25 @@ Public Class CrmHrTests
         Assert.Equal("http://biotime.local:8090/att/", shown)
         Assert.Empty(Saved)
     End Sub
+
+    <Fact>
+    Public Sub WhatsAppSessionLinkedWithItsQueueMovesEveryQueuedMessageThePreviewCounted()
+        SignedInCompany.Ensure()
+        Dim cs = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        SilaWhatsAppMigrationService.EnsureSchema(cs)
+        ' A device on session S1 with two queued messages: one on S1, one kept with no session.
+        SalesTests.Scalar("INSERT dbo.TblWhatsAppDeviceConfig(DeviceFingerprint,DeviceMode,SessionId,IsEnabled,CreatedByUser,UpdatedByUser) VALUES(N'link-test',0,N'S1',1,1,1);
+INSERT dbo.TblWhatsAppOutbox(RequestId,RecipientE164,MessageText,AssignedDispatcherFingerprint,SessionId) VALUES(NEWID(),N'+962795551234',N'a',N'link-test',NULL),(NEWID(),N'+962795551234',N'b',N'link-test',N'S1');")
+        Try
+            ' The centre's repository, as the session administration calls it: the preview, then the link to S2 with the move.
+            Dim repository = Activator.CreateInstance(GetType(FrmLogin).Assembly.GetType("TelvaBex.VelratoWhatsAppCenterRepository", True), BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic, Nothing, New Object() {cs}, Nothing)
+            Dim [call] = Function(name As String, args As Object()) repository.GetType().GetMethod(name).Invoke(repository, args)
+            Dim device = [call]("ReadDevice", {"link-test"})
+            Dim counted = CInt([call]("CountQueuedToMove", {"link-test", "S1"}))
+            Dim moved = CInt([call]("LinkSession", {"link-test", "S1", New VelratoWhatsAppSessionDetails With {.SessionId = "S2"}, device.GetType().GetProperty("RowVersion").GetValue(device), True, 1L}))
+            Assert.Equal({2, 2}, {counted, moved})
+        Finally
+            SalesTests.Scalar("DELETE dbo.TblWhatsAppOutbox WHERE AssignedDispatcherFingerprint=N'link-test'; DELETE dbo.TblWhatsAppDeviceConfig WHERE DeviceFingerprint=N'link-test';")
+        End Try
+    End Sub
 End Class
