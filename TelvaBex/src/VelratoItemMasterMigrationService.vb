@@ -382,14 +382,18 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
     Private Shared Sub EnsureNoRemainingColumnDependencies(connection As SqlConnection, transaction As SqlTransaction)
         ' Any object that still references either column is reported by name before the drop,
         ' instead of being left pointing at a missing column. Only the first one found is
-        ' reported.
+        ' reported. The catalog keeps column ids for schema-bound references only, so the columns
+        ' of a non-schema-bound reference are read from sys.dm_sql_referenced_entities.
         Dim remaining = ExecuteScalar(connection, transaction,
             "SELECT TOP(1) QUOTENAME(OBJECT_SCHEMA_NAME(d.referencing_id))+N'.'+QUOTENAME(OBJECT_NAME(d.referencing_id))" & vbLf &
             "FROM sys.sql_expression_dependencies d" & vbLf &
             "WHERE d.referenced_id=OBJECT_ID(N'dbo.TblItem')" & vbLf &
-            "  AND d.referenced_minor_id IN(" & vbLf &
+            "  AND (d.referenced_minor_id IN(" & vbLf &
             "      COLUMNPROPERTY(OBJECT_ID(N'dbo.TblItem'),N'ItemGroup','ColumnId')," & vbLf &
-            "      COLUMNPROPERTY(OBJECT_ID(N'dbo.TblItem'),N'ItemAltasnef','ColumnId'));")
+            "      COLUMNPROPERTY(OBJECT_ID(N'dbo.TblItem'),N'ItemAltasnef','ColumnId'))" & vbLf &
+            "    OR (d.is_schema_bound_reference=0 AND EXISTS(" & vbLf &
+            "      SELECT 1 FROM sys.dm_sql_referenced_entities(QUOTENAME(OBJECT_SCHEMA_NAME(d.referencing_id))+N'.'+QUOTENAME(OBJECT_NAME(d.referencing_id)),N'OBJECT') r" & vbLf &
+            "      WHERE r.referenced_id=d.referenced_id AND r.referenced_minor_name IN(N'ItemGroup',N'ItemAltasnef'))));")
         If SafeString(remaining) <> "" Then
             Throw New InvalidOperationException("LEGACY_COLUMN_DEPENDENCY_REMAINS: " & SafeString(remaining))
         End If

@@ -744,7 +744,9 @@ CREATE OR REPLACE VIEW sys.synonyms AS SELECT o.*, NULL::citext AS base_object_n
 CREATE OR REPLACE VIEW sys.table_types AS SELECT NULL::citext AS name, NULL::integer AS user_type_id, NULL::integer AS type_table_object_id, NULL::integer AS schema_id WHERE false;
 CREATE OR REPLACE VIEW sys.sql_expression_dependencies AS
   SELECT NULL::integer AS referencing_id, NULL::integer AS referenced_id, NULL::citext AS referenced_entity_name, NULL::citext AS referenced_schema_name,
-         NULL::integer AS referencing_minor_id, NULL::integer AS referenced_minor_id WHERE false;
+         NULL::integer AS referencing_minor_id, NULL::integer AS referenced_minor_id, false AS is_schema_bound_reference WHERE false;
+CREATE OR REPLACE FUNCTION sys.dm_sql_referenced_entities(text, text) RETURNS TABLE (referenced_id integer, referenced_minor_id integer, referenced_entity_name citext, referenced_minor_name citext)
+  LANGUAGE sql STABLE AS $f$ SELECT NULL::integer, NULL::integer, NULL::citext, NULL::citext WHERE false $f$;
 CREATE OR REPLACE VIEW sys.partitions AS
   SELECT c.oid::bigint AS partition_id, c.oid::int AS object_id, 1 AS index_id, 1 AS partition_number, greatest(c.reltuples, 0)::bigint AS rows
     FROM pg_class c WHERE c.relkind IN ('r', 'p');
