@@ -119,6 +119,19 @@ WHERE NOT EXISTS (
         If FindLineID(con, tx, header.SessionID, itemId, slahiaDate) > 0 Then Return False
 
         Dim currentBookKmia As Decimal = GetCurrentBookKmia(con, tx, itemId, header.StoreID, slahiaDate)
+        ' An undated row of an expiry item covers only the balance not spread over dates, as the
+        ' candidates offer it: a store book of 10 with dated balances of 7 gives 3.
+        Dim datedBook As Decimal = 0D
+        Dim datedLedger As Decimal = 0D
+        If SafeDec(row("ItemHasSlahia")) = 1D AndAlso slahiaDate Is DBNull.Value Then
+            datedBook = SafeDec(ExecuteDataTable(con, tx, SlahiaCachedTotalSql,
+                New SqlParameter("@item_id", SqlDbType.BigInt) With {.Value = itemId},
+                New SqlParameter("@store_id", SqlDbType.BigInt) With {.Value = header.StoreID}).Rows(0)(0))
+            datedLedger = SafeDec(ExecuteDataTable(con, tx, MovementExpiryBalanceSql,
+                New SqlParameter("@item_id", SqlDbType.BigInt) With {.Value = itemId},
+                New SqlParameter("@store_id", SqlDbType.BigInt) With {.Value = header.StoreID}).Rows(0)(0))
+            currentBookKmia = Decimal.Round(currentBookKmia - datedBook, 3)
+        End If
         ' The balance is checked again here because it can change between loading candidates and
         ' saving. An auto-negative or auto-zero line whose balance no longer qualifies is skipped,
         ' not saved.
@@ -129,11 +142,11 @@ WHERE NOT EXISTS (
             Return False
         End If
 
-        ' An undated row is compared with the store-level ledger. A dated row is compared with the
-        ' ledger for that expiry date.
+        ' An undated row is compared with the store-level ledger, less the dated movements for an
+        ' expiry item. A dated row is compared with the ledger for that expiry date.
         Dim ledgerBalance As Decimal
         If slahiaDate Is DBNull.Value Then
-            ledgerBalance = CDec(CalculateItemStoreBalance(con, tx, CInt(itemId), CInt(header.StoreID)))
+            ledgerBalance = CDec(CalculateItemStoreBalance(con, tx, CInt(itemId), CInt(header.StoreID))) - datedLedger
         Else
             ledgerBalance = CalculateSlahiaBalance(con, tx, itemId, header.StoreID, CDate(slahiaDate))
         End If
@@ -149,7 +162,7 @@ WHERE NOT EXISTS (
                 New List(Of JardHealItem)() From {New JardHealItem() With {.ItemId = itemId, .Store = True}})
             Dim healedCap As Decimal
             healedCap = 0D
-            If capFixed.TryGetValue(itemId, healedCap) Then currentBookKmia = Math.Round(healedCap, 3)
+            If capFixed.TryGetValue(itemId, healedCap) Then currentBookKmia = Math.Round(healedCap - datedBook, 3)
         End If
         ' The cached balance and the ledger may differ by at most 0.0001 before the count moment
         ' can be fixed.
@@ -163,11 +176,11 @@ WHERE NOT EXISTS (
         Dim rollResult As VelratoItemJardRollForwardResult = VelratoInventoryCountCalculator.RollForward(
             currentBookKmia, jardCalc.PhysicalBaseQuantity, currentBookKmia, costValue)
 
-        ' An expiry item may have a line with no date only when both the book balance and the
-        ' counted base quantity are zero. This runs after Calculate, so the test uses base units.
-        ' With UnitKmia 12, a count of 0.5 gives 6 and throws.
+        ' An expiry item may have a line with no date only when the counted base quantity is
+        ' zero. This runs after Calculate, so the test uses base units. With UnitKmia 12, a count
+        ' of 0.5 gives 6 and throws.
         If SafeDec(row("ItemHasSlahia")) = 1D AndAlso slahiaDate Is DBNull.Value Then
-            If Math.Abs(currentBookKmia) > 0.0001D OrElse Math.Abs(jardCalc.PhysicalBaseQuantity) > 0.0001D Then
+            If Math.Abs(jardCalc.PhysicalBaseQuantity) > 0.0001D Then
                 Throw New Exception("الصنف " & SafeString(row("ItemName")) & " مربوط بالصلاحية ولا يمكن جرده دون تاريخ صلاحية.")
             End If
         End If
