@@ -226,7 +226,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function BatchApproveWorkOrder(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal documentId As Integer) As SilaWebRequests.Outcome
         ' UPDLOCK holds this work order's row until the transaction ends, so concurrent approvals
         ' of the same order run one after another.
-        Dim current = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') FROM dbo.TblGarmetraAmal WITH(UPDLOCK) WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1 ORDER BY IDNumber DESC", New Object() {"@w", documentId}), CultureInfo.InvariantCulture)
+        Dim current = TryCast(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') FROM dbo.TblGarmetraAmal WITH(UPDLOCK) WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1 ORDER BY IDNumber DESC", New Object() {"@w", documentId}), String)
         If current Is Nothing Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim number = current.Trim()
         If VelratoWorkOrderCardService.NumberUsed(c, tx, number, documentId) Then
