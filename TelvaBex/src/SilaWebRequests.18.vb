@@ -285,10 +285,11 @@ Partial Public NotInheritable Class SilaWebRequests
         If postingStateError = "NO_PERSISTED_LINES" Then Throw New SilaWebRejection("WEB_LINES_REQUIRED", "lines")
         If postingStateError <> "" Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
         If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(t.QaidID, c, tx)
-        Dim currValue As Object = VelratoStoreRepository.Scalar(c, tx,
-            "SELECT TOP(1) ISNULL(CurrID,0) FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)<>1 ORDER BY IDNumber",
-            "@q", t.QaidID)
-        If currValue IsNot Nothing AndAlso Not IsDBNull(currValue) Then SilaReceiptEntryService.RecalculateCurrencyCost(c, tx, Convert.ToInt32(currValue, CultureInfo.InvariantCulture), BaseCurrency(c, tx))
+        For Each currValue As DataRow In VelratoStoreRepository.Table(c, tx,
+            "SELECT DISTINCT ISNULL(CurrID,0) CurrID FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)<>1",
+            "@q", t.QaidID).Rows
+            SilaReceiptEntryService.RecalculateCurrencyCost(c, tx, Convert.ToInt32(currValue("CurrID"), CultureInfo.InvariantCulture), BaseCurrency(c, tx))
+        Next
 
         Return New Outcome With {.SheetID = t.SheetID, .DocumentID = t.DocumentID,
             .DocumentNo = t.DocumentNo, .QaidID = t.QaidID, .Posted = True}
