@@ -60,7 +60,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 {"Sar", Decimal.Round(raw.Cost * raw.Factor, 6, MidpointRounding.AwayFromZero)}, {"CurrSar", Decimal.Round((raw.Cost * raw.Factor) / rate, 6, MidpointRounding.AwayFromZero)},
                 {"Sum", Decimal.Round((raw.Cost * baseQuantity) / rate, 3, MidpointRounding.AwayFromZero)}, {"ItemCost", raw.Cost}, {"CostBeforeExpenses", raw.Cost}, {"InventoryCostTotal", Decimal.Round(raw.Cost * baseQuantity, 3, MidpointRounding.AwayFromZero)},
                 {"MaxUnitKmia", Decimal.Round(baseQuantity / units, 3, MidpointRounding.AwayFromZero)}, {"SlahiaDate", If(raw.Expiry.HasValue, CType(raw.Expiry.Value.Date, Object), DBNull.Value)}, {"Note", raw.Note}},
-                If(raw.OutputRef = "", 0L, outputs.First(Function(o) o.OutputRef = raw.OutputRef).IdNumber),
+                If(raw.OutputRef = "", 0L, outputs.First(Function(o) o.LineId = raw.OutputRef).IdNumber),
                 VelratoManufacturingWebPosting.DocumentSnapshot(c, tx, fatoraId, sheetId))
             ' Reads the new raw row back as the highest non-output IDNumber on the document. This
             ' relies on the row just inserted in this transaction having the largest ID.
@@ -72,11 +72,11 @@ Partial Public NotInheritable Class SilaWebRequests
             ' SaveContributions is given the whole list for the document.
             Dim contributions = VelratoManufacturingWebPosting.Load(c, tx, fatoraId, sheetId).Contributions.ToList()
             For Each part In parts
-                ' Each part names a raw (Item1), an output (Item2) and a base quantity (Item3). An
+                ' Each part names an output (Item1), a raw (Item2) and a base quantity (Item3). An
                 ' unmatched reference makes First throw and abort the transaction.
-                Dim raw = raws.First(Function(r) r.OutputRef = part.Item1)
+                Dim raw = raws.First(Function(r) r.LineId = part.Item2)
                 contributions.Add(New VelratoManufacturingBatchContribution With {
-                    .OutputLineID = outputs.First(Function(o) o.OutputRef = part.Item2).IdNumber,
+                    .OutputLineID = outputs.First(Function(o) o.LineId = part.Item1).IdNumber,
                     .RawLineID = raw.IdNumber,
                     .RawItemID = raw.ItemId,
                     .RawUnitID = raw.UnitId,
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If row Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "demand_links")
             Allow(row, prefix, ManufacturingDemandFields)
             Dim outputRef = Text(row, "output_line_id", 40, prefix & "output_line_id")
-            Dim output = outputs.FirstOrDefault(Function(o) o.OutputRef = outputRef)
+            Dim output = outputs.FirstOrDefault(Function(o) o.LineId = outputRef)
             If output Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", prefix & "output_line_id")
             Dim quantity = Amount(row, "quantity", prefix & "quantity", True)
             If quantity <= 0D Then Throw New SilaWebRejection("WEB_QUANTITY_REQUIRED", prefix & "quantity")
