@@ -92,9 +92,10 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                             draftExpected = allExpenses
                         End If
                     End If
-                    ' The draft save uses the requested discount and loading but no token.
+                    ' The draft save uses the requested discount and loading but no token, and
+                    ' without an edit callback the requested outputs and allocation mode too.
                     ' Draft-to-draft saves do not validate a preview.
-                    Dim draftRequest = CopyApprovedEditRequest(request, draftBatch.Outputs, draftBatch.AllocationMode, request.ManufacturingDiscountPercent, request.WorkOrderLoading, Nothing)
+                    Dim draftRequest = CopyApprovedEditRequest(request, If(draftEdit Is Nothing, request.ManufacturingOutputs, draftBatch.Outputs), If(draftEdit Is Nothing, request.AllocationMode, draftBatch.AllocationMode), request.ManufacturingDiscountPercent, request.WorkOrderLoading, Nothing)
                     draftRequest.DocumentWait = 1
                     draftRequest.ExpectedDocumentWait = 1
                     draftRequest.ExpectedDocumentSnapshot = draftBatch.Snapshot
@@ -106,7 +107,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                     ' The locked-rewrite marker is added only when the caller's original token
                     ' allowed it.
                     Dim rewriteMarker = If(SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken), "|VelratoLockedJournalRewrite", "")
-                    Dim reapproveRequest = CopyApprovedEditRequest(request, draftBatch.Outputs, draftBatch.AllocationMode, request.ManufacturingDiscountPercent, request.WorkOrderLoading, SilaInventoryValuationReplayService.CaptureSourceSnapshot(connection, transaction, request.FatoraID, request.SheetID) & rewriteMarker)
+                    Dim reapproveRequest = CopyApprovedEditRequest(request, draftRequest.ManufacturingOutputs, draftRequest.AllocationMode, request.ManufacturingDiscountPercent, request.WorkOrderLoading, SilaInventoryValuationReplayService.CaptureSourceSnapshot(connection, transaction, request.FatoraID, request.SheetID) & rewriteMarker)
                     Dim currentHeader = Query(connection, transaction, "SELECT * FROM dbo.TblFatora WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", request.FatoraID, "@sheet", request.SheetID).Rows(0)
                     ' Header fields are taken from the current row so the reapprove carries the
                     ' stored values rather than values read before the draft save. Missing columns

@@ -757,6 +757,42 @@ Public Class StoresTests
     End Sub
 
     <Fact>
+    Public Sub ProductionInvoiceApprovedAndSavedWithAChangedProductQuantityIsReapprovedWithIt()
+        Dim main = SignedInMain()
+        Try
+            Template(main, "Vanity top 100cm", "6221000001501", {({"Marble dust 1kg", "30", "6221000001518", "5"})}).Close()
+            Licence(Function(tag) True)
+            Document(main, "BarFatoraFirst", {"6221000001518", "20"})
+            Dim doc = Open(Of FrmFatora)(main, "BarFatoraEntaj")
+            Try
+                Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+                Dim ready = Function() CBool(Member(doc, "ManufacturingBatchSnapshotReady")) AndAlso CBool(GetType(FrmFatora).GetMethod("ManufacturingBatchCanInteract", flags).Invoke(doc, Nothing))
+                Dim parts = CType(Member(doc, "GridView1"), DevExpress.XtraGrid.Views.Grid.GridView)
+                Assert.Equal("", Click(doc, "ManufacturingProductAdd", pick:=Function(box) Pick(box, "Vanity top 100cm"), done:=Function() parts.RowCount = 1 AndAlso ready()))
+                Dim approved = Click(doc, "BtnFatoraDon", done:=Function() Field(doc, "DocumentWait").Text = "0" AndAlso ready()) : Assert.True(approved = "", approved)
+                ' The approved note saved again with its product's quantity changed to 3 (confirmed): reapproved with 3.
+                Dim outputs = CType(GetType(FrmFatora).GetMethod("GetManufacturingBatchOutputs", flags).Invoke(doc, Nothing), List(Of SilaManufacturingBatchOutput))
+                outputs.Single().Quantity = 3D
+                Dim connection = CType(GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("OBJ").GetValue(Nothing), SilaDataAccess).SQLconn.ConnectionString
+                Dim saving As Task(Of VelratoManufacturingBatchDocument) = Nothing
+                Dim said = Boxes(Sub() saving = CType(GetType(FrmFatora).GetMethod("ExecuteApprovedManufacturingEditAsync", flags).Invoke(doc, {CInt(Member(doc, "_manufacturingBatchReadVersion")), connection, CLng(Field(doc, "FatoraID").Text), CLng(doc.DocumentType_Sheet), Nothing, outputs, False}), Task(Of VelratoManufacturingBatchDocument)),
+                                 done:=Function() saving IsNot Nothing AndAlso saving.IsCompleted,
+                                 pick:=Function(box)
+                                           If box.Text <> "تعديل مذكرة معتمدة" Then Return False
+                                           box.DialogResult = DialogResult.Yes : box.Close()
+                                           Return True
+                                       End Function)
+                Assert.True(saving.Result IsNot Nothing, said)
+                Assert.Equal({0, 3D}, {CDec(saving.Result.DocumentWait), saving.Result.Outputs.Single().Quantity})
+            Finally
+                Boxes(AddressOf doc.Close)
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReceiptPermitMovesTheQuantityThatTheItemMovementAndTheStockMovementReportShow()
         Dim main = SignedInMain()
         Licence(Function(tag) True)
