@@ -82,7 +82,10 @@ Partial Public Module SilaPayrollService
         Dim problemCount As Integer = totals.Item7
 
         ' A new run starts as Draft with no journal (QaidID 0) and DocumentWait 1. PostRun later
-        ' clears DocumentWait.
+        ' clears DocumentWait. An existing run keeps its header and lines until the loop below has
+        ' inserted the full new set.
+        Dim newRun As Boolean = (payrollRunId = 0)
+        Dim savedLineIds As New List(Of String)
         If payrollRunId = 0 Then
             Dim saveMarker As String = Guid.NewGuid().ToString("N")
             Dim insertSql As String =
@@ -128,7 +131,53 @@ Partial Public Module SilaPayrollService
                     Return result
                 End If
             End If
-        Else
+        End If
+
+        ' An ID of 0 here means the new header could not be read back after the insert.
+        If payrollRunId = 0 Then
+            result.ErrorMessage = "لم يتم حفظ رأس كشف المرتبات."
+            Return result
+        End If
+
+        ' The level is written only after the header row exists, because it is keyed by
+        ' PayrollRunID.
+        If documentClassification <> -1 Then
+            Dim classificationSaveError As String = OBJ.SqlCommand(VelratoDocumentClassificationFamilies.HeaderLevelSql("TblPayrollRun", "PayrollRunID", payrollRunId, documentClassification), False)
+            If classificationSaveError.Trim() <> "" Then
+                result.ErrorMessage = classificationSaveError
+                Return result
+            End If
+        End If
+
+        For Each lineRow As DataRow In lines.Rows
+            Dim lineError As String = InsertPayrollLine(payrollRunId, lineRow)
+            If lineError.Trim() <> "" Then
+                DropUnfinishedPayrollSave(payrollRunId, savedLineIds, newRun)
+                result.ErrorMessage = lineError
+                Return result
+            End If
+            Dim treeId As Long = ToLong(lineRow("TreeID"))
+            ' The line ID is the newest live line for this account by this user. Components attach
+            ' to it by TreeID, so two lines with the same TreeID would link all components to the
+            ' last one.
+            Dim findLineSql As String = "SELECT TOP(1) PayrollLineID FROM TblPayrollLine WHERE PayrollRunID=" & payrollRunId & " AND TreeID=" & treeId & " AND SaveUser=" & userId & " AND ISNULL(Del,0)<>1 ORDER BY PayrollLineID DESC"
+            Dim lineId As Long = ToLong(OBJ.GetValue(findLineSql, "PayrollLineID"))
+            savedLineIds.Add(CStr(lineId))
+            If components IsNot Nothing Then
+                ' Components are matched to their line by TreeID. A line with no matching
+                ' component rows simply has none.
+                For Each componentRow As DataRow In components.Select("TreeID = " & treeId)
+                    lineError = InsertPayrollComponent(payrollRunId, lineId, componentRow)
+                    If lineError.Trim() <> "" Then
+                        DropUnfinishedPayrollSave(payrollRunId, savedLineIds, newRun)
+                        result.ErrorMessage = lineError
+                        Return result
+                    End If
+                Next
+            End If
+        Next
+
+        If Not newRun Then
             ' Saving always sets the status back to Draft. A Reviewed run that is edited must be
             ' approved again before it can post.
             Dim updateSql As String =
@@ -155,60 +204,36 @@ Partial Public Module SilaPayrollService
                 "WHERE PayrollRunID=" & payrollRunId
             Dim updateError As String = OBJ.SqlCommand(updateSql, False)
             If updateError.Trim() <> "" Then
+                DropUnfinishedPayrollSave(payrollRunId, savedLineIds, newRun)
                 result.ErrorMessage = updateError
                 Return result
             End If
-            ' Old components and lines are soft-deleted, not removed. The loop below then
-            ' re-inserts the full set from the caller's tables.
-            OBJ.SqlCommand("UPDATE TblPayrollComponent SET Del=1 WHERE PayrollRunID=" & payrollRunId, False)
-            OBJ.SqlCommand("UPDATE TblPayrollLine SET Del=1 WHERE PayrollRunID=" & payrollRunId, False)
+            ' Old components and lines are soft-deleted, not removed, once the loop above has
+            ' re-inserted the full set from the caller's tables.
+            OBJ.SqlCommand("UPDATE TblPayrollComponent SET Del=1 WHERE PayrollRunID=" & payrollRunId & " AND PayrollLineID NOT IN (" & String.Join(",", savedLineIds) & ")", False)
+            OBJ.SqlCommand("UPDATE TblPayrollLine SET Del=1 WHERE PayrollRunID=" & payrollRunId & " AND PayrollLineID NOT IN (" & String.Join(",", savedLineIds) & ")", False)
         End If
-
-        ' An ID of 0 here means the new header could not be read back after the insert.
-        If payrollRunId = 0 Then
-            result.ErrorMessage = "لم يتم حفظ رأس كشف المرتبات."
-            Return result
-        End If
-
-        ' The level is written only after the header row exists, because it is keyed by
-        ' PayrollRunID.
-        If documentClassification <> -1 Then
-            Dim classificationSaveError As String = OBJ.SqlCommand(VelratoDocumentClassificationFamilies.HeaderLevelSql("TblPayrollRun", "PayrollRunID", payrollRunId, documentClassification), False)
-            If classificationSaveError.Trim() <> "" Then
-                result.ErrorMessage = classificationSaveError
-                Return result
-            End If
-        End If
-
-        For Each lineRow As DataRow In lines.Rows
-            Dim lineError As String = InsertPayrollLine(payrollRunId, lineRow)
-            If lineError.Trim() <> "" Then
-                result.ErrorMessage = lineError
-                Return result
-            End If
-            Dim treeId As Long = ToLong(lineRow("TreeID"))
-            ' The line ID is the newest live line for this account by this user. Components attach
-            ' to it by TreeID, so two lines with the same TreeID would link all components to the
-            ' last one.
-            Dim findLineSql As String = "SELECT TOP(1) PayrollLineID FROM TblPayrollLine WHERE PayrollRunID=" & payrollRunId & " AND TreeID=" & treeId & " AND SaveUser=" & userId & " AND ISNULL(Del,0)<>1 ORDER BY PayrollLineID DESC"
-            Dim lineId As Long = ToLong(OBJ.GetValue(findLineSql, "PayrollLineID"))
-            If components IsNot Nothing Then
-                ' Components are matched to their line by TreeID. A line with no matching
-                ' component rows simply has none.
-                For Each componentRow As DataRow In components.Select("TreeID = " & treeId)
-                    lineError = InsertPayrollComponent(payrollRunId, lineId, componentRow)
-                    If lineError.Trim() <> "" Then
-                        result.ErrorMessage = lineError
-                        Return result
-                    End If
-                Next
-            End If
-        Next
 
         result.Success = True
         result.PayrollRunID = payrollRunId
         Return result
     End Function
+
+    ''' <summary>
+    ''' Soft-deletes what a save that failed part way has written: the lines it inserted with their
+    ''' components, or the whole run when that save created it. The lines of an existing run that
+    ''' it was replacing stay as they were.
+    ''' </summary>
+    Private Sub DropUnfinishedPayrollSave(ByVal payrollRunId As Long, ByVal savedLineIds As List(Of String), ByVal newRun As Boolean)
+        If newRun Then
+            OBJ.SqlCommand("UPDATE TblPayrollComponent SET Del=1 WHERE PayrollRunID=" & payrollRunId, False)
+            OBJ.SqlCommand("UPDATE TblPayrollLine SET Del=1 WHERE PayrollRunID=" & payrollRunId, False)
+            OBJ.SqlCommand("UPDATE TblPayrollRun SET Del=1 WHERE PayrollRunID=" & payrollRunId, False)
+        ElseIf savedLineIds.Count > 0 Then
+            OBJ.SqlCommand("UPDATE TblPayrollComponent SET Del=1 WHERE PayrollRunID=" & payrollRunId & " AND PayrollLineID IN (" & String.Join(",", savedLineIds) & ")", False)
+            OBJ.SqlCommand("UPDATE TblPayrollLine SET Del=1 WHERE PayrollRunID=" & payrollRunId & " AND PayrollLineID IN (" & String.Join(",", savedLineIds) & ")", False)
+        End If
+    End Sub
 
     Public Function ApproveRun(payrollRunId As Long) As String
         If EnsurePayrollSchemaReady(True) = False Then Return "لم يتم تجهيز جداول المرتبات."

@@ -603,6 +603,49 @@ Public Class CrmHrTests
         Assert.Contains(mistakes, Function(m) m.Contains("كود بند المرتبات مطلوب"))
     End Sub
 
+    <Fact>
+    Public Sub PayrollDraftEditedWithALineThatFailsToSaveKeepsItsSavedLinesAndTotals()
+        SignedInCompany.Ensure()
+        Dim told As New List(Of String), failed As New List(Of String)
+        Behind({VelratoModuleAccessService.LicenseAccounting, VelratoModuleAccessService.LicensePayroll}, Sub()
+            Using main As New FrmMain()
+                Answering(AddressOf main.Show, Function(f) f Is main)
+                told.AddRange(Answering(Sub() CType(Member(main, "BarEmployee"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) f.GetType().Name = "FrmAccountCard"))
+                Dim card = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.GetType().Name = "FrmAccountCard")
+                card.Controls.Find("TreeName", True).Single().Text = "وائل منصور"
+                card.Controls.Find("EmpMoratab", True).Single().Text = "700"
+                told.AddRange(Answering(Sub() CType(Member(card, "SaveAccount"), Button).PerformClick(), Function(f) False))
+                card.Close()
+                told.AddRange(Answering(Sub() CType(Member(main, "BarPayrollRun"), DevExpress.XtraBars.BarItem).PerformClick(), Function(f) TypeOf f Is FrmPayrollRun))
+                Dim run = Application.OpenForms.OfType(Of FrmPayrollRun)().Single()
+                ' A month of its own (no other draft of these employees overlaps it), drafted from the program's salaries and saved.
+                Dim month = New Date(2001 + New Random().Next(40), 1 + New Random().Next(12), 1)
+                CType(Member(run, "PeriodFrom"), DevExpress.XtraEditors.BaseEdit).EditValue = month
+                CType(Member(run, "PeriodTo"), DevExpress.XtraEditors.BaseEdit).EditValue = month.AddMonths(1).AddDays(-1)
+                told.AddRange(Answering(Sub() CType(Member(run, "BtnPreview"), Button).PerformClick(),
+                    Function(f)
+                        If f.Text <> "كشف المرتبات" Then Return False
+                        f.DialogResult = DialogResult.Yes : Return True
+                    End Function))
+                told.AddRange(Answering(Sub() CType(Member(run, "BtnSaveDraft"), Button).PerformClick(), Function(f) False))
+                Dim runId = CLng(Member(run, "_currentRunId"))
+                Dim saved = SilaPayrollService.PayrollRunLinesTable(runId).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("EmployeeName"))).OrderBy(Function(n) n).ToArray()
+                Assert.Contains("وائل منصور", saved)
+                ' Saved again with his line's hourly rate larger than a payroll line holds: the save fails.
+                Dim line = CType(Member(run, "_currentLines"), DataTable).Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("EmployeeName")) = "وائل منصور")
+                line("HourlySalaryRate") = 10000000000000D
+                failed.AddRange(Answering(Sub() CType(Member(run, "BtnSaveDraft"), Button).PerformClick(), Function(f) False))
+                ' The run keeps every line it had, and its total is still theirs.
+                Dim kept = SilaPayrollService.PayrollRunLinesTable(runId)
+                Assert.Equal(saved, kept.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("EmployeeName"))).OrderBy(Function(n) n).ToArray())
+                Assert.Equal(kept.Rows.Cast(Of DataRow)().Sum(Function(r) CDec(r("FinalNetSalary"))), CDec(SilaPayrollService.PayrollRunRow(runId)("TotalFinalNet")))
+                run.Close()
+            End Using
+        End Sub)
+        Assert.Contains(told, Function(t) t.Contains("تم حفظ مسودة كشف المرتبات رقم"))
+        Assert.DoesNotContain(failed, Function(t) t.Contains("تم حفظ مسودة كشف المرتبات رقم"))
+    End Sub
+
     ''' <summary>Runs act on the CRM's "my day" screen as FrmMain's CRM button opens it (behind the CRM licence), once loaded;
     ''' the desktop's state is set meanwhile as in the deals test (no headless flag left by an earlier test).</summary>
     Private Shared Sub OnMyDay(act As Action(Of FrmCrmToday), ParamArray alsoLicensed As String())
