@@ -228,7 +228,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         If operatorValue = "contains" OrElse operatorValue = "like" Then
             conditions.Add(sqlExpression & " LIKE N'%" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "%'")
         Else
-            conditions.Add(sqlExpression & " = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "'")
+            conditions.Add(sqlExpression & " = N'" & value.Replace("'", "''") & "'")
         End If
     End Sub
 

@@ -1368,4 +1368,12 @@ Public Class AdminTests
         append.Invoke(Nothing, {where, "i.ItemID", New VelratoPlanFilter With {.Field = "item_id", .Operator = "contains", .Value = "5"}})
         Assert.Equal({"i.ItemID BETWEEN 1 AND 9"}, where)
     End Sub
+
+    <Fact>
+    Public Sub AssistantProfitReportFilteredOnATradeNumberWithAnUnderscoreComparesTheNumberAsWritten()
+        Dim where As New List(Of String)
+        Dim append = GetType(SilaSqlSelectBuilder).GetMethod("AppendLikeOrEqualsCondition", BindingFlags.Static Or BindingFlags.NonPublic)
+        append.Invoke(Nothing, {where, "c.ItemAlraqmAltejary", New VelratoPlanFilter With {.Field = "item_trade_no", .Operator = "=", .Value = "AB_12"}})
+        Assert.Equal({"c.ItemAlraqmAltejary = N'AB_12'"}, where)
+    End Sub
 End Class
