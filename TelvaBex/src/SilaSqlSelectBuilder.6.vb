@@ -142,7 +142,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
 
     Private Shared Function BuildSqlNVarCharLiteral(ByVal value As String) As String
         ' A null value becomes the empty literal N''.
-        Return "N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(If(value, "")) & "'"
+        Return "N'" & (If(value, "")).Replace("'", "''") & "'"
     End Function
 
     ''' <summary>
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         Dim value As String = (If(filterItem.Value, "")).Trim()
         If value = "" Then Return ""
 
-        Return columnExpression & " " & normalizedOperator & " N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(value) & "'"
+        Return columnExpression & " " & normalizedOperator & " N'" & value.Replace("'", "''") & "'"
     End Function
 
     Private Shared Function NormalizeStatementComparisonOperator(ByVal operatorValue As String) As String

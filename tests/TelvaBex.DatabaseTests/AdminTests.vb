@@ -1376,4 +1376,10 @@ Public Class AdminTests
         append.Invoke(Nothing, {where, "c.ItemAlraqmAltejary", New VelratoPlanFilter With {.Field = "item_trade_no", .Operator = "=", .Value = "AB_12"}})
         Assert.Equal({"c.ItemAlraqmAltejary = N'AB_12'"}, where)
     End Sub
+
+    <Fact>
+    Public Sub AssistantStatementFilteredOnACurrencyNameWithAnUnderscoreComparesTheNameAsWritten()
+        Dim build = GetType(SilaSqlSelectBuilder).GetMethod("BuildStatementTextFilterCondition", BindingFlags.Static Or BindingFlags.NonPublic)
+        Assert.Equal("v.CurrName = N'USD_2'", CStr(build.Invoke(Nothing, {"v.CurrName", New VelratoPlanFilter With {.Field = "currency_name", .Operator = "=", .Value = "USD_2"}})))
+    End Sub
 End Class
