@@ -147,7 +147,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     Public Shared Function BuildJournalMovementGroupReport(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim outerConditions = BuildJournalMovementWhere(plan, "a", "b", True)
         Dim openingConditions = BuildJournalMovementWhere(plan, "z", "y", False)
-        If plan IsNot Nothing AndAlso plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) Then
+        If plan IsNot Nothing AndAlso plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.To) Then
             openingConditions.Add("CAST(z.DocumentDate AS date) < CAST(N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(plan.DateRange.From.Trim()) & "' AS date)")
         Else
             openingConditions.Add("1 = 0")
