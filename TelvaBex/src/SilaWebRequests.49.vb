@@ -121,7 +121,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' numbers. A result of 0 means no sheet was found or the LoanTo column is absent.
         If journalSheetId <= 0 Then
             ' fall back to the earliest sheet with an empty LoanTo, when that column exists.
-            Dim loanSheetReady As Object = VelratoStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblSheet',N'LoanTo') IS NULL SELECT CONVERT(bigint,0) ELSE EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE Del<>1 AND DocumentType=11 AND LEN(LTRIM(RTRIM(ISNULL(LoanTo,N''''))))=0 ORDER BY SheetID),0)'")
+            Dim loanSheetReady As Object = VelratoStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblSheet',N'LoanTo') IS NULL SELECT CONVERT(bigint,0) ELSE EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE ISNULL(Del,0)<>1 AND DocumentType=11 AND LEN(LTRIM(RTRIM(ISNULL(LoanTo,N''''))))=0 ORDER BY SheetID),0)'")
             If loanSheetReady IsNot Nothing AndAlso Not IsDBNull(loanSheetReady) Then _
                 journalSheetId = Convert.ToInt64(loanSheetReady, CultureInfo.InvariantCulture)
         End If
