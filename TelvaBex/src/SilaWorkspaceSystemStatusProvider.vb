@@ -432,6 +432,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
         ' overwritten here.
         If snapshot.ChartRows Is Nothing OrElse snapshot.ChartRows.Rows.Count = 0 Then
             snapshot.ChartTitle = "التنبيهات حسب النوع"
+            alerts = Await Task.Run(Function() TelvaBexAlertCenterService.LoadAllAlerts(Date.Today, Date.Today), cancellationToken).ConfigureAwait(False)
             snapshot.ChartRows = CreateAlertCategoryChart(alerts)
         End If
         ' This guarantees that ChartRows is never Nothing, so the view always gets a table with

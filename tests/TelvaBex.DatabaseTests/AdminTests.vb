@@ -1382,4 +1382,28 @@ Public Class AdminTests
         Dim build = GetType(SilaSqlSelectBuilder).GetMethod("BuildStatementTextFilterCondition", BindingFlags.Static Or BindingFlags.NonPublic)
         Assert.Equal("v.CurrName = N'USD_2'", CStr(build.Invoke(Nothing, {"v.CurrName", New VelratoPlanFilter With {.Field = "currency_name", .Operator = "=", .Value = "USD_2"}})))
     End Sub
+
+    <Fact>
+    Public Sub SystemStatusTileWithoutTheHistoryCommandChartsTodaysAlertsByType()
+        SignedInCompany.Ensure()
+        ' A journal saved as pending today raises an alert; the tile's definition carries no history command.
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Dim journal As New SqlClient.SqlCommand("DECLARE @s bigint = (SELECT TOP (1) SheetID FROM dbo.TblSheet WHERE DocumentType = 11 AND Del <> 1 ORDER BY SheetID); " &
+            "INSERT dbo.TblQaidNo (DocumentType, DocumentID, DocumentNo, DocumentDate, SaveUser, Del, DocumentWait) VALUES (@s, 0, N'PJ-78', @day, 1, 0, 1); SELECT SCOPE_IDENTITY()", New SqlClient.SqlConnection(company))
+        journal.Parameters.AddWithValue("@day", Date.Today)
+        journal.Connection.Open()
+        Dim qaid = CLng(journal.ExecuteScalar())
+        ' Behind the licence (the journal's module), only inside the test.
+        SalesTests.Licence(Function(tag) True)
+        Try
+            Dim tile = SilaWorkspaceModuleDashboardProviderFactory.Create(New VelratoWorkspaceModuleDefinition With {.DashboardProviderKey = "SystemStatus"})
+            Assert.NotEqual(0, tile.LoadAsync(Nothing, Threading.CancellationToken.None).Result.ChartRows.Rows.Count)
+        Finally
+            SalesTests.Licence(Nothing)
+            journal.CommandText = "DELETE dbo.TblQaidNo WHERE QaidID = @q"
+            journal.Parameters.AddWithValue("@q", qaid)
+            journal.ExecuteNonQuery()
+            journal.Connection.Dispose()
+        End Try
+    End Sub
 End Class
