@@ -731,7 +731,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         Dim rawValue As String = (If(filterItem.Value, "")).Trim()
         If rawValue = "" Then Return ""
 
-        Return columnExpression & " = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(rawValue) & "'"
+        Return columnExpression & " = N'" & rawValue.Replace("'", "''") & "'"
     End Function
 
     Private Shared Function BuildCustomerTreeScopePredicate(treeAlias As String) As String
@@ -803,7 +803,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         Dim rawValue As String = (If(filterItem.Value, "")).Trim()
         If rawValue = "" Then Return
 
-        conditions.Add(columnExpression & " " & operatorText & " N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(rawValue) & "'")
+        conditions.Add(columnExpression & " " & operatorText & " N'" & rawValue.Replace("'", "''") & "'")
     End Sub
 
     Private Shared Function NormalizeComparisonOperator(operatorValue As String) As String

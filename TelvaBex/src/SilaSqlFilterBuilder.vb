@@ -437,7 +437,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         If receiptNoValue <> "" AndAlso Decimal.TryParse(receiptNoValue, NumberStyles.Any, CultureInfo.InvariantCulture, receiptNoDecimal) Then
             conditions.Add(prefix & "DocumentNo = " & Decimal.Truncate(receiptNoDecimal).ToString(CultureInfo.InvariantCulture))
         ElseIf receiptNoValue <> "" Then
-            conditions.Add(prefix & "DocumentNo = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(receiptNoValue) & "'")
+            conditions.Add(prefix & "DocumentNo = N'" & receiptNoValue.Replace("'", "''") & "'")
         End If
 
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing AndAlso plan.Entities.Account IsNot Nothing AndAlso plan.Entities.Account.Id.HasValue AndAlso plan.Entities.Account.Id.Value > 0 Then
@@ -459,7 +459,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         ' centre has that name, the subquery yields NULL and no receipt passes.
         Dim treeCostNameValue = GetFilterValue(plan, "tree_cost_name")
         If treeCostNameValue <> "" Then
-            Dim treeCostNameEscaped = VelratoCanonicalTerms.EscapeSqlLikeValue(treeCostNameValue)
+            Dim treeCostNameEscaped = treeCostNameValue.Replace("'", "''")
             conditions.Add(prefix & "TreeCostID = (SELECT TOP 1 TreeCostID FROM TblTreeCost WHERE TreeCostName = N'" & treeCostNameEscaped & "')")
         Else
             Dim treeCostIdValue = GetFilterValue(plan, "tree_cost_id")
@@ -570,7 +570,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
 
         Dim invoiceDocumentNoValue = GetFilterValue(plan, "invoice_document_no")
         If invoiceDocumentNoValue <> "" Then
-            conditions.Add(prefix & "DocumentNo = N'" & VelratoCanonicalTerms.EscapeSqlLikeValue(invoiceDocumentNoValue) & "'")
+            conditions.Add(prefix & "DocumentNo = N'" & invoiceDocumentNoValue.Replace("'", "''") & "'")
         End If
 
         Dim invoiceIdFromValue = GetFilterValue(plan, "invoice_id_from")
@@ -817,7 +817,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         If safeOperator = "not_contains" Then conditions.Add(columnExpression & " NOT LIKE N'%" & escaped & "%'")
         If safeOperator = "starts_with" Then conditions.Add(columnExpression & " LIKE N'" & escaped & "%'")
         If safeOperator = "ends_with" Then conditions.Add(columnExpression & " LIKE N'%" & escaped & "'")
-        If safeOperator = "=" OrElse safeOperator = "<>" Then conditions.Add(columnExpression & " " & safeOperator & " N'" & escaped & "'")
+        If safeOperator = "=" OrElse safeOperator = "<>" Then conditions.Add(columnExpression & " " & safeOperator & " N'" & rawValue.Replace("'", "''") & "'")
     End Sub
 
     ''' <summary>
@@ -848,7 +848,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         ElseIf safeOperator = "ends_with" Then
             matchCondition = "(ancestor_category.CategoryName LIKE N'%" & escaped & "' OR ancestor_category.CategoryCode LIKE N'%" & escaped & "' OR ancestor_path.FullPath LIKE N'%" & escaped & "')"
         ElseIf safeOperator = "=" OrElse safeOperator = "<>" Then
-            matchCondition = "(ancestor_category.CategoryName=N'" & escaped & "' OR ancestor_category.CategoryCode=N'" & escaped & "' OR ancestor_path.FullPath=N'" & escaped & "')"
+            matchCondition = "(ancestor_category.CategoryName=N'" & rawValue.Replace("'", "''") & "' OR ancestor_category.CategoryCode=N'" & rawValue.Replace("'", "''") & "' OR ancestor_path.FullPath=N'" & rawValue.Replace("'", "''") & "')"
         Else
             Exit Sub
         End If
