@@ -4198,19 +4198,43 @@ IF COL_LENGTH(N'dbo.TblMedicalSpecialtyModule', N'SortOrder') IS NULL ALTER TABL
 --[TblMedicalTextTemplate]
 IF OBJECT_ID(N'dbo.TblMedicalTextTemplate', N'U') IS NULL CREATE TABLE [dbo].[TblMedicalTextTemplate] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [FieldCaption] nvarchar(250) NULL,
+    [FieldKey] nvarchar(250) NULL,
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
+    [IsSystemTemplate] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateLanguage] nvarchar(50) NULL,
+    [TemplateText] nvarchar(max) NULL,
     [UseCount] int NULL DEFAULT 0)
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'Del') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [Del] int NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'DocNo') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [DocNo] bigint NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditDate] date NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditTime') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditTime] time(7) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EditUser') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EditUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EiadaNo') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EiadaNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'EiadaTypeNo') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [EiadaTypeNo] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'FieldCaption') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [FieldCaption] nvarchar(250) NULL
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'FieldKey') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [FieldKey] nvarchar(250) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsDoctorTemplate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsDoctorTemplate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsFavorite') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsFavorite] bit NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'IsSystemTemplate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [IsSystemTemplate] bit NULL DEFAULT 0
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'LastUseDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [LastUseDate] datetime NULL
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'SaveDate') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [SaveDate] date NULL
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'SaveTime') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [SaveTime] time(7) NULL
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'SaveUser') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [SaveUser] bigint NULL DEFAULT 0
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'TemplateLanguage') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [TemplateLanguage] nvarchar(50) NULL
+IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'TemplateText') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [TemplateText] nvarchar(max) NULL
 IF COL_LENGTH(N'dbo.TblMedicalTextTemplate', N'UseCount') IS NULL ALTER TABLE [dbo].[TblMedicalTextTemplate] ADD [UseCount] int NULL DEFAULT 0
 
 --[TblNisba]

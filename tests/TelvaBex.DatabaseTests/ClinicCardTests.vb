@@ -319,6 +319,43 @@ Public Class ClinicCardTests
         End Try
     End Sub
 
+    ''' <summary>Right-clicks the editor as the user does and gives the item of its shortcut menu with that caption.</summary>
+    Private Shared Function MenuItem(editor As DevExpress.XtraEditors.TextEdit, caption As String) As ToolStripItem
+        GetType(Control).GetMethod("OnMouseUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(editor.MaskBox, {New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0)})
+        Dim strips = CType(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), IEnumerable(Of WeakReference))
+        Return strips.Select(Function(w) TryCast(w.Target, ContextMenuStrip)).Where(Function(m) m IsNot Nothing AndAlso m.Visible).SelectMany(Function(m) m.Items.Cast(Of ToolStripItem)()).First(Function(i) i.Text = caption)
+    End Function
+
+    <Fact>
+    Public Sub DoctorsClinicSavesTheComplaintAsASuggestionThatItsSuggestionSearchLists()
+        Dim main = ClinicTests.SignedInMain()
+        Try
+            Dim doctor = "Dr. Rami Sharif"
+            Dim patient = "", visit = ""
+            Dim unit = Visited(main, doctor, New String() {"Hamza", "Adel", "Omar", "Sharif"}, "0925671234", patient, visit)
+            Dim clinicCard = SalesTests.Open(Of FrmDoctorCard)(main, "BarHospitalDoctorCard")
+            Dim saved = "", rows As New List(Of String)
+            Try
+                ClinicTests.Picking(clinicCard, "EiadaName_ButtonClick", unit(1))
+                ClinicTests.Picking(clinicCard, "DocName_ButtonClick", doctor)
+                Field(clinicCard, "FatoraID").Text = visit
+                Assert.Equal("", ClinicTests.Key(clinicCard, "FatoraID_KeyDown"))
+                ' The complaint's shortcut menu adds its text to the suggestions; its «اختيار اقتراح» lists it as a template.
+                Dim complaint = CType(Field(clinicCard, "MainComplain"), DevExpress.XtraEditors.TextEdit)
+                complaint.Text = "Dull headache since the morning"
+                saved = ClinicTests.Boxes(AddressOf MenuItem(complaint, "إضافة إلى الاقتراحات: Chief complaint").PerformClick)
+                Within(Of FrmMedicalTextSuggestionSearch)(AddressOf MenuItem(complaint, "اختيار اقتراح: Chief complaint").PerformClick,
+                    Sub(search) rows = Listed(Member(search, "GridView1"), "SourceType").Zip(Listed(Member(search, "GridView1"), "TemplateText"), Function(a, b) a & "|" & b).ToList())
+            Finally
+                Leave(clinicCard)
+            End Try
+            Assert.Contains("تمت إضافة الاقتراح", saved)
+            Assert.Equal({"Template|Dull headache since the morning"}, rows)
+        Finally
+            SalesTests.Licence(Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub DoctorsClinicLetsTheDoctorsOwnUserWriteADischargeSheetThatReadsBack()
         Dim main = ClinicTests.SignedInMain()

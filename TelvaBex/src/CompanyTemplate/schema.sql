@@ -2462,12 +2462,24 @@ GO
 
 CREATE TABLE [dbo].[TblMedicalTextTemplate] (
     [IDNumber] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Del] int NULL DEFAULT 0,
+    [DocNo] bigint NULL DEFAULT 0,
     [EditDate] date NULL,
     [EditTime] time(7) NULL,
     [EditUser] bigint NULL DEFAULT 0,
+    [EiadaNo] bigint NULL DEFAULT 0,
+    [EiadaTypeNo] bigint NULL DEFAULT 0,
+    [FieldCaption] nvarchar(250) NULL,
+    [FieldKey] nvarchar(250) NULL,
     [IsDoctorTemplate] bit NULL DEFAULT 0,
     [IsFavorite] bit NULL DEFAULT 0,
+    [IsSystemTemplate] bit NULL DEFAULT 0,
     [LastUseDate] datetime NULL,
+    [SaveDate] date NULL,
+    [SaveTime] time(7) NULL,
+    [SaveUser] bigint NULL DEFAULT 0,
+    [TemplateLanguage] nvarchar(50) NULL,
+    [TemplateText] nvarchar(max) NULL,
     [UseCount] int NULL DEFAULT 0
 )
 GO

@@ -67,8 +67,8 @@ namespace SqlServerStandIn.Translation
             return body + OrderAndLimit(q);
         }
 
-        /// <summary>Columns of UNION branches that SQL Server converts to a number because another branch gives a number
-        /// there (data type precedence); PostgreSQL won't match text with a number, so they go through tsql.num.</summary>
+        /// <summary>Columns (and named ISNULLs) of UNION branches that SQL Server converts to a number because another branch gives a number
+        /// there (data type precedence); PostgreSQL won't match text or a bit with a number, so they go through tsql.num.</summary>
         readonly HashSet<SelectScalarExpression> toNumber = new();
 
         void NumberColumns(BinaryQueryExpression b)
@@ -93,6 +93,8 @@ namespace SqlServerStandIn.Translation
                 if (specs.Any(s => Numeric(s.SelectElements[i])))
                     foreach (var s in specs)
                         if (s.SelectElements[i] is SelectScalarExpression { Expression: ColumnReferenceExpression } c) toNumber.Add(c);
+                        else if (s.SelectElements[i] is SelectScalarExpression { ColumnName: not null, Expression: FunctionCall { FunctionName.Value: var f } } n
+                                 && f.Equals("ISNULL", StringComparison.OrdinalIgnoreCase)) toNumber.Add(n);
         }
 
         /// <summary>A branch of UNION / EXCEPT / INTERSECT: in parentheses where it has its own TOP or ORDER BY.</summary>
