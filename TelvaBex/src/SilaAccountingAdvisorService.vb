@@ -1556,7 +1556,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     ''' </summary>
     Private Shared Function CleanAccountPhrase(value As String) As String
         Dim result As String = NormalizeDigits(If(value, ""))
-        result = Regex.Replace(result, "(حساب|الحساب|قيد|مالي|مالية|بقيمة|قيمة|قيمه|اصرف|صرف|سداد|تحصيل|اقترح)", " ", RegexOptions.IgnoreCase)
+        result = Regex.Replace(result, "\b(حساب|الحساب|قيد|مالي|مالية|بقيمة|قيمة|قيمه|اصرف|صرف|سداد|تحصيل|اقترح)\b", " ", RegexOptions.IgnoreCase)
         result = Regex.Replace(result, "\b\d+(?:[,.]\d+)?\b", " ")
         Return NormalizeSpaces(result)
     End Function

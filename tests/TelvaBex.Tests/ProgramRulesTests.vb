@@ -137,4 +137,11 @@ Public Class ProgramRulesTests
         Assert.Equal(8L, prepared.Eligible.Single().AccountId)
         Assert.Equal(7L, prepared.Excluded.Single().AccountId)
     End Sub
+
+    <Fact>
+    Public Sub AccountAdvisorKeepsABankNameThatHoldsAFillerWord()
+        ' The word for bank holds the filler word for paying inside it.
+        Dim clean = GetType(SilaAccountingAdvisorService).GetMethod("CleanAccountPhrase", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Assert.Equal("مصرف الجمهورية", CStr(clean.Invoke(Nothing, New Object() {"حساب مصرف الجمهورية"})))
+    End Sub
 End Class
