@@ -207,7 +207,7 @@ Public NotInheritable Class SilaDateRangeResolver
 
     For Each monthName As String In ArabicMonthNames.Keys
       normalized = Regex.Replace(normalized,
-                                 "(?:^|\s)(?:(?:شهر|لشهر|للشهر|الشهر)\s+)?" & Regex.Escape(monthName) & "(?:\s*(?:سنة|عام|لعام|لسنة)?\s*(?:19|20)[0-9]{2})?",
+                                 "(?:^|\s)(?:(?:شهر|لشهر|للشهر|الشهر)\s+)?" & Regex.Escape(monthName) & "(?!\p{L})(?:\s*(?:سنة|عام|لعام|لسنة)?\s*(?:19|20)[0-9]{2})?",
                                  " ",
                                  RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
     Next
@@ -356,7 +356,7 @@ Public NotInheritable Class SilaDateRangeResolver
         Dim monthName = VelratoCanonicalTerms.NormalizeArabic(monthEntry.Key).ToLowerInvariant()
         ' An empty name would leave a pattern that matches any text.
         If monthName = "" Then Continue For
-        Dim monthPattern = "(?:^|\s)" & Regex.Escape(monthName) & "(?:\s*(?:سنه|عام|لعام|لسنه)?\s*((?:19|20)[0-9]{2}))?"
+        Dim monthPattern = "(?:^|\s)" & Regex.Escape(monthName) & "(?!\p{L})(?:\s*(?:سنه|عام|لعام|لسنه)?\s*((?:19|20)[0-9]{2}))?"
         Dim monthWordMatch = Regex.Match(questionText, monthPattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
         If monthWordMatch.Success Then
           monthNumber = monthEntry.Value

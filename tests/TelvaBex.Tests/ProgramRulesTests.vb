@@ -144,4 +144,10 @@ Public Class ProgramRulesTests
         Dim clean = GetType(SilaAccountingAdvisorService).GetMethod("CleanAccountPhrase", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         Assert.Equal("مصرف الجمهورية", CStr(clean.Invoke(Nothing, New Object() {"حساب مصرف الجمهورية"})))
     End Sub
+
+    <Fact>
+    Public Sub AWordBeginningWithTheShortAugustNameIsNoMonth()
+        Assert.Equal("none", SilaDateRangeResolver.Resolve("مبيعات فرع ابو سليم", Nothing).Kind)
+        Assert.Equal("مبيعات فرع ابو سليم", SilaDateRangeResolver.StripDateExpressions("مبيعات فرع ابو سليم"))
+    End Sub
 End Class
