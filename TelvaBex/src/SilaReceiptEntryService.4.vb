@@ -275,7 +275,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         If explicit.Success Then Return TryParseUserDecimal(explicit.Groups(1).Value, amount)
         If TryExtractArabicAmountWords(normalized, amount, logContext) Then Return True
 
-        Dim matches = Regex.Matches(normalized, "(?<!فرع\s)(?<!مركز\s)(?<!خصم\s*[0-9.,]*)([0-9]+(?:[.,][0-9]+)?)", RegexOptions.IgnoreCase)
+        Dim matches = Regex.Matches(normalized, "(?<![0-9])(?<!فرع\s)(?<!مركز\s)(?<!خصم\s*[0-9.,]*)([0-9]+(?:[.,][0-9]+)?)", RegexOptions.IgnoreCase)
         For index = matches.Count - 1 To 0 Step -1
             Dim parsed As Decimal = 0D
             If TryParseUserDecimal(matches(index).Groups(1).Value, parsed) AndAlso parsed > 0 Then

@@ -150,4 +150,12 @@ Public Class ProgramRulesTests
         Assert.Equal("none", SilaDateRangeResolver.Resolve("مبيعات فرع ابو سليم", Nothing).Kind)
         Assert.Equal("مبيعات فرع ابو سليم", SilaDateRangeResolver.StripDateExpressions("مبيعات فرع ابو سليم"))
     End Sub
+
+    <Fact>
+    Public Sub ReceiptAmountBeforeATwoDigitBranchIsTheAmount()
+        Dim draft As New VelratoReceiptEntryDraft()
+        Dim extract = GetType(SilaReceiptEntryService).GetMethod("ExtractAmounts", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        extract.Invoke(Nothing, New Object() {draft, "قبض من محمد 500 فرع 12", Nothing})
+        Assert.Equal(500D, draft.Amount)
+    End Sub
 End Class
