@@ -1471,7 +1471,7 @@ Public NotInheritable Class SilaResultFormatter
             dateValue = CType(value, DateTime)
             Return True
         End If
-        Return DateTime.TryParse(Convert.ToString(value, CultureInfo.InvariantCulture), dateValue)
+        Return Not TryGetDecimalValue(value, Nothing) AndAlso DateTime.TryParse(Convert.ToString(value, CultureInfo.InvariantCulture), dateValue)
     End Function
 
     Private Shared Function FindFirstNonNullValue(dt As DataTable, column As DataColumn) As Object

@@ -158,4 +158,9 @@ Public Class ProgramRulesTests
         extract.Invoke(Nothing, New Object() {draft, "قبض من محمد 500 فرع 12", Nothing})
         Assert.Equal(500D, draft.Amount)
     End Sub
+
+    <Fact>
+    Public Sub AssistantShowsAPriceWithAFractionAsANumber()
+        Assert.Equal("12.50", SilaResultFormatter.FormatCellValue(Nothing, "price", 12.5D))
+    End Sub
 End Class
