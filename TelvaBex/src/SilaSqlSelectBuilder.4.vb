@@ -49,7 +49,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
             Case "document_datetime"
                 Return "DATEADD(SECOND, DATEDIFF(SECOND, 0, a.SaveTime), CAST(a.DocumentDate AS DATETIME)) AS [" & U("06220650062A") & "]"
             Case "days_overdue"
-                Return "DATEDIFF(DAY, GETDATE(), a.EstehqaqDate) AS [" & U("0638064802310627") & "]"
+                Return "DATEDIFF(DAY, a.EstehqaqDate, GETDATE()) AS [" & U("0638064802310627") & "]"
             Case "invoice_status"
                 Return "CASE WHEN ISNULL(a.Del, 0) = 1 THEN N" & ChrW(39) & U("0645068106557208") & ChrW(39) & " WHEN ISNULL(a.DocumentWait, 0) = 1 THEN N" & ChrW(39) & U("064506780642") & ChrW(39) & " WHEN ISNULL(a.FatoraType, 0) = 2 THEN N" & ChrW(39) & U("06110644") & ChrW(39) & " ELSE N" & ChrW(39) & U("062A0645") & ChrW(39) & " END AS [" & U("064806110639088F") & "]"
             Case "payment_type"

@@ -1384,6 +1384,16 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub AssistantInvoiceListCountsTheDaysSinceAPassedDueDateAsOverdue()
+        ' An invoice fell due five days ago; the column's day count without its heading.
+        Dim build = GetType(SilaSqlSelectBuilder).GetMethod("BuildInvoiceMovementColumnExpressionPatched", BindingFlags.Static Or BindingFlags.NonPublic)
+        Using query As New SqlClient.SqlCommand("SELECT " & CStr(build.Invoke(Nothing, {"days_overdue", False, False})).Split({" AS ["}, StringSplitOptions.None)(0) & " FROM (SELECT DATEADD(DAY, -5, GETDATE()) AS EstehqaqDate) a", New SqlClient.SqlConnection(CStr(SignedInCompany.ConnectionSettings()("serverCn"))))
+            query.Connection.Open()
+            Assert.Equal(5, CInt(query.ExecuteScalar()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SystemStatusTileWithoutTheHistoryCommandChartsTodaysAlertsByType()
         SignedInCompany.Ensure()
         ' A journal saved as pending today raises an alert; the tile's definition carries no history command.
