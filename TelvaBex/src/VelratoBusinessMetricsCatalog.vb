@@ -26,12 +26,20 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
                 Return "inventory_value_report"
             End If
 
+            ' The longest synonym found names the most specific measure.
+            Dim bestKey = ""
+            Dim bestLength = 0
             For Each pair In _definitions
                 If clean = pair.Key Then Return pair.Key
-                If pair.Value.Synonyms IsNot Nothing AndAlso VelratoCanonicalTerms.ContainsAny(clean, pair.Value.Synonyms) Then
-                    Return pair.Key
-                End If
+                If pair.Value.Synonyms Is Nothing Then Continue For
+                For Each synonym In pair.Value.Synonyms
+                    If synonym.Length > bestLength AndAlso VelratoCanonicalTerms.ContainsAny(clean, synonym) Then
+                        bestKey = pair.Key
+                        bestLength = synonym.Length
+                    End If
+                Next
             Next
+            If bestKey <> "" Then Return bestKey
         End If
 
         Return InferMetric(domain, action, userText, detailLevel)
