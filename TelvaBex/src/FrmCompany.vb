@@ -183,12 +183,12 @@ Public Class FrmCompany
                 Doon = "UPDATE TblCompany SET EditUser=" & User & ", EditDate='" & Format(Now, "yyyy-MM-dd") & "', EditTime='" & Format(Now, "HH:mm:ss") & "' WHERE ComNo=" & OBJ.ToDec(ComNo.Text)
                 OBJ.SqlCommand(Doon, False)
                 SetUserHistory(0, OBJ.ToDec(ComNo.Text), "تعديل شركة تأمين", "تعديل شركة تأمين [ " & OBJ.ToDec(ComNo.Text) & " - " & ComName.Text.Trim & " ]  عند الساعة: " & Now & " ")
-            End If
-            ' Quotes are doubled and the literal is N-prefixed so Arabic names and apostrophes
-            ' survive in the SQL text.
-            ERR = OBJ.SqlCommand("UPDATE TblTree SET TreeName=N'" & ComName.Text.Trim.Replace("'", "''") & "' WHERE TreeID=" & OBJ.ToDec(TreeID.Text), False)
-            If ERR <> "" Then
-                FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                ' Quotes are doubled and the literal is N-prefixed so Arabic names and apostrophes
+                ' survive in the SQL text.
+                ERR = OBJ.SqlCommand("UPDATE TblTree SET TreeName=N'" & com_tamen_name.Text.Trim.Replace("'", "''") & "' WHERE TreeID=" & OBJ.ToDec(TreeID.Text), False)
+                If ERR <> "" Then
+                    FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ERR, "FrmCompany.BtnSave_Click", Me, MessageBoxIcon.Exclamation)
+                End If
             End If
         End If
         ' The form resets after every path that reaches here, including failed saves.

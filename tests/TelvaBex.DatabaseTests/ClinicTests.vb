@@ -769,7 +769,11 @@ Public Class ClinicTests
             list.FocusedRowHandle = listed.IndexOf("Sahara Insurance / Oasis Oil / Nadia Fathi / 0917654321")
             screen.GetType().GetMethod("GridView_DoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(screen, {Nothing, EventArgs.Empty})
             Assert.Equal("Oasis Oil 0213334444 Nadia Fathi 0917654321", String.Join(" ", {"ComName", "mobile", "mandob_name", "mandob_mobile"}.Select(Function(c) CType(Member(screen, c), Control).Text)))
-            Assert.NotEqual(0D, CDec("0" & CType(Member(screen, "TreeID"), Control).Text))
+            Dim account = CDec("0" & CType(Member(screen, "TreeID"), Control).Text)
+            Assert.NotEqual(0D, account)
+            ' Saved again as an edit: the account keeps its insurer's name.
+            Click(screen, "BtnSave")
+            Assert.Equal("Sahara Insurance", CStr(SalesTests.Scalar("SELECT TreeName FROM dbo.TblTree WHERE TreeID=@p0", account)))
         Finally
             screen.Close()
             Licence(Nothing)
