@@ -375,7 +375,7 @@ Public Class FrmWelvezoNaqlList
     ''' </summary>
     Public Sub ReturnWelvezoNaqlList()
         ReturnedNo = OBJ.ToDec(GridView1.GetFocusedRowCellValue(colWelvezoNaqlListID), Nothing)
-        ReturnedName = GridView1.GetFocusedRowCellValue(colWelvezoNaqlCityName).ToString().Trim()
+        ReturnedName = GridView1.GetFocusedRowCellValue(colWelvezoNaqlListName).ToString().Trim()
         Me.Close()
     End Sub
 

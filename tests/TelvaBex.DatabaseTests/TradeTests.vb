@@ -371,6 +371,10 @@ Public Class TradeTests
                     Dim names = Column(list, "GridView1", "WelvezoNaqlCityName")
                     Dim shown = Enumerable.Range(0, names.Length).Select(Function(r) String.Join(" ", names(r), Plain(Column(list, "GridView1", "WelvezoHajezKmia")(r)), Plain(Column(list, "GridView1", "WelvezoNaqlQema")(r)))).ToArray()
                     Assert.Equal({"Irbid 20 60", "Zarqa 12 35"}, shown.OrderBy(Function(l) l).ToArray())
+                    ' Picked as a picker picks (Enter on a row): the list's name goes back with its number.
+                    list.FormBorderStyle = FormBorderStyle.FixedToolWindow
+                    list.GetType().GetMethod("GridView1_KeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(list, {Nothing, Nothing})
+                    Assert.Equal("Bulk cement routes", list.ReturnedName)
                 Finally
                     SalesTests.Boxes(AddressOf list.Close)
                 End Try
