@@ -137,7 +137,7 @@ Partial Public Class FrmEsalHajez
                     {"Del", OBJ.ToDec(Del.Text)}
                 }
 
-                ERR = OBJ.AddFieldRow("TblQaid",
+                ERR &= OBJ.AddFieldRow("TblQaid",
                 SilaDataAccess.WithNumericDimensionFields(dta1, QaidFrag))
 
                 If ERR <> "" Then
@@ -259,7 +259,7 @@ Partial Public Class FrmEsalHajez
                     {"Del", OBJ.ToDec(Del.Text)}
                 }
 
-                ERR = OBJ.AddFieldRow("TblQaid",
+                ERR &= OBJ.AddFieldRow("TblQaid",
                 SilaDataAccess.WithNumericDimensionFields(dta2, QaidFrag))
 
                 If ERR <> "" Then
