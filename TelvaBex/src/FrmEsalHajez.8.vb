@@ -92,13 +92,14 @@ PrintNow:
         End If
         RPT.Parameters("ReportTitel").Value = LblTitel.Text
         RPT.Parameters("UserName").Value = UserCaption
-        ' TreeName always comes from the TreeName_da box. TreeName2 comes from the stored row: ma
-        ' for form 21, da for form 22. Other form types leave both parameters unset.
+        ' TreeName comes from the box the user fills: TreeName_da for form 21, TreeName_ma for form
+        ' 22. TreeName2 comes from the stored row: ma for form 21, da for form 22. Other form
+        ' types leave both parameters unset.
         If FormType_Number = 21 Then
             RPT.Parameters("TreeName").Value = TreeName_da.Text.Trim
             RPT.Parameters("TreeName2").Value = Sheet.Rows(0)("TreeName_ma")
         ElseIf FormType_Number = 22 Then
-            RPT.Parameters("TreeName").Value = TreeName_da.Text.Trim
+            RPT.Parameters("TreeName").Value = TreeName_ma.Text.Trim
             RPT.Parameters("TreeName2").Value = Sheet.Rows(0)("TreeName_da")
         End If
         RPT.Parameters("WelvezoAlsefa").Value = WelvezoAlsefa.Text.Trim
