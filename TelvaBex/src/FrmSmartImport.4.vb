@@ -185,11 +185,11 @@ Partial Public Class FrmSmartImport
         If XtraMessageBox.Show("سيتم حذف أسطر آخر لصق أو ملف وإعادة تحميلها بالربط الجديد. هل تريد المتابعة؟",
                                "رسـالة", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then Return
         Dim plan = _lastPlan
-        ' ClearAll runs only after the dialog is accepted, so cancelling leaves the current rows
-        ' untouched.
+        ' The last load's rows are removed only after the dialog is accepted, so cancelling leaves
+        ' the current rows untouched.
         If Not ShowMapping(plan) Then Return
         _lastPlan = plan
-        _engine.ClearAll()
+        _engine.RemoveRows(_engine.LastAppendedKeys)
         Dim added = _engine.AppendRows(plan)
         LblSource.Text = SourceSummary(plan, added)
         RefreshAll()

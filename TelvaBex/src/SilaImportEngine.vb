@@ -53,6 +53,9 @@ Public NotInheritable Class SilaImportEngine
         End Get
     End Property
 
+    ''' <summary>The keys of the rows the last <see cref="AppendRows"/> added.</summary>
+    Public ReadOnly Property LastAppendedKeys As New List(Of Guid)()
+
     Public ReadOnly Property IsValidated As Boolean
         Get
             Return _validated
@@ -457,6 +460,8 @@ Public NotInheritable Class SilaImportEngine
             ' text.
             If Not entity.IsBlank() Then entities.Add(entity)
         Next
+        LastAppendedKeys.Clear()
+        LastAppendedKeys.AddRange(entities.Select(Function(row) row.ClientKey))
 
         If entities.Count > 0 Then
             ' The book's trailing blank rows would otherwise sit above the pasted rows.

@@ -1224,6 +1224,57 @@ Public Class StoresTests
     End Sub
 
     <Fact>
+    Public Sub SmartImportRemappingReloadsOnlyTheLastFilesRowsAndKeepsTheEarlierFiles()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True) ' (the import asks the licence by its own tag)
+        Dim context = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Dim first = IO.Path.Combine(IO.Path.GetTempPath(), "items-" & Guid.NewGuid().ToString("N") & ".csv"), second = IO.Path.Combine(IO.Path.GetTempPath(), "items-" & Guid.NewGuid().ToString("N") & ".csv")
+        IO.File.WriteAllText(first, "Item Name,Barcode,Unit,Cost,Price" & vbLf & "Corner bead 2.5m,6221000000700,قطعة,3,5" & vbLf & "Tile edge trim,6221000000717,قطعة,6,10" & vbLf, New Text.UTF8Encoding(True))
+        IO.File.WriteAllText(second, "Item Name,Barcode,Unit,Cost,Price" & vbLf & "Wall plug 8mm,6221000000724,كيس,2,4" & vbLf, New Text.UTF8Encoding(True))
+        Try
+            Dim card = Open(Of FrmItem)(main, "BarItem")
+            Try
+                Dim before = -1, after = -1, done = False
+                PageOf(card, "BtnExcel")
+                Dim shown = Click(card, "BtnExcel", done:=Function() done, pick:=Function(box)
+                    If TypeOf box Is FrmSmartImportMapping Then Return True ' (answered below)
+                    If Not TypeOf box Is FrmSmartImport Then Return False
+                    If done OrElse Not box.Visible Then Return True
+                    done = True
+                    Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+                    Dim busy = Function() CBool(Member(box, "_busy"))
+                    Dim rows = Function() CType(Member(box, "_engine"), SilaImportEngine).Summarize().Total
+                    ' Two files opened one after the other: their rows together; then the second one remapped as it stands.
+                    For Each file In {first, second}
+                        Boxes(Sub() GetType(FrmSmartImport).GetMethod("OpenFile", flags).Invoke(box, {file}), pick:=Function(b) b Is box)
+                        Boxes(Sub() Return, pick:=Function(b) b Is box, done:=Function() Not busy())
+                    Next
+                    before = rows()
+                    Boxes(AddressOf CType(Field(box, "BtnMapping"), Button).PerformClick, pick:=Function(b)
+                        If b Is box Then Return True
+                        If Not TypeOf b Is FrmSmartImportMapping Then Return False
+                        b.GetType().GetMethod("BtnOk_Click", flags).Invoke(b, {Field(b, "BtnOk"), EventArgs.Empty})
+                        Return True
+                    End Function)
+                    Boxes(Sub() Return, pick:=Function(b) b Is box, done:=Function() Not busy())
+                    after = rows()
+                    Boxes(AddressOf box.Close, pick:=Function(b) b Is box)
+                    Return True
+                End Function)
+                Assert.True(before = 3, shown)
+                Assert.Equal(3, after)
+            Finally
+                card.Close()
+            End Try
+        Finally
+            IO.File.Delete(first) : IO.File.Delete(second)
+            Threading.SynchronizationContext.SetSynchronizationContext(context)
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ItemShortcutManagerFromTheItemCardPutsTheItemOnANewPageAndFocusesItWhenOpenedAgain()
         Dim main = SignedInMain()
         Dim context = Threading.SynchronizationContext.Current
