@@ -173,7 +173,7 @@ ORDER BY CASE WHEN ISNULL(u.UnitDefult,0)=1 THEN 0 ELSE 1 END", con)
 SELECT CASE WHEN EXISTS (
     SELECT 1
     FROM dbo.TblGroupAndSheet gs WITH (NOLOCK)
-    WHERE gs.SheetID=(SELECT TOP(1) SheetID FROM dbo.TblItemJardMemo WHERE JardSessionID=@session_id)
+    WHERE gs.SheetID=(SELECT TOP(1) COALESCE(NULLIF(SheetID,0),DocumentType) FROM dbo.TblItemJardMemo WHERE JardSessionID=@session_id)
       AND gs.GroupNo=(SELECT TOP(1) GroupNo FROM dbo.TblUser WITH (NOLOCK) WHERE UserNo=@user_no)
 ) THEN 1 ELSE 0 END",
                 New SqlParameter("@session_id", SqlDbType.BigInt) With {.Value = sessionId},
@@ -182,7 +182,7 @@ SELECT CASE WHEN EXISTS (
 
         ' The sheet count is result set 2 when the group check is present, otherwise result set 1.
         Dim sheetIndex = If(groupIndex >= 0, groupIndex + 1, 1)
-        AppendBatchedStatement(sql, parameters, sheetIndex, "SELECT COUNT(1) FROM dbo.TblSheet WHERE SheetID=(SELECT TOP(1) SheetID FROM dbo.TblItemJardMemo WHERE JardSessionID=@session_id) AND ISNULL(Del,0)<>1",
+        AppendBatchedStatement(sql, parameters, sheetIndex, "SELECT COUNT(1) FROM dbo.TblSheet WHERE SheetID=(SELECT TOP(1) COALESCE(NULLIF(SheetID,0),DocumentType) FROM dbo.TblItemJardMemo WHERE JardSessionID=@session_id) AND ISNULL(Del,0)<>1",
             New SqlParameter("@session_id", SqlDbType.BigInt) With {.Value = sessionId})
 
         Dim tables = ExecuteBatchedTables(con, tx, sql.ToString(), parameters)

@@ -971,6 +971,35 @@ Public Class StoresTests
     End Sub
 
     <Fact>
+    Public Sub StockCountMemoDraftWhoseBookIsHeldInItsDocumentTypeTakesAnotherLine()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True) ' (the opening stock screen asks the licence by its own tag)
+        Try
+            SaveItem(main, "Grout white 5kg", "12", "6221000000731")
+            Document(main, "BarFatoraFirst", {"6221000000731", "10"})
+            Dim memo = Open(Of FrmItemJardMemo)(main, "BarItemJardMemo")
+            Try
+                Dim saved = Function() Not CBool(Member(memo, "_saveRunning")) AndAlso CType(Member(memo, "_saveQueue"), System.Collections.ICollection).Count = 0
+                Dim box = Field(memo, "Txt_Barcode")
+                box.Text = "6221000000731"
+                Assert.Equal("", Boxes(Sub() box.GetType().GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {New KeyEventArgs(Keys.Enter)})))
+                Field(memo, "PhysicalKmia").Text = "9"
+                Assert.Equal("", Click(memo, "BtnSaveLine", done:=saved))
+            Finally
+                Boxes(AddressOf memo.Close)
+            End Try
+            ' The draft as an older one is stored: no SheetID, its book in DocumentType; a line saved on it again.
+            Dim session = CLng(SalesTests.Scalar("SELECT MAX(JardSessionID) FROM dbo.TblItemJardMemo"))
+            SalesTests.Scalar("UPDATE dbo.TblItemJardMemo SET SheetID=0 WHERE JardSessionID=@p0; SELECT 1", session)
+            Dim item = CLng(SalesTests.Scalar("SELECT ItemID FROM dbo.TblItem WHERE ItemBarcode=@p0", "6221000000731"))
+            Dim unit = CLng(SalesTests.Scalar("SELECT UnitID FROM dbo.TblUnity WHERE ItemID=@p0 AND UnitDefult=1", item))
+            SilaItemJardMemoService.SaveLine(session, item, unit, 8D, "", "Manual", "", "Grout white 5kg", "", "", "", 12D)
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WorkOrderMovementReportListsTheOrderWithItsStateAndRefusesAReversedPeriod()
         Dim main = SignedInMain()
         Try
