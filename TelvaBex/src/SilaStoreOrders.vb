@@ -240,7 +240,7 @@ Public NotInheritable Class SilaStoreOrders
                     ' the current quote differs.
                     If Not acceptPriceDifference AndAlso price <> Decimal.Round((CDec(quote("Price")) * CDec(quote("CurrencyRate"))) / d.CurrSarf, 3) Then Throw New InvalidOperationException("STORE_PRICE_CHANGED_REVIEW_REQUIRED")
                 End If
-                d.Items.Add(New VelratoInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = CInt(R("UnitID")), .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = CDec(info.Rows(0)("ItemCost")), .Note = CStr(R("Note"))})
+                d.Items.Add(New VelratoInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = CInt(R("UnitID")), .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = If(IsDBNull(info.Rows(0)("ItemCost")), 0D, CDec(info.Rows(0)("ItemCost"))), .Note = CStr(R("Note"))})
             Next
             ' Zero lines, or a total that differs from the preliminary's stored net, falls through
             ' to STORE_TOTAL_MISMATCH.

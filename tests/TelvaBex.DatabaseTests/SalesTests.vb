@@ -1368,6 +1368,48 @@ Public Class SalesTests
             Licence(Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub OnlineStoreOrderForAnItemWithNoCostIsApprovedAsASalesInvoice()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Dim product = GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("SystemTypeName"), was = product.GetValue(Nothing)
+        product.SetValue(Nothing, SignedInCompany.Session("VelratoName"))
+        Dim company = CType(SignedInCompany.Session("OBJ"), SilaDataAccess).SQLconn.ConnectionString
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim buy = Open(Of FrmFatora)(main, "BarFatoraShra")
+                Try
+                    Lines(buy, {"6221000000073", "5", "35"})
+                    Assert.Equal("", Click(buy, "BtnFatoraDon", Function() Posted(buy)))
+                Finally
+                    Boxes(AddressOf buy.Close, answer:=DialogResult.No)
+                End Try
+                Dim setup = StoreSetUp(main)
+                Dim oil = CLng(Scalar("SELECT ItemID FROM dbo.TblItem WHERE ItemBarcode=@p0", "6221000000073"))
+                setup.SaveProducts({oil}, True, Nothing, Nothing, 0D)
+                ' An order of one oil at its card's price, for an item whose cost is empty (as an import may leave it).
+                Dim order = "WEB-" & (Now.Ticks Mod 1000000).ToString()
+                Dim payload = New Newtonsoft.Json.Linq.JObject From {
+                    {"version", "1"}, {"order_id", order}, {"occurred_at", DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ssZ")},
+                    {"customer", New Newtonsoft.Json.Linq.JObject From {{"name", "Omar Fathi"}, {"phone", "0923456789"}, {"address", "Souq Al Jumaa, Tripoli"}}},
+                    {"currency_id", CLng(Scalar("SELECT ItemCurrID FROM dbo.TblItem WHERE ItemID=@p0", oil))}, {"discount", 0}, {"shipping", 0}, {"total", 45}, {"payment_reference", "COD"}, {"note", ""},
+                    {"lines", New Newtonsoft.Json.Linq.JArray(
+                        New Newtonsoft.Json.Linq.JObject From {{"line_id", "1"}, {"item_id", oil}, {"unit_id", CLng(Scalar("SELECT UnitID FROM dbo.TblUnity WHERE ItemID=@p0 AND UnitDefult=1", oil))}, {"quantity", 1}, {"price", 45}, {"currency_id", CLng(Scalar("SELECT ItemCurrID FROM dbo.TblItem WHERE ItemID=@p0", oil))}})}}
+                Scalar("CREATE TABLE #r(request_id nvarchar(36), order_id nvarchar(100), state nvarchar(20), status nvarchar(20)); INSERT #r EXEC velrato_store.v1_submit_order @p0, @p1, @p2, @p3; SELECT state FROM #r", Guid.NewGuid(), StoreConnector, order, payload.ToString())
+                VelratoStoreWorker.Tick(company, Threading.CancellationToken.None).GetAwaiter().GetResult()
+                Scalar("UPDATE dbo.TblItem SET ItemCost=NULL WHERE ItemID=@p0; SELECT 1", oil)
+                Dim request = Guid.Parse(Convert.ToString(Scalar("SELECT RequestID FROM sila_store.Inbox WHERE OrderID=@p0", order)))
+                Dim saved = SilaStoreOrders.Approve(SilaStoreDesktop.Repository(), request, False)
+                Assert.True(saved.FatoraID > 0)
+                Assert.Equal("approved", Scalar("SELECT State FROM sila_store.Inbox WHERE OrderID=@p0", order))
+            End Using
+        Finally
+            product.SetValue(Nothing, was)
+            Licence(Nothing)
+        End Try
+    End Sub
 End Class
 
 ' The sales order, on a company of its own where the order workflow is switched on (OrderCompany).
