@@ -46,7 +46,8 @@ Partial Public Class UcItemMasterManagement
         Select Case section
             Case UcItemMasterSection.Store
                 BeginNewStore()
-            ' Every section except Store starts a new category, including CodeSeries.
+            Case UcItemMasterSection.CodeSeries
+                BeginNewSeries()
             Case Else
                 BeginNewCategory(parentCategoryID)
         End Select

@@ -1428,6 +1428,28 @@ Public Class StoresTests
     End Sub
 
     <Fact>
+    Public Sub CodeSeriesPlusOnANewItemStartsANewCodeSeriesOnTheItemDefinitionsPage()
+        Dim main = SignedInMain()
+        Try
+            Dim card = Open(Of FrmItem)(main, "BarItem")
+            Try
+                Click(card, "BtnNew") : Click(card, "BtnNew")
+                Dim series = Member(card, "ItemCodeSeriesName")
+                ' The series box's plus, as its button press reaches the card.
+                Dim plus = New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Plus))
+                Boxes(Sub() GetType(FrmItem).GetMethod("ItemCodeSeriesName_ButtonClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(card, {series, plus}))
+                Dim master = Member(card, "UcItemMasterManagement1")
+                Assert.Equal("0", CType(Member(master, "TxtSeriesID"), Control).Text)
+                Assert.NotEqual("0", CType(Member(master, "TxtCategoryID"), Control).Text)
+            Finally
+                card.Close()
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CodeSeriesMadeForACategoryOnTheItemCardGivesTheNewItemItsCode()
         Dim main = SignedInMain()
         Try
