@@ -54,8 +54,7 @@ Public NotInheritable Class VelratoNursingNoteService
     End Function
 
     Public Shared Function ListNotes(enterNo As Long) As DataTable
-        ' Columns are defined up front so callers get the same schema when the result is empty or
-        ' the query fails.
+        ' Columns are defined up front so callers get the same schema when the result is empty.
         Dim dt As New DataTable()
         dt.Columns.Add("NoteAt", GetType(DateTime))
         dt.Columns.Add("NurseName", GetType(String))
@@ -65,8 +64,9 @@ Public NotInheritable Class VelratoNursingNoteService
         dt.Columns.Add("Respiration", GetType(String))
         dt.Columns.Add("Oxygen", GetType(String))
         dt.Columns.Add("NoteText", GetType(String))
-        ' A non-positive admission number or a missing table gives an empty table, not an error.
-        If enterNo <= 0 OrElse Not TableExists() Then
+        ' A non-positive admission number or a missing table gives an empty table, not an error. A
+        ' check that failed goes on to the query, so its failure reaches the caller.
+        If enterNo <= 0 OrElse (Not TableExists() AndAlso Not lastCheckFailed) Then
             Return dt
         End If
         Dim connStr = MedicalClinicalSql.ConnectionString()
@@ -96,9 +96,8 @@ ORDER BY n.NoteAt DESC,n.NoteID DESC"
                 End Using
             End Using
         Catch
-            ' On failure no partial rows are returned, so a failure looks like a patient with no
-            ' notes.
-            dt.Rows.Clear()
+            ' A failure is thrown to the caller, so it is not shown as a patient with no notes.
+            Throw
         End Try
         Return dt
     End Function

@@ -163,4 +163,17 @@ Public Class ProgramRulesTests
     Public Sub AssistantShowsAPriceWithAFractionAsANumber()
         Assert.Equal("12.50", SilaResultFormatter.FormatCellValue(Nothing, "price", 12.5D))
     End Sub
+
+    <Fact>
+    Public Sub NursingNotesThatCannotBeReadAreAFailureNotAnEmptyList()
+        ' The company's server refuses the connection: nothing listens on its port.
+        Dim data = CType(GetType(FrmMain).Assembly.GetType("TelvaBex.TelvaBexModule", True).GetField("OBJ").GetValue(Nothing), PrivaFen.MainLibalary.EvnolorLibalary)
+        Dim was = data.SQLconn.ConnectionString
+        data.SQLconn.ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=Clinic;User ID=sa;Password=sa;Connect Timeout=3"
+        Try
+            Assert.Throws(Of SqlClient.SqlException)(Function() VelratoNursingNoteService.ListNotes(5))
+        Finally
+            data.SQLconn.ConnectionString = was
+        End Try
+    End Sub
 End Class
