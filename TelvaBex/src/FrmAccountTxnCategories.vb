@@ -149,7 +149,7 @@ Public Class FrmAccountTxnCategories
                        & "»؟ السطور المؤكَّدة به لا تتغير.", Text, MessageBoxButtons.YesNo, _
                        MessageBoxIcon.Question) <> DialogResult.Yes Then Return
                 TelvaBex.SilaAccountTransactionService.DeleteCategory(OBJ.SQLconn.ConnectionString, id, CLng(OBJ.ToDec(User, Nothing)), _rights)
-                LoadCategories()
+                _table.Rows.Remove(CurrentRow)
             Else
                 _table.Rows.Remove(CurrentRow)
             End If

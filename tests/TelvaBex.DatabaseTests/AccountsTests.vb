@@ -1462,8 +1462,14 @@ Public Class AccountsTests
                                                                 M(box, "BtnSave").PerformClick()
                                                                 status &= " | " & M(box, "StatusLabel").Text
                                                                 account = Convert.ToString(list.GetRowCellValue(Rows(list, "CategoryName", "Van fuel").Single(), "TreeName"))
-                                                            End Sub, leave:="FrmSearchTree")
-                Assert.Equal("اختر الحساب المقابل للتصنيف «Van fuel». | حُفظ 1 تصنيف.", status)
+                                                                ' A stored category deleted (and confirmed) keeps a new one not saved yet.
+                                                                M(box, "BtnNew").PerformClick()
+                                                                list.SetRowCellValue(list.FocusedRowHandle, "CategoryName", "Van wash")
+                                                                list.FocusedRowHandle = Rows(list, "CategoryName", "Van tolls").Single()
+                                                                LedgerTests.Boxes(Sub() M(box, "BtnDelete").PerformClick())
+                                                                status &= " | " & Rows(list, "CategoryName", "Van tolls").Count & " " & Rows(list, "CategoryName", "Van wash").Count
+                                                            End Sub, byDefault:=True, leave:="FrmSearchTree")
+                Assert.Equal("اختر الحساب المقابل للتصنيف «Van fuel». | حُفظ 1 تصنيف. | 0 1", status)
                 ' The category picked from the menu puts its account on the line, which is paid from the main cash box and approved.
                 Pressed(screen, DevExpress.XtraEditors.Controls.ButtonPredefines.Glyph)
                 MenuItem("Van fuel").PerformClick()
