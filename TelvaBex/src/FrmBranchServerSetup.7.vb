@@ -139,7 +139,7 @@ Partial Public Class FrmBranchServerSetup
                 Dim status As String
 
                 copy = Await RunAsync(Of VelratoBranchRemoteCopyResult)("تُجلب النسخة الأولى من الشركة…",
-                    Function(say) SilaBranchSeedService.FetchCopy(cloudServer, companyDatabase, branch.Id, branch.Text, machine.Database, say))
+                    Function(say) SilaBranchSeedService.FetchCopy(cloudServer, companyDatabase, branch.Id, branch.Text, machine.Database, machineLogin, machinePassword, say))
                 LastRemote = copy
                 ' A missing status counts as a failure, since only "done" passes.
                 status = If(copy.Status, String.Empty)

@@ -55,10 +55,12 @@ Partial Public NotInheritable Class SilaBranchSeedService
     ''' </summary>
     Public Shared Function FetchCopy(ByVal serverConnectionString As String, ByVal companyDatabase As String,
             ByVal branchId As Long, ByVal branchName As String, ByVal database As String,
+            ByVal loginName As String, ByVal loginPassword As String,
             ByVal progress As Action(Of String)) As VelratoBranchRemoteCopyResult
         Dim profile As New SilaBranchLocalProfile() With {
             .CompanyDatabase = companyDatabase, .Server = New SqlConnectionStringBuilder(serverConnectionString).DataSource,
             .Database = database, .BranchID = CInt(branchId), .BranchName = branchName, .IsServerPc = True,
+            .Login = loginName, .LoginPassword = loginPassword,
             .RestoreConnectionString = serverConnectionString}
         Return VelratoBranchRemoteCopy.PullAndRefresh(TelvaBexModule.OBJ.SQLconn.ConnectionString, profile,
             New Progress(Of String)(Sub(text) Say(progress, text)), CancellationToken.None)
