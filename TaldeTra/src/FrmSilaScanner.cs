@@ -354,12 +354,12 @@ namespace TaldeTra
                 {
                     selectMode.Items.Add("UYVY");
                 }
-                // Devices whose Talletra type is not 1 and that support MJPG start at index 1. All
+                // Devices whose Talletra type is not 1 and that support MJPG start at MJPG. All
                 // others start at the first listed mode.
                 if (1 != TaldeTra.TalletraDevice_GetTalletraType(device)
                     && 0 != (subtype & 2))
                 {
-                    selectMode.SelectedIndex = 1;
+                    selectMode.SelectedIndex = selectMode.Items.IndexOf("MJPG");
                 }
                 else
                 {
