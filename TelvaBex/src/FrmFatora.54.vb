@@ -341,7 +341,7 @@ Partial Public Class FrmFatora
                 Dim Query = "Select FatoraID FROM TblFatora WHERE FatoraID=" & OBJ.ToDec(TempFatoraID) & "  And DocumentType=" & DocumentType & " And Del<>1 "
 
                 If OBJ.CheckRecordExsist(Query) = False Then
-                    XtraMessageBox.Show("عـذراً... الـرجاء التـأكـد مـن رقـم الـفـاتـورة", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    XtraMessageBox.Show("عـذراً... الـرجاء التـأكـد مـن رقـم الـفـاتـورة", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) : Exit Sub
                 End If
             ElseIf e.Button = MouseButtons.Right Then
 

@@ -311,6 +311,8 @@ Public Class SalesTests
                     Dim find = Sub() pick.GetType().GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pick, {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
                     ' An invoice number that the book lacks is refused with the screen's message.
                     Assert.Contains("الـرجاء التـأكـد مـن رقـم الـفـاتـورة", Boxes(find, typed:="9999"))
+                    ' Nothing is loaded for it: the page keeps its title.
+                    Assert.DoesNotContain("9999", CType(Member(back, "XtraTabPageMardodat"), Control).Text)
                     ' The sold invoice's lines come up; a double-click brings the line's item, unit and price to the entry line.
                     Boxes(find, Function() soldLines.RowCount > 0, typed:=sold)
                     Assert.Equal(1, soldLines.RowCount)
