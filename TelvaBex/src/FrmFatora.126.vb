@@ -42,7 +42,10 @@ Partial Public Class FrmFatora
                 .IDNumber = OBJ.ToDec(GridView1.GetRowCellDisplayText(i, colIDNumber)),
                 .NewCurrSar = newSar,
                 .UnitFactor = OBJ.ToDec(GridView1.GetRowCellValue(i, colUnitKmia)),
-                .ItemOnPay = (OBJ.ToDec(GridView1.GetRowCellDisplayText(i, colItemOnPay)) = 1)})
+                .ItemOnPay = (OBJ.ToDec(GridView1.GetRowCellDisplayText(i, colItemOnPay)) = 1),
+                .ItemID = OBJ.ToDec(GridView1.GetRowCellDisplayText(i, colItemID)),
+                .ItemName = GridView1.GetRowCellDisplayText(i, colItemName),
+                .OldSar = OBJ.ToDec(oldSar, "0.000")})
         Next
         Dim focusedRowID = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colIDNumber))
         Dim operationCurrSarf = OBJ.ToDec(CurrSarf.Text)
@@ -105,7 +108,7 @@ Partial Public Class FrmFatora
                         ' A failed batch is reported but does not stop the loop; the history
                         ' entry below is written only for a line whose batch succeeded.
                         If result.Trim <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(result), "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, result, "")
-                        Dim sarText = "تعديل سعر الصنف: [ " & focusedItemID & " - " & focusedItemName & " ]  في [ " & operationTitle & " ] رقم: [ " & operationFatoraID & " ]  من: [ " & focusedOldSar & " ] إلى: [ " & row.NewCurrSar & " ]  عند الساعة: " & Now & " "
+                        Dim sarText = "تعديل سعر الصنف: [ " & row.ItemID & " - " & row.ItemName & " ]  في [ " & operationTitle & " ] رقم: [ " & operationFatoraID & " ]  من: [ " & row.OldSar & " ] إلى: [ " & row.NewCurrSar & " ]  عند الساعة: " & Now & " "
                         If result.Trim = "" Then SetUserHistory(operationDocumentType, operationFatoraID, "تعديل سعر الصنف", sarText)
                     Catch ex As Exception
                         FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", ex, "FrmFatora.UpdateInvoicePricesByRatioAsync", Me, "", "")

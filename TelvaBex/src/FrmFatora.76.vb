@@ -130,6 +130,9 @@ Partial Public Class FrmFatora
         Public Property NewCurrSar As Decimal
         Public Property UnitFactor As Decimal
         Public Property ItemOnPay As Boolean
+        Public Property ItemID As Long
+        Public Property ItemName As String
+        Public Property OldSar As Decimal
     End Class
 
     Private NotInheritable Class InvoiceQuantityCommandSnapshot

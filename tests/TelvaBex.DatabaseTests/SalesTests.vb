@@ -209,6 +209,35 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PriceRatioChangeLogsEachLineWithItsOwnItemAndOldPrice()
+        SignedInCompany.Ensure()
+        Licence(Function(tag) True)
+        Try
+            Using main As New FrmMain()
+                EnsureItems(main)
+                Dim invoice = Open(Of FrmFatora)(main, "BarFatoraPay")
+                Try
+                    Lines(invoice, {"6221000000066", "1", "30"}, {"6221000000073", "1", "40"})
+                    Dim id = CLng(Field(invoice, "FatoraID").Text), sheet = CLng(Field(invoice, "DocumentType").Text)
+                    Dim count = "SELECT COUNT(*) FROM dbo.TblUserHitory WHERE DocumentType=@p0 AND DocumentID=@p1 AND HarakaType=@p2"
+                    ' A 10 % rise on the prices, the update that the price ratio's confirmed double-click runs, logs each line
+                    ' under its own item and old price.
+                    CType(Member(invoice, "AddSarNisba"), Control).Tag = 10D
+                    Dim running As Task = Nothing
+                    Boxes(Sub() running = CType(GetType(FrmFatora).GetMethod("DispatchInvoicePriceRatioUpdateAsync", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(invoice, Nothing), Task),
+                          Function() running IsNot Nothing AndAlso running.IsCompleted AndAlso CInt(Scalar(count, sheet, id, "تعديل سعر الصنف")) = 2)
+                    Dim logged = String.Join(" | ", {"Rice bag 5kg", "Olive oil 1L"}.Select(Function(n) Scalar(count.Replace("COUNT(*)", "MAX(HarakaWasf)") & " AND HarakaWasf LIKE @p3", sheet, id, "تعديل سعر الصنف", "%" & n & "%")))
+                    Assert.Matches("^[^|]*Rice bag 5kg[^|]*من: \[ 30(\.0+)? \][^|]*\|[^|]*Olive oil 1L[^|]*من: \[ 40(\.0+)? \]", logged)
+                Finally
+                    Boxes(AddressOf invoice.Close, answer:=DialogResult.No)
+                End Try
+            End Using
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
     ''' <summary>Enters each line (barcode, quantity, price) on the invoice and saves it; returns the boxes each save showed.</summary>
     Friend Shared Function Lines(invoice As FrmFatora, ParamArray entered()() As String) As String()
         Dim busy = GetType(FrmFatora).GetProperty("IsItemEntryBusy", BindingFlags.Instance Or BindingFlags.NonPublic)
