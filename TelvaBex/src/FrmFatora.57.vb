@@ -47,7 +47,7 @@ Partial Public Class FrmFatora
 
         ' Each branch checks a permission, opens the card, and fills the party fields. Form types
         ' that no branch matches skip straight to the group lookup at the end.
-        If FormType_Number = 1 Or FormType_Number = 14 Then
+        If FormType_Number = 1 Then
 
             ' The permission check runs only when a user row is loaded. With no user row, the card
             ' opens without a check.
@@ -127,7 +127,7 @@ Partial Public Class FrmFatora
             Else
                 TreeName_ButtonClick(Nothing, Nothing)
             End If
-        ElseIf FormType_Number = 2 Or FormType_Number = 16 Then
+        ElseIf FormType_Number = 2 Or FormType_Number = 14 Or FormType_Number = 16 Then
 
             ' This is the same sequence as the customer branch, but it uses the supplier
             ' permission and the "BarSupplier" card key.

@@ -793,6 +793,33 @@ Public Class StoresTests
     End Sub
 
     <Fact>
+    Public Sub ProductionInvoiceWithNoAccountRootOnItsBookAddsItsPartyOnTheSupplierCard()
+        Dim main = SignedInMain()
+        Licence(Function(tag) True)
+        Try
+            Dim doc = Open(Of FrmFatora)(main, "BarFatoraEntaj")
+            Try
+                ' The book names no account root, so the new-party button takes the supplier root, and the card it opens is the
+                ' supplier card (cancelled here).
+                Assert.Equal(0L, CLng(Member(doc, "Sheet_TreeID_FatoraTree")))
+                Dim card = ""
+                Boxes(Sub() GetType(FrmFatora).GetMethod("BtnAddTreeName_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(doc, {Nothing, EventArgs.Empty}), done:=Function() card <> "",
+                      pick:=Function(box)
+                                If Not TypeOf box Is FrmTree Then Return False
+                                card = CType(box, FrmTree).EntryLicensePermission & " " & CType(box, FrmTree).TempParentTreeID
+                                box.DialogResult = DialogResult.Cancel : box.Close()
+                                Return True
+                            End Function)
+                Assert.Equal("BarSupplier " & CLng(Member(doc, "Sheet_TreeID_Supplier")), card)
+            Finally
+                Boxes(AddressOf doc.Close)
+            End Try
+        Finally
+            Licence(Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReceiptPermitMovesTheQuantityThatTheItemMovementAndTheStockMovementReportShow()
         Dim main = SignedInMain()
         Licence(Function(tag) True)
