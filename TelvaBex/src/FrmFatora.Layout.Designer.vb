@@ -1405,6 +1405,8 @@ Partial Class FrmFatora
         Me.FatoraSarType.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.FatoraSarType.Location = New System.Drawing.Point(10, 330)
         Me.FatoraSarType.Name = "FatoraSarType"
+        Me.FatoraSarType.Properties.Items.AddRange(New Object() {"السعر الأول", "السعر الثاني", "السعر الثالث", "سعر التكلفة", "أخر سعر بيع"})
+        Me.FatoraSarType.Tag = "index"
         Me.FatoraSarType.Size = New System.Drawing.Size(1070, 24)
         Me.FatoraID.Location = New System.Drawing.Point(10, 360)
         Me.FatoraID.Name = "FatoraID"

@@ -386,6 +386,8 @@ Partial Class FrmSheet
         '
         Me.FatoraSarType.Dock = System.Windows.Forms.DockStyle.Fill
         Me.FatoraSarType.Name = "FatoraSarType"
+        Me.FatoraSarType.Properties.Items.AddRange(New Object() {"الـكـل", "السعر الأول", "السعر الثاني", "السعر الثالث", "سعر التكلفة", "أخر سعر بيع"})
+        Me.FatoraSarType.Tag = "index"
         '
         'LabelControl5
         '

@@ -223,6 +223,8 @@ Public Class SalesTests
                     Dim count = "SELECT COUNT(*) FROM dbo.TblUserHitory WHERE DocumentType=@p0 AND DocumentID=@p1 AND HarakaType=@p2"
                     ' A 10 % rise on the prices, the update that the price ratio's confirmed double-click runs, logs each line
                     ' under its own item and old price.
+                    ' The double-click goes on only with a price type picked: a sales invoice starts at the first price.
+                    Assert.Equal(0, CType(Member(invoice, "FatoraSarType"), DevExpress.XtraEditors.ComboBoxEdit).SelectedIndex)
                     CType(Member(invoice, "AddSarNisba"), Control).Tag = 10D
                     Dim running As Task = Nothing
                     Boxes(Sub() running = CType(GetType(FrmFatora).GetMethod("DispatchInvoicePriceRatioUpdateAsync", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(invoice, Nothing), Task),
