@@ -149,10 +149,8 @@ Public Class FrmAccountTxnCategories
                        & "»؟ السطور المؤكَّدة به لا تتغير.", Text, MessageBoxButtons.YesNo, _
                        MessageBoxIcon.Question) <> DialogResult.Yes Then Return
                 TelvaBex.SilaAccountTransactionService.DeleteCategory(OBJ.SQLconn.ConnectionString, id, CLng(OBJ.ToDec(User, Nothing)), _rights)
-                _table.Rows.Remove(CurrentRow)
-            Else
-                _table.Rows.Remove(CurrentRow)
             End If
+            _table.Rows.Remove(CurrentRow)
             StatusLabel.Text = "حُذف التصنيف."
         Catch ex As Exception
             StatusLabel.Text = VelratoFailureDiagnostics.CustomerMessage(ex.Message, "تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.")

@@ -54,9 +54,6 @@ Partial Public Class FrmFatora
         ' refreshed and recalculated and the change is still logged.
         Dim isDocumentLocked As Object = (OBJ.ToDec(User) <> 0 AndAlso DonDocumentLable.Visible)
         Dim focusedItemOnPay = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colItemOnPay))
-        Dim focusedOldSar = OBJ.ToDec(GridView1.GetFocusedRowCellValue(colCurrSar), "0.000")
-        Dim focusedItemID = OBJ.ToDec(GridView1.GetFocusedRowCellDisplayText(colItemID))
-        Dim focusedItemName As String = GridView1.GetFocusedRowCellDisplayText(colItemName)
         Dim operationFatoraID = OBJ.ToDec(FatoraID.Text)
         Dim operationDocumentType As Object = DocumentType_Sheet
         Dim operationTitle As String = LblTitel.Text
@@ -71,9 +68,6 @@ Partial Public Class FrmFatora
                     operationFormType,
                     isDocumentLocked,
                     focusedItemOnPay,
-                    focusedOldSar,
-                    focusedItemID,
-                    focusedItemName,
                     operationFatoraID,
                     operationDocumentType,
                     operationTitle)
@@ -82,7 +76,7 @@ Partial Public Class FrmFatora
         SetUserHistory(operationDocumentType, operationFatoraID, "تغيير أسعار الفاتورة", changeTxt)
     End Function
 
-    Private Async Function UpdateInvoicePricesByRatioAsync(useAsyncIO As Boolean, rows As List(Of InvoicePriceRatioRowSnapshot), focusedRowID As Long, operationCurrSarf As Decimal, operationFormType As Integer, isDocumentLocked As Boolean, focusedItemOnPay As Decimal, focusedOldSar As Decimal, focusedItemID As Long, focusedItemName As String, operationFatoraID As Long, operationDocumentType As Integer, operationTitle As String) As Task
+    Private Async Function UpdateInvoicePricesByRatioAsync(useAsyncIO As Boolean, rows As List(Of InvoicePriceRatioRowSnapshot), focusedRowID As Long, operationCurrSarf As Decimal, operationFormType As Integer, isDocumentLocked As Boolean, focusedItemOnPay As Decimal, operationFatoraID As Long, operationDocumentType As Integer, operationTitle As String) As Task
         Try
             Try
                 ' Splash-screen errors are ignored so the update still runs.
